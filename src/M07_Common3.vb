@@ -1,0 +1,97 @@
+Namespace Torlafen.Net
+
+    Module M07_Common3
+
+        ' ============================================================
+        ' M07_Common3  -  Common routines
+        ' ============================================================
+
+        Public G_OldCursor As System.Windows.Forms.Cursor
+
+        ''' <summary>
+        ''' End stops the process at once, so form closing events, Dispose and Finally blocks do not
+        ''' run.
+        ''' </summary>
+        Sub App_End()
+            End
+        End Sub
+
+        Sub Imp2_ProgressBar(ByVal Position As Integer, ByVal Count As Integer)
+            Dim Msgbar As String
+            ' Example: Position 3 and Count 10 give "3/10".
+            Msgbar = Position.ToString + "/" + Count.ToString
+            frmImp2.test.Variable = Msgbar
+        End Sub
+
+        Sub GUI_ProgressBar(ByVal Frm As System.Windows.Forms.Form, ByVal Position As Integer, ByVal Count As Integer)
+            ' Without a form no status text is shown.
+            If IsNothing(Frm) Then Exit Sub
+
+            Dim Msgbar As String
+            Msgbar = Position.ToString + "/" + Count.ToString
+            GUI_MessBar(Msg(311, -1) + " " + GetBalInterval2(BDT.BalTime2) + " ... " + Msgbar, 4)
+        End Sub
+
+        Sub APP_DoEvents()
+            ' Pending messages are processed here, so event handlers can run again during the long
+            ' work.
+            System.Windows.Forms.Application.DoEvents()
+        End Sub
+
+        Sub StoreCursor()
+            ' Only one cursor is kept, so a second StoreCursor before RestoreCursor overwrites the
+            ' first.
+            G_OldCursor = System.Windows.Forms.Cursor.Current
+        End Sub
+
+        Sub RestoreCursor()
+            System.Windows.Forms.Cursor.Current = G_OldCursor
+        End Sub
+
+        Sub CursorWait2Current()
+            System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
+        End Sub
+
+        Sub CursorDefault2Current()
+            System.Windows.Forms.Cursor.Current = Cursors.Default
+        End Sub
+
+        Sub CursorCross2Current()
+            System.Windows.Forms.Cursor.Current = Cursors.Cross
+        End Sub
+
+        Sub CursorSizeAll2Current()
+            System.Windows.Forms.Cursor.Current = Cursors.SizeAll
+        End Sub
+        Sub CursorSizeNWSE2Current()
+            System.Windows.Forms.Cursor.Current = Cursors.SizeNWSE
+        End Sub
+
+        Sub CursorArrow2Current()
+            System.Windows.Forms.Cursor.Current = Cursors.Arrow
+        End Sub
+
+        Sub CursorHelp2Current()
+            System.Windows.Forms.Cursor.Current = Cursors.Help
+        End Sub
+
+        Function App_StartupPath() As String
+            Return System.Windows.Forms.Application.StartupPath
+        End Function
+
+        Function App_ProductName() As String
+            Return System.Windows.Forms.Application.ProductName
+        End Function
+
+
+        Sub App_EnableVisualStyles()
+            System.Windows.Forms.Application.EnableVisualStyles()
+        End Sub
+
+        Sub App_SetCompatibleTextRenderingDefault()
+            ' This must run before the first window is created, or it throws.
+            System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(False)
+        End Sub
+    End Module
+
+End Namespace

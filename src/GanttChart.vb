@@ -20,4 +20,5 @@ Public Class ValueUpdatedEventArgs : Inherits EventArgs
         End Get
     End Property
 End Class
+Public Delegate Sub ValueUpdatedEventHandler(sender As Object, e As ValueUpdatedEventArgs)
 End Namespace

@@ -2054,6 +2054,24 @@ Module M02_Declar
     ''' Program configuration. Most fields share a name with a G_KEY_ constant above. Colours are
     ''' Integer values.
     ''' </summary>
+    ' Parameters of an automatic run (/A=...): the command line fills them, the gross-error trials read them.
+    Public Structure TypeAC
+        Dim Ac As String
+        Dim Task As String
+        Dim BegDate As String
+        Dim EndDate As String
+        Dim StepMinutes As Integer
+        Dim ExportPref As String
+        Dim NoImport As Boolean
+        Dim NoExport As Boolean
+        Dim NoHistory As Boolean
+        Dim StatusMax As Double
+        Dim RunF As Form
+        Dim MessGEE As String
+        Dim StatusGEE As Double
+    End Structure
+    Public ParAC As TypeAC
+
     <Serializable()> Public Structure TypeCFG
         Dim Lang As Integer            '  User language   1-Czech,2-English,3-German
         Dim Debug As Integer           ' Debug flag=0/1/2/3

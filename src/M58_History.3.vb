@@ -181,7 +181,7 @@ Partial Module M58_History
 
     Public Sub SaveHistRec2(ByVal DTM1 As Date, ByVal QTP As String, ByVal QID As Integer, _
             ByVal QNM As String, ByVal CID As Integer, ByVal CNM As String, ByVal QUT As String, ByVal MTp As String, _
-            ByVal MTag As String, ByVal MVal, ByVal rval, ByVal AErr)
+            ByVal MTag As String, ByVal MVal As Object, ByVal rval As Object, ByVal AErr As Object)
 
         On Error GoTo Err_Renamed
         Dim iid As Integer

@@ -115,6 +115,8 @@ Partial Module M58_History   'PROCS FROM HISTORY AND TABLES IN DATABASE:
       Dim TabIdx, TpIdx, QtyIdx, CompIdx, GrpIdx, ExpIdx As Integer
       Dim InitDate, LastDate As Date
       Dim QLimit As Double
+      Dim FullName As String
+      Dim OK As Boolean
    End Structure
 
    <Serializable>

@@ -6,10 +6,6 @@ Imports System.Data.OleDb
 Namespace Torlafen.Net
 Partial Module M58_History
 
-    Public Structure TypeHST
-        Dim FullName As String
-        Dim OK As Boolean
-    End Structure
 
     Public FDB, FDB_Init As TypeFDB
     Public HDB, HDB_Init As TypeHDB

@@ -29,7 +29,7 @@ L_EXIT:
     ''' <summary>
     ''' Case-insensitive match; returns -1 when not found or when vntItem is Nothing.
     ''' </summary>
-    Function GetPosInArray(vntItem, vntArr As Object()) As Integer
+    Function GetPosInArray(vntItem As Object, vntArr As Object()) As Integer
         Dim GetPosInArray2 As Integer
         Dim I As Integer
 
@@ -198,7 +198,7 @@ L_EXIT:
     ''' For example, "1,234.5" has the dot after the comma, so the comma goes to CancelCode and the
     ''' rest is read with a dot as the decimal mark.
     ''' </summary>
-    Public Function NumContent(strVal As String, TheValue) As Boolean
+    Public Function NumContent(strVal As String, TheValue As Object) As Boolean
         Dim TmpVal As Double
         Dim DotPos As Integer, CommaPos As Integer
         NumContent = False
@@ -471,7 +471,7 @@ L0:
         On Error GoTo 0
     End Function
 
-    Function ItemPresent(Dst As DataSet, strCol As String, vntItem, Optional ItemPos As Integer = 0) As Boolean
+    Function ItemPresent(Dst As DataSet, strCol As String, vntItem As Object, Optional ItemPos As Integer = 0) As Boolean
         Dim vntArr() As Object, TestPos As Integer
 
         vntArr = GetRstColumn(Dst, strCol)
@@ -669,7 +669,7 @@ L_EXIT:
     ''' <summary>
     ''' Each character of Delim is an allowed delimiter, and each may appear once.
     ''' </summary>
-    Sub NameWithSpecDelims(ByRef KeyAscii As Integer, strKeyDownText As String, Optional Delim = ".")
+    Sub NameWithSpecDelims(ByRef KeyAscii As Integer, strKeyDownText As String, Optional Delim As Object = ".")
         Dim strChar As String
         Dim Pos As Integer
 

@@ -52,7 +52,7 @@ Partial Module M13_Files
                 SortStreams()   'pro spravne razeni streamu v Result.res
                 ' The single-result layout is used when BilSlo is 0 or .C.n is 1.
                 If SLV.BilSlo = 0 Or .C.n = 1 Then
-                    SaveResSingle(FileNum) 'single result
+                    SaveResSingle(FileNum, True) 'single result
                 Else
                     ' bRC decides the output layout here and also whether imbalances are checked
                     ' near the end of the report.
@@ -251,8 +251,9 @@ Partial Module M13_Files
                 ' The X section is printed only when at least one entry has an accessory or a type
                 ' other than f. If every entry is free and of type f, the section is left out.
                 bXPresent = False
+                Dim WhereUsed As String = ""
                 For i2 = 1 To .X.n
-                    If Not IsAccessoryFree("X", i2) Then bXPresent = True : Exit For
+                    If Not IsAccessoryFree("X", i2, Nothing, WhereUsed, WhereUsed, False) Then bXPresent = True : Exit For
                     If .X.Tp(i2) <> ValTP.f Then bXPresent = True : Exit For
                 Next
                 If bXPresent Then

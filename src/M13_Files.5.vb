@@ -286,7 +286,7 @@ Partial Module M13_Files
                             sUnit = GetStreamUnit("MF", k)
                         ElseIf BDT.EnS(L) = 1 Then
                             F = BDT.Strm.OutV(L) / FF
-                            sUnit = GetShortUnitJ(GetStreamUnit("HF"))
+                            sUnit = GetShortUnitJ(GetStreamUnit("HF", 0))
                         End If
                         ID = FmtNum(F, 9, 3)
                         Desc = BDT.Strm.Desc(L)
@@ -440,7 +440,7 @@ Partial Module M13_Files
 
     Public Function GetHeadLine(ByVal VarTP As String, ByVal HeadID As String, ByVal HeadRest As String) As String
         Dim VarTPLen As Integer, NewLen As Integer, Txt As String
-        VarTPLen = GetMaxLength(VarTP, )
+        VarTPLen = GetMaxLength(VarTP)
         NewLen = VarTPLen - 10
         If NewLen < 0 Then NewLen = 0
         Txt = Space(80)

@@ -1094,7 +1094,7 @@ dtas2:
             ' The buffer reaches disk only here, after all sections, including the DTA_Save*
             ' calls, have finished. An exception anywhere earlier leaves the buffered sections
             ' unwritten and Result False.
-            G_SB.SaveOnDisk(FileDTA, Nothing)
+            G_SB.SaveOnDisk(FileDTA)
 
             G_SB.sb = Nothing
 

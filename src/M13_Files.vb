@@ -163,7 +163,7 @@ Partial Module M13_Files
             ' The existing file is deleted before the new text is written, so a failure in
             ' SaveOnDisk leaves no file at that path.
             KillFile(FileBDT)
-            G_SB.SaveOnDisk(FileBDT, Nothing)
+            G_SB.SaveOnDisk(FileBDT)
             G_SB.sb = Nothing
             SaveHistComm(BDT.BalTime2 & "")
         Catch ex As Exception

@@ -423,7 +423,7 @@ Function GetBalanceBasis(ByVal RateUnit As String) As Integer
    End If
 End Function
 
-Function GetStreamFact(VarTP As String, StrmPos As Integer, ByRef MBUnit As String) As Double
+Function GetStreamFact(VarTP As String, StrmPos As Integer, Optional ByRef MBUnit As String = "") As Double
    'Updated 6.2.2011'
    'Returns target stream unit factor - AND - UNIT 
    'relative to COMMON stream unit

@@ -442,7 +442,7 @@ Partial Module M50_Excel
                 Next
                 G_SB.PrintLine(0, SS)
             Next
-            G_SB.SaveOnDisk(Nam, Nothing)
+            G_SB.SaveOnDisk(Nam)
             G_SB.sb = Nothing
         End If
         ' The message box blocks until OK is clicked, so the user can close the workbook first.

@@ -138,7 +138,7 @@ Partial Module M82_Libra
     ' tak, jak je zadano v n1, n2, n3
     ' 
     '------------------------------------------------------------------
-    Public Function FmtExp(ByVal X As Object, ByVal n1 As Integer, ByVal n2 As Integer, ByVal n3 As Integer) As String
+    Public Function FmtExp(ByVal X As Object, Optional ByVal n1 As Integer = 1, Optional ByVal n2 As Integer = 3, Optional ByVal n3 As Integer = 2) As String
 
         ' kontrola parametru
         If n1 < 0 Then Return ""
@@ -172,7 +172,7 @@ Partial Module M82_Libra
     ' a jinak
     ' v exponencialnim tvaru
     '------------------------------------------------------------------
-    Public Function FmtNum(ByVal X As Object, ByVal n1 As Integer, ByVal n2 As Integer, Optional ByVal PrevStr As String = "", Optional ByVal PrevStrLen As Integer = 0) As String
+    Public Function FmtNum(ByVal X As Object, ByVal n1 As Integer, Optional ByVal n2 As Integer = 0, Optional ByVal PrevStr As String = "", Optional ByVal PrevStrLen As Integer = 0) As String
 
         Dim s As String
         Dim n3 As Integer
@@ -256,7 +256,7 @@ Partial Module M82_Libra
     ' vrati string s Txt oriznutym, pripadne 
     ' doplnenym mezerami na pozadovanou delku n.
     '------------------------------------------------------------------
-    Public Function FmtTxt(ByVal Txt As String, ByVal n As Integer, ByVal ToLeft As Boolean, Optional ByVal PrevStr As String = "", Optional ByVal PrevStrLen As Integer = 0) As String
+    Public Function FmtTxt(ByVal Txt As String, ByVal n As Integer, Optional ByVal ToLeft As Boolean = False, Optional ByVal PrevStr As String = "", Optional ByVal PrevStrLen As Integer = 0) As String
 
         Dim s As String
         Dim t As String
@@ -714,7 +714,7 @@ Partial Module M82_Libra
         For i = LBound(TheLine, 1) To UBound(TheLine, 1)
             G_SB.PrintLine(FileNum, TheLine(i))
         Next
-        G_SB.SaveOnDisk(TheFile, Nothing)
+        G_SB.SaveOnDisk(TheFile)
     End Sub
 
 

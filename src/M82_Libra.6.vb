@@ -559,7 +559,7 @@ ByVal intDelimPos As Integer) As String
     End Function
 
     Public Function IsAppDbl(ByVal strVal As String,
-  ByRef dblAppVal As Double) As Boolean
+  Optional ByRef dblAppVal As Double = 0) As Boolean
 
         Return ValueIsDouble(strVal, dblAppVal)
     End Function

@@ -155,7 +155,7 @@ Err_Routine:
         Loop
     End Sub
 
-    Public Sub CancelCode2(ByRef Text As String, ByVal code As String)
+    Public Sub CancelCode2(ByRef Text As String, Optional ByVal code As String = "&")
 
 
         Dim ChPos As Integer

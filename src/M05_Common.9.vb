@@ -239,6 +239,33 @@ Partial Module M05_Common
     End Sub
 
 
+    ''' <summary>
+    ''' User functions that a variable can take its input from (PrepX.UDE): the user equations
+    ''' with Used = 0, which RunPreprocess evaluates instead of the solver. UF2 and UF3 pick from the
+    ''' same list (UF3 for auxiliaries).
+    ''' </summary>
+    Public Sub UF_Array(ByRef Arr2D As String(,))
+        Dim i As Integer, n As Integer = -1
+        ReDim Arr2D(0, 1)
+        If BDT.UDE.n > 0 Then ReDim Arr2D(BDT.UDE.n - 1, 1)
+        For i = 1 To BDT.UDE.n
+            If BDT.UDE.Used(i) = 0 Then
+                n += 1
+                Arr2D(n, 0) = BDT.UDE.ID(i)
+                Arr2D(n, 1) = BDT.UDE.Desc(i)
+            End If
+        Next i
+        If n >= 0 Then RedimPreserveStr2(Arr2D, n, 1) Else ReDim Arr2D(0, 1)
+    End Sub
+
+    Public Sub UF2_Array(ByRef Arr2D As String(,))
+        UF_Array(Arr2D)
+    End Sub
+
+    Public Sub UF3_Array(ByRef Arr2D As String(,))
+        UF_Array(Arr2D)
+    End Sub
+
     Public Sub FillFuncArray4(ByRef Arr2D As String(,))
         Dim I As Integer
         ReDim Arr2D(0, 1)

@@ -193,7 +193,7 @@ Sub ReorderVector(ByVal intStart As Integer, ByVal strOrig() As String, ByVal in
     Next
 End Sub
 '-------------------------------------------------------------------------------
-Sub SortAndOrderArray(ByVal intStart As Integer, ByRef strArray(,) As String, ByVal Idx As Integer)
+Sub SortAndOrderArray(ByVal intStart As Integer, ByRef strArray(,) As String, Optional ByVal Idx As Integer = 0)
 '/##spec/trida/funkce/premenne/52 Popis.
     Dim intRow, intCol, intSortedArr, intDimension As Integer    '/##spec/trida/funkce/premenne/53 Popis.
     Dim intSortPos() As Integer                                                             '/##spec/trida/funkce/premenne/54 Popis.

@@ -62,7 +62,7 @@ Partial Module M82_Libra
 		'FindItemPositionArray2D
 		Return GetArrayIdx(StartRow, TheName, TheArray, ColIdx)
 	End Function
-	Public Function GetArrayIdx(StartRow As Integer, TheName As String, ByVal TheArray(,) As String, ColIdx As Integer) As Integer
+	Public Function GetArrayIdx(StartRow As Integer, TheName As String, ByVal TheArray(,) As String, Optional ColIdx As Integer = 0) As Integer
 		If IsArrayOK(TheArray) Then
 			' The function name is the loop variable, so the row found is already the return
 			' value.

@@ -867,7 +867,7 @@ ByVal Idx As Integer)
     End Function
 
     Public Function ReplaceCode(ByVal strText As String,
-    ByVal strOldChr As String, ByVal strNewChr As String) As String
+    ByVal strOldChr As String, Optional ByVal strNewChr As String = "") As String
 
         Dim intPos, IntOldLen, intNewLen As Integer
         ReplaceCode = strText

@@ -63,8 +63,8 @@ Partial Module M82_Libra
     Public Function GetSubstring(ByVal strOrigString As String,
                              ByVal InitChar As String,
                              ByVal LastChar As String,
-                             ByRef InitPos As Integer,
-                             ByRef LastPos As Integer) As String
+                             Optional ByRef InitPos As Integer = 0,
+                             Optional ByRef LastPos As Integer = 0) As String
 
         InitPos = 0
         LastPos = 0

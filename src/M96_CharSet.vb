@@ -1,6 +1,6 @@
 Namespace Torlafen.Net
 Module M96_CharSet
-    Public Function GetFontObj(ByVal objFont As System.Drawing.Font, ByVal intCharset As Integer, ByVal strFName As String, ByVal FSize As Single) As Font
+    Public Function GetFontObj(ByVal objFont As System.Drawing.Font, ByVal intCharset As Integer, ByVal strFName As String, Optional ByVal FSize As Single = 0) As Font
         Dim oS As System.Drawing.FontStyle
         oS = FontStyle.Regular
         If objFont.Italic = True Then oS = FontStyle.Italic
@@ -18,7 +18,7 @@ Module M96_CharSet
         Return objFont
     End Function
 
-    Public Sub SetFontObj(ByRef Frm As System.Windows.Forms.Form, ByVal intCharset As Integer, ByVal strFName As String, ByVal FSize As Single)
+    Public Sub SetFontObj(ByRef Frm As System.Windows.Forms.Form, ByVal intCharset As Integer, ByVal strFName As String, Optional ByVal FSize As Single = 0)
         Dim C As Control
         ' A control whose font cannot be built is skipped and the loop goes on.
         On Error Resume Next

@@ -1,6 +1,13 @@
 Namespace Torlafen.Net
 Public Class frmEdit
 
+    ''' <summary>
+    ''' WorkMode.wMode 7 shows a task for review (the schema is drawn inverted): the table is read-only.
+    ''' </summary>
+    Friend Enum enumWorkModes
+        foReadOnly = 7
+    End Enum
+
     Dim L_KeyDownTxt As String
     Dim L_KeyUpTxt As String
     Dim L_ColIdx As Integer

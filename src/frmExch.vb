@@ -10,6 +10,13 @@ Namespace Torlafen.Net
 ''' </summary>
 Public Class frmExch
 
+    ''' <summary>
+    ''' Help topic of this editor, numbered with the other task editors (nodes 18, functions 28).
+    ''' </summary>
+    Friend Enum HelpIdx
+        HlpCfgExchanger = 20
+    End Enum
+
     ' Constants
     Dim L_LightGray As Integer
     Dim L_Title As String

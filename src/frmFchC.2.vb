@@ -109,7 +109,7 @@ Partial Public Class frmFchC
         Data(0, 0) = Msg(1844) : Data(0, 1) = 0
         Data(1, 0) = Msg(1845) : Data(1, 1) = 1
         Data(2, 0) = Msg(1846) : Data(2, 1) = 2
-        AddArrayItems2(Combo14, Data, , 1)
+        AddArrayItems2(Combo14, Data, 0, 1)
         L_Part = 0
 
         FillGrid()
@@ -124,7 +124,7 @@ Partial Public Class frmFchC
         SetEnabled(0)
         SetButtons()
 
-        Object_TabIndex(Me, Text1)
+        Object_TabIndex(Me, Text1, 0)
 
         DescForm()
 
@@ -142,7 +142,7 @@ Exit_Sub:
         End If
         Exit Sub
 Err_:
-        ErrDisply("Form_Load")
+        ShowErrorVBW("Form_Load")
         GoTo Exit_Sub
     End Sub
 

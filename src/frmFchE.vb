@@ -249,7 +249,7 @@ errHandler:
         G_Exc.Arr = GetItemArray(4, L_Array)
         Call SaveExcelSheets(Me, strWrkSheets, strWrkTitles, _
                              New String()() {strTitle2}, New String()() {strForms2}, _
-                             New String(,)() {G_Exc.Arr}, 7)
+                             New String()(,) {G_Exc.Arr}, 7)
         WRK.JustName = wrn
     End Sub
     Private Sub cmdHelp_Click(sender As Object, e As EventArgs) Handles cmdHelp.Click

@@ -69,7 +69,7 @@ Public Class frmFchM
         End If
         Font = GetFontObj(Font, CFG.Charset, CFG.FName)
         '
-        Call AddArrayItems2(Combo14, New String(,) {{Msg(1843, 0), "-1"}}, 0)
+        Call AddArrayItems2(Combo14, New String(,) {{Msg(1843, 0), "-1"}}, 0, 1)
         '
         DescForm()
         '
@@ -87,7 +87,7 @@ Public Class frmFchM
         SetEnabled(0)
         SetButtons()
         '
-        Object_TabIndex(Me, Text1)
+        Object_TabIndex(Me, Text1, 0)
         L_Activated = True
         '
         Call Form_Resize(Nothing, Nothing)
@@ -410,7 +410,7 @@ Error_Handler:
     Private Sub Command17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Command17.Click
         L_Part = 1
         SetEnabled(L_Part)
-        If IsPropertyMissing("FHEAT") Then Exit Sub
+        If IsPropertyMissing("FHEAT", "") Then Exit Sub
         '
         SEL.DstTP = "CA"
         SEL.SelID = Text1(7).Text
@@ -862,7 +862,7 @@ Error_Handler:
     Private Sub ReadGArray()
         ' Reads all mixtures and puts them to the array
         Dim SQLstring As String
-        SQLstring = GetMixsSQL()
+        SQLstring = GetMixsSQL("")
         FileToArray(PathTo.Data, "RFCH.ACCDB", SQLstring, L_Array)
         Dim upp As Integer = L_Array.GetUpperBound(1)
         ' The array is padded to six columns so indexes 0..5 are always valid, even when the query
@@ -874,7 +874,7 @@ Error_Handler:
     Private Sub ReadGArray2(ByVal strCCounter As String)
         ' Reads all mixture components and puts them to the array
         Dim SQLstring As String
-        SQLstring = GetMixCompsSQL(strCCounter)
+        SQLstring = GetMixCompsSQL(strCCounter, "", "")
         FileToArray(PathTo.Data, "RFCH.ACCDB", SQLstring, L_Array2)
         Dim upp As Integer = L_Array2.GetUpperBound(1)
         ' The array is padded to three columns: counter, name, fraction.
@@ -1182,17 +1182,17 @@ Error_Handler:
                 If IsRecordNew(0, blnUpdate) Then
                     ' NewVals receives the text values 1..5; existing rows are compared against
                     ' grid columns 1..5.
-                    Orig = GetFullString_Txt(Text1, 1, 5, NewVals)
+                    Orig = GetFullString_Txt(Text1, 1, 5, NewVals, False)
                     If blnUpdate Then
-                        Compare = GetFullString_Rst(Grid, L_RowIdx, 1, 5, Nothing)
+                        Compare = GetFullString_Rst(Grid, L_RowIdx, 1, 5, Nothing, False)
                     End If
                 End If
             Case 1
                 If IsRecordNew(1, blnUpdate) Then
                     ' NewVals receives the text values 6..8, compared against grid columns 0..2.
-                    Orig = GetFullString_Txt(Text1, 6, 8, NewVals)
+                    Orig = GetFullString_Txt(Text1, 6, 8, NewVals, False)
                     If blnUpdate Then
-                        Compare = GetFullString_Rst(Grid2, L_RowIdx2, 0, 2, Nothing)
+                        Compare = GetFullString_Rst(Grid2, L_RowIdx2, 0, 2, Nothing, False)
                     End If
                 End If
         End Select
@@ -1359,7 +1359,7 @@ CloseDB: myConnect.Close() : myConnect.Dispose() : myConnect = Nothing
                 ' The name for messages is read from the selected row, so L_RowIdx or L_RowIdx2
                 ' must be valid here.
                 strMixName = Grid.Rows(L_RowIdx).Cells(1).Value.ToString
-                strDelSQL = GetDeleteMixSQL(intPart, strCCounter)
+                strDelSQL = GetDeleteMixSQL(intPart, strCCounter, "")
                 '
                 If Not ExecuteDML(myConnect, strDelSQL) Then DeleteMix = 1
             Case 1
@@ -1579,7 +1579,7 @@ CloseDB: myConnect.Close() : myConnect.Dispose() : myConnect = Nothing
         Dim i, j As Integer
         ' The field order here sets the six export columns built in cmdExcel_Click.
         Const vbFields3 As String = "CC.NAME,CC.CAS,CC.TP_DESC,CC.MW,CC2.NAME,M.FRACT"
-        SQLstring = GetMixCompsSQL("", vbFields3)
+        SQLstring = GetMixCompsSQL("", vbFields3, "")
         FileToArray(PathTo.Data, "RFCH.ACCDB", SQLstring, TempArr)
         ReDim arr(0, 0)
         If Trim(TempArr(0, 0) & "") = "" Then

@@ -431,6 +431,26 @@ Public Class frmFunc
 
 #Region " COMMAND BUTTONS GRID 1 "
 
+    Private Sub cmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' Adds a function with a free ID as the last row; row r stays function r + 1.
+        If IsLimitReached("F") Then Exit Sub
+        Dim TheName As String = ""
+        AcceptFunctions()
+        EnhanceVarCount("F")
+        UpdateArrays()
+        FreeName("F", TheName)
+        PutName("F", TheName)
+        BDT.F.Desc(BDT.F.n) = ""
+        FuncArray()
+        FillRows()
+        L_RowIdx = BDT.F.n - 1
+        L_ColIdx = 0
+        grdFunc.CurrentCell = grdFunc.Rows(L_RowIdx).Cells(L_ColIdx)
+        RefillGrid2()
+        ResizeDBGridCols()
+        grdFunc.Focus()
+    End Sub
+
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
 
         If L_RowIdx < 0 Then Exit Sub

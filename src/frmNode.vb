@@ -67,7 +67,7 @@ Public Class frmNode
 
         ' If either preparation step returns False, L_Elems and L_RHeats stay False, and the
         ' element-balance and reaction-heat options then act as unavailable.
-        If UnitsBDT(True) Then
+        If UnitsBDT(True, True) Then
             If PrepareOutV() Then
                 L_Elems = IsElemAvail(L_ElemsMess)
                 L_RHeats = IsRHeatAvail(L_RHeatsMess)
@@ -2040,7 +2040,7 @@ Public Class frmNode
         SLV.BilSlo = 0
         If BDT.C.n > 1 Then SLV.BilSlo = 1
 
-        If UnitsBDT(True) Then
+        If UnitsBDT(True, True) Then
             If PrepareOutV() Then
 
                 HNodIdx = BDT.HNode.Node(HNodePos)

@@ -1,6 +1,13 @@
 Namespace Torlafen.Net
 Public Class frmNodeR
 
+    ''' <summary>
+    ''' WorkMode.wMode 7 shows a task for review (the schema is drawn inverted): nothing is accepted.
+    ''' </summary>
+    Friend Enum eWorkMode
+        REVIEW = 7
+    End Enum
+
 #Region "Declarations of module variables"
 
     Private L_Title As String
@@ -42,8 +49,8 @@ Public Class frmNodeR
         ' once the grids exist.
         L_Activated = True
 
-        chkRHeat.Enabled = IsRHeatAvail()
-        chkElements.Enabled = IsElemAvail()
+        chkRHeat.Enabled = IsRHeatAvail("")
+        chkElements.Enabled = IsElemAvail("")
 
         L_RowIdx = 0
         ' FillGrid must run before RefillGrid2 and DescForm, because both read L_Grid(L_RowIdx,

@@ -3,6 +3,14 @@ Option Explicit On
 Namespace Torlafen.Net
 Public Class frmSelec2
 
+    ''' <summary>
+    ''' Source kind (src.src) whose values are imported from dated text files: GetLatestDate finds
+    ''' the newest one.
+    ''' </summary>
+    Friend Enum eImpSrc
+        Import = 6
+    End Enum
+
     Dim L_Resized As Boolean
     Dim L_MaxLen As Integer
     ''' <summary>

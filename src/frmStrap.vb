@@ -458,7 +458,7 @@ Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Cl
 
             SaveExcelSheets(Me, {strPATH}, {strSHEET},
                             New String()() {hdrArr}, New String()() {fmtArr},
-                            New String(,)() {G_Exc.Arr},
+                            New String()(,) {G_Exc.Arr},
             7)
 
         Case Else
@@ -492,7 +492,7 @@ Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Cl
 
             SaveExcelSheets(Me, {strPATH}, {strSHEET},
                             New String()() {hdrArr}, New String()() {fmtArr},
-                            New String(,)() {G_Exc.Arr},
+                            New String()(,) {G_Exc.Arr},
             7)
     End Select
 

@@ -469,5 +469,92 @@ Function GetStreamFact(VarTP As String, StrmPos As Integer, ByRef MBUnit As Stri
 
 End Function
 
+
+''' <summary>
+''' Variable type of a unit as the task lists use it: "T", "P", "HF", "MF" (an amount per time),
+''' "M", "C"; any other known unit gives "V" with its auxiliary type in AuxType. An empty or
+''' unknown unit gives "".
+''' </summary>
+Public Function GetVarType(ByVal TheUnit As String, ByRef AuxType As String) As String
+   Dim TimeU As String = ""
+   AuxType = ""
+   TheUnit = UCase(Trim(TheUnit))
+   If TheUnit = "" Then Return ""
+   If IsThisUnitType(TheUnit, "T") Then Return "T"
+   If IsThisUnitType(TheUnit, "P") Then Return "P"
+   If IsHDutyUnit(TheUnit) Then Return "HF"
+   GetMassUnit(TheUnit, TimeU)
+   If TimeU <> "" AndAlso IsThisUnitType(TimeU, "TM") AndAlso GetBalanceBasis(TheUnit) >= 0 Then Return "MF"
+   If GetBalanceBasis(TheUnit) = 0 Then Return "M"
+   If IsThisUnitType(TheUnit, "C") Then Return "C"
+   AuxType = GetAuxType(TheUnit, 0)
+   If AuxType = "U" Then AuxType = "" : Return ""
+   Return "V"
+End Function
+
+''' <summary>
+''' Takes the unit written in brackets in a description, e.g. "[kg/h] Fuel" gives "KG/H" in Unit
+''' and "Fuel" in Desc. Without brackets both stay as they are.
+''' </summary>
+Public Sub UnitFromDesc(ByVal VarTP As String, ByRef Desc As String, ByRef Unit As String)
+   Dim i1 As Integer = InStr(Desc & "", "[")
+   If i1 = 0 Then Exit Sub
+   Dim i2 As Integer = InStr(i1 + 1, Desc & "", "]")
+   If i2 = 0 Then Exit Sub
+   Unit = UCase(Trim(Mid(Desc, i1 + 1, i2 - i1 - 1)))
+   Desc = Trim(Left(Desc, i1 - 1) & Mid(Desc, i2 + 1))
+End Sub
+
+''' <summary>
+''' Unit of the auxiliary variable AuxID from its description, in brackets ("[KG/H]"), or DefUnit
+''' when the description holds none. NoBrackets drops the brackets from either.
+''' </summary>
+Public Function AuxUnitFromDesc2(ByVal AuxID As String, ByVal DefUnit As String, ByVal NoBrackets As Boolean) As String
+   Dim Unit As String = ""
+   Dim pos As Integer = GetVectorIdx(1, AuxID, M02_Declar.BDT.A.ID)
+   If pos > 0 Then
+      Dim Desc As String = M02_Declar.BDT.A.Desc(pos)
+      UnitFromDesc("V", Desc, Unit)
+   End If
+   Dim Res As String = If(Unit <> "", "[" & Unit & "]", DefUnit)
+   If NoBrackets Then Res = Res.Replace("[", "").Replace("]", "")
+   Return Res
+End Function
+
+''' <summary>
+''' Unit written in the description Desc of the auxiliary variable ID (its own description when
+''' Desc is empty); VarTP receives the variable type of that unit ("U" when it has none).
+''' </summary>
+Public Function AuxUnitFromDesc(ByVal ID As String, ByVal Desc As String, ByRef VarTP As String) As String
+   Dim Unit As String = ""
+   Dim AuxTp As String = ""
+   If Trim(Desc & "") = "" Then
+      Dim pos As Integer = GetVectorIdx(1, ID, M02_Declar.BDT.A.ID)
+      If pos > 0 Then Desc = M02_Declar.BDT.A.Desc(pos)
+   End If
+   UnitFromDesc("V", Desc, Unit)
+   VarTP = ""
+   If Unit <> "" Then
+      VarTP = GetVarType(Unit, AuxTp)
+      If VarTP = "" Then VarTP = "U"
+   End If
+   Return Unit
+End Function
+
+Public Enum eSpUnit
+   kJkgK = 2
+End Enum
+
+Public Enum eTempUnit
+   Kelvin = 2
+End Enum
+
+''' <summary>
+''' Pressure along a pipe between its end pressures P1 and P2, taken on the straight line between
+''' them, as the pipe temperature is the mean of its ends.
+''' </summary>
+Public Function GetMedianPres(ByVal P1 As Double, ByVal P2 As Double) As Double
+   Return (P1 + P2) / 2
+End Function
 End Module
 End Namespace

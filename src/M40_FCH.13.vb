@@ -740,5 +740,114 @@ L0:
 L0:
 		If Err.Number <> 0 Then ReadReconCrit = Err.Number
 	End Function
+
+	''' <summary>
+	''' Concentrations of all components of the stream (through its master stream) into x(1..n),
+	''' in the task's concentration unit and basis. x(0) stays unused.
+	''' </summary>
+	Public Sub MakeConcVector(ByVal StrmPos As Integer, ByVal InputVals As Boolean, ByRef x() As Double)
+		Dim c As Integer
+		ReDim x(BDT.C.n)
+		For c = 1 To BDT.C.n
+			x(c) = GetVarValue("C", Math.Abs(StrmPos), c, InputVals)
+		Next c
+	End Sub
+
+	''' <summary>
+	''' Scales the fractions x(1..n) so that they sum to 1, e.g. 20, 30, 50 (%) give 0.2, 0.3, 0.5.
+	''' A zero or negative sum leaves them as they are.
+	''' </summary>
+	Public Sub ReconcConc(ByRef x() As Double)
+		Dim c As Integer, Sum As Double = 0
+		For c = 1 To UBound(x)
+			Sum = Sum + x(c)
+		Next c
+		If Not IsGTZero(Sum) Then Exit Sub
+		For c = 1 To UBound(x)
+			x(c) = x(c) / Sum
+		Next c
+	End Sub
+
+	''' <summary>
+	''' Mole fractions from mass fractions (in any unit) with the components' molecular weights.
+	''' MWm receives the mixture's molar mass; CError is set when a weight is missing or the sum is
+	''' zero.
+	''' </summary>
+	Public Sub CalcMoleFractions(ByVal xMas() As Double, ByRef xMole() As Double, ByRef MWm As Double, ByRef CError As Boolean)
+		Dim c As Integer, Sum As Double = 0, SumMas As Double = 0, iErr As Integer = 0
+		CError = False
+		ReDim xMole(BDT.C.n)
+		If IsEQZero(BDT.C.MW(1)) Then ProvideMW(iErr)
+		For c = 1 To BDT.C.n
+			If IsEQZero(BDT.C.MW(c)) Then
+				If IsNonZero(xMas(c)) Then CError = True
+			Else
+				xMole(c) = xMas(c) / BDT.C.MW(c)
+				Sum = Sum + xMole(c)
+				SumMas = SumMas + xMas(c)
+			End If
+		Next c
+		If Not IsGTZero(Sum) Then CError = True : Exit Sub
+		For c = 1 To BDT.C.n
+			xMole(c) = xMole(c) / Sum
+		Next c
+		MWm = SumMas / Sum
+	End Sub
+
+	''' <summary>
+	''' Mass fractions into mole fractions; haveSoln is True when the conversion succeeded.
+	''' </summary>
+	Public Sub MasToMolFract(ByVal xMas() As Double, ByRef xMole() As Double, ByRef MWm As Double, ByRef haveSoln As Boolean)
+		Dim CError As Boolean
+		CalcMoleFractions(xMas, xMole, MWm, CError)
+		haveSoln = Not CError
+	End Sub
+
+	''' <summary>
+	''' Mole fractions from volume fractions: each volume share times the pure component's density
+	''' at T and P (the stream's model) over its molecular weight. For ideal gases at one T and P
+	''' this leaves the fractions as they are. MWm receives the mixture's molar mass.
+	''' </summary>
+	Public Sub VolToMolFract(ByVal StrmPos As Integer, ByVal ModelPos As Integer, ByVal T As Double, ByVal P As Double, ByVal X As Double,
+		ByVal InputVals As Boolean, ByVal xVol() As Double, ByRef xMole() As Double, ByRef MWm As Double, ByRef CError As Boolean)
+		Dim c As Integer, Sum As Double = 0, SumMas As Double = 0, iErr As Integer = 0
+		Dim CompDens As Double
+		CError = False
+		ReDim xMole(BDT.C.n)
+		If IsEQZero(BDT.C.MW(1)) Then ProvideMW(iErr)
+		For c = 1 To BDT.C.n
+			If IsNonZero(xVol(c)) Then
+				CompDens = GetCompDensPure(StrmPos, c, ModelPos, InputVals, T, P, X, CError)
+				If CError Or Not IsGTZero(CompDens) Or IsEQZero(BDT.C.MW(c)) Then CError = True : Exit Sub
+				xMole(c) = xVol(c) * CompDens / BDT.C.MW(c)
+				Sum = Sum + xMole(c)
+				SumMas = SumMas + xVol(c) * CompDens
+			End If
+		Next c
+		If Not IsGTZero(Sum) Then CError = True : Exit Sub
+		For c = 1 To BDT.C.n
+			xMole(c) = xMole(c) / Sum
+		Next c
+		MWm = SumMas / Sum
+	End Sub
+
+	''' <summary>
+	''' Mass fractions of the stream's components from its concentrations on whatever basis the
+	''' master stream uses, through the mole fractions of GetCompMoles.
+	''' </summary>
+	Public Sub CalcMassFractions(ByVal StrmPos As Integer, ByRef xMas() As Double, ByRef CError As Boolean, Optional ByVal InputVals As Boolean = True)
+		Dim c As Integer, Sum As Double = 0
+		Dim xMole() As Double = GetCompMoles(StrmPos, InputVals, False, CError)
+		ReDim xMas(BDT.C.n)
+		If CError Then Exit Sub
+		For c = 1 To BDT.C.n
+			xMas(c) = xMole(c) * BDT.C.MW(c)
+			Sum = Sum + xMas(c)
+		Next c
+		If Not IsGTZero(Sum) Then CError = True : Exit Sub
+		For c = 1 To BDT.C.n
+			xMas(c) = xMas(c) / Sum
+		Next c
+	End Sub
 End Module
 End Namespace

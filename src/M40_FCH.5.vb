@@ -299,7 +299,7 @@ Partial Module M40_FCH
         GetDensWaterX = 0.0#
         Select Case FuncPos
             Case -3
-                Call CritWater(Tc, Pc)
+                Call CritWater(Tc, Pc, 0, 0, 0)
 
                 Dim xE1, xE2 As Double
 

@@ -575,10 +575,10 @@ L0:
         ' over-ice formula. In the one-degree band between them the two are blended, so the result
         ' does not jump at the changeover.
         If T >= tmpStmdP Then
-          ErrNum2 = CalcSteam2(T, tmp1)
+          ErrNum2 = CalcSteam2(T, tmp1, 0, 0, 0, 0, 0, 0)
 
         ElseIf T > sngMinT Then
-          ErrNum2 = CalcSteam2(tmpStmdP, Psat1)
+          ErrNum2 = CalcSteam2(tmpStmdP, Psat1, 0, 0, 0, 0, 0, 0)
           If ErrNum2 = 0 Then
             Psat2 = GetSatPresOverIce(sngMinT)
             If IsGTZero(Psat2) Then
@@ -699,10 +699,10 @@ L0:
     Select Case FuncPos
       Case -1
         If P >= dblStLimT Then
-          ErrNum2 = CalcSteam1(P, tmp1)
+          ErrNum2 = CalcSteam1(P, tmp1, 0, 0, 0, 0, 0, 0)
 
         ElseIf P > sngMinP Then
-          ErrNum2 = CalcSteam1(dblStLimT, Tsat1)
+          ErrNum2 = CalcSteam1(dblStLimT, Tsat1, 0, 0, 0, 0, 0, 0)
 
           If ErrNum2 = 0 Then
             Tsat2 = GetSteamDewPoint(sngMinP)

@@ -1933,5 +1933,52 @@ Error_GetDeltaCS:
 		Next
 	End Sub
 '==========================================================================
+
+    '===========================================================================
+    Public Sub ProvideWilsonForStream(ByVal StrmPos As Integer, ByVal T As Double, ByVal P As Double, ByRef Wilson As TWilson)
+    '===========================================================================
+        ' Lambda(i, j) of the stream's components from the task's pairs (L12 for ID1-ID2, L21 for
+        ' ID2-ID1); of several rows for one pair the one measured nearest to T, then P, is taken.
+        ' Pairs without a row keep 1 (ideal), as ProvideChaoSeadForStream keeps its defaults.
+        Wilson.Known = False
+        Wilson.Missing = True
+        ReDim Wilson.Lambda(BDT.C.n, BDT.C.n)
+
+        Dim I As Integer, J As Integer, K As Integer, Best As Integer
+        Dim Dist As Double, BestDist As Double
+        For I = 1 To BDT.C.n
+            For J = 1 To BDT.C.n
+                Wilson.Lambda(I, J) = 1.0
+            Next J
+        Next I
+
+        If Wilson.n = 0 Then Exit Sub
+
+        Wilson.Missing = False
+        For I = 1 To BDT.C.n
+            For J = I + 1 To BDT.C.n
+                Best = 0
+                BestDist = Double.MaxValue
+                For K = 1 To Wilson.n
+                    If (Wilson.Nm1(K) = BDT.C.DtbID(I) And Wilson.Nm2(K) = BDT.C.DtbID(J)) Or
+                       (Wilson.Nm1(K) = BDT.C.DtbID(J) And Wilson.Nm2(K) = BDT.C.DtbID(I)) Then
+                        Dist = Math.Abs(Wilson.T(K) - T) + Math.Abs(Wilson.P(K) - P) * 0.000001
+                        If Best = 0 Or Dist < BestDist Then Best = K : BestDist = Dist
+                    End If
+                Next K
+                If Best > 0 Then
+                    If Wilson.Nm1(Best) = BDT.C.DtbID(I) Then
+                        Wilson.Lambda(I, J) = Wilson.L12(Best)
+                        Wilson.Lambda(J, I) = Wilson.L21(Best)
+                    Else
+                        Wilson.Lambda(I, J) = Wilson.L21(Best)
+                        Wilson.Lambda(J, I) = Wilson.L12(Best)
+                    End If
+                    Wilson.Known = True
+                    If IsEQZero(Wilson.Lambda(I, J)) Or IsEQZero(Wilson.Lambda(J, I)) Then Wilson.Missing = True
+                End If
+            Next J
+        Next I
+    End Sub
 End Module
 End Namespace

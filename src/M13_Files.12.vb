@@ -446,23 +446,6 @@ ErrH:
     End Sub
 
     ''' <summary>
-    ''' The unit of an auxiliary is written in brackets in its description, e.g. "[kg/h] Fuel".
-    ''' Returns the unit in Unit ("" when there is none) and the description without it.
-    ''' </summary>
-    Public Sub UnitFromDesc(ByVal VarTP As String, ByRef Desc As String, ByRef Unit As String)
-        Dim Pos1 As Integer, Pos2 As Integer
-        Unit = ""
-        If VarTP <> "V" Then Exit Sub
-        Desc = Desc & ""
-        Pos1 = InStr(Desc, "[")
-        If Pos1 = 0 Then Exit Sub
-        Pos2 = InStr(Pos1 + 1, Desc, "]")
-        If Pos2 = 0 Then Exit Sub
-        Unit = Trim(Mid(Desc, Pos1 + 1, Pos2 - Pos1 - 1))
-        Desc = Trim(Left(Desc, Pos1 - 1) & Mid(Desc, Pos2 + 1))
-    End Sub
-
-    ''' <summary>
     ''' A flow in the stream's unit (TheVal / Fact) whose size is below the zero-flow limit of the
     ''' settings counts as zero.
     ''' </summary>

@@ -17,6 +17,7 @@ Public Class ClsSBuilder
             Dim StrValue As String = ""
             ' A DBNull value becomes an empty field. The type switch below still runs on it and
             ' takes Case Else.
+            If Value(i) Is Nothing Then Value(i) = ""
             If Not IsDBNull(Value(i)) Then StrValue = Value(i).ToString
             Select Case Value(i).GetType.FullName
                 Case "System.String"
@@ -63,6 +64,8 @@ Public Class ClsSBuilder
         Dim StrValue1 As String = ""
         For i = 0 To Value.GetUpperBound(0)
             Dim StrValue As String = ""
+            ' A string field never set (Nothing) is written as an empty string.
+            If Value(i) Is Nothing Then Value(i) = ""
             If Not IsDBNull(Value(i)) Then StrValue = Value(i).ToString
             Select Case Value(i).GetType.FullName
                 Case "System.String"

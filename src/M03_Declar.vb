@@ -13,6 +13,8 @@ Imports System.Runtime.Serialization.Formatters
 Namespace Torlafen.Net
 Partial Module M03_Declar2
 
+  Private Const NL As String = vbNewLine
+
   Public Sub ReadMainConfig()
     ' Failures here only beep; reading goes on either way.
     If Not IsConfigConverted() Then ErrBeep()

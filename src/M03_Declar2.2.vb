@@ -101,7 +101,7 @@ Partial Module M03_Declar2
                     ' Passing 4 as the interval selects DateInterval.Day, so this is one day
                     ' before today's midnight, and WorkDay is yesterday's day of month. Run on 1
                     ' March, it gives 28 or 29.
-                    BufDate = DateAdd(hour, -1, BufDate.Date)
+                    BufDate = DateAdd(CType(hour, DateInterval), -1, BufDate.Date)
                     WorkDay = BufDate.Day
 
                     k = UBound(ParVct) + 1
@@ -124,7 +124,7 @@ Partial Module M03_Declar2
                 ElseIf InStr(WrdVal, "A:") = 1 Then
                     hour = 4
                     BufDate = Now()
-                    BufDate = DateAdd(hour, -1, BufDate.Date)
+                    BufDate = DateAdd(CType(hour, DateInterval), -1, BufDate.Date)
                     WorkDay = BufDate.Day
 
                     ' Two slots are added here, so /nD goes before /t.

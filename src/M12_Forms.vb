@@ -1263,6 +1263,19 @@ Module M12_Forms
             Loop
             GetAuxUnit = NewType
         End Function
+    ''' <summary>
+    ''' Window placement values of SetWindowPos.
+    ''' </summary>
+    Public Enum HWND As Short
+        TOPMOST = -1
+        NOTOPMOST = -2
+    End Enum
+
+    Public Enum SWP As Short
+        NOSIZE = 1
+        NOMOVE = 2
+    End Enum
+
     Public Sub MakeNonTopmost(ByRef theForm As Form)
         SetWindowPos(theForm.Handle.ToInt32, HWND.NOTOPMOST, 0, 0, 0, 0, -1)
     End Sub

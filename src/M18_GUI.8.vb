@@ -544,6 +544,46 @@ Escape:
 		CapturedRectanglePosition(X1, Y1, X2, Y2, False)
 	End Sub
 
+	''' <summary>
+	''' Keeps the schema under a bubble (in form coordinates less the menu) in bmBubble, so that
+	''' ReturnRectangle can put it back.
+	''' </summary>
+	Public Sub CaptureRectangle(ByVal X1 As Single, ByVal Y1 As Single, ByVal X2 As Single, ByVal Y2 As Single)
+		CapturedRectanglePosition(X1, Y1, X2, Y2, True)
+		Dim Src As Bitmap = TryCast(frmGUI.BackgroundImage, Bitmap)
+		If Src Is Nothing Then Exit Sub
+		Dim R As Rectangle = Rectangle.Intersect(New Rectangle(CInt(X1), CInt(Y1) + G_MenuH, CInt(X2 - X1), CInt(Y2 - Y1)), New Rectangle(0, 0, Src.Width, Src.Height))
+		If R.Width > 0 AndAlso R.Height > 0 Then bmBubble = Src.Clone(R, Src.PixelFormat)
+	End Sub
+
+	''' <summary>
+	''' Position and scale of the screen against the logical pixels; the window is drawn at scale 1.
+	''' </summary>
+	Public Sub ReadScreenParams(ByRef X As Integer, ByRef Y As Integer, ByRef ScaleWidth As Double, ByRef ScaleHeight As Double, ByVal ToLog As Boolean)
+		X = Screen.PrimaryScreen.Bounds.X
+		Y = Screen.PrimaryScreen.Bounds.Y
+		ScaleWidth = 1
+		ScaleHeight = 1
+		If ToLog Then SaveDebug("ReadScreenParams: " & X & ", " & Y)
+	End Sub
+
+	Public Sub ReadPixels(ByRef X0 As Integer, ByRef Y0 As Integer, ByRef X As Integer, ByRef Y As Integer, ByRef ScreenWidth As Integer, ByRef ScreenHeight As Integer, ByVal ToLog As Boolean)
+		ReadScreenParams(X0, Y0, 1, 1, False)
+		X = X0 : Y = Y0
+		ScreenWidth = Screen.PrimaryScreen.Bounds.Width
+		ScreenHeight = Screen.PrimaryScreen.Bounds.Height
+		If ToLog Then SaveDebug("ReadPixels: " & ScreenWidth & " x " & ScreenHeight)
+	End Sub
+
+	Public Function CaptureScreen(ByVal X As Integer, ByVal Y As Integer, ByVal Width As Integer, ByVal Height As Integer) As Bitmap
+		Return TakePartImage(X, Y, Width, Height)
+	End Function
+
+	<DllImport("gdi32.dll")>
+	Private Function BitBlt(ByVal hdcDest As IntPtr, ByVal nXDest As Integer, ByVal nYDest As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer,
+	                        ByVal hdcSrc As IntPtr, ByVal nXSrc As Integer, ByVal nYSrc As Integer, ByVal dwRop As Integer) As Boolean
+	End Function
+
 	'----------------------------------------------------------------------------------------------------------------------------
 	'Returns a bitmap with the client area size of the specified form to fit the actual screen resolution
 	'Parameters

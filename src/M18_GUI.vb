@@ -598,5 +598,106 @@ Partial Module M18_GUI
         DrawDescLabel(DescPos)
 
     End Sub
+
+    ''' <summary>
+    ''' Foreground colour G_FColor and node fill BDT.NColor; a negative position draws in the
+    ''' background colour, which erases.
+    ''' </summary>
+    Public Sub SetNodeColor(ByVal NodePos As Integer)
+        If NodePos < 0 Then
+            G_FColor = CFG.BColor
+            BDT.NColor = CFG.BColor
+        Else
+            G_FColor = RGB(255, 255, 255) - CFG.BColor
+            BDT.NColor = CFG.NColor
+        End If
+    End Sub
+
+    Public Sub SetColor_Circ(ByVal ExchPos As Integer)
+        If ExchPos < 0 Then
+            G_FColor = CFG.BColor
+            BDT.EColor = CFG.BColor
+        Else
+            G_FColor = RGB(255, 255, 255) - CFG.BColor
+            BDT.EColor = CFG.EColor
+        End If
+    End Sub
+
+    Public Sub SetColor_Desc(ByVal DescPos As Integer)
+        G_FColor = If(DescPos < 0, CFG.BColor, RGB(255, 255, 255) - CFG.BColor)
+    End Sub
+
+    ''' <summary>
+    ''' Hit tests take form client coordinates, as the mouse events give them; the drawing lies
+    ''' G_MenuH lower. The last object drawn, which lies on top, is found first.
+    ''' A node is hit inside its frame. InsideHit is True on its edge strip, where streams attach,
+    ''' and FX, FY then give the point on the edge (IsNodeStripHit).
+    ''' </summary>
+    Public Function IsNodeHit(ByVal X As Single, ByVal Y As Single, ByRef NodePos As Integer, ByRef InsideHit As Boolean, ByRef FX As Single, ByRef FY As Single) As Boolean
+        Dim X1, Y1, X2, Y2 As Single
+        NodePos = 0 : InsideHit = False : FX = X : FY = Y
+        For i As Integer = BDT.Node.n To 1 Step -1
+            NodeFramePosition(i, 0, X1, Y1, X2, Y2)
+            If X >= X1 AndAlso X <= X2 AndAlso Y - G_MenuH >= Y1 AndAlso Y - G_MenuH <= Y2 Then
+                NodePos = i
+                InsideHit = IsNodeStripHit(i, X, Y, FX, FY)
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' A stream is hit within a few pixels of one of its segments, or on its label.
+    ''' </summary>
+    Public Function IsStrmHit(ByVal X As Single, ByVal Y As Single, ByRef StrmPos As Integer) As Boolean
+        Dim X1, Y1, X2, Y2 As Single
+        Dim Tol As Double = Math.Max(4, DRW.SThick * (ZM.FactX + ZM.FactY) / 2 + 2)
+        Dim PY As Single = Y - G_MenuH
+        StrmPos = 0
+        For i As Integer = BDT.Strm.n To 1 Step -1
+            StrmFramePosition(i, 0, X1, Y1, X2, Y2)
+            If X >= X1 AndAlso X <= X2 AndAlso PY >= Y1 AndAlso PY <= Y2 Then StrmPos = i : Return True
+            For j As Integer = 1 To GUI.PPL(i)
+                X1 = CSng((GUI.X1F(i, j) - ZM.X1) * ZM.FactX) : Y1 = CSng((GUI.Y1F(i, j) - ZM.Y1) * ZM.FactY)
+                X2 = CSng((GUI.X2F(i, j) - ZM.X1) * ZM.FactX) : Y2 = CSng((GUI.Y2F(i, j) - ZM.Y1) * ZM.FactY)
+                If DistToSegment(X, PY, X1, Y1, X2, Y2) <= Tol Then StrmPos = i : Return True
+            Next
+        Next
+        Return False
+    End Function
+
+    Private Function DistToSegment(ByVal X As Double, ByVal Y As Double, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double) As Double
+        Dim L2 As Double = (X2 - X1) ^ 2 + (Y2 - Y1) ^ 2
+        Dim T As Double = 0
+        If L2 > 0 Then T = Math.Max(0, Math.Min(1, ((X - X1) * (X2 - X1) + (Y - Y1) * (Y2 - Y1)) / L2))
+        Return Math.Sqrt((X - X1 - T * (X2 - X1)) ^ 2 + (Y - Y1 - T * (Y2 - Y1)) ^ 2)
+    End Function
+
+    ''' <summary>
+    ''' An exchanger is hit inside its circle.
+    ''' </summary>
+    Public Function IsExchHit(ByVal X As Single, ByVal Y As Single, ByRef ExchPos As Integer) As Boolean
+        ExchPos = 0
+        For i As Integer = BDT.Exch.n To 1 Step -1
+            Dim DX As Double = (GUI.xCTR(i) - ZM.X1) * ZM.FactX - X
+            Dim DY As Double = (GUI.yCTR(i) - ZM.Y1) * ZM.FactY - (Y - G_MenuH)
+            If Math.Sqrt(DX * DX + DY * DY) <= GUI.rCirc(i) * (ZM.FactX + ZM.FactY) / 2 Then ExchPos = i : Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' A note is hit inside its frame.
+    ''' </summary>
+    Public Function IsDescHit(ByVal X As Single, ByVal Y As Single, ByRef DescPos As Integer) As Boolean
+        Dim X1, Y1, X2, Y2 As Single
+        DescPos = 0
+        For i As Integer = BDT.Com.n To 1 Step -1
+            DescFramePosition(i, 0, X1, Y1, X2, Y2)
+            If X >= X1 AndAlso X <= X2 AndAlso Y - G_MenuH >= Y1 AndAlso Y - G_MenuH <= Y2 Then DescPos = i : Return True
+        Next
+        Return False
+    End Function
 End Module
 End Namespace

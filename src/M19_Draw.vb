@@ -3081,5 +3081,96 @@ eh:
 
 #End Region
 
+#Region "Streams and notes"
+
+    ''' <summary>
+    ''' Draws a stream: its segments, arrow, environment marks and label. A negative index draws
+    ''' the line in the editing colour and leaves the label as it is.
+    ''' </summary>
+    Public Sub DrawStrm(ByVal StrmPos As Integer)
+        Dim S As Integer = Math.Abs(StrmPos)
+        If S < 1 OrElse S > BDT.Strm.n OrElse GUI.PPL(S) < 1 Then Exit Sub
+        Call DrawStrmParts(StrmPos, GetLStyle(S))
+        Call DrawStrmArrow(StrmPos)
+        Call DrawEnvirNode(S)
+        If StrmPos > 0 Then Call DrawStrmLabel(S)
+    End Sub
+
+    ''' <summary>
+    ''' Energy streams are dashed, stock streams dash-dotted, the others solid.
+    ''' </summary>
+    Public Function GetLStyle(ByVal StrmPos As Integer) As DashStyle
+        StrmPos = Math.Abs(StrmPos)
+        If BDT.EnS(StrmPos) = 1 Then Return DashStyle.Dash
+        If BDT.StS(StrmPos) = 1 Then Return DashStyle.DashDot
+        Return DashStyle.Solid
+    End Function
+
+    ''' <summary>
+    ''' Arrow head at the drawn end of the stream, with the geometry of MeasureStrmArrow scaled by
+    ''' the zoom. A negative index draws it in the editing colour.
+    ''' </summary>
+    Public Sub DrawStrmArrow(ByVal StrmPos As Integer)
+        Dim S As Integer = Math.Abs(StrmPos)
+        Dim m As Integer
+        Dim x0, y0, xb, yb As Double
+        If GUI.SDir(S) = 1 Then
+            m = GUI.PPL(S)
+            x0 = GUI.X2F(S, m) : y0 = GUI.Y2F(S, m) : xb = GUI.X1F(S, m) : yb = GUI.Y1F(S, m)
+        Else
+            x0 = GUI.X1F(S, 1) : y0 = GUI.Y1F(S, 1) : xb = GUI.X2F(S, 1) : yb = GUI.Y2F(S, 1)
+        End If
+        Dim dblAlpha As Double = UhelVektoru(xb, yb, CInt(x0), CInt(y0))
+        Dim F As Double = (ZM.FactX + ZM.FactY) / 2
+        Dim ShaftL As Double = Math.Max(6, 3 * DRW.SThick) * F
+        Dim HeadW As Double = ShaftL / 3
+        Dim tx As Single = CSng((x0 - ZM.X1) * ZM.FactX)
+        Dim ty As Single = CSng((y0 - ZM.Y1) * ZM.FactY)
+        Dim Color As Integer = If(StrmPos < 0, GetEditingColor(S), BDT.SColor(S))
+        Call DrawArrowLine(tx, ty, CSng(tx - Math.Cos(dblAlpha) * ShaftL - Math.Sin(dblAlpha) * HeadW),
+                           CSng(ty - Math.Sin(dblAlpha) * ShaftL + Math.Cos(dblAlpha) * HeadW), Color, DashStyle.Solid)
+        Call DrawArrowLine(tx, ty, CSng(tx - Math.Cos(dblAlpha) * ShaftL + Math.Sin(dblAlpha) * HeadW),
+                           CSng(ty - Math.Sin(dblAlpha) * ShaftL - Math.Cos(dblAlpha) * HeadW), Color, DashStyle.Solid)
+    End Sub
+
+    ''' <summary>
+    ''' The stream's name in its frame or, when values are shown after a solve, its bubble of
+    ''' values (FillStrmInfo).
+    ''' </summary>
+    Public Sub DrawStrmLabel(ByVal StrmPos As Integer)
+        Dim x1, y1, x2, y2, RateX As Single
+        Dim Info(,) As String = Nothing
+        Dim InfoColor() As Integer = Nothing
+        Dim S As Integer = Math.Abs(StrmPos)
+
+        If StrmPos > 0 Then Call FillStrmInfo(S, False, Info, InfoColor)
+        If Info IsNot Nothing AndAlso Info(0, 0) <> "" Then
+            Call StrmFramePosition2(S, 0, Info, x1, y1, x2, y2, RateX)
+            Call DrawStrmFrame2(StrmPos, x1, y1, x2, y2)
+            Call PrintStrmLabel2(S, Info, InfoColor, x1, y1, x2, y2, RateX, 0)
+        Else
+            Call StrmFramePosition(S, 0, x1, y1, x2, y2)
+            Call DrawStrmFrame(StrmPos, x2 - x1, y2 - y1)
+            Call PrintStrmLabel(StrmPos, x1, y1, x2, y2, 0)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A note: its frame and text. A negative index erases it.
+    ''' </summary>
+    Public Sub DrawDescLabel(ByVal DescPos As Integer)
+        Dim x1, y1, x2, y2, LeftX, TopY As Single
+        Dim D As Integer = Math.Abs(DescPos)
+        If D < 1 OrElse D > BDT.Com.n Then Exit Sub
+        Call DescFramePosition(D, 0, x1, y1, x2, y2)
+        Call DrawDescFrame(DescPos, x2 - x1, y2 - y1)
+        Dim FSize As Single = GetStrmFSize(2 * DRW.FCom) / 1.03
+        Call StringPosition(BDT.Com.Txt(D), FSize, 0, x1, y1, x2, y2, LeftX, TopY)
+        Call PrintLabel(BDT.Com.Txt(D), LeftX, TopY, 0, FSize, If(DescPos < 0, CFG.BColor, G_FColor))
+        UpdateLimits(GUI.X1D(D), GUI.Y1D(D), GUI.X1D(D), GUI.Y1D(D))
+    End Sub
+
+#End Region
+
 End Module
 End Namespace

@@ -32,6 +32,16 @@ ERR_Handling:
     '   #########################################################################################################################
     '   ############################### TARGETS 
 
+    ''' <summary>
+    ''' Reports the error that an On Error jump brought here, with the place it came from.
+    ''' </summary>
+    Public Sub ErrHandling_CatchBlock(ByVal Where As String)
+        CursorDefault2Current()
+        SaveDebug(Where & ": " & Err.Number & " " & Err.Description)
+        ShowError(Err.Description, Where)
+        Err.Clear()
+    End Sub
+
     Public Sub Admin_Targets(ByVal Frm As Form)
 #If (Not Debug_) Then
         On Error GoTo ERR_Handling

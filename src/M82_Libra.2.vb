@@ -714,7 +714,7 @@ Partial Module M82_Libra
         For i = LBound(TheLine, 1) To UBound(TheLine, 1)
             G_SB.PrintLine(FileNum, TheLine(i))
         Next
-        G_SB.SaveOnDisk(TheFile, Nothing)
+        G_SB.SaveOnDisk(TheFile)
     End Sub
 
 

@@ -389,7 +389,7 @@ Partial Public Class frmGUI
         Solver_Click(19)
     End Sub
 
-    Private Sub mnuSolver20_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSolver20_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSolver20.Click
         Solver_Click(20)
     End Sub
 
@@ -397,7 +397,7 @@ Partial Public Class frmGUI
         Solver_Click(21)
     End Sub
 
-    Private Sub mnuSolver22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSolver22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSolver22.Click
         Solver_Click(22)
     End Sub
 
@@ -611,7 +611,7 @@ Partial Public Class frmGUI
         Call mnuSystemZoom2.PerformClick()
     End Sub
 
-    Private Sub mnuRM21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuRM21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRM21.Click
         Call mnuSystemZoom3.PerformClick()
     End Sub
 

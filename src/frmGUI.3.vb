@@ -275,7 +275,7 @@ Partial Public Class frmGUI
 		mnuRM11.Text = mnuAccessories6.Text
 		mnuRM12.Text = mnuAccessories7.Text
 		mnuRM14.Text = mnuAccessoriesUE0.Text
-		mnuRM17.Text = mnuAccessoriesUE1.Text
+		mnuRM15.Text = mnuAccessoriesUE1.Text
 		mnuRM16.Text = mnuAccessoriesUE2.Text
 		mnuRM18.Text = mnuSystemZoom0.Text
         mnuRM19.Text = mnuSystemZoom1.Text

@@ -547,7 +547,272 @@ ErrExit:
     End Sub
 
 
+
     ' //=====================================================================
+
+    ''' <summary>
+    ''' Left-click release in node mode (wMode 2); also replayed at the right-click position by the
+    ''' node menu items.
+    ''' </summary>
+    Sub NodeUp(X As Single, Y As Single)
+
+        Dim NodePos As Integer, Inside As Boolean, FX, FY As Single
+        Dim X1, Y1, X2, Y2 As Single
+
+        Select Case WorkMode.OMode
+
+            Case 101
+                ' End of the box of a new node; a click without a drag gives a node of 80 by 40.
+                MouseRectangle(X1, Y1, X2, Y2)
+                If X2 - X1 < 3 * NodeStrip Then X2 = X1 + CSng(80 * ZM.FactX)
+                If Y2 - Y1 < 3 * NodeStrip Then Y2 = Y1 + CSng(40 * ZM.FactY)
+                StartNewNode(X1, Y1, X2, Y2)
+                WorkMode.OMode = 100 : GUI_ModeMess() : DrawSchema(False)
+
+            Case 701, 800
+                ' End of a move or a resize: the streams take their reshaped fractions, then the
+                ' node its new frame.
+                NodePos = L_ActNode
+                If NodePos > 0 AndAlso (MouseNow.X <> MouseBeg.X OrElse MouseNow.Y <> MouseBeg.Y) Then
+                    NodeMove(WorkMode.OMode, NodePos, X1, Y1, X2, Y2)
+                    NodeMoveEnd(WorkMode.OMode, NodePos, X1, Y1, X2, Y2)
+                    GUI.X1N(NodePos) = ZM.X1 + NewBox.X1 / ZM.FactX
+                    GUI.Y1N(NodePos) = ZM.Y1 + NewBox.Y1 / ZM.FactY
+                    GUI.X2N(NodePos) = ZM.X1 + (NewBox.X1 + NewBox.Width) / ZM.FactX
+                    GUI.Y2N(NodePos) = ZM.Y1 + (NewBox.Y1 + NewBox.Height) / ZM.FactY
+                    TSK.TaskChanged = True
+                End If
+                WorkMode.OMode = 700 : L_Dragged = 0 : DrawSchema(False) : GUI_ModeMess()
+
+            Case 900 To 1500
+                If Not IsNodeHit(X, Y, NodePos, Inside, FX, FY) Then Exit Sub
+                Select Case WorkMode.OMode
+                    Case 900
+                        If RenameOK("N", NodePos) Then
+                            BDT.Node.ID(NodePos) = CRTF.NameZ
+                            TSK.TaskChanged = True : DrawSchema(False)
+                        End If
+                    Case 1000
+                        If IsNodeFree(NodePos) Then DelNode(NodePos) : DrawSchema(False)
+                    Case 1100
+                        If IsNodeParOK(BDT.Node.ID(NodePos), NodePos, WorkMode.wMode) Then DrawSchema(False)
+                    Case 1200
+                        PAR.TabIdx = 2 : PAR.VarIdx = NodePos
+                        Dim Dial As New frmBal() : Dial.ShowDialog()
+                    Case 1300
+                        PAR.TabIdx = 2 : PAR.VarTP = "S" : PAR.VarIdx = NodePos
+                        frmImp.ShowDialog(Me)
+                    Case 1400
+                        PAR.TabIdx = 2 : PAR.VarTP = "S" : PAR.VarIdx = NodePos
+                        frmExp.ShowDialog(Me)
+                    Case 1500
+                        ShowTrend("N", NodePos)
+                End Select
+                CursorDefault2Current()
+
+            Case 1601
+                ' End of the zoom box: the box fills the window.
+                MouseRectangle(X1, Y1, X2, Y2)
+                WorkMode = CloneObj(L_PrevNWorkMode)
+                If X2 - X1 < 4 OrElse Y2 - Y1 < 4 Then ErrBeep() : DrawSchema(False) : Exit Sub
+                Dim F As Double = Math.Min(GetPixelsX() / (X2 - X1), GetPixelsY() / (Y2 - Y1))
+                ZM.X1 = ZM.X1 + X1 / ZM.FactX
+                ZM.Y1 = ZM.Y1 + Y1 / ZM.FactY
+                ZM.FactX = ZM.FactX * F
+                ZM.FactY = ZM.FactY * F
+                ZM.MenuPres = 2
+                SetMenuSystemZoom() : GUI_SetScrolls() : DrawSchema(False)
+                CursorDefault2Current()
+
+            Case 1651, 1661
+                ' Second click of a re-layout: the schema (or, from the image menu, the background
+                ' image) is scaled so that its box takes the new size.
+                If MouseNow.X = MouseOld.X AndAlso MouseNow.Y = MouseOld.Y Then Exit Sub
+                Dim OldW As Double = (ZM.LimX2 - ZM.LimX1) * ZM.FactX
+                If OldW <= 0 OrElse NewBox.Width <= 0 Then ErrBeep() : Exit Sub
+                ResizeSchema(If(L_ToLayout = 1, 1, 0), NewBox.Width / OldW, ZM.LimX1, ZM.LimY1)
+                WorkMode = CloneObj(L_PrevNWorkMode)
+                ZM.MenuPres = 1
+                TSK.TaskChanged = True
+                MeasureSchema() : DrawSchema(False) : SetMenuSystemZoom()
+                CursorDefault2Current()
+
+            Case 2001
+                ' The area is chosen; a press inside it starts the move.
+                MouseRectangle(X1, Y1, X2, Y2)
+                WorkMode.OMode = 2002
+                DrawBoxShape(X1, Y1, X2, Y2, True)
+
+            Case 2002
+                AreaUp()
+                TSK.TaskChanged = True
+                GUI_Click(13)
+
+        End Select
+
+    End Sub
+
+    ''' <summary>
+    ''' Left-click release in stream mode (wMode 3); also replayed at the right-click position by
+    ''' the stream menu items. A new stream starts on a node's edge or, away from nodes, in the
+    ''' environment; each further click adds a break point, and a click on a node's edge, or a
+    ''' click with Ctrl, ends it (the latter in the environment).
+    ''' </summary>
+    Sub StrmUp(Button As MouseButtons, Shift As Integer, X As Single, Y As Single)
+
+        Dim StrmPos, NodePos, k As Integer
+        Dim Inside, NodeOK As Boolean
+        Dim FX, FY As Single
+
+        If X <= 0 OrElse Y <= 0 Then Exit Sub
+        NodeOK = IsNodeHit(X, Y, NodePos, Inside, FX, FY)
+        If Not NodeOK Then NodePos = 0 : FX = X : FY = Y
+
+        Select Case WorkMode.OMode
+
+            Case 100
+                If BDT.Strm.n >= Max.NS Then ErrBeep() : Exit Sub
+                L_SrcNode = NodePos
+                SF(1).X1 = ZM.X1 + FX / ZM.FactX : SF(1).Y1 = ZM.Y1 + (FY - G_MenuH) / ZM.FactY
+                NewLine.X1 = FX : NewLine.Y1 = FY - G_MenuH
+                WorkMode.OMode = 101 : GUI_ModeMess()
+
+            Case 101 To 99 + CFG.FractMax, 401 To 399 + CFG.FractMax
+                k = WorkMode.OMode Mod 100
+                Dim Ends As Boolean
+                Dim Target As Integer
+                If WorkMode.OMode < 400 Then
+                    Ends = (NodeOK AndAlso NodePos <> L_SrcNode) OrElse Shift = 2
+                    Target = If(Shift = 2, 0, NodePos)
+                Else
+                    ' A rerouted stream ends on its own target node.
+                    Target = BDT.SN2(L_Dragged)
+                    Ends = If(Target = 0, Shift = 2, NodeOK AndAlso NodePos = Target)
+                End If
+                SF(k).X2 = ZM.X1 + FX / ZM.FactX : SF(k).Y2 = ZM.Y1 + (FY - G_MenuH) / ZM.FactY
+                If Ends Then
+                    If Target = L_SrcNode AndAlso WorkMode.OMode < 400 Then ErrBeep() : Exit Sub
+                    If WorkMode.OMode < 400 Then
+                        StartNewStrm(L_SrcNode, Target, k)
+                        WorkMode.OMode = 100
+                    Else
+                        TakeNewSegments(L_Dragged, k)
+                        WorkMode.OMode = 300
+                    End If
+                    ReDim SF(UBound(SF))
+                    DrawSchema(False) : GUI_ModeMess()
+                ElseIf k + 1 < CFG.FractMax Then
+                    SF(k + 1).X1 = SF(k).X2 : SF(k + 1).Y1 = SF(k).Y2
+                    NewLine.X1 = FX : NewLine.Y1 = FY - G_MenuH
+                    WorkMode.OMode += 1
+                Else
+                    ErrBeep()
+                End If
+
+            Case 300
+                ' The stream to reroute is redrawn from its source end.
+                If Not IsStrmHit(X, Y, StrmPos) Then Exit Sub
+                L_Dragged = StrmPos
+                If GUI.SDir(StrmPos) = 1 Then
+                    SF(1).X1 = GUI.X1F(StrmPos, 1) : SF(1).Y1 = GUI.Y1F(StrmPos, 1)
+                Else
+                    SF(1).X1 = GUI.X2F(StrmPos, GUI.PPL(StrmPos)) : SF(1).Y1 = GUI.Y2F(StrmPos, GUI.PPL(StrmPos))
+                End If
+                L_SrcNode = BDT.SN1(StrmPos)
+                NewLine.X1 = (SF(1).X1 - ZM.X1) * ZM.FactX : NewLine.Y1 = (SF(1).Y1 - ZM.Y1) * ZM.FactY
+                WorkMode.OMode = 401 : GUI_ModeMess()
+
+            Case 701
+                ' End of a label move.
+                DrawSchema(False) : WorkMode.OMode = 700 : GUI_ModeMess()
+                L_Dragged = 0 : TSK.TaskChanged = True
+
+            Case 600, 900 To 1500
+                If Not IsStrmHit(X, Y, StrmPos) Then Exit Sub
+                Select Case WorkMode.OMode
+                    Case 600
+                        ' Reversed: the nodes swap and the arrow goes to the other end.
+                        Dim N1 As Integer = BDT.SN1(StrmPos)
+                        BDT.SN1(StrmPos) = BDT.SN2(StrmPos) : BDT.SN2(StrmPos) = N1
+                        GUI.SDir(StrmPos) = -GUI.SDir(StrmPos)
+                        IncidStreams()
+                        BDT.Solved = False : TSK.TaskChanged = True : DrawSchema(False)
+                    Case 900
+                        If RenameOK("S", StrmPos) Then
+                            BDT.Strm.ID(StrmPos) = CRTF.NameZ
+                            TSK.TaskChanged = True : DrawSchema(False)
+                        End If
+                    Case 1000
+                        If IsStrmFree(StrmPos) AndAlso AnswerIsOK(GetTaskCapt(False, True), mnuStreams5.Text.Replace("&", "") & " '" & BDT.Strm.ID(StrmPos) & "' ?", 1) Then
+                            DelStream(StrmPos)
+                            BDT.Solved = False : TSK.TaskChanged = True : DrawSchema(False)
+                        End If
+                    Case 1100
+                        If IsStrmParOK(BDT.Strm.ID(StrmPos), BDT.Strm.Tp(StrmPos), Str(CSng(BDT.Strm.InV(StrmPos))), StrmPos, WorkMode.wMode, BDT.Strm.MErr(StrmPos)) Then DrawSchema(False)
+                    Case 1300
+                        PAR.TabIdx = 1 : PAR.VarTP = "S" : PAR.VarIdx = StrmPos
+                        frmImp.ShowDialog(Me)
+                    Case 1400
+                        PAR.TabIdx = 1 : PAR.VarTP = "S" : PAR.VarIdx = StrmPos
+                        frmExp.ShowDialog(Me)
+                    Case 1500
+                        ShowTrend("S", StrmPos)
+                End Select
+                CursorDefault2Current()
+
+        End Select
+
+    End Sub
+
+    ''' <summary>
+    ''' A new stream from node Src to node Trg (0 = environment) along segments SF(1..nSeg), with
+    ''' its name and parameters asked for as a new node's are; cancelling either drops it.
+    ''' </summary>
+    Sub StartNewStrm(ByVal Src As Integer, ByVal Trg As Integer, ByVal nSeg As Integer)
+        If Not IsNameOK("S", -1, "") Then Exit Sub
+
+        BDT.Strm.n = BDT.Strm.n + 1
+        UpdateArrays()
+        Dim i As Integer = BDT.Strm.n
+        BDT.Strm.ID(i) = CRTF.NameZ
+        BDT.Strm.Desc(i) = "" : BDT.Strm.Tp(i) = ValTP.n : BDT.Strm.InV(i) = 0 : BDT.Strm.MErr(i) = 0
+        BDT.Strm.OrigSet(i) = "" : BDT.Strm.ImpRef(i) = "" : BDT.Strm.ExpTag(i) = ""
+        BDT.SN1(i) = Src : BDT.SN2(i) = Trg
+        BDT.MS(i) = i : BDT.EnS(i) = 0 : BDT.HyS(i) = 0 : BDT.StS(i) = 0
+        If BDT.C.n = 1 Then
+            BDT.C.Tp(i, 1) = ValTP.f
+            BDT.C.InV(i, 1) = RecalcC("%", BDT.U.Conc, 100)
+        End If
+        TakeNewSegments(i, nSeg)
+        SetColor_Strm(i)
+        IncidStreams()
+        CountDependentStreams()
+
+        If Not IsStrmParOK(BDT.Strm.ID(i), BDT.Strm.Tp(i), Str(CSng(BDT.Strm.InV(i))), i, 3, BDT.Strm.MErr(i)) Then
+            BDT.Strm.n = BDT.Strm.n - 1
+            UpdateArrays()
+            IncidStreams()
+            CountDependentStreams()
+            Exit Sub
+        End If
+        BDT.nEnS = EnergyStreamsCount() : BDT.nHyS = HydraulicStreamsCount() : BDT.nStS = StockStreamsCount(True)
+        BDT.Solved = False
+        TSK.TaskChanged = True
+    End Sub
+
+    ''' <summary>
+    ''' Stream StrmPos takes segments SF(1..nSeg), drawn from its source to its target.
+    ''' </summary>
+    Sub TakeNewSegments(ByVal StrmPos As Integer, ByVal nSeg As Integer)
+        GUI.PPL(StrmPos) = nSeg
+        GUI.SDir(StrmPos) = 1
+        For j As Integer = 1 To nSeg
+            GUI.X1F(StrmPos, j) = SF(j).X1 : GUI.Y1F(StrmPos, j) = SF(j).Y1
+            GUI.X2F(StrmPos, j) = SF(j).X2 : GUI.Y2F(StrmPos, j) = SF(j).Y2
+        Next
+        LabelPos_Strm(StrmPos, 0)
+        TSK.TaskChanged = True
+    End Sub
 
 #End Region
 

@@ -1,6 +1,21 @@
 Namespace Torlafen.Net
+''' <summary>
+''' Character sets of GDI fonts (the values of Font.GdiCharSet).
+''' </summary>
+Public Enum GdiCharSet
+    Ansi = 0
+    Symbol = 2
+    Greek = 161
+    Turkish = 162
+    Hebrew = 177
+    Arabic = 178
+    Baltic = 186
+    Russian = 204
+    EasternEuropean = 238
+End Enum
+
 Module M96_CharSet
-    Public Function GetFontObj(ByVal objFont As System.Drawing.Font, ByVal intCharset As Integer, ByVal strFName As String, ByVal FSize As Single) As Font
+    Public Function GetFontObj(ByVal objFont As System.Drawing.Font, ByVal intCharset As Integer, ByVal strFName As String, Optional ByVal FSize As Single = 0) As Font
         Dim oS As System.Drawing.FontStyle
         oS = FontStyle.Regular
         If objFont.Italic = True Then oS = FontStyle.Italic

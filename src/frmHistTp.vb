@@ -583,8 +583,8 @@ Public Class frmHistTp
     Sub LoginUser()
         If USR.Rank = "7" Then Exit Sub
 
-        Dim FORM As frmLogin
-        FORM = New frmLogin()
+        Dim FORM As frmLogin2
+        FORM = New frmLogin2()
         FORM.StartPosition = FormStartPosition.CenterScreen
         Select Case FORM.ShowDialog()
             Case DialogResult.OK

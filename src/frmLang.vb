@@ -56,7 +56,7 @@ Public Class frmLang
         End If
         ' Keeps only the digits of the encoding name, e.g. "windows-1250" gives 1250 and "utf-8"
         ' gives 8, which is shown as 1252.
-        Dim sTmp$ = RegularExpressions.Regex.Replace(CFG.Encoding, "\D", "")
+        Dim sTmp$ = System.Text.RegularExpressions.Regex.Replace(CFG.Encoding, "\D", "")
         Dim lCod% = Val(sTmp)
         lCod = IIf(lCod = 8, 1252, lCod)
         Me.cboCode.SelectedIndex = GetObjectIdx2(lCod.ToString(), Me.cboCode)

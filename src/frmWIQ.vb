@@ -219,7 +219,7 @@ Public Class frmWIQ
     End Sub
 
     Private Sub imgRegister_Click(sender As Object, e As EventArgs) Handles imgRegister.Click
-        Dim ChildForm As New frmLogin
+        Dim ChildForm As New frmLogin2
         Dim result As DialogResult
 
         result = ChildForm.ShowDialog()

@@ -23,6 +23,7 @@ Partial Module M33_Tests
         DiffMess = Nothing
 
         Dim lErrMess As String
+        Dim g As Integer
         Dim Res As Boolean = True
         Dim s As Integer
 

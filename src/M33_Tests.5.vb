@@ -123,7 +123,7 @@ Partial Module M33_Tests
                         QTP As String,
                         QID As String,
                         CID As String,
-                        ByRef MembPos As Integer) As Boolean
+                        Optional ByRef MembPos As Integer = 0) As Boolean
         Dim u, n As Integer
         '
         IsInGrp = False                         'assume failure

@@ -899,7 +899,7 @@ ErrorHandler:
     ''' returns False without touching BDT. True is returned once the variant row was read and
     ''' ApplyVariant ran; its own flag in bx is not checked.
     ''' </summary>
-    Public Function IsVariantApplied(ByVal Frm As Form, ByVal VID As Integer, Optional ByVal ChangeInV As Boolean = False) As Boolean
+    Public Function IsVariantApplied(Optional ByVal Frm As Form = Nothing, Optional ByVal VID As Integer = 0, Optional ByVal ChangeInV As Boolean = False) As Boolean
         Dim bx As Boolean
 
         On Error GoTo ErrorHandler
@@ -3324,6 +3324,17 @@ ErrorHandler:
         ResultOK = APIFileCopy(TaskFile2, TaskFile1, 0)
 
     End Sub
+
+    ''' <summary>
+    ''' Position of a data source in src by its ID (0 when unknown); the sources are read first
+    ''' when none are loaded.
+    ''' </summary>
+    Public Function GetSourceIdx(ByVal SrcID As String) As Integer
+        If Trim(SrcID) = "" Then Return 0
+        If src.n = 0 Then ReadSources("", "")
+        If src.n = 0 Then Return 0
+        Return Math.Max(GetVectorIdx(1, Trim(SrcID), src.ID), 0)
+    End Function
 
 End Module
 End Namespace

@@ -379,7 +379,7 @@ NextW:      Next w
 
     End Sub
 
-    Public Function GetItemDesc(ByVal VarTP As String, ByVal Idx As Integer, ByVal Idx2 As Integer) As String
+    Public Function GetItemDesc(ByVal VarTP As String, ByVal Idx As Integer, Optional ByVal Idx2 As Integer = 0) As String
         Dim CmpSmb As String, ItemDesc As String
         ItemDesc = New String(" "c, 4) : CmpSmb = VarTP
         Dim VarSmb As String = GetVarName(VarTP, Idx, Idx2)

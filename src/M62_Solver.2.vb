@@ -1,7 +1,7 @@
 Namespace Torlafen.Net
 Partial Module M62_Solver
-    Public Function RunBase(ByVal OpenStock As Integer, ByRef vntTagNm() As String, ByRef vntMUnit() As String,
-       ByRef vntMVal() As String, Optional ByVal MaxCalcTime As Integer = 0) As Integer
+    Public Function RunBase(ByVal OpenStock As Integer, Optional ByRef vntTagNm() As String = Nothing, Optional ByRef vntMUnit() As String = Nothing,
+       Optional ByRef vntMVal() As String = Nothing, Optional ByVal MaxCalcTime As Integer = 0) As Integer
         Dim Result As Integer
         Dim ResFileName As String = "", ErrMsg As String = ""
         Dim BdtBckp As TypeBDT : BdtBckp = New TypeBDT

@@ -16,6 +16,7 @@ Partial Module M66_Calc
     Private Enum Precedence
         None = 11
         Unary = 10
+        Factorial = 10
         Power = 9
         Times = 8
         Div = 7

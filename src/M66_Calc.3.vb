@@ -33,7 +33,7 @@ Partial Module M66_Calc
         UpdateStrmSymbol = "[" & strNewRef & "<" & strID & ">]"
     End Function
 
-    Public Function PutValues(strFormula As String, blnArgsToBasic As Boolean, blnVarsToBasic As Boolean, blnInputVals As Boolean, ByRef ErrNum As Integer, ByRef strErrMess As String) As String
+    Public Function PutValues(strFormula As String, blnArgsToBasic As Boolean, blnVarsToBasic As Boolean, blnInputVals As Boolean, ByRef ErrNum As Integer, Optional ByRef strErrMess As String = "") As String
         'blnArgsToBasic = True: Bool  Args -> Basic Args: Bool  Args values should be inserted for each iteration
         'blnVarsToBasic = True: Vars  Args -> Basic Args: Var   Args values should be inserted for each iteration
         'blnArgsToBasic = False: Basic Args -> True / False: Bool  Args values assessed if formula is used for Bool value

@@ -1,5 +1,16 @@
 Namespace Torlafen.Net
 Partial Module M66_Calc
+    ' ErrNum value of a formula step that went through without error.
+    Const noerror As Integer = 0
+
+    ' Steam table regions as RegionASME97 numbers them.
+    Enum SteamRegion
+        Region1 = 1
+        Region2 = 2
+        Region3 = 3
+        Region4 = 4
+    End Enum
+
     Dim STN As Integer
     Dim STO As Integer
     Dim StackNum() As Double

@@ -764,6 +764,28 @@ Error_Handler_Exit:
             .Columns.Add("C7", GetType(String))
         End With
     End Sub
+    ''' <summary>
+    ''' The UDE sheet of the comparison: user equations carry no measurement error, so the two
+    ''' error rows (4 and 7, "-" in VariSheetDiffs) are left out with their headers and formats.
+    ''' </summary>
+    Sub CompareVariantUDE(ByRef Heads() As String, ByRef Formats() As String, ByRef Vars(,) As String)
+        Dim Keep As New List(Of Integer)
+        For r As Integer = 0 To UBound(Vars, 1)
+            If r <> 4 AndAlso r <> 7 Then Keep.Add(r)
+        Next r
+        Dim NewVars(Keep.Count - 1, UBound(Vars, 2)) As String
+        Dim NewHeads As New List(Of String), NewFormats As New List(Of String)
+        For k As Integer = 0 To Keep.Count - 1
+            For c As Integer = 0 To UBound(Vars, 2)
+                NewVars(k, c) = Vars(Keep(k), c)
+            Next c
+            If Keep(k) <= UBound(Heads) Then NewHeads.Add(Heads(Keep(k)))
+            If Keep(k) <= UBound(Formats) Then NewFormats.Add(Formats(Keep(k)))
+        Next k
+        Vars = NewVars
+        Heads = NewHeads.ToArray()
+        Formats = NewFormats.ToArray()
+    End Sub
     Sub FillRowCells(ByRef dr As DataRow, _
                  CID As String, _
                  CDESC As String, _

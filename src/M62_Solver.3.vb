@@ -426,7 +426,7 @@ QQQ:        '3.krok + 4.krok
 
             '5.krok
             Solve3 = 334
-            Err = CalcElim()
+            Err = Elim()
             If Err <> 0 Then Exit Do
             DifferentToExcel(3)
 

@@ -29,35 +29,6 @@ Partial Module M62_Solver
     Public Dtm As TypeDTM
     Public DtmMC As TypeDTM
 
-#Region "DLL declarations"
-    Declare Sub PROCELIM Lib "RECONSLV.dll" Alias "PROCELIM" (
-        ByRef SLV_NEQ As Short,
-        ByRef SLV_NX As Short,
-        ByRef SLV_NY As Short,
-        ByRef SLV_KGX As Integer,
-        ByRef SLV_KGY As Integer,
-        ByRef SLV_NSP As Short,
-        ByRef SLV_NNOV As Short,
-        ByRef SLV_IterX As Short,
-        ByRef SLV_HMY As Short,
-        ByRef IGXcount As Integer,
-        ByRef IGYcount As Integer,
-        ByRef SLV_EpsA As Double,
-        ByRef SLV_EpsR As Double,
-        ByRef vSLV_iPY As Short,
-        ByRef vSLV_iGX As Integer,
-        ByRef vSLV_iGY As Integer,
-        ByRef vSLV_iPX As Short,
-        ByRef vSLV_iSP As Short,
-        ByRef vSLV_GX As Double,
-        ByRef vSLV_GY As Double,
-        ByRef vSLV_GC As Double,
-        ByRef vSLV_GCres As Double,
-        ByRef aSLV_IX As Integer,
-        ByRef aSLV_IY As Integer,
-        ByRef ErrOut As Short
-        )
-#End Region
 
     Public SLV As TypeSLV = New TypeSLV
     Public SLV_Prev As TypeSLV = New TypeSLV

@@ -22,6 +22,7 @@ Partial Module GALSAREN_Pinch
     Public Const xlSeries = 3
     Public Const xlValue = 2                           'Values axis.
     Public Const xlCategoryScale = 2
+    Public Const xlPrimary = 1                         'Primary axis group.
     Public Const msoFalse As Integer = 0
     Public Const msoTrue As Integer = -1
     Public Const msoScaleFromTopLeft As Integer = 0

@@ -16,6 +16,7 @@ Partial Module M18_GUI
     ''' nodes, the linked T, P and X measurements.
     ''' </summary>
     Function GetNodeVarArray(ByVal intColCount As Integer) As String(,)
+        Dim vntArr As String(,)
 
         Dim ir As Integer
         Dim ip As Integer
@@ -41,8 +42,8 @@ Partial Module M18_GUI
         iTotRows = -1
         For ir = 1 To BDT.Node.n : iTotRows += BDT.Node.nInS(ir) : Next ir
         If iTotRows < 0 Then
-            GetNodeVarArray = New String(intColCount - 1, 0) {}
-            Return GetNodeVarArray
+            vntArr = New String(intColCount - 1, 0) {}
+            Return vntArr
         End If
 
         'ordina per ID di Nodo
@@ -54,7 +55,7 @@ Partial Module M18_GUI
         ' Rows are one per node-stream pair plus one blank separator row before each node.
         ' Example: two nodes with 3 and 2 streams give iTotRows = 4, so rows 0..6 are allocated:
         ' row 0 blank, rows 1-3 first node, row 4 blank, rows 5-6 second node.
-        GetNodeVarArray = New String(intColCount - 1, iTotRows + BDT.Node.n) {}
+        vntArr = New String(intColCount - 1, iTotRows + BDT.Node.n) {}
         iTotRows = -1
         For ir = 1 To BDT.Node.n
             iTotRows += 1
@@ -64,65 +65,65 @@ Partial Module M18_GUI
             For ic = 1 To BDT.Node.nInS(ip)
                 ix = Abs(BDT.Node.InS(ip, ic))
                 iTotRows += 1
-                GetNodeVarArray(0, iTotRows) = ChrW(39) & BDT.Node.ID(ip)
-                GetNodeVarArray(1, iTotRows) = BDT.Node.Desc(ip)
-                If BDT.Node.BaN(ip) = 1 Then GetNodeVarArray(2, iTotRows) = Msg(1686, -1) _
-                Else GetNodeVarArray(2, iTotRows) = Msg(1687, -1)
-                If BDT.Node.HyN(ip) = 1 Then GetNodeVarArray(3, iTotRows) = Msg(1686, -1) _
-                Else GetNodeVarArray(3, iTotRows) = Msg(1687, -1)
+                vntArr(0, iTotRows) = ChrW(39) & BDT.Node.ID(ip)
+                vntArr(1, iTotRows) = BDT.Node.Desc(ip)
+                If BDT.Node.BaN(ip) = 1 Then vntArr(2, iTotRows) = Msg(1686, -1) _
+                Else vntArr(2, iTotRows) = Msg(1687, -1)
+                If BDT.Node.HyN(ip) = 1 Then vntArr(3, iTotRows) = Msg(1686, -1) _
+                Else vntArr(3, iTotRows) = Msg(1687, -1)
                 ' IsHeatNode also sets c, the HNode position used below for this stream slot's
                 ' Func lookups.
-                If IsHeatNode(ip, c) Then GetNodeVarArray(4, iTotRows) = Msg(1686, -1) _
-                Else GetNodeVarArray(4, iTotRows) = Msg(1687, -1)
-                If IsReacNode(ip, 0) Then GetNodeVarArray(5, iTotRows) = Msg(1686, -1) _
-                Else GetNodeVarArray(5, iTotRows) = Msg(1687, -1)
-                If BDT.StS(ix) = 1 Then GetNodeVarArray(6, iTotRows) = Msg(1686, -1) _
-                Else GetNodeVarArray(6, iTotRows) = Msg(1687, -1)
-                GetNodeVarArray(7, iTotRows) = ChrW(39) & BDT.Strm.ID(ix)
-                GetNodeVarArray(8, iTotRows) = BDT.Strm.Desc(ix)
-                If BDT.Node.InS(ip, ic) > 0 Then GetNodeVarArray(9, iTotRows) = Msg(443, -1) _
-                Else GetNodeVarArray(9, iTotRows) = Msg(444, -1)
+                If IsHeatNode(ip, c) Then vntArr(4, iTotRows) = Msg(1686, -1) _
+                Else vntArr(4, iTotRows) = Msg(1687, -1)
+                If IsReacNode(ip, 0) Then vntArr(5, iTotRows) = Msg(1686, -1) _
+                Else vntArr(5, iTotRows) = Msg(1687, -1)
+                If BDT.StS(ix) = 1 Then vntArr(6, iTotRows) = Msg(1686, -1) _
+                Else vntArr(6, iTotRows) = Msg(1687, -1)
+                vntArr(7, iTotRows) = ChrW(39) & BDT.Strm.ID(ix)
+                vntArr(8, iTotRows) = BDT.Strm.Desc(ix)
+                If BDT.Node.InS(ip, ic) > 0 Then vntArr(9, iTotRows) = Msg(443, -1) _
+                Else vntArr(9, iTotRows) = Msg(444, -1)
 
                 ' EnS takes priority over HyS, which takes priority over StS. The first label is
                 ' used only when all three are zero.
                 If BDT.EnS(ix) = 0 And BDT.HyS(ix) = 0 And BDT.StS(ix) = 0 Then
-                    GetNodeVarArray(10, iTotRows) = Msg(1673, -1)
+                    vntArr(10, iTotRows) = Msg(1673, -1)
                 ElseIf BDT.EnS(ix) = 1 Then
-                    GetNodeVarArray(10, iTotRows) = Msg(1675, -1)
+                    vntArr(10, iTotRows) = Msg(1675, -1)
                 ElseIf BDT.HyS(ix) = 1 Then
-                    GetNodeVarArray(10, iTotRows) = Msg(1674, -1)
+                    vntArr(10, iTotRows) = Msg(1674, -1)
                 ElseIf BDT.StS(ix) = 1 Then
-                    GetNodeVarArray(10, iTotRows) = Msg(1809, -1)
+                    vntArr(10, iTotRows) = Msg(1809, -1)
                 End If
 
-                GetNodeVarArray(11, iTotRows) = BDT.Strm.Tp(ix)
-                GetNodeVarArray(12, iTotRows) = BDT.Strm.InV(ix).ToString
-                If BDT.Solved Then GetNodeVarArray(13, iTotRows) = BDT.Strm.OutV(ix).ToString
-                GetNodeVarArray(14, iTotRows) = GetErrStr(BDT.Strm.Tp(ix), BDT.Strm.MErr(ix))
+                vntArr(11, iTotRows) = BDT.Strm.Tp(ix)
+                vntArr(12, iTotRows) = BDT.Strm.InV(ix).ToString
+                If BDT.Solved Then vntArr(13, iTotRows) = BDT.Strm.OutV(ix).ToString
+                vntArr(14, iTotRows) = GetErrStr(BDT.Strm.Tp(ix), BDT.Strm.MErr(ix))
                 ' Error strings ending in "%" get the same leading apostrophe as the IDs, so the
                 ' cell stays text rather than being read as a percentage.
-                If Right(GetNodeVarArray(14, iTotRows), 1) = "%" Then GetNodeVarArray(14, iTotRows) = ChrW(39) & GetNodeVarArray(14, iTotRows)
-                If BDT.Solved Then GetNodeVarArray(15, iTotRows) = BDT.Strm.AbsErr(ix).ToString
-                GetNodeVarArray(16, iTotRows) = GetVarUnit("S", ix)
-                GetNodeVarArray(17, iTotRows) = BDT.Strm.ImpRef(ix)
-                GetNodeVarArray(18, iTotRows) = BDT.Strm.ExpTag(ix)
+                If Right(vntArr(14, iTotRows), 1) = "%" Then vntArr(14, iTotRows) = ChrW(39) & vntArr(14, iTotRows)
+                If BDT.Solved Then vntArr(15, iTotRows) = BDT.Strm.AbsErr(ix).ToString
+                vntArr(16, iTotRows) = GetVarUnit("S", ix)
+                vntArr(17, iTotRows) = BDT.Strm.ImpRef(ix)
+                vntArr(18, iTotRows) = BDT.Strm.ExpTag(ix)
                 ' Var 1..5 gives the first label and above 5 the second; 0 or negative leaves the
                 ' cell blank.
-                If BDT.SModel(ix).Var >= 1 And BDT.SModel(ix).Var <= 5 Then GetNodeVarArray(19, iTotRows) = Msg(1686, -1) _
-                Else If BDT.SModel(ix).Var > 5 Then GetNodeVarArray(19, iTotRows) = Msg(1687, -1)
+                If BDT.SModel(ix).Var >= 1 And BDT.SModel(ix).Var <= 5 Then vntArr(19, iTotRows) = Msg(1686, -1) _
+                Else If BDT.SModel(ix).Var > 5 Then vntArr(19, iTotRows) = Msg(1687, -1)
 
                 'diametro
                 Dim D As Double = GetDiamVal(ix)
                 ' Columns 21-25 depend on a diameter being written here. A zero or negative
                 ' diameter leaves the whole density, model and energy block empty.
-                If IsGTZero(D) Then GetNodeVarArray(20, iTotRows) = D.ToString
+                If IsGTZero(D) Then vntArr(20, iTotRows) = D.ToString
                 'nell'incertezza sul calcolo/soluzione del diametro, posso avere errore in funzione di un D non corretto
-                If Trim(GetNodeVarArray(20, iTotRows)) <> "" Then
+                If Trim(vntArr(20, iTotRows)) <> "" Then
                     'densita
-                    If BDT.SDens(ix).Var > 0 Then GetNodeVarArray(21, iTotRows) = BDT.A.ID(BDT.SDens(ix).Var)
-                    If BDT.SDens(ix).UDE > 0 Then GetNodeVarArray(22, iTotRows) = BDT.UDE.ID(BDT.SDens(ix).UDE)
+                    If BDT.SDens(ix).Var > 0 Then vntArr(21, iTotRows) = BDT.A.ID(BDT.SDens(ix).Var)
+                    If BDT.SDens(ix).UDE > 0 Then vntArr(22, iTotRows) = BDT.UDE.ID(BDT.SDens(ix).UDE)
                     ' Model numbers are 1-based while the rows of the model array start at 0.
-                    If BDT.SModel(ix).Var > 0 Then GetNodeVarArray(23, iTotRows) = data(BDT.SModel(ix).Var - 1, 0)
+                    If BDT.SModel(ix).Var > 0 Then vntArr(23, iTotRows) = data(BDT.SModel(ix).Var - 1, 0)
 
                     'energia ed errore
                     If BDT.Solved And SLV.BilTep = 1 And SLV.BilKin = 1 Then
@@ -148,11 +149,11 @@ Partial Module M18_GUI
                                 ' not wiped out.
                                 If IsEQZero(dMW) Then dMW = 1
                             End If
-                            GetNodeVarArray(24, iTotRows) = Tlg / uFactD
+                            vntArr(24, iTotRows) = Tlg / uFactD
                             un = BDT.U.Spen
                             ' E * dMW is converted from the base "SE" unit into the user's
                             ' BDT.U.Spen unit.
-                            GetNodeVarArray(25, iTotRows) = RecalcSE(BaseUnit("SE"), un, E * dMW).ToString
+                            vntArr(25, iTotRows) = RecalcSE(BaseUnit("SE"), un, E * dMW).ToString
                         End If
                     End If
                 End If
@@ -160,11 +161,11 @@ Partial Module M18_GUI
                 ' A negative function pointer refers to the IHF2 table by its absolute value; zero
                 ' or positive indexes BDT.F.
                 If BDT.HNode.Func(c, ic, 0) < 0 Then
-                    GetNodeVarArray(26, iTotRows) = ChrW(39) & IHF2.ID(Abs(BDT.HNode.Func(c, ic, 0)))
-                    GetNodeVarArray(27, iTotRows) = IHF2.Desc(Abs(BDT.HNode.Func(c, ic, 0)))
+                    vntArr(26, iTotRows) = ChrW(39) & IHF2.ID(Abs(BDT.HNode.Func(c, ic, 0)))
+                    vntArr(27, iTotRows) = IHF2.Desc(Abs(BDT.HNode.Func(c, ic, 0)))
                 Else
-                    GetNodeVarArray(26, iTotRows) = ChrW(39) & BDT.F.ID(BDT.HNode.Func(c, ic, 0))
-                    GetNodeVarArray(27, iTotRows) = BDT.F.Desc(BDT.HNode.Func(c, ic, 0))
+                    vntArr(26, iTotRows) = ChrW(39) & BDT.F.ID(BDT.HNode.Func(c, ic, 0))
+                    vntArr(27, iTotRows) = BDT.F.Desc(BDT.HNode.Func(c, ic, 0))
                 End If
 
                 ' Temperature, pressure and wetness columns are filled only for a heat node, and
@@ -172,49 +173,50 @@ Partial Module M18_GUI
                 ' those cells stay empty.
                 If c > 0 Then
                     If BDT.HNode.Func(c, ic, 1) > 0 Then
-                        GetNodeVarArray(28, iTotRows) = ChrW(39) & BDT.T.ID(BDT.HNode.Func(c, ic, 1))
-                        GetNodeVarArray(29, iTotRows) = BDT.T.Desc(BDT.HNode.Func(c, ic, 1))
-                        GetNodeVarArray(30, iTotRows) = BDT.T.Tp(BDT.HNode.Func(c, ic, 1))
-                        GetNodeVarArray(31, iTotRows) = BDT.T.InV(BDT.HNode.Func(c, ic, 1)).ToString
-                        If BDT.Solved Then GetNodeVarArray(32, iTotRows) = BDT.T.OutV(BDT.HNode.Func(c, ic, 1)).ToString
-                        GetNodeVarArray(33, iTotRows) = GetErrStr(BDT.T.Tp(BDT.HNode.Func(c, ic, 1)), BDT.T.MErr(BDT.HNode.Func(c, ic, 1)))
-                        If Right(GetNodeVarArray(33, iTotRows), 1) = "%" Then GetNodeVarArray(33, iTotRows) = ChrW(39) & GetNodeVarArray(33, iTotRows)
-                        If BDT.Solved Then GetNodeVarArray(34, iTotRows) = BDT.T.AbsErr(BDT.HNode.Func(c, ic, 1)).ToString
-                        GetNodeVarArray(35, iTotRows) = BDT.U.Temp
-                        GetNodeVarArray(36, iTotRows) = BDT.T.ImpRef(BDT.HNode.Func(c, ic, 1))
-                        GetNodeVarArray(37, iTotRows) = BDT.T.ExpTag(BDT.HNode.Func(c, ic, 1))
+                        vntArr(28, iTotRows) = ChrW(39) & BDT.T.ID(BDT.HNode.Func(c, ic, 1))
+                        vntArr(29, iTotRows) = BDT.T.Desc(BDT.HNode.Func(c, ic, 1))
+                        vntArr(30, iTotRows) = BDT.T.Tp(BDT.HNode.Func(c, ic, 1))
+                        vntArr(31, iTotRows) = BDT.T.InV(BDT.HNode.Func(c, ic, 1)).ToString
+                        If BDT.Solved Then vntArr(32, iTotRows) = BDT.T.OutV(BDT.HNode.Func(c, ic, 1)).ToString
+                        vntArr(33, iTotRows) = GetErrStr(BDT.T.Tp(BDT.HNode.Func(c, ic, 1)), BDT.T.MErr(BDT.HNode.Func(c, ic, 1)))
+                        If Right(vntArr(33, iTotRows), 1) = "%" Then vntArr(33, iTotRows) = ChrW(39) & vntArr(33, iTotRows)
+                        If BDT.Solved Then vntArr(34, iTotRows) = BDT.T.AbsErr(BDT.HNode.Func(c, ic, 1)).ToString
+                        vntArr(35, iTotRows) = BDT.U.Temp
+                        vntArr(36, iTotRows) = BDT.T.ImpRef(BDT.HNode.Func(c, ic, 1))
+                        vntArr(37, iTotRows) = BDT.T.ExpTag(BDT.HNode.Func(c, ic, 1))
                     End If
                     If BDT.HNode.Func(c, ic, 2) > 0 Then
-                        GetNodeVarArray(38, iTotRows) = ChrW(39) & BDT.P.ID(BDT.HNode.Func(c, ic, 2))
-                        GetNodeVarArray(39, iTotRows) = BDT.P.Desc(BDT.HNode.Func(c, ic, 2))
-                        GetNodeVarArray(40, iTotRows) = BDT.P.Tp(BDT.HNode.Func(c, ic, 2))
-                        GetNodeVarArray(41, iTotRows) = BDT.P.InV(BDT.HNode.Func(c, ic, 2)).ToString
-                        If BDT.Solved Then GetNodeVarArray(42, iTotRows) = BDT.P.OutV(BDT.HNode.Func(c, ic, 2)).ToString
-                        GetNodeVarArray(43, iTotRows) = GetErrStr(BDT.P.Tp(BDT.HNode.Func(c, ic, 2)), BDT.P.MErr(BDT.HNode.Func(c, ic, 2)))
-                        If Right(GetNodeVarArray(43, iTotRows), 1) = "%" Then GetNodeVarArray(43, iTotRows) = ChrW(39) & GetNodeVarArray(43, iTotRows)
-                        If BDT.Solved Then GetNodeVarArray(44, iTotRows) = BDT.P.AbsErr(BDT.HNode.Func(c, ic, 2)).ToString
-                        GetNodeVarArray(45, iTotRows) = BDT.U.Pres
-                        GetNodeVarArray(46, iTotRows) = BDT.P.ImpRef(BDT.HNode.Func(c, ic, 2))
-                        GetNodeVarArray(47, iTotRows) = BDT.P.ExpTag(BDT.HNode.Func(c, ic, 2))
+                        vntArr(38, iTotRows) = ChrW(39) & BDT.P.ID(BDT.HNode.Func(c, ic, 2))
+                        vntArr(39, iTotRows) = BDT.P.Desc(BDT.HNode.Func(c, ic, 2))
+                        vntArr(40, iTotRows) = BDT.P.Tp(BDT.HNode.Func(c, ic, 2))
+                        vntArr(41, iTotRows) = BDT.P.InV(BDT.HNode.Func(c, ic, 2)).ToString
+                        If BDT.Solved Then vntArr(42, iTotRows) = BDT.P.OutV(BDT.HNode.Func(c, ic, 2)).ToString
+                        vntArr(43, iTotRows) = GetErrStr(BDT.P.Tp(BDT.HNode.Func(c, ic, 2)), BDT.P.MErr(BDT.HNode.Func(c, ic, 2)))
+                        If Right(vntArr(43, iTotRows), 1) = "%" Then vntArr(43, iTotRows) = ChrW(39) & vntArr(43, iTotRows)
+                        If BDT.Solved Then vntArr(44, iTotRows) = BDT.P.AbsErr(BDT.HNode.Func(c, ic, 2)).ToString
+                        vntArr(45, iTotRows) = BDT.U.Pres
+                        vntArr(46, iTotRows) = BDT.P.ImpRef(BDT.HNode.Func(c, ic, 2))
+                        vntArr(47, iTotRows) = BDT.P.ExpTag(BDT.HNode.Func(c, ic, 2))
                     End If
                     If BDT.HNode.Func(c, ic, 3) > 0 Then
-                        GetNodeVarArray(48, iTotRows) = ChrW(39) & BDT.X.ID(BDT.HNode.Func(c, ic, 3))
-                        GetNodeVarArray(49, iTotRows) = BDT.X.Desc(BDT.HNode.Func(c, ic, 3))
-                        GetNodeVarArray(50, iTotRows) = BDT.X.Tp(BDT.HNode.Func(c, ic, 3))
-                        GetNodeVarArray(51, iTotRows) = BDT.X.InV(BDT.HNode.Func(c, ic, 3)).ToString
-                        If BDT.Solved Then GetNodeVarArray(52, iTotRows) = BDT.X.OutV(BDT.HNode.Func(c, ic, 3)).ToString
-                        GetNodeVarArray(53, iTotRows) = GetErrStr(BDT.X.Tp(BDT.HNode.Func(c, ic, 3)), BDT.X.MErr(BDT.HNode.Func(c, ic, 3)))
-                        If Right(GetNodeVarArray(53, iTotRows), 1) = "%" Then GetNodeVarArray(53, iTotRows) = ChrW(39) & GetNodeVarArray(53, iTotRows)
-                        If BDT.Solved Then GetNodeVarArray(54, iTotRows) = BDT.X.AbsErr(BDT.HNode.Func(c, ic, 3)).ToString
-                        GetNodeVarArray(55, iTotRows) = BDT.U.Wetn
-                        GetNodeVarArray(56, iTotRows) = BDT.X.ImpRef(BDT.HNode.Func(c, ic, 3))
-                        GetNodeVarArray(57, iTotRows) = BDT.X.ExpTag(BDT.HNode.Func(c, ic, 3))
+                        vntArr(48, iTotRows) = ChrW(39) & BDT.X.ID(BDT.HNode.Func(c, ic, 3))
+                        vntArr(49, iTotRows) = BDT.X.Desc(BDT.HNode.Func(c, ic, 3))
+                        vntArr(50, iTotRows) = BDT.X.Tp(BDT.HNode.Func(c, ic, 3))
+                        vntArr(51, iTotRows) = BDT.X.InV(BDT.HNode.Func(c, ic, 3)).ToString
+                        If BDT.Solved Then vntArr(52, iTotRows) = BDT.X.OutV(BDT.HNode.Func(c, ic, 3)).ToString
+                        vntArr(53, iTotRows) = GetErrStr(BDT.X.Tp(BDT.HNode.Func(c, ic, 3)), BDT.X.MErr(BDT.HNode.Func(c, ic, 3)))
+                        If Right(vntArr(53, iTotRows), 1) = "%" Then vntArr(53, iTotRows) = ChrW(39) & vntArr(53, iTotRows)
+                        If BDT.Solved Then vntArr(54, iTotRows) = BDT.X.AbsErr(BDT.HNode.Func(c, ic, 3)).ToString
+                        vntArr(55, iTotRows) = BDT.U.Wetn
+                        vntArr(56, iTotRows) = BDT.X.ImpRef(BDT.HNode.Func(c, ic, 3))
+                        vntArr(57, iTotRows) = BDT.X.ExpTag(BDT.HNode.Func(c, ic, 3))
                     End If
                 End If
 
             Next ic
         Next ir
 
+        Return vntArr
     End Function
 
     ''' <summary>
@@ -222,6 +224,7 @@ Partial Module M18_GUI
     ''' both streams of each exchanger.
     ''' </summary>
     Function GetExchVarArray(ByVal intColCount As Integer) As String(,)
+        Dim vntArr As String(,)
 
         Dim isd As Integer
         Dim ir As Integer
@@ -234,8 +237,8 @@ Partial Module M18_GUI
 
         iRow = 4 * BDT.Exch.n
         If BDT.Exch.n = 0 Then
-            GetExchVarArray = New String(intColCount - 1, 0) {}
-            Return GetExchVarArray
+            vntArr = New String(intColCount - 1, 0) {}
+            Return vntArr
         End If
 
         'ordina per ID di scambiatore
@@ -244,7 +247,7 @@ Partial Module M18_GUI
         ' Each exchanger uses one blank separator row followed by four data rows: inlet and outlet
         ' of the HS stream, then of the CS stream. That is 5n rows out of the 5n+1 allocated; for
         ' example n = 2 fills rows 0..9 of 11.
-        GetExchVarArray = New String(intColCount - 1, iRow + BDT.Exch.n) {}
+        vntArr = New String(intColCount - 1, iRow + BDT.Exch.n) {}
         iRow = -1
         For ir = 1 To BDT.Exch.n
             iRow += 1
@@ -290,11 +293,11 @@ Partial Module M18_GUI
                         End If
                     End If
 
-                    GetExchVarArray(0, iRow) = BDT.Exch.ID(isd)
-                    GetExchVarArray(1, iRow) = BDT.Exch.Desc(isd)
-                    If BDT.Exch.BAL(isd) = 1 Then GetExchVarArray(2, iRow) = Msg(1686, -1) _
-                    Else GetExchVarArray(2, iRow) = Msg(1687, -1)
-                    GetExchVarArray(3, iRow) = Trim(BDT.Exch.Area(isd).ToString)
+                    vntArr(0, iRow) = BDT.Exch.ID(isd)
+                    vntArr(1, iRow) = BDT.Exch.Desc(isd)
+                    If BDT.Exch.BAL(isd) = 1 Then vntArr(2, iRow) = Msg(1686, -1) _
+                    Else vntArr(2, iRow) = Msg(1687, -1)
+                    vntArr(3, iRow) = Trim(BDT.Exch.Area(isd).ToString)
                     ' The pass list is rebuilt for every row, and only the first column of its
                     ' first six rows is used, so BDT.Exch.Pass must lie in 0..5.
                     Dim data As String(,) = {}
@@ -307,93 +310,94 @@ Partial Module M18_GUI
                         data(4, 0), _
                         data(5, 0)}
 
-                    GetExchVarArray(4, iRow) = ChrW(39) & vntSide(BDT.Exch.Pass(isd))
-                    If BDT.Solved Then GetExchVarArray(5, iRow) = Trim(BDT.Exch.Q(isd).ToString)
-                    If hc = BDT.Exch.HS(isd) Then GetExchVarArray(6, iRow) = Msg(1684, -1) _
-                    Else GetExchVarArray(6, iRow) = Msg(1685, -1)
+                    vntArr(4, iRow) = ChrW(39) & vntSide(BDT.Exch.Pass(isd))
+                    If BDT.Solved Then vntArr(5, iRow) = Trim(BDT.Exch.Q(isd).ToString)
+                    If hc = BDT.Exch.HS(isd) Then vntArr(6, iRow) = Msg(1684, -1) _
+                    Else vntArr(6, iRow) = Msg(1685, -1)
 
-                    GetExchVarArray(7, iRow) = ChrW(39) & BDT.Strm.ID(hc)
-                    GetExchVarArray(8, iRow) = BDT.Strm.Desc(hc)
-                    If ic = 1 Then GetExchVarArray(9, iRow) = Msg(443, -1) _
-                    Else GetExchVarArray(9, iRow) = Msg(444, -1)
+                    vntArr(7, iRow) = ChrW(39) & BDT.Strm.ID(hc)
+                    vntArr(8, iRow) = BDT.Strm.Desc(hc)
+                    If ic = 1 Then vntArr(9, iRow) = Msg(443, -1) _
+                    Else vntArr(9, iRow) = Msg(444, -1)
 
                     If BDT.EnS(hc) = 0 And BDT.HyS(hc) = 0 And BDT.StS(hc) = 0 Then
-                        GetExchVarArray(10, iRow) = Msg(1673, -1)
+                        vntArr(10, iRow) = Msg(1673, -1)
                     ElseIf BDT.EnS(hc) = 1 Then
-                        GetExchVarArray(10, iRow) = Msg(1675, -1)
+                        vntArr(10, iRow) = Msg(1675, -1)
                     ElseIf BDT.HyS(hc) = 1 Then
-                        GetExchVarArray(10, iRow) = Msg(1674, -1)
+                        vntArr(10, iRow) = Msg(1674, -1)
                     ElseIf BDT.StS(hc) = 1 Then
-                        GetExchVarArray(10, iRow) = Msg(1809, -1)
+                        vntArr(10, iRow) = Msg(1809, -1)
                     End If
 
-                    GetExchVarArray(11, iRow) = BDT.Strm.Tp(hc)
-                    GetExchVarArray(12, iRow) = BDT.Strm.InV(hc).ToString
-                    If BDT.Solved Then GetExchVarArray(13, iRow) = BDT.Strm.OutV(hc).ToString
-                    GetExchVarArray(14, iRow) = BDT.Strm.MErr(hc).ToString
-                    GetExchVarArray(14, iRow) = GetErrStr(BDT.Strm.Tp(hc), BDT.Strm.MErr(hc))
-                    If Right(GetExchVarArray(14, iRow), 1) = "%" Then GetExchVarArray(14, iRow) = ChrW(39) & GetExchVarArray(14, iRow)
-                    If BDT.Solved Then GetExchVarArray(15, iRow) = BDT.Strm.AbsErr(hc).ToString
-                    GetExchVarArray(16, iRow) = GetVarUnit("S", hc)
-                    GetExchVarArray(17, iRow) = BDT.Strm.ImpRef(hc)
-                    GetExchVarArray(18, iRow) = BDT.Strm.ExpTag(hc)
+                    vntArr(11, iRow) = BDT.Strm.Tp(hc)
+                    vntArr(12, iRow) = BDT.Strm.InV(hc).ToString
+                    If BDT.Solved Then vntArr(13, iRow) = BDT.Strm.OutV(hc).ToString
+                    vntArr(14, iRow) = BDT.Strm.MErr(hc).ToString
+                    vntArr(14, iRow) = GetErrStr(BDT.Strm.Tp(hc), BDT.Strm.MErr(hc))
+                    If Right(vntArr(14, iRow), 1) = "%" Then vntArr(14, iRow) = ChrW(39) & vntArr(14, iRow)
+                    If BDT.Solved Then vntArr(15, iRow) = BDT.Strm.AbsErr(hc).ToString
+                    vntArr(16, iRow) = GetVarUnit("S", hc)
+                    vntArr(17, iRow) = BDT.Strm.ImpRef(hc)
+                    vntArr(18, iRow) = BDT.Strm.ExpTag(hc)
 
                     ' A negative pointer refers to IHF2 by its absolute value; zero or positive
                     ' indexes BDT.F.
                     If Arr1(0) < 0 Then
-                        GetExchVarArray(19, iRow) = ChrW(39) & IHF2.ID(Abs(Arr1(0)))
-                        GetExchVarArray(20, iRow) = IHF2.Desc(Abs(Arr1(0)))
+                        vntArr(19, iRow) = ChrW(39) & IHF2.ID(Abs(Arr1(0)))
+                        vntArr(20, iRow) = IHF2.Desc(Abs(Arr1(0)))
                     Else
-                        GetExchVarArray(19, iRow) = ChrW(39) & BDT.F.ID(Arr1(0))
-                        GetExchVarArray(20, iRow) = BDT.F.Desc(Arr1(0))
+                        vntArr(19, iRow) = ChrW(39) & BDT.F.ID(Arr1(0))
+                        vntArr(20, iRow) = BDT.F.Desc(Arr1(0))
                     End If
 
                     If Arr1(1) > 0 Then
-                        GetExchVarArray(21, iRow) = ChrW(39) & BDT.T.ID(Arr1(1))
-                        GetExchVarArray(22, iRow) = BDT.T.Desc(Arr1(1))
-                        GetExchVarArray(23, iRow) = BDT.T.Tp(Arr1(1))
-                        GetExchVarArray(24, iRow) = BDT.T.InV(Arr1(1)).ToString
-                        If BDT.Solved Then GetExchVarArray(25, iRow) = BDT.T.OutV(Arr1(1)).ToString
-                        GetExchVarArray(26, iRow) = GetErrStr(BDT.T.Tp(Arr1(1)), BDT.T.MErr(Arr1(1)))
-                        If Right(GetExchVarArray(26, iRow), 1) = "%" Then GetExchVarArray(26, iRow) = ChrW(39) & GetExchVarArray(26, iRow)
-                        If BDT.Solved Then GetExchVarArray(27, iRow) = BDT.T.AbsErr(Arr1(1)).ToString
-                        GetExchVarArray(28, iRow) = BDT.U.Temp
-                        GetExchVarArray(29, iRow) = BDT.T.ImpRef(Arr1(1))
-                        GetExchVarArray(30, iRow) = BDT.T.ExpTag(Arr1(1))
+                        vntArr(21, iRow) = ChrW(39) & BDT.T.ID(Arr1(1))
+                        vntArr(22, iRow) = BDT.T.Desc(Arr1(1))
+                        vntArr(23, iRow) = BDT.T.Tp(Arr1(1))
+                        vntArr(24, iRow) = BDT.T.InV(Arr1(1)).ToString
+                        If BDT.Solved Then vntArr(25, iRow) = BDT.T.OutV(Arr1(1)).ToString
+                        vntArr(26, iRow) = GetErrStr(BDT.T.Tp(Arr1(1)), BDT.T.MErr(Arr1(1)))
+                        If Right(vntArr(26, iRow), 1) = "%" Then vntArr(26, iRow) = ChrW(39) & vntArr(26, iRow)
+                        If BDT.Solved Then vntArr(27, iRow) = BDT.T.AbsErr(Arr1(1)).ToString
+                        vntArr(28, iRow) = BDT.U.Temp
+                        vntArr(29, iRow) = BDT.T.ImpRef(Arr1(1))
+                        vntArr(30, iRow) = BDT.T.ExpTag(Arr1(1))
                     End If
 
                     If Arr1(2) > 0 Then
-                        GetExchVarArray(31, iRow) = ChrW(39) & BDT.P.ID(Arr1(2))
-                        GetExchVarArray(32, iRow) = BDT.P.Desc(Arr1(2))
-                        GetExchVarArray(33, iRow) = BDT.P.Tp(Arr1(2))
-                        GetExchVarArray(34, iRow) = BDT.P.InV(Arr1(2)).ToString
-                        If BDT.Solved Then GetExchVarArray(35, iRow) = BDT.P.OutV(Arr1(2)).ToString
-                        GetExchVarArray(36, iRow) = GetErrStr(BDT.P.Tp(Arr1(2)), BDT.P.MErr(Arr1(2)))
-                        If Right(GetExchVarArray(36, iRow), 1) = "%" Then GetExchVarArray(36, iRow) = ChrW(39) & GetExchVarArray(36, iRow)
-                        If BDT.Solved Then GetExchVarArray(37, iRow) = BDT.P.AbsErr(Arr1(2)).ToString
-                        GetExchVarArray(38, iRow) = BDT.U.Pres
-                        GetExchVarArray(39, iRow) = BDT.P.ImpRef(Arr1(2))
-                        GetExchVarArray(40, iRow) = BDT.P.ExpTag(Arr1(2))
+                        vntArr(31, iRow) = ChrW(39) & BDT.P.ID(Arr1(2))
+                        vntArr(32, iRow) = BDT.P.Desc(Arr1(2))
+                        vntArr(33, iRow) = BDT.P.Tp(Arr1(2))
+                        vntArr(34, iRow) = BDT.P.InV(Arr1(2)).ToString
+                        If BDT.Solved Then vntArr(35, iRow) = BDT.P.OutV(Arr1(2)).ToString
+                        vntArr(36, iRow) = GetErrStr(BDT.P.Tp(Arr1(2)), BDT.P.MErr(Arr1(2)))
+                        If Right(vntArr(36, iRow), 1) = "%" Then vntArr(36, iRow) = ChrW(39) & vntArr(36, iRow)
+                        If BDT.Solved Then vntArr(37, iRow) = BDT.P.AbsErr(Arr1(2)).ToString
+                        vntArr(38, iRow) = BDT.U.Pres
+                        vntArr(39, iRow) = BDT.P.ImpRef(Arr1(2))
+                        vntArr(40, iRow) = BDT.P.ExpTag(Arr1(2))
                     End If
 
                     If Arr1(3) > 0 Then
-                        GetExchVarArray(41, iRow) = ChrW(39) & BDT.X.ID(Arr1(3))
-                        GetExchVarArray(42, iRow) = BDT.X.Desc(Arr1(3))
-                        GetExchVarArray(43, iRow) = BDT.X.Tp(Arr1(3))
-                        GetExchVarArray(44, iRow) = BDT.X.InV(Arr1(3)).ToString
-                        If BDT.Solved Then GetExchVarArray(45, iRow) = BDT.X.OutV(Arr1(3)).ToString
-                        GetExchVarArray(46, iRow) = GetErrStr(BDT.X.Tp(Arr1(3)), BDT.X.MErr(Arr1(3)))
-                        If Right(GetExchVarArray(46, iRow), 1) = "%" Then GetExchVarArray(46, iRow) = ChrW(39) & GetExchVarArray(46, iRow)
-                        If BDT.Solved Then GetExchVarArray(47, iRow) = BDT.X.AbsErr(Arr1(3)).ToString
-                        GetExchVarArray(48, iRow) = BDT.U.Wetn
-                        GetExchVarArray(49, iRow) = BDT.X.ImpRef(Arr1(3))
-                        GetExchVarArray(50, iRow) = BDT.X.ExpTag(Arr1(3))
+                        vntArr(41, iRow) = ChrW(39) & BDT.X.ID(Arr1(3))
+                        vntArr(42, iRow) = BDT.X.Desc(Arr1(3))
+                        vntArr(43, iRow) = BDT.X.Tp(Arr1(3))
+                        vntArr(44, iRow) = BDT.X.InV(Arr1(3)).ToString
+                        If BDT.Solved Then vntArr(45, iRow) = BDT.X.OutV(Arr1(3)).ToString
+                        vntArr(46, iRow) = GetErrStr(BDT.X.Tp(Arr1(3)), BDT.X.MErr(Arr1(3)))
+                        If Right(vntArr(46, iRow), 1) = "%" Then vntArr(46, iRow) = ChrW(39) & vntArr(46, iRow)
+                        If BDT.Solved Then vntArr(47, iRow) = BDT.X.AbsErr(Arr1(3)).ToString
+                        vntArr(48, iRow) = BDT.U.Wetn
+                        vntArr(49, iRow) = BDT.X.ImpRef(Arr1(3))
+                        vntArr(50, iRow) = BDT.X.ExpTag(Arr1(3))
                     End If
 
                 Next ic
             Next hc
         Next ir
 
+        Return vntArr
     End Function
 
     ''' <summary>

@@ -9,6 +9,7 @@ Partial Module M92_Report
                           ByVal blnHourly As Boolean,
                           ByVal vntVal24() As String) _
                  As String()
+        Dim vntRes As String() = Nothing
 
         Dim strFN As String
         Dim strFN2 As String
@@ -21,57 +22,57 @@ Partial Module M92_Report
         strFN = UCase(Trim(cellRFR.FN))
         ' The input vector is returned unchanged for tags without "|", for FN codes ending in "24"
         ' and for daily data.
-        GetSrcValues2 = vntVal24
+        vntRes = vntVal24
 
         ' this is bypassed for tags
-        If InStr(strTag, "|") = 0 Then Exit Function
-        If Right(strFN, 2) = "24" Then Exit Function
-        If Not blnHourly Then Exit Function
+        If InStr(strTag, "|") = 0 Then Return vntRes
+        If Right(strFN, 2) = "24" Then Return vntRes
+        If Not blnHourly Then Return vntRes
 
         dblTimeFact = cellRFR.Times
-        GetSrcValues2 = vntVal24
+        vntRes = vntVal24
 
         ' User for the report
         If strFN Like "USER" Then
-            GetSrcValues2 = {gstrUserName}
+            vntRes = {gstrUserName}
 
         ElseIf strFN Like "RD?*" Then
             ' The RD, RP and RS forms return one value. The branches are tried in order, so a code
             ' starting with RD, RP or RS never reaches the "??RD?*" branch.
-            ReDim GetSrcValues2(0)
+            ReDim vntRes(0)
             intN = 0
             If strFN Like "RDA*" Then
-                GetSrcValues2(0) = GetVectAvg(0, vntVal24, intN).ToString
+                vntRes(0) = GetVectAvg(0, vntVal24, intN).ToString
             ElseIf strFN Like "RDX*" Then
-                GetSrcValues2(0) = GetVectMax(0, vntVal24, intN).ToString
+                vntRes(0) = GetVectMax(0, vntVal24, intN).ToString
             ElseIf strFN Like "RDN*" Then
-                GetSrcValues2(0) = GetVectMin(0, vntVal24, intN).ToString
+                vntRes(0) = GetVectMin(0, vntVal24, intN).ToString
             ElseIf strFN Like "RDS*" Then
-                GetSrcValues2(0) = GetVectSum(0, vntVal24, intN).ToString
+                vntRes(0) = GetVectSum(0, vntVal24, intN).ToString
                 ' RDS gives the sum divided by the number of values, which is then scaled by
                 ' Times. A sum of 120 over 24 values with Times 24 gives 120.
-                If intN > 0 Then GetSrcValues2(0) = (CDbl(GetSrcValues2(0)) / intN).ToString
+                If intN > 0 Then vntRes(0) = (CDbl(vntRes(0)) / intN).ToString
             ElseIf strFN Like "RDL*" Then
                 lngDim1 = UBound(vntVal24)
-                GetSrcValues2(0) = GetVectLast(lngDim1, vntVal24, intN)
+                vntRes(0) = GetVectLast(lngDim1, vntVal24, intN)
             End If
             If intN > 0 Then
-                GetSrcValues2(0) = (CDbl(GetSrcValues2(0)) * dblTimeFact).ToString
+                vntRes(0) = (CDbl(vntRes(0)) * dblTimeFact).ToString
             End If
 
             ' "*" marks a cell with no usable value.
-            If Trim(GetSrcValues2(0) & "") = "" Then GetSrcValues2(0) = "*"
+            If Trim(vntRes(0) & "") = "" Then vntRes(0) = "*"
 
         ElseIf strFN Like "RP*" Then
-            ReDim GetSrcValues2(0)
-            GetSrcValues2(0) = ""
+            ReDim vntRes(0)
+            vntRes(0) = ""
             intN = 0
             If strFN Like "RPA*" Then
-                GetSrcValues2(0) = GetVectAvg(0, vntVal24, intN).ToString
+                vntRes(0) = GetVectAvg(0, vntVal24, intN).ToString
             ElseIf strFN Like "RPX*" Then
-                GetSrcValues2(0) = GetVectMax(0, vntVal24, intN).ToString
+                vntRes(0) = GetVectMax(0, vntVal24, intN).ToString
             ElseIf strFN Like "RPN*" Then
-                GetSrcValues2(0) = GetVectMin(0, vntVal24, intN).ToString
+                vntRes(0) = GetVectMin(0, vntVal24, intN).ToString
             ElseIf strFN Like "RPS*" Then
                 If Not IsArrayOK(vntVal24) Then
                     ReDim vntVal24(0)
@@ -89,45 +90,45 @@ Partial Module M92_Report
                         ' Times. For example, 240 over 24 values with Times 24 adds 240. Days with
                         ' no values add nothing.
                         strFN2 = (CDbl(strFN2) / intN * dblTimeFact).ToString
-                        If Trim(GetSrcValues2(0) & "") = "" Then
-                            GetSrcValues2(0) = strFN2
+                        If Trim(vntRes(0) & "") = "" Then
+                            vntRes(0) = strFN2
                         ElseIf Trim(strFN2 & "") <> "" Then
-                            GetSrcValues2(0) = (CDbl(GetSrcValues2(0)) + CDbl(strFN2)).ToString
+                            vntRes(0) = (CDbl(vntRes(0)) + CDbl(strFN2)).ToString
                         Else
-                            GetSrcValues2(0) = ""
+                            vntRes(0) = ""
                         End If
                     End If
                 Next
-                If Trim(GetSrcValues2(0) & "") = "" Then GetSrcValues2(0) = "*"
+                If Trim(vntRes(0) & "") = "" Then vntRes(0) = "*"
 
             ElseIf strFN Like "RPL*" Then
                 lngDim2 = UBound(vntVal24)
-                GetSrcValues2(0) = GetVectLast(lngDim2, vntVal24, intN)
+                vntRes(0) = GetVectLast(lngDim2, vntVal24, intN)
             End If
             If intN > 0 Then
-                GetSrcValues2(0) = (CDbl(GetSrcValues2(0)) * dblTimeFact).ToString
+                vntRes(0) = (CDbl(vntRes(0)) * dblTimeFact).ToString
             End If
 
-            If Trim(GetSrcValues2(0) & "") = "" Then GetSrcValues2(0) = "*"
+            If Trim(vntRes(0) & "") = "" Then vntRes(0) = "*"
 
         ElseIf strFN Like "RS?*" Then
 
-            ReDim GetSrcValues2(0)
+            ReDim vntRes(0)
             intN = 0
-            GetSrcValues2(0) = ""
+            vntRes(0) = ""
             If IsArrayOK(vntVal24) Then
                 lngDim2 = UBound(vntVal24)
-                GetSrcValues2(0) = GetVectLast(lngDim2, vntVal24, intN)
+                vntRes(0) = GetVectLast(lngDim2, vntVal24, intN)
             End If
 
             If intN > 0 Then
-                GetSrcValues2(0) = (CDbl(GetSrcValues2(0)) * dblTimeFact).ToString
+                vntRes(0) = (CDbl(vntRes(0)) * dblTimeFact).ToString
             End If
-            If Trim(GetSrcValues2(0) & "") = "" Then GetSrcValues2(0) = "*"
+            If Trim(vntRes(0) & "") = "" Then vntRes(0) = "*"
 
         ElseIf strFN Like "??RD?*" Then
             ' One result per day; with DayCount 0 the result is an empty array.
-            ReDim GetSrcValues2(DayCount - 1)
+            ReDim vntRes(DayCount - 1)
             If Not IsArrayOK(vntVal24) Then
                 ReDim vntVal24(0)
             End If
@@ -139,37 +140,38 @@ Partial Module M92_Report
                 ReDim Preserve vntVal24(0 To (intI * 24 - 1))
                 intN = 0
                 If strFN Like "??RDA*" Then
-                    GetSrcValues2(intI - 1) = GetVectAvg((intI - 1) * 24, vntVal24, intN).ToString
+                    vntRes(intI - 1) = GetVectAvg((intI - 1) * 24, vntVal24, intN).ToString
                 ElseIf strFN Like "??RDX*" Then
-                    GetSrcValues2(intI - 1) = GetVectMax((intI - 1) * 24, vntVal24, intN).ToString
+                    vntRes(intI - 1) = GetVectMax((intI - 1) * 24, vntVal24, intN).ToString
                 ElseIf strFN Like "??RDN*" Then
-                    GetSrcValues2(intI - 1) = GetVectMin((intI - 1) * 24, vntVal24, intN).ToString
+                    vntRes(intI - 1) = GetVectMin((intI - 1) * 24, vntVal24, intN).ToString
                 ElseIf strFN Like "??RDS*" Then
-                    GetSrcValues2(intI - 1) = GetVectSum((intI - 1) * 24, vntVal24, intN).ToString
+                    vntRes(intI - 1) = GetVectSum((intI - 1) * 24, vntVal24, intN).ToString
                 ElseIf strFN Like "??RDL*" Then
                     lngDim1 = UBound(vntVal24)
-                    GetSrcValues2(intI - 1) = GetVectLast(lngDim1, vntVal24, intN)
+                    vntRes(intI - 1) = GetVectLast(lngDim1, vntVal24, intN)
                 End If
                 If intN > 0 Then
-                    GetSrcValues2(intI - 1) = (CDbl(GetSrcValues2(intI - 1)) * dblTimeFact).ToString
+                    vntRes(intI - 1) = (CDbl(vntRes(intI - 1)) * dblTimeFact).ToString
                 End If
-                If Trim(GetSrcValues2(intI - 1) & "") = "" Then GetSrcValues2(intI - 1) = "*"
+                If Trim(vntRes(intI - 1) & "") = "" Then vntRes(intI - 1) = "*"
             Next
 
         Else
-            ReDim GetSrcValues2(0)
-            GetSrcValues2(0) = "*"
+            ReDim vntRes(0)
+            vntRes(0) = "*"
         End If
 
         ' A blank text value in the target cell replaces every result above with a single "N".
         ' TypeName is checked first so the comparison with "" is only made for strings.
         If TypeName(cellRFR.Addr.Offset(0, 0).Value) = "String" Then
             If cellRFR.Addr.Offset(0, 0).Value = "" Then
-                ReDim GetSrcValues2(0)
-                GetSrcValues2(0) = "N"
+                ReDim vntRes(0)
+                vntRes(0) = "N"
             End If
         End If
 
+        Return vntRes
     End Function
 
     ''' <summary>
@@ -241,6 +243,7 @@ Partial Module M92_Report
                             Optional ByRef strRelat2 As String = "",
                             Optional ByVal dblLimit2 As Double = 0) _
                  As String(,)
+        Dim vntRes As String(,) = Nothing
 
         Dim lngC As Integer
         Dim strv1 As String
@@ -248,16 +251,16 @@ Partial Module M92_Report
         Dim dblv1 As Double
         Dim dblv2 As Double
 
-        If Not IsArrayOK(vntArr1) Then Exit Function
-        If Not IsArrayOK(vntArr2) Then Exit Function
+        If Not IsArrayOK(vntArr1) Then Return vntRes
+        If Not IsArrayOK(vntArr2) Then Return vntRes
 
         ' This is the same array object as vntArr1, not a copy, so row 2 of vntArr1 is overwritten
         ' as well.
-        MultiplyArrays = vntArr1
-        For lngC = 0 To UBound(MultiplyArrays, 2)
+        vntRes = vntArr1
+        For lngC = 0 To UBound(vntRes, 2)
             strv1 = Trim(vntArr1(2, lngC) & "")
             strv2 = Trim(vntArr2(2, lngC) & "")
-            MultiplyArrays(2, lngC) = ""    ' preset the multiplied value
+            vntRes(2, lngC) = ""    ' preset the multiplied value
 
             If IsAppDbl(strv1, dblv1) Then
                 If IsAppDbl(strv2, dblv2) Then
@@ -268,35 +271,36 @@ Partial Module M92_Report
                     Select Case strRelat2
                         Case ">"
                             If IsGTZero(dblv2 - dblLimit2) Then
-                                MultiplyArrays(2, lngC) = (dblv1).ToString
+                                vntRes(2, lngC) = (dblv1).ToString
                             End If
                         Case ">="
                             If IsGEZero(dblv2 - dblLimit2) Then
-                                MultiplyArrays(2, lngC) = (dblv1).ToString
+                                vntRes(2, lngC) = (dblv1).ToString
                             End If
                         Case "="
                             If IsEQZero(dblv2 - dblLimit2) Then
-                                MultiplyArrays(2, lngC) = (dblv1).ToString
+                                vntRes(2, lngC) = (dblv1).ToString
                             End If
                         Case "<>", "!="
                             If IsNonZero(dblv2 - dblLimit2) Then
-                                MultiplyArrays(2, lngC) = (dblv1).ToString
+                                vntRes(2, lngC) = (dblv1).ToString
                             End If
                         Case "<="
                             If IsLEZero(dblv2 - dblLimit2) Then
-                                MultiplyArrays(2, lngC) = (dblv1).ToString
+                                vntRes(2, lngC) = (dblv1).ToString
                             End If
                         Case "<"
                             If IsLTZero(dblv2 - dblLimit2) Then
-                                MultiplyArrays(2, lngC) = (dblv1).ToString
+                                vntRes(2, lngC) = (dblv1).ToString
                             End If
                         Case ""
-                            MultiplyArrays(2, lngC) = (dblv1 * dblv2).ToString
+                            vntRes(2, lngC) = (dblv1 * dblv2).ToString
                     End Select
                 End If
             End If
         Next
 
+        Return vntRes
     End Function
 
     ''' <summary>
@@ -308,6 +312,7 @@ Partial Module M92_Report
                            ByVal blnHourly As Boolean,
                            ByVal vntArr(,) As String) _
                  As String()
+        Dim vntRes As String() = Nothing
 
         Dim intDim As Integer
         Dim lngC As Integer
@@ -326,10 +331,10 @@ Partial Module M92_Report
             ' ReDim Preserve can only change the last dimension. Record columns beyond the slot
             ' count are dropped and missing ones are added empty.
             ReDim Preserve vntArr(0 To intDim, 0 To DayCount - 1)
-            ReDim GetRecValues2(0 To DayCount - 1)
+            ReDim vntRes(0 To DayCount - 1)
         Else
             ReDim Preserve vntArr(0 To intDim, 0 To DayCount * 24 - 1)
-            ReDim GetRecValues2(0 To DayCount * 24 - 1)
+            ReDim vntRes(0 To DayCount * 24 - 1)
         End If
 
         For lngC = 0 To UBound(vntArr, 2)
@@ -352,13 +357,14 @@ Partial Module M92_Report
                     intRecIdx = DateDiff("h", BegDate, TheDate)
                 End If
                 If IsAppDbl(vntArr(2, lngC), dblDBL) Then
-                    GetRecValues2(intRecIdx) = dblDBL.ToString
+                    vntRes(intRecIdx) = dblDBL.ToString
                 Else
-                    GetRecValues2(intRecIdx) = vntArr(2, lngC)
+                    vntRes(intRecIdx) = vntArr(2, lngC)
                 End If
             End If
         Next
 
+        Return vntRes
     End Function
 
     Function GetRecValueArrayForVar(ByVal VarPos As Integer,
@@ -381,6 +387,8 @@ Partial Module M92_Report
         Dim iHour As Integer
         Dim dayBeg1 As Date
         Dim dayEnd1 As Date
+        Dim strMT As String = ""
+        Dim strErr As String = ""
 
         strSQL = ""
         strVal = ""   ' use for Unit conversion value
@@ -414,8 +422,8 @@ Partial Module M92_Report
                 ' skipped there.
                 For iHour = 1 To DayCount * 24
                     dayEnd1 = DateAdd("h", iHour, BegDate)
-                    If IsHistValueRead_Var4(VarTP, VarPos, CompPos, dayEnd1, True, ,
-                        ValCol, , strVal, strVU) Then
+                    If IsHistValueRead_Var4(VarTP, VarPos, CompPos, dayEnd1, True, "",
+                        ValCol, strMT, strVal, strVU, strErr) Then
                         vntArr(0, iHour - 1) = CStr(dayEnd1.AddHours(-1))
                         vntArr(1, iHour - 1) = "0"
                         vntArr(2, iHour - 1) = strVal
@@ -428,8 +436,8 @@ Partial Module M92_Report
                 ReDim vntArr(0 To 2, 0 To DayCount - 1)
                 For iHour = 1 To DayCount
                     dayEnd1 = BegDate.AddDays(iHour)
-                    If IsHistValueRead_Var4(VarTP, VarPos, CompPos, dayEnd1, True, ,
-                        ValCol, , strVal, strVU) Then
+                    If IsHistValueRead_Var4(VarTP, VarPos, CompPos, dayEnd1, True, "",
+                        ValCol, strMT, strVal, strVU, strErr) Then
                         vntArr(0, iHour - 1) = CStr(dayEnd1.AddDays(-1))
                         vntArr(1, iHour - 1) = "0"
                         vntArr(2, iHour - 1) = strVal
@@ -443,8 +451,8 @@ Partial Module M92_Report
         If blnDaySum Then
             ' On every path dayEnd1 equals BegDate plus DayCount here, so the unit is read at the
             ' end of the period. Only the MF, HF and Q types are converted.
-            If IsHistValueRead_Var4(VarTP, VarPos, CompPos, dayEnd1, True, ,
-                    ValCol, , , strVU) Then
+            If IsHistValueRead_Var4(VarTP, VarPos, CompPos, dayEnd1, True, "",
+                    ValCol, strMT, strVal, strVU, strErr) Then
                 Select Case VarTP
                     Case "MF", "HF", "Q"
                         UpdateValArray(strVU, vntArr)
@@ -475,7 +483,7 @@ Partial Module M92_Report
         If Not IsArrayOK(vntArr) Then Exit Sub
 
         strMUnit = UCase(Trim(strMUnit))
-        LineSplitting(UCase(strMUnit), "/", , strUni)
+        LineSplitting(UCase(strMUnit), "/", "", strUni)
 
         UnitsArray("TM", UnitArray)
         Index = GetArrayIdx(0, strUni, UnitArray, 0)
@@ -517,6 +525,7 @@ Partial Module M92_Report
         strVU = ""
         strST = ""
         strVal = ""
+        Dim strErr As String = ""
         ReDim vntArr(-1, -1)
 
         ' don't read history, if there are no columns
@@ -541,7 +550,7 @@ Partial Module M92_Report
 
                     dayEnd1 = DateAdd("h", iHour, BegDate)
                     If IsHistValueRead_Tag4(TheTag, dayEnd1, True, ValCol, strST,
-                        strVal, strVU) Then
+                        strVal, strVU, strErr) Then
                         vntArr(0, iHour - 1) = DateAdd("h", -1, dayEnd1)
                         vntArr(1, iHour - 1) = "0"
                         vntArr(2, iHour - 1) = strVal
@@ -554,7 +563,7 @@ Partial Module M92_Report
                 For iHour = 1 To DayCount
                     dayEnd1 = BegDate.AddDays(iHour)
                     If IsHistValueRead_Tag4(TheTag, dayEnd1, True, ValCol, strST,
-                        strVal, strVU) Then
+                        strVal, strVU, strErr) Then
                         ' The stamp is one hour before the day's end, which still falls within
                         ' that day, so GetRecValues2 gives it the same day slot.
                         vntArr(0, iHour - 1) = dayEnd1.AddHours(-1)
@@ -569,7 +578,7 @@ Partial Module M92_Report
 
         If blnDaySum Then
             If IsHistValueRead_Tag4(TheTag, BegDate.AddDays(DayCount), True, ValCol, strST,
-                    , strVU) Then
+                    strVal, strVU, strErr) Then
                 ' Here the type comes from strST as returned by the read, not from a passed type.
                 Select Case strST
                     Case "MF", "HF", "Q"

@@ -5,6 +5,7 @@ Imports System.Globalization
 Imports System.IO
 Imports System.Text
 Imports DocumentFormat.OpenXml
+Imports Math = System.Math
 Imports DocumentFormat.OpenXml.Packaging
 Imports DocumentFormat.OpenXml.Spreadsheet
 

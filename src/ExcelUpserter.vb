@@ -339,7 +339,7 @@ Public Class ExcelUpserter
         If ws Is Nothing Then Return 0
         ' Returns the largest row among ws.Dimension, any cell with a value, formula or rich text,
         ' and the end of any table. A null sheet gives 0.
-        Dim dim0 As ExcelDimension = ws.Dimension
+        Dim dim0 As ExcelAddressBase = ws.Dimension
         Dim lastRow As Integer = 0
         If dim0 IsNot Nothing Then lastRow = dim0.End.Row
         Dim tempRow = lastRow 'to scan

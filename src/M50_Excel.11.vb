@@ -4,7 +4,7 @@ Partial Module M50_Excel
 
   Public Sub VytezkyDoExcelu(ByVal ObsahMakrouzlu As String, ByVal AktVytezek As String, ByVal aInp As String(,), ByVal aOut As String(,), ByVal aDif As String(,),
        ByVal SheetIdx As Integer, ByRef vSheet As String(), ByRef vTitle As String(), ByRef aaIdx As Integer()(), ByRef aaTit As String()(), ByRef aaCol As String()(), ByRef aaFrm As String()(),
-       ByRef aaInp As String(,)(), ByRef aaOut As String(,)(), ByRef aaDif As String(,)()
+       ByRef aaInp()(,) As String, ByRef aaOut()(,) As String, ByRef aaDif()(,) As String
   ) '20170824
     Dim a, i, j As Integer
     Dim colNum As String = ""

@@ -244,7 +244,7 @@ Module M53_EPPlus
             CellPosition(ws, "B2", sngL1, sngT1, sngW1, sngH1, r1, c1)
             CellPosition(ws, "F10", sngL2, sngT2, sngW2, sngH2, r4, c4)
             '--------------------------------------------------------------------------------------------------------
-            Dim LStyle_1 As OfficeOpenXml.Drawing.eShapeStyle = OfficeOpenXml.Drawing.eShapeStyle.Line
+            Dim LStyle_1 As eShapeStyle = eShapeStyle.Line
             Dim shape As ExcelShape = ws.Drawings.AddShape("Cara1", LStyle_1)
             shape.From.Column = c1 - 1
             shape.From.Row = r1 - 1
@@ -305,7 +305,7 @@ Module M53_EPPlus
         ' Create the shape from cell address
         Dim shape As ExcelShape
         ' Each shape is named with a new GUID, so repeated calls never reuse a drawing name.
-        shape = ws.Drawings.AddShape(System.Guid.NewGuid.ToString, OfficeOpenXml.Drawing.eShapeStyle.Line)
+        shape = ws.Drawings.AddShape(System.Guid.NewGuid.ToString, eShapeStyle.Line)
 
         shape.Fill.Color = System.Drawing.ColorTranslator.FromOle(RGBColor)
         ' Shape anchors are zero-based while cell rows and columns are one-based, hence the - 1.
@@ -327,7 +327,7 @@ Module M53_EPPlus
         Dim x1 As Integer = CInt(arrLeng * Math.Cos(angleRad + Math.PI - alfa))
         Dim y1 As Integer = CInt(arrLeng * Math.Sin(angleRad + Math.PI - alfa))
         Dim shape2 As ExcelShape
-        shape2 = ws.Drawings.AddShape(System.Guid.NewGuid.ToString, OfficeOpenXml.Drawing.eShapeStyle.Line)
+        shape2 = ws.Drawings.AddShape(System.Guid.NewGuid.ToString, eShapeStyle.Line)
         shape2.SetPosition(r4, hp, c4, wp)
         shape2.SetSize(x1, y1)
         shape2.Border.Width = 2
@@ -335,7 +335,7 @@ Module M53_EPPlus
         Dim x2 As Integer = CInt(arrLeng * Math.Cos(angleRad + Math.PI + alfa))
         Dim y2 As Integer = CInt(arrLeng * Math.Sin(angleRad + Math.PI + alfa))
         Dim shape3 As ExcelShape
-        shape3 = ws.Drawings.AddShape(System.Guid.NewGuid.ToString, OfficeOpenXml.Drawing.eShapeStyle.Line)
+        shape3 = ws.Drawings.AddShape(System.Guid.NewGuid.ToString, eShapeStyle.Line)
         shape3.SetPosition(r4, hp, c4, wp)
         shape3.SetSize(x2, y2)
         shape3.Border.Width = 2
@@ -348,20 +348,20 @@ Module M53_EPPlus
     Public Sub AddArrowToEPPlus(ws As ExcelWorksheet, row As Integer, col As Integer, length As Integer)
         ' Arrow construction
         ' Main line
-        Dim myShape As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid.ToString, OfficeOpenXml.Drawing.eShapeStyle.Line)
+        Dim myShape As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid.ToString, eShapeStyle.Line)
         myShape.SetPosition(row, 0, col, 0)
         myShape.SetSize(length, 0)
         ' Style of the line
         myShape.Border.Fill.Color = Color.Red  ' color of the line
         myShape.Border.Width = 2               ' width of the line
         'left part of arrow 
-        Dim shape1 As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid.ToString, OfficeOpenXml.Drawing.eShapeStyle.Line)
+        Dim shape1 As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid.ToString, eShapeStyle.Line)
         shape1.SetPosition(row, -6, col, 10)
         shape1.SetSize(20, 6)
         shape1.Border.Width = 2
         shape1.Border.Fill.Color = Color.Blue
         'right part of arrow 
-        Dim shape2 As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid.ToString, OfficeOpenXml.Drawing.eShapeStyle.Line)
+        Dim shape2 As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid.ToString, eShapeStyle.Line)
         shape2.SetPosition(row, 0, col, 0)
         shape2.SetSize(10, 6)
         shape2.Border.Width = 2
@@ -371,7 +371,7 @@ Module M53_EPPlus
     Public Sub AddLineToEPPlus(ws As ExcelWorksheet)
         '-------------------------------------------------------------------------------------------------------
         ' Drawing
-        Dim LStyle_1 As OfficeOpenXml.Drawing.eShapeStyle = OfficeOpenXml.Drawing.eShapeStyle.Line
+        Dim LStyle_1 As eShapeStyle = eShapeStyle.Line
         Dim shape As ExcelShape = ws.Drawings.AddShape("line1", LStyle_1)
         Dim r1 As Integer
         Dim c1 As Integer

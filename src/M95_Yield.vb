@@ -4,7 +4,6 @@ Imports System.Windows.Forms
 Imports Spire.Xls
 
 Imports DocumentFormat.OpenXml.Drawing
-Imports DocumentFormat.OpenXml
 
 Namespace Torlafen.Net
 Module M95_Yield

@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Drawing.Printing
-Imports System.Windows
 Namespace Torlafen.Net
 Public Class frmBrow
 

@@ -86,7 +86,7 @@ Partial Module M92_Report
         TypeCurs = Left(xContent(1), 1)
         RFR(iCell).Type = TypeCurs
         RFR(iCell).No = 1
-        RFR(iCell).FN = GetAlias(xContent(2))
+        RFR(iCell).FN = GetAlias(xContent(2), False, "")
         RFR(iCell).Template = G_Template
         '
         Select Case TypeCurs
@@ -119,7 +119,7 @@ Partial Module M92_Report
                 Exit Sub
             Case "S"
                 ' Sources are read the first time an S tag appears.
-                If Src.N = 0 Then ReadSources()
+                If Src.N = 0 Then ReadSources("", "")
                 RFR(iCell).No = GetVectorIdx(1, xContent(3), Src.ID)
                 RFR(iCell).Mater = ""
                 RFR(iCell).From = ""

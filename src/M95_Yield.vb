@@ -1273,5 +1273,25 @@ Err_Renamed:
 
     End Sub
 
+    ''' <summary>
+    ''' Balance steps in minutes (BDT.BalStep): an hour, or a whole day.
+    ''' </summary>
+    Public Enum eBalStep
+        BalLat = 60
+        BalDay = 1440
+    End Enum
+
+    ''' <summary>
+    ''' Exchanges two members of a yield, all three columns of Memb.
+    ''' </summary>
+    Public Sub SwapYieldMembers(ByVal YieldPos As Integer, ByVal MembPos1 As Integer, ByVal MembPos2 As Integer)
+        Dim k As Integer, Tmp As String
+        For k = 0 To 2
+            Tmp = BDT.Yield.Memb(YieldPos, MembPos1, k)
+            BDT.Yield.Memb(YieldPos, MembPos1, k) = BDT.Yield.Memb(YieldPos, MembPos2, k)
+            BDT.Yield.Memb(YieldPos, MembPos2, k) = Tmp
+        Next k
+    End Sub
+
 End Module
 End Namespace

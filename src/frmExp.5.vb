@@ -334,7 +334,7 @@ Partial Public Class frmExp
         Select Case ColIndex
             Case 1
                 ' Processing mode uses the "TPZ" list of value types, and other modes use "TP".
-                If PAR.wMode = WorkMode.Processing Then
+                If PAR.wMode = WMode.Processing Then
                     SEL.DstTP = "TPZ"
                 Else
                     SEL.DstTP = "TP"
@@ -509,7 +509,7 @@ Partial Public Class frmExp
 
         Select Case ColIndex
             Case 1
-                If PAR.wMode = WorkMode.Processing Then
+                If PAR.wMode = WMode.Processing Then
                     SEL.DstTP = "TPZ"
                 Else
                     SEL.DstTP = "TP"

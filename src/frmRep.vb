@@ -199,7 +199,7 @@ Failed:
         DescForm()
         SetRepButtons()
 
-        MessBar(Me)
+        MessBar(Me, "")
     End Sub
 
     Private Sub lstBooks0_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) _
@@ -1040,13 +1040,14 @@ Failed:
         Dim S1 As String, S2 As String
         Dim FirstDate As Date, LastDate As Date
         Dim FirstHist As Date, LastHist As Date
+        Dim Success As Boolean
 
-        FirstDate = GetWinDate(lblOpening20.Text)
-        LastDate = GetWinDate(lblClosing20.Text)
+        FirstDate = GetWinDate(lblOpening20.Text, Success)
+        LastDate = GetWinDate(lblClosing20.Text, Success)
         ' Reversed entries are accepted. The bounds are swapped.
         If FirstDate > LastDate Then Swap(FirstDate, LastDate)
-        FirstHist = GetWinDate(lstDates0.Items(0).ToString)
-        LastHist = GetWinDate(lstDates0.Items(lstDates0.Items.Count - 1).ToString)
+        FirstHist = GetWinDate(lstDates0.Items(0).ToString, Success)
+        LastHist = GetWinDate(lstDates0.Items(lstDates0.Items.Count - 1).ToString, Success)
         For i = 0 To lstDates0.Items.Count - 1
             lstDates0.SetSelected(i, False)
         Next
@@ -1425,7 +1426,7 @@ Failed:
             G_Wkb.Application.Workbooks(G_Wkb.Application.ActiveWorkbook.Name).Close()
 
             CursorDefault2Current()
-            MessBar(Me)
+            MessBar(Me, "")
 
             ' M counts the problems found. The messages collected in MessLine go to the error log,
             ' which is then shown.
@@ -1537,13 +1538,13 @@ Get_Name:
         AddWBook2(NewWkb, NewTemplName)
         ' The sheet name Excel actually assigned replaces the requested one.
         NewTemplName = GetActiveWSheetName(NewWkb)
-        SaveBookAs(NewWkb, NewGroupName, Excel.XlFileFormat.xlWorkbookDefault)
+        SaveBookAs(NewWkb, NewGroupName, Excel.XlFileFormat.xlWorkbookDefault, "", "")
         NewGroupName = NewWkb.FullName
         NewWkb.Close()
 
         CursorDefault2Current()
         CloseWBooks(G_Excel)
-        MessBar(Me)
+        MessBar(Me, "")
 
     End Sub
 
@@ -1595,7 +1596,7 @@ Get_Name:
                 L_lstSheets(Index).Items.Clear()
             End If
 
-            MessBar(Me)
+            MessBar(Me, "")
 
         End If
 
@@ -1620,7 +1621,7 @@ Get_Name:
         End If
 
         If UBound(NewAttr) > 0 Then
-            ReprotectGroups(Me, "Locking workgroups", G_PathToXltAct, NewAttr, ".XLSX")
+            ReprotectGroups(Me, "Locking workgroups", G_PathToXltAct, NewAttr, ".XLSX", "")
         End If
         CheckGroups(NewAttr)
         ReDim G_FileAttrOld(0)
@@ -1646,14 +1647,14 @@ Get_Name:
             Key = True
         ElseIf M > 1 Then
             Mess = Mess & vbCr & Msg(1945)
-            Key = (MessSplit(Mess) = vbYes)
+            Key = (MessSplit(Mess, 68) = vbYes)
         End If
         If Not Key Then Exit Sub
 
         For I = 1 To M
 
             Mess = Msg(1917) & " " & NewAttr(I) & ".XLSX' - " & Msg(1945)
-            If MessSplit(Mess) <> vbYes Then Continue For
+            If MessSplit(Mess, 68) <> vbYes Then Continue For
             MessBar(G_CurForm, Msg(1951) & " " & NewAttr(I) & ".XLSX ...")
             BookFullNameAct = G_PathToXltAct & NewAttr(I) & ".XLSX"
             ReDim MessLine(0)
@@ -1677,7 +1678,7 @@ Get_Name:
             MessBar(G_CurForm, Msg(1952) & " " & G_Wkb.Name & " ...")
             G_Wkb.Saved = True
             G_Wkb.Close()
-            MessBar(G_CurForm)
+            MessBar(G_CurForm, "")
 
             If K > 0 Then
                 RF.LOG = RF.Err

@@ -1060,7 +1060,7 @@ Public Class frmRep2
         End If
 
         Dim ext As String = System.IO.Path.GetExtension(path)
-        pathXlsx = StartExcelViewer(path, ext)
+        StartExcelViewer(path, ext)
 
     End Sub
 

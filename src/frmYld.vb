@@ -39,7 +39,7 @@ Partial Public Class frmYld
         ' The form needs at least one node. With none, an error is shown and the form is unloaded.
         If BDT.Node.n > 0 Then
             Univ_Array("N", Rate2D)
-            SortAndOrderArray(0, Rate2D)
+            SortAndOrderArray(0, Rate2D, 0)
             If Not FillListView(lvwTag0, Rate2D, {lblNode.Width, lblDesc.Width - 22}) Then
                 ErrBeep()
             End If

@@ -1054,14 +1054,18 @@ Namespace Microsoft.Office.Interop.Excel
             If after IsNot Nothing AndAlso after._r1 >= _r1 AndAlso after._r1 <= r2 AndAlso after._c1 >= _c1 AndAlso after._c1 <= c2 Then
                 start = (after._r1 - _r1) * w + (after._c1 - _c1) + 1
             End If
-            Dim cmp As StringComparison = If(app.LastCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
+            ' Excel's wildcards: ? one character, * any run of characters.
+            Dim pat As String = Text.RegularExpressions.Regex.Escape(app.LastWhat).Replace("\?", ".").Replace("\*", ".*")
+            If app.LastWhole Then pat = "^" & pat & "$"
+            Dim rx As New Text.RegularExpressions.Regex(pat, If(app.LastCase, Text.RegularExpressions.RegexOptions.Singleline,
+                                                                Text.RegularExpressions.RegexOptions.Singleline Or Text.RegularExpressions.RegexOptions.IgnoreCase))
             For k As Integer = 0 To n - 1
                 Dim p As Integer = (start + k) Mod n
                 Dim r As Integer = _r1 + p \ w, c As Integer = _c1 + p Mod w
                 Dim cl = _ws.Inner.Cells(r, c)
                 Dim s As String = If(String.IsNullOrEmpty(cl.Formula), If(cl.Value, "").ToString(), "=" & cl.Formula)
                 If s = "" Then Continue For
-                If If(app.LastWhole, String.Equals(s, app.LastWhat, cmp), s.IndexOf(app.LastWhat, cmp) >= 0) Then Return New Range(_ws, r, c, r, c)
+                If rx.IsMatch(s) Then Return New Range(_ws, r, c, r, c)
             Next
             Return Nothing
         End Function

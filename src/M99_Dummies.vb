@@ -128,8 +128,8 @@ Module M99_Dummies
             For mycolcounter As Integer = 0 To mycolcount
                 Dim collsize As Integer = grdVar.Columns.Count
                 For colcounter As Integer = 1 To collsize
-                    xlWorkSheet.Cells(1, colcounter) = grdVar.Columns.Item(colcounter - 1).HeaderText
-                    xlWorkSheet.Cells(myrowcounter + 2, mycolcounter + 1) = grdVar(mycolcounter, myrowcounter).Value.ToString
+                    xlWorkSheet.Cells(1, colcounter).Value = grdVar.Columns.Item(colcounter - 1).HeaderText
+                    xlWorkSheet.Cells(myrowcounter + 2, mycolcounter + 1).Value = grdVar(mycolcounter, myrowcounter).Value.ToString
                 Next
             Next
         Next
@@ -636,7 +636,7 @@ Module M99_Dummies
         Dim count As Integer = 1
 
         For Each col As DataColumn In QueryTable.Columns
-            wsActive.Cells(3, count) = col.ColumnName
+            wsActive.Cells(3, count).Value = col.ColumnName
             If col.ColumnName.Contains("Qty") Then
                 ' Headers go in row 3, and formats start at row 4. When a name contains several
                 ' keywords, the last matching block sets the format.

@@ -96,14 +96,15 @@ Partial Module M13_Files
         Dim key As String = ""
         Dim intVersion As Integer
         Dim nStr As Integer
+        Dim NextKey As String = ""
         Dim ok As Boolean
         Try
             FileOpen(FileNum, strFileBDT, OpenMode.Input)
             Input(FileNum, strVersion)
             intVersion = GetVersionNum(strVersion)
             ReduceReconVariables()
-            Do While Not EOF(FileNum)
-                Input(FileNum, key)
+            Do While NextKey <> "" OrElse Not EOF(FileNum)
+                If NextKey <> "" Then key = NextKey : NextKey = "" Else Input(FileNum, key)
                 G_LAST_KEY = key
                 Select Case key
                     Case "[TITLE]"
@@ -149,7 +150,7 @@ Partial Module M13_Files
                     Case "[COMMENTS]"
                         LoadComments(FileNum)
                     Case "[STRMLAYOUT]"
-                        LoadStrmLayout(FileNum, nStr)
+                        NextKey = LoadStrmLayout(FileNum, nStr)
                     Case "[NODELAYOUT]"
                         LoadNodeLayout(FileNum)
                     Case "[EXCHLAYOUT]"
@@ -334,35 +335,38 @@ Partial Module M13_Files
         Next i
     End Sub
 
-    Public Sub LoadStrmLayout(ByVal FileNum As Integer, ByVal nStr As Integer)
+    ''' <summary>
+    ''' Reads the stream layout line by line: a stream line starts with its quoted ID, and the
+    ''' segment lines that follow it start with a number (the first one with the segment count).
+    ''' A stream without segments has none. Returns the [KEY] line that ends the section.
+    ''' </summary>
+    Public Function LoadStrmLayout(ByVal FileNum As Integer, ByVal nStr As Integer) As String
         Dim i As Integer, j As Integer
-        Dim strID As String = ""
-        Dim Pos As Long
         Dim Line As String
-        For i = 1 To nStr
-            Input(FileNum, strID)
-            Input(FileNum, GUI.SDir(i))
-            Input(FileNum, GUI.X1S(i))
-            Input(FileNum, GUI.Y1S(i))
-            ' Segment lines start with a number; a stream without segments is followed by the next
-            ' stream's quoted ID or by the next [KEY].
-            GUI.PPL(i) = 0
-            If Not EOF(FileNum) Then
-                Pos = Seek(FileNum)
-                Line = LTrim(LineInput(FileNum))
-                Seek(FileNum, Pos)
-                If Line <> "" AndAlso (Char.IsDigit(Line(0)) OrElse Line(0) = "-"c) Then
-                    Input(FileNum, GUI.PPL(i))
-                    For j = 1 To GUI.PPL(i)
-                        Input(FileNum, GUI.X1F(i, j))
-                        Input(FileNum, GUI.Y1F(i, j))
-                        Input(FileNum, GUI.X2F(i, j))
-                        Input(FileNum, GUI.Y2F(i, j))
-                    Next j
-                End If
+        Dim Parts() As String
+        Do While Not EOF(FileNum)
+            Line = Trim(LineInput(FileNum))
+            If Line.StartsWith("[") Then Return Line
+            If Line.StartsWith("""") Then
+                i += 1
+                j = 0
+                Parts = Line.Substring(Line.LastIndexOf("""") + 1).TrimStart(","c).Split(","c)
+                GUI.SDir(i) = CInt(Val(Parts(0)))
+                GUI.X1S(i) = CInt(Val(Parts(1)))
+                GUI.Y1S(i) = CInt(Val(Parts(2)))
+                GUI.PPL(i) = 0
+            ElseIf Line <> "" AndAlso i > 0 AndAlso i <= nStr Then
+                Parts = Line.Split(","c)
+                If j = 0 Then GUI.PPL(i) = CInt(Val(Parts(0))) : Parts = Parts.Skip(1).ToArray()
+                j += 1
+                GUI.X1F(i, j) = CInt(Val(Parts(0)))
+                GUI.Y1F(i, j) = CInt(Val(Parts(1)))
+                GUI.X2F(i, j) = CInt(Val(Parts(2)))
+                GUI.Y2F(i, j) = CInt(Val(Parts(3)))
             End If
-        Next i
-    End Sub
+        Loop
+        Return ""
+    End Function
 
     Public Sub LoadNodeLayout(ByVal FileNum As Integer)
         Dim i As Integer

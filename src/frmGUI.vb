@@ -428,6 +428,14 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
+    ''' The variant's values (VARIANTS2 rows) written into the base task, before the variant solver
+    ''' of the second group runs on it.
+    ''' </summary>
+    Private Sub ImportToBaseTask(ByRef ImportFinished As Boolean)
+        ApplyVariant(BDT.Vari.ID, ImportFinished)
+    End Sub
+
+    ''' <summary>
     ''' Callback of MyTimer, which runs on a pool thread.
     ''' </summary>
     Private Sub Tick(ByVal state As Object)

@@ -559,7 +559,7 @@ ByVal intDelimPos As Integer) As String
     End Function
 
     Public Function IsAppDbl(ByVal strVal As String,
-  ByRef dblAppVal As Double) As Boolean
+  Optional ByRef dblAppVal As Double = 0) As Boolean
 
         Return ValueIsDouble(strVal, dblAppVal)
     End Function
@@ -867,7 +867,7 @@ ByVal Idx As Integer)
     End Function
 
     Public Function ReplaceCode(ByVal strText As String,
-    ByVal strOldChr As String, ByVal strNewChr As String) As String
+    ByVal strOldChr As String, Optional ByVal strNewChr As String = "") As String
 
         Dim intPos, IntOldLen, intNewLen As Integer
         ReplaceCode = strText

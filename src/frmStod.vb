@@ -5,6 +5,11 @@ Imports System.Drawing.Drawing2D
 Namespace Torlafen.Net
 Public Class frmStod
 
+    ''' <summary>
+    ''' The VB6 colour constant black, as the drawing code names it.
+    ''' </summary>
+    Private Const vbBlack As Integer = 0
+
 #Region "Objects"
     Private gr As Graphics
 #End Region

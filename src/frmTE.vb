@@ -1124,5 +1124,32 @@ Public Class frmTE
     Return MyBase.ProcessDialogKey(keyData)
   End Function
 
+  ''' <summary>
+  ''' Takes apart an efficiency equation that AcceptData wrote,
+  ''' [V&lt;eff&gt;]-[IEE([F&lt;model:T:P:X&gt;];[F&lt;model:T:P:X&gt;];[T&lt;id&gt;];[X&lt;id&gt;])]:
+  ''' row 0 of Strm2D is the inlet, row 1 the outlet, columns 1 to 4 their model, T, P and X.
+  ''' </summary>
+  Private Sub DemountUDE(ByVal UDE As String, ByRef Strm2D(,) As String, ByRef EfficID As String, ByRef TempID As String, ByRef WetnID As String)
+    ReDim Strm2D(1, 4)
+    EfficID = "" : TempID = "" : WetnID = ""
+    Dim Body As String = UCase(Trim(UDE & ""))
+    If Body.StartsWith("[V<") Then EfficID = GetSubstring(Body, "[V<", ">]")
+    Dim Row As Integer = 0
+    For Each Part As String In GetSubstring(Body, "[IEE(", ")]").Split(";"c)
+      Dim Args As String = GetSubstring(Part, "<", ">")
+      Select Case GetSubstring(Part, "[", "<")
+        Case "F"
+          If Row > 1 Then Continue For
+          Dim A() As String = (Args & ":::").Split(":"c)
+          For c As Integer = 0 To 3
+            Strm2D(Row, c + 1) = A(c)
+          Next
+          Row += 1
+        Case "T" : TempID = Args
+        Case "X" : WetnID = Args
+      End Select
+    Next
+  End Sub
+
 End Class
 End Namespace

@@ -30,6 +30,16 @@ Public Module TestApp
         Started = True
     End Sub
 
+    ''' <summary>
+    ''' The main window as the program's modules reach it: the default instance of frmGUI
+    ''' (My.Forms), which DrawSchema and the menu code use.
+    ''' </summary>
+    Public Function MainWindow() As frmGUI
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
+        Dim Forms As Object = GetType(frmGUI).Assembly.GetType("My.MyProject").GetProperty("Forms", Flags).GetValue(Nothing)
+        Return CType(Forms.GetType().GetProperty("frmGUI").GetValue(Forms), frmGUI)
+    End Function
+
     Private Sub CopyFolder(ByVal Source As String, ByVal Target As String)
         If Not Directory.Exists(Source) OrElse Path.GetFullPath(Source) = Path.GetFullPath(Target) Then Exit Sub
         Directory.CreateDirectory(Target)

@@ -676,6 +676,34 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
+    ''' Import: 0 the import settings of the whole task (frmImp), 1 sources and tags renamed en
+    ''' bloc (frmImpST), 3 an import unit changed (frmImpMU), 4 the measured values imported for a
+    ''' balance time, 6 the import report, 7 the check of the task's sources.
+    ''' </summary>
+    Private Sub mnuTaskImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuTaskImport0.Click, mnuTaskImport1.Click,
+            mnuTaskImport3.Click, mnuTaskImport4.Click, mnuTaskImport6.Click, mnuTaskImport7.Click
+        Dim Res As DialogResult
+        Select Case ItemIndex(sender, "mnuTaskImport")
+            Case 0
+                PAR.TabIdx = 0 : PAR.VarTP = "S" : PAR.VarIdx = 0
+                Res = New frmImp().ShowDialog(Me)
+            Case 1 : Res = New frmImpST().ShowDialog(Me)
+            Case 3 : Res = New frmImpMU().ShowDialog(Me)
+            Case 4
+                Dim Mess As String = "", Entered As Boolean
+                Dim Imported As Boolean = IsImportOK(Me, 0, 0, False, Mess)
+                VerifyImpValues(Imported, 0, Entered, Mess)
+                If Mess <> "" Then ShowInfo(Mess, GetTaskCapt(False, True))
+                If Entered Then BDT.Solved = False : DrawSchema(False)
+            Case 6 : ViewImports()
+            Case 7
+                StartError(RF.LOG, True, Msg(712, -1))
+                If AreTaskSourcesOK("") Then ShowInfo(Msg(774, -1), GetTaskCapt(False, True)) Else BrowseText(RF.LOG)
+        End Select
+        SetAllMenus()
+    End Sub
+
+    ''' <summary>
     ''' Output and yields open on the tab of the item: matrix, list or layout. The report manager
     ''' works through EPPlus, the older one through Excel.
     ''' </summary>

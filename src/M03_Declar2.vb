@@ -97,7 +97,9 @@ Partial Module M03_Declar2
             If Not PathTo.App.EndsWith("\") Then PathTo.App &= "\"
             ' Upper-cased and trimmed, so the "TASK"/"USER" search is case-insensitive. An empty
             ' name means an interactive run.
-            TaskFullName = UCase(Trim(TaskFullName))
+            ' The path keeps its spelling in TaskFile, for file systems that tell case apart.
+            Dim TaskFile As String = Trim(TaskFullName)
+            TaskFullName = UCase(TaskFile)
             If TaskFullName = "" Then
                 TSK.AutoMode = False
                 PathTo.App = PathTo.App
@@ -115,10 +117,10 @@ Partial Module M03_Declar2
                 End If
                 TSK.AutoMode = True
                 If tPos > 1 Then
-                    PathTo.App = Left(TaskFullName, tPos - 1)
+                    PathTo.App = Left(TaskFile, tPos - 1)
                 End If
-                WRK.JustName = System.IO.Path.GetFileNameWithoutExtension(TaskFullName)
-                PathTo.Task = SlashAddition(System.IO.Path.GetDirectoryName(TaskFullName))
+                WRK.JustName = System.IO.Path.GetFileNameWithoutExtension(TaskFile)
+                PathTo.Task = SlashAddition(System.IO.Path.GetDirectoryName(TaskFile))
             End If
 
             TSK.AutoTime2 = ""

@@ -145,7 +145,7 @@ Public Class ShellTests
 
     ''' <summary>
     ''' The program started in an automatic mode without a licence refuses, says why in the log
-    ''' and ends.
+    ''' and ends. The task is named as a UNC-style path, which BasePath reads and Mono maps to /.
     ''' </summary>
     <Fact>
     Public Sub AutomaticModeWithoutLicenceIsRefusedInTheLog()
@@ -155,7 +155,7 @@ Public Class ShellTests
         IO.File.WriteAllText(TaskFile, "")
         Dim LogFile As String = IO.Path.Combine(ExeDir, "LOGBOOK", Date.Today.ToString("yyyyMMdd") & "_AUTOTEST.LOG")
         If IO.File.Exists(LogFile) Then IO.File.Delete(LogFile)
-        Dim Info As New ProcessStartInfo("mono", """" & IO.Path.Combine(ExeDir, "Torlafen.Net.exe") & """ /A=AC /tN=""" & TaskFile.Replace("/", "\") & """")
+        Dim Info As New ProcessStartInfo("mono", """" & IO.Path.Combine(ExeDir, "Torlafen.Net.exe") & """ /A=AC /tN=""" & "\\" & TaskFile.TrimStart("/"c).Replace("/", "\") & """")
         Info.UseShellExecute = False
         Info.EnvironmentVariables("MONO_IOMAP") = "all"
         Using Proc As Process = Process.Start(Info)

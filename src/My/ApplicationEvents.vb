@@ -26,7 +26,7 @@ Namespace My
                 Case "AC"
                     ParAC.Ac = Proc
                     Dim Required As Boolean = IsCalculationRequired(G_CommandLine, ParAC, WRK, USR)
-                    If WRK.JustName <> "" Then TaskFile = WRK.Path & WRK.JustName & WRK.Ext
+                    If WRK.JustName <> "" Then TaskFile = OnDisk(WRK.Path & WRK.JustName & WRK.Ext)
                     App_Start(TaskFile)
                     If Required Then
                         G_ExportPref = ParAC.ExportPref : G_StatusMax = ParAC.StatusMax
@@ -37,7 +37,7 @@ Namespace My
                 Case "AS"
                     Dim Path As String = "", Name As String = "", Ext As String = "", SimID As String = ""
                     Dim Required As Boolean = IsSimulationRequired(G_CommandLine, Path, Name, Ext, SimID)
-                    If Name <> "" Then TaskFile = Path & Name & Ext
+                    If Name <> "" Then TaskFile = OnDisk(Path & Name & Ext)
                     App_Start(TaskFile)
                     If Required AndAlso Task_Load() Then
                         SEL.SelID = SimID
@@ -75,6 +75,26 @@ Namespace My
             App_Stop()
             e.Cancel = True
         End Sub
+
+
+        ''' <summary>
+        ''' The file as it is spelled on disk. UpdateCommand and CommandParser upper-case the
+        ''' command line, which a file system that tells case apart does not find.
+        ''' </summary>
+        Private Shared Function OnDisk(ByVal ThePath As String) As String
+            If IO.File.Exists(ThePath) Then Return ThePath
+            Dim Found As String = If(ThePath.StartsWith("\") OrElse ThePath.StartsWith("/"), "/", "")
+            For Each Part As String In ThePath.Replace("\", "/").Split("/"c)
+                If Part = "" Then Continue For
+                Dim Dir As String = If(Found = "", ".", Found)
+                Dim Match As String = Nothing
+                If IO.Directory.Exists(Dir) Then
+                    Match = IO.Directory.GetFileSystemEntries(Dir).Select(Function(E) IO.Path.GetFileName(E)).FirstOrDefault(Function(N) String.Equals(N, Part, StringComparison.OrdinalIgnoreCase))
+                End If
+                Found = IO.Path.Combine(Found, If(Match, Part))
+            Next
+            Return Found
+        End Function
 
     End Class
 

@@ -100,7 +100,8 @@ Partial Public Class frmGUI
     End Sub
 
     Private Sub frmGUI_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
-        If Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        ' InitializeComponent sizes the window before the default instance exists.
+        If Not Me.IsHandleCreated OrElse Me.WindowState = FormWindowState.Minimized Then Exit Sub
         GUI_Form_Resize()
     End Sub
 

@@ -119,17 +119,17 @@ Public Class ShellTests
         Assert.True(IsRunningUnderRM(Cmd, User, Pass, Lang))
         Assert.Equal("JOE", User) : Assert.Equal("PW", Pass) : Assert.Equal("4", Lang)
 
-        Dim TaskFile As String = TestApp.AppDir & "TASK\SHELLTEST.BDT"
-        IO.File.WriteAllText(TaskFile, "")
-        Cmd = UpdateCommand(TaskFile & " 60 -NOE")
-        Assert.Equal("AC", GetProcessRequired(Cmd))
         ParAC.Ac = "AC"
-        Dim MyWRK As TypeWRK, MyUSR As TypeUsr
+        Dim MyWRK As New TypeWRK, MyUSR As New TypeUsr
+        Cmd = "/A=AC /tN=C:\APP\TASK\PLANT.BDT /dS=60 /nE"
+        Assert.Equal("AC", GetProcessRequired(Cmd))
         ' Without a date or /nI there is nothing to calculate.
         Assert.False(IsCalculationRequired(Cmd, ParAC, MyWRK, MyUSR))
-        Assert.Equal("SHELLTEST", MyWRK.JustName)
-        Assert.Equal(60, ParAC.StepMinutes) : Assert.True(ParAC.NoExport)
-        Assert.True(IsCalculationRequired(Cmd & " /nI", ParAC, MyWRK, MyUSR))
+        Assert.Equal("PLANT", MyWRK.JustName) : Assert.Equal("C:\APP\TASK\", MyWRK.Path)
+        Assert.Equal(60, ParAC.StepMinutes) : Assert.True(ParAC.NoExport) : Assert.False(ParAC.NoImport)
+        Assert.True(IsCalculationRequired(Cmd & " /d1=01.01.2024", ParAC, MyWRK, MyUSR))
+        ParAC.Ac = "GEE"
+        Assert.False(IsCalculationRequired(Cmd & " /nI", ParAC, MyWRK, MyUSR))
 
         Dim P As String = "", N As String = "", E As String = "", Sim As String = ""
         Assert.True(IsSimulationRequired("/A=AS /tN=C:\APP\TASK\X.BDT /sN=3", P, N, E, Sim))
@@ -149,13 +149,15 @@ Public Class ShellTests
     ''' </summary>
     <Fact>
     Public Sub AutomaticModeWithoutLicenceIsRefusedInTheLog()
-        Dim ExeDir As String = IO.Path.GetDirectoryName(GetType(frmGUI).Assembly.Location)
+        Dim ExeDir As String = AppDomain.CurrentDomain.BaseDirectory
         Dim TaskFile As String = IO.Path.Combine(ExeDir, "TASK", "AUTOTEST.BDT")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(TaskFile))
         IO.File.WriteAllText(TaskFile, "")
         Dim LogFile As String = IO.Path.Combine(ExeDir, "LOGBOOK", Date.Today.ToString("yyyyMMdd") & "_AUTOTEST.LOG")
         If IO.File.Exists(LogFile) Then IO.File.Delete(LogFile)
-        Dim Info As New ProcessStartInfo("mono", """" & IO.Path.Combine(ExeDir, "Torlafen.Net.exe") & """ /A=AC /tN=""" & "\\" & TaskFile.TrimStart("/"c).Replace("/", "\") & """")
+        ' Mono reads a backslash in quotes as an escape, so each is doubled.
+        Dim TaskArg As String = ("\\" & TaskFile.TrimStart("/"c).Replace("/", "\")).Replace("\", "\\")
+        Dim Info As New ProcessStartInfo("mono", """" & IO.Path.Combine(ExeDir, "Torlafen.Net.exe") & """ /A=AC ""/tN=" & TaskArg & """")
         Info.UseShellExecute = False
         Info.EnvironmentVariables("MONO_IOMAP") = "all"
         Using Proc As Process = Process.Start(Info)

@@ -2,8 +2,8 @@ Imports System.IO
 
 ''' <summary>
 ''' The one start shared by the tests. The program takes its folder from the running executable
-''' (App_StartupPath); the DATA, CONF and TASK folders that the build copies beside the test
-''' assembly are copied there when it is another folder. App_Start then runs as the program's own
+''' (App_StartupPath); the DATA, CONF and TASK folders that the build copies into the test
+''' output folder are copied there when it is another folder. App_Start then runs as the program's own
 ''' interactive start runs it: the Msg texts are read and, without a licence file, the Lite limits
 ''' are set. It runs once per test run; tests that change the task load their own.
 ''' </summary>
@@ -22,7 +22,7 @@ Public Module TestApp
 
     Public Sub Start()
         If Started Then Exit Sub
-        Dim Source As String = Path.GetDirectoryName(GetType(TestApp).Assembly.Location)
+        Dim Source As String = AppDomain.CurrentDomain.BaseDirectory
         For Each Folder As String In {"DATA", "CONF", "TASK"}
             CopyFolder(Path.Combine(Source, Folder), Path.Combine(AppDir.TrimEnd("\"c), Folder))
         Next

@@ -664,11 +664,11 @@ Module M61_WIQ
         '-------------
 
         '...Find target
-        If TRG.n = 0 Then ReadTargets()
+        If TRG.n = 0 Then ReadTargets("")
         IdxT = GetVectorIdx(1, WiqSource, TRG.ID)
 
         '...Find source
-        If src.n = 0 Then ReadSources()
+        If src.n = 0 Then ReadSources("", "")
         IdxS = GetVectorIdx(1, WiqSource, src.ID)
 
     End Sub

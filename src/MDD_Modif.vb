@@ -1111,6 +1111,23 @@ L0:
         End If
         SEL = CType(CloneObj(SaveSel), TypeSel)
     End Sub
+    ''' <summary>
+    ''' Gross-error run of the error manager: one balance of AC.Task from AC.BegDate by
+    ''' CyclicRun, whose GEE branch closes the running window AC.RunF, keeps the status and
+    ''' message in AC and opens frmElim on a status above 1. The working task W is kept.
+    ''' </summary>
+    Public Sub RunGEE(ByRef AC As TypeAC, ByRef W As TypeWRK)
+        Dim W_Old As TypeWRK = CType(CloneObj(W), TypeWRK)
+        Dim ErrNum As Integer, Solved As Boolean, Status As Double
+        AC.MessGEE = "" : AC.StatusGEE = -1
+        AC.RunF = New frmRun
+        AC.RunF.Show()
+        CyclicRun(0, AC.Task, AC.BegDate, AC.EndDate, AC.StepMinutes, ErrNum, Solved, Status)
+        If AC.RunF IsNot Nothing Then AC.RunF.Hide() : AC.RunF = Nothing
+        If ErrNum <> 0 And AC.MessGEE = "" Then AC.MessGEE = ErrDescDLL(ErrNum)
+        W = CType(CloneObj(W_Old), TypeWRK)
+    End Sub
+
     Public Function ShowEditType() As Boolean
         Dim blnTpHistoryDone As Boolean
         Dim ChangedTask(,) As String = New String(-1, -1) {}

@@ -465,6 +465,42 @@ Public Class frmWIQ
 
     End Sub
 
+    ''' <summary>
+    ''' Shows the chosen scenario WRK: loads its task as BDT_Start, reads its what-if database
+    ''' and variant from the task's .CFG and sets labels and buttons. A task that can't be loaded
+    ''' is reported through Problem (frmWIQ_Activated).
+    ''' </summary>
+    Public Sub UpdateForm()
+        Call CursorWait2Current()
+        FileBDT = WRK.Path & WRK.JustName & ".BDT"
+        FileCFG = WRK.Path & WRK.JustName & ".CFG"
+        WiqACCDB = WRK.Path & WRK.JustName & "@W.ACCDB"
+        lblTask.Text = "" : lblData.Text = "" : lblVari.Text = ""
+        DtbID = "" : VariID = ""
+        TaskOK = Task_Load()
+        If Not TaskOK Then
+            Problem = Msg(57, -1) & vbCrLf & FileBDT
+        Else
+            Problem = ""
+            BDT_Start = CloneObj(BDT)
+            lblTask.Text = WRK.JustName & "  [" & BDT.Desc & "]"
+            If CFG_FromWiq(FileCFG, DtbID, VariID) Then
+                If DtbID <> "" Then lblData.Text = DtbID
+                If VariID <> "" Then
+                    Dim VariDesc As String = "", Kind As Integer
+                    If Val(VariID) > 0 Then ReadVariParams(CInt(Val(VariID)), VariDesc, Kind)
+                    lblVari.Text = VariID & If(VariDesc <> "", "  [" & VariDesc & "]", "")
+                End If
+            End If
+            Dim Vari2DAll(,) As String = New String(-1, -1) {}
+            VariantsArray(Vari2DAll)
+            L_MoreVariants = Vari2DAll.Length > 0 AndAlso Vari2DAll(0, 0) <> ""
+        End If
+        Call DescForm()
+        Call SetButtons()
+        Call CursorDefault2Current()
+    End Sub
+
     Public Sub SaveToConfWIQ(ConfWIQ As String, FileBDT As String)
         Dim ConfNew() As String = {}
         Dim vCfg() As String = {}

@@ -506,7 +506,7 @@ Namespace Torlafen.Net
 
    'ms-help://MS.VSCC.v90/MS.MSDNQTR.v90.en/dv_vbcon/html/c1d36bb2-739d-4394-aa73-af428f3c5671.htm
    'ms-help://MS.VSCC.v90/MS.MSDNQTR.v90.en/cpref12/html/M_System_DBNull_op_Equality.htm
-   If grdEdit2.Rows(Grid02ResInt(1)).Cells(0).Value.Equals(DBNull.Value) Then
+   If grdEdit2.CurrentRow.Cells(0).Value.Equals(DBNull.Value) Then
     ErrBeep()
     Exit Sub
    End If

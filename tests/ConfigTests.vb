@@ -1,0 +1,177 @@
+Imports System.IO
+Imports System.Reflection
+Imports Torlafen.Net
+
+''' <summary>
+''' The configuration layer (M08_System): RECON.CFG, the task's .CFG, the user's RUSER.CFG, the
+''' Blowfish coding of passwords, users and the Lite edition. Each test works in its own folder.
+''' </summary>
+Public Class ConfigTests
+    Private ReadOnly AppDir As String
+
+    Public Sub New()
+        AppDir = Path.Combine(Path.GetTempPath(), "cfg" & Guid.NewGuid().ToString("N"))
+        For Each d As String In {"CONF", "USER", "TASK"}
+            Directory.CreateDirectory(Path.Combine(AppDir, d))
+        Next
+        PathTo.App = AppDir & "\"
+        DerivePaths()
+        WRK.Path = PathTo.App & "TASK\" : WRK.JustName = "T1"
+        G_VersionNum = GetVersionNum(GetCurVersion())
+        USR = New TypeUsr : ADM = New TypeUsr
+        CFG = New TypeCFG : CFG_Defaults()
+    End Sub
+
+    Private ReadOnly Property MainFile As String
+        Get
+            Return PathTo.Conf & "RECON.CFG"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub CfgTo_UpdatesKeysInPlaceAndKeepsOtherLines()
+        Dim F As String = PathTo.Conf & "A.CFG"
+        File.WriteAllLines(F, {"; note", "[A]", "X=1", "", "[B]", "Z=3"})
+        Assert.True(CFG_To(F, "a", "y", "2"))
+        Assert.True(CFG_To(F, "[A]", "x", "5"))
+        Assert.True(CFG_To(F, "C", "W", ""))
+        Assert.Equal({"; note", "[A]", "x=5", "y=2", "", "[B]", "Z=3", "", "[C]", "W="}, File.ReadAllLines(F))
+        Dim V As String = "keep"
+        Assert.True(CFG_From(F, "B", "z", V, False)) : Assert.Equal("3", V)
+        Assert.False(CFG_From(F, "B", "X", V, False)) : Assert.Equal("3", V)
+        Assert.False(CFG_From(F, "C", "W", V, False)) : Assert.Equal("3", V)
+        Assert.True(CFG_From(F, "C", "W", V, True)) : Assert.Equal("", V)
+        Assert.False(CFG_From(PathTo.Conf & "NONE.CFG", "A", "X", V, True))
+    End Sub
+
+    <Fact>
+    Public Sub MainCfg_RoundTripsEveryWrittenField()
+        Dim Boxed As Object = CFG, I As Integer = 0
+        For Each Fld As FieldInfo In GetType(TypeCFG).GetFields()
+            I += 1
+            If Fld.FieldType Is GetType(Integer) Then Fld.SetValue(Boxed, 100 + I)
+            If Fld.FieldType Is GetType(Double) Then Fld.SetValue(Boxed, I / 1000.0)
+            If Fld.FieldType Is GetType(String) Then Fld.SetValue(Boxed, "V" & I)
+        Next
+        CFG = CType(Boxed, TypeCFG)
+        Dim Written As TypeCFG = CFG
+        Assert.True(MainCFG_To(MainFile))
+        CFG = New TypeCFG
+        Assert.True(MainCFG_From(MainFile))
+        ' Task-only settings and scratch fields are not part of RECON.CFG.
+        Dim NotInFile As String() = {"SColorZF", "Target2", "FLimit", "EPrefix", "Caption", "Number"}
+        For Each Fld As FieldInfo In GetType(TypeCFG).GetFields()
+            If Array.IndexOf(NotInFile, Fld.Name) < 0 Then Assert.Equal(Fld.GetValue(Written), Fld.GetValue(CFG))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MainCfg_KeysMissingFromTheFileKeepTheirDefaults()
+        File.WriteAllLines(MainFile, {"[TEXT]", "ENCODING=1250", "CHUNK=7"})
+        CFG.IterMax = 0 : CFG.BColor = 0
+        ReadMainConfig()
+        Assert.Equal("1250", CFG.Encoding)
+        Assert.Equal(7, CFG.Chunk)
+        Assert.Equal(10, CFG.IterMax)
+        Assert.Equal(16777215, CFG.BColor)
+    End Sub
+
+    <Fact>
+    Public Sub NamedSectionWriters_RoundTrip()
+        Dim F As String = WRK.Path & "T1.CFG"
+        CFG.IterMax = 33 : CFG.IterTwice = 1 : Assert.True(CFG_ToSolver(F))
+        CFG.EPrefix = "PX_" : Assert.True(CFG_ToExport(F))
+        Assert.True(CFG_ToWiq(F, "DB1", "4"))
+        CFG.IterMax = 0 : CFG.IterTwice = 0 : CFG.EPrefix = ""
+        Assert.True(CFG_FromIter(F))
+        Assert.Equal(33, CFG.IterMax) : Assert.Equal(1, CFG.IterTwice)
+        Assert.True(CFG_FromExport(F)) : Assert.Equal("PX_", CFG.EPrefix)
+        Dim Dtb As String = "", Vari As String = ""
+        Assert.True(CFG_FromWiq(F, Dtb, Vari))
+        Assert.Equal("DB1", Dtb) : Assert.Equal("4", Vari)
+        CFG.Encoding = "UTF8-BOM" : CFG.Chunk = 50 : Assert.True(CFG_ToText(MainFile))
+        CFG.Encoding = "" : CFG.Chunk = 0
+        Assert.True(CFG_FromText(MainFile))
+        Assert.Equal("UTF8-BOM", CFG.Encoding) : Assert.Equal(50, CFG.Chunk)
+    End Sub
+
+    <Fact>
+    Public Sub TaskCfg_RoundTripsAndBringsTheLimitsToTheSolver()
+        ' RECON.CFG gives the limits of a task without its own settings.
+        CFG.QXB = 0.002 : CFG.QEB = 0.03 : CFG.IterMax = 17 : CFG.FNode = 4
+        Assert.True(MainCFG_To(MainFile))
+        Dim F As String = WRK.Path & "T1.CFG"
+        SLV = New TypeSLV
+        Assert.True(TaskCFG_From(F))
+        Assert.Equal(0.002, SLV.QXB) : Assert.Equal(0.03, SLV.QEB) : Assert.Equal(17, SLV.IterMax)
+        Assert.Equal(4, DRW.FNode)
+        ' The task's own settings, as the limits dialog and the solver dialog leave them.
+        CFG.QXB = 0.0001 : CFG.IterMax = 40 : CFG.FLimit = "1E-05" : CFG.Target2 = "TRG2"
+        SLV.SQP = 3 : SLV.QNH = 0.01 : DRW.SThick = 3 : SQL.HServer = "HS" : SQL.EPrefix = "EX_"
+        Assert.True(TaskCFG_To(F))
+        CFG = New TypeCFG : SLV = New TypeSLV : DRW = New TypeDRW : SQL.HServer = "" : SQL.EPrefix = ""
+        Assert.True(TaskCFG_From(F))
+        Assert.Equal(0.0001, SLV.QXB) : Assert.Equal(0.03, SLV.QEB) : Assert.Equal(40, SLV.IterMax)
+        Assert.Equal(3, SLV.SQP) : Assert.Equal(0.01, SLV.QNH) : Assert.Equal(3, DRW.SThick)
+        Assert.Equal("1E-05", CFG.FLimit) : Assert.Equal("TRG2", CFG.Target2)
+        Assert.Equal("HS", SQL.HServer) : Assert.Equal("EX_", SQL.EPrefix)
+    End Sub
+
+    <Fact>
+    Public Sub UserCfg_IsMadeForANewUserAndReadBack()
+        USR.ID = "JOE" : USR.Lang = 3 : ADM.FName = "Arial" : ADM.Charset = 238
+        PathTo.UserDir = PathTo.User & "JOE\" : Directory.CreateDirectory(Path.Combine(AppDir, "USER", "JOE"))
+        USR.CFG = PathTo.UserDir & "RUSER.CFG"
+        Assert.True(IsUserConfigConverted(PathTo.UserDir, USR.ID))
+        USR.Lang = 1 : Assert.True(CFG_ToWintis(USR.CFG))
+        USR = New TypeUsr : CFG.Lang = 0
+        Assert.True(UserCFG_From(PathTo.UserDir & "RUSER.CFG"))
+        Assert.Equal(1, USR.Lang) : Assert.Equal(1, CFG.Lang)
+        Assert.Equal("Arial", CFG.FName) : Assert.Equal(238, CFG.Charset)
+        Assert.False(IsUserConfigConverted(PathTo.UserDir, ""))
+    End Sub
+
+    <Fact>
+    Public Sub GetCodedBF_EncryptsAndDecryptsBack()
+        Dim Coded As String = GetCodedBF("KEY-1", "PASSWORD9", "E")
+        Assert.Matches("^[0-9A-F]{16}$", Coded)
+        Assert.Equal("PASSWORD9", GetCodedBF("KEY-1", Coded, "D"))
+        Assert.NotEqual("PASSWORD9", GetCodedBF("KEY-2", Coded, "D"))
+        Assert.Equal("", GetCodedBF("KEY-1", "not hex", "D"))
+        Assert.Equal("", GetCodedBF("", "PASSWORD9", "E"))
+        Dim Plain As String = ""
+        SetBlowKey("KEY-1", False)
+        Assert.True(DecryptBlow(Coded, 1, Plain)) : Assert.Equal("PASSWORD9", Plain)
+        Assert.False(DecryptBlow(Coded.Substring(2), 1, Plain))
+    End Sub
+
+    <Fact>
+    Public Sub Users_AdminIsMadeAndAChangedPasswordLogsIn()
+        MakeUsersReady()
+        Dim Rank As String = "", Lang As String = ""
+        Assert.True(IsUserConfirmed("ADMIN", "ADMIN", Rank, Lang))
+        Assert.Equal("7", Rank)
+        ' The login dialog stores a new password the way the user list reads it.
+        Dim Login As New frmLogin2
+        Login.Show()
+        Dim Box = Function(Name As String) Login.Controls.Find(Name, True)(0)
+        Box("txtUsername").Text = "admin" : Box("txtPass").Text = "admin"
+        Login.CheckRegistration()
+        Box("txtNewPass1").Text = "secret" : Box("txtNewPass2").Enabled = True : Box("txtNewPass2").Text = "secret"
+        Login.CheckRegistration()
+        Assert.Equal(Windows.Forms.DialogResult.OK, Login.DialogResult)
+        Login.Dispose()
+        Assert.False(IsUserConfirmed("ADMIN", "ADMIN", Rank, Lang))
+        Assert.True(IsUserConfirmed("ADMIN", "SECRET", Rank, Lang))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutLicence_LiteLimitsApply()
+        TSK.AppVersion = 3
+        CheckLicense()
+        Assert.Equal(CInt(TypeAppVersions.GW_LIT), TSK.AppVersion)
+        SetTaskLimits(TSK.AppVersion)
+        Assert.Equal({50, 20, 5, 10, 10}, {Max.NS, Max.NN, Max.NE, Max.NUE, Max.NC})
+        Assert.Equal("RECON", GetAppTitle())
+    End Sub
+End Class

@@ -270,7 +270,7 @@ Partial Module M33_Tests
 
     End Function
 
-    Function IsColdStream(ByVal StrmPos As Integer, ByRef ExchPos As Integer) As Boolean
+    Function IsColdStream(ByVal StrmPos As Integer, Optional ByRef ExchPos As Integer = 0) As Boolean
 
         Dim i As Integer
 
@@ -289,7 +289,7 @@ Partial Module M33_Tests
 
     End Function
 
-    Function IsHotStream(ByVal StrmPos As Integer, ByRef ExchPos As Integer) As Boolean
+    Function IsHotStream(ByVal StrmPos As Integer, Optional ByRef ExchPos As Integer = 0) As Boolean
 
         Dim i As Integer
 

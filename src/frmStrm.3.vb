@@ -133,7 +133,7 @@ Partial Public Class frmStrm
                         Msg += M11_DESC2.Msg(952) & ": """ & M02_Declar.BDT.Strm.ImpRef(M02_Declar.PAR.VarIdx) & """" & vbCrLf & vbCrLf
                         Msg += grdRate.Columns(2).HeaderText & ": """ & Rate2D(0, 2) & """" & vbCrLf
                         Msg += grdRate.Columns(3).HeaderText & ":  " & Rate2D(0, 3) & " " & lblMVal1.Text & vbCrLf & vbCrLf
-                        Msg += PrunedText(M11_DESC2.Msg(1623)) + " ?"
+                        Msg += PrunedText(M11_DESC2.Msg(1623), "&") + " ?"
                         ErrBeep()
                         If Not MsgBox(Msg, MsgBoxStyle.Question + MsgBoxStyle.YesNo, lblMVal.Text) = vbYes Then Exit Sub 'user has selected No, let him return to the form
                         ' Stores the confirmed zero as plain "0", whatever form was typed.
@@ -416,7 +416,7 @@ Partial Public Class frmStrm
             TotalMW = TotalMW + MWCompVal(i) * CompMW(i)
         Next
         '------------------------------------------------------------------------------
-        Dim CBasTxt As String = GetSubstring(lblCVal1.Text, "[", "]")
+        Dim CBasTxt As String = GetSubstring(lblCVal1.Text, "[", "]", 0, 0)
         'the mixture given in %w
         For i = 0 To Count
             ' Base 0 example: 50 and 50 with MW 18 and 44 gives 50*18/(900+2200) = 0.29. A TotalMW

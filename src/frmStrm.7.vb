@@ -2,7 +2,7 @@ Namespace Torlafen.Net
 Partial Public Class frmStrm
     Inherits System.Windows.Forms.Form
 
-    Function IsGridAccepted(ByRef Grd As DataGridView, ByVal VarTP As String, ByVal ShowError As Boolean, Optional ByVal ColIdx As Integer = -1) As Boolean
+    Function IsGridAccepted(ByRef Grd As DataGridView, ByVal VarTP As String, Optional ByVal ShowError As Boolean = False, Optional ByVal ColIdx As Integer = -1) As Boolean
         Dim nRow As Integer = -1
         With Grd
             ' An empty grid is never accepted.

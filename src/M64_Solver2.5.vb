@@ -96,7 +96,7 @@ Partial Module M64_Solver2
         Select Case BDT.BalBas 
             Case 0
                 F1 = 1
-                Dens = GetStrmDens(StrmPos, ModelPos, T, P, X, , blnMissing)
+                Dens = GetStrmDens(StrmPos, ModelPos, T, P, X, 0, blnMissing)
                 If blnMissing = True Then
                     Exit Function
                 End If
@@ -105,7 +105,7 @@ Partial Module M64_Solver2
                 If blnMissing = True Then
                     Exit Function
                 End If
-                Dens = GetStrmDens(StrmPos, ModelPos, T, P, X, , blnMissing)
+                Dens = GetStrmDens(StrmPos, ModelPos, T, P, X, 0, blnMissing)
                 If blnMissing = True Then
                     Exit Function
                 End If
@@ -288,7 +288,7 @@ Partial Module M64_Solver2
         ' model of 0 is replaced by GetFakeModel.
         If InputVals = False Then
             If IsGTZero(Diam) Then
-                Call ParamsS(InStrmPos, vntModel2)
+                Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
                 VolFlowIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, H, False, 0, blnSuccess)
             End If
@@ -304,7 +304,7 @@ Partial Module M64_Solver2
 
         If InputVals = False Then
             If IsGTZero(Diam) Then
-                Call ParamsS(InStrmPos, vntModel2)
+                Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
                 VolFlowOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, H, False, 0, blnSuccess)
             End If
@@ -334,7 +334,7 @@ sbDone:
 
         If InputVals = False Then
             If IsGTZero(Diam) Then
-                Call ParamsS(InStrmPos, vntModel2)
+                Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
                 VolFlowIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, H, False, 0, blnSuccess)
             End If
@@ -350,7 +350,7 @@ sbDone:
 
         If InputVals = False Then
             If IsGTZero(Diam) Then
-                Call ParamsS(InStrmPos, vntModel2)
+                Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
                 VolFlowOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, H, False, 0, blnSuccess)
             End If

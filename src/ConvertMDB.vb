@@ -649,6 +649,24 @@ Partial Module ConvertMDB
     End Function
 
     ''' <summary>
+    ''' After the copy, makes every column that was an AutoNumber in the source one in the target
+    ''' too, where CREATE TABLE did not already make it so.
+    ''' </summary>
+    Private Sub ConvertAutoNumbers(accdb As String, schema As List(Of TableInfo))
+        Dim db As Object = CreateObject("DAO.DBEngine.120")
+        db = db.OpenDatabase(accdb)
+        For Each tbl As TableInfo In schema
+            For Each col As ColumnInfo In tbl.Columns.Where(Function(c) c.IsAutoNumber)
+                If ColumnExistsInTable(db, tbl.Name, col.Name) AndAlso Not IsFieldAutoNumber(db, tbl.Name, col.Name) Then
+                    db.Execute($"ALTER TABLE [{tbl.Name}] ALTER COLUMN [{col.Name}] COUNTER")
+                End If
+            Next col
+        Next tbl
+        db.Close()
+        ReleaseAllComObjects(db)
+    End Sub
+
+    ''' <summary>
     ''' Simple ColumnExists for DAO.TableDef Returns true if there is such field
     ''' </summary>
     ''' <param name="db">Object Database</param>

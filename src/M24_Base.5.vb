@@ -90,7 +90,7 @@ Partial Module M24_Base
                 Where(Function(r) r.Field(Of Boolean)("PRIMARY_KEY")).
                 GroupBy(Function(r) r.Field(Of String)("TABLE_NAME"))
 
-                For Each grp In grouped
+                For Each grp As IGrouping(Of String, DataRow) In grouped
                     Dim tableName As String = grp.Key
                     Dim colList As String = String.Join(", ",
                             grp.Select(Function(r) $"[{r("COLUMN_NAME")}]"))

@@ -7,6 +7,7 @@ Imports SQLitePCL
 
 Namespace Torlafen.Net
 Module M51_SQLite
+    Public Const QM As String = """"
     '-----------------------------------------------------------------
     ' 2025-01-26: vraceno, jinak se naseda pristrojum
     Public Function IsSQLiteAvailable() As Boolean

@@ -110,6 +110,12 @@ Partial Module M58_History   'PROCS FROM HISTORY AND TABLES IN DATABASE:
 
 #Region "Type declarations"
 
+   ''' <summary>Numbers of the history messages (Msg).</summary>
+   Public Enum MsgNum
+      NoAdd = 273          'The record was not saved
+      UpdateHist2 = 2359   'Saving the results to the history
+   End Enum
+
    <Serializable>
    Public Structure TypeHST   'INPUT DATA FOR HISTORY
       Dim TabIdx, TpIdx, QtyIdx, CompIdx, GrpIdx, ExpIdx As Integer

@@ -22,6 +22,7 @@ Module M98_ADONET
     Public Const G_Provider_MSQL_ODBC As String = ".NET Framework Data Provider for ODBC"
     Public Const G_Provider_MSQL As String = ".NET Framework Data Provider for OLE DB"
     Public G_ExcelErr As String
+    Public Const SQuote As String = "'"
 
     Public Function GetConnectString(strConnectType As String, strDataSource As String, strOwnerID As String,
                                      strUserID As String, strPassword As String, Optional strSecurity As String = "True", Optional strProperties As String = "") As String
@@ -87,8 +88,8 @@ Module M98_ADONET
         Return sCon
     End Function
     Public Function GetOleDbConnection(strConnectType As String,
-                                       strDataSource As String, strOwnerID As String, strUserID As String,
-                                       strPassword As String, Optional ByRef ConnStr As String = Nothing) As OleDbConnection
+                                       strDataSource As String, Optional strOwnerID As String = "", Optional strUserID As String = "",
+                                       Optional strPassword As String = "", Optional ByRef ConnStr As String = Nothing) As OleDbConnection
         ' The connection is returned unopened; ConnStr receives the string it was built from.
         Dim ConnectString As String = GetConnectString(strConnectType, strDataSource, strOwnerID, strUserID, strPassword, "True", "")
         Dim cnn As OleDbConnection = New OleDbConnection(ConnectString)

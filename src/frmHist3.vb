@@ -42,7 +42,7 @@ Public Class frmHist3
 
         SetButtons()
 
-        Call M11_DESC2.MessBar(Me, "", Ready)
+        Call M11_DESC2.MessBar(Me, "", 4)
 
 ' Any error jumps here and its text replaces the caption. The cursor is restored on both paths.
 L0:
@@ -373,8 +373,8 @@ L0:
         If lblOpening2.Text = "" Then Exit Sub
         If lblClosing2.Text = "" Then Exit Sub
 
-        Dat1 = GetWinDate(lblOpening2.Text)
-        Dat2 = GetWinDate(lblClosing2.Text)
+        Dat1 = GetWinDate(lblOpening2.Text, Nothing)
+        Dat2 = GetWinDate(lblClosing2.Text, Nothing)
 
         If Dat1 > Dat2 Then
             s0 = lblOpening2.Text
@@ -399,13 +399,13 @@ L0:
         If lblClosing2.Text = "" Then Exit Sub
         If lstDates.Items.Count = 0 Then Exit Sub
 
-        DatS1 = GetWinDate(lblOpening2.Text)
-        DatS2 = GetWinDate(lblClosing2.Text)
+        DatS1 = GetWinDate(lblOpening2.Text, Nothing)
+        DatS2 = GetWinDate(lblClosing2.Text, Nothing)
         ' The labels may be in either order, so they are swapped here only for the selection.
         If DatS1 > DatS2 Then Swap(DatS1, DatS2)
 
-        D1 = GetWinDate(lstDates.Items.Item(0).ToString)
-        D2 = GetWinDate(lstDates.Items.Item(lstDates.Items.Count - 1).ToString)
+        D1 = GetWinDate(lstDates.Items.Item(0).ToString, Nothing)
+        D2 = GetWinDate(lstDates.Items.Item(lstDates.Items.Count - 1).ToString, Nothing)
 
         ' Everything is deselected first. If the range lies wholly outside the list dates, nothing
         ' stays selected.

@@ -182,7 +182,7 @@ Namespace ADOX
             Dim cnn As New OleDbConnection(connectString)
             Dim file As String = cnn.DataSource
             If IO.File.Exists(file) Then Throw New IO.IOException("Database already exists.")
-            OleDbConnection.ReleaseObjectPool()
+            JetSql.EnsureProvider()
             Using cn As New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = file, .Mode = SqliteOpenMode.ReadWriteCreate, .Pooling = False}.ToString)
                 cn.Open()
                 Using cmd = cn.CreateCommand()

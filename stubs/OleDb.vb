@@ -840,13 +840,13 @@ Namespace System.Data.OleDb
                 row("IsLong") = JetSql.OleType(decl) = OleDbType.LongVarWChar OrElse JetSql.OleType(decl) = OleDbType.LongVarBinary
                 row("IsRowVersion") = False
                 row("IsHidden") = False
-                row("IsReadOnly") = IsDBNull(row("BaseColumnName"))
+                row("IsReadOnly") = Convert.IsDBNull(row("BaseColumnName"))
                 If t.Columns.Contains("BaseCatalogName") Then row("BaseCatalogName") = DBNull.Value
                 If t.Columns.Contains("BaseSchemaName") Then row("BaseSchemaName") = DBNull.Value
-                If IsDBNull(row("IsKey")) Then row("IsKey") = False
-                If IsDBNull(row("IsUnique")) Then row("IsUnique") = False
-                If IsDBNull(row("IsAutoIncrement")) Then row("IsAutoIncrement") = False
-                Dim tbl As String = If(IsDBNull(row("BaseTableName")), "", CStr(row("BaseTableName")))
+                If Convert.IsDBNull(row("IsKey")) Then row("IsKey") = False
+                If Convert.IsDBNull(row("IsUnique")) Then row("IsUnique") = False
+                If Convert.IsDBNull(row("IsAutoIncrement")) Then row("IsAutoIncrement") = False
+                Dim tbl As String = If(Convert.IsDBNull(row("BaseTableName")), "", CStr(row("BaseTableName")))
                 If cn IsNot Nothing AndAlso tbl <> "" AndAlso Not keyTables.ContainsKey(tbl) Then keyTables(tbl) = JetSql.KeyColumns(cn, tbl)
             Next
             ' Jet reports the columns of a unique index as the key when the table has no primary key
@@ -1444,19 +1444,20 @@ Namespace System.Data.OleDb
                 End While
                 If k < w.Count Then type &= ")" : k += 1
             End If
+            type = type.ToLowerInvariant                                                ' the engine names storage classes in capitals
             Dim tail As String = If(k < w.Count, Join(rest.Skip(w(k))), "")
             If Not inTable Then tail = Regex.Replace(tail, "\bNOT\s+NULL\b", "", RegexOptions.IgnoreCase)
             Select Case OleType(type)
                 Case OleDbType.Integer
-                    If type.ToUpperInvariant.StartsWith("COUNTER") OrElse type.ToUpperInvariant.StartsWith("AUTOINCREMENT") Then
-                        If tail.ToUpperInvariant.Contains("PRIMARY KEY") OrElse Not inTable Then Return ("INTEGER " & tail).Trim
-                        Return ("INTEGER PRIMARY KEY AUTOINCREMENT " & tail).Trim
+                    If type.StartsWith("counter") OrElse type.StartsWith("autoincrement") Then
+                        If tail.ToUpperInvariant.Contains("PRIMARY KEY") OrElse Not inTable Then Return ("integer " & tail).Trim
+                        Return ("integer PRIMARY KEY AUTOINCREMENT " & tail).Trim
                     End If
                 Case OleDbType.WChar
                     If Not type.Contains("(") Then type &= "(255)"
                     Return (type & " COLLATE NOCASE " & tail).Trim
                 Case OleDbType.LongVarWChar
-                    Return ("LONGTEXT COLLATE NOCASE " & tail).Trim
+                    Return ("longtext COLLATE NOCASE " & tail).Trim
             End Select
             Return (type & " " & tail).Trim
         End Function
@@ -1488,7 +1489,7 @@ Namespace System.Data.OleDb
             Dim w = Words(def)
             If w.Count = 0 Then Return ""
             If def(w(0)).Is_("CONSTRAINT") OrElse def(w(0)).Is_("PRIMARY") OrElse def(w(0)).Is_("UNIQUE") OrElse def(w(0)).Is_("FOREIGN") Then Return Join(def)
-            If w.Count = 1 Then Return def(w(0)).Text & " TEXT(255) COLLATE NOCASE"
+            If w.Count = 1 Then Return def(w(0)).Text & " text(255) COLLATE NOCASE"
             Return (def(w(0)).Text & " " & ColumnType(def.GetRange(w(0) + 1, def.Count - w(0) - 1), True)).Trim
         End Function
 
@@ -1540,7 +1541,7 @@ Namespace System.Data.OleDb
                 Using r = cmd.ExecuteReader()
                     While r.Read()
                         Dim name As String = r.GetString(0)
-                        Dim tt As String = If(r.GetString(1) = "view", "VIEW", If(name.StartsWith("sqlite_"), "SYSTEM TABLE", "TABLE"))
+                        Dim tt As String = If(r.GetString(1) = "view", "VIEW", If(name.StartsWith("sqlite_") OrElse name.StartsWith("MSys"), "SYSTEM TABLE", "TABLE"))
                         If table IsNot Nothing AndAlso Not String.Equals(name, table, StringComparison.OrdinalIgnoreCase) Then Continue While
                         If type IsNot Nothing AndAlso Not String.Equals(tt, type, StringComparison.OrdinalIgnoreCase) Then Continue While
                         t.Rows.Add(Nothing, Nothing, name, tt)

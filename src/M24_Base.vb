@@ -361,7 +361,7 @@ ErrBack:
             ResizeAccessCol(cnn, "SOURCES", "TTAB", idefvColSize)
             ResizeAccessCol(cnn, "SOURCES", "UTAB", idefvColSize)
         End If
-        cnn.Dispose()
+        cnn.Close()
 
         iColSize = GetColSize(cnn, "TARGETS", "VTAB")
         If iColSize < idefvColSize Then ResizeAccessCol(cnn, "TARGETS", "VTAB", idefvColSize)

@@ -1,0 +1,3 @@
+-- Empty.ACCDB: the empty database that CreateEmptyAccess copies.
+-- The build makes the database from this file (src/MakeDatabases.py); the tables are the program's own Jet DDL
+-- (GetAccessTableCols, GetAccessTableIdxCols) as stubs/OleDb.vb translates it for SQLite.

@@ -723,7 +723,7 @@ Module M12_Forms
         ' then fails.
         DialogResult = formHIST.ShowDialog
         '====================================================================================
-        HistOpenOK = (frmHist.DialogResult = System.Windows.Forms.DialogResult.OK)
+        HistOpenOK = (DialogResult = System.Windows.Forms.DialogResult.OK)
         MessBar(frmGUI, "", 4)
 
         frmGUI.GUIRefresh(frmGUI)

@@ -488,5 +488,85 @@ ChybaRst:
          blnXML = FilePresent(pathXML)
       End Try
    End Sub
+   ''' <summary>Position of a source in src by its ID (1-based, 0 when absent).</summary>
+   Public Function GetSourceIdx(SrcID As String) As Integer
+      If src.n = 0 Then ReadSources("", "")
+      Return Math.Max(0, GetVectorIdx(1, SrcID, src.ID))
+   End Function
+
+   ''' <summary>Error handler of the admin screens: restores the cursor and reports where the error came from.</summary>
+   Public Sub ErrHandling_CatchBlock(strWhere As String)
+      CursorDefault2Current()
+      ShowErrorVBW(strWhere, Err.Description)
+   End Sub
 End Module
+
+''' <summary>Source types, as GetSourceIndex numbers them (src.src).</summary>
+Public Enum SourceTP
+   Oracle = 1
+   SQLServer = 2
+   Access = 3
+   Excel = 4
+   DBF = 5
+   Text = 6
+   INServer = 7
+   PIServer = 8
+   PHDServer = 9
+   OPCServer = 10
+   IP21Server = 11
+   LIMSServer = 12
+   OPHServer = 13
+   MySQLServer = 14
+End Enum
+
+''' <summary>Where a source stamps a value in its interval (src.STAMP): end, middle, start.</summary>
+Public Enum DatumKind
+   Right = 0
+   Middle = 1
+   Left = 2
+End Enum
+
+''' <summary>Kinds of items and bases in the source and target lists that no source type of this program has.</summary>
+Public Enum TGF
+   Litems = -1
+End Enum
+Public Enum RA
+   Masses = -1
+   Grams = -2
+   MolVol = -3
+   MassVol = -4
+   MolMass = -5
+End Enum
+Public Enum RTF
+   Vm = -1
+   Dens = -2
+End Enum
+
+Public Enum MessBarType
+   Regular = 4
+End Enum
+
+Public Enum ComputationMode
+   QualityMode = 9
+End Enum
+
+Public Module M26_SourceKinds
+   Public Const SRC_ORA As Integer = SourceTP.Oracle
+   Public Const SRC_SQLS As Integer = SourceTP.SQLServer
+   Public Const SRC_ACC As Integer = SourceTP.Access
+   Public Const SRC_XLS As Integer = SourceTP.Excel
+   Public Const SRC_DBF As Integer = SourceTP.DBF
+   Public Const SRC_TXT As Integer = SourceTP.Text
+   Public Const SRC_INF As Integer = SourceTP.INServer
+   Public Const SRC_PI_ As Integer = SourceTP.PIServer
+   Public Const SRC_PHD As Integer = SourceTP.PHDServer
+   Public Const SRC_OPC As Integer = SourceTP.OPCServer
+   Public Const SRC_IP2 As Integer = SourceTP.IP21Server
+   Public Const SRC_LIMS As Integer = SourceTP.LIMSServer
+   Public Const SRC_OPH As Integer = SourceTP.OPHServer
+   Public Const SRC_MYS As Integer = SourceTP.MySQLServer
+   ''' <summary>src.FMT of a narrow source (one row per tag and time); 1 is wide.</summary>
+   Public Const SF_NARROW As Integer = 0
+End Module
+
 End Namespace

@@ -454,9 +454,9 @@ ErrHandler:
                 ' G_OraClient selects the connection in src.Ole; otherwise the one in src.Ora is
                 ' used.
                 If G_OraClient Then
-                    blnSuccess = IsChemplantRowProcessed(src.Ole(Idx), strSQL, blnLastVal, AgrFun, strMVal, vntMVal)
+                    blnSuccess = IsQuaberoRowProcessed(src.Ole(Idx), strSQL, blnLastVal, AgrFun, strMVal, vntMVal)
                 Else
-                    blnSuccess = IsChemplantRowProcessed(src.Ora(Idx), strSQL, blnLastVal, AgrFun, strMVal, vntMVal)
+                    blnSuccess = IsQuaberoRowProcessed(src.Ora(Idx), strSQL, blnLastVal, AgrFun, strMVal, vntMVal)
                 End If
                 Exit Sub
             End If
@@ -584,7 +584,7 @@ ErrHandler:
             blnSuccess = If(strMVal = "", False, True)
         Else 'Importing a row 
             Dim strMVals() As String = New String(-1) {}
-            If IsChemplantRowProcessed(src.Ole(Idx), strSQL, blnLastVal, AgrFun, strMVal, strMVals) Then
+            If IsQuaberoRowProcessed(src.Ole(Idx), strSQL, blnLastVal, AgrFun, strMVal, strMVals) Then
                 blnSuccess = vbTrue
             End If
         End If
@@ -629,7 +629,7 @@ ErrHandler:
             ' A whole row is handled in one call and returns here, skipping the scalar query
             ' below.
             If blnWholeRow Then
-                If IsChemplantRowProcessed(src.Ole(Idx), strSQL, blnLastVal, AgrFun, strMVal, vntMVal) Then
+                If IsQuaberoRowProcessed(src.Ole(Idx), strSQL, blnLastVal, AgrFun, strMVal, vntMVal) Then
                     blnSuccess = vbTrue
                 End If
                 Exit Sub

@@ -426,7 +426,7 @@ Partial Module M54_Import
     If src.FMT(Idx) = 0 Then
       strSQL = GetDbfCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
     Else
-      strSQL = GetDbfQuaberoMValSQL(Idx, strTag, DTM2, blnWholeRow)
+      strSQL = GetDbfChemplantMValSQL(Idx, strTag, DTM2, blnWholeRow)
       ' A whole-row read returns its values in vntMVal and never reaches RetrieveStrValue.
       If blnWholeRow Then
         If IsQuaberoRowProcessed(src.Ole(Idx),

@@ -106,6 +106,53 @@ Partial Module M54_Import
         PAR.VarTP = QTP
     End Sub
     ''' <summary>
+    ''' Fills Arr2D with one grid row per variable of type VarTP (Put_Rates2): those of the object VarIdx
+    ''' when the screen edits one stream, node or exchanger (PAR.TabIdx 1-3), else all of IDs. Import rows
+    ''' have ten columns, export rows seven.
+    ''' </summary>
+    Public Sub Put_Rates(ByVal blnImport As Boolean, ByVal VarTP As String, ByVal VarIdx As Integer, ByVal IDs() As String, ByRef Arr2D(,) As String)
+        Dim Names() As String = New String(0) {}
+        Dim Rows As New List(Of String)
+        Dim i As Integer, n As Integer
+        Select Case PAR.TabIdx
+            Case 1 : StrmVarList(VarIdx, VarTP, Names)
+            Case 2 : NodeVarList(VarIdx, VarTP, Names)
+            Case 3 : ExchVarList(VarIdx, VarTP, Names)
+            Case Else
+                Select Case VarTP
+                    Case "S" : n = BDT.Strm.n
+                    Case "T" : n = BDT.T.n
+                    Case "P" : n = BDT.P.n
+                    Case "X" : n = BDT.X.n
+                    Case "EPS" : n = BDT.Eps.n
+                    Case "V" : n = BDT.A.n
+                    Case "RE", "IMB" : n = BDT.Node.n
+                    Case "Q", "HTC" : n = BDT.Exch.n
+                End Select
+                ReDim Names(n)
+                For i = 1 To Math.Min(n, UBound(IDs))
+                    Names(i) = IDs(i)
+                    ' Only nodes with reactions (or with a balance) have rows of these kinds.
+                    If VarTP = "RE" Or VarTP = "IMB" Then
+                        Dim NV() As String = New String(0) {}
+                        NodeVarList(i, VarTP, NV, False)
+                        If UBound(NV) = 0 Then Names(i) = ""
+                    End If
+                Next i
+        End Select
+        For i = 1 To UBound(Names)
+            If Trim(Names(i)) <> "" Then Rows.Add(Names(i))
+        Next i
+        ReDim Arr2D(Math.Max(Rows.Count - 1, 0), If(blnImport, 9, 6))
+        For i = 0 To Rows.Count - 1
+            Dim C(9) As String
+            Put_Rates2(blnImport, VarTP, Rows(i), C(0), C(1), C(2), C(3), C(4), C(5), C(6), C(7), C(8), C(9))
+            For k As Integer = 0 To UBound(Arr2D, 2)
+                Arr2D(i, k) = C(k)
+            Next k
+        Next i
+    End Sub
+    ''' <summary>
     ''' Fills one grid row: name, value type, value, error, target, tag, error unit, error type,
     ''' error and misc in Col0 to Col9.
     ''' </summary>
@@ -425,6 +472,51 @@ Partial Module M54_Import
             If IsEQZero(dblError) Then Return False
         End If
         Return True
+    End Function
+
+    ''' <summary>
+    ''' A tag (column 5) goes unquoted into the sources' SQL and into the reference strings, so it may not hold
+    ''' a quote, a semicolon or square brackets. ErrMsg is left for the caller to complete.
+    ''' </summary>
+    Public Function Check_TagName(ByVal VarTP As String, ByVal RatePos As Integer, ByRef WrongCol As Integer, ByRef ErrMsg As String) As Boolean
+        Dim ImpTag As String = "", ExpTag As String = "", Dummy As String = ""
+        ErrMsg = ""
+        WrongCol = 5
+        Select Case VarTP
+            Case "S", "T", "P", "X", "EPS", "V"
+                AnalImpRef(VarTP, RatePos, 0, "", ImpTag, "", "", "", "")
+                EXP_Unpack(GetExpTagRef(VarTP, RatePos, 0), "", ExpTag, Dummy, True)
+        End Select
+        Return IsTagNameOK(ImpTag) AndAlso IsTagNameOK(ExpTag)
+    End Function
+
+    Public Function CheckC_TagName(ByVal RatePos As Integer, ByVal ConcPos As Integer, ByRef WrongCol As Integer, ByRef ErrMsg As String) As Boolean
+        Dim ImpTag As String = "", ExpTag As String = "", Dummy As String = ""
+        ErrMsg = ""
+        WrongCol = 5
+        If RatePos < 1 Or ConcPos < 1 Then Return True
+        If PAR.VarTP = "S" Then
+            AnalImpRef("C", RatePos, ConcPos, "", ImpTag, "", "", "", "")
+            EXP_Unpack(BDT.C.ExpTag(RatePos, ConcPos), "", ExpTag, Dummy, True)
+        End If
+        Return IsTagNameOK(ImpTag) AndAlso IsTagNameOK(ExpTag)
+    End Function
+
+    Private Function IsTagNameOK(ByVal Tag As String) As Boolean
+        Return (Tag & "").IndexOfAny(New Char() {"'"c, ";"c, "["c, "]"c}) < 0
+    End Function
+
+    Private Function GetExpTagRef(ByVal VarTP As String, ByVal Idx As Integer, ByVal Idx2 As Integer) As String
+        Select Case VarTP
+            Case "S" : Return BDT.Strm.ExpTag(Idx)
+            Case "T" : Return BDT.T.ExpTag(Idx)
+            Case "P" : Return BDT.P.ExpTag(Idx)
+            Case "X" : Return BDT.X.ExpTag(Idx)
+            Case "EPS" : Return BDT.Eps.ExpTag(Idx)
+            Case "V" : Return BDT.A.ExpTag(Idx)
+            Case "C" : Return BDT.C.ExpTag(Idx, Idx2)
+        End Select
+        Return ""
     End Function
 
     ''' <summary>

@@ -385,7 +385,7 @@ Partial Module M54_Import
 
     Public Sub ReadTagNamesFromExcel(ByVal BookPath As String, ByVal JustBook As String, ByVal SheetNm As String, _
                                      ByVal OldColumn As String, ByVal NewColumn As String, _
-                                     ByVal OldTagNm() As String, ByVal NewTagNm() As String)
+                                     ByRef OldTagNm() As String, ByRef NewTagNm() As String)
 
         Dim i As Integer
         Dim strSql, strFullBook, strSh As String

@@ -343,6 +343,12 @@ Compute_Error:
 
   End Sub
 
+  ''' <summary>Moves both ends of a time window by the same number of seconds.</summary>
+  Public Sub ShiftBothDatums(Seconds As Integer, ByRef DTM1 As Date, ByRef DTM2 As Date)
+    DTM1 = DTM1.AddSeconds(Seconds)
+    DTM2 = DTM2.AddSeconds(Seconds)
+  End Sub
+
   '-----------------------------------------------------------------------------
 
   Public Sub TakeHistDataOld(DTM1 As Date, blnSaveNewBDT As Boolean, ByRef Success As Boolean)

@@ -392,7 +392,7 @@ Partial Module M54_Import
                ' Infoplus Server
                '----------------------------------
                If src.Ole(idx) Is Nothing Then
-                  SrcIsValid = IsValidINServer(Nothing, SrcIdx, strErr)
+                  SrcIsValid = IsValidINServer(Nothing, SrcIdx, strErr, "")
                End If
                If src.Ole(idx) Is Nothing Then Exit Sub
 
@@ -609,7 +609,7 @@ Partial Module M54_Import
 
             ' Names whose suffix is not an integer are skipped. An impossible date such as month
             ' 13 throws in the Date constructor, and the scan moves on to the next older file.
-            If IsAppInt(strYMD) Then
+            If IsAppInt(strYMD, 0) Then
                Dim vDay As Integer = Val(strYMD.Substring(6, 2))
                Dim vMonth As Integer = Val(strYMD.Substring(4, 2))
                Dim vYear As Integer = Val(strYMD.Substring(0, 4))
@@ -695,6 +695,24 @@ Partial Module M54_Import
       Cols = HeaderLine.Split(sep.ToCharArray())
       ReDim Types(Cols.GetUpperBound(0))
    End Sub
+
+   ''' <summary>The column separator of a text source: the first of ";", tab and "," found in its header line.</summary>
+   Public Function GetTxtSeparator(ByVal strFile As String) As String
+      Dim HeaderLine As String = ""
+      If FilePresent(strFile) Then
+         Using reader As New IO.StreamReader(strFile)
+            HeaderLine = reader.ReadLine & ""
+         End Using
+      End If
+      For Each sep As String In {";", vbTab, ","}
+         If HeaderLine.Contains(sep) Then Return sep
+      Next
+      Return ","
+   End Function
+
+   Public Function LikeString(ByVal strText As String, ByVal strPattern As String) As Boolean
+      Return (strText & "") Like strPattern
+   End Function
 
    ''' <summary>
    ''' Returns the smallest gap in minutes between consecutive parseable timestamps. The seed 1440

@@ -124,7 +124,7 @@ Partial Module M54_Import
     ''' <summary>
     ''' Unknown codes and # return an empty string. Idx2 is read only for C, NR and RE.
     ''' </summary>
-    Public Function GetVarID(VarTP As String, Idx As Integer, Optional Idx2 As Integer = 0) As String
+    Public Function GetVarID(VarTP As String, Optional Idx As Integer = 0, Optional Idx2 As Integer = 0) As String
 
         GetVarID = ""
 

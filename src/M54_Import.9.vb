@@ -478,7 +478,7 @@ Partial Module M54_Import
     ImportInputs(0) = ""
     ImpVarTP(0) = ""
     ImpValTp(0) = ""
-    ImpTime0(0) = ""
+    ImpTime0(0) = ImpTime
     ImpPos(0) = TmpStrmPos
     ImpSubPos(0) = TmpCompPos
     ImpVarTP(0) = QTP
@@ -493,7 +493,7 @@ Partial Module M54_Import
     APP_DoEvents()
 
     RunImport1(2, ImpTime, ConnImportInputs(0), ImportInputs(0), ImpPos(0), ImpSubPos(0),
-               ImpVarTP(0), ImpValTp(0), ImpMValue(0), ImpMError(0), ImpTime0(0), VarUnit(0), ImpUnitList(0), False,
+               ImpVarTP(0), ImpValTp(0), ImpMValue(0), ImpMError(0), ImpUnits, VarUnit(0), ImpUnitList(0), False,
                TestOnly, GetHistEstmFlag, VarOKFlag, "", 0.0)
     APP_DoEvents()
 

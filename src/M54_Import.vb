@@ -35,7 +35,7 @@ Partial Module M54_Import
     End Function
     'Returns the unit of the variable of type VarTP (VarPos is the position
     'of the variable)
-    Public Function GetVarUnit(VarTP As String, VarPos As Integer) As String
+    Public Function GetVarUnit(VarTP As String, Optional VarPos As Integer = 0) As String
         GetVarUnit = ""
         Dim Temp As String = ""
 
@@ -230,6 +230,24 @@ Partial Module M54_Import
         MinVal = MQual2
         LastVal = Cnd
         MasterTag = ConvertReferences(MyTag, False)
+    End Sub
+
+    'Extracts the parts of an export reference ExpRef ("Tag[Unit]"): the tag in ETag and the unit in
+    'EUnit (TaskUt if no unit or "*" is given). Without IgnoreUnit a reference without "[" gives nothing.
+    Public Sub EXP_Unpack(ExpRef As String, TaskUt As String, ByRef ETag As String, ByRef EUnit As String,
+                          Optional ByVal IgnoreUnit As Boolean = False)
+        Dim Temp As String = "", MQual As String = ""
+        ETag = ""
+        EUnit = ""
+        Dim ExpRef2 As String = Trim(ExpRef & "")
+        If ExpRef2 = "" Then Exit Sub
+        If InStr(ExpRef2, "[") = 0 And Not IgnoreUnit Then Exit Sub
+        LineSplitting(ExpRef2, "[", Temp, MQual)
+        If Temp = "" Then Exit Sub
+        LineSplitting(MQual, "]", MQual, "")
+        If MQual = "" Or Left(MQual, 1) = "*" Then MQual = TaskUt
+        ETag = Temp
+        EUnit = UCase(MQual)
     End Sub
     'Returns current value of the variable VarTP (position within BDT.VT matrix
     'is specified in Idx; component ID is specified in Idx2)

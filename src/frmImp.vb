@@ -64,7 +64,7 @@ Public Class frmImp
 
         CursorWait2Current()
         Try
-            Font = GetFontObj(Font, CFG.Charset, CFG.FName)
+            Font = GetFontObj(Font, CFG.Charset, CFG.FName, 0)
             G_LoadErr = False
 
             TaskChangedOld = TSK.TaskChanged
@@ -72,7 +72,7 @@ Public Class frmImp
             L_Activated = False
             L_Checking = False
 
-            ReadSources()
+            ReadSources("", "")
             ' ImpTag is indexed by source number from 1 to src.n. Index 0 always exists so the
             ' array is valid even with no sources.
             ReDim ImpTag(0)
@@ -1224,7 +1224,7 @@ ExitFunc:
         ' If the source count has dropped to zero, sources are read again and ImpTag is
         ' reallocated, which also drops any cached tag lists.
         If src.n = 0 AndAlso srcCount > 0 Then
-            Call ReadSources()
+            Call ReadSources("", "")
             ReDim ImpTag(src.n)
         End If
 
@@ -1419,7 +1419,7 @@ ExitFunc:
                             ' On invalid data, the position goes back to the previous stream and
                             ' its row, so the user stays on the data that failed.
                             L_RatePos = L_RatePos_Old       'odkreslamy tabele
-                            L_RowIdx = GetArrayIdx(0, BDT.Strm.ID(L_RatePos), Rate2D)
+                            L_RowIdx = GetArrayIdx(0, BDT.Strm.ID(L_RatePos), Rate2D, 0)
                         End If
                     ElseIf PAR.VarTP = "IMB" Then
                         AcceptImbals(L_RatePos_Old)                      'akceptacja danych dla bilansu strumieniowego (wpisanie strumienia z <stream> do RAM)
@@ -1957,7 +1957,7 @@ LBL_ERROR:
                                 SEL.SelID = strCmp
                             End If
                             If SEL.DstTP <> "U" Then
-                                strTarg = GetAuxType(SEL.SelID)
+                                strTarg = GetAuxType(SEL.SelID, 0)
                                 SEL.DstTP = strTarg & "U*"
                             Else
                                 SEL.DstTP = "AU*"
@@ -2002,7 +2002,7 @@ LBL_ERROR:
                                         SEL.SelID = strCmp
                                     End If
                                     If SEL.DstTP <> "U" Then
-                                        strTarg = GetAuxType(SEL.SelID)
+                                        strTarg = GetAuxType(SEL.SelID, 0)
                                         SEL.DstTP = strTarg & "U*"
                                     Else
                                         SEL.DstTP = "AU*"
@@ -2052,8 +2052,8 @@ LBL_ERROR:
             Case 99                        'Table
 
                 strImp = Rate2D(RowIndex, ColIndex)
-                strSrc = GetSubstring(strImp, "[", "<")
-                strTarg = GetSubstring(Rate2D(RowIndex, ColIndex), "<", ">")
+                strSrc = GetSubstring(strImp, "[", "<", 0, 0)
+                strTarg = GetSubstring(Rate2D(RowIndex, ColIndex), "<", ">", 0, 0)
                 Select Case PAR.VarTP
                     Case "S"        'Table
                         If strSrc = "" Then
@@ -2197,8 +2197,8 @@ LBL_ERROR:
                 End If
             Case 9
                 strImp = Conc2D(RowIndex, ColIndex)
-                strSrc = GetSubstring(strImp, "[", "<") 'zwraca tekst od [ do <
-                strTarg = GetSubstring(Conc2D(RowIndex, ColIndex), "<", ">") 'zwraca tekst od < do >
+                strSrc = GetSubstring(strImp, "[", "<", 0, 0) 'zwraca tekst od [ do <
+                strTarg = GetSubstring(Conc2D(RowIndex, ColIndex), "<", ">", 0, 0) 'zwraca tekst od < do >
                 Select Case PAR.VarTP
                     Case "S"
                         If strSrc = "" Then

@@ -1,16 +1,344 @@
 ' Stand-in for the Oracle client (Oracle.ManagedDataAccess): no net48 package is served and no Oracle server can be had.
+' A connection "Data Source=host:port/service" is served by the local data file of that host (stubs/Servers.vb); the
+' Oracle SQL the code sends (To_date, ROWNUM, owner.table, all_tables, all_tab_columns, decode, DUAL) runs on it there.
+Imports System.Data.Common
+Imports Microsoft.Data.Sqlite
+Imports StandIns
+
 Namespace Oracle.ManagedDataAccess.Client
     Public Class OracleConnection
+        Inherits DbConnection
+        Private mConn As String = ""
+        Friend Inner As SqliteConnection
+
+        Public Sub New()
+        End Sub
+        Public Sub New(connectionString As String)
+            mConn = connectionString
+        End Sub
+
+        Public Overrides Property ConnectionString As String
+            Get
+                Return mConn
+            End Get
+            Set(value As String)
+                mConn = value
+            End Set
+        End Property
+
+        Private Function Part(key As String) As String
+            For Each p As String In mConn.Split(";"c)
+                Dim i As Integer = p.IndexOf("="c)
+                If i > 0 AndAlso String.Equals(p.Substring(0, i).Trim(), key, StringComparison.OrdinalIgnoreCase) Then Return p.Substring(i + 1).Trim()
+            Next
+            Return ""
+        End Function
+
+        Public Overrides ReadOnly Property DataSource As String
+            Get
+                Return Part("Data Source")
+            End Get
+        End Property
+        Public Overrides ReadOnly Property Database As String
+            Get
+                Return Part("User ID")
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ServerVersion As String
+            Get
+                Return "19.0.0.0.0"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property State As ConnectionState
+            Get
+                Return If(Inner Is Nothing, ConnectionState.Closed, Inner.State)
+            End Get
+        End Property
+
+        Public Overrides Sub Open()
+            If Inner IsNot Nothing AndAlso Inner.State = ConnectionState.Open Then Return
+            Try
+                Inner = ServerStandIn.OpenDatabase(DataSource)
+            Catch ex As Exception
+                Throw New OracleException("ORA-12154: TNS:could not resolve the connect identifier specified (" & ex.Message & ")")
+            End Try
+        End Sub
+        Public Overrides Sub Close()
+            If Inner IsNot Nothing Then Inner.Close() : Inner = Nothing
+        End Sub
+        Public Overrides Sub ChangeDatabase(databaseName As String)
+        End Sub
+        Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As DbTransaction
+            Return New OracleTransaction(Me, Inner.BeginTransaction())
+        End Function
+        Public Shadows Function BeginTransaction() As OracleTransaction
+            Return CType(BeginDbTransaction(IsolationLevel.Unspecified), OracleTransaction)
+        End Function
+        Protected Overrides Function CreateDbCommand() As DbCommand
+            Return New OracleCommand("", Me)
+        End Function
+        Public Shadows Function CreateCommand() As OracleCommand
+            Return New OracleCommand("", Me)
+        End Function
     End Class
-    Public Class OracleCommand
+
+    Public Class OracleException
+        Inherits DbException
+        Public Sub New(message As String)
+            MyBase.New(message)
+        End Sub
     End Class
-    Public Class OracleDataReader
-    End Class
-    Public Class OracleDataAdapter
-    End Class
+
     Public Class OracleTransaction
+        Inherits DbTransaction
+        Private ReadOnly mConn As OracleConnection
+        Friend ReadOnly Inner As SqliteTransaction
+        Friend Sub New(conn As OracleConnection, tr As SqliteTransaction)
+            mConn = conn : Inner = tr
+        End Sub
+        Protected Overrides ReadOnly Property DbConnection As DbConnection
+            Get
+                Return mConn
+            End Get
+        End Property
+        Public Overrides ReadOnly Property IsolationLevel As IsolationLevel
+            Get
+                Return Inner.IsolationLevel
+            End Get
+        End Property
+        Public Overrides Sub Commit()
+            Inner.Commit()
+        End Sub
+        Public Overrides Sub Rollback()
+            Inner.Rollback()
+        End Sub
     End Class
+
+    Public Class OracleParameterCollection
+        Inherits List(Of KeyValuePair(Of String, Object))
+        Public Overloads Sub Add(name As String, value As Object)
+            MyBase.Add(New KeyValuePair(Of String, Object)(name, value))
+        End Sub
+    End Class
+
+    Public Class OracleCommand
+        Inherits DbCommand
+        Private mConn As OracleConnection
+        Private ReadOnly mParams As New OracleParameterCollection
+
+        Public Sub New()
+        End Sub
+        Public Sub New(cmdText As String)
+            CommandText = cmdText
+        End Sub
+        Public Sub New(cmdText As String, conn As OracleConnection)
+            CommandText = cmdText : mConn = conn
+        End Sub
+
+        Public Overrides Property CommandText As String
+        Public Overrides Property CommandTimeout As Integer
+        Public Overrides Property CommandType As CommandType
+        Public Overrides Property DesignTimeVisible As Boolean
+        Public Overrides Property UpdatedRowSource As UpdateRowSource
+        Protected Overrides Property DbConnection As DbConnection
+            Get
+                Return mConn
+            End Get
+            Set(value As DbConnection)
+                mConn = CType(value, OracleConnection)
+            End Set
+        End Property
+        Protected Overrides Property DbTransaction As DbTransaction
+        Public Shadows ReadOnly Property Parameters As OracleParameterCollection
+            Get
+                Return mParams
+            End Get
+        End Property
+        Protected Overrides ReadOnly Property DbParameterCollection As DbParameterCollection
+            Get
+                Return Nothing
+            End Get
+        End Property
+
+        Private Function Prepared() As SqliteCommand
+            If mConn Is Nothing Then Throw New InvalidOperationException("Connection property has not been initialized.")
+            If mConn.State <> ConnectionState.Open Then Throw New InvalidOperationException("Connection must be open for this operation")
+            Dim cmd As SqliteCommand = mConn.Inner.CreateCommand()
+            cmd.CommandText = ServerStandIn.OracleSql(CommandText.Trim().TrimEnd(";"c))
+            If DbTransaction IsNot Nothing Then cmd.Transaction = CType(DbTransaction, OracleTransaction).Inner
+            For Each p In mParams
+                cmd.Parameters.AddWithValue(If(p.Key.StartsWith(":"), p.Key, ":" & p.Key), If(p.Value, DBNull.Value))
+            Next
+            Return cmd
+        End Function
+
+        Public Overrides Sub Cancel()
+        End Sub
+        Public Overrides Sub Prepare()
+        End Sub
+        Public Overrides Function ExecuteNonQuery() As Integer
+            Using cmd = Prepared()
+                Return cmd.ExecuteNonQuery()
+            End Using
+        End Function
+        Public Overrides Function ExecuteScalar() As Object
+            Using cmd = Prepared()
+                Return cmd.ExecuteScalar()
+            End Using
+        End Function
+        Protected Overrides Function CreateDbParameter() As DbParameter
+            Return New SqliteParameter()
+        End Function
+        Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As DbDataReader
+            Return New OracleDataReader(Prepared().ExecuteReader(behavior))
+        End Function
+        Public Shadows Function ExecuteReader() As OracleDataReader
+            Return CType(ExecuteDbDataReader(CommandBehavior.Default), OracleDataReader)
+        End Function
+    End Class
+
+    Public Class OracleDataReader
+        Inherits DbDataReader
+        Private ReadOnly r As SqliteDataReader
+        Friend Sub New(reader As SqliteDataReader)
+            r = reader
+        End Sub
+        Public Overrides ReadOnly Property Depth As Integer
+            Get
+                Return r.Depth
+            End Get
+        End Property
+        Public Overrides ReadOnly Property FieldCount As Integer
+            Get
+                Return r.FieldCount
+            End Get
+        End Property
+        Public Overrides ReadOnly Property HasRows As Boolean
+            Get
+                Return r.HasRows
+            End Get
+        End Property
+        Public Overrides ReadOnly Property IsClosed As Boolean
+            Get
+                Return r.IsClosed
+            End Get
+        End Property
+        Public Overrides ReadOnly Property RecordsAffected As Integer
+            Get
+                Return r.RecordsAffected
+            End Get
+        End Property
+        Default Public Overrides ReadOnly Property Item(ordinal As Integer) As Object
+            Get
+                Return r(ordinal)
+            End Get
+        End Property
+        Default Public Overrides ReadOnly Property Item(name As String) As Object
+            Get
+                Return r(name)
+            End Get
+        End Property
+        Public Overrides Function GetBoolean(ordinal As Integer) As Boolean
+            Return r.GetBoolean(ordinal)
+        End Function
+        Public Overrides Function GetByte(ordinal As Integer) As Byte
+            Return r.GetByte(ordinal)
+        End Function
+        Public Overrides Function GetBytes(ordinal As Integer, dataOffset As Long, buffer() As Byte, bufferOffset As Integer, length As Integer) As Long
+            Return r.GetBytes(ordinal, dataOffset, buffer, bufferOffset, length)
+        End Function
+        Public Overrides Function GetChar(ordinal As Integer) As Char
+            Return r.GetChar(ordinal)
+        End Function
+        Public Overrides Function GetChars(ordinal As Integer, dataOffset As Long, buffer() As Char, bufferOffset As Integer, length As Integer) As Long
+            Return r.GetChars(ordinal, dataOffset, buffer, bufferOffset, length)
+        End Function
+        Public Overrides Function GetDataTypeName(ordinal As Integer) As String
+            Return r.GetDataTypeName(ordinal)
+        End Function
+        Public Overrides Function GetDateTime(ordinal As Integer) As Date
+            Return r.GetDateTime(ordinal)
+        End Function
+        Public Overrides Function GetDecimal(ordinal As Integer) As Decimal
+            Return r.GetDecimal(ordinal)
+        End Function
+        Public Overrides Function GetDouble(ordinal As Integer) As Double
+            Return r.GetDouble(ordinal)
+        End Function
+        Public Overrides Function GetEnumerator() As IEnumerator
+            Return CType(r, IEnumerable).GetEnumerator()
+        End Function
+        Public Overrides Function GetFieldType(ordinal As Integer) As Type
+            Return r.GetFieldType(ordinal)
+        End Function
+        Public Overrides Function GetFloat(ordinal As Integer) As Single
+            Return r.GetFloat(ordinal)
+        End Function
+        Public Overrides Function GetGuid(ordinal As Integer) As Guid
+            Return r.GetGuid(ordinal)
+        End Function
+        Public Overrides Function GetInt16(ordinal As Integer) As Short
+            Return r.GetInt16(ordinal)
+        End Function
+        Public Overrides Function GetInt32(ordinal As Integer) As Integer
+            Return r.GetInt32(ordinal)
+        End Function
+        Public Overrides Function GetInt64(ordinal As Integer) As Long
+            Return r.GetInt64(ordinal)
+        End Function
+        Public Overrides Function GetName(ordinal As Integer) As String
+            Return r.GetName(ordinal)
+        End Function
+        Public Overrides Function GetOrdinal(name As String) As Integer
+            Return r.GetOrdinal(name)
+        End Function
+        Public Overrides Function GetSchemaTable() As DataTable
+            Return r.GetSchemaTable()
+        End Function
+        Public Overrides Function GetString(ordinal As Integer) As String
+            Return Convert.ToString(r.GetValue(ordinal), Globalization.CultureInfo.InvariantCulture)
+        End Function
+        Public Overrides Function GetValue(ordinal As Integer) As Object
+            Return r.GetValue(ordinal)
+        End Function
+        Public Overrides Function GetValues(values() As Object) As Integer
+            Return r.GetValues(values)
+        End Function
+        Public Overrides Function IsDBNull(ordinal As Integer) As Boolean
+            Return r.IsDBNull(ordinal)
+        End Function
+        Public Overrides Function NextResult() As Boolean
+            Return r.NextResult()
+        End Function
+        Public Overrides Function Read() As Boolean
+            Return r.Read()
+        End Function
+        Public Overrides Sub Close()
+            r.Close()
+        End Sub
+    End Class
+
+    Public Class OracleDataAdapter
+        Inherits DbDataAdapter
+        Public Sub New()
+        End Sub
+        Public Sub New(cmd As OracleCommand)
+            SelectCommand = cmd
+        End Sub
+        Public Sub New(sql As String, conn As OracleConnection)
+            SelectCommand = New OracleCommand(sql, conn)
+        End Sub
+    End Class
+
     Public Class OracleClientFactory
+        Inherits DbProviderFactory
+        Public Shared ReadOnly Instance As New OracleClientFactory
+        Public Overrides Function CreateConnection() As DbConnection
+            Return New OracleConnection()
+        End Function
+        Public Overrides Function CreateCommand() As DbCommand
+            Return New OracleCommand()
+        End Function
     End Class
 End Namespace
 Namespace Oracle.ManagedDataAccess.Types

@@ -488,12 +488,6 @@ ChybaRst:
          blnXML = FilePresent(pathXML)
       End Try
    End Sub
-   ''' <summary>Position of a source in src by its ID (1-based, 0 when absent).</summary>
-   Public Function GetSourceIdx(SrcID As String) As Integer
-      If src.n = 0 Then ReadSources("", "")
-      Return Math.Max(0, GetVectorIdx(1, SrcID, src.ID))
-   End Function
-
    ''' <summary>Error handler of the admin screens: restores the cursor and reports where the error came from.</summary>
    Public Sub ErrHandling_CatchBlock(strWhere As String)
       CursorDefault2Current()
@@ -526,24 +520,13 @@ Public Enum DatumKind
    Left = 2
 End Enum
 
-''' <summary>Kinds of items and bases in the source and target lists that no source type of this program has.</summary>
-Public Enum TGF
-   Litems = -1
-End Enum
-Public Enum RA
-   Masses = -1
-   Grams = -2
-   MolVol = -3
-   MassVol = -4
-   MolMass = -5
-End Enum
-Public Enum RTF
-   Vm = -1
-   Dens = -2
-End Enum
-
 Public Enum MessBarType
    Regular = 4
+End Enum
+
+''' <summary>Header lines of the sheets SaveExcelSheets writes for each kind of data.</summary>
+Public Enum DATA_TP
+   IMPORT = 7
 End Enum
 
 Public Enum ComputationMode

@@ -140,6 +140,76 @@ L0:
 
  End Sub
 
+ ''' <summary>
+ ''' Lists the points of the source's PI server. Returns True when they cannot be listed (the caller then keeps
+ ''' its empty list).
+ ''' </summary>
+ Public Function ListPIServerTagsSDK(IdxS As Integer, ByRef TagArrLst() As String) As Boolean
+  Dim strMess As String = ""
+  ReDim TagArrLst(0)
+  If Not IsValidPIServerSDK(IdxS, strMess) Then Return True
+  Try
+   Dim Names As New List(Of String)
+   For Each pt As PISDK.PIPoint In PisCFG.PIS.PIPoints
+    Names.Add(pt.Name)
+   Next
+   If Names.Count = 0 Then Return True
+   TagArrLst = Names.ToArray()
+   SortAndOrderVector(0, TagArrLst)
+   Return False
+  Catch ex As Exception
+   M13_Files.SaveDebug("ListPIServerTagsSDK: " & ex.Message)
+   Return True
+  End Try
+ End Function
+
+ ''' <summary>
+ ''' Values of a point for each interval of BalStep0 seconds from DTM1 to DTM2: the time-weighted average of its
+ ''' recorded values (each held until the next), stamped at the interval's end. When the window is shorter than
+ ''' one interval the single value is the one in effect at DTM2. The last element is the interval ending at DTM2.
+ ''' </summary>
+ Public Sub ReadPIServerValsSDK(ByVal strTag As String, ByVal DTM1 As Date, ByVal DTM2 As Date, ByVal BalStep0 As Long,
+                                ByRef SnapDate() As Date, ByRef strSnapVal() As String, ByRef SngSnapVal() As Single,
+                                ByRef blnSuccess As Boolean)
+  Dim RecDate() As Date = Nothing, RecVal() As String = Nothing
+  Dim ta As Date, tb As Date, n As Integer = -1
+  ReDim SnapDate(0), strSnapVal(0), SngSnapVal(0)
+  blnSuccess = False
+  ReadPIServerSnapsSDK(strTag, DTM1, DTM2, RecDate, RecVal, blnSuccess)
+  If Not blnSuccess Then
+   ' No value recorded inside the window: the one in effect at its start holds throughout.
+   ReDim RecDate(0), RecVal(0)
+   ReadPIServerPrevSnapSDK(strTag, DTM1, RecDate(0), RecVal(0), blnSuccess)
+   If Not blnSuccess Then Exit Sub
+  End If
+  If BalStep0 <= 0 Or DateDiff("s", DTM1, DTM2) < BalStep0 Then BalStep0 = DateDiff("s", DTM1, DTM2)
+  ta = DTM1
+  Do While ta < DTM2
+   tb = DateAdd("s", BalStep0, ta)
+   If tb > DTM2 Then tb = DTM2
+   Dim Sum As Double = 0, Span As Double = 0
+   For i As Integer = 0 To UBound(RecVal)
+    ' Value i holds from its stamp to the next stamp (or the window's end).
+    Dim t1 As Date = If(RecDate(i) < ta, ta, RecDate(i))
+    Dim t2 As Date = If(i < UBound(RecVal), RecDate(i + 1), tb)
+    If t2 > tb Then t2 = tb
+    Dim v As Double
+    If t2 > t1 AndAlso IsAppDbl(RecVal(i), v) Then
+     Sum += v * (t2 - t1).TotalSeconds : Span += (t2 - t1).TotalSeconds
+    End If
+   Next i
+   n += 1
+   ReDim Preserve SnapDate(n), strSnapVal(n), SngSnapVal(n)
+   SnapDate(n) = tb
+   If Span > 0 Then
+    SngSnapVal(n) = CSng(Sum / Span)
+    strSnapVal(n) = Trim(Str(Sum / Span))
+   End If
+   ta = tb
+  Loop
+  blnSuccess = n >= 0 AndAlso strSnapVal(n) <> ""
+ End Sub
+
  Public Function IsValidPIServerSDK(Idx As Integer, ByRef Mess As String) As Boolean
 
   ' Switching to another source index drops the cached server. The same index keeps the open

@@ -2,6 +2,10 @@ Namespace Torlafen.Net
 Partial Public Class frmSrc
     Inherits Form
 
+    ' Time and date formats of a CSV source (kept for the text source boxes).
+    Private FmtZeitCsv As String = ""
+    Private FmtDatumCsv As String = ""
+
 #Region "A3310 VALIDATE SOURCE DATA"
     'AP50: A6020 VALIDATE SOURCE DATA
     Function IsSourceOK(strVarTP As String) As Boolean

@@ -148,6 +148,20 @@ Namespace StandIns
             End Select
         End Function
 
+        ''' <summary>
+        ''' Opens an OleDb connection string that is not an Access file (the OleDb stand-in calls this): a server speaking
+        ''' its own SQL gets a ServerConnection that translates each command; a dBase folder gets SQLite directly, so the
+        ''' OleDb stand-in's Jet translation applies. Nothing for the providers no server here serves.
+        ''' </summary>
+        Public Function OpenOther(cn As System.Data.OleDb.OleDbConnection) As Common.DbConnection
+            Dim connStr As String = cn.ConnectionString
+            Select Case ServerKind(connStr)
+                Case "" : Return Nothing
+                Case "DBF" : Return OpenServer(connStr)
+                Case Else : Return New ServerConnection(connStr, OpenServer(connStr))
+            End Select
+        End Function
+
         ''' <summary>The command text in the SQL that SQLite runs, for the dialect the connection's server speaks.</summary>
         Public Function ServerSql(connStr As String, sql As String) As String
             Select Case ServerKind(connStr)
@@ -323,6 +337,112 @@ Namespace StandIns
             Return h
         End Function
     End Module
+
+    ''' <summary>A server's connection: the commands' text is turned from the server's SQL into SQLite's on execution.</summary>
+    Public Class ServerConnection
+        Inherits Common.DbConnection
+        Private mConn As String
+        Friend Inner As SqliteConnection
+        Public Sub New(connStr As String, cn As SqliteConnection)
+            mConn = connStr : Inner = cn
+        End Sub
+        Public Overrides Property ConnectionString As String
+            Get
+                Return mConn
+            End Get
+            Set(value As String)
+                mConn = value
+            End Set
+        End Property
+        Public Overrides ReadOnly Property Database As String
+            Get
+                Return Inner.Database
+            End Get
+        End Property
+        Public Overrides ReadOnly Property DataSource As String
+            Get
+                Return Inner.DataSource
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ServerVersion As String
+            Get
+                Return Inner.ServerVersion
+            End Get
+        End Property
+        Public Overrides ReadOnly Property State As ConnectionState
+            Get
+                Return Inner.State
+            End Get
+        End Property
+        Public Overrides Sub ChangeDatabase(databaseName As String)
+        End Sub
+        Public Overrides Sub Close()
+            Inner.Close()
+        End Sub
+        Public Overrides Sub Open()
+            If Inner.State <> ConnectionState.Open Then Inner.Open()
+        End Sub
+        Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As Common.DbTransaction
+            Return Inner.BeginTransaction()
+        End Function
+        Protected Overrides Function CreateDbCommand() As Common.DbCommand
+            Return New ServerCommand(Me)
+        End Function
+    End Class
+
+    Public Class ServerCommand
+        Inherits Common.DbCommand
+        Private ReadOnly mConn As ServerConnection
+        Private ReadOnly mCmd As SqliteCommand
+        Friend Sub New(cn As ServerConnection)
+            mConn = cn : mCmd = cn.Inner.CreateCommand()
+        End Sub
+        Public Overrides Property CommandText As String
+        Public Overrides Property CommandTimeout As Integer
+        Public Overrides Property CommandType As CommandType
+        Public Overrides Property DesignTimeVisible As Boolean
+        Public Overrides Property UpdatedRowSource As UpdateRowSource
+        Protected Overrides Property DbConnection As Common.DbConnection
+            Get
+                Return mConn
+            End Get
+            Set(value As Common.DbConnection)
+            End Set
+        End Property
+        Protected Overrides ReadOnly Property DbParameterCollection As Common.DbParameterCollection
+            Get
+                Return mCmd.Parameters
+            End Get
+        End Property
+        Protected Overrides Property DbTransaction As Common.DbTransaction
+            Get
+                Return mCmd.Transaction
+            End Get
+            Set(value As Common.DbTransaction)
+                mCmd.Transaction = CType(value, SqliteTransaction)
+            End Set
+        End Property
+        Private Function Prepared() As SqliteCommand
+            mCmd.CommandText = ServerStandIn.ServerSql(mConn.ConnectionString, CommandText.Trim())
+            Return mCmd
+        End Function
+        Public Overrides Sub Cancel()
+        End Sub
+        Public Overrides Sub Prepare()
+        End Sub
+        Public Overrides Function ExecuteNonQuery() As Integer
+            Return Prepared().ExecuteNonQuery()
+        End Function
+        Public Overrides Function ExecuteScalar() As Object
+            Return Prepared().ExecuteScalar()
+        End Function
+        Protected Overrides Function CreateDbParameter() As Common.DbParameter
+            Return mCmd.CreateParameter()
+        End Function
+        Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As Common.DbDataReader
+            Return Prepared().ExecuteReader(behavior)
+        End Function
+    End Class
 
     ''' <summary>The dBase provider: the .DBF files of a folder, loaded as tables of an in-memory SQLite database.</summary>
     Public Module DbaseFolder

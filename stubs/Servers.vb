@@ -69,7 +69,7 @@ Namespace StandIns
                 Function(s, st, n, r) If(s Is Nothing OrElse st < 1 OrElse st > s.Length, Nothing, s.Substring(0, st - 1) & r & s.Substring(Math.Min(s.Length, st - 1 + n))))
             cnn.CreateFunction(Of Object, Object, Object)("ISNULL", Function(a, b) If(a Is Nothing OrElse TypeOf a Is DBNull, b, a))
             cnn.CreateFunction(Of Object, Object, Object)("NVL", Function(a, b) If(a Is Nothing OrElse TypeOf a Is DBNull, b, a))
-            cnn.CreateFunction(Of Object(), Object)("DECODE", AddressOf Decode)
+            cnn.CreateFunction(Of Object)("DECODE", Function(args As Object()) Decode(args))
         End Sub
 
         Private Function Decode(args As Object()) As Object

@@ -269,8 +269,8 @@ Partial Module GALSAREN_Pinch
                     .TickLabels.font.Size = 8
                 End With
                 With .Axes(xlValue, xlPrimary)
-                    .AxisTitle.HorizontalAlignment = XLINFO.xlCenter
-                    .AxisTitle.VerticalAlignment = XLINFO.xlCenter
+                    .AxisTitle.HorizontalAlignment = xlCenter
+                    .AxisTitle.VerticalAlignment = xlCenter
                     .AxisTitle.Orientation = xlUpward
                     .TickLabels.font.Size = 8
                 End With

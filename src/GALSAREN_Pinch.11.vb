@@ -16,7 +16,7 @@ Partial Module GALSAREN_Pinch
 
     Public Const xlXYScatterLines As Integer = 74
 
-    Public Sub TargetsToEPPlus(Frm As Microsoft.Office.Interop.Access.Form, _
+    Public Sub TargetsToEPPlus(Frm As System.Windows.Forms.Form, _
                                ByVal vTitle() As String, _
                                ByVal vSheet() As String, _
                                ByVal vvCol()() As String, _

@@ -710,5 +710,66 @@ Partial Module GALSAREN_Pinch
         ' blnChanged is true only when this call inserted a column.
         blnChanged = (NL <> UBound(NetGrid, 2)) 'just inserted new col
     End Sub
+    ''' <summary>
+    ''' Puts the exchangers of each hot stream in the order of falling inlet temperature along its
+    ''' row, each side of the PINCH column on its own. blnChanged tells whether an exchanger moved.
+    ''' </summary>
+    Sub ReorderExchHS(ForGrid2D(,) As String, ByRef NetGrid(,) As String, ByRef blnChanged As Boolean)
+        ReorderExchs("HS", ForGrid2D, NetGrid, blnChanged)
+    End Sub
+    ''' <summary>
+    ''' As ReorderExchHS, for the cold streams by their outlet temperatures.
+    ''' </summary>
+    Sub ReorderExchCS(ForGrid2D(,) As String, ByRef NetGrid(,) As String, ByRef blnChanged As Boolean)
+        ReorderExchs("CS", ForGrid2D, NetGrid, blnChanged)
+    End Sub
+    Private Sub ReorderExchs(Side As String, ForGrid2D(,) As String, ByRef NetGrid(,) As String, ByRef blnChanged As Boolean)
+        Dim PinchCol As Integer = GetColIdx(5, G_PINCH, NetGrid, 0)
+        Dim NM As Integer = UBound(NetGrid, 1)
+        Dim NL As Integer = UBound(NetGrid, 2)
+        blnChanged = False
+        For i As Integer = 5 To NM - 4
+            If NetGrid(i, 0) <> Side OrElse NetGrid(i, 1) = "" Then Continue For
+            For Each Part As Integer() In {New Integer() {5, PinchCol - 1}, New Integer() {PinchCol + 1, NL}}
+                Dim Cols As New List(Of Integer)
+                Dim Temps As New List(Of KeyValuePair(Of Double, String))
+                For j As Integer = Part(0) To Part(1)
+                    Dim ExchID As String = NetGrid(i, j)
+                    If ExchID = "" OrElse j = PinchCol Then Continue For
+                    Dim idx As Integer = GetRowIdx(0, ExchID, ForGrid2D, 0)
+                    If idx < 0 Then idx = GetArrayIdx_Like(0, If(Side = "HS", ExchID & ">*", "*>" & ExchID), ForGrid2D, 0)
+                    Dim T As Double = If(idx > -1, Val(ForGrid2D(idx, If(Side = "HS", 9, 8))), 0)
+                    Cols.Add(j)
+                    Temps.Add(New KeyValuePair(Of Double, String)(T, ExchID))
+                Next j
+                Dim Sorted = Temps.OrderByDescending(Function(kv) kv.Key).ToList()
+                For k As Integer = 0 To Cols.Count - 1
+                    If NetGrid(i, Cols(k)) <> Sorted(k).Value Then
+                        NetGrid(i, Cols(k)) = Sorted(k).Value
+                        blnChanged = True
+                    End If
+                Next k
+            Next Part
+        Next i
+    End Sub
+    ''' <summary>
+    ''' Moves the cold end of an exchanger into the column of its hot end when that cell is free
+    ''' and on the same side of the pinch, so that both ends stand one above the other.
+    ''' </summary>
+    Sub OrderNetGrid(Address(,) As String, nHot As Integer, nCold As Integer, ByRef NetGrid(,) As String, ByRef blnChanged As Boolean)
+        Dim PinchCol As Integer = GetColIdx(5, G_PINCH, NetGrid, 0)
+        blnChanged = False
+        For B As Integer = 0 To UBound(Address, 1)
+            If Address(B, 0) <> "E" OrElse Val(Address(B, 9)) = 0 Then Continue For
+            Dim i As Integer = CInt(Val(Address(B, 5))), j As Integer = CInt(Val(Address(B, 6)))
+            Dim k As Integer = CInt(Val(Address(B, 7))), ExchCol As Integer = CInt(Val(Address(B, 8)))
+            If NetGrid(i, 0) <> "HS" Then Continue For
+            If NetGrid(k, ExchCol) <> Address(B, 12) OrElse NetGrid(k, j) <> "" Then Continue For
+            If WhereExchLies(j, PinchCol) <> WhereExchLies(ExchCol, PinchCol) Then Continue For
+            NetGrid(k, j) = NetGrid(k, ExchCol)
+            NetGrid(k, ExchCol) = ""
+            blnChanged = True
+        Next B
+    End Sub
 End Module
 End Namespace

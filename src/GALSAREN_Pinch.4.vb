@@ -393,5 +393,43 @@ Namespace Torlafen.Net
             CellHS = Address(i, 12)
 
         End Sub
+        ''' <summary>
+        ''' Writes NetGrid to the sheet below HeadRow and formats its numbers, as the EPPlus
+        ''' FormatNetGridNumbers does: temperatures with one decimal, duties without decimals, the
+        ''' exchanger cells empty and the pinch comments beside the PINCH column.
+        ''' </summary>
+        Public Sub FormatNetGridNumbers(ByVal objExc As Microsoft.Office.Interop.Excel.Application, ByVal strSheet As String,
+                                        ByVal HeadRow As Integer, ByVal NetGrid(,) As String)
+            Dim NetGridDbl(,) As String = {}
+            Dim Num As Double
+            CopyMatr(NetGrid, NetGridDbl)
+            Dim PinchCol As Integer = GetColIdx(5, G_PINCH, NetGrid, 0)
+            Dim UC1 As Integer = UBound(NetGrid, 1)
+            Dim LastCol As Integer = UBound(NetGrid, 2)
+            Dim a0 As String = ConvertColNumberToLetter(LastCol + 1)
+            For r As Integer = 5 To UC1 - 4
+                For c As Integer = 5 To LastCol - 1
+                    NetGridDbl(r, c) = ""
+                Next
+            Next
+            For r As Integer = 2 To UC1 - 1
+                For c As Integer = 2 To LastCol
+                    If IsAppDbl(NetGridDbl(r, c), Num) Then NetGridDbl(r, c) = CStr(Num)
+                Next
+            Next
+            Dim Sheet As Object = objExc.Application.Sheets(strSheet)
+            Sheet.Range("A" & (HeadRow + 1) & ":" & a0 & (HeadRow + 1 + UC1)).Value = NetGridDbl
+            With Sheet.Range("C" & (HeadRow + 2) & ":D" & (HeadRow + UC1))
+                .HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignRight
+                .NumberFormat = "#,##0.0"
+            End With
+            Sheet.Range("E" & (HeadRow + 2) & ":" & a0 & (HeadRow + UC1)).NumberFormat = "#,##0"
+            Sheet.Range("E" & (HeadRow + 1) & ":" & ConvertColNumberToLetter(LastCol) & (HeadRow + 1 + UC1)).HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignCenter
+            Dim ClmL As String = ConvertColNumberToLetter(PinchCol + 1)
+            For r As Integer = 5 To UC1 - 4
+                If NetGrid(r, PinchCol) <> AKZ0 Then Sheet.Range(ClmL & (HeadRow + 1 + r)).AddComment(NetGrid(r, PinchCol))
+            Next
+            Sheet.Range("C:" & a0).EntireColumn.AutoFit()
+        End Sub
     End Module
 End Namespace

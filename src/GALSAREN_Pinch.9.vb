@@ -16,7 +16,7 @@ Partial Module GALSAREN_Pinch
     ''' Writes each table in vntArr2D to its own worksheet. If Excel cannot be prepared, the tables
     ''' are saved as HTML pages and opened instead.
     ''' </summary>
-    Public Sub TargetsToExcel(ByVal Frm As Access.Form, ByVal vntTitle() As String, ByVal vntSheet() As String, ByVal vntCol()() As String,
+    Public Sub TargetsToExcel(ByVal Frm As System.Windows.Forms.Form, ByVal vntTitle() As String, ByVal vntSheet() As String, ByVal vntCol()() As String,
                               ByVal vntFrm()() As String, ByVal vntArr2D()(,) As String, ByRef objExc As Excel.Application)
 
         Dim i, j, lUpp, lRow1, lCol1, lRow2, lCol2, lHght As Integer

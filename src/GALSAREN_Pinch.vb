@@ -27,6 +27,7 @@ Partial Module GALSAREN_Pinch
     Public Const msoTrue As Integer = -1
     Public Const msoScaleFromTopLeft As Integer = 0
     Public Const xlCenter = -4108                      'Center.
+    Public Const AKZ0 As String = ""                   'Empty text.
     Public Const msoConnectorStraight = 1              'Straight line.
     Public Const msoArrowheadNone = 1                  'No arrowhead.
     Public Const msoShapeStylePreset2 = 2

@@ -951,6 +951,9 @@ Namespace Microsoft.Office.Interop.Excel
                 Block.Merge = CBool(v)
             End Set
         End Property
+        Public Function AddComment(Optional Text As Object = Nothing) As Object
+            Return Cell.AddComment(If(Given(Text), CStr(Text), ""), Environment.UserName)
+        End Function
         Public Sub Merge(Optional Across As Object = Nothing)
             Block.Merge = True
         End Sub

@@ -18,14 +18,14 @@ Public Class frmProd2
 
         Text111.Text = Round4(BDT.Strm.InV(Idx))
         If BDT.EnS(Idx) = 1 Then
-            TVal = RecalcERR(BDT.Strm.MErr(Idx), BDT.Strm.Tp(Idx), BDT.Strm.InV(Idx))
+            TVal = RecalcERR(BDT.Strm.MErr(Idx), BDT.Strm.Tp(Idx), BDT.Strm.InV(Idx), 1.0, True, True)
         Else
             If BDT.StS(Idx) = 1 Then
                 Value = GetStreamFact("M", Idx)
-                TVal = RecalcERR(BDT.Strm.MErr(Idx), BDT.Strm.Tp(Idx), BDT.Strm.InV(Idx))
+                TVal = RecalcERR(BDT.Strm.MErr(Idx), BDT.Strm.Tp(Idx), BDT.Strm.InV(Idx), 1.0, True, True)
             Else
                 Value1 = GetStreamFact("MF", Idx) * BDT.StockFact
-                TVal = RecalcERR(BDT.Strm.MErr(Idx), BDT.Strm.Tp(Idx), BDT.Strm.InV(Idx))
+                TVal = RecalcERR(BDT.Strm.MErr(Idx), BDT.Strm.Tp(Idx), BDT.Strm.InV(Idx), 1.0, True, True)
             End If
         End If
         Text121.Text = ""

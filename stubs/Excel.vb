@@ -639,7 +639,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return New Range(_ws, _r1 - 1 + a.Start.Row, _c1 - 1 + a.Start.Column, _r1 - 1 + a.End.Row, _c1 - 1 + a.End.Column)
         End Function
 
-        Default Public ReadOnly Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Range
+        Default Public Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Object
+            Set(v As Object)
+                Dim target As Range = Item(RowIndex, ColumnIndex)
+                target.Value = If(TypeOf v Is Range, CType(v, Range).Value, v)
+            End Set
             Get
                 If Not Given(ColumnIndex) Then
                     If TypeOf RowIndex Is String Then Return [Sub](CStr(RowIndex))

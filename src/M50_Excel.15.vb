@@ -273,9 +273,6 @@ Sub ConvertXlsxToHtml(ByVal reportXlsx As String, ByRef reportHtml As String)
     If Not IsReportKilled(Nothing, ".HTML") Then ErrBeep()
     reportHtml = M02_Declar.G_Exc.PathXLS & reportName & ".HTML"        'new HTML
     aExcWB.SaveToFile(reportHtml, Spire.Xls.FileFormat.Html)             'vyrobi htmlpre vsetky worksheets !!!
-
-    reportHtml = M02_Declar.G_Exc.PathXLS & reportName & ".PDF"         'new pdf
-    aExcWB.SaveToFile(reportHtml, Spire.Xls.FileFormat.PDF)      'vyrobi pdf pre vsetky worksheets !!!
 End Sub
     'ok:
 Sub SaveSheetsHTML(ByVal Frm As Form, ByVal vTitle() As String, ByVal vSheet() As String, ByVal aaCol()() As String,

@@ -1062,10 +1062,10 @@ Namespace Microsoft.Office.Interop.Excel
                 start = (after._r1 - _r1) * w + (after._c1 - _c1) + 1
             End If
             ' Excel's wildcards: ? one character, * any run of characters.
-            Dim pat As String = Text.RegularExpressions.Regex.Escape(app.LastWhat).Replace("\?", ".").Replace("\*", ".*")
+            Dim pat As String = System.Text.RegularExpressions.Regex.Escape(app.LastWhat).Replace("\?", ".").Replace("\*", ".*")
             If app.LastWhole Then pat = "^" & pat & "$"
-            Dim rx As New Text.RegularExpressions.Regex(pat, If(app.LastCase, Text.RegularExpressions.RegexOptions.Singleline,
-                                                                Text.RegularExpressions.RegexOptions.Singleline Or Text.RegularExpressions.RegexOptions.IgnoreCase))
+            Dim rx As New System.Text.RegularExpressions.Regex(pat, If(app.LastCase, System.Text.RegularExpressions.RegexOptions.Singleline,
+                                                                System.Text.RegularExpressions.RegexOptions.Singleline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase))
             For k As Integer = 0 To n - 1
                 Dim p As Integer = (start + k) Mod n
                 Dim r As Integer = _r1 + p \ w, c As Integer = _c1 + p Mod w
@@ -1467,7 +1467,7 @@ Namespace Microsoft.Office.Interop.Excel
             If TextFileSemicolonDelimiter Then seps.Add(";"c)
             If TextFileCommaDelimiter Then seps.Add(","c)
             If TextFileSpaceDelimiter Then seps.Add(" "c)
-            Dim lines = File.ReadAllLines(_conn.Substring(5), Text.Encoding.Default)
+            Dim lines = File.ReadAllLines(_conn.Substring(5), System.Text.Encoding.Default)
             Dim r As Integer = 0
             For i As Integer = TextFileStartRow - 1 To lines.Length - 1
                 Dim parts = lines(i).Split(seps.ToArray(), If(TextFileConsecutiveDelimiter, StringSplitOptions.RemoveEmptyEntries, StringSplitOptions.None))

@@ -33,7 +33,7 @@ Module M96_CharSet
         Return objFont
     End Function
 
-    Public Sub SetFontObj(ByRef Frm As System.Windows.Forms.Form, ByVal intCharset As Integer, ByVal strFName As String, ByVal FSize As Single)
+    Public Sub SetFontObj(ByRef Frm As System.Windows.Forms.Form, ByVal intCharset As Integer, ByVal strFName As String, Optional ByVal FSize As Single = 0)
         Dim C As Control
         ' A control whose font cannot be built is skipped and the loop goes on.
         On Error Resume Next

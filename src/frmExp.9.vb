@@ -31,16 +31,17 @@ Partial Public Class frmExp
     End Sub
 
     ''' <summary>
-    ''' The unit that the import reference of auxiliary variable ID carries; SrcExt gets its type
-    ''' ("U" when unknown, "" when there is no such variable).
+    ''' The type of auxiliary variable VarID from the unit of its import reference ("U" when none is
+    ''' known); AuxUnit gets the task unit of that type, and the lists the type and unit.
     ''' </summary>
-    Private Function AuxUnitFromDesc(ByVal ID As String, ByVal Desc As String, ByRef SrcExt As String) As String
-        Dim AuxPos As Integer = GetVarPos("V", ID, "")
-        Dim TaskUnit As String = "", RefUnit As String = ""
-        SrcExt = ""
-        If AuxPos < 1 Then Return ""
-        GetAuxBaseUt(AuxPos, SrcExt, TaskUnit, RefUnit)
-        Return RefUnit
+    Private Function CurrentAuxType(ByVal VarID As String, ByRef AuxUnit As String, ByRef TypeList() As String, ByRef UnitList() As String) As String
+        Dim AuxPos As Integer = GetVarPos("V", VarID, "")
+        Dim AuxType As String = "U", RefUnit As String = ""
+        AuxUnit = ""
+        If AuxPos > 0 Then GetAuxBaseUt(AuxPos, AuxType, AuxUnit, RefUnit)
+        TypeList = {AuxType}
+        UnitList = {AuxUnit}
+        Return AuxType
     End Function
 
     ''' <summary>

@@ -100,7 +100,8 @@ Partial Public Class frmGUI
     End Sub
 
     Private Sub frmGUI_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
-        If Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        ' InitializeComponent sizes the window before the default instance exists.
+        If Not Me.IsHandleCreated OrElse Me.WindowState = FormWindowState.Minimized Then Exit Sub
         GUI_Form_Resize()
     End Sub
 
@@ -428,6 +429,14 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
+    ''' The variant's values (VARIANTS2 rows) written into the base task, before the variant solver
+    ''' of the second group runs on it.
+    ''' </summary>
+    Private Sub ImportToBaseTask(ByRef ImportFinished As Boolean)
+        ApplyVariant(BDT.Vari.ID, ImportFinished)
+    End Sub
+
+    ''' <summary>
     ''' Callback of MyTimer, which runs on a pool thread.
     ''' </summary>
     Private Sub Tick(ByVal state As Object)
@@ -663,6 +672,34 @@ Partial Public Class frmGUI
                     KillHistoryFile(WRK.Path, WRK.JustName)
                 End If
             Case 6 : Dim Res As DialogResult = New frmHistTp().ShowDialog(Me)
+        End Select
+        SetAllMenus()
+    End Sub
+
+    ''' <summary>
+    ''' Import: 0 the import settings of the whole task (frmImp), 1 sources and tags renamed en
+    ''' bloc (frmImpST), 3 an import unit changed (frmImpMU), 4 the measured values imported for a
+    ''' balance time, 6 the import report, 7 the check of the task's sources.
+    ''' </summary>
+    Private Sub mnuTaskImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuTaskImport0.Click, mnuTaskImport1.Click,
+            mnuTaskImport3.Click, mnuTaskImport4.Click, mnuTaskImport6.Click, mnuTaskImport7.Click
+        Dim Res As DialogResult
+        Select Case ItemIndex(sender, "mnuTaskImport")
+            Case 0
+                PAR.TabIdx = 0 : PAR.VarTP = "S" : PAR.VarIdx = 0
+                Res = New frmImp().ShowDialog(Me)
+            Case 1 : Res = New frmImpST().ShowDialog(Me)
+            Case 3 : Res = New frmImpMU().ShowDialog(Me)
+            Case 4
+                Dim Mess As String = "", Entered As Boolean
+                Dim Imported As Boolean = IsImportOK(Me, 0, 0, False, Mess)
+                VerifyImpValues(Imported, 0, Entered, Mess)
+                If Mess <> "" Then ShowInfo(Mess, GetTaskCapt(False, True))
+                If Entered Then BDT.Solved = False : DrawSchema(False)
+            Case 6 : ViewImports()
+            Case 7
+                StartError(RF.LOG, True, Msg(712, -1))
+                If AreTaskSourcesOK("") Then ShowInfo(Msg(774, -1), GetTaskCapt(False, True)) Else BrowseText(RF.LOG)
         End Select
         SetAllMenus()
     End Sub

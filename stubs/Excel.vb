@@ -639,7 +639,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return New Range(_ws, _r1 - 1 + a.Start.Row, _c1 - 1 + a.Start.Column, _r1 - 1 + a.End.Row, _c1 - 1 + a.End.Column)
         End Function
 
-        Default Public ReadOnly Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Range
+        Default Public Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Object
+            Set(v As Object)
+                Dim target As Range = Item(RowIndex, ColumnIndex)
+                target.Value = If(TypeOf v Is Range, CType(v, Range).Value, v)
+            End Set
             Get
                 If Not Given(ColumnIndex) Then
                     If TypeOf RowIndex Is String Then Return [Sub](CStr(RowIndex))
@@ -951,6 +955,9 @@ Namespace Microsoft.Office.Interop.Excel
                 Block.Merge = CBool(v)
             End Set
         End Property
+        Public Function AddComment(Optional Text As Object = Nothing) As Object
+            Return Cell.AddComment(If(Given(Text), CStr(Text), ""), Environment.UserName)
+        End Function
         Public Sub Merge(Optional Across As Object = Nothing)
             Block.Merge = True
         End Sub
@@ -1055,10 +1062,10 @@ Namespace Microsoft.Office.Interop.Excel
                 start = (after._r1 - _r1) * w + (after._c1 - _c1) + 1
             End If
             ' Excel's wildcards: ? one character, * any run of characters.
-            Dim pat As String = Text.RegularExpressions.Regex.Escape(app.LastWhat).Replace("\?", ".").Replace("\*", ".*")
+            Dim pat As String = System.Text.RegularExpressions.Regex.Escape(app.LastWhat).Replace("\?", ".").Replace("\*", ".*")
             If app.LastWhole Then pat = "^" & pat & "$"
-            Dim rx As New Text.RegularExpressions.Regex(pat, If(app.LastCase, Text.RegularExpressions.RegexOptions.Singleline,
-                                                                Text.RegularExpressions.RegexOptions.Singleline Or Text.RegularExpressions.RegexOptions.IgnoreCase))
+            Dim rx As New System.Text.RegularExpressions.Regex(pat, If(app.LastCase, System.Text.RegularExpressions.RegexOptions.Singleline,
+                                                                System.Text.RegularExpressions.RegexOptions.Singleline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase))
             For k As Integer = 0 To n - 1
                 Dim p As Integer = (start + k) Mod n
                 Dim r As Integer = _r1 + p \ w, c As Integer = _c1 + p Mod w
@@ -1460,7 +1467,7 @@ Namespace Microsoft.Office.Interop.Excel
             If TextFileSemicolonDelimiter Then seps.Add(";"c)
             If TextFileCommaDelimiter Then seps.Add(","c)
             If TextFileSpaceDelimiter Then seps.Add(" "c)
-            Dim lines = File.ReadAllLines(_conn.Substring(5), Text.Encoding.Default)
+            Dim lines = File.ReadAllLines(_conn.Substring(5), System.Text.Encoding.Default)
             Dim r As Integer = 0
             For i As Integer = TextFileStartRow - 1 To lines.Length - 1
                 Dim parts = lines(i).Split(seps.ToArray(), If(TextFileConsecutiveDelimiter, StringSplitOptions.RemoveEmptyEntries, StringSplitOptions.None))

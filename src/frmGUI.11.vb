@@ -602,7 +602,8 @@ Ex:
         End If
 
         '20220706
-        FileOpen = FileOpen.ToUpper
+        ' Only the task name is upper-cased: the folder keeps its spelling (case-sensitive file systems).
+        FileOpen = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(FileOpen), System.IO.Path.GetFileName(FileOpen).ToUpper)
         NewJustName = System.IO.Path.GetFileNameWithoutExtension(FileOpen)
 
         ' "@" separates a task name from its companion file suffixes (@V, @W, @MC, @S), so a name

@@ -747,8 +747,8 @@ Partial Public Class frmGUI
     ''' </summary>
     Public Sub ShowLoadedTask()
         DescForm()
-        WorkMode.wMode = 0 : WorkMode.OMode = 0
-        L_PrevNWorkMode = WorkMode
+        ' As after the window's load: work mode, drawing sizes the task left at zero, menus.
+        GUI_Form_Load()
         Panel1.Visible = False
         MeasureSchema()
         ZM.MenuPres = 1

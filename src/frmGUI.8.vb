@@ -766,7 +766,8 @@ ErrExit:
 
     ''' <summary>
     ''' A new stream from node Src to node Trg (0 = environment) along segments SF(1..nSeg), with
-    ''' its name and parameters asked for as a new node's are; cancelling either drops it.
+    ''' its name and parameters asked for as a new node's are; cancelling either drops it. Its
+    ''' value starts at 1, as the stream editor takes no zero.
     ''' </summary>
     Sub StartNewStrm(ByVal Src As Integer, ByVal Trg As Integer, ByVal nSeg As Integer)
         If Not IsNameOK("S", -1, "") Then Exit Sub
@@ -775,7 +776,7 @@ ErrExit:
         UpdateArrays()
         Dim i As Integer = BDT.Strm.n
         BDT.Strm.ID(i) = CRTF.NameZ
-        BDT.Strm.Desc(i) = "" : BDT.Strm.Tp(i) = ValTP.n : BDT.Strm.InV(i) = 0 : BDT.Strm.MErr(i) = 0
+        BDT.Strm.Desc(i) = "" : BDT.Strm.Tp(i) = ValTP.n : BDT.Strm.InV(i) = 1 : BDT.Strm.MErr(i) = 0
         BDT.Strm.OrigSet(i) = "" : BDT.Strm.ImpRef(i) = "" : BDT.Strm.ExpTag(i) = ""
         BDT.SN1(i) = Src : BDT.SN2(i) = Trg
         BDT.MS(i) = i : BDT.EnS(i) = 0 : BDT.HyS(i) = 0 : BDT.StS(i) = 0

@@ -121,7 +121,7 @@ Public Class frmLogin2
                         End If
 
                         If IsWholeUserRead(RegisteredItem) = True Then
-                            USR.Pass = GetCodedBF("http://www.vendor.example", TextNewPassword2, "E")
+                            USR.Pass = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", TextNewPassword2, "E")
                             If IsWholeUserSaved(PathTo.User & "RUSERS.XML", USR) = True Then
                                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
                             End If

@@ -62,7 +62,7 @@ Public Class frmUsers
         If DataGridView1.Rows.Count = 0 Then Exit Sub
         Dim strPas As String = DataGridView1.CurrentRow.Cells("PSW").Value
 
-        DropButton107.DropDownItems(DownTextBox1.Name).Text = GetCodedBF("YOUR_ENCRYPTION_KEY", strPas, "D")
+        DropButton107.DropDownItems(DownTextBox1.Name).Text = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strPas, "D")
 
     End Sub
     Private Sub DownTextBox1_Click(sender As Object, e As EventArgs) Handles DownTextBox1.Click
@@ -90,7 +90,7 @@ Public Class frmUsers
         Dim strNewPass As String = DownTextBox2.Text.Trim.ToUpper
         If strNewPass = "" Then Exit Sub
 
-        Dim strEncodedPass As String = GetCodedBF("YOUR_ENCRYPTION_KEY", strNewPass, "E")
+        Dim strEncodedPass As String = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strNewPass, "E")
         DataGridView1.CurrentRow.Cells("PSW").Value = strEncodedPass
     End Sub
 
@@ -124,11 +124,11 @@ Public Class frmUsers
             Dim strRank As String = CStr(dr.Item("RNK"))
             Dim strPass As String = CStr(dr.Item("PSW"))
 
-            Dim strDecrPass As String = GetCodedBF("YOUR_ENCRYPTION_KEY", strPass, "D").Trim
+            Dim strDecrPass As String = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strPass, "D").Trim
             If strPass = "" OrElse strDecrPass = "" Then
                 dr.Item("RNK") = "1"
                 strDecrPass = (strUsr & New String(" "c, 6)).Substring(0, 6).Trim
-                Dim strEnrPass As String = GetCodedBF("YOUR_ENCRYPTION_KEY", strDecrPass, "E").Trim
+                Dim strEnrPass As String = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strDecrPass, "E").Trim
                 dr.Item("PSW") = strEnrPass
             End If
         Next
@@ -186,7 +186,7 @@ Public Class frmUsers
         USR.Desc = strFullName
         USR.Lang = Val(strLang)
         USR.Rank = strRank
-        Dim strPass As String = GetCodedBF("YOUR_ENCRYPTION_KEY", strUsr, "E")
+        Dim strPass As String = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strUsr, "E")
         USR.Pass = strPass
         If Not IsWholeUserSaved(PathTo.User & "RUSERS.XML", USR) Then
         End If

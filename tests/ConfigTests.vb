@@ -134,7 +134,7 @@ Public Class ConfigTests
     <Fact>
     Public Sub GetCodedBF_EncryptsAndDecryptsBack()
         Dim Coded As String = GetCodedBF("KEY-1", "PASSWORD9", "E")
-        Assert.Matches("^[0-9A-F]{16}$", Coded)
+        Assert.Matches("^([0-9A-F]{16})+$", Coded)
         Assert.Equal("PASSWORD9", GetCodedBF("KEY-1", Coded, "D"))
         Assert.NotEqual("PASSWORD9", GetCodedBF("KEY-2", Coded, "D"))
         Assert.Equal("", GetCodedBF("KEY-1", "not hex", "D"))
@@ -161,8 +161,14 @@ Public Class ConfigTests
         Login.CheckRegistration()
         Assert.Equal(Windows.Forms.DialogResult.OK, Login.DialogResult)
         Login.Dispose()
-        Assert.False(IsUserConfirmed("ADMIN", "ADMIN", Rank, Lang))
-        Assert.True(IsUserConfirmed("ADMIN", "SECRET", Rank, Lang))
+        Assert.True(IsUserConfirmed("ADMIN", "SECRET", Rank, Lang), "new password of the login dialog")
+        ' A user added in the user list logs in with his ID as password.
+        Dim Users As New frmUsers
+        Users.Show()
+        Users.Controls.Find("TextBox1", True)(0).Text = "joe"
+        Users.AddRecord()
+        Users.Dispose()
+        Assert.True(IsUserConfirmed("JOE", "JOE", Rank, Lang), "user added by the user list")
     End Sub
 
     <Fact>

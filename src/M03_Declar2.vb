@@ -53,28 +53,6 @@ Partial Module M03_Declar2
             SaveDebug(StepMsg)
         End Try
 
-        Dim tCFG As String = PathTo.Conf & "RECON.CFG"
-        If CFG_FromText(tCFG) Then
-            '-----------------------------------
-            'OK => configuration read from TEXT
-        End If
-        ' Defaults are used when the file is missing, Chunk is 0 or Encoding is empty. The
-        ' encoding is then written back to the file.
-        If FilePresent(tCFG) AndAlso CFG.Chunk <> 0 AndAlso CFG.Encoding <> "" Then
-            '-----------------------------------
-        Else
-            '-----------------------------------
-            CFG.Encoding = GetDefaultEncoding()
-            CFG.Chunk = GetDefaultcHUNK()
-            If CFG_To(tCFG, "TEXT", "ENCODING", CFG.Encoding) Then
-                '-----------------------------------
-            End If
-        End If
-
-        ConfigHelper.AppCfg = New ClsAppSettings With {
-                             .DefaultEncoding = CFG.Encoding,
-                             .ChunkSize = CFG.Chunk
-                             }
 
         Try
 
@@ -128,6 +106,28 @@ Partial Module M03_Declar2
             Call DerivePaths()
             ' Relative file names then resolve against the application folder.
             System.IO.Directory.SetCurrentDirectory(PathTo.App)
+        Dim tCFG As String = PathTo.Conf & "RECON.CFG"
+        If CFG_FromText(tCFG) Then
+            '-----------------------------------
+            'OK => configuration read from TEXT
+        End If
+        ' Defaults are used when the file is missing, Chunk is 0 or Encoding is empty. The
+        ' encoding is then written back to the file.
+        If FilePresent(tCFG) AndAlso CFG.Chunk <> 0 AndAlso CFG.Encoding <> "" Then
+            '-----------------------------------
+        Else
+            '-----------------------------------
+            CFG.Encoding = GetDefaultEncoding()
+            CFG.Chunk = GetDefaultcHUNK()
+            If CFG_To(tCFG, "TEXT", "ENCODING", CFG.Encoding) Then
+                '-----------------------------------
+            End If
+        End If
+
+        ConfigHelper.AppCfg = New ClsAppSettings With {
+                             .DefaultEncoding = CFG.Encoding,
+                             .ChunkSize = CFG.Chunk
+                             }
             If WRK.Path = "" Then
                 WRK.Path = PathTo.Task
             End If

@@ -243,6 +243,25 @@ Namespace GBHDAAutomation
             ItemValues = vals : Errors = errs
         End Sub
 
+        ''' <summary>The value in effect at each of the time stamps (1-based), for each item.</summary>
+        Public Sub SyncReadAtTime(NumTimeStamps As Integer, TimeStamps As Object, NumItems As Integer, ServerHandles As Array,
+                                  ByRef ItemValues As Object, ByRef Errors As Object)
+            Dim vals(NumItems) As Object, errs(NumItems) As Integer
+            Dim stamps As Array = CType(TimeStamps, Array)
+            For i As Integer = 1 To NumItems
+                Dim it = ByHandle(ServerHandles.GetValue(i))
+                Dim h As New OPCHDAHistory
+                If it Is Nothing Then errs(i) = 1 : vals(i) = h : Continue For
+                For k As Integer = 1 To NumTimeStamps
+                    Dim t As Date = ToTime(stamps.GetValue(k))
+                    Dim s = mSrv.Data.AtOrBefore(it.ItemID, t)
+                    h.Add(If(s Is Nothing, Nothing, CObj(s.Value)), t, If(s Is Nothing, 0, 192))
+                Next k
+                vals(i) = h
+            Next i
+            ItemValues = vals : Errors = errs
+        End Sub
+
         ''' <summary>Attributes of one item: 1 data type, 2 description, 3 engineering units (arrays 1-based).</summary>
         Public Sub SyncReadAttribute(StartTime As Object, EndTime As Object, ServerHandle As Integer, NumAttributes As Integer,
                                      AttributeIDs As Array, ByRef AttributeValues As Array, ByRef Errors As Array)

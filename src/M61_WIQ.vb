@@ -468,7 +468,8 @@ Module M61_WIQ
                     ReDim Preserve strISrcID(SrcIdx)
                     ReDim Preserve strITagNm(SrcIdx)
                     ReDim Preserve strIUnit(SrcIdx)
-                    IMP_Unpack(TagNm$, , strISrcID(SrcIdx), strITagNm(SrcIdx), , , , , True)
+                    Dim MUnit As String = "", MinVal As String = "", LastVal As String = "", MasterTag As String = ""
+                    IMP_Unpack(TagNm$, "", strISrcID(SrcIdx), strITagNm(SrcIdx), MUnit, MinVal, LastVal, MasterTag, True)
                     strIUnit(SrcIdx) = TagUn$
                     IRowIdx(I) = SrcIdx
                 Else
@@ -713,7 +714,7 @@ Module M61_WIQ
 
         '...Test data source
         K = UBound(strTagName)
-        Rtrn = IsSourceOK_Tags(IdxS, EndTime, , src.Cnn(IdxS), ErrMess)
+        Rtrn = IsSourceOK_Tags(IdxS, EndTime, SQL1, src.Cnn(IdxS), ErrMess)
         If Rtrn = False Then
             ReDim dblValue(K)
             ErrMess = "Data source """ & src.ID(IdxS) & """ not open !"
@@ -727,7 +728,7 @@ Module M61_WIQ
             ' Every slot starts at the missing-value marker, so tags that fail keep 8.0E+29 and
             ' CalculateModel ignores them.
             dblValue(I) = 8.0E+29                                                          '...Init missing value
-            Rtrn = IsValueImported(IdxS, strTagName(I), EndTime, , , "AVG", CurrValue$)
+            Rtrn = IsValueImported(IdxS, strTagName(I), EndTime, False, False, "AVG", CurrValue$)
             If Rtrn Then
                 If IsAppDbl(CurrValue$, R) Then                                             'Convert string to double var. "R"
                     M = M + 1                                                               '...Sucessful value retrieved !

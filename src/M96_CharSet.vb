@@ -4,6 +4,7 @@ Namespace Torlafen.Net
 ''' </summary>
 Public Enum GdiCharSet
     Ansi = 0
+    [Default] = 1
     Symbol = 2
     Greek = 161
     Turkish = 162
@@ -94,6 +95,10 @@ Module M96_CharSet
                 strRetFont = "Arial"
             Case GdiCharSet.Symbol
                 strRetFont = "Arial"
+            Case GdiCharSet.[Default]
+                ' No font has this charset of its own (Mono reports it for every family), so the
+                ' system's default font is taken rather than the first family listed.
+                strRetFont = System.Windows.Forms.Control.DefaultFont.Name
             Case Else
                 strRetFont = M96_CharSet.GetFirstFont(intCharset)
         End Select

@@ -7,9 +7,14 @@ Imports Torlafen.Net
 ''' Blowfish coding of passwords, users and the Lite edition. Each test works in its own folder.
 ''' </summary>
 Public Class ConfigTests
+    Implements IDisposable
     Private ReadOnly AppDir As String
+    ' The program's state as the shared start left it; Dispose puts it back for the other tests.
+    Private ReadOnly Saved As Object()
 
     Public Sub New()
+        TestApp.Start()
+        Saved = New Object() {PathTo, WRK, CFG, USR, ADM, SLV, DRW, SQL, TSK, Max}
         AppDir = Path.Combine(Path.GetTempPath(), "cfg" & Guid.NewGuid().ToString("N"))
         For Each d As String In {"CONF", "USER", "TASK"}
             Directory.CreateDirectory(Path.Combine(AppDir, d))
@@ -17,9 +22,14 @@ Public Class ConfigTests
         PathTo.App = AppDir & "\"
         DerivePaths()
         WRK.Path = PathTo.App & "TASK\" : WRK.JustName = "T1"
-        G_VersionNum = GetVersionNum(GetCurVersion())
         USR = New TypeUsr : ADM = New TypeUsr
         CFG = New TypeCFG : CFG_Defaults()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PathTo = Saved(0) : WRK = Saved(1) : CFG = Saved(2) : USR = Saved(3) : ADM = Saved(4)
+        SLV = Saved(5) : DRW = Saved(6) : SQL = Saved(7) : TSK = Saved(8) : Max = Saved(9)
+        Directory.Delete(AppDir, True)
     End Sub
 
     Private ReadOnly Property MainFile As String

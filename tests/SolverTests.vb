@@ -61,4 +61,64 @@ Public Class SolverTests
         Assert.Matches("S1 +0.265", Sen) : Assert.Matches("S2 +-0.265", Sen) : Assert.Matches("S4 +0.735", Sen)
     End Sub
 
+    ' y1 + x1 - x2 + 2 = 0 and y1 - x3 + 5 = 0. Elim pivots y1 in row 1, then x1 in row 2:
+    ' row 2 becomes x1 - x2 + x3 - 3 = 0 (the one redundancy) and row 1 y1 - x3 + 5 = 0.
+    <Fact>
+    Public Sub Elim_SmallSystem_GivesTheReducedForm()
+        TestApp.Start()
+        InitSolverVariables()
+        SLV.NEQ = 2 : SLV.NX = 3 : SLV.NY = 1 : SLV.EpsA = 0.00000000000001 : SLV.EpsR = 0.0001
+        ReDim SLV.IX(2, 3) : ReDim SLV.IY(2, 1) : ReDim SLV.GX(20) : ReDim SLV.GY(20)
+        ReDim SLV.iGX(20) : ReDim SLV.iGY(20) : ReDim SLV.iPX(3) : ReDim SLV.iPY(1) : ReDim SLV.iSP(1)
+        ReDim SLV.GC(2) : ReDim SLV.GCres(2)
+        SLV.IY(1, 1) = 1 : SLV.GY(1) = 1 : SLV.IY(2, 1) = 2 : SLV.GY(2) = 1 : SLV.KGY = 2
+        SLV.IX(1, 1) = 1 : SLV.GX(1) = 1 : SLV.IX(1, 2) = 2 : SLV.GX(2) = -1 : SLV.IX(2, 3) = 3 : SLV.GX(3) = -1 : SLV.KGX = 3
+        SLV.GC(1) = 2 : SLV.GC(2) = 5
+        Assert.Equal(0, Elim())
+        Assert.Equal(1, SLV.HMY) : Assert.Equal(1, SLV.IterX) : Assert.Equal(0, SLV.nNOV) : Assert.Equal(1, SLV.nSP)
+        Dim X = Function(r As Integer, c As Integer) If(SLV.IX(r, c) = 0, 0.0, SLV.GX(SLV.IX(r, c)))
+        Assert.Equal({1.0, -1.0, 1.0}, {X(2, 1), X(2, 2), X(2, 3)})
+        Assert.Equal(-3.0, SLV.GCres(2))
+        Assert.Equal({0.0, 0.0, -1.0}, {X(1, 1), X(1, 2), X(1, 3)})
+        Assert.Equal(5.0, SLV.GCres(1))
+    End Sub
+
+    ' Two components: per component the node balance sum(sign F c) gives sign c at each flow and
+    ' sign F at each concentration (DerivN_M, DerivN_C); each stream's sum(c) - 1 gives 1 at its
+    ' concentrations (DerivNorm_C); a reaction extent enters with minus its coefficient (DerivR_RE).
+    <Fact>
+    Public Sub JacobianBuilders_GiveTheEquationsDerivatives()
+        SolverTask.Build()
+        BDT.C.n = 2 : RedimPresComps(3, 2) : BDT.C.ID(2) = "SALT"
+        For s As Integer = 1 To 3
+            BDT.C.Tp(s, 1) = ValTP.M : BDT.C.InV(s, 1) = 0.9 : BDT.C.MErr(s, 1) = 0.01
+            BDT.C.Tp(s, 2) = ValTP.n : BDT.C.InV(s, 2) = 0.1
+        Next s
+        SLV.BilSlo = 1
+        Assert.Equal(0, Prepare()) : Assert.Equal(0, Prepare2()) : Assert.Equal(0, BilEqp())
+        Dim X = Function(r As Integer, c As Integer) If(SLV.IX(r, c) = 0, 0.0, SLV.GX(SLV.IX(r, c)))
+        Dim Y = Function(r As Integer, c As Integer) If(SLV.IY(r, c) = 0, 0.0, SLV.GY(SLV.IY(r, c)))
+        ' Row 1: component 1 at N1 (S1 in, S2 and S3 out); row 2: component 2.
+        Assert.Equal(0.9, X(1, SLV.iHmot(1)), 9) : Assert.Equal(-0.9, X(1, SLV.iHmot(2)), 9)
+        Assert.Equal(100.0, X(1, SLV.iKonc(1, 1)), 9) : Assert.Equal(-35.0, X(1, SLV.iKonc(3, 1)), 9)
+        Assert.Equal(0.1, X(2, SLV.iHmot(1)), 9) : Assert.Equal(-60.0, Y(2, SLV.iKonc(2, 2)), 9)
+        ' Rows 3 to 5: normalisation of S1 to S3.
+        Assert.Equal(1.0, X(3, SLV.iKonc(1, 1))) : Assert.Equal(1.0, Y(3, SLV.iKonc(1, 2)))
+        ' A reaction of coefficient -2 on component 2 at reaction node 1, extent in Y column 7.
+        BDT.RNode.n = 1 : BDT.Reac.n = 1 : RedimPresRNodes(1, 1) : RedimPresReactions(1, 2)
+        BDT.RNode.NR(1) = 1 : BDT.RNode.Reac(1, 1) = 1 : BDT.Reac.SC(1, 2) = -2
+        ReDim SLV.IRPOS(1, 1) : SLV.IRPOS(1, 1) = 7 : ReDim SLV.IY(5, 7) : ReDim SLV.GY(5) : SLV.KGY = 1 : SLV.iEQ = 2
+        DerivR_RE(1, 2, 1, True)
+        Assert.Equal(2.0, Y(2, 7))
+    End Sub
+
+    <Fact>
+    Public Sub GetEps_CorrectsTheLogMeanForShellPasses()
+        ' Counterflow (pass 0) needs no correction; one shell with R = 1 and P = 0.5 gives 0.802.
+        Assert.Equal(1.0, GetEps(100, 50, 0, 50, 0))
+        Assert.Equal(0.8023, GetEps(100, 50, 0, 50, 1), 4)
+        ' A cross of the temperatures where the factor has no value leaves the log mean as it is.
+        Assert.Equal(1.0, GetEps(100, 20, 10, 95, 1))
+    End Sub
+
 End Class

@@ -2,9 +2,9 @@
 ' An .ACCDB/.MDB file is an SQLite file here (Microsoft.Data.Sqlite); the Jet SQL the program sends is translated
 ' where SQLite differs (JetSql below), and values come back typed as Jet gives them. Only the members the program
 ' calls. A type declared here wins over Mono's System.Data.OleDb of the same name.
-' Other providers (Excel, text, dBase, SQL Server, ...) are not Access files: OleDbConnection.OpenOther opens them
-' when set (the import area plugs its readers in there); when it returns a SqliteConnection the Jet translation
-' applies to it as well.
+' Other providers (Excel, text, dBase, SQL Server, ...) are not Access files: OleDbConnection.OpenOther hands them to
+' the plant-server stand-ins (stubs/Servers.vb); when that returns a SqliteConnection the Jet translation applies to
+' it as well.
 Imports System.Data.Common
 Imports System.Globalization
 Imports System.Text
@@ -89,8 +89,8 @@ Namespace System.Data.OleDb
         Inherits DbConnection
         Implements ICloneable
 
-        ''' <summary>Opens a connection string that is not an Access file; Nothing leaves such strings unopenable.</summary>
-        Public Shared OpenOther As Func(Of OleDbConnection, DbConnection)
+        ''' <summary>Opens a connection string that is not an Access file: the plant-server stand-ins (stubs/Servers.vb).</summary>
+        Public Shared OpenOther As Func(Of OleDbConnection, DbConnection) = AddressOf StandIns.ServerStandIn.OpenOther
 
         Private _cs As String = ""
         Private _state As ConnectionState = ConnectionState.Closed

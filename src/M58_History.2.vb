@@ -402,9 +402,9 @@ Err_Renamed:
 
             Dim QUT As String = ""
             Dim MTP As String = ""
-            Dim MVAL As Double
-            Dim RVAL As Double
-            Dim MERR As Double
+            Dim MVAL As Double = 0
+            Dim RVAL As Double = 0
+            Dim MERR As Double = 0
             Dim MTAG As String = ""
             Dim rval1 As Integer = 0
             Select Case QType

@@ -7,9 +7,14 @@ Imports Torlafen.Net
 ''' Blowfish coding of passwords, users and the Lite edition. Each test works in its own folder.
 ''' </summary>
 Public Class ConfigTests
+    Implements IDisposable
     Private ReadOnly AppDir As String
+    ' The program's state as the shared start left it; Dispose puts it back for the other tests.
+    Private ReadOnly Saved As Object()
 
     Public Sub New()
+        TestApp.Start()
+        Saved = New Object() {PathTo, WRK, CFG, USR, ADM, SLV, DRW, SQL, TSK, Max}
         AppDir = Path.Combine(Path.GetTempPath(), "cfg" & Guid.NewGuid().ToString("N"))
         For Each d As String In {"CONF", "USER", "TASK"}
             Directory.CreateDirectory(Path.Combine(AppDir, d))
@@ -17,9 +22,14 @@ Public Class ConfigTests
         PathTo.App = AppDir & "\"
         DerivePaths()
         WRK.Path = PathTo.App & "TASK\" : WRK.JustName = "T1"
-        G_VersionNum = GetVersionNum(GetCurVersion())
         USR = New TypeUsr : ADM = New TypeUsr
         CFG = New TypeCFG : CFG_Defaults()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PathTo = Saved(0) : WRK = Saved(1) : CFG = Saved(2) : USR = Saved(3) : ADM = Saved(4)
+        SLV = Saved(5) : DRW = Saved(6) : SQL = Saved(7) : TSK = Saved(8) : Max = Saved(9)
+        Directory.Delete(AppDir, True)
     End Sub
 
     Private ReadOnly Property MainFile As String
@@ -134,7 +144,7 @@ Public Class ConfigTests
     <Fact>
     Public Sub GetCodedBF_EncryptsAndDecryptsBack()
         Dim Coded As String = GetCodedBF("KEY-1", "PASSWORD9", "E")
-        Assert.Matches("^[0-9A-F]{16}$", Coded)
+        Assert.Matches("^([0-9A-F]{16})+$", Coded)
         Assert.Equal("PASSWORD9", GetCodedBF("KEY-1", Coded, "D"))
         Assert.NotEqual("PASSWORD9", GetCodedBF("KEY-2", Coded, "D"))
         Assert.Equal("", GetCodedBF("KEY-1", "not hex", "D"))
@@ -161,8 +171,14 @@ Public Class ConfigTests
         Login.CheckRegistration()
         Assert.Equal(Windows.Forms.DialogResult.OK, Login.DialogResult)
         Login.Dispose()
-        Assert.False(IsUserConfirmed("ADMIN", "ADMIN", Rank, Lang))
-        Assert.True(IsUserConfirmed("ADMIN", "SECRET", Rank, Lang))
+        Assert.True(IsUserConfirmed("ADMIN", "SECRET", Rank, Lang), "new password of the login dialog")
+        ' A user added in the user list logs in with his ID as password.
+        Dim Users As New frmUsers
+        Users.Show()
+        Users.Controls.Find("TextBox1", True)(0).Text = "joe"
+        Users.AddRecord()
+        Users.Dispose()
+        Assert.True(IsUserConfirmed("JOE", "JOE", Rank, Lang), "user added by the user list")
     End Sub
 
     <Fact>

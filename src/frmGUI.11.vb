@@ -717,6 +717,7 @@ Ex:
         ' The snapshots taken after the save become the baseline for later change checks.
         BDT_Prev = CloneObj(BDT)
         GUI_Prev = CloneObj(GUI)
+        WRK_Prev = CloneObj(WRK)
 
         HDB.Present = False
         TSK.TaskChanged = False

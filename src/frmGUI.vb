@@ -746,6 +746,8 @@ Partial Public Class frmGUI
     ''' window.
     ''' </summary>
     Public Sub ShowLoadedTask()
+        ' The task as loaded or made is the last saved state that System > Revert goes back to.
+        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI) : WRK_Prev = CloneObj(WRK)
         DescForm()
         ' As after the window's load: work mode, drawing sizes the task left at zero, menus.
         GUI_Form_Load()

@@ -1,4 +1,4 @@
-Imports System.Math
+﻿Imports System.Math
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Threading
@@ -197,7 +197,9 @@ Partial Public Class frmGUI
                    (400 < WorkMode.OMode AndAlso WorkMode.OMode < 400 + CFG.FractMax) Then
                     DrawLineShape(NewLine.X1, NewLine.Y1, X, Y - G_MenuH)
                 ElseIf WorkMode.OMode = 701 AndAlso Dragging Then
-                    StrmMove(701, L_Dragged, X, Y, L_X1old, L_Y1old)
+                    ' The press (StrmDown) keeps the stream under the pointer in L_ActStrm; the
+                    ' move marks it as dragged.
+                    StrmMove(701, L_ActStrm, X, Y, L_X1old, L_Y1old)
                 Else
                     SetMousePointer(X, Y)
                 End If
@@ -206,13 +208,13 @@ Partial Public Class frmGUI
                     Dim R As Single = CSng(Math.Sqrt((X - NewBox.X1) ^ 2 + (Y - G_MenuH - NewBox.Y1) ^ 2))
                     DrawCircShape(NewBox.X1 - R, NewBox.Y1 - R, NewBox.X1 + R, NewBox.Y1 + R, True)
                 ElseIf (WorkMode.OMode = 701 OrElse WorkMode.OMode = 800) AndAlso Dragging Then
-                    ExchMove(WorkMode.OMode, L_Dragged)
+                    ExchMove(WorkMode.OMode, L_ActExch)
                 Else
                     SetMousePointer(X, Y)
                 End If
             Case 5
                 If WorkMode.OMode = 701 AndAlso Dragging Then
-                    DescMove(701, L_Dragged, X, Y, L_X1old, L_Y1old)
+                    DescMove(701, L_ActDesc, X, Y, L_X1old, L_Y1old)
                 Else
                     SetMousePointer(X, Y)
                 End If

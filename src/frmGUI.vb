@@ -159,15 +159,27 @@ Partial Public Class frmGUI
             Exit Sub
         End If
         If e.Button <> MouseButtons.Left Then Exit Sub
+        If L_InMouseWork Then Exit Sub
         mdown = True
         FindActiveItem(X, Y)
-        Select Case WorkMode.wMode
-            Case 2 : NodeDown(e.Button, GetShift(), X, Y)
-            Case 3 : StrmDown(e.Button, GetShift(), X, Y)
-            Case 4 : ExchDown(e.Button, GetShift(), X, Y)
-            Case 5 : DescDown(e.Button, GetShift(), X, Y)
-        End Select
+        L_InMouseWork = True
+        Try
+            Select Case WorkMode.wMode
+                Case 2 : NodeDown(e.Button, GetShift(), X, Y)
+                Case 3 : StrmDown(e.Button, GetShift(), X, Y)
+                Case 4 : ExchDown(e.Button, GetShift(), X, Y)
+                Case 5 : DescDown(e.Button, GetShift(), X, Y)
+            End Select
+        Finally
+            L_InMouseWork = False
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' True while a press or release worker runs: a click that arrives while its dialog is open
+    ''' (Mono hands queued clicks to the window under the dialog) is not worked a second time.
+    ''' </summary>
+    Private L_InMouseWork As Boolean
 
     ''' <summary>
     ''' Previews what a drag or a stream being drawn would give; the workers of MouseUp commit it.
@@ -224,13 +236,19 @@ Partial Public Class frmGUI
     Private Sub frmGUI_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
         If e.Button <> MouseButtons.Left Then Exit Sub
         mdown = False
+        If L_InMouseWork Then Exit Sub
         MouseNow.X = e.X : MouseNow.Y = e.Y
-        Select Case WorkMode.wMode
-            Case 2 : NodeUp(e.X, e.Y)
-            Case 3 : StrmUp(e.Button, GetShift(), e.X, e.Y)
-            Case 4 : ExchUp(e.X, e.Y)
-            Case 5 : DescUp(e.X, e.Y)
-        End Select
+        L_InMouseWork = True
+        Try
+            Select Case WorkMode.wMode
+                Case 2 : NodeUp(e.X, e.Y)
+                Case 3 : StrmUp(e.Button, GetShift(), e.X, e.Y)
+                Case 4 : ExchUp(e.X, e.Y)
+                Case 5 : DescUp(e.X, e.Y)
+            End Select
+        Finally
+            L_InMouseWork = False
+        End Try
         SetAllMenus()
     End Sub
 

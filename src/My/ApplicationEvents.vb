@@ -12,6 +12,7 @@ Namespace My
         ''' without the main window, except the logins RM and PDIS, which open it.
         ''' </summary>
         Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As StartupEventArgs) Handles Me.Startup
+            AddHandler System.Windows.Forms.Application.ThreadException, AddressOf UI_ThreadException
             G_CommandLineOrig = Interaction.Command()
             G_CommandLine = UpdateCommand(G_CommandLineOrig)
             Dim Proc As String = GetProcessRequired(G_CommandLine) & ""
@@ -76,6 +77,17 @@ Namespace My
             e.Cancel = True
         End Sub
 
+        ''' <summary>
+        ''' An error that no handler of the window caught is logged and shown, and the program goes
+        ''' on (a window's event handler failing must not close the main window).
+        ''' </summary>
+        Private Shared Sub UI_ThreadException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
+            Try
+                SaveDebug("Unhandled: " & e.Exception.ToString())
+                ShowError(e.Exception.Message, GetTaskCapt(False, True))
+            Catch
+            End Try
+        End Sub
 
         ''' <summary>
         ''' The file as it is spelled on disk. UpdateCommand and CommandParser upper-case the

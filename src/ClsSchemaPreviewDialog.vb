@@ -9,10 +9,37 @@ Namespace Torlafen.Net
 Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
     Private bu As Int32
 
+    Public Sub New()
+        MyBase.New()
+        ' Maximized from the start: set in Shown, Mono keeps the first size.
+        WindowState = FormWindowState.Maximized
+    End Sub
+
     Private Sub MyPrintPreviewDialog_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         'GrisClaro & Ivory
-        Dim ts As ToolStrip = Controls(1)
         DirectCast(sender, ClsSchemaPreviewDialog).Text = "Print Schema"
+        ' The dialog's own tool strip is trimmed where it is one (Mono's dialog has a tool bar,
+        ' which is kept as it is).
+        Dim ts As ToolStrip = Controls.OfType(Of ToolStrip)().FirstOrDefault()
+        If ts IsNot Nothing AndAlso ts.Items("printToolStripButton") IsNot Nothing Then TrimToolStrip(ts)
+
+        ' With no configured printer, the default printer is used in landscape. The page is set
+        ' before the document goes to the preview, which lays it out at once.
+        Dim Doc As PrintDocument = PrepareMyDocument()
+        If Not G_SchemaPrinter = "" Then
+            Doc.PrinterSettings.PrinterName = G_SchemaPrinter
+            Doc.DefaultPageSettings.Landscape = G_PrinterLandscape
+        Else
+            Doc.DefaultPageSettings.Landscape = True
+        End If
+        Document = Doc
+        PrintPreviewControl.BackColor = Color.Ivory
+        WindowState = FormWindowState.Maximized
+
+        Text = GetTaskCapt(False, False)
+    End Sub
+
+    Private Sub TrimToolStrip(ByVal ts As ToolStrip)
         Dim ToolStripButton1 As ToolStripItem = ts.Items("printToolStripButton")
         Dim ToolStripSeparator1 As ToolStripItem = ts.Items("separatorToolStripSeparator")
         Dim ToolStripButton2 As ToolStripItem = ts.Items("onePageToolStripButton")
@@ -38,19 +65,6 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
             ts.Items.Remove(ToolStripButton2) '1,1
             ts.Items.Remove(ToolStripSeparator1)
         End If
-
-        Document = PrepareMyDocument()
-        ' With no configured printer, the default printer is used in landscape.
-        If Not G_SchemaPrinter = "" Then
-            Document.PrinterSettings.PrinterName = G_SchemaPrinter
-            Document.DefaultPageSettings.Landscape = G_PrinterLandscape
-        Else
-            Document.DefaultPageSettings.Landscape = True
-        End If
-        PrintPreviewControl.BackColor = Color.Ivory
-        WindowState = FormWindowState.Maximized
-
-        Text = GetTaskCapt(False, False)
     End Sub
 
     Private Sub MyPrintItemClicked(sender As Object, e As EventArgs) 'Show the printer dialog box
@@ -79,7 +93,7 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
     ''' <summary>
     ''' Called once per printed page. The screen client area is scaled to fit the page margins.
     ''' </summary>
-    Private Sub OnMyPrintPage(sender As Object, e As Printing.PrintPageEventArgs)
+    Friend Sub OnMyPrintPage(sender As Object, e As Printing.PrintPageEventArgs)
         Dim ScrWidth, ScrHeight As Integer
         MaximumClientSize(Me, G_MenuH, G_HelpH, ScrWidth, ScrHeight)
         Dim rectImp As New RectangleF(0, 0, CSng(ScrWidth), CSng(ScrHeight))

@@ -411,31 +411,14 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' Print preview of the schema: the displayed screen, or the whole schema when
-    ''' G_PrintWholeSchema is set.
+    ''' Print preview of the schema (ClsSchemaPreviewDialog): the displayed screen, or the whole
+    ''' schema when G_PrintWholeSchema is set, on one page or on four.
     ''' </summary>
     Public Sub PrintMyPreview()
-        Dim Doc As New Printing.PrintDocument
-        Doc.DocumentName = GetTaskCapt(False, True)
-        Doc.DefaultPageSettings.Landscape = True
-        AddHandler Doc.PrintPage, AddressOf PrintSchemaPage
-        dlgPrintPreview.Document = Doc
-        dlgPrintPreview.ShowDialog(Me)
+        Using Dlg As New ClsSchemaPreviewDialog
+            Dlg.ShowDialog(Me)
+        End Using
         DrawSchema(False)
-    End Sub
-
-    Private Sub PrintSchemaPage(ByVal sender As Object, ByVal e As Printing.PrintPageEventArgs)
-        Dim W, H As Integer
-        MaximumClientSize(Me, G_MenuH, G_HelpH, W, H)
-        Dim Fact As Single = CSng(Math.Min(e.MarginBounds.Width / Math.Max(W, 1), e.MarginBounds.Height / Math.Max(H, 1)))
-        Dim Saved As Graphics = gr
-        gr = e.Graphics
-        gr.SetClip(e.MarginBounds)
-        gr.TranslateTransform(e.MarginBounds.Left, e.MarginBounds.Top - G_MenuH * Fact)
-        gr.ScaleTransform(Fact, Fact)
-        DrawSchema(True)
-        gr = Saved
-        e.HasMorePages = False
     End Sub
 
     ''' <summary>

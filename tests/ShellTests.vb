@@ -91,6 +91,31 @@ Public Class ShellTests
         Assert.True(IsNodeHit(300, 240 + M, Pos, Strip, FX, FY)) : Assert.Equal(1, Pos)
     End Sub
 
+    ''' <summary>
+    ''' The print preview's page: the displayed screen scaled into the page margins, blank
+    ''' outside its frame, one page, and the window's zoom left as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintPageDrawsTheSchemaInsideItsFrame()
+        MakeSchema()
+        G_PrintWholeSchema = False
+        Using Bmp As New Bitmap(1100, 850), G As Graphics = Graphics.FromImage(Bmp), Dlg As New ClsSchemaPreviewDialog
+            G.Clear(Color.White)
+            Dim Args As New Printing.PrintPageEventArgs(G, New Rectangle(50, 50, 1000, 750), New Rectangle(0, 0, 1100, 850), Nothing)
+            Dlg.OnMyPrintPage(Nothing, Args)
+            Assert.False(Args.HasMorePages)
+            Dim Inked As Integer = 0
+            For X As Integer = 60 To 1040 Step 4
+                For Y As Integer = 60 To 790 Step 4
+                    If Bmp.GetPixel(X, Y).ToArgb <> Color.White.ToArgb Then Inked += 1
+                Next
+            Next
+            Assert.True(Inked > 1000)
+            Assert.Equal(Color.White.ToArgb, Bmp.GetPixel(1080, 820).ToArgb)
+        End Using
+        Assert.Equal(1.0, ZM.FactX)
+    End Sub
+
     <Fact>
     Public Sub MenusFollowTheEditionAndTheTask()
         MakeSchema()

@@ -1,4 +1,4 @@
-Imports Microsoft.VisualBasic.ApplicationServices
+﻿Imports Microsoft.VisualBasic.ApplicationServices
 Imports Torlafen.Net
 
 Namespace My
@@ -83,6 +83,7 @@ Namespace My
         ''' </summary>
         Private Shared Sub UI_ThreadException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
             Try
+                Console.Error.WriteLine(e.Exception.ToString())
                 SaveDebug("Unhandled: " & e.Exception.ToString())
                 ShowError(e.Exception.Message, GetTaskCapt(False, True))
             Catch

@@ -14,7 +14,7 @@ Public Class ConfigTests
 
     Public Sub New()
         TestApp.Start()
-        Saved = New Object() {PathTo, WRK, CFG, USR, ADM, SLV, DRW, SQL, TSK, Max}
+        Saved = New Object() {PathTo, WRK, CFG, USR, ADM, SLV, DRW, SQL, TSK, Max, BDT, PAR}
         AppDir = Path.Combine(Path.GetTempPath(), "cfg" & Guid.NewGuid().ToString("N"))
         For Each d As String In {"CONF", "USER", "TASK"}
             Directory.CreateDirectory(Path.Combine(AppDir, d))
@@ -28,7 +28,7 @@ Public Class ConfigTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         PathTo = Saved(0) : WRK = Saved(1) : CFG = Saved(2) : USR = Saved(3) : ADM = Saved(4)
-        SLV = Saved(5) : DRW = Saved(6) : SQL = Saved(7) : TSK = Saved(8) : Max = Saved(9)
+        SLV = Saved(5) : DRW = Saved(6) : SQL = Saved(7) : TSK = Saved(8) : Max = Saved(9) : BDT = Saved(10) : PAR = Saved(11)
         Directory.Delete(AppDir, True)
     End Sub
 
@@ -37,6 +37,97 @@ Public Class ConfigTests
             Return PathTo.Conf & "RECON.CFG"
         End Get
     End Property
+
+    ''' <summary>
+    ''' A control of a dialog (the designer's fields are Friend).
+    ''' </summary>
+    Private Shared Function Ctl(Of T)(ByVal F As Windows.Forms.Form, ByVal Name As String) As T
+        Return CType(F.GetType().GetProperty(Name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(F), T)
+    End Function
+
+    ''' <summary>
+    ''' Opens a dialog as the menu does, lets Act change it and presses its OK.
+    ''' </summary>
+    Private Shared Function RunDialog(ByVal F As Windows.Forms.Form, ByVal Act As Action(Of Windows.Forms.Form)) As Windows.Forms.DialogResult
+        F.Show()
+        Act(F)
+        Ctl(Of Windows.Forms.ToolStripButton)(F, "cmdOK").PerformClick()
+        Dim Result As Windows.Forms.DialogResult = F.DialogResult
+        F.Close() : F.Dispose()
+        Return Result
+    End Function
+
+    <Fact>
+    Public Sub Language_IsWrittenToReconCfgAndReadAtTheNextStart()
+        TSK.AppVersion = 0
+        Assert.Equal(Windows.Forms.DialogResult.OK, RunDialog(New frmLang, Sub(F) Ctl(Of Windows.Forms.RadioButton)(F, "optLang3").Checked = True))
+        CFG = New TypeCFG : USR.Lang = 0
+        ReadMainConfig()
+        Assert.Equal(3, CFG.Lang) : Assert.Equal(3, USR.Lang)
+    End Sub
+
+    <Fact>
+    Public Sub Fonts_OfTheTaskAreWrittenToItsCfgAndReadWithTheTask()
+        Dim F As String = WRK.Path & "T1.CFG"
+        Assert.True(CreateTaskCFG(F))
+        PAR.TabTag = WRK.JustName
+        Assert.Equal(Windows.Forms.DialogResult.OK, RunDialog(New frmFonts, Sub(D)
+                                                                             Ctl(Of Windows.Forms.NumericUpDown)(D, "vsbFont1").Value = 2
+                                                                             Ctl(Of Windows.Forms.NumericUpDown)(D, "vsbThick0").Value = 3
+                                                                         End Sub))
+        DRW = New TypeDRW
+        Assert.True(TaskCFG_From(F))
+        Assert.Equal(2, DRW.FNode) : Assert.Equal(3, DRW.SThick)
+    End Sub
+
+    <Fact>
+    Public Sub Colours_AreWrittenToReconCfgAndReadAtTheNextStart()
+        PAR.TabTag = ""
+        Assert.Equal(Windows.Forms.DialogResult.OK, RunDialog(New frmColors, Sub(D)
+                                                                              CFG.NColor = 255 ' as the colour picker leaves it
+                                                                              Ctl(Of Windows.Forms.NumericUpDown)(D, "Numeric11").Value = 4
+                                                                          End Sub))
+        CFG = New TypeCFG
+        ReadMainConfig()
+        Assert.Equal(255, CFG.NColor) : Assert.Equal(4, CFG.FNode)
+    End Sub
+
+    <Fact>
+    Public Sub Limits_OfTheTaskAreWrittenToItsCfgAndReachTheSolver()
+        Dim F As String = WRK.Path & "T1.CFG"
+        Assert.True(CreateTaskCFG(F))
+        PAR.TabTag = WRK.JustName
+        Assert.Equal(Windows.Forms.DialogResult.OK, RunDialog(New frmLimits, Sub(D)
+                                                                              Ctl(Of Windows.Forms.NumericUpDown)(D, "VScroll02").Value = 25
+                                                                              Ctl(Of Windows.Forms.ComboBox)(D, "cboQXB").SelectedItem = "0.0001"
+                                                                          End Sub))
+        SLV = New TypeSLV
+        Assert.True(TaskCFG_From(F))
+        Assert.Equal(25, SLV.IterMax) : Assert.Equal(0.0001, SLV.QXB) : Assert.Equal(0.01, SLV.QEB)
+    End Sub
+
+    <Fact>
+    Public Sub Units_AreSetByTheDialogAndTheTaskIsConverted()
+        InitReconVariables()
+        BDT.U.Flow = "KG/S" : BDT.U.Pres = "KPA" : DefaultUnits() : BDT.AtmPres = 101.325
+        BDT.Strm.n = 1 : UpdateArrays() : BDT.Strm.ID(1) = "S1" : BDT.Strm.Tp(1) = "M" : BDT.Strm.InV(1) = 2
+        ' Options > units: the task goes to basic units while the dialog is open, then to the new ones.
+        BasicUnitFactors(BDT.U.Flow, BDT.U.Conc, BDT.U.Temp, BDT.U.Pres, BDT.U.Wetn, BDT.U.Heat, BDT.U.Leng, BDT.U.Dens, BDT.U.Visc, BDT.U.Volu, BDT.U.Spen)
+        Assert.True(UnitsBDT(True, False))
+        PAR.VarTP = ""
+        Dim Units As New frmUnits
+        Units.Show()
+        Ctl(Of Windows.Forms.ComboBox)(Units, "cboTime").SelectedItem = "H"
+        Ctl(Of Windows.Forms.ComboBox)(Units, "cboPres").SelectedItem = "BAR"
+        Ctl(Of Windows.Forms.Button)(Units, "cmdOK").PerformClick()
+        Assert.True(FrmChanged)
+        Units.Dispose()
+        Assert.Equal("KG/H", BDT.U.Flow) : Assert.Equal("BAR", BDT.U.Pres)
+        Assert.Equal(1.01325, BDT.AtmPres, 9)
+        BasicUnitFactors(BDT.U.Flow, BDT.U.Conc, BDT.U.Temp, BDT.U.Pres, BDT.U.Wetn, BDT.U.Heat, BDT.U.Leng, BDT.U.Dens, BDT.U.Visc, BDT.U.Volu, BDT.U.Spen)
+        Assert.True(UnitsBDT(False, False))
+        Assert.Equal(7200, BDT.Strm.InV(1), 6)
+    End Sub
 
     <Fact>
     Public Sub CfgTo_UpdatesKeysInPlaceAndKeepsOtherLines()

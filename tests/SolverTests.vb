@@ -33,32 +33,38 @@ Public Class SolverTests
     Public Sub Analyses_WriteTheirReports()
         Assert.Equal(0, SolverTask.Solve())
         BDT = CloneObj(BDT_Anal)
-        AnalClas(RF.CLS)
-        Assert.Contains("S1", File.ReadAllText(RF.CLS))
-        ' QMIN 11.3 exceeds chi2 3.84: S1, S2 and S3 are gross-error candidates.
-        SLV.SRatio = 0.05
-        Dim Err2D(,) As String = Nothing
-        Assert.Equal(0, AnalGErr(RF.GER, Err2D))
-        Dim Ger As String = File.ReadAllText(RF.GER)
-        Assert.Contains("S1", Ger) : Assert.Contains("S2", Ger)
-        Assert.Equal(0, AnalNormAdjust(RF.GER, Err2D))
-        Assert.Contains("S3", File.ReadAllText(RF.GER))
-        ' One node and one equation, taken up by the redundancy: nothing is left to analyse.
-        Assert.Equal(0, AnalSolv(RF.SLV))
-        Assert.Contains(Msg(1055), File.ReadAllText(RF.SLV))
+        ' As in library mode, a failure is logged instead of shown in a message box.
+        TSK.DLLMode = True
+        Try
+            AnalClas(RF.CLS)
+            Assert.Contains("S1", File.ReadAllText(RF.CLS))
+            ' QMIN 11.3 exceeds chi2 3.84: S1, S2 and S3 are gross-error candidates.
+            SLV.SRatio = 0.05
+            Dim Err2D(,) As String = Nothing
+            Assert.Equal(0, AnalGErr(RF.GER, Err2D))
+            Dim Ger As String = File.ReadAllText(RF.GER)
+            Assert.Contains("S1", Ger) : Assert.Contains("S2", Ger)
+            Assert.Equal(0, AnalNormAdjust(RF.GER, Err2D))
+            Assert.Contains("S3", File.ReadAllText(RF.GER))
+            ' One node and one equation, taken up by the redundancy: nothing is left to analyse.
+            Assert.Equal(0, AnalSolv(RF.SLV))
+            Assert.Contains(Msg(1055), File.ReadAllText(RF.SLV))
 
-        ' S3 computed from S1 - S2 and from S4: property estimation and sensitivity of S3.
-        Assert.Equal(0, SolverTask.Solve(True))
-        BDT = CloneObj(BDT_Anal)
-        Assert.Equal(1, SLV.NY)
-        Assert.Equal(-1, AnalProp(RF.PRP, 1, "S3"))
-        ' By hand: S3 = S4 + 2.25 (S1 - S2 - S4) / 8.5, so dS3/dS1 = 0.265, dS3/dS2 = -0.265,
-        ' dS3/dS4 = 0.735, and the shares of var(S3) are 0.265² 4 : 0.265² 2.25 : 0.735² 2.25.
-        Dim Prp As String = File.ReadAllText(RF.PRP)
-        Assert.Matches("S1 +17 %", Prp) : Assert.Matches("S2 +10 %", Prp) : Assert.Matches("S4 +74 %", Prp)
-        Assert.Equal(-1, AnalSen(RF.SEN, 1, "S3"))
-        Dim Sen As String = File.ReadAllText(RF.SEN)
-        Assert.Matches("S1 +0.265", Sen) : Assert.Matches("S2 +-0.265", Sen) : Assert.Matches("S4 +0.735", Sen)
+            ' S3 computed from S1 - S2 and from S4: property estimation and sensitivity of S3.
+            Assert.Equal(0, SolverTask.Solve(True))
+            BDT = CloneObj(BDT_Anal)
+            Assert.Equal(1, SLV.NY)
+            Assert.Equal(-1, AnalProp(RF.PRP, 1, "S3"))
+            ' By hand: S3 = S4 + 2.25 (S1 - S2 - S4) / 8.5, so dS3/dS1 = 0.265, dS3/dS2 = -0.265,
+            ' dS3/dS4 = 0.735, and the shares of var(S3) are 0.265² 4 : 0.265² 2.25 : 0.735² 2.25.
+            Dim Prp As String = File.ReadAllText(RF.PRP)
+            Assert.Matches("S1 +17 %", Prp) : Assert.Matches("S2 +10 %", Prp) : Assert.Matches("S4 +74 %", Prp)
+            Assert.Equal(-1, AnalSen(RF.SEN, 1, "S3"))
+            Dim Sen As String = File.ReadAllText(RF.SEN)
+            Assert.Matches("S1 +0.265", Sen) : Assert.Matches("S2 +-0.265", Sen) : Assert.Matches("S4 +0.735", Sen)
+        Finally
+            TSK.DLLMode = False
+        End Try
     End Sub
 
     ' y1 + x1 - x2 + 2 = 0 and y1 - x3 + 5 = 0. Elim pivots y1 in row 1, then x1 in row 2:

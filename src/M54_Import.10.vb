@@ -535,21 +535,21 @@ Partial Module M54_Import
                         If MdbTabPresent(src.Ole(Idx), src.TTAB(Idx)) Then
                             strSQL = "SELECT DISTINCT [" & src.TCOLT(Idx) & "] FROM [" & src.TTAB(Idx) _
                                     & "] ORDER BY [" & src.TCOLT(Idx) & "] "
+                        Else
+                            Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(1427) & src.TTAB(Idx) & "'"
                         End If
-                    Else
-                        Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(1427) & src.TTAB(Idx) & "'"
                     End If
-                    ' With no tag-table query built, the value table is tried. strSQL stays empty
-                    ' if that table is missing as well.
+                    ' With no tag-table query built, the value table is tried; the source fails
+                    ' when that table is missing as well.
                     If strSQL = "" Then
                         If MdbTabPresent(src.Ole(Idx), src.VTAB(Idx)) Then
                             strSQL = "SELECT DISTINCT [" & src.TCOL(Idx) & "] FROM [" & src.VTAB(Idx) _
                                     & "] ORDER BY [" & src.TCOL(Idx) & "] "
+                        Else
+                            If Mess <> "" Then Mess = Mess & vbCrLf
+                            Mess = Mess & Msg(1157) & " " & src.ID(Idx) & "; " & Msg(1427) & src.VTAB(Idx) & "'"
+                            Exit Function
                         End If
-                    Else
-                        If Mess <> "" Then Mess = Mess & vbCrLf
-                        Mess = Mess & Msg(1157) & " " & src.ID(Idx) & "; " & Msg(1427) & src.VTAB(Idx) & "'"
-                        Exit Function
                     End If
                 Case 4
                     If Not FilePresent(src.Cnn(Idx)) Then

@@ -27,7 +27,9 @@ Partial Module M54_Import
                 Case 5 : If Not BDT.BalStep = 5 Then Exit Function
             End Select : Return True
         End If
-        If src.FMT(Idx) = 0 Or src.src(Idx) = 4 Or src.src(Idx) = 6 Then Exit Function
+        ' A narrow source stamps each row, and Excel and text sources are checked by their own
+        ' readers, so any balance step fits them.
+        If src.FMT(Idx) = 0 Or src.src(Idx) = 4 Or src.src(Idx) = 6 Then Return True
         ' Left then Trim, so a padded code such as "TD  " matches "TD"; an unlisted code makes the
         ' source incompatible.
         Dim strStep As String : strStep = Trim(Left(src.VTAB(Idx), 4))

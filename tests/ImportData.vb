@@ -1,0 +1,164 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Microsoft.Data.Sqlite
+
+''' <summary>
+''' Data the import tests make: a small task with measured streams and a temperature, readings of its tags in each
+''' kind of source for one balance hour, and the source definitions entered in the source screen (frmSrc) as a user
+''' enters them. The Professional edition is set here: the data jobs lie behind the edition check.
+''' </summary>
+Public Module ImportData
+
+    ''' <summary>Balance hour of the tests: 04.05.2024 09:00-10:00.</summary>
+    Public ReadOnly BalEnd As New Date(2024, 5, 4, 10, 0, 0)
+    Public ReadOnly Tags() As String = {"FI-S1", "FI-S2", "FI-S3", "TI-T1"}
+    ''' <summary>Readings of each tag in the hour; their average is what an import must give.</summary>
+    Public ReadOnly Readings()() As Double = {New Double() {98, 102}, New Double() {61, 59}, New Double() {34, 36}, New Double() {80, 84}}
+
+    Public Function Average(i As Integer) As Double
+        Return Readings(i).Average()
+    End Function
+
+    Public ReadOnly Property WorkDir As String
+        Get
+            Dim d As String = Path.Combine(Path.GetTempPath(), "importtests")
+            Directory.CreateDirectory(d)
+            Return d
+        End Get
+    End Property
+
+    ''' <summary>Start behind the edition check, with messages to the log, an empty source list and a fresh server folder.</summary>
+    Public Sub Start()
+        TestApp.Start()
+        TSK.AppVersion = 3
+        TSK.AutoMode = True
+        RF.LOG = Path.Combine(WorkDir, "IMPORT.LOG")
+        File.WriteAllText(RF.LOG, "")
+        CloseSources()
+        ' A source list of its own: an empty copy of the program's DSOURCES.ACCDB.
+        Directory.CreateDirectory(Path.Combine(WorkDir, "CONF"))
+        File.Copy(Path.Combine(TestApp.AppDir.TrimEnd("\"c), "CONF", "DSOURCES.ACCDB"), Path.Combine(WorkDir, "CONF", "DSOURCES.ACCDB"), True)
+        PathTo.Conf = WorkDir & "\CONF\"
+        Dim cnn = GetOleDbConnection("MDB", PathTo.Conf & "DSOURCES.ACCDB", "", "", "")
+        ExecuteDML(cnn, "DELETE FROM SOURCES", False)
+        ExecuteDML(cnn, "DELETE FROM TARGETS", False)
+        cnn.Close()
+        StandIns.ServerStandIn.DataFolder = Path.Combine(WorkDir, "SERVERS")
+        If Directory.Exists(StandIns.ServerStandIn.DataFolder) Then Directory.Delete(StandIns.ServerStandIn.DataFolder, True)
+        Directory.CreateDirectory(StandIns.ServerStandIn.DataFolder)
+        Dim Cn As Type = GetType(StandIns.ServerStandIn).Assembly.GetType("System.Data.OleDb.OleDbConnection")
+        Dim Open As [Delegate] = [Delegate].CreateDelegate(Cn.GetField("OpenOther").FieldType, GetType(StandIns.ServerStandIn).GetMethod("OpenOther"))
+        Cn.GetField("OpenOther").SetValue(Nothing, Open)
+    End Sub
+
+    ''' <summary>Time stamps of the readings: inside the hour ending at BalEnd.</summary>
+    Public Function ReadingTime(k As Integer) As Date
+        Return BalEnd.AddMinutes(-45 + 30 * k)
+    End Function
+
+    ''' <summary>An SQLite file with the narrow table VTAB(D, TAG, V) of the readings and TAGS(TAG, UNIT).</summary>
+    Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Extra As String = "")
+        If File.Exists(FilePath) Then File.Delete(FilePath)
+        Using c As New SqliteConnection("Data Source=" & FilePath)
+            c.Open()
+            Using cmd = c.CreateCommand()
+                cmd.CommandText = "CREATE TABLE VTAB (D DATETIME, TAG TEXT, V DOUBLE" & Extra & "); CREATE TABLE TAGS (TAG TEXT, UNIT TEXT)"
+                cmd.ExecuteNonQuery()
+                For i As Integer = 0 To Tags.Length - 1
+                    For k As Integer = 0 To Readings(i).Length - 1
+                        cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture,
+                            "INSERT INTO VTAB (D, TAG, V) VALUES ('{0:yyyy-MM-dd HH:mm:ss}', '{1}', {2})", ReadingTime(k), Tags(i), Readings(i)(k))
+                        cmd.ExecuteNonQuery()
+                    Next k
+                    cmd.CommandText = "INSERT INTO TAGS VALUES ('" & Tags(i) & "', '" & If(i = 3, "C", "T/H") & "')"
+                    cmd.ExecuteNonQuery()
+                Next i
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Enters a source in the source screen as a user does: the tab of its type, the ID, connection, user, server and
+    ''' password boxes, the table and column boxes, then New. The screen checks the columns against the data before
+    ''' it saves.
+    ''' </summary>
+    Public Function DefineSource(VarTP As String, ID As String, Cnn As String, Optional Usr As String = "", Optional Srv As String = "",
+                                 Optional Psw As String = "", Optional Boxes As Dictionary(Of Integer, String) = Nothing,
+                                 Optional Wide As Boolean = False) As frmSrc
+        Dim f As New frmSrc
+        f.Show()
+        Dim tab As TabControl = f.tabSource
+        For i As Integer = 0 To tab.TabPages.Count - 1
+            If tab.TabPages(i).Name = VarTP Then tab.SelectedIndex = i
+        Next
+        Application.DoEvents()
+        f.txtGrid0.Text = ID : f.txtGrid1.Text = Cnn : f.txtGrid2.Text = Usr : f.txtGrid3.Text = Srv : f.txtGrid4.Text = Psw
+        If Wide Then f.optFormat1.Checked = True Else f.optFormat0.Checked = True
+        If Boxes IsNot Nothing Then
+            For Each kv In Boxes
+                CType(f.Controls.Find("txtSource" & kv.Key, True)(0), TextBox).Text = kv.Value
+            Next
+        End If
+        f.cmdNew.PerformClick()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    Public Function NarrowBoxes() As Dictionary(Of Integer, String)
+        Return New Dictionary(Of Integer, String) From {{10, "VTAB"}, {11, "TAG"}, {12, "D"}, {13, "V"}, {20, "TAGS"}, {21, "TAG"}, {25, "UNIT"}}
+    End Function
+
+    ''' <summary>
+    ''' A small task: node N1 fed by S1 from the environment, S2 and S3 leaving it, temperature T1; all measured, each
+    ''' with its tag (Tags) in the source SrcID. The values before the import are 1.
+    ''' </summary>
+    Public Sub MakeTask(ByVal SrcID As String)
+        InitReconVariables() : InitSolverVariables()
+        BDT.BalStep = 60
+        DefaultUnits()
+        BDT.C.n = 1 : RedimPresComps(3, 1)
+        BDT.C.ID(1) = "WATER" : BDT.C.DtbID(1) = "WATER" : BDT.C.MW(1) = 18.015
+        BDT.Node.n = 1 : RedimPresNodes(1)
+        BDT.Node.ID(0) = "ENVIRON" : BDT.Node.ID(1) = "N1" : BDT.Node.BaN(1) = 1
+        BDT.Strm.n = 3 : RedimPresStrms(3) : RedimPresIncid(3, 1)
+        RedimPresGUI(CFG.IncidMax, CFG.FractMax)
+        For s As Integer = 1 To 3
+            BDT.Strm.ID(s) = "S" & s : BDT.MS(s) = s
+            BDT.Strm.Tp(s) = ValTP.M : BDT.Strm.InV(s) = 1 : BDT.Strm.MErr(s) = 2
+            BDT.FlowBas(s) = BDT.BalBas : BDT.ConcBas(s) = BDT.BalBas
+            BDT.C.Tp(s, 1) = ValTP.f : BDT.C.InV(s, 1) = 1
+        Next s
+        BDT.SN1(1) = 0 : BDT.SN2(1) = 1 : BDT.SN1(2) = 1 : BDT.SN2(2) = 0 : BDT.SN1(3) = 1 : BDT.SN2(3) = 0
+        BDT.Node.nInS(1) = 3
+        BDT.Node.InS(1, 1) = 1 : BDT.Node.InS(1, 2) = -2 : BDT.Node.InS(1, 3) = -3
+        BDT.T.n = 1 : UpdateArrays()
+        BDT.T.ID(1) = "T1" : BDT.T.Tp(1) = ValTP.M : BDT.T.InV(1) = 1 : BDT.T.MErr(1) = 1
+        For s As Integer = 1 To 3
+            BDT.Strm.ImpRef(s) = IMP_Pack(SrcID, Tags(s - 1), GetVarUnit("S", s), "", "", "")
+        Next s
+        BDT.T.ImpRef(1) = IMP_Pack(SrcID, Tags(3), GetVarUnit("T", 1), "", "", "")
+        BDT_Init = CloneObj(BDT)
+        WRK.Path = WorkDir & "\" : WRK.JustName = "IMPTASK" : WRK.Ext = ".BDT"
+        DefResultFiles(WRK.Path, WRK.JustName)
+        RF.LOG = Path.Combine(WorkDir, "IMPORT.LOG")
+    End Sub
+
+    ''' <summary>Imports the task's measured values for the test hour, as an unattended run does.</summary>
+    Public Function ImportTask(ByRef Mess As String) As Boolean
+        TSK.AutoTime2 = GetAppDateTimeShort(BalEnd)
+        BDT.BalTime2 = TSK.AutoTime2
+        Return IsImportOK(Nothing, 0, 0, False, Mess)
+    End Function
+
+    ''' <summary>Asserts that the task holds the hour's averages of the readings.</summary>
+    Public Sub AssertImported()
+        For s As Integer = 1 To 3
+            Assert.Equal(Average(s - 1), BDT.Strm.InV(s), 6)
+        Next s
+        Assert.Equal(Average(3), BDT.T.InV(1), 6)
+    End Sub
+
+    Public Function LogText() As String
+        Return File.ReadAllText(RF.LOG)
+    End Function
+End Module

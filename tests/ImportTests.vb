@@ -1,0 +1,41 @@
+Imports System.IO
+
+''' <summary>Data sources of each type: defined in the source screen, checked, their tags listed, values imported.</summary>
+Public Class ImportTests
+
+    Public Sub New()
+        ImportData.Start()
+    End Sub
+
+    ''' <summary>The source just defined: checked by the screen, its tags listed, and the task imported from it.</summary>
+    Private Sub CheckListImport(ByVal frm As frmSrc, ByVal ID As String)
+        Dim Log0 As Integer = LogText().Length
+        frm.cmdCheck.PerformClick()
+        frm.Close()
+        Assert.Contains(Msg(1399, -1), LogText().Substring(Log0))
+        ReadSources("", "")
+        Dim Idx As Integer = GetSourceIdx(ID)
+        Assert.True(Idx > 0, LogText())
+        ReDim ImpTag(src.n)
+        LoadTagList(Idx)
+        Dim Listed As New List(Of String)
+        For r As Integer = 0 To UBound(ImpTag(Idx).XTAG, 1)
+            Listed.Add(ImpTag(Idx).XTAG(r, 0))
+        Next r
+        For Each t In Tags
+            Assert.Contains(t, Listed)
+        Next
+        MakeTask(ID)
+        Dim Mess As String = ""
+        Assert.True(ImportTask(Mess), BDT.Strm.ImpRef(1) & " " & BDT.T.ImpRef(1) & " " & Mess & LogText())
+        AssertImported()
+    End Sub
+
+    <Fact>
+    Public Sub AccessSource()
+        Dim f As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(f)
+        CheckListImport(DefineSource("MDB", "ACC1", f, Boxes:=NarrowBoxes()), "ACC1")
+    End Sub
+
+End Class

@@ -8,7 +8,7 @@ Partial Module M50_Excel
         Dim F1() As String = {"Prepare", "Prepare2", "BilEqp", "Elim",
                               "Reconc", "Coapt", "Adjoin", "RHS", "Input conc"}
 
-        Dim TMR As Date = Now, NOP As Int32 = 0
+        Dim TMR As Date = Now, NOP As Int32 = If(CFG.Debug = 0, 1, 0)
         If NOP <> 0 Then
             Exit Sub
         End If

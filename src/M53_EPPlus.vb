@@ -2235,12 +2235,15 @@ Module M53_EPPlus
         G_SeriousErr = False
         G_PathToXltAct = G_AutoPathToXltAct
         G_PathToXlsAct = G_AutoPathToXlsAct
+        ' The period ends at G_AutoPeriodEnd and covers G_AutoRepDays days, or the month so far.
+        Dim EndAN As Date = G_AutoPeriodEnd
+        InitReportRun(If(G_AutoRepDays = 0, GetMonth1st(EndAN, 0), DateAdd(DateInterval.Day, -G_AutoRepDays + 1, EndAN)), EndAN)
         ' XLSX files
         Dim orgReportName As String = BookFullNameAct
         Dim OrigBk As String = IO.Path.ChangeExtension(BookFullNameAct, ".XLS")
-        Dim TempFN As String = BookFullNameAct.ToUpper
-        ' The name is upper-cased before the replacement, so "~tmpt" matches whatever its case.
-        Dim TmptName As String = TempFN.Replace("~TMPT", "")
+        Dim TempFN As String = BookFullNameAct
+        ' "~tmpt" is removed whatever its case; the path keeps its own case for case-sensitive file systems.
+        Dim TmptName As String = System.Text.RegularExpressions.Regex.Replace(TempFN, "~TMPT", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         Call KillFile(TmptName)
         '---------------------------------------------------------------
         ' Variables
@@ -2267,13 +2270,9 @@ Module M53_EPPlus
     End Sub
 
     ''' <summary>
-    ''' Resets the reference and source state, derives the period and runs all selected groups. It
-    ''' clears the state again afterwards, so nothing carries over into the next run.
+    ''' Resets the reference and source state and derives the report period from its two ends.
     ''' </summary>
-    Public Sub RunReportEPPLus(BegDate24 As Date, EndDate24 As Date, TheCount As Integer)
-        ' Using EPPlus to create file in .XLSX format
-        If Not G_EPPlus Then Exit Sub
-        '
+    Private Sub InitReportRun(BegDate24 As Date, EndDate24 As Date)
         ReDim InUse.E(1, 0)
         ReDim InUse.s(1, 0)
         ReDim InUse.R(1, 0)
@@ -2301,6 +2300,17 @@ Module M53_EPPlus
         If G_PeriodLen < 1 Then G_PeriodLen = 1
         Count_R = 0 : Count_S = 0 : Count_E = 0 : Count_U = 0
         gstrUserName = USR.ID
+    End Sub
+
+    ''' <summary>
+    ''' Resets the reference and source state, derives the period and runs all selected groups. It
+    ''' clears the state again afterwards, so nothing carries over into the next run.
+    ''' </summary>
+    Public Sub RunReportEPPLus(BegDate24 As Date, EndDate24 As Date, TheCount As Integer)
+        ' Using EPPlus to create file in .XLSX format
+        If Not G_EPPlus Then Exit Sub
+        '
+        InitReportRun(BegDate24, EndDate24)
 
         Call ProcessTempEPPlus(TheCount)
         ' Clean the APP after processing

@@ -108,7 +108,7 @@ Module M96_CharSet
     Public Function GetUnpropFont(ByVal intCharset As Integer) As String
         Dim strRetFont As String
         Select Case intCharset
-            Case GdiCharSet.Ansi
+            Case GdiCharSet.Ansi, GdiCharSet.[Default]
                 strRetFont = "Courier New"
             Case GdiCharSet.Greek
                 strRetFont = "Courier New Greek"

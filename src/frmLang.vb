@@ -59,7 +59,7 @@ Public Class frmLang
         Dim sTmp$ = System.Text.RegularExpressions.Regex.Replace(CFG.Encoding, "\D", "")
         Dim lCod% = Val(sTmp)
         lCod = IIf(lCod = 8, 1252, lCod)
-        Me.cboCode.SelectedIndex = GetObjectIdx2(lCod.ToString(), Me.cboCode)
+        IgnoreClick = True : Me.cboCode.SelectedIndex = GetObjectIdx2(lCod.ToString(), Me.cboCode) : IgnoreClick = False
         ' Only ADMIN may change the default code page.
         Me.cboCode.Enabled = USR.ID = "ADMIN"
         DescForm()

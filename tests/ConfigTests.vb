@@ -59,11 +59,13 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub Language_IsWrittenToReconCfgAndReadAtTheNextStart()
-        TSK.AppVersion = 0
+        TSK.AppVersion = 0 : CFG.Encoding = "UTF8"
         Assert.Equal(Windows.Forms.DialogResult.OK, RunDialog(New frmLang, Sub(F) Ctl(Of Windows.Forms.RadioButton)(F, "optLang3").Checked = True))
         CFG = New TypeCFG : USR.Lang = 0
         ReadMainConfig()
         Assert.Equal(3, CFG.Lang) : Assert.Equal(3, USR.Lang)
+        ' The code page list has no UTF-8 entry; showing it as 1252 does not change it.
+        Assert.Equal("UTF8", CFG.Encoding)
     End Sub
 
     <Fact>

@@ -66,6 +66,12 @@ Module M23_XML
 
         ReDim LangMat(4, 0)
         TraverseTreeXML(xDoc, cText, cLang, cRow, LangMat, 0, 0)
+        ' A text the file holds in language 0 only is shown in that language whatever the user chose.
+        For Row As Integer = 0 To UBound(LangMat, 2)
+            For Lang As Integer = 1 To UBound(LangMat, 1)
+                If LangMat(Lang, Row) Is Nothing Then LangMat(Lang, Row) = LangMat(0, Row)
+            Next
+        Next
 
         xDoc = Nothing
 

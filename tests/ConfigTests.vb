@@ -64,6 +64,8 @@ Public Class ConfigTests
         CFG = New TypeCFG : USR.Lang = 0
         ReadMainConfig()
         Assert.Equal(3, CFG.Lang) : Assert.Equal(3, USR.Lang)
+        ' RTEXTS.XML holds language 0: the chosen language shows those texts.
+        Assert.Equal(Msg(616, 0), Msg(616, -1))
         ' The code page list has no UTF-8 entry; showing it as 1252 does not change it.
         Assert.Equal("UTF8", CFG.Encoding)
     End Sub

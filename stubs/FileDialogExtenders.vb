@@ -21,6 +21,13 @@ Namespace FileDialogExtenders
         Public Function ShowDialog(ByVal Dialog As FileDialog, ByVal Ctrl As FileDialogControlBase, ByVal Owner As IWin32Window) As DialogResult
             If Ctrl.FileDlgCaption <> "" Then Dialog.Title = Ctrl.FileDlgCaption
             If Ctrl.FileDlgInitialDirectory <> "" Then Dialog.InitialDirectory = Ctrl.FileDlgInitialDirectory
+            If IO.Path.DirectorySeparatorChar = "/"c Then
+                ' A file system that tells case apart: the patterns list both cases, and the
+                ' program's backslashes become slashes the dialog can follow.
+                Dialog.Filter = WidenFilter(Dialog.Filter)
+                Dialog.InitialDirectory = If(Dialog.InitialDirectory, "").Replace("\", "/")
+                Dialog.FileName = If(Dialog.FileName, "").Replace("\", "/")
+            End If
             Dim Res As DialogResult = Dialog.ShowDialog(Owner)
             If Res <> DialogResult.OK Then Return Res
             If Not Ctrl.Controls.OfType(Of CheckBox).Any(Function(c) c.Visible) Then Return Res
@@ -39,6 +46,25 @@ Namespace FileDialogExtenders
                 Host.Controls.Remove(Ctrl)
             End Using
             Return Res
+        End Function
+
+        ''' <summary>
+        ''' Each pattern of a dialog filter ("Tasks (*.bdt) |*.bdt") in lower and upper case:
+        ''' "*.bdt;*.BDT".
+        ''' </summary>
+        Public Function WidenFilter(ByVal Filter As String) As String
+            If String.IsNullOrEmpty(Filter) Then Return Filter
+            Dim Parts() As String = Filter.Split("|"c)
+            For i As Integer = 1 To Parts.Length - 1 Step 2
+                Dim Patterns As New List(Of String)
+                For Each P As String In Parts(i).Split(";"c)
+                    For Each Q As String In {P.Trim(), P.Trim().ToLowerInvariant(), P.Trim().ToUpperInvariant()}
+                        If Q <> "" AndAlso Not Patterns.Contains(Q) Then Patterns.Add(Q)
+                    Next
+                Next
+                Parts(i) = String.Join(";", Patterns)
+            Next
+            Return String.Join("|", Parts)
         End Function
     End Module
 

@@ -1,4 +1,4 @@
-Imports System.Drawing
+﻿Imports System.Drawing
 
 ''' <summary>
 ''' The start, the command line and the main window's schema: drawing, hit tests and the rules
@@ -166,6 +166,12 @@ Public Class ShellTests
         Assert.True(IsDataPumpingRequired("/A=PUMP /d1=01.01.2024 /tS=2000 /sN=SRC /tN=TRG /fN=MAP.TXT", Proc, D1, D2, Stp, Src, Trg, Fil, Per, Avg, Rec))
         Assert.Equal(1440, Stp)
         Assert.False(IsDataPumpingRequired("/A=PUMP /sN=SRC /tN=SRC /fN=MAP.TXT", Proc, D1, D2, Stp, Src, Trg, Fil, Per, Avg, Rec))
+    End Sub
+
+    <Fact>
+    Public Sub FileDialogPatternsListBothCases()
+        Assert.Equal("Tasks (*.bdt) |*.bdt;*.BDT", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("Tasks (*.bdt) |*.bdt"))
+        Assert.Equal("A|*.xlsx;*.XLSX;*.Xls;*.xls;*.XLS", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("A|*.xlsx;*.Xls"))
     End Sub
 
     ''' <summary>

@@ -1,4 +1,4 @@
-﻿Imports System.Drawing
+Imports System.Drawing
 
 ''' <summary>
 ''' The start, the command line and the main window's schema: drawing, hit tests and the rules

@@ -470,7 +470,7 @@ ErrExit:
                 If IsExchHit(X, Y, L_SrcNode) Then
                     If RenameOK("E", L_SrcNode) Then
                         BDT.Exch.ID(L_SrcNode) = CRTF.NameZ
-                        DrawExch(L_SrcNode, DRW.FNode, 0)
+                        BDT.Solved = False : TSK.TaskChanged = True : DrawSchema(False)
                     End If
                 End If
 
@@ -589,8 +589,10 @@ ErrExit:
                 Select Case WorkMode.OMode
                     Case 900
                         If RenameOK("N", NodePos) Then
+                            ' A solved task is drawn from its solved copy, which keeps the old
+                            ' name: the results are dropped, as after other edits.
                             BDT.Node.ID(NodePos) = CRTF.NameZ
-                            TSK.TaskChanged = True : DrawSchema(False)
+                            BDT.Solved = False : TSK.TaskChanged = True : DrawSchema(False)
                         End If
                     Case 1000
                         If IsNodeFree(NodePos) Then DelNode(NodePos) : DrawSchema(False)
@@ -740,7 +742,7 @@ ErrExit:
                     Case 900
                         If RenameOK("S", StrmPos) Then
                             BDT.Strm.ID(StrmPos) = CRTF.NameZ
-                            TSK.TaskChanged = True : DrawSchema(False)
+                            BDT.Solved = False : TSK.TaskChanged = True : DrawSchema(False)
                         End If
                     Case 1000
                         If IsStrmFree(StrmPos) AndAlso AnswerIsOK(GetTaskCapt(False, True), mnuStreams5.Text.Replace("&", "") & " '" & BDT.Strm.ID(StrmPos) & "' ?", 1) Then

@@ -75,8 +75,12 @@ Namespace Torlafen.Net
             System.Windows.Forms.Cursor.Current = Cursors.Help
         End Sub
 
+        ''' <summary>
+        ''' The program's folder: where its own executable lies (the same as the startup path
+        ''' when it runs by itself; a host that loads it, such as a test runner, starts elsewhere).
+        ''' </summary>
         Function App_StartupPath() As String
-            Return System.Windows.Forms.Application.StartupPath
+            Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         End Function
 
         Function App_ProductName() As String

@@ -1,9 +1,9 @@
 Imports System.IO
 
 ''' <summary>
-''' The one start shared by the tests. The program takes its folder from the running executable
-''' (App_StartupPath); the DATA, CONF and TASK folders that the build copies into the test
-''' output folder are copied there when it is another folder. App_Start then runs as the program's own
+''' The one start shared by the tests. The program's folder is the folder of its executable
+''' (App_StartupPath), here the test output folder, where the build copies DATA, CONF and TASK
+''' (copied again should they be missing). App_Start then runs as the program's own
 ''' interactive start runs it: the Msg texts are read and, without a licence file, the Lite limits
 ''' are set. That start runs once per test run; every later call of Start is the reset each test
 ''' makes first: the program's module state (edition, paths, settings, the open task ...) goes
@@ -24,7 +24,7 @@ Public Module TestApp
     ''' </summary>
     Public ReadOnly Property AppDir As String
         Get
-            Return System.Windows.Forms.Application.StartupPath.TrimEnd("\"c, "/"c) & "\"
+            Return App_StartupPath().TrimEnd("\"c, "/"c) & "\"
         End Get
     End Property
 

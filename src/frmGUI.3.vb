@@ -22,6 +22,7 @@ Partial Public Class frmGUI
 		End If
 
 		lblTitle2.Text = M11_DESC2.Msg(793)
+		lblTitle.Text = M05_Common.GetAppCapt(True)
 
 		mnuProgram.Text = "Program"
 

@@ -102,6 +102,9 @@ Partial Public Class frmGUI
     Private Sub frmGUI_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' InitializeComponent sizes the window before the default instance exists.
         If Not Me.IsHandleCreated OrElse Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        ' The title shown while no task is open stays in the middle of the window.
+        Panel1.Left = Math.Max(0, (ClientSize.Width - Panel1.Width) \ 2)
+        Panel1.Top = Math.Max(0, (ClientSize.Height - Panel1.Height) \ 2)
         GUI_Form_Resize()
     End Sub
 

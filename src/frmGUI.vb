@@ -211,6 +211,7 @@ Partial Public Class frmGUI
                 If (100 < WorkMode.OMode AndAlso WorkMode.OMode < 100 + CFG.FractMax) OrElse
                    (400 < WorkMode.OMode AndAlso WorkMode.OMode < 400 + CFG.FractMax) Then
                     DrawLineShape(NewLine.X1, NewLine.Y1, X, Y - G_MenuH)
+                    DrawFixedSegments(WorkMode.OMode Mod 100 - 1)
                 ElseIf WorkMode.OMode = 701 AndAlso Dragging Then
                     ' The press (StrmDown) keeps the stream under the pointer in L_ActStrm; the
                     ' move marks it as dragged.
@@ -253,6 +254,20 @@ Partial Public Class frmGUI
             L_InMouseWork = False
         End Try
         SetAllMenus()
+    End Sub
+
+    ''' <summary>
+    ''' The segments already clicked of a stream being drawn (SF, world units), drawn again over
+    ''' the window after the refresh that wipes the rubber band.
+    ''' </summary>
+    Private Sub DrawFixedSegments(ByVal Count As Integer)
+        If Count < 1 OrElse SF Is Nothing Then Exit Sub
+        Using Pn As New Pen(ColorTranslator.FromOle(RGB(255, 255, 255) - CFG.BColor), 1), G As Graphics = CreateGraphics()
+            For i As Integer = 1 To Math.Min(Count, UBound(SF))
+                G.DrawLine(Pn, CSng((SF(i).X1 - ZM.X1) * ZM.FactX), CSng((SF(i).Y1 - ZM.Y1) * ZM.FactY + G_MenuH),
+                           CSng((SF(i).X2 - ZM.X1) * ZM.FactX), CSng((SF(i).Y2 - ZM.Y1) * ZM.FactY + G_MenuH))
+            Next
+        End Using
     End Sub
 
     ''' <summary>

@@ -20,9 +20,7 @@ Partial Class frmChart
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim ChartArea1 As System.Windows.Forms.DataVisualization.Charting.ChartArea = New System.Windows.Forms.DataVisualization.Charting.ChartArea()
-        Dim Legend1 As System.Windows.Forms.DataVisualization.Charting.Legend = New System.Windows.Forms.DataVisualization.Charting.Legend()
-        Me.chtTrend = New System.Windows.Forms.DataVisualization.Charting.Chart()
+        Me.zgcTrend = New ZedGraph.ZedGraphControl()
         Me.lstTags = New System.Windows.Forms.ListBox()
         Me.lblSpan = New System.Windows.Forms.Label()
         Me.cboSpan = New System.Windows.Forms.ComboBox()
@@ -31,22 +29,16 @@ Partial Class frmChart
         Me.chkDrift = New System.Windows.Forms.CheckBox()
         Me.cmdExcel = New System.Windows.Forms.Button()
         Me.cmdClose = New System.Windows.Forms.Button()
-        CType(Me.chtTrend, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
-        'chtTrend
+        'zgcTrend
         '
-        Me.chtTrend.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.zgcTrend.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        ChartArea1.Name = "ChartArea1"
-        Me.chtTrend.ChartAreas.Add(ChartArea1)
-        Legend1.Docking = System.Windows.Forms.DataVisualization.Charting.Docking.Bottom
-        Legend1.Name = "Legend1"
-        Me.chtTrend.Legends.Add(Legend1)
-        Me.chtTrend.Location = New System.Drawing.Point(8, 8)
-        Me.chtTrend.Name = "chtTrend"
-        Me.chtTrend.Size = New System.Drawing.Size(600, 440)
-        Me.chtTrend.TabIndex = 0
+        Me.zgcTrend.Location = New System.Drawing.Point(8, 8)
+        Me.zgcTrend.Name = "zgcTrend"
+        Me.zgcTrend.Size = New System.Drawing.Size(600, 440)
+        Me.zgcTrend.TabIndex = 0
         '
         'lstTags
         '
@@ -129,7 +121,7 @@ Partial Class frmChart
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.cmdClose
         Me.ClientSize = New System.Drawing.Size(800, 456)
-        Me.Controls.Add(Me.chtTrend)
+        Me.Controls.Add(Me.zgcTrend)
         Me.Controls.Add(Me.lstTags)
         Me.Controls.Add(Me.lblSpan)
         Me.Controls.Add(Me.cboSpan)
@@ -143,11 +135,10 @@ Partial Class frmChart
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "Trend"
-        CType(Me.chtTrend, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents chtTrend As System.Windows.Forms.DataVisualization.Charting.Chart
+    Friend WithEvents zgcTrend As ZedGraph.ZedGraphControl
     Friend WithEvents lstTags As System.Windows.Forms.ListBox
     Friend WithEvents lblSpan As System.Windows.Forms.Label
     Friend WithEvents cboSpan As System.Windows.Forms.ComboBox

@@ -1,15 +1,17 @@
-Imports System.Windows.Forms.DataVisualization.Charting
+Imports ZedGraph
 
 Namespace Torlafen.Net
 ''' <summary>
 ''' Trend chart of the tags in TR (M46_Group) over a time span ending at GRP.LastDate, read from the task history
-''' by ReadForTrend. ShowTrend, frmHist4 and frmGRP fill GRP, SPN and TR and open it. With more tags than
-''' GRP.ChartCount one tag is shown at a time: GRP.Pos (from 1) chooses it and receives the last choice.
+''' by ReadForTrend and drawn with ZedGraph (Mono's System.Windows.Forms.DataVisualization draws nothing). ShowTrend,
+''' frmHist4 and frmGRP fill GRP, SPN and TR and open it. With more tags than GRP.ChartCount one tag is shown at a
+''' time: GRP.Pos (from 1) chooses it and receives the last choice.
 ''' </summary>
 Public Class frmChart
 
     Private L_Loading As Boolean
     Private L_DescY()() As String
+    Private ReadOnly L_Colors() As Color = {Color.Blue, Color.Red, Color.Green, Color.DarkOrange, Color.Purple, Color.Teal, Color.Brown, Color.Black}
 
     Private Sub frmChart_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         L_Loading = True
@@ -51,12 +53,15 @@ Public Class frmChart
         SPN.Drift = chkDrift.Checked
         Dim InitDate As Date = CalcXDate(SPN.XUnit, GRP.LastDate, -Span)
 
-        chtTrend.Series.Clear()
-        With chtTrend.ChartAreas(0).AxisX
-            .LabelStyle.Format = If(SPN.XUnit = "H", "dd.MM HH:mm", "dd.MM.yy")
-            .Minimum = InitDate.ToOADate
-            .Maximum = GRP.LastDate.ToOADate
-        End With
+        Dim Pane As GraphPane = zgcTrend.GraphPane
+        Pane.CurveList.Clear()
+        Pane.Title.Text = GRP.Name
+        Pane.XAxis.Title.Text = Msg(924, -1)
+        Pane.YAxis.Title.Text = ""
+        Pane.XAxis.Type = AxisType.Date
+        Pane.XAxis.Scale.Format = If(SPN.XUnit = "H", "dd.MM HH:mm", "dd.MM.yy")
+        Pane.XAxis.Scale.Min = New XDate(InitDate)
+        Pane.XAxis.Scale.Max = New XDate(GRP.LastDate)
         Dim Shown As Integer = 0
         For Each i As Integer In lstTags.SelectedIndices
             If Shown >= Math.Max(1, GRP.ChartCount) Then Exit For
@@ -70,28 +75,32 @@ Public Class frmChart
                 Trend_Steps(TR(i))
                 Trend_Drift(TR(i))
             End If
-            AddSeries(i, 1)
-            AddSeries(i, 2)
+            AddCurve(i, 1)
+            AddCurve(i, 2)
         Next
+        zgcTrend.AxisChange()
+        zgcTrend.Invalidate()
         CursorDefault2Current()
     End Sub
 
-    Private Sub AddSeries(ByVal i As Integer, ByVal Row As Integer)
-        Dim s As New Series(TR(i).tag & " - " & TR(i).DescY(Row)) With {
-            .ChartType = SeriesChartType.Line, .XValueType = ChartValueType.DateTime, .BorderWidth = 2}
-        If SPN.Markers Then s.MarkerStyle = MarkerStyle.Circle
+    ''' <summary>One curve of TR(i): row 1 of its Arr holds the measured values, row 2 the reconciled, row 3 the time stamps.</summary>
+    Private Sub AddCurve(ByVal i As Integer, ByVal Row As Integer)
+        Dim Points As New PointPairList()
         For k As Integer = 0 To TR(i).PointCount - 1
             If IsNothing(TR(i).Arr(3, k)) OrElse IsNothing(TR(i).Arr(Row, k)) Then Continue For
-            s.Points.AddXY(CDate(TR(i).Arr(3, k)), CDbl(TR(i).Arr(Row, k)))
+            Points.Add(New XDate(CDate(TR(i).Arr(3, k))), CDbl(TR(i).Arr(Row, k)))
         Next
-        If s.Points.Count > 0 Then chtTrend.Series.Add(s)
+        If Points.Count = 0 Then Exit Sub
+        Dim Clr As Color = L_Colors((2 * i + Row - 1) Mod L_Colors.Length)
+        Dim Curve As LineItem = zgcTrend.GraphPane.AddCurve(TR(i).tag & " - " & TR(i).DescY(Row), Points, Clr, If(SPN.Markers, SymbolType.Circle, SymbolType.None))
+        Curve.Line.Width = 2
     End Sub
 
     Private Sub Options_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboSpan.SelectedIndexChanged, chkSteps.CheckedChanged, chkMarkers.CheckedChanged, chkDrift.CheckedChanged, lstTags.SelectedIndexChanged
         DrawTrends()
     End Sub
 
-    Private Sub cmdExcel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdExcel.Click
+    Private Sub cmdExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExcel.Click
         TrendToExcel(Me, GRP.Name)
     End Sub
 

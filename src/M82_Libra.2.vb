@@ -478,8 +478,10 @@ Partial Module M82_Libra
     Public Sub KillProcess(ByVal ProcessName As String)
         For Each ThatProcess As Process In Process.GetProcesses()
             ' The comparison ignores case, and ProcessName carries no ".exe". Only the first
-            ' matching process is handled.
-            If ThatProcess.ProcessName.ToUpper() = ProcessName.ToUpper() Then
+            ' matching process is handled. A process that ends meanwhile has no name to read.
+            Dim ThatName As String = ""
+            Try : ThatName = ThatProcess.ProcessName : Catch ex As InvalidOperationException : End Try
+            If ThatName.ToUpper() = ProcessName.ToUpper() Then
                 ' A process with a main window is asked to close, which it may refuse; a
                 ' windowless one is killed outright.
                 If ThatProcess.MainWindowHandle.Equals(IntPtr.Zero) = False Then

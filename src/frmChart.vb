@@ -2,7 +2,7 @@ Imports ZedGraph
 
 Namespace Torlafen.Net
 ''' <summary>
-''' Trend chart of the tags in TR (M46_Group) over a time span ending at GRP.LastDate, read from the task history
+''' Trend chart of the tags in TR (M46_Group) over a time span ending after GRP.LastDate, read from the task history
 ''' by ReadForTrend and drawn with ZedGraph (Mono's System.Windows.Forms.DataVisualization draws nothing). ShowTrend,
 ''' frmHist4 and frmGRP fill GRP, SPN and TR and open it. With more tags than GRP.ChartCount one tag is shown at a
 ''' time: GRP.Pos (from 1) chooses it and receives the last choice.
@@ -51,7 +51,10 @@ Public Class frmChart
         SPN.Steps = chkSteps.Checked
         SPN.Markers = chkMarkers.Checked
         SPN.Drift = chkDrift.Checked
-        Dim InitDate As Date = CalcXDate(SPN.XUnit, GRP.LastDate, -Span)
+        ' The chart ends at GRP.ZeroDate, the midnight after GRP.LastDate, and begins Span hours or days before it;
+        ' the callers read GRP.ZeroDate and SPN.CurSpan back when it closes.
+        Dim InitDate As Date
+        SetDates(SPN.XUnit, GRP.LastDate, Span, GRP.ZeroDate, InitDate)
 
         Dim Pane As GraphPane = zgcTrend.GraphPane
         Pane.CurveList.Clear()
@@ -61,7 +64,7 @@ Public Class frmChart
         Pane.XAxis.Type = AxisType.Date
         Pane.XAxis.Scale.Format = If(SPN.XUnit = "H", "dd.MM HH:mm", "dd.MM.yy")
         Pane.XAxis.Scale.Min = New XDate(InitDate)
-        Pane.XAxis.Scale.Max = New XDate(GRP.LastDate)
+        Pane.XAxis.Scale.Max = New XDate(GRP.ZeroDate)
         Dim Shown As Integer = 0
         For Each i As Integer In lstTags.SelectedIndices
             If Shown >= Math.Max(1, GRP.ChartCount) Then Exit For
@@ -69,9 +72,9 @@ Public Class frmChart
             TR(i).PointCount = 0
             ReDim TR(i).Arr(3, 0)
             TR(i).DescY = CType(L_DescY(i).Clone, String())
-            ReadForTrend(InitDate, GRP.LastDate, GRP.QLimit, i)
+            ReadForTrend(InitDate, GRP.ZeroDate, GRP.QLimit, i)
             If TR(i).PointCount > 0 Then
-                Trend_Cut(TR(i), GRP.LastDate, Span)
+                Trend_Cut(TR(i), GRP.ZeroDate, Span)
                 Trend_Steps(TR(i))
                 Trend_Drift(TR(i))
             End If

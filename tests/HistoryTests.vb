@@ -1,0 +1,225 @@
+Imports System.IO
+Imports System.Windows.Forms
+
+''' <summary>
+''' The task history (Task > history), behind the edition check: the Lite edition keeps these menus disabled, so the
+''' tests raise TSK.AppVersion to 3, log in and then use the main window's menus and the dialogs they open.
+''' The one-node task of SolverTask is solved for two balance times; its history is an .ACCDB beside the task.
+''' </summary>
+Public Class HistoryTests
+    Implements IDisposable
+
+    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "dbhist" & Guid.NewGuid.ToString("N")) & "/"
+    Private ReadOnly Dialogs As New Answerer
+    Private ReadOnly OldPrint As String
+
+    Public Sub New()
+        SolverTask.Build()
+        Directory.CreateDirectory(Dir)
+        WRK.Path = Dir : WRK.JustName = "HTASK"
+        File.WriteAllText(Dir & "HTASK.BDT", "")
+        CloseHistory(True)
+        OldPrint = PathTo.UserPrint
+        PathTo.UserPrint = Dir
+        TSK.AppVersion = 3 : USR.ID = "TEST"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dialogs.Dispose()
+        CloseHistory(True)
+        TSK.AppVersion = 0 : USR.ID = "" : PathTo.UserPrint = OldPrint
+        WRK.Path = "" : WRK.JustName = ""
+        Try
+            Directory.Delete(Dir, True)
+        Catch
+        End Try
+    End Sub
+
+    ''' <summary>Solves the task with S1 measured at Flow for the hour that ends at BalTime2.</summary>
+    Private Shared Sub SolveAt(ByVal BalTime2 As String, ByVal Flow As Double)
+        BDT.Strm.InV(1) = Flow
+        BDT.BalTime2 = BalTime2 : BDT.BalTime1 = GetBalTime1(BalTime2)
+        TSK.AutoMode = True
+        Try
+            Assert.Equal(0, RunBase(0))
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Assert.True(BDT.Solved)
+    End Sub
+
+    ''' <summary>Rows of S1 in the history: DTM, MVAL, RVAL by time.</summary>
+    Private Function StoredS1() As DataTable
+        Dim cnn = GetOleDbConnection("MDB", Dir & "HTASK.ACCDB")
+        Return GetDataset(cnn, "SELECT H2.DTM,H2.MVAL,H2.RVAL FROM HIST2 H2, HIST H WHERE H2.IDX=H.COUNT AND H.QTP='MF' AND H.QNM='S1' ORDER BY H2.DTM").Tables(0)
+    End Function
+
+    <Fact>
+    Public Sub HistoryCreatedStoredThinnedExportedAndTrended()
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        Assert.True(F.mnuTaskHistory0.Enabled)
+        F.mnuTaskHistory0.PerformClick()
+        Assert.True(File.Exists(Dir & "HTASK.ACCDB"))
+
+        ' the solved results of two balance times, stored from Task > history > store results
+        Dim Reconciled As New List(Of Double)
+        For k As Integer = 0 To 1
+            SolveAt("05.03.2024 1" & (4 + k) & ":00", 100 + 10 * k)
+            Reconciled.Add(BDT.Strm.OutV(1))
+            F.SetAllMenus()
+            F.mnuTaskHistory1.PerformClick()
+        Next
+        Dim t = StoredS1()
+        Assert.Equal(2, t.Rows.Count)
+        Assert.Equal(#3/5/2024 1:00:00 PM#, t.Rows(0)("DTM"))
+        Assert.Equal(110.0, CDbl(t.Rows(1)("MVAL")), 6)
+        Assert.Equal(Reconciled(1), CDbl(t.Rows(1)("RVAL")), 6)
+        Assert.NotEqual(CDbl(t.Rows(0)("RVAL")), CDbl(t.Rows(1)("RVAL")))
+
+        ' Task > history > delete time stamps: the first one
+        Dialogs.OnForm = Sub(Frm As Form)
+                             Dim H = TryCast(Frm, frmHist2)
+                             If H Is Nothing Then Exit Sub
+                             If H.grdDates.Rows.Count = 2 Then
+                                 H.grdDates.ClearSelection()
+                                 H.grdDates.CurrentCell = H.grdDates.Rows(0).Cells(0)
+                                 H.grdDates.Rows(0).Selected = True
+                                 H.cmdOK.PerformClick()
+                             Else
+                                 H.cmdCancel.PerformClick()
+                             End If
+                         End Sub
+        F.SetAllMenus()
+        F.mnuTaskHistory3.PerformClick()
+        t = StoredS1()
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal(#3/5/2024 2:00:00 PM#, t.Rows(0)("DTM"))
+
+        ' Task > history to Excel: the workbook holds the stored value
+        Dim Started As Boolean
+        Dialogs.OnForm = Sub(Frm As Form)
+                             Dim H = TryCast(Frm, frmHist3)
+                             If H Is Nothing Then Exit Sub
+                             If Started Then H.Close() Else Started = True : H.cmdOK.PerformClick()
+                         End Sub
+        F.SetAllMenus()
+        F.mnuTask14.PerformClick()
+        Dim Book As String = Directory.GetFiles(Dir, "*.XLSX").Single
+        Dim Cells = CellValues(Book).Select(Function(v) If(v, "").ToString).ToList
+        Assert.Contains("2024-03-05 14:00", Cells)
+        Assert.DoesNotContain("2024-03-05 13:00", Cells)
+        Assert.Contains("110", Cells)
+        Assert.Contains(Cells, Function(v) v <> "" AndAlso Math.Abs(Val(v) - Reconciled(1)) < 0.001)
+
+        ' Task > trends: S1 drawn from the history, its reconciled value at the remaining time stamp
+        Dim Curves As New List(Of Object)
+        Dialogs.OnForm = Sub(Frm As Form)
+                             If TypeOf Frm Is frmChart Then
+                                 Dim Graph As Object = GetType(frmChart).GetProperty("zgcTrend", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Frm)
+                                 For Each C As Object In Graph.GraphPane.CurveList
+                                     Curves.Add(C)
+                                 Next
+                                 Frm.Close()
+                             ElseIf TypeOf Frm Is frmHist4 Then
+                                 Dim H = DirectCast(Frm, frmHist4)
+                                 If Curves.Count > 0 Then H.Close() : Exit Sub
+                                 H.optType0.Checked = True
+                                 H.lstQty3.SelectedIndex = 0
+                                 H.cmdOK.PerformClick()
+                                 If Curves.Count = 0 Then H.Close()
+                             End If
+                         End Sub
+        F.SetAllMenus()
+        F.mnuTask15.PerformClick()
+        Dim S1R = Curves.Single(Function(C) C.Label.Text = "S1 - " & Msg(567, 0))
+        Assert.Equal(1, CInt(S1R.Points.Count))
+        Assert.Equal(Reconciled(1), CDbl(S1R.Points(0).Y), 6)
+        Assert.DoesNotContain(Dialogs.Texts, Function(x) x.StartsWith("EXCEPTION"))
+    End Sub
+
+    <Fact>
+    Public Sub StoringATimeStampAgainReplacesItsValues()
+        ' HIST2 has no primary key: the rows of one time stamp are found through its unique index (IDX,DTM,CD)
+        Assert.True(IsHistCreated())
+        SolveAt("05.03.2024 14:00", 100)
+        Assert.True(IsHistRecSaved(Nothing, False))
+        SolveAt("05.03.2024 14:00", 104)
+        Assert.True(IsHistRecSaved(Nothing, False))
+        Dim t = StoredS1()
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal(104.0, CDbl(t.Rows(0)("MVAL")), 6)
+        Assert.Equal(BDT.Strm.OutV(1), CDbl(t.Rows(0)("RVAL")), 6)
+    End Sub
+
+    ''' <summary>Every cell value of a workbook, read with the program's EPPlus.</summary>
+    Private Shared Function CellValues(ByVal Book As String) As List(Of Object)
+        Dim Values As New List(Of Object)
+        Dim PackageType As Type = Type.GetType("OfficeOpenXml.ExcelPackage, EPPlus")
+        Using Package As IDisposable = CType(Activator.CreateInstance(PackageType, New FileInfo(Book)), IDisposable)
+            Dim P As Object = Package
+            For Each Sheet As Object In P.Workbook.Worksheets
+                If Sheet.Dimension Is Nothing Then Continue For
+                For r As Integer = 1 To CInt(Sheet.Dimension.End.Row)
+                    For c As Integer = 1 To CInt(Sheet.Dimension.End.Column)
+                        Values.Add(Sheet.Cells(r, c).Value)
+                    Next
+                Next
+            Next
+        End Using
+        Return Values
+    End Function
+
+    ''' <summary>
+    ''' Answers the program's dialogs: a message box gets the Yes button (else its first one); the topmost other modal
+    ''' form is handed to OnForm through the message loop, so that the dialogs it opens in turn are answered too.
+    ''' </summary>
+    Private Class Answerer
+        Implements IDisposable
+        Private ReadOnly Tick As New Timer With {.Interval = 100}
+        Private ReadOnly Handling As New HashSet(Of Form)
+        Public ReadOnly Texts As New List(Of String)
+        Public OnForm As Action(Of Form)
+
+        Public Sub New()
+            AddHandler Tick.Tick, AddressOf OnTick
+            Tick.Start()
+        End Sub
+
+        Private Sub OnTick(sender As Object, e As EventArgs)
+            Dim Open = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList
+            Dim Box = Open.FirstOrDefault(Function(f) f.GetType.Name.Contains("MessageBox"))
+            If Box IsNot Nothing Then
+                Texts.Add(Box.Text)
+                Dim Buttons = Controls(Box).OfType(Of Button).ToList
+                Dim B = If(Buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = "Yes"), Buttons.FirstOrDefault())
+                If B IsNot Nothing Then B.PerformClick() Else Box.Close()
+            ElseIf OnForm IsNot Nothing Then
+                Dim Top = Open.LastOrDefault(Function(f) f.Modal)
+                If Top Is Nothing OrElse Handling.Contains(Top) Then Exit Sub
+                Handling.Add(Top)
+                Top.BeginInvoke(New Action(Sub()
+                                               Try
+                                                   OnForm(Top)
+                                               Catch ex As Exception
+                                                   Texts.Add("EXCEPTION " & ex.ToString)
+                                                   Top.Close()
+                                               Finally
+                                                   Handling.Remove(Top)
+                                               End Try
+                                           End Sub))
+            End If
+        End Sub
+
+        Private Shared Iterator Function Controls(c As Control) As IEnumerable(Of Control)
+            For Each x As Control In c.Controls
+                Yield x
+                For Each y In Controls(x) : Yield y : Next
+            Next
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Tick.Stop() : Tick.Dispose()
+        End Sub
+    End Class
+End Class

@@ -136,7 +136,7 @@ ErrHandler:
         Else
             s = s & " s"
         End If
-        MsgBox(Process & " = " & s)
+        ShowInfo(Process & " = " & s)
     End Sub
 
 

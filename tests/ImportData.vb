@@ -77,6 +77,29 @@ Public Module ImportData
         End Using
     End Sub
 
+    ''' <summary>A workbook with the narrow sheet VTAB (D, TAG, V) of the readings and the sheet TAGS (TAG, UNIT).</summary>
+    Public Sub MakeNarrowWorkbook(ByVal FilePath As String)
+        If File.Exists(FilePath) Then File.Delete(FilePath)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(FilePath))
+            Dim ws = p.Workbook.Worksheets.Add("VTAB")
+            ws.Cells(1, 1).Value = "D" : ws.Cells(1, 2).Value = "TAG" : ws.Cells(1, 3).Value = "V"
+            Dim r As Integer = 2
+            For i As Integer = 0 To Tags.Length - 1
+                For k As Integer = 0 To Readings(i).Length - 1
+                    ws.Cells(r, 1).Value = ReadingTime(k) : ws.Cells(r, 1).Style.Numberformat.Format = "yyyy-mm-dd hh:mm:ss"
+                    ws.Cells(r, 2).Value = Tags(i) : ws.Cells(r, 3).Value = Readings(i)(k)
+                    r += 1
+                Next k
+            Next i
+            Dim wt = p.Workbook.Worksheets.Add("TAGS")
+            wt.Cells(1, 1).Value = "TAG" : wt.Cells(1, 2).Value = "UNIT"
+            For i As Integer = 0 To Tags.Length - 1
+                wt.Cells(i + 2, 1).Value = Tags(i) : wt.Cells(i + 2, 2).Value = If(i = 3, "C", "T/H")
+            Next i
+            p.Save()
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Enters a source in the source screen as a user does: the tab of its type, the ID, connection, user, server and
     ''' password boxes, the table and column boxes, then New. The screen checks the columns against the data before

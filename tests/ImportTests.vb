@@ -38,4 +38,10 @@ Public Class ImportTests
         CheckListImport(DefineSource("MDB", "ACC1", f, Boxes:=NarrowBoxes()), "ACC1")
     End Sub
 
+    <Fact>
+    Public Sub ExcelSource()
+        Dim f As String = Path.Combine(WorkDir, "PLANT.XLSX")
+        MakeNarrowWorkbook(f)
+        CheckListImport(DefineSource("XLS", "XLS1", f, Boxes:=NarrowBoxes()), "XLS1")
+    End Sub
 End Class

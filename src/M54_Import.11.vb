@@ -136,7 +136,7 @@ Partial Module M54_Import
         If TimeStep = BDT.BalStep Then : Return True
         ElseIf TimeStep = 0 Then : Exit Function
         ElseIf TimeStep < BDT.BalStep Then
-            Dim iTstep As Integer : iTstep = BDT.BalStep \ TimeStep * TimeStep
+            Dim iTstep As Integer : iTstep = (BDT.BalStep \ TimeStep) * TimeStep
             Return iTstep = BDT.BalStep
         End If
     End Function

@@ -100,6 +100,18 @@ Public Module ImportData
         End Using
     End Sub
 
+    ''' <summary>A text source file: header "D;TAG;V" and one line per reading (time as the program writes it).</summary>
+    Public Sub MakeNarrowText(ByVal FilePath As String)
+        Dim Lines As New List(Of String) From {"D;TAG;V"}
+        For i As Integer = 0 To Tags.Length - 1
+            For k As Integer = 0 To Readings(i).Length - 1
+                Lines.Add(GetAppDateTime(ReadingTime(k), False) & ";" & Tags(i) & ";" & Readings(i)(k).ToString(Globalization.CultureInfo.InvariantCulture))
+            Next k
+        Next i
+        Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+        File.WriteAllLines(FilePath, Lines)
+    End Sub
+
     ''' <summary>
     ''' Enters a source in the source screen as a user does: the tab of its type, the ID, connection, user, server and
     ''' password boxes, the table and column boxes, then New. The screen checks the columns against the data before

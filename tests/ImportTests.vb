@@ -44,4 +44,11 @@ Public Class ImportTests
         MakeNarrowWorkbook(f)
         CheckListImport(DefineSource("XLS", "XLS1", f, Boxes:=NarrowBoxes()), "XLS1")
     End Sub
+    <Fact>
+    Public Sub TextSource()
+        MakeNarrowText(Path.Combine(WorkDir, "TXT", "PLANT.CSV"))
+        Dim Boxes = NarrowBoxes()
+        Boxes(10) = "PLANT"
+        CheckListImport(DefineSource("TXT", "TXT1", WorkDir & "\TXT\", Boxes:=Boxes), "TXT1")
+    End Sub
 End Class

@@ -1311,6 +1311,13 @@ Module M53_EPPlus
                         vsFrm = vvFrm(i)
                         Dim ArrExc(,) As String = GetExcelWholeArr(HeadLines, LastRow, UpRows, vsCol, vsFrm, arr2D)
                         LastRow = UBound(ArrExc)
+                        ' A leading apostrophe marks a text entry for Excel, which drops it; the
+                        ' cells written here take the text without it.
+                        For Each r In Enumerable.Range(0, ArrExc.GetLength(0))
+                            For Each c2 In Enumerable.Range(0, ArrExc.GetLength(1))
+                                If Left(ArrExc(r, c2), 1) = "'" Then ArrExc(r, c2) = Mid(ArrExc(r, c2), 2)
+                            Next
+                        Next
                         ' Set cells number format
                         For c = 1 To GetMin(New Integer() {UpRows, UBound(vsFrm)})
                             vntCol = Sheet.Cells(HeadLines + 1, c)

@@ -477,9 +477,16 @@ Partial Module M82_Libra
     ' vypne proces daneho jmena
     Public Sub KillProcess(ByVal ProcessName As String)
         For Each ThatProcess As Process In Process.GetProcesses()
+            ' A process that ends while the list is walked has no name any more and is passed by.
+            Dim TheName As String
+            Try
+                TheName = ThatProcess.ProcessName
+            Catch ex As InvalidOperationException
+                Continue For
+            End Try
             ' The comparison ignores case, and ProcessName carries no ".exe". Only the first
             ' matching process is handled.
-            If ThatProcess.ProcessName.ToUpper() = ProcessName.ToUpper() Then
+            If TheName.ToUpper() = ProcessName.ToUpper() Then
                 ' A process with a main window is asked to close, which it may refuse; a
                 ' windowless one is killed outright.
                 If ThatProcess.MainWindowHandle.Equals(IntPtr.Zero) = False Then

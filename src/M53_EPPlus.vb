@@ -2396,11 +2396,12 @@ Module M53_EPPlus
                     End If
 
                     BlnIsRealXls = IsRealXls(ReportFN)
-                    ' The report is a copy of the template with "~TMPT" removed from the name. The
+                    ' The report is a copy of the template in the report folder, named as the
+                    ' template without "~TMPT" and coded with the closing date when asked. The
                     ' package below opens that copy, not the template.
-                    RepName = ReportFN.Replace("~TMPT.XLSX", ".XLSX")
+                    RepName = G_PathToXlsAct & GetCodedName(AppendDateCode, NewRepName.Replace("~TMPT", ""), G_PeriodEnd) & ".XLSX"
                     If Not BlnIsRealXls Then KillFile(RepName)
-                    BookFullNameAct = ReportFN
+                    BookFullNameAct = RepName
                     Dim blnOK As Boolean = APIFileCopy(ReportFN, RepName, 0)
 
                     Dim FiInp As FileInfo = New FileInfo(RepName)

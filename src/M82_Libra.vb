@@ -587,7 +587,17 @@ Err_Routine:
                        Optional ByVal FailIfDestExists As Integer = 0) As Boolean
         Dim ret As Integer
 
-        ret = CopyFile(srcFile, destFile, FailIfDestExists)
+        Try
+            ret = CopyFile(srcFile, destFile, FailIfDestExists)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' Where kernel32 is missing (Mono off Windows) the framework makes the same copy.
+            Try
+                System.IO.File.Copy(srcFile, destFile, FailIfDestExists = 0)
+                ret = 1
+            Catch ex2 As System.IO.IOException
+                ret = 0
+            End Try
+        End Try
         APIFileCopy = ret > 0
 
     End Function

@@ -959,12 +959,9 @@ Public Class frmRep2
         G_CurForm = iForml
 
         If G_MultiRep = False Then
-            Dim FileWrittenName As String
-            ' For a single report, the written name is upper-cased and its template suffix is
-            ' replaced. For example, 'SALES~TMPT.XLSX' becomes 'SALES.XLSX', and that file is
+            ' For a single report, BookFullNameAct holds the report just written, which is
             ' opened only if it exists.
-            FileWrittenName = BookFullNameAct.ToUpper
-            Dim XlsFile As String = FileWrittenName.Replace("~TMPT.XLSX", ".XLSX")
+            Dim XlsFile As String = BookFullNameAct
             If FilePresent(XlsFile) Then ShowTheGroup(XlsFile, False, "")
 
         ElseIf Not G_AutoRepPrint Then
@@ -1229,7 +1226,7 @@ Public Class frmRep2
     ''' Asks for a new template group name until one is accepted or the input is empty. It rejects
     ''' reserved names, names already in G_Books2 (compared without case), and paths that
     ''' ProperFileName refuses. On success the argument holds the full path, e.g. 'Sales' becomes
-    ''' G_PathToXltAct &amp; 'Sales~TMPT.XLSX', and on cancel it is empty. G_Books2 must be set
+    ''' G_PathToXltAct &amp; 'SALES~TMPT.XLSX', and on cancel it is empty. G_Books2 must be set
     ''' first, as cmdNew_Click does.
     ''' </summary>
     Private Sub Temp_BookName(ByRef NewGroupName As String)
@@ -1261,7 +1258,8 @@ Public Class frmRep2
             End If
             If Msg1 = "" Then
                 If ProperFileName(G_PathToXltAct & NewGroupName & "~TMPT.XLSX") Then
-                    NewGroupName = G_PathToXltAct & NewGroupName & "~TMPT.XLSX"
+                    ' Group names are kept in capitals, as the lists show them.
+                    NewGroupName = G_PathToXltAct & UCase(NewGroupName) & "~TMPT.XLSX"
                     Exit Do
                 Else
                     S = "'" & NewGroupName & "' - " & Msg(450, -1) & vbCr

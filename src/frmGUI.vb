@@ -1,4 +1,4 @@
-Imports System.Math
+﻿Imports System.Math
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Threading
@@ -159,15 +159,27 @@ Partial Public Class frmGUI
             Exit Sub
         End If
         If e.Button <> MouseButtons.Left Then Exit Sub
+        If L_InMouseWork Then Exit Sub
         mdown = True
         FindActiveItem(X, Y)
-        Select Case WorkMode.wMode
-            Case 2 : NodeDown(e.Button, GetShift(), X, Y)
-            Case 3 : StrmDown(e.Button, GetShift(), X, Y)
-            Case 4 : ExchDown(e.Button, GetShift(), X, Y)
-            Case 5 : DescDown(e.Button, GetShift(), X, Y)
-        End Select
+        L_InMouseWork = True
+        Try
+            Select Case WorkMode.wMode
+                Case 2 : NodeDown(e.Button, GetShift(), X, Y)
+                Case 3 : StrmDown(e.Button, GetShift(), X, Y)
+                Case 4 : ExchDown(e.Button, GetShift(), X, Y)
+                Case 5 : DescDown(e.Button, GetShift(), X, Y)
+            End Select
+        Finally
+            L_InMouseWork = False
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' True while a press or release worker runs: a click that arrives while its dialog is open
+    ''' (Mono hands queued clicks to the window under the dialog) is not worked a second time.
+    ''' </summary>
+    Private L_InMouseWork As Boolean
 
     ''' <summary>
     ''' Previews what a drag or a stream being drawn would give; the workers of MouseUp commit it.
@@ -197,7 +209,9 @@ Partial Public Class frmGUI
                    (400 < WorkMode.OMode AndAlso WorkMode.OMode < 400 + CFG.FractMax) Then
                     DrawLineShape(NewLine.X1, NewLine.Y1, X, Y - G_MenuH)
                 ElseIf WorkMode.OMode = 701 AndAlso Dragging Then
-                    StrmMove(701, L_Dragged, X, Y, L_X1old, L_Y1old)
+                    ' The press (StrmDown) keeps the stream under the pointer in L_ActStrm; the
+                    ' move marks it as dragged.
+                    StrmMove(701, L_ActStrm, X, Y, L_X1old, L_Y1old)
                 Else
                     SetMousePointer(X, Y)
                 End If
@@ -206,13 +220,13 @@ Partial Public Class frmGUI
                     Dim R As Single = CSng(Math.Sqrt((X - NewBox.X1) ^ 2 + (Y - G_MenuH - NewBox.Y1) ^ 2))
                     DrawCircShape(NewBox.X1 - R, NewBox.Y1 - R, NewBox.X1 + R, NewBox.Y1 + R, True)
                 ElseIf (WorkMode.OMode = 701 OrElse WorkMode.OMode = 800) AndAlso Dragging Then
-                    ExchMove(WorkMode.OMode, L_Dragged)
+                    ExchMove(WorkMode.OMode, L_ActExch)
                 Else
                     SetMousePointer(X, Y)
                 End If
             Case 5
                 If WorkMode.OMode = 701 AndAlso Dragging Then
-                    DescMove(701, L_Dragged, X, Y, L_X1old, L_Y1old)
+                    DescMove(701, L_ActDesc, X, Y, L_X1old, L_Y1old)
                 Else
                     SetMousePointer(X, Y)
                 End If
@@ -222,13 +236,19 @@ Partial Public Class frmGUI
     Private Sub frmGUI_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
         If e.Button <> MouseButtons.Left Then Exit Sub
         mdown = False
+        If L_InMouseWork Then Exit Sub
         MouseNow.X = e.X : MouseNow.Y = e.Y
-        Select Case WorkMode.wMode
-            Case 2 : NodeUp(e.X, e.Y)
-            Case 3 : StrmUp(e.Button, GetShift(), e.X, e.Y)
-            Case 4 : ExchUp(e.X, e.Y)
-            Case 5 : DescUp(e.X, e.Y)
-        End Select
+        L_InMouseWork = True
+        Try
+            Select Case WorkMode.wMode
+                Case 2 : NodeUp(e.X, e.Y)
+                Case 3 : StrmUp(e.Button, GetShift(), e.X, e.Y)
+                Case 4 : ExchUp(e.X, e.Y)
+                Case 5 : DescUp(e.X, e.Y)
+            End Select
+        Finally
+            L_InMouseWork = False
+        End Try
         SetAllMenus()
     End Sub
 

@@ -1,0 +1,224 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports OfficeOpenXml
+
+''' <summary>
+''' Results, reports, review sheets and yields written to Excel workbooks (EPPlus), read back with
+''' EPPlus, for the example task solved by the program.
+''' </summary>
+<Collection("Program state")>
+Public Class ExcelReportTests
+
+    Private Shared ReadOnly TaskDir As String = Path.Combine(Path.GetTempPath(), "exceltask")
+
+    ''' <summary>
+    ''' The example task in a folder of its own, loaded by Task_Load and solved by RunBase; BDT then
+    ''' holds the solved task as Solver > reports takes it (BDT_Hist). Messages go to the log.
+    ''' </summary>
+    Private Shared Sub SolveExample(Optional ByVal BalTime1 As String = "")
+        TestApp.Start()
+        Directory.CreateDirectory(TaskDir)
+        For Each Old As String In Directory.GetFiles(TaskDir) : File.Delete(Old) : Next
+        File.Copy(Path.Combine(TestApp.AppDir.TrimEnd("\"c), "TASK", "EXAMPLE.BDT"), Path.Combine(TaskDir, "EXAMPLE.BDT"))
+        WRK.Path = TaskDir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"
+        Assert.True(Task_Load())
+        TSK.AutoMode = True
+        If BalTime1 <> "" Then
+            BDT.BalStep = 1440 : BDT.BalTime1 = BalTime1 : BDT.BalTime2 = GetBalTime2(BalTime1)
+            BDT_Init = CloneObj(BDT)
+        End If
+        Assert.Equal(0, RunBase(0))
+        BDT = CloneObj(BDT_Hist)
+    End Sub
+
+    ''' <summary>
+    ''' A user folder of the tests (PRINT, REPORT, YIELD below it), as the login makes it.
+    ''' </summary>
+    Private Shared Sub UserFolders()
+        USR.ID = "TESTER" : PathTo.User = Path.Combine(Path.GetTempPath(), "excelusers") & "\"
+        DefSubdirsForUserDir()
+        For Each Dir As String In {PathTo.UserDir, PathTo.UserPrint, PathTo.UserReport, PathTo.UserYield}
+            For Each Old As String In Directory.GetFiles(Dir) : File.Delete(Old) : Next
+        Next
+    End Sub
+
+    Private Shared Sub Reset()
+        TSK.AutoMode = False : TSK.AppVersion = 0
+        USR.ID = "" : PathTo.User = TestApp.AppDir & "USER\" : PathTo.UserDir = "" : PathTo.UserPrint = "" : PathTo.UserReport = "" : PathTo.UserYield = ""
+    End Sub
+
+    ''' <summary>
+    ''' The row of the sheet whose column 1 holds Id, below the title block.
+    ''' </summary>
+    Private Shared Function RowOf(ByVal Ws As ExcelWorksheet, ByVal Id As String, Optional ByVal Col As Integer = 1) As Integer
+        For R As Integer = 1 To Ws.Dimension.End.Row
+            If Ws.Cells(R, Col).Text = Id Then Return R
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The program opens each workbook it writes in a viewer; Mono cannot start a program for a
+    ''' document ("Access denied") once the file is written.
+    ''' </summary>
+    Private Shared Sub RunWithViewer(ByVal Job As Action)
+        Try
+            Job()
+        Catch ex As System.ComponentModel.Win32Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Accepts each modal dialog that opens (an InputBox keeps its proposed text) until Finished.
+    ''' </summary>
+    Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean))
+        Dim T As New Timer() With {.Interval = 200}
+        AddHandler T.Tick, Sub()
+                               For Each Frm As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If Frm.Modal AndAlso Frm.AcceptButton IsNot Nothing Then Frm.AcceptButton.PerformClick()
+                               Next
+                               If Finished() Then T.Stop()
+                           End Sub
+        T.Start()
+    End Sub
+
+    <Fact>
+    Public Sub ResultsToExcel_WritesTheReconciledFlows()
+        SolveExample()
+        Try
+            Dim NoExcel As Boolean
+            ResultsToExcel(Nothing, NoExcel)
+            Assert.False(NoExcel)
+            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "PRINT.XLSX")))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("MF")
+                For S As Integer = 1 To BDT.Strm.n
+                    Dim R As Integer = RowOf(Ws, BDT.Strm.ID(S))
+                    Assert.True(R > 7, BDT.Strm.ID(S))
+                    Assert.Equal(BDT.Strm.InV(S), CDbl(Ws.Cells(R, 4).Value), 9)
+                    Assert.Equal(BDT.Strm.OutV(S), CDbl(Ws.Cells(R, 6).Value), 9)
+                Next
+                ' The flows were reconciled: the feed S1 moved off its measurement.
+                Assert.NotEqual(BDT.Strm.InV(1), BDT.Strm.OutV(1))
+            End Using
+        Finally
+            Reset()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AutomaticReport_FillsTheTaskTemplate()
+        SolveExample("14.12.2026")
+        Try
+            Dim Tmpt As String = WRK.Path & WRK.JustName & "~TMPT.XLSX"
+            Assert.True(IsEPPlusTemplate(Tmpt, "REPORT", True))
+            Using P As New ExcelPackage(New FileInfo(Tmpt))
+                P.Workbook.Worksheets("REPORT").Cells("A5").Value = "#D:DPC#"
+                P.Workbook.Worksheets("REPORT").Cells("A6").Value = "#U:[MF<S3>]#"
+                P.Save()
+            End Using
+            RunWithViewer(Sub() TestApp.MainWindow().SolverReport_Click(4))
+            Using P As New ExcelPackage(New FileInfo(WRK.Path & WRK.JustName & ".XLSX"))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("REPORT")
+                Assert.Equal(GetAppCapt(True), Ws.Cells("A1").Text)
+                Assert.Equal(GetAppDate(CDate("2026-12-14")), Ws.Cells("A5").Text)
+                Assert.Equal(BDT.Strm.OutV(3), CDbl(Ws.Cells("A6").Value), 4)
+            End Using
+        Finally
+            Reset()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReviewSheets_ShowTheTaskNumbers()
+        SolveExample()
+        Try
+            ' Flowsheet review: one row per node and stream.
+            BrowseExcel(Nothing, 2)
+            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "PRINT.XLSX")))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(Msg(100, 0))
+                Dim R As Integer = RowOf(Ws, "S1", 8)
+                Assert.Equal("N1", Ws.Cells(R, 1).Text)
+                Assert.Equal(BDT.Strm.InV(1), CDbl(Ws.Cells(R, 13).Value), 9)
+                Assert.Equal(BDT.Strm.OutV(1), CDbl(Ws.Cells(R, 14).Value), 9)
+            End Using
+            ' Standards: the measured values of every stream.
+            StandardsToExcel(Nothing)
+            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "EXPORT.XLSX")))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(Msg(877, 0))
+                Assert.Equal(BDT.Strm.InV(6), CDbl(Ws.Cells(RowOf(Ws, "S6"), 4).Value), 9)
+            End Using
+            ' Node imbalances of the measured flows: N1 takes S1 and S2 and gives S3.
+            ImbalsToExcel(Nothing)
+            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "PRINT.XLSX")))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(1)
+                Dim Imb As Double = BDT.Strm.InV(3) - BDT.Strm.InV(1) - BDT.Strm.InV(2)
+                Assert.Equal(Imb, CDbl(Ws.Cells(RowOf(Ws, "N1"), 2).Value), 9)
+            End Using
+        Finally
+            Reset()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BalanceDialog_ShowsTheNodeBalance()
+        SolveExample()
+        Dim F As New frmBal()
+        Try
+            PAR.TabIdx = 2 : PAR.VarIdx = 1 : BAL.Solved = True
+            F.Show()
+            Application.DoEvents()
+            Assert.Equal("N1", F.lblName1.Text)
+            Assert.Equal("S1", F.grdIn.Rows(0).Cells(0).FormattedValue)
+            Assert.Equal("S2", F.grdIn.Rows(1).Cells(0).FormattedValue)
+            Assert.Equal("S3", F.grdOut.Rows(0).Cells(0).FormattedValue)
+            Assert.Equal(BDT.Strm.OutV(1), CDbl(F.grdIn.Rows(0).Cells(1).Value), 1)
+            Assert.Equal(BDT.Strm.OutV(3), CDbl(F.grdOut.Rows(0).Cells(1).Value), 1)
+        Finally
+            F.Close()
+            Reset()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the edition check: a template group made as tab 2 makes it (the file of the group
+    ''' with one sheet), then produced from tab 0 for a day: the report goes to the report folder
+    ''' under the group's name with the closing date's code.
+    ''' </summary>
+    <Fact>
+    Public Sub ReportManager_MakesAndProducesAGroup()
+        SolveExample()
+        Dim F As frmRep2 = Nothing
+        Try
+            TSK.AppVersion = 3
+            UserFolders()
+            G_PathToXltAct = PathTo.UserDir
+            Dim Tmpt As String = PathTo.UserDir & "DAILY~TMPT.XLSX"
+            Assert.True(IsEPPlusTemplate(Tmpt, "FLOWS", False))
+            Using P As New ExcelPackage(New FileInfo(Tmpt))
+                P.Workbook.Worksheets("FLOWS").Cells("A1").Value = "#D:DPC#"
+                P.Workbook.Worksheets("FLOWS").Cells("A2").Value = "#U:[MF<S1>]#"
+                P.Save()
+            End Using
+            PAR.TabIdx = 0 : PAR.wMode = 0
+            F = New frmRep2()
+            F.Show()
+            Application.DoEvents()
+            Assert.Equal("DAILY~TMPT", F.lstBooks0.Items(0).ToString)
+            F.lstBooks0.SetSelected(0, True)
+            F.ListSheets(0)
+            Assert.Equal("FLOWS", F.lstSheets0.Items(0).ToString)
+            F.lblOpening20.Text = "14.12.2026 00:00"
+            F.lblClosing20.Text = "14.12.2026 23:00"
+            RunWithViewer(AddressOf F.CreateReports)
+            Using P As New ExcelPackage(New FileInfo(PathTo.UserReport & "DAILY261214.XLSX"))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("FLOWS")
+                Assert.Equal(GetAppDate(CDate("2026-12-14")), Ws.Cells("A1").Text)
+                Assert.Equal(BDT_Hist.Strm.OutV(1), CDbl(Ws.Cells("A2").Value), 4)
+            End Using
+        Finally
+            If F IsNot Nothing Then F.Close()
+            Reset()
+        End Try
+    End Sub
+
+End Class

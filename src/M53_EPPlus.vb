@@ -1344,9 +1344,10 @@ Module M53_EPPlus
                         vntCol = Sheet.Cells(1, 1)                                      ' first cell in the range
                         vntFrm = Sheet.Cells(1, 1).Offset(LastRow - 1, UpRows - 1)      ' final cell in the range
                         strRange = String.Format("{0}:{1}", vntCol, vntFrm)
-                        ' All texts, headers included, are written first. The numeric pass below
-                        ' then overwrites the data block.
-                        Sheet.Cells(strRange).Value = ArrExc
+                        ' All texts, headers included, are written first, numbers as numbers in the
+                        ' columns not formatted as text ("@"). The numeric pass below then overwrites
+                        ' the data block.
+                        Sheet.Cells(strRange).Value = GetObjectArray(ArrExc, vsFrm)
                         If blnFmt Then
                             ' Set all cells a Num format
                             Dim c0 As Integer = arr2D.GetUpperBound(0)

@@ -96,6 +96,9 @@ Public Class ExcelReportTests
                     Assert.True(R > 7, BDT.Strm.ID(S))
                     Assert.Equal(BDT.Strm.InV(S), CDbl(Ws.Cells(R, 4).Value), 9)
                     Assert.Equal(BDT.Strm.OutV(S), CDbl(Ws.Cells(R, 6).Value), 9)
+                    ' Numbers are numbers; the stream ID stays text.
+                    Assert.IsType(Of Double)(Ws.Cells(R, 6).Value)
+                    Assert.IsType(Of String)(Ws.Cells(R, 1).Value)
                 Next
                 ' The flows were reconciled: the feed S1 moved off its measurement.
                 Assert.NotEqual(BDT.Strm.InV(1), BDT.Strm.OutV(1))

@@ -99,6 +99,8 @@ Partial Module M92_Report
                         End If
                     End If
                 Next
+                ' Each day is scaled by Times above, so the scaling below is not applied again.
+                intN = 0
                 If Trim(vntRes(0) & "") = "" Then vntRes(0) = "*"
 
             ElseIf strFN Like "RPL*" Then

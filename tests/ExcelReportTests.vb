@@ -82,6 +82,11 @@ Public Class ExcelReportTests
         T.Start()
     End Sub
 
+    ' The workbook the last export wrote.
+    Private Shared Function Written() As FileInfo
+        Return New FileInfo(Path.Combine(G_Exc.PathXLS, G_Exc.JustNameXLS & ".XLSX"))
+    End Function
+
     <Fact>
     Public Sub ResultsToExcel_WritesTheReconciledFlows()
         SolveExample()
@@ -89,7 +94,7 @@ Public Class ExcelReportTests
             Dim NoExcel As Boolean
             ResultsToExcel(Nothing, NoExcel)
             Assert.False(NoExcel)
-            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "PRINT.XLSX")))
+            Using P As New ExcelPackage(Written())
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("MF")
                 For S As Integer = 1 To BDT.Strm.n
                     Dim R As Integer = RowOf(Ws, BDT.Strm.ID(S))
@@ -137,7 +142,7 @@ Public Class ExcelReportTests
         Try
             ' Flowsheet review: one row per node and stream.
             BrowseExcel(Nothing, 2)
-            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "PRINT.XLSX")))
+            Using P As New ExcelPackage(Written())
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(Msg(100, 0))
                 Dim R As Integer = RowOf(Ws, "S1", 8)
                 Assert.Equal("N1", Ws.Cells(R, 1).Text)
@@ -146,13 +151,23 @@ Public Class ExcelReportTests
             End Using
             ' Standards: the measured values of every stream.
             StandardsToExcel(Nothing)
-            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "EXPORT.XLSX")))
+            Using P As New ExcelPackage(Written())
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(Msg(877, 0))
                 Assert.Equal(BDT.Strm.InV(6), CDbl(Ws.Cells(RowOf(Ws, "S6"), 4).Value), 9)
             End Using
+            ' Compare with another task (chosen in the file dialog: the task itself): the IDs of
+            ' both tasks side by side.
+            Dim Done As Boolean
+            AcceptDialogs(Function() Done)
+            BrowseExcel(TestApp.MainWindow(), 3)
+            Done = True
+            Using P As New ExcelPackage(Written())
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(Msg(746, 0).Replace("&", ""))
+                Assert.Equal("S5", Ws.Cells(RowOf(Ws, "S5"), 3).Text)
+            End Using
             ' Node imbalances of the measured flows: N1 takes S1 and S2 and gives S3.
             ImbalsToExcel(Nothing)
-            Using P As New ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, "PRINT.XLSX")))
+            Using P As New ExcelPackage(Written())
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(1)
                 Dim Imb As Double = BDT.Strm.InV(3) - BDT.Strm.InV(1) - BDT.Strm.InV(2)
                 Assert.Equal(Imb, CDbl(Ws.Cells(RowOf(Ws, "N1"), 2).Value), 9)

@@ -1311,6 +1311,13 @@ Module M53_EPPlus
                         vsFrm = vvFrm(i)
                         Dim ArrExc(,) As String = GetExcelWholeArr(HeadLines, LastRow, UpRows, vsCol, vsFrm, arr2D)
                         LastRow = UBound(ArrExc)
+                        ' A leading apostrophe marks a text entry for Excel, which drops it; the
+                        ' cells written here take the text without it.
+                        For Each r In Enumerable.Range(0, ArrExc.GetLength(0))
+                            For Each c2 In Enumerable.Range(0, ArrExc.GetLength(1))
+                                If Left(ArrExc(r, c2), 1) = "'" Then ArrExc(r, c2) = Mid(ArrExc(r, c2), 2)
+                            Next
+                        Next
                         ' Set cells number format
                         For c = 1 To GetMin(New Integer() {UpRows, UBound(vsFrm)})
                             vntCol = Sheet.Cells(HeadLines + 1, c)
@@ -1337,9 +1344,10 @@ Module M53_EPPlus
                         vntCol = Sheet.Cells(1, 1)                                      ' first cell in the range
                         vntFrm = Sheet.Cells(1, 1).Offset(LastRow - 1, UpRows - 1)      ' final cell in the range
                         strRange = String.Format("{0}:{1}", vntCol, vntFrm)
-                        ' All texts, headers included, are written first. The numeric pass below
-                        ' then overwrites the data block.
-                        Sheet.Cells(strRange).Value = ArrExc
+                        ' All texts, headers included, are written first, numbers as numbers in the
+                        ' columns not formatted as text ("@"). The numeric pass below then overwrites
+                        ' the data block.
+                        Sheet.Cells(strRange).Value = GetObjectArray(ArrExc, vsFrm)
                         If blnFmt Then
                             ' Set all cells a Num format
                             Dim c0 As Integer = arr2D.GetUpperBound(0)
@@ -2389,11 +2397,12 @@ Module M53_EPPlus
                     End If
 
                     BlnIsRealXls = IsRealXls(ReportFN)
-                    ' The report is a copy of the template with "~TMPT" removed from the name. The
+                    ' The report is a copy of the template in the report folder, named as the
+                    ' template without "~TMPT" and coded with the closing date when asked. The
                     ' package below opens that copy, not the template.
-                    RepName = ReportFN.Replace("~TMPT.XLSX", ".XLSX")
+                    RepName = G_PathToXlsAct & GetCodedName(AppendDateCode, NewRepName.Replace("~TMPT", ""), G_PeriodEnd) & ".XLSX"
                     If Not BlnIsRealXls Then KillFile(RepName)
-                    BookFullNameAct = ReportFN
+                    BookFullNameAct = RepName
                     Dim blnOK As Boolean = APIFileCopy(ReportFN, RepName, 0)
 
                     Dim FiInp As FileInfo = New FileInfo(RepName)

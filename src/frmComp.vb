@@ -271,6 +271,27 @@ Public Class frmComp
 
     End Sub
 
+    Private Sub cmdAdd_Click(sender As Object, e As EventArgs) Handles cmdAdd.Click
+        ' Adds a component with a free ID as the last row; row r stays component r + 1.
+        If IsLimitReached("C") Then Exit Sub
+        Dim TheName As String = ""
+        AcceptComponents()
+        EnhanceVarCount("C")
+        UpdateArrays()
+        FreeName("C", TheName)
+        PutName("C", TheName)
+        BDT.C.Desc(BDT.C.n) = ""
+        BDT.C.DtbID(BDT.C.n) = ""
+        CompArray()
+        FillRows()
+        L_RowIdx = BDT.C.n - 1
+        L_ColIdx = 0
+        grdComp.CurrentCell = grdComp.Rows(L_RowIdx).Cells(L_ColIdx)
+        RefillGrid2()
+        ResizeDBGridCols()
+        grdComp.Focus()
+    End Sub
+
     Private Sub cmdDelete_Click(sender As System.Object, e As System.EventArgs) Handles cmdDelete.Click
         Dim id As String, s As String, strCTp As String, i As Integer, z As String
         If L_RowIdx < 0 Then Exit Sub

@@ -478,6 +478,44 @@ Public Class frmList
     Private Sub cmdCancel_Click(sender As Object, e As EventArgs) Handles cmdCancel.Click
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
+    Private Sub cmdAdd_Click(sender As Object, e As EventArgs) Handles cmdAdd.Click
+        ' Adds a fixed variable with a free ID as the last row; its BDT position is the new count.
+        If IsLimitReached(PAR.VarTP) Then Exit Sub
+        AcceptGridRows()
+        Dim TheName As String = ""
+        EnhanceVarCount(PAR.VarTP)
+        UpdateArrays()
+        FreeName(PAR.VarTP, TheName)
+        PutName(PAR.VarTP, TheName)
+
+        Dim Row As Integer = 0
+        If L_Var2D(0, 0) <> "" Then
+            Row = UBound(L_Var2D, 1) + 1
+            RedimPreserveStr2(L_Var2D, Row, UBound(L_Var2D, 2))
+            ReDim Preserve L_FullPos(Row)
+        End If
+        L_Var2D(Row, 0) = TheName
+        L_Var2D(Row, 1) = ""
+        L_Var2D(Row, 2) = ValTP.f
+        L_Var2D(Row, 3) = "0"
+        L_Var2D(Row, 4) = GetErrStr(ValTP.f, 0)
+        L_Var2D(Row, 5) = ""
+        L_FullPos(Row) = GetVarCount(PAR.VarTP)
+
+        L_Activated = False
+        FillGridRows(L_Var2D)
+        L_Activated = True
+        AcceptGridRows()
+        L_RowIdx = Row
+        L_ColIdx = 0
+        grdVar.CurrentCell = grdVar.Rows(L_RowIdx).Cells(L_ColIdx)
+        ResizeGrid()
+        FillGridCount(0)
+        lblPostproc.Visible = IsPostPossible()
+        cmdDelete.Enabled = True
+        grdVar.Focus()
+    End Sub
+
     Private Sub cmdDelete_Click(sender As Object, e As EventArgs) Handles cmdDelete.Click
         If IsNothing(grdVar.CurrentCell) Then Exit Sub
 

@@ -455,6 +455,29 @@ Public Class frmReac
 #End Region
 
 #Region "Deletes or adds reactions..."
+    Private Sub cmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAdd.Click
+        ' Adds a reaction with a free ID and no coefficients as the last row.
+        If IsLimitReached("R") Then Exit Sub
+        Dim TheName As String = ""
+        Call AcceptReactions()
+        EnhanceVarCount("R")
+        Call M03_Declar2.UpdateArrays()
+        FreeName("R", TheName)
+        PutName("R", TheName)
+        M02_Declar.BDT.Reac.Desc(M02_Declar.BDT.Reac.n) = ""
+        Call ReacArray()
+        Call FillRows()
+        ReDim Preserve L_RUndo(M02_Declar.BDT.Reac.n - 1)
+        L_RowIdx = M02_Declar.BDT.Reac.n - 1
+        L_ColIdx = 0
+        grdReac.CurrentCell = grdReac.Rows(L_RowIdx).Cells(L_ColIdx)
+        Call RefillGrid2()
+        Call ResizeDBGridCols()
+        cmdCalc.Enabled = L_Calc
+        cmdUndo.Enabled = False
+        grdReac.Focus()
+    End Sub
+
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
         Dim ID As String
         Dim strm0, strm1 As String

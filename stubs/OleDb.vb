@@ -87,7 +87,6 @@ Namespace System.Data.OleDb
 
     Public NotInheritable Class OleDbConnection
         Inherits DbConnection
-        Implements ICloneable
 
         ''' <summary>Opens a connection string that is not an Access file: the plant-server stand-ins (stubs/Servers.vb).</summary>
         Public Shared OpenOther As Func(Of OleDbConnection, DbConnection) = AddressOf StandIns.ServerStandIn.OpenOther
@@ -225,10 +224,6 @@ Namespace System.Data.OleDb
         End Function
         Protected Overrides Function CreateDbCommand() As DbCommand
             Return CreateCommand()
-        End Function
-
-        Public Function Clone() As Object Implements ICloneable.Clone
-            Return New OleDbConnection(_cs)
         End Function
 
         Public Shared Sub ReleaseObjectPool()
@@ -863,16 +858,8 @@ Namespace System.Data.OleDb
         End Function
     End Class
 
-    Public NotInheritable Class OleDbRowUpdatingEventArgs
-        Inherits RowUpdatingEventArgs
-        Public Sub New(row As DataRow, command As IDbCommand, statementType As StatementType, tableMapping As DataTableMapping)
-            MyBase.New(row, command, statementType, tableMapping)
-        End Sub
-    End Class
-
     Public NotInheritable Class OleDbDataAdapter
         Inherits DbDataAdapter
-        Implements ICloneable
 
         Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
         Public Event RowUpdated As EventHandler(Of RowUpdatedEventArgs)
@@ -922,18 +909,12 @@ Namespace System.Data.OleDb
             End Set
         End Property
 
-        Protected Overrides Function CreateRowUpdatingEvent(dataRow As DataRow, command As IDbCommand, statementType As StatementType, tableMapping As DataTableMapping) As RowUpdatingEventArgs
-            Return New OleDbRowUpdatingEventArgs(dataRow, command, statementType, tableMapping)
-        End Function
         Protected Overrides Sub OnRowUpdating(value As RowUpdatingEventArgs)
             RaiseEvent RowUpdating(Me, value)
         End Sub
         Protected Overrides Sub OnRowUpdated(value As RowUpdatedEventArgs)
             RaiseEvent RowUpdated(Me, value)
         End Sub
-        Public Function Clone() As Object Implements ICloneable.Clone
-            Return MemberwiseClone()
-        End Function
     End Class
 
     Public NotInheritable Class OleDbCommandBuilder
@@ -994,7 +975,7 @@ Namespace System.Data.OleDb
 
     ''' <summary>
     ''' Jet SQL on SQLite: the statement is re-written token by token where the two differ; what both read alike passes
-    ''' unchanged ([brackets], IIF, aggregates). Dates are stored as ISO text 'yyyy-MM-dd HH:mm:ss', which sorts and
+    ''' unchanged ([brackets], aggregates). Dates are stored as ISO text 'yyyy-MM-dd HH:mm:ss', which sorts and
     ''' compares as the dates do.
     ''' </summary>
     Public NotInheritable Class JetSql
@@ -1109,19 +1090,14 @@ Namespace System.Data.OleDb
             Return 8
         End Function
 
-        ''' <summary>The functions of Jet SQL that SQLite lacks, as SQL functions of the connection.</summary>
+        ''' <summary>The functions of Jet SQL that the program uses and SQLite lacks, as SQL functions of the connection.</summary>
         Friend Shared Sub AddFunctions(cn As SqliteConnection)
             cn.CreateFunction(Of Object)("DATESERIAL", Function(a As Object()) IsoDate(New Date(CInt(a(0)), 1, 1).AddMonths(CInt(a(1)) - 1).AddDays(CInt(a(2)) - 1)), True)
             cn.CreateFunction(Of Object)("YEAR", Function(a As Object()) DatePart(a, Function(d) d.Year), True)
             cn.CreateFunction(Of Object)("MONTH", Function(a As Object()) DatePart(a, Function(d) d.Month), True)
             cn.CreateFunction(Of Object)("DAY", Function(a As Object()) DatePart(a, Function(d) d.Day), True)
             cn.CreateFunction(Of Object)("HOUR", Function(a As Object()) DatePart(a, Function(d) d.Hour), True)
-            cn.CreateFunction(Of Object)("MINUTE", Function(a As Object()) DatePart(a, Function(d) d.Minute), True)
-            cn.CreateFunction(Of Object)("NOW", Function(a As Object()) IsoDate(Date.Now.AddMilliseconds(-Date.Now.Millisecond)), False)
             cn.CreateFunction(Of Object)("CDBL", Function(a As Object()) ToDouble(a(0)), True)
-            cn.CreateFunction(Of Object)("VAL", Function(a As Object()) If(IsNull(a(0)), CObj(DBNull.Value), Conversion.Val(a(0).ToString)), True)
-            cn.CreateFunction(Of Object)("NZ", Function(a As Object()) If(IsNull(a(0)), If(a.Length > 1, a(1), CObj("")), a(0)), True)
-            cn.CreateFunction(Of Object)("UCASE", Function(a As Object()) If(IsNull(a(0)), a(0), CObj(a(0).ToString.ToUpperInvariant)), True)
         End Sub
         Private Shared Function IsNull(v As Object) As Boolean
             Return v Is Nothing OrElse Convert.IsDBNull(v)
@@ -1249,8 +1225,6 @@ Namespace System.Data.OleDb
                     Dim nm As String = "@" & sql.Substring(i + 1, j - i - 1)
                     If Not names.Contains(nm, StringComparer.OrdinalIgnoreCase) Then names.Add(nm)   ' one value for each name, as Jet binds them
                     toks.Add(New Tok(TK.Param, nm))
-                ElseIf c = "&"c Then
-                    toks.Add(New Tok(TK.Punct, "||"))
                 ElseIf (c = "<"c OrElse c = ">"c OrElse c = "!"c) AndAlso j < n AndAlso (sql(j) = "="c OrElse sql(j) = ">"c) Then
                     j += 1
                     toks.Add(New Tok(TK.Punct, sql.Substring(i, 2)))

@@ -152,6 +152,21 @@ Public Class HistoryTests
         Assert.Equal(BDT.Strm.OutV(1), CDbl(t.Rows(0)("RVAL")), 6)
     End Sub
 
+    <Fact>
+    Public Sub AnOldMdbHistoryIsConvertedWhenTheTaskLooksForItsHistory()
+        ' <task>.MDB of an older version: IsHistPresent (task open, menus) makes <task>.ACCDB from it, rows and all
+        File.Copy(PathTo.Conf & "TEMP_HST.ACCDB", Dir & "HTASK.MDB")
+        Dim cnn = GetOleDbConnection("MDB", Dir & "HTASK.MDB")
+        Assert.True(IsNonQueryExecuted(cnn, New List(Of String) From {
+            "INSERT INTO HIST (QTP,QID,QNM,CID,CNM) VALUES('MF',1,'S1',0,'')",
+            "INSERT INTO HIST2 (IDX,DTM,CD,QUT,MTP,MTAG,MVAL,RVAL,MERR) VALUES(1,#3/5/24 14:00:00#,60,'kg/s','M','FI01',100,102.5,.5)"}))
+        cnn.Close()
+        Assert.True(IsHistPresent())
+        Dim t = StoredS1()
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal(102.5, CDbl(t.Rows(0)("RVAL")))
+    End Sub
+
     ''' <summary>Every cell value of a workbook, read with the program's EPPlus.</summary>
     Private Shared Function CellValues(ByVal Book As String) As List(Of Object)
         Dim Values As New List(Of Object)

@@ -38,4 +38,17 @@ Public Class ImportTests
         CheckListImport(DefineSource("MDB", "ACC1", f, Boxes:=NarrowBoxes()), "ACC1")
     End Sub
 
+    <Fact>
+    Public Sub ExcelSource()
+        Dim f As String = Path.Combine(WorkDir, "PLANT.XLSX")
+        MakeNarrowWorkbook(f)
+        CheckListImport(DefineSource("XLS", "XLS1", f, Boxes:=NarrowBoxes()), "XLS1")
+    End Sub
+    <Fact>
+    Public Sub TextSource()
+        MakeNarrowText(Path.Combine(WorkDir, "TXT", "PLANT.CSV"))
+        Dim Boxes = NarrowBoxes()
+        Boxes(10) = "PLANT"
+        CheckListImport(DefineSource("TXT", "TXT1", WorkDir & "\TXT\", Boxes:=Boxes), "TXT1")
+    End Sub
 End Class

@@ -51,7 +51,7 @@ Namespace Microsoft.Office.Interop.Access
                 Using cnn As New OleDbConnection("Data Source=" & src)
                     cnn.Open()
                     Using cmd = cnn.CreateCommand()
-                        cmd.CommandText = "VACUUM INTO " & "'" & dst.Replace("'", "''") & "'"
+                        cmd.CommandText = "VACUUM INTO " & "'" & JetSql.NativePath(dst).Replace("'", "''") & "'"
                         cmd.ExecuteNonQuery()
                     End Using
                 End Using
@@ -183,7 +183,7 @@ Namespace ADOX
             Dim file As String = cnn.DataSource
             If IO.File.Exists(file) Then Throw New IO.IOException("Database already exists.")
             JetSql.EnsureProvider()
-            Using cn As New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = file, .Mode = SqliteOpenMode.ReadWriteCreate, .Pooling = False}.ToString)
+            Using cn As New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = JetSql.NativePath(file), .Mode = SqliteOpenMode.ReadWriteCreate, .Pooling = False}.ToString)
                 cn.Open()
                 Using cmd = cn.CreateCommand()
                     cmd.CommandText = "CREATE TABLE t_(a); DROP TABLE t_"

@@ -163,7 +163,7 @@ Namespace System.Data.OleDb
             If IsAccessFile Then
                 Dim file As String = DataSource
                 If Not IO.File.Exists(file) Then Throw New OleDbException("Could not find file '" & file & "'.", -2147467259, Nothing)
-                Dim sb As New SqliteConnectionStringBuilder With {.DataSource = file, .Mode = SqliteOpenMode.ReadWrite, .Pooling = False}
+                Dim sb As New SqliteConnectionStringBuilder With {.DataSource = JetSql.NativePath(file), .Mode = SqliteOpenMode.ReadWrite, .Pooling = False}
                 Dim cn As New SqliteConnection(sb.ToString)
                 Try
                     JetSql.EnsureProvider()
@@ -992,6 +992,28 @@ Namespace System.Data.OleDb
             End Try
             _provider = True
         End Sub
+
+        ''' <summary>
+        ''' The file as the native engine must name it: the program writes paths with backslashes and in any case, which
+        ''' Mono's file functions map (MONO_IOMAP) but SQLite does not. Each part is matched as the folder spells it.
+        ''' </summary>
+        Public Shared Function NativePath(file As String) As String
+            If IO.Path.DirectorySeparatorChar = "\"c Then Return file
+            Dim parts = file.Replace("\"c, "/"c).Split("/"c)
+            Dim p As String = If(parts(0) = "", "/", parts(0))
+            For i As Integer = 1 To parts.Length - 1
+                If parts(i) = "" Then Continue For
+                Dim exact As String = IO.Path.Combine(p, parts(i))
+                Dim found As String = Nothing
+                Try
+                    found = IO.Directory.GetFileSystemEntries(p).FirstOrDefault(Function(e) IO.Path.GetFileName(e) = parts(i))
+                    If found Is Nothing Then found = IO.Directory.GetFileSystemEntries(p).FirstOrDefault(Function(e) String.Equals(IO.Path.GetFileName(e), parts(i), StringComparison.OrdinalIgnoreCase))
+                Catch
+                End Try
+                p = If(found, exact)
+            Next
+            Return p
+        End Function
 
         Public Shared Function IsoDate(d As Date) As String
             If d.Millisecond = 0 Then Return d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)

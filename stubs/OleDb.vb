@@ -162,7 +162,7 @@ Namespace System.Data.OleDb
             If _cs = "" Then Throw New InvalidOperationException("The ConnectionString property has not been initialized.")
             If IsAccessFile Then
                 Dim file As String = DataSource
-                If Not IO.File.Exists(file) Then Throw New OleDbException("Could not find file '" & file & "'.", -2147467259, Nothing)
+                If Not IO.File.Exists(JetSql.NativePath(file)) Then Throw New OleDbException("Could not find file '" & file & "'.", -2147467259, Nothing)
                 Dim sb As New SqliteConnectionStringBuilder With {.DataSource = JetSql.NativePath(file), .Mode = SqliteOpenMode.ReadWrite, .Pooling = False}
                 Dim cn As New SqliteConnection(sb.ToString)
                 Try

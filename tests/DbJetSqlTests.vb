@@ -112,6 +112,13 @@ Public Class DbJetSqlTests
     End Sub
 
     <Fact>
+    Public Sub PathsAsTheProgramWritesThemOpen()
+        ' PathTo.Conf & "DSOURCES.ACCDB": backslashes, and letters in another case than the folder's
+        Dim cnn = GetOleDbConnection("MDB", Dir & "\t.accdb")
+        Assert.True(DoesTableExist(cnn, "HIST"))
+    End Sub
+
+    <Fact>
     Public Sub ParametersBindByPositionAndOneValueEachName()
         Dim cnn = GetOleDbConnection("MDB", DbFile)
         cnn.Open()

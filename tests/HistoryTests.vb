@@ -55,20 +55,24 @@ Public Class HistoryTests
     End Function
 
     <Fact>
-    Public Sub HistoryCreatedStoredThinnedExportedAndTrended()
+    Public Sub HistoryCreatedStoredThinnedExportedAndTrendedFromTheMenus()
         Dim F As frmGUI = TestApp.MainWindow()
         F.SetAllMenus()
         Assert.True(F.mnuTaskHistory0.Enabled)
         F.mnuTaskHistory0.PerformClick()
         Assert.True(File.Exists(Dir & "HTASK.ACCDB"))
 
-        ' the solved results of two balance times, stored from Task > history > store results
+        ' the solved results of two balance times: the first by Task > history > store results, the second by choose
+        ' a time stamp, whose dialog offers the balance time
         Dim Reconciled As New List(Of Double)
+        Dialogs.OnForm = Sub(Frm As Form)
+                             If TypeOf Frm Is frmHist Then DirectCast(Frm, frmHist).cmdOK.PerformClick()
+                         End Sub
         For k As Integer = 0 To 1
             SolveAt("05.03.2024 1" & (4 + k) & ":00", 100 + 10 * k)
             Reconciled.Add(BDT.Strm.OutV(1))
             F.SetAllMenus()
-            F.mnuTaskHistory1.PerformClick()
+            If k = 0 Then F.mnuTaskHistory1.PerformClick() Else F.mnuTaskHistory2.PerformClick()
         Next
         Dim t = StoredS1()
         Assert.Equal(2, t.Rows.Count)

@@ -999,6 +999,7 @@ Namespace System.Data.OleDb
         ''' </summary>
         Public Shared Function NativePath(file As String) As String
             If IO.Path.DirectorySeparatorChar = "\"c Then Return file
+            If IO.File.Exists(file.Replace("\"c, "/"c)) Then Return file.Replace("\"c, "/"c)
             Dim parts = file.Replace("\"c, "/"c).Split("/"c)
             Dim p As String = If(parts(0) = "", "/", parts(0))
             For i As Integer = 1 To parts.Length - 1

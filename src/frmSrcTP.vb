@@ -56,13 +56,13 @@ Partial Public Class frmSrc
                 With dbgSource
                     .Columns(0).Width = cTot * 0.2
                     .Columns(1).Width = cTot * 0.4
-                    ' Columns 2 and 4 get zero width as well as being hidden, so the label loop
-                    ' below collapses their text boxes.
+                    ' Columns 2 and 4 get their least width as well as being hidden, so the label
+                    ' loop below collapses their text boxes.
                     .Columns(2).Visible = False
-                    .Columns(2).Width = 0
+                    .Columns(2).Width = .Columns(2).MinimumWidth
                     .Columns(3).Width = cTot * 0.4
                     .Columns(4).Visible = False
-                    .Columns(4).Width = 0
+                    .Columns(4).Width = .Columns(4).MinimumWidth
                 End With
                 txtGrid0.Width = dbgSource.Columns(0).Width
                 txtGrid1.Width = dbgSource.Columns(1).Width
@@ -82,8 +82,8 @@ Partial Public Class frmSrc
             Case "IP21"
                 With dbgSource
                     .Columns(0).Width = cTot * 0.2
-                    .Columns(1).Width = 0
-                    .Columns(2).Width = 0
+                    .Columns(1).Width = .Columns(1).MinimumWidth
+                    .Columns(2).Width = .Columns(2).MinimumWidth
                     .Columns(3).Width = cTot * 0.4
                     .Columns(4).Width = cTot * 0.4
                     .Columns(1).Visible = False

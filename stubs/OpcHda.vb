@@ -9,6 +9,7 @@ Namespace GBHDAAutomation
         Function GetOPCHDAServers(Optional Node As Object = Nothing) As Object
     End Interface
 
+    <Serializable>
     Public Class OPCHDAServer
         Implements IOPCHDAAutoServer
         Friend Data As ServerStandIn.HistData
@@ -79,18 +80,20 @@ Namespace GBHDAAutomation
         End Sub
         Public Sub MoveDown(Branch As String)
         End Sub
-        Public ReadOnly Property OPCHDABranches As Object()
+        ''' <summary>Names of the branches and leaves as the automation server gives them: arrays that start at 1.</summary>
+        Public ReadOnly Property OPCHDABranches As Object
             Get
-                Return New Object() {}
+                Return Array.CreateInstance(GetType(Object), {0}, {1})
             End Get
         End Property
-        Public ReadOnly Property OPCHDALeaves As Object()
+        Public ReadOnly Property OPCHDALeaves As Object
             Get
-                Dim l As New List(Of Object)
+                Dim l As Array = Array.CreateInstance(GetType(Object), {mSrv.Data.Samples.Count}, {1})
+                Dim i As Integer = 1
                 For Each k In mSrv.Data.Samples.Keys
-                    l.Add(k)
+                    l.SetValue(k, i) : i += 1
                 Next
-                Return l.ToArray()
+                Return l
             End Get
         End Property
         Public Function GetItemID(Leaf As String) As String
@@ -122,12 +125,14 @@ Namespace GBHDAAutomation
         End Property
     End Class
 
+    <Serializable>
     Public Class OPCHDAItem
         Public ItemID As String
         Public ClientHandle As Integer
         Public ServerHandle As Integer
     End Class
 
+    <Serializable>
     Public Class OPCHDAItems
         Private ReadOnly mSrv As OPCHDAServer
         Private ReadOnly mItems As New List(Of OPCHDAItem)

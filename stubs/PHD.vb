@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 Imports StandIns
 
 Namespace VisualPHD
-    <ProgId("VisualPHD.Data"), ComVisible(True)>
+    <ProgId("VisualPHD.Data"), ComVisible(True), Serializable>
     Public Class Data
         Friend Hist As ServerStandIn.HistData
         Private mHost As String = ""
@@ -56,6 +56,7 @@ Namespace VisualPHD
         End Sub
     End Class
 
+    <Serializable>
     Public Class PHDTags
         Private ReadOnly mOwner As Data
         Friend ReadOnly All As New List(Of PHDTag)
@@ -84,6 +85,7 @@ Namespace VisualPHD
         End Sub
     End Class
 
+    <Serializable>
     Public Class PHDTag
         Private ReadOnly mOwner As Data
         Public ReadOnly TagName As String

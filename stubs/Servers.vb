@@ -10,6 +10,7 @@ Imports System.Text.RegularExpressions
 Imports Microsoft.Data.Sqlite
 
 Namespace StandIns
+    <Serializable>
     Public Class HistSample
         Public Time As Date
         Public Value As Double
@@ -235,7 +236,8 @@ Namespace StandIns
         End Function
 
         '---------------- historians: samples of each tag from <server>.CSV ----------------
-        Public Class HistData
+        <Serializable>
+    Public Class HistData
             Public Samples As New Dictionary(Of String, List(Of HistSample))(StringComparer.OrdinalIgnoreCase)
             Public Units As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             Public Descriptions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)

@@ -28,8 +28,11 @@ Public Module ImportData
     End Property
 
     ''' <summary>Start behind the edition check, with messages to the log, an empty source list and a fresh server folder.</summary>
+    Private Saved As (AppVersion As Integer, AutoMode As Boolean, AutoTime2 As String, Conf As String, Log As String)
+
     Public Sub Start()
         TestApp.Start()
+        Saved = (TSK.AppVersion, TSK.AutoMode, TSK.AutoTime2, PathTo.Conf, RF.LOG)
         TSK.AppVersion = 3
         TSK.AutoMode = True
         RF.LOG = Path.Combine(WorkDir, "IMPORT.LOG")
@@ -51,10 +54,32 @@ Public Module ImportData
         Cn.GetField("OpenOther").SetValue(Nothing, Open)
     End Sub
 
-    ''' <summary>Time stamps of the readings: inside the hour ending at BalEnd.</summary>
+    ''' <summary>Puts back what Start changed: edition, unattended mode, paths; closes the sources.</summary>
+    Public Sub Finish()
+        CloseSources()
+        TSK.AppVersion = Saved.AppVersion : TSK.AutoMode = Saved.AutoMode : TSK.AutoTime2 = Saved.AutoTime2
+        PathTo.Conf = Saved.Conf : RF.LOG = Saved.Log
+    End Sub
+
+    ''' <summary>
+    ''' Time stamps of the readings: the start and the middle of the hour ending at BalEnd, so that their plain average
+    ''' is also the time-weighted one the historians compute.
+    ''' </summary>
     Public Function ReadingTime(k As Integer) As Date
-        Return BalEnd.AddMinutes(-45 + 30 * k)
+        Return BalEnd.AddMinutes(-60 + 30 * k)
     End Function
+
+    ''' <summary>The data file of a historian (OPC HDA, PI, PHD) in the server folder: tag;time;value[;unit].</summary>
+    Public Sub MakeHistorian(ByVal Server As String)
+        Dim Lines As New List(Of String)
+        For i As Integer = 0 To Tags.Length - 1
+            For k As Integer = 0 To Readings(i).Length - 1
+                Lines.Add(Tags(i) & ";" & ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss") & ";" &
+                          Readings(i)(k).ToString(Globalization.CultureInfo.InvariantCulture) & If(k = 0, ";" & If(i = 3, "C", "T/H"), ""))
+            Next k
+        Next i
+        File.WriteAllLines(Path.Combine(StandIns.ServerStandIn.DataFolder, Server & ".CSV"), Lines)
+    End Sub
 
     ''' <summary>An SQLite file with the narrow table VTAB(D, TAG, V) of the readings and TAGS(TAG, UNIT).</summary>
     Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Extra As String = "")

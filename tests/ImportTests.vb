@@ -2,9 +2,14 @@ Imports System.IO
 
 ''' <summary>Data sources of each type: defined in the source screen, checked, their tags listed, values imported.</summary>
 Public Class ImportTests
+    Implements IDisposable
 
     Public Sub New()
         ImportData.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ImportData.Finish()
     End Sub
 
     ''' <summary>The source just defined: checked by the screen, its tags listed, and the task imported from it.</summary>
@@ -50,5 +55,10 @@ Public Class ImportTests
         Dim Boxes = NarrowBoxes()
         Boxes(10) = "PLANT"
         CheckListImport(DefineSource("TXT", "TXT1", WorkDir & "\TXT\", Boxes:=Boxes), "TXT1")
+    End Sub
+    <Fact>
+    Public Sub OpcHdaSource()
+        MakeHistorian("HDA.PLANT")
+        CheckListImport(DefineSource("OPC", "OPC1", "localhost", Srv:="HDA.PLANT"), "OPC1")
     End Sub
 End Class

@@ -1,5 +1,5 @@
 ' Stand-in for the Honeywell PHD automation object (ProgID "VisualPHD.Data", reached late-bound): no PHD server can be had
-' here. HostName names the historian data file (stubs/Servers.vb); Fetch reduces the samples of each tag to one value per
+' here. HostName names the historian data file (stubs/Servers.vb) and fills Tags with the host's tags; Fetch reduces the samples of each tag to one value per
 ' reduction period (average, first, last, minimum, maximum) placed before, around or after each time from StartTime to
 ' EndTime; Modify and Remove write to the data.
 Imports System.Runtime.InteropServices
@@ -33,6 +33,11 @@ Namespace VisualPHD
                 Hist = ServerStandIn.ReadHistorian(value)
                 If Hist Is Nothing Then Throw New COMException("PHD host '" & value & "' not reachable")
                 mHost = value
+                ' On connecting, the tag collection holds the tags of the host.
+                Tags.RemoveAll()
+                For Each t In Hist.Samples.Keys
+                    Tags.Add(t)
+                Next
             End Set
         End Property
 
@@ -105,11 +110,11 @@ Namespace VisualPHD
             End Get
         End Property
 
-        ''' <summary>DBNull for a tag the server knows, an error text otherwise.</summary>
+        ''' <summary>The check of the tag on the host: 0 for a tag the host knows, -1 for one it does not.</summary>
         Public ReadOnly Property CheckError As Object
             Get
-                If mOwner.Hist IsNot Nothing AndAlso mOwner.Hist.Has(TagName) Then Return DBNull.Value
-                Return "Tag not found"
+                If mOwner.Hist IsNot Nothing AndAlso mOwner.Hist.Has(TagName) Then Return 0
+                Return -1
             End Get
         End Property
 

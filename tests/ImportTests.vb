@@ -20,7 +20,7 @@ Public Class ImportTests
         Assert.Contains(Msg(1399, -1), LogText().Substring(Log0))
         ReadSources("", "")
         Dim Idx As Integer = GetSourceIdx(ID)
-        Assert.True(Idx > 0, LogText())
+        Assert.True(Idx > 0, "sources " & src.n & " " & String.Join(",", If(src.ID, New String() {})) & " " & LogText())
         ReDim ImpTag(src.n)
         LoadTagList(Idx)
         Dim Listed As New List(Of String)
@@ -60,5 +60,17 @@ Public Class ImportTests
     Public Sub OpcHdaSource()
         MakeHistorian("HDA.PLANT")
         CheckListImport(DefineSource("OPC", "OPC1", "localhost", Srv:="HDA.PLANT"), "OPC1")
+    End Sub
+    <Fact>
+    Public Sub PiSource()
+        MakeHistorian("PISRV")
+        Dim Boxes As New Dictionary(Of Integer, String) From {{10, "PI"}, {11, "TAG"}, {12, "TIME"}, {13, "VALUE"}}
+        CheckListImport(DefineSource("PIS", "PI1", "", Srv:="PISRV", Boxes:=Boxes), "PI1")
+    End Sub
+
+    <Fact>
+    Public Sub PhdSource()
+        MakeHistorian("PHDHOST")
+        CheckListImport(DefineSource("PHD", "PHD1", "", Srv:="PHDHOST"), "PHD1")
     End Sub
 End Class

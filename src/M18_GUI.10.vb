@@ -180,7 +180,7 @@ Partial Module M18_GUI
 		DataNb(4) = Msg(872, 0) : DataNb(5) = Msg(866, 0) : DataNb(6) = Msg(243, 0) : DataNb(7) = Msg(408, 0)
 		DataNb(8) = Msg(877, 0) : DataNb(0) = PrunedText(DataNb(0), "&")
 		Dim ExcSuffix As String  ' -> Data
-		ExcSuffix = Msg(2353, -1)
+		ExcSuffix = PrunedText(Msg(2353, -1), "&") ' the menu caption without its accelerator
 		DataN = {"", UCase(Msg(1963, -1)), Msg(261, -1), Msg(868, -1), Msg(872, -1), Msg(866, -1), Msg(243, -1), Msg(408, -1), Msg(877, -1)}
 		For J = 1 To UBound(DataNb) : DataN(J) = DataN(J) & ":  " & ExcSuffix : Next J
 		' -> Read the data (pres. values or differences)
@@ -193,7 +193,8 @@ Partial Module M18_GUI
 		MxA = New String()(,) {UDE, Aeb, V, Eps, X, P, T, NC, S}
 		Dim LastElement As Integer : LastElement = -1
 		For J = 0 To UBound(MxA) ' -> Control elimination of empty matrices
-			If (MxA(J).Length > 0 AndAlso MxA(J)(0, 0) <> "") Then
+			' GetDataPreproc gives Nothing for a type no preprocessing uses.
+			If (MxA(J) IsNot Nothing AndAlso MxA(J).Length > 0 AndAlso MxA(J)(0, 0) <> "") Then
 				LastElement += 1 : MxA(LastElement) = MxA(J) : DataN(LastElement) = DataN(J)
 				DataNb(LastElement) = DataNb(J) : MxH(LastElement) = MxH(J) : MxF(LastElement) = MxF(J)
 			End If 	' Remove empty elements from the array

@@ -320,10 +320,13 @@ Partial Module M50_Excel
 				
 				Try
 					' strFrm is 1-based per column. "@" keeps the cell as text; other cells become
-					' Double when IsAppDbl parses them. If strFrm is too short, the cell stays a
-					' string.
-					If strFrm(c + 1) <> "@" Then
-						If IsAppDbl(strArr2D(i, c), dblVal) Then
+					' Double when the whole text is a number (IsAppDbl's rule of the decimal point,
+					' but IsAppDbl accepts any text that is not empty, so titles and headers would
+					' become 0). If strFrm is too short, the cell stays a string.
+					If strFrm(c + 1) <> "@" AndAlso strArr2D(i, c) IsNot Nothing Then
+						Dim Txt As String = strArr2D(i, c).Trim
+						Dim Cult As Globalization.CultureInfo = If(Txt.IndexOf(",") < 0, Globalization.CultureInfo.InvariantCulture, Globalization.CultureInfo.CurrentCulture)
+						If Double.TryParse(Txt, Globalization.NumberStyles.Float, Cult, dblVal) Then
 							objArr2D(i, c) = dblVal
 						End If
 					End If

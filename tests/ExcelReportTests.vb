@@ -172,6 +172,22 @@ Public Class ExcelReportTests
                 Dim Imb As Double = BDT.Strm.InV(3) - BDT.Strm.InV(1) - BDT.Strm.InV(2)
                 Assert.Equal(Imb, CDbl(Ws.Cells(RowOf(Ws, "N1"), 2).Value), 9)
             End Using
+            ' Preprocessing (confirmed): S2 given by an equation, its value before and after; the
+            ' headers of number columns stay text.
+            Dim In2 As Double = BDT.Strm.InV(2)
+            BDT.UDE.n = 1 : BDT.UDE.ID = {"", "P1"} : BDT.UDE.Desc = {"", ""} : BDT.UDE.Body = {"", "7.5"} : BDT.UDE.Used = {0, 0}
+            BDT.PrepS(2).UDE = 1
+            Done = False
+            AcceptDialogs(Function() Done)
+            PreprocToExcel(Nothing)
+            Done = True
+            Using P As New ExcelPackage(Written())
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(1)
+                Dim R As Integer = RowOf(Ws, "S2", 2)
+                Assert.Equal(In2, CDbl(Ws.Cells(R, 5).Value), 9)
+                Assert.Equal(7.5, CDbl(Ws.Cells(R, 9).Value), 9)
+                Assert.StartsWith("PRE-", Ws.Cells(R - 1, 9).Text)
+            End Using
         Finally
             Reset()
         End Try

@@ -1481,18 +1481,31 @@ Module M53_EPPlus
     ''' <summary>
     ''' Opens the file with its associated program when an Excel viewer is present. Otherwise the
     ''' file is converted to HTML and the HTML is opened. Nothing opens when no HTML file was
-    ''' produced.
+    ''' produced, nor when no program here opens the document (as with no viewer found: the file
+    ''' stays written and no error is shown).
     ''' </summary>
     Public Sub StartExcelViewer(FullNameXLSX As String, Optional Ext As String = ".XLSX")
         Dim blnOK As Boolean = HasExcelViewer(Ext)
         If blnOK Then
-            Process.Start(FullNameXLSX)
+            OpenDocument(FullNameXLSX)
         Else        ' If no Excel, try to find Libre viewers
             Dim HtmlPath As String = ""
             ConvertXlsxToHtml(FullNameXLSX, HtmlPath)
             If HtmlPath = "" Then Exit Sub  ' Not found any viewer
-            Process.Start(HtmlPath)
+            OpenDocument(HtmlPath)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Opens a document with the program the system associates with it. Mono without a desktop
+    ''' handler refuses a document that is not a program ("Access denied").
+    ''' </summary>
+    Private Sub OpenDocument(ByVal FullName As String)
+        Try
+            Process.Start(FullName)
+        Catch ex As System.ComponentModel.Win32Exception
+            ' As with no viewer found: the file stays where it was written.
+        End Try
     End Sub
 
     ''' <summary>

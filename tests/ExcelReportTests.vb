@@ -58,17 +58,6 @@ Public Class ExcelReportTests
     End Function
 
     ''' <summary>
-    ''' The program opens each workbook it writes in a viewer; Mono cannot start a program for a
-    ''' document ("Access denied") once the file is written.
-    ''' </summary>
-    Private Shared Sub RunWithViewer(ByVal Job As Action)
-        Try
-            Job()
-        Catch ex As System.ComponentModel.Win32Exception
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' Accepts each modal dialog that opens (an InputBox keeps its proposed text) until Finished.
     ''' </summary>
     Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean))
@@ -124,7 +113,7 @@ Public Class ExcelReportTests
                 P.Workbook.Worksheets("REPORT").Cells("A6").Value = "#U:[MF<S3>]#"
                 P.Save()
             End Using
-            RunWithViewer(Sub() TestApp.MainWindow().SolverReport_Click(4))
+            TestApp.MainWindow().SolverReport_Click(4)
             Using P As New ExcelPackage(New FileInfo(WRK.Path & WRK.JustName & ".XLSX"))
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("REPORT")
                 Assert.Equal(GetAppCapt(True), Ws.Cells("A1").Text)
@@ -243,7 +232,7 @@ Public Class ExcelReportTests
             Assert.Equal("FLOWS", F.lstSheets0.Items(0).ToString)
             F.lblOpening20.Text = "14.12.2026 00:00"
             F.lblClosing20.Text = "14.12.2026 23:00"
-            RunWithViewer(AddressOf F.CreateReports)
+            F.CreateReports()
             Using P As New ExcelPackage(New FileInfo(PathTo.UserReport & "DAILY261214.XLSX"))
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("FLOWS")
                 Assert.Equal(GetAppDate(CDate("2026-12-14")), Ws.Cells("A1").Text)

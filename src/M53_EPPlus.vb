@@ -1311,6 +1311,13 @@ Module M53_EPPlus
                         vsFrm = vvFrm(i)
                         Dim ArrExc(,) As String = GetExcelWholeArr(HeadLines, LastRow, UpRows, vsCol, vsFrm, arr2D)
                         LastRow = UBound(ArrExc)
+                        ' A leading apostrophe marks a text entry for Excel, which drops it; the
+                        ' cells written here take the text without it.
+                        For Each r In Enumerable.Range(0, ArrExc.GetLength(0))
+                            For Each c2 In Enumerable.Range(0, ArrExc.GetLength(1))
+                                If Left(ArrExc(r, c2), 1) = "'" Then ArrExc(r, c2) = Mid(ArrExc(r, c2), 2)
+                            Next
+                        Next
                         ' Set cells number format
                         For c = 1 To GetMin(New Integer() {UpRows, UBound(vsFrm)})
                             vntCol = Sheet.Cells(HeadLines + 1, c)
@@ -1337,9 +1344,10 @@ Module M53_EPPlus
                         vntCol = Sheet.Cells(1, 1)                                      ' first cell in the range
                         vntFrm = Sheet.Cells(1, 1).Offset(LastRow - 1, UpRows - 1)      ' final cell in the range
                         strRange = String.Format("{0}:{1}", vntCol, vntFrm)
-                        ' All texts, headers included, are written first. The numeric pass below
-                        ' then overwrites the data block.
-                        Sheet.Cells(strRange).Value = ArrExc
+                        ' All texts, headers included, are written first, numbers as numbers in the
+                        ' columns not formatted as text ("@"). The numeric pass below then overwrites
+                        ' the data block.
+                        Sheet.Cells(strRange).Value = GetObjectArray(ArrExc, vsFrm)
                         If blnFmt Then
                             ' Set all cells a Num format
                             Dim c0 As Integer = arr2D.GetUpperBound(0)
@@ -1473,18 +1481,31 @@ Module M53_EPPlus
     ''' <summary>
     ''' Opens the file with its associated program when an Excel viewer is present. Otherwise the
     ''' file is converted to HTML and the HTML is opened. Nothing opens when no HTML file was
-    ''' produced.
+    ''' produced, nor when no program here opens the document (as with no viewer found: the file
+    ''' stays written and no error is shown).
     ''' </summary>
     Public Sub StartExcelViewer(FullNameXLSX As String, Optional Ext As String = ".XLSX")
         Dim blnOK As Boolean = HasExcelViewer(Ext)
         If blnOK Then
-            Process.Start(FullNameXLSX)
+            OpenDocument(FullNameXLSX)
         Else        ' If no Excel, try to find Libre viewers
             Dim HtmlPath As String = ""
             ConvertXlsxToHtml(FullNameXLSX, HtmlPath)
             If HtmlPath = "" Then Exit Sub  ' Not found any viewer
-            Process.Start(HtmlPath)
+            OpenDocument(HtmlPath)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Opens a document with the program the system associates with it. Mono without a desktop
+    ''' handler refuses a document that is not a program ("Access denied").
+    ''' </summary>
+    Private Sub OpenDocument(ByVal FullName As String)
+        Try
+            Process.Start(FullName)
+        Catch ex As System.ComponentModel.Win32Exception
+            ' As with no viewer found: the file stays where it was written.
+        End Try
     End Sub
 
     ''' <summary>
@@ -2235,12 +2256,15 @@ Module M53_EPPlus
         G_SeriousErr = False
         G_PathToXltAct = G_AutoPathToXltAct
         G_PathToXlsAct = G_AutoPathToXlsAct
+        ' The period ends at G_AutoPeriodEnd and covers G_AutoRepDays days, or the month so far.
+        Dim EndAN As Date = G_AutoPeriodEnd
+        InitReportRun(If(G_AutoRepDays = 0, GetMonth1st(EndAN, 0), DateAdd(DateInterval.Day, -G_AutoRepDays + 1, EndAN)), EndAN)
         ' XLSX files
         Dim orgReportName As String = BookFullNameAct
         Dim OrigBk As String = IO.Path.ChangeExtension(BookFullNameAct, ".XLS")
-        Dim TempFN As String = BookFullNameAct.ToUpper
-        ' The name is upper-cased before the replacement, so "~tmpt" matches whatever its case.
-        Dim TmptName As String = TempFN.Replace("~TMPT", "")
+        Dim TempFN As String = BookFullNameAct
+        ' "~tmpt" is removed whatever its case; the path keeps its own case for case-sensitive file systems.
+        Dim TmptName As String = System.Text.RegularExpressions.Regex.Replace(TempFN, "~TMPT", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         Call KillFile(TmptName)
         '---------------------------------------------------------------
         ' Variables
@@ -2267,13 +2291,9 @@ Module M53_EPPlus
     End Sub
 
     ''' <summary>
-    ''' Resets the reference and source state, derives the period and runs all selected groups. It
-    ''' clears the state again afterwards, so nothing carries over into the next run.
+    ''' Resets the reference and source state and derives the report period from its two ends.
     ''' </summary>
-    Public Sub RunReportEPPLus(BegDate24 As Date, EndDate24 As Date, TheCount As Integer)
-        ' Using EPPlus to create file in .XLSX format
-        If Not G_EPPlus Then Exit Sub
-        '
+    Private Sub InitReportRun(BegDate24 As Date, EndDate24 As Date)
         ReDim InUse.E(1, 0)
         ReDim InUse.s(1, 0)
         ReDim InUse.R(1, 0)
@@ -2301,6 +2321,17 @@ Module M53_EPPlus
         If G_PeriodLen < 1 Then G_PeriodLen = 1
         Count_R = 0 : Count_S = 0 : Count_E = 0 : Count_U = 0
         gstrUserName = USR.ID
+    End Sub
+
+    ''' <summary>
+    ''' Resets the reference and source state, derives the period and runs all selected groups. It
+    ''' clears the state again afterwards, so nothing carries over into the next run.
+    ''' </summary>
+    Public Sub RunReportEPPLus(BegDate24 As Date, EndDate24 As Date, TheCount As Integer)
+        ' Using EPPlus to create file in .XLSX format
+        If Not G_EPPlus Then Exit Sub
+        '
+        InitReportRun(BegDate24, EndDate24)
 
         Call ProcessTempEPPlus(TheCount)
         ' Clean the APP after processing
@@ -2379,11 +2410,12 @@ Module M53_EPPlus
                     End If
 
                     BlnIsRealXls = IsRealXls(ReportFN)
-                    ' The report is a copy of the template with "~TMPT" removed from the name. The
+                    ' The report is a copy of the template in the report folder, named as the
+                    ' template without "~TMPT" and coded with the closing date when asked. The
                     ' package below opens that copy, not the template.
-                    RepName = ReportFN.Replace("~TMPT.XLSX", ".XLSX")
+                    RepName = G_PathToXlsAct & GetCodedName(AppendDateCode, NewRepName.Replace("~TMPT", ""), G_PeriodEnd) & ".XLSX"
                     If Not BlnIsRealXls Then KillFile(RepName)
-                    BookFullNameAct = ReportFN
+                    BookFullNameAct = RepName
                     Dim blnOK As Boolean = APIFileCopy(ReportFN, RepName, 0)
 
                     Dim FiInp As FileInfo = New FileInfo(RepName)

@@ -1,4 +1,4 @@
-Imports System.Math
+﻿Imports System.Math
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Threading
@@ -102,6 +102,9 @@ Partial Public Class frmGUI
     Private Sub frmGUI_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' InitializeComponent sizes the window before the default instance exists.
         If Not Me.IsHandleCreated OrElse Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        ' The title shown while no task is open stays in the middle of the window.
+        Panel1.Left = Math.Max(0, (ClientSize.Width - Panel1.Width) \ 2)
+        Panel1.Top = Math.Max(0, (ClientSize.Height - Panel1.Height) \ 2)
         GUI_Form_Resize()
     End Sub
 
@@ -159,15 +162,27 @@ Partial Public Class frmGUI
             Exit Sub
         End If
         If e.Button <> MouseButtons.Left Then Exit Sub
+        If L_InMouseWork Then Exit Sub
         mdown = True
         FindActiveItem(X, Y)
-        Select Case WorkMode.wMode
-            Case 2 : NodeDown(e.Button, GetShift(), X, Y)
-            Case 3 : StrmDown(e.Button, GetShift(), X, Y)
-            Case 4 : ExchDown(e.Button, GetShift(), X, Y)
-            Case 5 : DescDown(e.Button, GetShift(), X, Y)
-        End Select
+        L_InMouseWork = True
+        Try
+            Select Case WorkMode.wMode
+                Case 2 : NodeDown(e.Button, GetShift(), X, Y)
+                Case 3 : StrmDown(e.Button, GetShift(), X, Y)
+                Case 4 : ExchDown(e.Button, GetShift(), X, Y)
+                Case 5 : DescDown(e.Button, GetShift(), X, Y)
+            End Select
+        Finally
+            L_InMouseWork = False
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' True while a press or release worker runs: a click that arrives while its dialog is open
+    ''' (Mono hands queued clicks to the window under the dialog) is not worked a second time.
+    ''' </summary>
+    Private L_InMouseWork As Boolean
 
     ''' <summary>
     ''' Previews what a drag or a stream being drawn would give; the workers of MouseUp commit it.
@@ -196,8 +211,11 @@ Partial Public Class frmGUI
                 If (100 < WorkMode.OMode AndAlso WorkMode.OMode < 100 + CFG.FractMax) OrElse
                    (400 < WorkMode.OMode AndAlso WorkMode.OMode < 400 + CFG.FractMax) Then
                     DrawLineShape(NewLine.X1, NewLine.Y1, X, Y - G_MenuH)
+                    DrawFixedSegments(WorkMode.OMode Mod 100 - 1)
                 ElseIf WorkMode.OMode = 701 AndAlso Dragging Then
-                    StrmMove(701, L_Dragged, X, Y, L_X1old, L_Y1old)
+                    ' The press (StrmDown) keeps the stream under the pointer in L_ActStrm; the
+                    ' move marks it as dragged.
+                    StrmMove(701, L_ActStrm, X, Y, L_X1old, L_Y1old)
                 Else
                     SetMousePointer(X, Y)
                 End If
@@ -206,13 +224,13 @@ Partial Public Class frmGUI
                     Dim R As Single = CSng(Math.Sqrt((X - NewBox.X1) ^ 2 + (Y - G_MenuH - NewBox.Y1) ^ 2))
                     DrawCircShape(NewBox.X1 - R, NewBox.Y1 - R, NewBox.X1 + R, NewBox.Y1 + R, True)
                 ElseIf (WorkMode.OMode = 701 OrElse WorkMode.OMode = 800) AndAlso Dragging Then
-                    ExchMove(WorkMode.OMode, L_Dragged)
+                    ExchMove(WorkMode.OMode, L_ActExch)
                 Else
                     SetMousePointer(X, Y)
                 End If
             Case 5
                 If WorkMode.OMode = 701 AndAlso Dragging Then
-                    DescMove(701, L_Dragged, X, Y, L_X1old, L_Y1old)
+                    DescMove(701, L_ActDesc, X, Y, L_X1old, L_Y1old)
                 Else
                     SetMousePointer(X, Y)
                 End If
@@ -222,14 +240,34 @@ Partial Public Class frmGUI
     Private Sub frmGUI_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
         If e.Button <> MouseButtons.Left Then Exit Sub
         mdown = False
+        If L_InMouseWork Then Exit Sub
         MouseNow.X = e.X : MouseNow.Y = e.Y
-        Select Case WorkMode.wMode
-            Case 2 : NodeUp(e.X, e.Y)
-            Case 3 : StrmUp(e.Button, GetShift(), e.X, e.Y)
-            Case 4 : ExchUp(e.X, e.Y)
-            Case 5 : DescUp(e.X, e.Y)
-        End Select
+        L_InMouseWork = True
+        Try
+            Select Case WorkMode.wMode
+                Case 2 : NodeUp(e.X, e.Y)
+                Case 3 : StrmUp(e.Button, GetShift(), e.X, e.Y)
+                Case 4 : ExchUp(e.X, e.Y)
+                Case 5 : DescUp(e.X, e.Y)
+            End Select
+        Finally
+            L_InMouseWork = False
+        End Try
         SetAllMenus()
+    End Sub
+
+    ''' <summary>
+    ''' The segments already clicked of a stream being drawn (SF, world units), drawn again over
+    ''' the window after the refresh that wipes the rubber band.
+    ''' </summary>
+    Private Sub DrawFixedSegments(ByVal Count As Integer)
+        If Count < 1 OrElse SF Is Nothing Then Exit Sub
+        Using Pn As New Pen(ColorTranslator.FromOle(RGB(255, 255, 255) - CFG.BColor), 1), G As Graphics = CreateGraphics()
+            For i As Integer = 1 To Math.Min(Count, UBound(SF))
+                G.DrawLine(Pn, CSng((SF(i).X1 - ZM.X1) * ZM.FactX), CSng((SF(i).Y1 - ZM.Y1) * ZM.FactY + G_MenuH),
+                           CSng((SF(i).X2 - ZM.X1) * ZM.FactX), CSng((SF(i).Y2 - ZM.Y1) * ZM.FactY + G_MenuH))
+            Next
+        End Using
     End Sub
 
     ''' <summary>
@@ -391,31 +429,14 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' Print preview of the schema: the displayed screen, or the whole schema when
-    ''' G_PrintWholeSchema is set.
+    ''' Print preview of the schema (ClsSchemaPreviewDialog): the displayed screen, or the whole
+    ''' schema when G_PrintWholeSchema is set, on one page or on four.
     ''' </summary>
     Public Sub PrintMyPreview()
-        Dim Doc As New Printing.PrintDocument
-        Doc.DocumentName = GetTaskCapt(False, True)
-        Doc.DefaultPageSettings.Landscape = True
-        AddHandler Doc.PrintPage, AddressOf PrintSchemaPage
-        dlgPrintPreview.Document = Doc
-        dlgPrintPreview.ShowDialog(Me)
+        Using Dlg As New ClsSchemaPreviewDialog
+            Dlg.ShowDialog(Me)
+        End Using
         DrawSchema(False)
-    End Sub
-
-    Private Sub PrintSchemaPage(ByVal sender As Object, ByVal e As Printing.PrintPageEventArgs)
-        Dim W, H As Integer
-        MaximumClientSize(Me, G_MenuH, G_HelpH, W, H)
-        Dim Fact As Single = CSng(Math.Min(e.MarginBounds.Width / Math.Max(W, 1), e.MarginBounds.Height / Math.Max(H, 1)))
-        Dim Saved As Graphics = gr
-        gr = e.Graphics
-        gr.SetClip(e.MarginBounds)
-        gr.TranslateTransform(e.MarginBounds.Left, e.MarginBounds.Top - G_MenuH * Fact)
-        gr.ScaleTransform(Fact, Fact)
-        DrawSchema(True)
-        gr = Saved
-        e.HasMorePages = False
     End Sub
 
     ''' <summary>

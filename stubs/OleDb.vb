@@ -87,7 +87,6 @@ Namespace System.Data.OleDb
 
     Public NotInheritable Class OleDbConnection
         Inherits DbConnection
-        Implements ICloneable
 
         ''' <summary>Opens a connection string that is not an Access file: the plant-server stand-ins (stubs/Servers.vb).</summary>
         Public Shared OpenOther As Func(Of OleDbConnection, DbConnection) = AddressOf StandIns.ServerStandIn.OpenOther
@@ -163,8 +162,8 @@ Namespace System.Data.OleDb
             If _cs = "" Then Throw New InvalidOperationException("The ConnectionString property has not been initialized.")
             If IsAccessFile Then
                 Dim file As String = DataSource
-                If Not IO.File.Exists(file) Then Throw New OleDbException("Could not find file '" & file & "'.", -2147467259, Nothing)
-                Dim sb As New SqliteConnectionStringBuilder With {.DataSource = file, .Mode = SqliteOpenMode.ReadWrite, .Pooling = False}
+                If Not IO.File.Exists(JetSql.NativePath(file)) Then Throw New OleDbException("Could not find file '" & file & "'.", -2147467259, Nothing)
+                Dim sb As New SqliteConnectionStringBuilder With {.DataSource = JetSql.NativePath(file), .Mode = SqliteOpenMode.ReadWrite, .Pooling = False}
                 Dim cn As New SqliteConnection(sb.ToString)
                 Try
                     JetSql.EnsureProvider()
@@ -225,10 +224,6 @@ Namespace System.Data.OleDb
         End Function
         Protected Overrides Function CreateDbCommand() As DbCommand
             Return CreateCommand()
-        End Function
-
-        Public Function Clone() As Object Implements ICloneable.Clone
-            Return New OleDbConnection(_cs)
         End Function
 
         Public Shared Sub ReleaseObjectPool()
@@ -863,16 +858,8 @@ Namespace System.Data.OleDb
         End Function
     End Class
 
-    Public NotInheritable Class OleDbRowUpdatingEventArgs
-        Inherits RowUpdatingEventArgs
-        Public Sub New(row As DataRow, command As IDbCommand, statementType As StatementType, tableMapping As DataTableMapping)
-            MyBase.New(row, command, statementType, tableMapping)
-        End Sub
-    End Class
-
     Public NotInheritable Class OleDbDataAdapter
         Inherits DbDataAdapter
-        Implements ICloneable
 
         Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
         Public Event RowUpdated As EventHandler(Of RowUpdatedEventArgs)
@@ -922,18 +909,12 @@ Namespace System.Data.OleDb
             End Set
         End Property
 
-        Protected Overrides Function CreateRowUpdatingEvent(dataRow As DataRow, command As IDbCommand, statementType As StatementType, tableMapping As DataTableMapping) As RowUpdatingEventArgs
-            Return New OleDbRowUpdatingEventArgs(dataRow, command, statementType, tableMapping)
-        End Function
         Protected Overrides Sub OnRowUpdating(value As RowUpdatingEventArgs)
             RaiseEvent RowUpdating(Me, value)
         End Sub
         Protected Overrides Sub OnRowUpdated(value As RowUpdatedEventArgs)
             RaiseEvent RowUpdated(Me, value)
         End Sub
-        Public Function Clone() As Object Implements ICloneable.Clone
-            Return MemberwiseClone()
-        End Function
     End Class
 
     Public NotInheritable Class OleDbCommandBuilder
@@ -994,7 +975,7 @@ Namespace System.Data.OleDb
 
     ''' <summary>
     ''' Jet SQL on SQLite: the statement is re-written token by token where the two differ; what both read alike passes
-    ''' unchanged ([brackets], IIF, aggregates). Dates are stored as ISO text 'yyyy-MM-dd HH:mm:ss', which sorts and
+    ''' unchanged ([brackets], aggregates). Dates are stored as ISO text 'yyyy-MM-dd HH:mm:ss', which sorts and
     ''' compares as the dates do.
     ''' </summary>
     Public NotInheritable Class JetSql
@@ -1011,6 +992,29 @@ Namespace System.Data.OleDb
             End Try
             _provider = True
         End Sub
+
+        ''' <summary>
+        ''' The file as the native engine must name it: the program writes paths with backslashes and in any case, which
+        ''' Mono's file functions map (MONO_IOMAP) but SQLite does not. Each part is matched as the folder spells it.
+        ''' </summary>
+        Public Shared Function NativePath(file As String) As String
+            If IO.Path.DirectorySeparatorChar = "\"c Then Return file
+            If IO.File.Exists(file.Replace("\"c, "/"c)) Then Return file.Replace("\"c, "/"c)
+            Dim parts = file.Replace("\"c, "/"c).Split("/"c)
+            Dim p As String = If(parts(0) = "", "/", parts(0))
+            For i As Integer = 1 To parts.Length - 1
+                If parts(i) = "" Then Continue For
+                Dim exact As String = IO.Path.Combine(p, parts(i))
+                Dim found As String = Nothing
+                Try
+                    found = IO.Directory.GetFileSystemEntries(p).FirstOrDefault(Function(e) IO.Path.GetFileName(e) = parts(i))
+                    If found Is Nothing Then found = IO.Directory.GetFileSystemEntries(p).FirstOrDefault(Function(e) String.Equals(IO.Path.GetFileName(e), parts(i), StringComparison.OrdinalIgnoreCase))
+                Catch
+                End Try
+                p = If(found, exact)
+            Next
+            Return p
+        End Function
 
         Public Shared Function IsoDate(d As Date) As String
             If d.Millisecond = 0 Then Return d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
@@ -1109,19 +1113,14 @@ Namespace System.Data.OleDb
             Return 8
         End Function
 
-        ''' <summary>The functions of Jet SQL that SQLite lacks, as SQL functions of the connection.</summary>
+        ''' <summary>The functions of Jet SQL that the program uses and SQLite lacks, as SQL functions of the connection.</summary>
         Friend Shared Sub AddFunctions(cn As SqliteConnection)
             cn.CreateFunction(Of Object)("DATESERIAL", Function(a As Object()) IsoDate(New Date(CInt(a(0)), 1, 1).AddMonths(CInt(a(1)) - 1).AddDays(CInt(a(2)) - 1)), True)
             cn.CreateFunction(Of Object)("YEAR", Function(a As Object()) DatePart(a, Function(d) d.Year), True)
             cn.CreateFunction(Of Object)("MONTH", Function(a As Object()) DatePart(a, Function(d) d.Month), True)
             cn.CreateFunction(Of Object)("DAY", Function(a As Object()) DatePart(a, Function(d) d.Day), True)
             cn.CreateFunction(Of Object)("HOUR", Function(a As Object()) DatePart(a, Function(d) d.Hour), True)
-            cn.CreateFunction(Of Object)("MINUTE", Function(a As Object()) DatePart(a, Function(d) d.Minute), True)
-            cn.CreateFunction(Of Object)("NOW", Function(a As Object()) IsoDate(Date.Now.AddMilliseconds(-Date.Now.Millisecond)), False)
             cn.CreateFunction(Of Object)("CDBL", Function(a As Object()) ToDouble(a(0)), True)
-            cn.CreateFunction(Of Object)("VAL", Function(a As Object()) If(IsNull(a(0)), CObj(DBNull.Value), Conversion.Val(a(0).ToString)), True)
-            cn.CreateFunction(Of Object)("NZ", Function(a As Object()) If(IsNull(a(0)), If(a.Length > 1, a(1), CObj("")), a(0)), True)
-            cn.CreateFunction(Of Object)("UCASE", Function(a As Object()) If(IsNull(a(0)), a(0), CObj(a(0).ToString.ToUpperInvariant)), True)
         End Sub
         Private Shared Function IsNull(v As Object) As Boolean
             Return v Is Nothing OrElse Convert.IsDBNull(v)
@@ -1249,8 +1248,6 @@ Namespace System.Data.OleDb
                     Dim nm As String = "@" & sql.Substring(i + 1, j - i - 1)
                     If Not names.Contains(nm, StringComparer.OrdinalIgnoreCase) Then names.Add(nm)   ' one value for each name, as Jet binds them
                     toks.Add(New Tok(TK.Param, nm))
-                ElseIf c = "&"c Then
-                    toks.Add(New Tok(TK.Punct, "||"))
                 ElseIf (c = "<"c OrElse c = ">"c OrElse c = "!"c) AndAlso j < n AndAlso (sql(j) = "="c OrElse sql(j) = ">"c) Then
                     j += 1
                     toks.Add(New Tok(TK.Punct, sql.Substring(i, 2)))

@@ -1,12 +1,12 @@
 ' Stand-in for the Honeywell PHD automation object (ProgID "VisualPHD.Data", reached late-bound): no PHD server can be had
-' here. HostName names the historian data file (stubs/Servers.vb); Fetch reduces the samples of each tag to one value per
+' here. HostName names the historian data file (stubs/Servers.vb) and fills Tags with the host's tags; Fetch reduces the samples of each tag to one value per
 ' reduction period (average, first, last, minimum, maximum) placed before, around or after each time from StartTime to
 ' EndTime; Modify and Remove write to the data.
 Imports System.Runtime.InteropServices
 Imports StandIns
 
 Namespace VisualPHD
-    <ProgId("VisualPHD.Data"), ComVisible(True)>
+    <ProgId("VisualPHD.Data"), ComVisible(True), Serializable>
     Public Class Data
         Friend Hist As ServerStandIn.HistData
         Private mHost As String = ""
@@ -33,6 +33,11 @@ Namespace VisualPHD
                 Hist = ServerStandIn.ReadHistorian(value)
                 If Hist Is Nothing Then Throw New COMException("PHD host '" & value & "' not reachable")
                 mHost = value
+                ' On connecting, the tag collection holds the tags of the host.
+                Tags.RemoveAll()
+                For Each t In Hist.Samples.Keys
+                    Tags.Add(t)
+                Next
             End Set
         End Property
 
@@ -56,6 +61,7 @@ Namespace VisualPHD
         End Sub
     End Class
 
+    <Serializable>
     Public Class PHDTags
         Private ReadOnly mOwner As Data
         Friend ReadOnly All As New List(Of PHDTag)
@@ -84,6 +90,7 @@ Namespace VisualPHD
         End Sub
     End Class
 
+    <Serializable>
     Public Class PHDTag
         Private ReadOnly mOwner As Data
         Public ReadOnly TagName As String
@@ -103,11 +110,11 @@ Namespace VisualPHD
             End Get
         End Property
 
-        ''' <summary>DBNull for a tag the server knows, an error text otherwise.</summary>
+        ''' <summary>The check of the tag on the host: 0 for a tag the host knows, -1 for one it does not.</summary>
         Public ReadOnly Property CheckError As Object
             Get
-                If mOwner.Hist IsNot Nothing AndAlso mOwner.Hist.Has(TagName) Then Return DBNull.Value
-                Return "Tag not found"
+                If mOwner.Hist IsNot Nothing AndAlso mOwner.Hist.Has(TagName) Then Return 0
+                Return -1
             End Get
         End Property
 

@@ -2,15 +2,14 @@ Imports System.IO
 Namespace Torlafen.Net
 Module M86_Libra3
 
-    Private Declare Function GetTickCount Lib "kernel32" () As Integer
 
 
     Sub Cekacka(MiliSeconds As Integer)
         Dim TickNow As Integer
-        TickNow = GetTickCount() + MiliSeconds
+        TickNow = Environment.TickCount + MiliSeconds
         ' Polls the tick count and pumps messages so the UI stays responsive. A zero or negative
         ' delay returns at once.
-        Do While TickNow > GetTickCount()
+        Do While TickNow > Environment.TickCount
             APP_DoEvents()
         Loop
     End Sub

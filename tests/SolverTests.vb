@@ -127,4 +127,30 @@ Public Class SolverTests
         Assert.Equal(1.0, GetEps(100, 20, 10, 95, 1))
     End Sub
 
+    ' Solver > Monte Carlo: ten trials of the one-node task with Gaussian noise on the measured
+    ' flows, each solved, listed in <task>@MC.MCA with its status and QMIN, then summarised.
+    <Fact>
+    Public Sub MonteCarlo_RunsItsTrials()
+        Assert.Equal(0, SolverTask.Solve())
+        Dim Mca As String = WRK.Path & WRK.JustName & "@MC.MCA"
+        File.Delete(Mca)
+        ' Library mode keeps the closing "calculation finished" box out of the way (it goes to the log).
+        TSK.DLLMode = True
+        Try
+            Using Monte As New frmMonte
+                Monte.Show()
+                Monte.List1.SelectedIndex = 1
+                Monte.cmdStart.PerformClick()
+            End Using
+        Finally
+            TSK.DLLMode = False
+        End Try
+        Dim Rows As String() = File.ReadAllLines(Mca)
+        For Trial As Integer = 1 To 10
+            Assert.Contains(Rows, Function(r) r.StartsWith(Trial.ToString.PadLeft(10)))
+        Next
+        Assert.Contains(Rows, Function(r) r.Contains("Qmin-CRIT") AndAlso r.Contains("3.840"))
+        Assert.False(G_MonteCarlo)
+    End Sub
+
 End Class

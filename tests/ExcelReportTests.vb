@@ -58,17 +58,6 @@ Public Class ExcelReportTests
     End Function
 
     ''' <summary>
-    ''' The program opens each workbook it writes in a viewer; Mono cannot start a program for a
-    ''' document ("Access denied") once the file is written.
-    ''' </summary>
-    Private Shared Sub RunWithViewer(ByVal Job As Action)
-        Try
-            Job()
-        Catch ex As System.ComponentModel.Win32Exception
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' Accepts each modal dialog that opens (an InputBox keeps its proposed text) until Finished.
     ''' </summary>
     Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean))
@@ -124,7 +113,7 @@ Public Class ExcelReportTests
                 P.Workbook.Worksheets("REPORT").Cells("A6").Value = "#U:[MF<S3>]#"
                 P.Save()
             End Using
-            RunWithViewer(Sub() TestApp.MainWindow().SolverReport_Click(4))
+            TestApp.MainWindow().SolverReport_Click(4)
             Using P As New ExcelPackage(New FileInfo(WRK.Path & WRK.JustName & ".XLSX"))
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("REPORT")
                 Assert.Equal(GetAppCapt(True), Ws.Cells("A1").Text)
@@ -171,6 +160,22 @@ Public Class ExcelReportTests
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(1)
                 Dim Imb As Double = BDT.Strm.InV(3) - BDT.Strm.InV(1) - BDT.Strm.InV(2)
                 Assert.Equal(Imb, CDbl(Ws.Cells(RowOf(Ws, "N1"), 2).Value), 9)
+            End Using
+            ' Preprocessing (confirmed): S2 given by an equation, its value before and after; the
+            ' headers of number columns stay text.
+            Dim In2 As Double = BDT.Strm.InV(2)
+            BDT.UDE.n = 1 : BDT.UDE.ID = {"", "P1"} : BDT.UDE.Desc = {"", ""} : BDT.UDE.Body = {"", "7.5"} : BDT.UDE.Used = {0, 0}
+            BDT.PrepS(2).UDE = 1
+            Done = False
+            AcceptDialogs(Function() Done)
+            PreprocToExcel(Nothing)
+            Done = True
+            Using P As New ExcelPackage(Written())
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(1)
+                Dim R As Integer = RowOf(Ws, "S2", 2)
+                Assert.Equal(In2, CDbl(Ws.Cells(R, 5).Value), 9)
+                Assert.Equal(7.5, CDbl(Ws.Cells(R, 9).Value), 9)
+                Assert.StartsWith("PRE-", Ws.Cells(R - 1, 9).Text)
             End Using
         Finally
             Reset()
@@ -227,7 +232,7 @@ Public Class ExcelReportTests
             Assert.Equal("FLOWS", F.lstSheets0.Items(0).ToString)
             F.lblOpening20.Text = "14.12.2026 00:00"
             F.lblClosing20.Text = "14.12.2026 23:00"
-            RunWithViewer(AddressOf F.CreateReports)
+            F.CreateReports()
             Using P As New ExcelPackage(New FileInfo(PathTo.UserReport & "DAILY261214.XLSX"))
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("FLOWS")
                 Assert.Equal(GetAppDate(CDate("2026-12-14")), Ws.Cells("A1").Text)

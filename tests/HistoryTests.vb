@@ -55,20 +55,24 @@ Public Class HistoryTests
     End Function
 
     <Fact>
-    Public Sub HistoryCreatedStoredThinnedExportedAndTrended()
+    Public Sub HistoryCreatedStoredThinnedExportedAndTrendedFromTheMenus()
         Dim F As frmGUI = TestApp.MainWindow()
         F.SetAllMenus()
         Assert.True(F.mnuTaskHistory0.Enabled)
         F.mnuTaskHistory0.PerformClick()
         Assert.True(File.Exists(Dir & "HTASK.ACCDB"))
 
-        ' the solved results of two balance times, stored from Task > history > store results
+        ' the solved results of two balance times: the first by Task > history > store results, the second by choose
+        ' a time stamp, whose dialog offers the balance time
         Dim Reconciled As New List(Of Double)
+        Dialogs.OnForm = Sub(Frm As Form)
+                             If TypeOf Frm Is frmHist Then DirectCast(Frm, frmHist).cmdOK.PerformClick()
+                         End Sub
         For k As Integer = 0 To 1
             SolveAt("05.03.2024 1" & (4 + k) & ":00", 100 + 10 * k)
             Reconciled.Add(BDT.Strm.OutV(1))
             F.SetAllMenus()
-            F.mnuTaskHistory1.PerformClick()
+            If k = 0 Then F.mnuTaskHistory1.PerformClick() Else F.mnuTaskHistory2.PerformClick()
         Next
         Dim t = StoredS1()
         Assert.Equal(2, t.Rows.Count)
@@ -150,6 +154,21 @@ Public Class HistoryTests
         Assert.Equal(1, t.Rows.Count)
         Assert.Equal(104.0, CDbl(t.Rows(0)("MVAL")), 6)
         Assert.Equal(BDT.Strm.OutV(1), CDbl(t.Rows(0)("RVAL")), 6)
+    End Sub
+
+    <Fact>
+    Public Sub AnOldMdbHistoryIsConvertedWhenTheTaskLooksForItsHistory()
+        ' <task>.MDB of an older version: IsHistPresent (task open, menus) makes <task>.ACCDB from it, rows and all
+        File.Copy(PathTo.Conf & "TEMP_HST.ACCDB", Dir & "HTASK.MDB")
+        Dim cnn = GetOleDbConnection("MDB", Dir & "HTASK.MDB")
+        Assert.True(IsNonQueryExecuted(cnn, New List(Of String) From {
+            "INSERT INTO HIST (QTP,QID,QNM,CID,CNM) VALUES('MF',1,'S1',0,'')",
+            "INSERT INTO HIST2 (IDX,DTM,CD,QUT,MTP,MTAG,MVAL,RVAL,MERR) VALUES(1,#3/5/24 14:00:00#,60,'kg/s','M','FI01',100,102.5,.5)"}))
+        cnn.Close()
+        Assert.True(IsHistPresent())
+        Dim t = StoredS1()
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal(102.5, CDbl(t.Rows(0)("RVAL")))
     End Sub
 
     ''' <summary>Every cell value of a workbook, read with the program's EPPlus.</summary>

@@ -183,8 +183,12 @@ Namespace StandIns
             sql = Regex.Replace(sql, "\bFROM\s+DUAL\b", "", RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "\ball_tab_columns\b", ColumnsView, RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "\ball_tables\b", TablesView, RegexOptions.IgnoreCase)
-            ' Owner-qualified tables: the data file is the owner's schema.
-            Return Regex.Replace(sql, "\b(FROM|INTO|UPDATE|JOIN)\s+\w+\.(\w+)", "$1 $2", RegexOptions.IgnoreCase)
+            Return WithoutOwner(sql)
+        End Function
+
+        ''' <summary>Owner-qualified tables (OWNER.TAB, [dbo].[TAB]): the data file is the owner's schema.</summary>
+        Private Function WithoutOwner(sql As String) As String
+            Return Regex.Replace(sql, "\b(FROM|INTO|UPDATE|JOIN)\s+(\[?\w+\]?)\.(\[?\w+\]?)", "$1 $3", RegexOptions.IgnoreCase)
         End Function
 
         Public Function TransactSql(sql As String) As String
@@ -194,7 +198,7 @@ Namespace StandIns
             sql = Regex.Replace(sql, "\bINFORMATION_SCHEMA\.COLUMNS\b", Regex.Replace(ColumnsView, "\b(table_name|column_name|data_type)\b", Function(m) m.Value.ToUpperInvariant()), RegexOptions.IgnoreCase)
             ' The IN server's retrieval mode is the way it samples; the stand-in reads the stored rows.
             sql = Regex.Replace(sql, "\bwwRetrievalMode\s*=\s*'\w+'", "1=1", RegexOptions.IgnoreCase)
-            Return TopToLimit(sql)
+            Return TopToLimit(WithoutOwner(sql))
         End Function
 
         Public Function MySql(sql As String) As String
@@ -204,7 +208,7 @@ Namespace StandIns
         End Function
 
         Private Function TopToLimit(sql As String) As String
-            Dim m As Match = Regex.Match(sql, "^\s*SELECT\s+TOP\s+(\d+)\s+", RegexOptions.IgnoreCase)
+            Dim m As Match = Regex.Match(sql, "^\s*SELECT\s+TOP\s*\(?\s*(\d+)\s*\)?\s+", RegexOptions.IgnoreCase)
             If Not m.Success Then Return sql
             Return "SELECT " & sql.Substring(m.Length).TrimEnd().TrimEnd(";"c) & " LIMIT " & m.Groups(1).Value
         End Function
@@ -358,28 +362,28 @@ Namespace StandIns
         End Property
         Public Overrides ReadOnly Property Database As String
             Get
-                Return Inner.Database
+                Return If(Inner Is Nothing, "", Inner.Database)
             End Get
         End Property
         Public Overrides ReadOnly Property DataSource As String
             Get
-                Return Inner.DataSource
+                Return If(Inner Is Nothing, "", Inner.DataSource)
             End Get
         End Property
         Public Overrides ReadOnly Property ServerVersion As String
             Get
-                Return Inner.ServerVersion
+                Return "16.0"
             End Get
         End Property
         Public Overrides ReadOnly Property State As ConnectionState
             Get
-                Return Inner.State
+                Return If(Inner Is Nothing, ConnectionState.Closed, Inner.State)
             End Get
         End Property
         Public Overrides Sub ChangeDatabase(databaseName As String)
         End Sub
         Public Overrides Sub Close()
-            Inner.Close()
+            If Inner IsNot Nothing Then Inner.Close()
         End Sub
         Public Overrides Sub Open()
             If Inner.State <> ConnectionState.Open Then Inner.Open()
@@ -444,6 +448,128 @@ Namespace StandIns
         Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As Common.DbDataReader
             Return Prepared().ExecuteReader(behavior)
         End Function
+    End Class
+
+    ''' <summary>A data reader of a server stand-in: the rows SQLite reads, as the server's reader gives them.</summary>
+    Public Class ServerReader
+        Inherits Common.DbDataReader
+        Private ReadOnly r As SqliteDataReader
+        Public Sub New(reader As SqliteDataReader)
+            r = reader
+        End Sub
+        Public Overrides ReadOnly Property Depth As Integer
+            Get
+                Return r.Depth
+            End Get
+        End Property
+        Public Overrides ReadOnly Property FieldCount As Integer
+            Get
+                Return r.FieldCount
+            End Get
+        End Property
+        Public Overrides ReadOnly Property HasRows As Boolean
+            Get
+                Return r.HasRows
+            End Get
+        End Property
+        Public Overrides ReadOnly Property IsClosed As Boolean
+            Get
+                Return r.IsClosed
+            End Get
+        End Property
+        Public Overrides ReadOnly Property RecordsAffected As Integer
+            Get
+                Return r.RecordsAffected
+            End Get
+        End Property
+        Default Public Overrides ReadOnly Property Item(ordinal As Integer) As Object
+            Get
+                Return r(ordinal)
+            End Get
+        End Property
+        Default Public Overrides ReadOnly Property Item(name As String) As Object
+            Get
+                Return r(name)
+            End Get
+        End Property
+        Public Overrides Function GetBoolean(ordinal As Integer) As Boolean
+            Return r.GetBoolean(ordinal)
+        End Function
+        Public Overrides Function GetByte(ordinal As Integer) As Byte
+            Return r.GetByte(ordinal)
+        End Function
+        Public Overrides Function GetBytes(ordinal As Integer, dataOffset As Long, buffer() As Byte, bufferOffset As Integer, length As Integer) As Long
+            Return r.GetBytes(ordinal, dataOffset, buffer, bufferOffset, length)
+        End Function
+        Public Overrides Function GetChar(ordinal As Integer) As Char
+            Return r.GetChar(ordinal)
+        End Function
+        Public Overrides Function GetChars(ordinal As Integer, dataOffset As Long, buffer() As Char, bufferOffset As Integer, length As Integer) As Long
+            Return r.GetChars(ordinal, dataOffset, buffer, bufferOffset, length)
+        End Function
+        Public Overrides Function GetDataTypeName(ordinal As Integer) As String
+            Return r.GetDataTypeName(ordinal)
+        End Function
+        Public Overrides Function GetDateTime(ordinal As Integer) As Date
+            Return r.GetDateTime(ordinal)
+        End Function
+        Public Overrides Function GetDecimal(ordinal As Integer) As Decimal
+            Return r.GetDecimal(ordinal)
+        End Function
+        Public Overrides Function GetDouble(ordinal As Integer) As Double
+            Return r.GetDouble(ordinal)
+        End Function
+        Public Overrides Function GetEnumerator() As IEnumerator
+            Return CType(r, IEnumerable).GetEnumerator()
+        End Function
+        Public Overrides Function GetFieldType(ordinal As Integer) As Type
+            Return r.GetFieldType(ordinal)
+        End Function
+        Public Overrides Function GetFloat(ordinal As Integer) As Single
+            Return r.GetFloat(ordinal)
+        End Function
+        Public Overrides Function GetGuid(ordinal As Integer) As Guid
+            Return r.GetGuid(ordinal)
+        End Function
+        Public Overrides Function GetInt16(ordinal As Integer) As Short
+            Return r.GetInt16(ordinal)
+        End Function
+        Public Overrides Function GetInt32(ordinal As Integer) As Integer
+            Return r.GetInt32(ordinal)
+        End Function
+        Public Overrides Function GetInt64(ordinal As Integer) As Long
+            Return r.GetInt64(ordinal)
+        End Function
+        Public Overrides Function GetName(ordinal As Integer) As String
+            Return r.GetName(ordinal)
+        End Function
+        Public Overrides Function GetOrdinal(name As String) As Integer
+            Return r.GetOrdinal(name)
+        End Function
+        Public Overrides Function GetSchemaTable() As DataTable
+            Return r.GetSchemaTable()
+        End Function
+        Public Overrides Function GetString(ordinal As Integer) As String
+            Return Convert.ToString(r.GetValue(ordinal), Globalization.CultureInfo.InvariantCulture)
+        End Function
+        Public Overrides Function GetValue(ordinal As Integer) As Object
+            Return r.GetValue(ordinal)
+        End Function
+        Public Overrides Function GetValues(values() As Object) As Integer
+            Return r.GetValues(values)
+        End Function
+        Public Overrides Function IsDBNull(ordinal As Integer) As Boolean
+            Return r.IsDBNull(ordinal)
+        End Function
+        Public Overrides Function NextResult() As Boolean
+            Return r.NextResult()
+        End Function
+        Public Overrides Function Read() As Boolean
+            Return r.Read()
+        End Function
+        Public Overrides Sub Close()
+            r.Close()
+        End Sub
     End Class
 
     ''' <summary>The dBase provider: the .DBF files of a folder, loaded as tables of an in-memory SQLite database.</summary>

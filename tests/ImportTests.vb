@@ -73,4 +73,9 @@ Public Class ImportTests
         MakeHistorian("PHDHOST")
         CheckListImport(DefineSource("PHD", "PHD1", "", Srv:="PHDHOST"), "PHD1")
     End Sub
+    <Fact>
+    Public Sub SqlServerSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "SQLSRV.DB"))
+        CheckListImport(DefineSource("SQL", "SQL1", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes()), "SQL1")
+    End Sub
 End Class

@@ -405,19 +405,20 @@ Module M32_SQL4
         Dim SQLCmd As String
 
         Call CalcImportDates(Idx, DTM2, DTM1, DTM2)
-        strDT1 = USDateTimeStr(DTM1)
-        strDT2 = USDateTimeStr(DTM2)
+        ' The IN server is queried through SQL Server, which takes dates as quoted ISO text.
+        strDT1 = "'" & IsoDateTimeStr(DTM1) & "'"
+        strDT2 = "'" & IsoDateTimeStr(DTM2) & "'"
 
         If Not blnLastVal Then
             SQLCmd = "SELECT " & AgrFun & "(" & src.VCOL(Idx) & ") FROM " & src.VTAB(Idx) & " WHERE " &
                      src.QCOL(Idx) & ">=" & src.QVAL(Idx) & " AND " &
-                     src.DCOL(Idx) & ">=#" & strDT1 & "# AND " &
-                     src.DCOL(Idx) & "<#" & strDT2 & "# AND " &
+                     src.DCOL(Idx) & ">=" & strDT1 & " AND " &
+                     src.DCOL(Idx) & "<" & strDT2 & " AND " &
                      src.TCOL(Idx) & "='" & strTag & "' AND wwRetrievalMode='CYCLIC' "
         Else
             SQLCmd = "SELECT TOP 1 " & src.VCOL(Idx) & " FROM " & src.VTAB(Idx) & " WHERE " &
                      src.QCOL(Idx) & ">=" & src.QVAL(Idx) & " AND " &
-                     src.DCOL(Idx) & "<#" & strDT2 & "# AND " &
+                     src.DCOL(Idx) & "<" & strDT2 & " AND " &
                      src.TCOL(Idx) & "='" & strTag & "' AND wwRetrievalMode='CYCLIC' " &
                      " ORDER BY " & src.DCOL(Idx) & " DESC "
         End If

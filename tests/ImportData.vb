@@ -81,21 +81,29 @@ Public Module ImportData
         File.WriteAllLines(Path.Combine(StandIns.ServerStandIn.DataFolder, Server & ".CSV"), Lines)
     End Sub
 
-    ''' <summary>An SQLite file with the narrow table VTAB(D, TAG, V) of the readings and TAGS(TAG, UNIT).</summary>
-    Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Extra As String = "")
+    ''' <summary>
+    ''' An SQLite file with the narrow table of the readings, VTAB(D, TAG, V) unless Names gives the table and its time,
+    ''' tag and value columns, then the tag table and its tag and unit columns (TAGS(TAG, UNIT) by default). With
+    ''' Status, the readings table also has that status column (192) and a GOODNESS column (0) to filter it by.
+    ''' </summary>
+    Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Names() As String = Nothing, Optional ByVal Status As String = "")
+        If Names Is Nothing Then Names = {"VTAB", "D", "TAG", "V", "TAGS", "TAG", "UNIT"}
         If File.Exists(FilePath) Then File.Delete(FilePath)
+        Dim Q1 As String = If(Status = "", "", ", " & Status & ", GOODNESS"), Q2 As String = If(Status = "", "", ", 192, 0")
         Using c As New SqliteConnection("Data Source=" & FilePath)
             c.Open()
             Using cmd = c.CreateCommand()
-                cmd.CommandText = "CREATE TABLE VTAB (D DATETIME, TAG TEXT, V DOUBLE" & Extra & "); CREATE TABLE TAGS (TAG TEXT, UNIT TEXT)"
+                cmd.CommandText = String.Format("CREATE TABLE {0} ({1} DATETIME, {2} TEXT, {3} DOUBLE{7}); CREATE TABLE {4} ({5} TEXT, {6} TEXT)",
+                                                Names(0), Names(1), Names(2), Names(3), Names(4), Names(5), Names(6), Q1.Replace("GOODNESS", "GOODNESS INTEGER"))
                 cmd.ExecuteNonQuery()
                 For i As Integer = 0 To Tags.Length - 1
                     For k As Integer = 0 To Readings(i).Length - 1
                         cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture,
-                            "INSERT INTO VTAB (D, TAG, V) VALUES ('{0:yyyy-MM-dd HH:mm:ss}', '{1}', {2})", ReadingTime(k), Tags(i), Readings(i)(k))
+                            "INSERT INTO {0} ({1}, {2}, {3}{4}) VALUES ('{5:yyyy-MM-dd HH:mm:ss}', '{6}', {7}{8})",
+                            Names(0), Names(1), Names(2), Names(3), Q1, ReadingTime(k), Tags(i), Readings(i)(k), Q2)
                         cmd.ExecuteNonQuery()
                     Next k
-                    cmd.CommandText = "INSERT INTO TAGS VALUES ('" & Tags(i) & "', '" & If(i = 3, "C", "T/H") & "')"
+                    cmd.CommandText = "INSERT INTO " & Names(4) & " VALUES ('" & Tags(i) & "', '" & If(i = 3, "C", "T/H") & "')"
                     cmd.ExecuteNonQuery()
                 Next i
             End Using

@@ -78,4 +78,10 @@ Public Class ImportTests
         MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "SQLSRV.DB"))
         CheckListImport(DefineSource("SQL", "SQL1", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes()), "SQL1")
     End Sub
+    ''' <summary>The IN server's layout is the one the source screen proposes (MVALUES, TAGNAME, DATUM, CASKONV, MUNITS).</summary>
+    <Fact>
+    Public Sub InServerSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "INSQL.DB"), {"MVALUES", "DATUM", "TAGNAME", "CASKONV", "MUNITS", "TAGNAME", "TPCOD"}, "STSREF")
+        CheckListImport(DefineSource("INS", "INS1", "Runtime", "reader", "INSQL", "secret"), "INS1")
+    End Sub
 End Class

@@ -232,6 +232,7 @@ Namespace System.Data.OleDb
 
         Private Function Sqlite() As SqliteConnection
             If _state <> ConnectionState.Open Then Throw New InvalidOperationException("The connection is not open.")
+            If TypeOf Inner Is StandIns.ServerConnection Then Return DirectCast(Inner, StandIns.ServerConnection).Inner
             Return TryCast(Inner, SqliteConnection)
         End Function
 

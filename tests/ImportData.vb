@@ -49,9 +49,6 @@ Public Module ImportData
         StandIns.ServerStandIn.DataFolder = Path.Combine(WorkDir, "SERVERS")
         If Directory.Exists(StandIns.ServerStandIn.DataFolder) Then Directory.Delete(StandIns.ServerStandIn.DataFolder, True)
         Directory.CreateDirectory(StandIns.ServerStandIn.DataFolder)
-        Dim Cn As Type = GetType(StandIns.ServerStandIn).Assembly.GetType("System.Data.OleDb.OleDbConnection")
-        Dim Open As [Delegate] = [Delegate].CreateDelegate(Cn.GetField("OpenOther").FieldType, GetType(StandIns.ServerStandIn).GetMethod("OpenOther"))
-        Cn.GetField("OpenOther").SetValue(Nothing, Open)
     End Sub
 
     ''' <summary>Puts back what Start changed: edition, unattended mode, paths; closes the sources.</summary>

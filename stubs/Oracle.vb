@@ -195,6 +195,9 @@ Namespace Oracle.ManagedDataAccess.Client
         Public Shadows Function ExecuteReader() As OracleDataReader
             Return CType(ExecuteDbDataReader(CommandBehavior.Default), OracleDataReader)
         End Function
+        Public Shadows Function ExecuteReader(behavior As CommandBehavior) As OracleDataReader
+            Return CType(ExecuteDbDataReader(behavior), OracleDataReader)
+        End Function
     End Class
 
     Public Class OracleDataReader

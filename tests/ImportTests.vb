@@ -84,4 +84,10 @@ Public Class ImportTests
         MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "INSQL.DB"), {"MVALUES", "DATUM", "TAGNAME", "CASKONV", "MUNITS", "TAGNAME", "TPCOD"}, "STSREF")
         CheckListImport(DefineSource("INS", "INS1", "Runtime", "reader", "INSQL", "secret"), "INS1")
     End Sub
+    ''' <summary>Oracle: the connection is "host/service", the server box is the owner of the tables.</summary>
+    <Fact>
+    Public Sub OracleSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "ORAHOST.DB"))
+        CheckListImport(DefineSource("ORA", "ORA1", "orahost/PLANT", "reader", "OWNER", "secret", NarrowBoxes()), "ORA1")
+    End Sub
 End Class

@@ -587,11 +587,6 @@ LIMSrr: ErrDesc = Err.Description
                                                  "True",
                                                  "")
 
-            cs = "Provider=SQLOLEDB;" &
-                         "Server=" & strServer & ";" &
-                         "Database=" & strBase & ";" &
-                         "UID=" & strUser & ";" &
-                         "Pwd=" & strPass & ";"
             Dim testdb As New OleDbConnection(cs)
             SqlOleDb = testdb
             ' The connection is opened and closed as a test. On success the caller gets it back

@@ -501,7 +501,8 @@ Partial Module M54_Import
                End If
                SrcAccessible = True
 
-               GetSQLTableColumns("DBO", strTab, src.Ole(idx), Columns, ColTypes)
+               ' The SQL Server reader (TOP 1, DBO.) is not MySQL; the provider's column list is.
+               ReadColumnNames(src.Ole(idx), strTab, Columns, ColTypes)
 
             Case Else
          End Select

@@ -90,4 +90,10 @@ Public Class ImportTests
         MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "ORAHOST.DB"))
         CheckListImport(DefineSource("ORA", "ORA1", "orahost/PLANT", "reader", "OWNER", "secret", NarrowBoxes()), "ORA1")
     End Sub
+    ''' <summary>MySQL: the database named in the connection box holds the tables.</summary>
+    <Fact>
+    Public Sub MySqlSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "PLANTDB.DB"))
+        CheckListImport(DefineSource("MSQL", "MYS1", "PLANTDB", "reader", "myhost", "secret", NarrowBoxes()), "MYS1")
+    End Sub
 End Class

@@ -344,6 +344,8 @@ Partial Module M54_Import
                   ' src.Cnn is joined directly to the file name, so it must end with a path
                   ' separator.
                   DbfName = src.Cnn(idx) & src.VTAB(idx) & ".DBF"
+                  DbfPath = src.Cnn(idx)
+                  strTab = src.VTAB(idx)
                Else
                   ' The second character of VTAB selects the dated file name and folder.
                   Dim chL As String = Mid(src.VTAB(idx), 2, 1)

@@ -142,6 +142,46 @@ Public Module ImportData
         File.WriteAllLines(FilePath, Lines)
     End Sub
 
+    ''' <summary>A dBase III table: character fields (name, length) and a numeric value field V when given.</summary>
+    Public Sub WriteDbf(ByVal FilePath As String, ByVal Fields() As String, ByVal Lengths() As Integer, ByVal Rows As List(Of String()))
+        Dim Enc = Text.Encoding.ASCII
+        Dim RecLen As Integer = 1 + Lengths.Sum()
+        Dim HdrLen As Integer = 32 + 32 * Fields.Length + 1
+        Using w As New BinaryWriter(File.Create(FilePath))
+            w.Write(CByte(3)) : w.Write(CByte(124)) : w.Write(CByte(5)) : w.Write(CByte(4))
+            w.Write(Rows.Count) : w.Write(CShort(HdrLen)) : w.Write(CShort(RecLen)) : w.Write(New Byte(19) {})
+            For i As Integer = 0 To Fields.Length - 1
+                Dim Name(10) As Byte
+                Enc.GetBytes(Fields(i)).CopyTo(Name, 0)
+                w.Write(Name) : w.Write(CByte(Asc(If(Fields(i) = "V", "N", "C")))) : w.Write(New Byte(3) {})
+                w.Write(CByte(Lengths(i))) : w.Write(CByte(If(Fields(i) = "V", 3, 0))) : w.Write(New Byte(13) {})
+            Next i
+            w.Write(CByte(&HD))
+            For Each r In Rows
+                w.Write(CByte(&H20))
+                For i As Integer = 0 To Fields.Length - 1
+                    Dim v As String = If(Fields(i) = "V", r(i).PadLeft(Lengths(i)), r(i).PadRight(Lengths(i)))
+                    w.Write(Enc.GetBytes(v.Substring(0, Lengths(i))))
+                Next i
+            Next r
+            w.Write(CByte(&H1A))
+        End Using
+    End Sub
+
+    ''' <summary>dBase files in a folder: VTAB.DBF (D, TAG, V) of the readings and TAGS.DBF (TAG, UNIT).</summary>
+    Public Sub MakeNarrowDbf(ByVal Folder As String)
+        Directory.CreateDirectory(Folder)
+        Dim Rows As New List(Of String()), TagRows As New List(Of String())
+        For i As Integer = 0 To Tags.Length - 1
+            For k As Integer = 0 To Readings(i).Length - 1
+                Rows.Add({ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss"), Tags(i), Readings(i)(k).ToString("0.000", Globalization.CultureInfo.InvariantCulture)})
+            Next k
+            TagRows.Add({Tags(i), If(i = 3, "C", "T/H")})
+        Next i
+        WriteDbf(Path.Combine(Folder, "VTAB.DBF"), {"D", "TAG", "V"}, {19, 10, 12}, Rows)
+        WriteDbf(Path.Combine(Folder, "TAGS.DBF"), {"TAG", "UNIT"}, {10, 8}, TagRows)
+    End Sub
+
     ''' <summary>
     ''' Enters a source in the source screen as a user does: the tab of its type, the ID, connection, user, server and
     ''' password boxes, the table and column boxes, then New. The screen checks the columns against the data before

@@ -96,4 +96,9 @@ Public Class ImportTests
         MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "PLANTDB.DB"))
         CheckListImport(DefineSource("MSQL", "MYS1", "PLANTDB", "reader", "myhost", "secret", NarrowBoxes()), "MYS1")
     End Sub
+    <Fact>
+    Public Sub DbaseSource()
+        MakeNarrowDbf(Path.Combine(WorkDir, "DBF"))
+        CheckListImport(DefineSource("DBF", "DBF1", WorkDir & "\DBF\", Boxes:=NarrowBoxes()), "DBF1")
+    End Sub
 End Class

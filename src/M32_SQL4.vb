@@ -455,7 +455,8 @@ Module M32_SQL4
         strDT1 = GetIP21TimeFormat(DTM1)
         strDT2 = GetIP21TimeFormat(DTM2)
 
-        SQLCmd = "SELECT name,ts,avg FROM Aggregates WHERE name='" & strTag & "' AND ts BETWEEN '" & strDT1 & "' AND '" & strDT2 & "' AND period=" & strPeriod & "; "
+        ' The reader takes the first column, so the average comes first.
+        SQLCmd = "SELECT avg,name,ts FROM Aggregates WHERE name='" & strTag & "' AND ts BETWEEN '" & strDT1 & "' AND '" & strDT2 & "' AND period=" & strPeriod & "; "
 
         GetIP21ServerCommonMValSQL = SQLCmd
 

@@ -71,7 +71,8 @@ Module M98_ADONET
             Case "TXT"
                 ConnectString = $"Provider=Microsoft.Jet.OLEDB.4.0;Data Source={strDataSource};Extended Properties=""text;HDR=Yes;FMT=Delimited(,)"";"
             Case "IP21" ' Aspentech IP21 - valid only with machines with license
-                ConnectString = $"Driver={G_Provider_IP21};Host={strDataSource};TIBCO=Y;"
+                ' OLE DB reaches the SQLplus ODBC driver through the ODBC provider.
+                ConnectString = $"Provider=MSDASQL;Driver={G_Provider_IP21};Host={strDataSource};TIBCO=Y;"
         End Select
         ' Unknown connection types return "".
         Return ConnectString

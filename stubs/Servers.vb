@@ -115,7 +115,8 @@ Namespace StandIns
             Dim s As String = UCase(If(connStr, ""))
             If s.Contains("PROVIDER=SQLOLEDB") Then Return "SQL"
             If s.Contains("PROVIDER=MSDAORA") Then Return "ORA"
-            If s.Contains("ASPENTECH SQLPLUS") Then Return "IP21"
+            ' OLE DB reaches an ODBC driver only through the ODBC provider (MSDASQL).
+            If s.Contains("ASPENTECH SQLPLUS") AndAlso s.Contains("PROVIDER=MSDASQL") Then Return "IP21"
             If s.Contains("OVATION") Then Return "OPH"
             If s.Contains(".NET FRAMEWORK DATA PROVIDER") Then Return "MSQL"
             If s.Contains("DBASE") Then Return "DBF"
@@ -213,15 +214,19 @@ Namespace StandIns
             Return "SELECT " & sql.Substring(m.Length).TrimEnd().TrimEnd(";"c) & " LIMIT " & m.Groups(1).Value
         End Function
 
-        ''' <summary>IP.21 SQLplus: the Aggregates table is computed from the raw rows of table History(name, ts, value).</summary>
+        ''' <summary>
+        ''' IP.21 SQLplus: the Aggregates table is computed from the raw rows of table History(name, ts, value) for the tag
+        ''' and the time range its WHERE names (one period: the range).
+        ''' </summary>
         Public Function IP21Sql(sql As String) As String
-            Dim m As Match = Regex.Match(sql, "FROM\s+Aggregates\s+WHERE\s+name\s*=\s*('[^']*')\s+AND\s+ts\s+BETWEEN\s+'([^']*)'\s+AND\s+'([^']*)'", RegexOptions.IgnoreCase)
+            sql = sql.Trim().TrimEnd(";"c)
+            Dim m As Match = Regex.Match(sql, "FROM\s+Aggregates\s+WHERE\s+name\s*=\s*('[^']*')\s+AND\s+ts\s+BETWEEN\s+'([^']*)'\s+AND\s+'([^']*)'.*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If m.Success Then
                 Dim t1 As String = IP21Time(m.Groups(2).Value), t2 As String = IP21Time(m.Groups(3).Value)
-                Return "SELECT name, max(ts) AS ts, avg(value) AS avg FROM History WHERE name=" & m.Groups(1).Value &
-                       " AND ts>='" & t1 & "' AND ts<'" & t2 & "' GROUP BY name"
+                Return sql.Substring(0, m.Index) & "FROM (SELECT name, max(ts) AS ts, avg(value) AS avg FROM History WHERE name=" & m.Groups(1).Value &
+                       " AND ts>='" & t1 & "' AND ts<'" & t2 & "' GROUP BY name) AS Aggregates"
             End If
-            Return TopToLimit(sql.TrimEnd().TrimEnd(";"c))
+            Return TopToLimit(sql)
         End Function
 
         Private Function IP21Time(s As String) As String

@@ -182,6 +182,25 @@ Public Module ImportData
         WriteDbf(Path.Combine(Folder, "TAGS.DBF"), {"TAG", "UNIT"}, {10, 8}, TagRows)
     End Sub
 
+    ''' <summary>A historian spoken to in SQL (IP.21, Ovation): History(name, ts, value) of the readings and All_Tags(name).</summary>
+    Public Sub MakeHistoryDb(ByVal FilePath As String)
+        Using c As New SqliteConnection("Data Source=" & FilePath)
+            c.Open()
+            Using cmd = c.CreateCommand()
+                cmd.CommandText = "CREATE TABLE History (name TEXT, ts DATETIME, value DOUBLE); CREATE TABLE All_Tags (name TEXT)"
+                cmd.ExecuteNonQuery()
+                For i As Integer = 0 To Tags.Length - 1
+                    For k As Integer = 0 To Readings(i).Length - 1
+                        cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO History VALUES ('{0}', '{1:yyyy-MM-dd HH:mm:ss}', {2})", Tags(i), ReadingTime(k), Readings(i)(k))
+                        cmd.ExecuteNonQuery()
+                    Next k
+                    cmd.CommandText = "INSERT INTO All_Tags VALUES ('" & Tags(i) & "')"
+                    cmd.ExecuteNonQuery()
+                Next i
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Enters a source in the source screen as a user does: the tab of its type, the ID, connection, user, server and
     ''' password boxes, the table and column boxes, then New. The screen checks the columns against the data before

@@ -101,4 +101,9 @@ Public Class ImportTests
         MakeNarrowDbf(Path.Combine(WorkDir, "DBF"))
         CheckListImport(DefineSource("DBF", "DBF1", WorkDir & "\DBF\", Boxes:=NarrowBoxes()), "DBF1")
     End Sub
+    <Fact>
+    Public Sub IP21Source()
+        MakeHistoryDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "IP21HOST.DB"))
+        CheckListImport(DefineSource("IP21", "IP1", "", Srv:="IP21HOST", Psw:="secret"), "IP1")
+    End Sub
 End Class

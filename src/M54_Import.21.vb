@@ -80,12 +80,13 @@ Compute_Error:
 
     On Error Resume Next
 
-    If SRC.Obj(Idx) Is Nothing Then
+    ' The login keeps its connection in SRC.Ole.
+    If SRC.Ole(Idx) Is Nothing Then
       ' With Resume Next, any error during login returns the default False.
       If Not LoginOPHServer(SRC.USR(Idx), SRC.Cnn(Idx), SRC.PSW(Idx), SRC.SRV(Idx), SRC.Ole(Idx), "") Then Exit Function
     End If
 
-    Return (SRC.Obj(Idx) IsNot Nothing)
+    Return (SRC.Ole(Idx) IsNot Nothing)
 
   End Function
 

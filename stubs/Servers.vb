@@ -238,7 +238,8 @@ Namespace StandIns
             Dim m As Match = Regex.Match(sql, "FROM\s+ProcessedData\s*\(\s*#([^#]*)#\s*,\s*#([^#]*)#.*'([^']*)'\s*\)", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If m.Success Then
                 Dim t1 As Date = Date.Parse(m.Groups(1).Value, CultureInfo.InvariantCulture), t2 As Date = Date.Parse(m.Groups(2).Value, CultureInfo.InvariantCulture)
-                Return "SELECT avg(value) AS F_VALUE FROM History WHERE name='" & m.Groups(3).Value.Replace("'", "''") & "' AND ts>='" &
+                Dim Agr As String = If(Regex.IsMatch(sql, "OPH_MINIMUM", RegexOptions.IgnoreCase), "min", If(Regex.IsMatch(sql, "OPH_MAXIMUM", RegexOptions.IgnoreCase), "max", "avg"))
+                Return "SELECT " & Agr & "(value) AS F_VALUE FROM History WHERE name='" & m.Groups(3).Value.Replace("'", "''") & "' AND ts>='" &
                        t1.ToString("yyyy-MM-dd HH:mm:ss") & "' AND ts<'" & t2.ToString("yyyy-MM-dd HH:mm:ss") & "'"
             End If
             Return TopToLimit(sql)

@@ -182,19 +182,21 @@ Public Module ImportData
         WriteDbf(Path.Combine(Folder, "TAGS.DBF"), {"TAG", "UNIT"}, {10, 8}, TagRows)
     End Sub
 
-    ''' <summary>A historian spoken to in SQL (IP.21, Ovation): History(name, ts, value) of the readings and All_Tags(name).</summary>
+    ''' <summary>A historian spoken to in SQL (IP.21, Ovation): History(name, ts, value) of the readings, its tags in All_Tags(name) and cfg_pt_name(id, name), their units in pt_attrib(id, engineering_units).</summary>
     Public Sub MakeHistoryDb(ByVal FilePath As String)
         Using c As New SqliteConnection("Data Source=" & FilePath)
             c.Open()
             Using cmd = c.CreateCommand()
-                cmd.CommandText = "CREATE TABLE History (name TEXT, ts DATETIME, value DOUBLE); CREATE TABLE All_Tags (name TEXT)"
+                cmd.CommandText = "CREATE TABLE History (name TEXT, ts DATETIME, value DOUBLE); CREATE TABLE All_Tags (name TEXT); " &
+                                  "CREATE TABLE cfg_pt_name (id INTEGER, name TEXT); CREATE TABLE pt_attrib (id INTEGER, engineering_units TEXT)"
                 cmd.ExecuteNonQuery()
                 For i As Integer = 0 To Tags.Length - 1
                     For k As Integer = 0 To Readings(i).Length - 1
                         cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO History VALUES ('{0}', '{1:yyyy-MM-dd HH:mm:ss}', {2})", Tags(i), ReadingTime(k), Readings(i)(k))
                         cmd.ExecuteNonQuery()
                     Next k
-                    cmd.CommandText = "INSERT INTO All_Tags VALUES ('" & Tags(i) & "')"
+                    cmd.CommandText = "INSERT INTO All_Tags VALUES ('" & Tags(i) & "'); INSERT INTO cfg_pt_name VALUES (" & i & ", '" & Tags(i) & "'); " &
+                                      "INSERT INTO pt_attrib VALUES (" & i & ", '" & If(i = 3, "C", "T/H") & "')"
                     cmd.ExecuteNonQuery()
                 Next i
             End Using

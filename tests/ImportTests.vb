@@ -106,4 +106,9 @@ Public Class ImportTests
         MakeHistoryDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "IP21HOST.DB"))
         CheckListImport(DefineSource("IP21", "IP1", "", Srv:="IP21HOST", Psw:="secret"), "IP1")
     End Sub
+    <Fact>
+    Public Sub OvationSource()
+        MakeHistoryDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "OPHDS.DB"))
+        CheckListImport(DefineSource("OPH", "OPH1", "OPHDS", "reader", "plant", "secret"), "OPH1")
+    End Sub
 End Class

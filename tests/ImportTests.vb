@@ -73,4 +73,42 @@ Public Class ImportTests
         MakeHistorian("PHDHOST")
         CheckListImport(DefineSource("PHD", "PHD1", "", Srv:="PHDHOST"), "PHD1")
     End Sub
+    <Fact>
+    Public Sub SqlServerSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "SQLSRV.DB"))
+        CheckListImport(DefineSource("SQL", "SQL1", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes()), "SQL1")
+    End Sub
+    ''' <summary>The IN server's layout is the one the source screen proposes (MVALUES, TAGNAME, DATUM, CASKONV, MUNITS).</summary>
+    <Fact>
+    Public Sub InServerSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "INSQL.DB"), {"MVALUES", "DATUM", "TAGNAME", "CASKONV", "MUNITS", "TAGNAME", "TPCOD"}, "STSREF")
+        CheckListImport(DefineSource("INS", "INS1", "Runtime", "reader", "INSQL", "secret"), "INS1")
+    End Sub
+    ''' <summary>Oracle: the connection is "host/service", the server box is the owner of the tables.</summary>
+    <Fact>
+    Public Sub OracleSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "ORAHOST.DB"))
+        CheckListImport(DefineSource("ORA", "ORA1", "orahost/PLANT", "reader", "OWNER", "secret", NarrowBoxes()), "ORA1")
+    End Sub
+    ''' <summary>MySQL: the database named in the connection box holds the tables.</summary>
+    <Fact>
+    Public Sub MySqlSource()
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "PLANTDB.DB"))
+        CheckListImport(DefineSource("MSQL", "MYS1", "PLANTDB", "reader", "myhost", "secret", NarrowBoxes()), "MYS1")
+    End Sub
+    <Fact>
+    Public Sub DbaseSource()
+        MakeNarrowDbf(Path.Combine(WorkDir, "DBF"))
+        CheckListImport(DefineSource("DBF", "DBF1", WorkDir & "\DBF\", Boxes:=NarrowBoxes()), "DBF1")
+    End Sub
+    <Fact>
+    Public Sub IP21Source()
+        MakeHistoryDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "IP21HOST.DB"))
+        CheckListImport(DefineSource("IP21", "IP1", "", Srv:="IP21HOST", Psw:="secret"), "IP1")
+    End Sub
+    <Fact>
+    Public Sub OvationSource()
+        MakeHistoryDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "OPHDS.DB"))
+        CheckListImport(DefineSource("OPH", "OPH1", "OPHDS", "reader", "plant", "secret"), "OPH1")
+    End Sub
 End Class

@@ -244,4 +244,39 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The export-tag editor on node N1: a tag typed for S2 is kept by OK (the empty unit stands
+    ''' for the task's unit) and shown on the editor's sheet. The editor refuses an unmeasured
+    ''' composition without an estimate, so S3's composition gets one.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportTagEditor_KeepsATag()
+        SolveExample()
+        Dim F As frmExp = Nothing
+        Try
+            UserFolders()
+            TSK.AppVersion = 3
+            For C As Integer = 1 To BDT.C.n : BDT.C.InV(3, C) = 50 : Next
+            PAR.TabIdx = 2 : PAR.VarIdx = 1 : PAR.VarTP = "S"
+            F = New frmExp()
+            F.Show()
+            Application.DoEvents()
+            Dim Row As DataGridViewRow = F.grdImp.Rows.Cast(Of DataGridViewRow).First(Function(R) CStr(R.Cells(0).Value) = "S2")
+            Row.Cells(5).Value = "FI102"
+            F.cmdExcel.PerformClick()
+            Using P As New ExcelPackage(Written())
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("S")
+                Dim R As Integer = RowOf(Ws, "S2")
+                Assert.Equal("FI102", Ws.Cells(R, 12).Text)
+                Assert.Equal(BDT.U.Flow, Ws.Cells(R, 13).Text)
+            End Using
+            F.cmdOK.PerformClick()
+            Assert.Equal(DialogResult.OK, F.DialogResult)
+            Assert.Equal("FI102[]", BDT.Strm.ExpTag(2))
+        Finally
+            If F IsNot Nothing Then F.Close()
+            Reset()
+        End Try
+    End Sub
+
 End Class

@@ -91,6 +91,31 @@ Public Class ShellTests
         Assert.True(IsNodeHit(300, 240 + M, Pos, Strip, FX, FY)) : Assert.Equal(1, Pos)
     End Sub
 
+    ''' <summary>
+    ''' The print preview's page: the displayed screen scaled into the page margins, blank
+    ''' outside its frame, one page, and the window's zoom left as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintPageDrawsTheSchemaInsideItsFrame()
+        MakeSchema()
+        G_PrintWholeSchema = False
+        Using Bmp As New Bitmap(1100, 850), G As Graphics = Graphics.FromImage(Bmp), Dlg As New ClsSchemaPreviewDialog
+            G.Clear(Color.White)
+            Dim Args As New Printing.PrintPageEventArgs(G, New Rectangle(50, 50, 1000, 750), New Rectangle(0, 0, 1100, 850), Nothing)
+            Dlg.OnMyPrintPage(Nothing, Args)
+            Assert.False(Args.HasMorePages)
+            Dim Inked As Integer = 0
+            For X As Integer = 60 To 1040 Step 4
+                For Y As Integer = 60 To 790 Step 4
+                    If Bmp.GetPixel(X, Y).ToArgb <> Color.White.ToArgb Then Inked += 1
+                Next
+            Next
+            Assert.True(Inked > 1000)
+            Assert.Equal(Color.White.ToArgb, Bmp.GetPixel(1080, 820).ToArgb)
+        End Using
+        Assert.Equal(1.0, ZM.FactX)
+    End Sub
+
     <Fact>
     Public Sub MenusFollowTheEditionAndTheTask()
         MakeSchema()
@@ -141,6 +166,25 @@ Public Class ShellTests
         Assert.True(IsDataPumpingRequired("/A=PUMP /d1=01.01.2024 /tS=2000 /sN=SRC /tN=TRG /fN=MAP.TXT", Proc, D1, D2, Stp, Src, Trg, Fil, Per, Avg, Rec))
         Assert.Equal(1440, Stp)
         Assert.False(IsDataPumpingRequired("/A=PUMP /sN=SRC /tN=SRC /fN=MAP.TXT", Proc, D1, D2, Stp, Src, Trg, Fil, Per, Avg, Rec))
+    End Sub
+
+    ''' <summary>
+    ''' Started for a task (an automatic run) without a licence, App_Start logs its refusal and
+    ''' returns the stop code 9 to its caller instead of ending the process.
+    ''' </summary>
+    <Fact>
+    Public Sub AutomaticStartWithoutLicenceReturnsTheStopCode()
+        Dim TaskFile As String = TestApp.AppDir & "TASK\REFUSED.BDT"
+        App_Start(TaskFile)
+        Assert.Equal(9, TSK.ErrNumber)
+        Assert.Equal(0, TSK.AppVersion)
+        Assert.Contains("Professional version required for an automatic mode", IO.File.ReadAllText(RF.LOG))
+    End Sub
+
+    <Fact>
+    Public Sub FileDialogPatternsListBothCases()
+        Assert.Equal("Tasks (*.bdt) |*.bdt;*.BDT", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("Tasks (*.bdt) |*.bdt"))
+        Assert.Equal("A|*.xlsx;*.XLSX;*.Xls;*.xls;*.XLS", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("A|*.xlsx;*.Xls"))
     End Sub
 
     ''' <summary>

@@ -279,4 +279,80 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Behind the edition check: results stored in the history for a day, a yield of node N1, and
+    ''' the yield report of that day made in the yields window (its file name proposed in the
+    ''' InputBox).
+    ''' </summary>
+    <Fact>
+    Public Sub YieldReport_IsMadeFromHistory()
+        SolveExample("14.12.2026")
+        Dim F As frmYld = Nothing
+        Try
+            TSK.AppVersion = 3
+            Assert.True(IsHistRecSaved(Nothing, False))
+            BDT.Yield.n = 1 : UpdateArrays()
+            BDT.Yield.ID(1) = "Y1"
+            Dim MembPos As Integer
+            AddYieldMember(1, "N", "1", "", MembPos)
+            UserFolders()
+            PAR.TabIdx = 0
+            F = New frmYld()
+            F.Show()
+            Application.DoEvents()
+            F.lstBooks0.SetSelected(0, True)
+            F.ListSheets(0)
+            Assert.Equal("N1", F.lstSheets0.Items(0).ToString)
+            F.lblOpening20.Text = "14.12.2026 00:00"
+            F.lblClosing20.Text = "14.12.2026 23:00"
+            Dim Done As Boolean
+            AcceptDialogs(Function() Done)
+            F.CreateReports()
+            Done = True
+            Using P As New ExcelPackage(New FileInfo(PathTo.UserYield & "YIELDS1261214.XLSX"))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("Y1")
+                ' The daily flow of the feed S1 from the history (KG/DAY).
+                Assert.Equal(BDT_Hist.Strm.OutV(1) * 86400, CDbl(Ws.Cells(RowOf(Ws, "S1", 2), 3).Value), 0)
+            End Using
+        Finally
+            If F IsNot Nothing Then F.Close()
+            Reset()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the edition check: the production info of node N1 stored in the history for the
+    ''' balance time, read back by the dialog and written to a sheet.
+    ''' </summary>
+    <Fact>
+    Public Sub NodeInfo_IsKeptInHistory()
+        SolveExample("14.12.2026")
+        Dim F As frmProd = Nothing
+        Try
+            TSK.AppVersion = 3
+            Assert.True(IsHistRecSaved(Nothing, False))
+            PAR.VarIdx = 1
+            F = New frmProd()
+            F.Show() : Application.DoEvents()
+            F.Option11.Checked = True
+            F.Text110.Text = "12.5" : F.Text115.Text = "note"
+            F.cmdOK.PerformClick()
+            F.Close()
+            F = New frmProd()
+            F.Show() : Application.DoEvents()
+            Assert.True(F.Option11.Checked)
+            Assert.Equal("12.5", F.Text110.Text)
+            Assert.Equal("note", F.Text115.Text)
+            UserFolders()
+            F.cmdExcel.PerformClick()
+            Using P As New ExcelPackage(Written())
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("NODE")
+                Assert.Equal("12.5", Ws.Cells(RowOf(Ws, F.Label110.Text), 2).Text)
+            End Using
+        Finally
+            If F IsNot Nothing Then F.Close()
+            Reset()
+        End Try
+    End Sub
+
 End Class

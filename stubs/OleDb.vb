@@ -1366,7 +1366,7 @@ Namespace System.Data.OleDb
             Dim ordered As New List(Of Boolean)
             Dim cur As New List(Of Tok)
             Dim top As String = Nothing
-            Dim hasOrder As Boolean
+            Dim hasOrder As Boolean, hasGroup As Boolean
             Dim depth As Integer = 0
             Dim i As Integer = start
             Dim unions As New List(Of String)
@@ -1399,11 +1399,14 @@ Namespace System.Data.OleDb
                         k += 1
                     End While
                     unions.Add(u)
-                    cur = New List(Of Tok) : top = Nothing : hasOrder = False
+                    cur = New List(Of Tok) : top = Nothing : hasOrder = False : hasGroup = False
                     i = k
                     Continue While
                 End If
                 If depth = 0 AndAlso t.Is_("ORDER") Then hasOrder = True
+                If depth = 0 AndAlso t.Is_("GROUP") Then hasGroup = True
+                ' Jet takes HAVING without GROUP BY over the whole select (SELECT 100 ... HAVING NOT SUM(x) IS NULL); SQLite only with a group
+                If depth = 0 AndAlso t.Is_("HAVING") AndAlso Not hasGroup Then cur.Add(New Tok(TK.Word, "GROUP BY NULL ")) : hasGroup = True
                 If depth = 0 AndAlso t.Is_("TOP") AndAlso top Is Nothing Then
                     Dim k As Integer = i + 1
                     While k < toks.Count AndAlso toks(k).Kind = TK.Space : k += 1 : End While

@@ -102,6 +102,9 @@ Partial Public Class frmGUI
     Private Sub frmGUI_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' InitializeComponent sizes the window before the default instance exists.
         If Not Me.IsHandleCreated OrElse Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        ' The title shown while no task is open stays in the middle of the window.
+        Panel1.Left = Math.Max(0, (ClientSize.Width - Panel1.Width) \ 2)
+        Panel1.Top = Math.Max(0, (ClientSize.Height - Panel1.Height) \ 2)
         GUI_Form_Resize()
     End Sub
 
@@ -208,6 +211,7 @@ Partial Public Class frmGUI
                 If (100 < WorkMode.OMode AndAlso WorkMode.OMode < 100 + CFG.FractMax) OrElse
                    (400 < WorkMode.OMode AndAlso WorkMode.OMode < 400 + CFG.FractMax) Then
                     DrawLineShape(NewLine.X1, NewLine.Y1, X, Y - G_MenuH)
+                    DrawFixedSegments(WorkMode.OMode Mod 100 - 1)
                 ElseIf WorkMode.OMode = 701 AndAlso Dragging Then
                     ' The press (StrmDown) keeps the stream under the pointer in L_ActStrm; the
                     ' move marks it as dragged.
@@ -250,6 +254,20 @@ Partial Public Class frmGUI
             L_InMouseWork = False
         End Try
         SetAllMenus()
+    End Sub
+
+    ''' <summary>
+    ''' The segments already clicked of a stream being drawn (SF, world units), drawn again over
+    ''' the window after the refresh that wipes the rubber band.
+    ''' </summary>
+    Private Sub DrawFixedSegments(ByVal Count As Integer)
+        If Count < 1 OrElse SF Is Nothing Then Exit Sub
+        Using Pn As New Pen(ColorTranslator.FromOle(RGB(255, 255, 255) - CFG.BColor), 1), G As Graphics = CreateGraphics()
+            For i As Integer = 1 To Math.Min(Count, UBound(SF))
+                G.DrawLine(Pn, CSng((SF(i).X1 - ZM.X1) * ZM.FactX), CSng((SF(i).Y1 - ZM.Y1) * ZM.FactY + G_MenuH),
+                           CSng((SF(i).X2 - ZM.X1) * ZM.FactX), CSng((SF(i).Y2 - ZM.Y1) * ZM.FactY + G_MenuH))
+            Next
+        End Using
     End Sub
 
     ''' <summary>
@@ -411,31 +429,14 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' Print preview of the schema: the displayed screen, or the whole schema when
-    ''' G_PrintWholeSchema is set.
+    ''' Print preview of the schema (ClsSchemaPreviewDialog): the displayed screen, or the whole
+    ''' schema when G_PrintWholeSchema is set, on one page or on four.
     ''' </summary>
     Public Sub PrintMyPreview()
-        Dim Doc As New Printing.PrintDocument
-        Doc.DocumentName = GetTaskCapt(False, True)
-        Doc.DefaultPageSettings.Landscape = True
-        AddHandler Doc.PrintPage, AddressOf PrintSchemaPage
-        dlgPrintPreview.Document = Doc
-        dlgPrintPreview.ShowDialog(Me)
+        Using Dlg As New ClsSchemaPreviewDialog
+            Dlg.ShowDialog(Me)
+        End Using
         DrawSchema(False)
-    End Sub
-
-    Private Sub PrintSchemaPage(ByVal sender As Object, ByVal e As Printing.PrintPageEventArgs)
-        Dim W, H As Integer
-        MaximumClientSize(Me, G_MenuH, G_HelpH, W, H)
-        Dim Fact As Single = CSng(Math.Min(e.MarginBounds.Width / Math.Max(W, 1), e.MarginBounds.Height / Math.Max(H, 1)))
-        Dim Saved As Graphics = gr
-        gr = e.Graphics
-        gr.SetClip(e.MarginBounds)
-        gr.TranslateTransform(e.MarginBounds.Left, e.MarginBounds.Top - G_MenuH * Fact)
-        gr.ScaleTransform(Fact, Fact)
-        DrawSchema(True)
-        gr = Saved
-        e.HasMorePages = False
     End Sub
 
     ''' <summary>

@@ -28,8 +28,11 @@ Public Module ImportData
     End Property
 
     ''' <summary>Start behind the edition check, with messages to the log, an empty source list and a fresh server folder.</summary>
+    Private Saved As (AppVersion As Integer, AutoMode As Boolean, AutoTime2 As String, Conf As String, Log As String)
+
     Public Sub Start()
         TestApp.Start()
+        Saved = (TSK.AppVersion, TSK.AutoMode, TSK.AutoTime2, PathTo.Conf, RF.LOG)
         TSK.AppVersion = 3
         TSK.AutoMode = True
         RF.LOG = Path.Combine(WorkDir, "IMPORT.LOG")
@@ -51,10 +54,32 @@ Public Module ImportData
         Cn.GetField("OpenOther").SetValue(Nothing, Open)
     End Sub
 
-    ''' <summary>Time stamps of the readings: inside the hour ending at BalEnd.</summary>
+    ''' <summary>Puts back what Start changed: edition, unattended mode, paths; closes the sources.</summary>
+    Public Sub Finish()
+        CloseSources()
+        TSK.AppVersion = Saved.AppVersion : TSK.AutoMode = Saved.AutoMode : TSK.AutoTime2 = Saved.AutoTime2
+        PathTo.Conf = Saved.Conf : RF.LOG = Saved.Log
+    End Sub
+
+    ''' <summary>
+    ''' Time stamps of the readings: the start and the middle of the hour ending at BalEnd, so that their plain average
+    ''' is also the time-weighted one the historians compute.
+    ''' </summary>
     Public Function ReadingTime(k As Integer) As Date
-        Return BalEnd.AddMinutes(-45 + 30 * k)
+        Return BalEnd.AddMinutes(-60 + 30 * k)
     End Function
+
+    ''' <summary>The data file of a historian (OPC HDA, PI, PHD) in the server folder: tag;time;value[;unit].</summary>
+    Public Sub MakeHistorian(ByVal Server As String)
+        Dim Lines As New List(Of String)
+        For i As Integer = 0 To Tags.Length - 1
+            For k As Integer = 0 To Readings(i).Length - 1
+                Lines.Add(Tags(i) & ";" & ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss") & ";" &
+                          Readings(i)(k).ToString(Globalization.CultureInfo.InvariantCulture) & If(k = 0, ";" & If(i = 3, "C", "T/H"), ""))
+            Next k
+        Next i
+        File.WriteAllLines(Path.Combine(StandIns.ServerStandIn.DataFolder, Server & ".CSV"), Lines)
+    End Sub
 
     ''' <summary>An SQLite file with the narrow table VTAB(D, TAG, V) of the readings and TAGS(TAG, UNIT).</summary>
     Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Extra As String = "")
@@ -75,6 +100,41 @@ Public Module ImportData
                 Next i
             End Using
         End Using
+    End Sub
+
+    ''' <summary>A workbook with the narrow sheet VTAB (D, TAG, V) of the readings and the sheet TAGS (TAG, UNIT).</summary>
+    Public Sub MakeNarrowWorkbook(ByVal FilePath As String)
+        If File.Exists(FilePath) Then File.Delete(FilePath)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(FilePath))
+            Dim ws = p.Workbook.Worksheets.Add("VTAB")
+            ws.Cells(1, 1).Value = "D" : ws.Cells(1, 2).Value = "TAG" : ws.Cells(1, 3).Value = "V"
+            Dim r As Integer = 2
+            For i As Integer = 0 To Tags.Length - 1
+                For k As Integer = 0 To Readings(i).Length - 1
+                    ws.Cells(r, 1).Value = ReadingTime(k) : ws.Cells(r, 1).Style.Numberformat.Format = "yyyy-mm-dd hh:mm:ss"
+                    ws.Cells(r, 2).Value = Tags(i) : ws.Cells(r, 3).Value = Readings(i)(k)
+                    r += 1
+                Next k
+            Next i
+            Dim wt = p.Workbook.Worksheets.Add("TAGS")
+            wt.Cells(1, 1).Value = "TAG" : wt.Cells(1, 2).Value = "UNIT"
+            For i As Integer = 0 To Tags.Length - 1
+                wt.Cells(i + 2, 1).Value = Tags(i) : wt.Cells(i + 2, 2).Value = If(i = 3, "C", "T/H")
+            Next i
+            p.Save()
+        End Using
+    End Sub
+
+    ''' <summary>A text source file: header "D;TAG;V" and one line per reading (time as the program writes it).</summary>
+    Public Sub MakeNarrowText(ByVal FilePath As String)
+        Dim Lines As New List(Of String) From {"D;TAG;V"}
+        For i As Integer = 0 To Tags.Length - 1
+            For k As Integer = 0 To Readings(i).Length - 1
+                Lines.Add(GetAppDateTime(ReadingTime(k), False) & ";" & Tags(i) & ";" & Readings(i)(k).ToString(Globalization.CultureInfo.InvariantCulture))
+            Next k
+        Next i
+        Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
+        File.WriteAllLines(FilePath, Lines)
     End Sub
 
     ''' <summary>

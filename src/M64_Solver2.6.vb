@@ -118,7 +118,7 @@ Partial Module M64_Solver2
         Dim L As TypeSLV
         Dim dofs(,) As String = New String(-1, -1) {}
         On Error GoTo EH
-        TaskFullName = UCase(Trim(TaskFullName))
+        TaskFullName = Trim(TaskFullName)
         BegDate = UCase(Trim(BegDate))
         EndDate = UCase(Trim(EndDate))
         StepMinutes = Math.Abs(StepMinutes)
@@ -131,8 +131,8 @@ Partial Module M64_Solver2
         ErrNum = 2
         ' The name must contain TASK, or failing that USER, at position 4 or later, else the run
         ' ends with ErrNum 2.
-        i = InStr(TaskFullName, "TASK")
-        If i < 4 Then i = InStr(TaskFullName, "USER")
+        i = InStr(UCase(TaskFullName), "TASK")
+        If i < 4 Then i = InStr(UCase(TaskFullName), "USER")
         If i < 4 Then Exit Sub
         '
         ErrNum = 4

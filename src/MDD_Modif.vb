@@ -911,7 +911,7 @@ L0:
         Dim ID As Integer
 
         OpenTask = 1 : ErrMess = "Unknown file"
-        FullName = UCase(Trim(FullName))
+        FullName = Trim(FullName)
         If FullName = "" Then
             AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")
             Exit Function
@@ -939,8 +939,8 @@ L0:
         OpenTask = 2
         ' The uppercased path must contain TASK or USER at position 4 or later, and InStr gives 0
         ' when the text is absent. For example, C:\TASK\... finds it at 4.
-        ecd = InStr(FullName, "TASK")
-        If ecd < 4 Then ecd = InStr(FullName, "USER")
+        ecd = InStr(UCase(FullName), "TASK")
+        If ecd < 4 Then ecd = InStr(UCase(FullName), "USER")
         If ecd < 4 Then
             ErrMess = "Inappropriate path"
             AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")
@@ -1006,6 +1006,7 @@ L0:
             Exit Sub
         End If
         RetVal = OpenTask(Name, False, ErrMess)
+        PrevRuns_Load(PathTo.Conf & "RECON.TSK")
 
         TSK.AutoMode = False
 
@@ -1040,6 +1041,7 @@ L0:
                 ParAC.Ac = "GEE" : ParAC.Task = Name
                 Dim frmET = New frmEditTp
                 Dim DResult As DialogResult = frmET.ShowDialog()
+                If DResult = DialogResult.OK Then Task_Save()
             Case Else
                 ShowError(ErrMess & "." & vbCrLf & Msg(422, -1), "")
         End Select

@@ -17,7 +17,7 @@ Public Class frmEditTp
         cmdCancel.Text = Msg(619, -1).Replace("&", "")
         colType.Items.AddRange(ValTP.M, ValTP.n, ValTP.f)
         Dim i, j As Integer
-        For i = 1 To BDT.Strm.n : AddVar("S", i, 0) : Next
+        For i = 1 To BDT.Strm.n : AddVar(GetStrmSymbol(i), i, 0) : Next
         If BDT.C.n > 1 Then
             For i = 1 To BDT.Strm.n
                 If AreConcsNeeded(i) Then
@@ -47,6 +47,8 @@ Public Class frmEditTp
         grdTp.EndEdit()
         Dim Changed As Boolean = False
         Dim WithHistory As Boolean = IsHistPresent(WRK.JustName) AndAlso IsHistOpen()
+        ' The original types and values are stored once, before the first change (as frmElim does).
+        If WithHistory AndAlso Not HasHist5Data("") Then SaveHist5Rec(Now, "original", "original", 0)
         For r As Integer = 0 To L_Vars.Count - 1
             Dim NewTp As String = CStr(grdTp.Rows(r).Cells(colType.Index).Value)
             Dim V As Object() = L_Vars(r)

@@ -972,7 +972,7 @@ Public Class frmHistTp
                     ParAC.Task = OldFile
                     Dim FORM As frmEditTp
                     FORM = New frmEditTp()
-                    FORM.ShowDialog()
+                    If FORM.ShowDialog() = DialogResult.OK Then Task_Save()
                 End If
                 Exit Sub
             End If

@@ -9,7 +9,9 @@ Imports OfficeOpenXml
 <Collection("Program state")>
 Public Class ExcelReportTests
 
-    Private Shared ReadOnly TaskDir As String = Path.Combine(Path.GetTempPath(), "exceltask")
+    ' A folder of its own for each test's task, history and user folders (other worktrees run
+    ' these tests at the same time), removed by Reset.
+    Private Shared TaskDir As String
 
     ''' <summary>
     ''' The example task in a folder of its own, loaded by Task_Load and solved by RunBase; BDT then
@@ -17,8 +19,8 @@ Public Class ExcelReportTests
     ''' </summary>
     Private Shared Sub SolveExample(Optional ByVal BalTime1 As String = "")
         TestApp.Start()
+        TaskDir = Path.Combine(Path.GetTempPath(), "exceltask" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(TaskDir)
-        For Each Old As String In Directory.GetFiles(TaskDir) : File.Delete(Old) : Next
         File.Copy(Path.Combine(TestApp.AppDir.TrimEnd("\"c), "TASK", "EXAMPLE.BDT"), Path.Combine(TaskDir, "EXAMPLE.BDT"))
         WRK.Path = TaskDir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"
         Assert.True(Task_Load())
@@ -35,14 +37,16 @@ Public Class ExcelReportTests
     ''' A user folder of the tests (PRINT, REPORT, YIELD below it), as the login makes it.
     ''' </summary>
     Private Shared Sub UserFolders()
-        USR.ID = "TESTER" : PathTo.User = Path.Combine(Path.GetTempPath(), "excelusers") & "\"
+        USR.ID = "TESTER" : PathTo.User = Path.Combine(TaskDir, "USERS") & "\"
         DefSubdirsForUserDir()
-        For Each Dir As String In {PathTo.UserDir, PathTo.UserPrint, PathTo.UserReport, PathTo.UserYield}
-            For Each Old As String In Directory.GetFiles(Dir) : File.Delete(Old) : Next
-        Next
     End Sub
 
     Private Shared Sub Reset()
+        CloseHistory(True)
+        Try
+            Directory.Delete(TaskDir, True)
+        Catch ex As IOException
+        End Try
         TSK.AutoMode = False : TSK.AppVersion = 0
         USR.ID = "" : PathTo.User = TestApp.AppDir & "USER\" : PathTo.UserDir = "" : PathTo.UserPrint = "" : PathTo.UserReport = "" : PathTo.UserYield = ""
     End Sub
@@ -59,12 +63,16 @@ Public Class ExcelReportTests
 
     ''' <summary>
     ''' Accepts each modal dialog that opens (an InputBox keeps its proposed text) until Finished.
+    ''' A dialog is accepted a tick after it was first seen, once its texts are in place (an
+    ''' InputBox accepted at once can give an empty answer).
     ''' </summary>
     Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean))
         Dim T As New Timer() With {.Interval = 200}
+        Dim Seen As New HashSet(Of Form)
         AddHandler T.Tick, Sub()
                                For Each Frm As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If Frm.Modal AndAlso Frm.AcceptButton IsNot Nothing Then Frm.AcceptButton.PerformClick()
+                                   If Not Frm.Modal OrElse Frm.AcceptButton Is Nothing Then Continue For
+                                   If Seen.Contains(Frm) Then Frm.AcceptButton.PerformClick() Else Seen.Add(Frm)
                                Next
                                If Finished() Then T.Stop()
                            End Sub

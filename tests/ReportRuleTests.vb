@@ -21,7 +21,7 @@ Public Class ReportRuleTests
 
     <Fact>
     Public Sub CheckReference_CountsEachFaultyReference()
-        Dim Dir As String = Path.Combine(Path.GetTempPath(), "excelrules")
+        Dim Dir As String = Path.Combine(Path.GetTempPath(), "excelrules" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Dir)
         File.Copy(Path.Combine(TestApp.AppDir.TrimEnd("\"c), "TASK", "EXAMPLE.BDT"), Path.Combine(Dir, "EXAMPLE.BDT"), True)
         WRK.Path = Dir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"
@@ -36,6 +36,7 @@ Public Class ReportRuleTests
         Assert.Contains(Msg(729, -1), String.Join(" ", MessLine))
         ' A task that is not there.
         Assert.Equal(1, Check("R:RPA:" & Dir & "\NOSUCH:MF:S1"))
+        Directory.Delete(Dir, True)
     End Sub
 
     <Fact>

@@ -64,15 +64,20 @@ Public Class ExcelReportTests
     ''' <summary>
     ''' Accepts each modal dialog that opens (an InputBox keeps its proposed text) until Finished.
     ''' A dialog is accepted a tick after it was first seen, once its texts are in place (an
-    ''' InputBox accepted at once can give an empty answer).
+    ''' InputBox accepted at once can give an empty answer). Answers are typed, in turn, into the
+    ''' dialogs that have a text box.
     ''' </summary>
-    Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean))
+    Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean), ByVal ParamArray Answers() As String)
         Dim T As New Timer() With {.Interval = 200}
         Dim Seen As New HashSet(Of Form)
+        Dim Typed As New Queue(Of String)(Answers)
         AddHandler T.Tick, Sub()
                                For Each Frm As Form In Application.OpenForms.Cast(Of Form).ToList()
                                    If Not Frm.Modal OrElse Frm.AcceptButton Is Nothing Then Continue For
-                                   If Seen.Contains(Frm) Then Frm.AcceptButton.PerformClick() Else Seen.Add(Frm)
+                                   If Not Seen.Contains(Frm) Then Seen.Add(Frm) : Continue For
+                                   Dim Box As TextBox = Frm.Controls.OfType(Of TextBox).FirstOrDefault()
+                                   If Box IsNot Nothing AndAlso Typed.Count > 0 Then Box.Text = Typed.Dequeue()
+                                   Frm.AcceptButton.PerformClick()
                                Next
                                If Finished() Then T.Stop()
                            End Sub
@@ -211,9 +216,9 @@ Public Class ExcelReportTests
     End Sub
 
     ''' <summary>
-    ''' Behind the edition check: a template group made as tab 2 makes it (the file of the group
-    ''' with one sheet), then produced from tab 0 for a day: the report goes to the report folder
-    ''' under the group's name with the closing date's code.
+    ''' Behind the edition check: a template group made on tab 2 (its name and its sheet's typed),
+    ''' its references written into the sheet, then the group produced on tab 0 for a day: the
+    ''' report goes to the report folder under the group's name with the closing date's code.
     ''' </summary>
     <Fact>
     Public Sub ReportManager_MakesAndProducesAGroup()
@@ -223,8 +228,18 @@ Public Class ExcelReportTests
             TSK.AppVersion = 3
             UserFolders()
             G_PathToXltAct = PathTo.UserDir
+            PAR.TabIdx = 2 : PAR.wMode = 0
+            F = New frmRep2()
+            F.Show()
+            Application.DoEvents()
+            Dim Done As Boolean
+            AcceptDialogs(Function() Done, "Daily", "FLOWS")
+            F.cmdNew.PerformClick()
+            Done = True
+            Assert.Equal("DAILY~TMPT", F.lstBooks2.Items(0).ToString)
+            Assert.Equal("FLOWS", F.lstSheets2.Items(0).ToString)
+            F.Close()
             Dim Tmpt As String = PathTo.UserDir & "DAILY~TMPT.XLSX"
-            Assert.True(IsEPPlusTemplate(Tmpt, "FLOWS", False))
             Using P As New ExcelPackage(New FileInfo(Tmpt))
                 P.Workbook.Worksheets("FLOWS").Cells("A1").Value = "#D:DPC#"
                 P.Workbook.Worksheets("FLOWS").Cells("A2").Value = "#U:[MF<S1>]#"

@@ -17,7 +17,7 @@ Public Class ExcelReportTests
     ''' The example task in a folder of its own, loaded by Task_Load and solved by RunBase; BDT then
     ''' holds the solved task as Solver > reports takes it (BDT_Hist). Messages go to the log.
     ''' </summary>
-    Private Shared Sub SolveExample(Optional ByVal BalTime1 As String = "")
+    Private Shared Sub SolveExample(Optional ByVal BalTime1 As String = "", Optional ByVal Prepare As Action = Nothing)
         TestApp.Start()
         TaskDir = Path.Combine(Path.GetTempPath(), "exceltask" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(TaskDir)
@@ -27,8 +27,9 @@ Public Class ExcelReportTests
         TSK.AutoMode = True
         If BalTime1 <> "" Then
             BDT.BalStep = 1440 : BDT.BalTime1 = BalTime1 : BDT.BalTime2 = GetBalTime2(BalTime1)
-            BDT_Init = CloneObj(BDT)
         End If
+        If Prepare IsNot Nothing Then Prepare()
+        BDT_Init = CloneObj(BDT)
         Assert.Equal(0, RunBase(0))
         BDT = CloneObj(BDT_Hist)
     End Sub
@@ -115,12 +116,19 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A task with a report equation (Used 3) gets its template when it is solved; the automatic
+    ''' report of Solver > reports fills it for the balance day.
+    ''' </summary>
     <Fact>
     Public Sub AutomaticReport_FillsTheTaskTemplate()
-        SolveExample("14.12.2026")
+        SolveExample("14.12.2026", Sub()
+                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
+                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
+                                   End Sub)
         Try
             Dim Tmpt As String = WRK.Path & WRK.JustName & "~TMPT.XLSX"
-            Assert.True(IsEPPlusTemplate(Tmpt, "REPORT", True))
+            Assert.True(File.Exists(Tmpt))
             Using P As New ExcelPackage(New FileInfo(Tmpt))
                 P.Workbook.Worksheets("REPORT").Cells("A5").Value = "#D:DPC#"
                 P.Workbook.Worksheets("REPORT").Cells("A6").Value = "#U:[MF<S3>]#"

@@ -153,4 +153,57 @@ Public Class SolverTests
         Assert.False(G_MonteCarlo)
     End Sub
 
+    ' Variants (Pro: the test begins behind the edition check): Solver > Variants, New, Open,
+    ' change S1 to 104 and save, run the variant (S1 reconciled to 104 - 4 * 9 / 8.5), compare it
+    ' with the base task in the comparison workbook.
+    <Fact>
+    Public Sub Variant_IsCreatedRunAndCompared()
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB")
+        TSK.AppVersion = 3
+        Try
+            ' As Solver > Variants prepares them (frmGUI Solver_Click 19).
+            BDT_Curr = CloneObj(BDT) : BDT_Curr2 = CloneObj(BDT)
+            RememberTask()
+            WorkMode.wMode = 7 : WorkMode.OMode = 1800
+            Dim Sames(-1, -1) As String
+            VariantsAsBase(Nothing, Sames)
+            ClearValuesInAllVariants()
+            Using Vari As New frmVari
+                Vari.Show()
+                Vari.txtHeader.Text = "More feed" : Vari.cboParam.SelectedIndex = 0
+                Vari.cmdNew.PerformClick()
+                Assert.Equal(1, GetMaxVariantID(False))
+                Vari.List1.SelectedIndex = 0
+                Vari.cmdOpen.PerformClick()
+            End Using
+            Assert.Equal(1, BDT.Vari.ID)
+            ' The edit and the save that IsVariantSaved does once its question is answered.
+            BDT.Strm.InV(1) = 104
+            SaveVariant()
+            Dim Rows(-1, -1) As String
+            Variant2Array(1, Rows)
+            Assert.Equal("S1", Rows(0, 8)) : Assert.Equal("104", Rows(0, 10))
+            Dim OK As Boolean
+            RunVariant(1, Nothing, OK)
+            Assert.True(OK)
+            Assert.Equal(104 - 4 * 9 / 8.5, BDT_Solv.Strm.OutV(1), 6)
+            Dim Started As Date = Now.AddSeconds(-1)
+            Using Vari As New frmVari
+                Vari.Show()
+                Vari.List1.SelectedIndex = 0
+                Vari.cmdCompare.PerformClick()
+            End Using
+            Dim Book As String = (G_Exc.PathXLS & G_Exc.NameXLS).Replace("\", "/")
+            Assert.True(File.GetLastWriteTime(Book) >= Started)
+            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+                Dim Cells = Pkg.Workbook.Worksheets.SelectMany(Function(w) w.Cells.Select(Function(c) c.Text)).ToList()
+                Assert.Contains("S1", Cells) : Assert.Contains("104", Cells)
+            End Using
+        Finally
+            TSK.AppVersion = 0
+            WorkMode.wMode = 0 : G_VariMode = False
+        End Try
+    End Sub
+
 End Class

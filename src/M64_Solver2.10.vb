@@ -261,25 +261,31 @@ Partial Module M64_Solver2
     ''' <summary>
     ''' Solver > simulations: pick or create a simulation (frmSelec "SIM"), edit its INPUT and
     ''' OUTPUT quantities (frmSimul), edit its scenario table &lt;task&gt;@S&lt;n&gt;.DAT, then solve
-    ''' every scenario (TaskSimulations) and write the results to Excel.
+    ''' every scenario (TaskSimulations) and write the results to Excel. An automatic run skips the
+    ''' dialogs and the editing.
     ''' </summary>
     Public Sub RunSimulations()
         Dim SimConf(,) As String = Nothing, SimData(,) As String = Nothing
-        SEL.DstTP = "SIM" : SEL.SelID = ""
-        Using Dlg As New frmSelec
-            If Dlg.ShowDialog() <> DialogResult.OK Then Exit Sub
-        End Using
-        Using Dlg As New frmSimul
-            If Dlg.ShowDialog() <> DialogResult.OK Then Exit Sub
-        End Using
+        ' An automatic run (/A=AS) names the simulation in SEL.SelID and runs it as stored.
+        If Not TSK.AutoMode Then
+            SEL.DstTP = "SIM" : SEL.SelID = ""
+            Using Dlg As New frmSelec
+                If Dlg.ShowDialog() <> DialogResult.OK Then Exit Sub
+            End Using
+            Using Dlg As New frmSimul
+                If Dlg.ShowDialog() <> DialogResult.OK Then Exit Sub
+            End Using
+        End If
         Dim SimID As Integer = CInt(Val(ReplaceCode(ReplaceCode(SEL.SelID, "<", ""), ">", "")))
         If SimID < 1 Then ErrBeep() : Exit Sub
-        Try
-            EditSimData(SimID)
-        Catch ex As Exception
-            ' No editor could be started: the scenario table is run as it stands.
-            AppendToFile(RF.LOG, "EditSimData: " & ex.Message)
-        End Try
+        If Not TSK.AutoMode Then
+            Try
+                EditSimData(SimID)
+            Catch ex As Exception
+                ' No editor could be started: the scenario table is run as it stands.
+                AppendToFile(RF.LOG, "EditSimData: " & ex.Message)
+            End Try
+        End If
         SimulationsArray(SimConf, SimID.ToString)
         SimulationsArray2(SimID.ToString, SimData)
         If SimConf(0, 0) = "" OrElse SimConf(0, 2) = "" OrElse SimConf(0, 3) = "" Then ErrBeep() : Exit Sub

@@ -206,4 +206,31 @@ Public Class SolverTests
         End Try
     End Sub
 
+    ' Simulations as the automatic run (/A=AS) starts them: simulation 1 sets S1 to 100 and 110
+    ' and reads S2 and S3; each scenario is solved (S2 = 60 + 2.25 (S1 - 95) / 8.5) and the table
+    ' goes to <task>@S1.XLSX.
+    <Fact>
+    Public Sub Simulations_SolveEachScenario()
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@S1.CFG")
+        SIM_Save(1, "INPUT", "S<S1>") : SIM_Save(1, "OUTPUT", "S<S2>,S<S3>")
+        File.WriteAllLines(WRK.Path & WRK.JustName & "@S1.DAT", {"S<S1>", "100", "110"})
+        Dim Book As String = Path.Combine(WRK.Path, WRK.JustName & "@S1.XLSX")
+        File.Delete(Book)
+        TSK.AutoMode = True : SEL.SelID = "1"
+        Try
+            RunSimulations()
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+            Dim Values = Pkg.Workbook.Worksheets.SelectMany(Function(w) w.Cells.Select(Function(c) c.Value)).
+                OfType(Of Object).Select(Function(v) Val(CStr(v))).ToList()
+            Assert.Contains(Values, Function(v) Math.Abs(v - (60 + 2.25 * 5 / 8.5)) < 0.001)
+            Assert.Contains(Values, Function(v) Math.Abs(v - (60 + 2.25 * 15 / 8.5)) < 0.001)
+        End Using
+        ' The task's own data are back after the scenarios.
+        Assert.Equal(100.0, BDT.Strm.InV(1))
+    End Sub
+
 End Class

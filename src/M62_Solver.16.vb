@@ -239,8 +239,10 @@ Partial Module M62_Solver
     ' task's print folder.
     Private Sub ReportRowsToExcel(ByVal Title() As String, ByVal Rows(,) As String, ByVal Sheet As String)
         If Rows Is Nothing OrElse Rows.Length = 0 Then ErrBeep() : Exit Sub
+        ' Column j of the sheet is field j of Data and takes header and format j + 1 (entry 0 is
+        ' not used); a field without a header is left out.
         Dim nCols As Integer = UBound(Rows, 2)
-        Dim Heads(nCols) As String, Formats(nCols) As String
+        Dim Heads(nCols + 1) As String, Formats(nCols + 1) As String
         Dim Data(nCols, UBound(Rows, 1)) As String
         For i As Integer = 0 To UBound(Rows, 1)
             For j As Integer = 0 To nCols
@@ -248,8 +250,8 @@ Partial Module M62_Solver
             Next j
         Next i
         For j As Integer = 0 To nCols
-            Heads(j) = If(j < Title.Length - 1, Title(j + 1), "")
-            Formats(j) = "@"
+            Heads(j + 1) = If(j < Title.Length - 1, Title(j + 1), "")
+            Formats(j + 1) = "@"
         Next j
         PrepareExcelPath("PRINT")
         SaveExcelSheets(G_CurForm, {Title(0)}, {Sheet}, {Heads}, {Formats}, {Data}, 7)

@@ -62,6 +62,12 @@ Public Class SolverTests
             Assert.Equal(-1, AnalSen(RF.SEN, 1, "S3"))
             Dim Sen As String = File.ReadAllText(RF.SEN)
             Assert.Matches("S1 +0.265", Sen) : Assert.Matches("S2 +-0.265", Sen) : Assert.Matches("S4 +0.735", Sen)
+            ' The same rows to Excel (RunProp and RunSen offer it after the report).
+            SenExcel()
+            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo((G_Exc.PathXLS & G_Exc.NameXLS).Replace("\", "/")))
+                Dim Cells = Pkg.Workbook.Worksheets("SEN").Cells.Select(Function(c) c.Text).ToList()
+                Assert.Contains("MF  S4", Cells) : Assert.Contains("0.735", Cells)
+            End Using
         Finally
             TSK.DLLMode = False
         End Try

@@ -239,4 +239,25 @@ Public Class SolverTests
         Assert.Equal(100.0, BDT.Strm.InV(1))
     End Sub
 
+    ' A user equation S2 - S3 = 0 ([S<2>]-[S<3>] as the task stores it) joins the node balance:
+    ' A = [1 -1 -1; 0 1 -1], r = (5, 25), A S A' = diag(8.5, 4.5), so x = m - S A' (r1/8.5, r2/4.5).
+    <Fact>
+    Public Sub UserEquation_JoinsTheReconciliation()
+        SolverTask.Build()
+        BDT.UDE.n = 1 : RedimPresUDE(1)
+        BDT.UDE.ID(1) = "U1" : BDT.UDE.Body(1) = "[S<2>]-[S<3>]" : BDT.UDE.Used(1) = 1
+        BDT_Init = CloneObj(BDT)
+        SLV.UzivVyp = 1
+        TSK.AutoMode = True
+        Try
+            Assert.Equal(0, RunBase(0))
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Assert.Equal(2, SLV.NEQ)
+        Assert.Equal(100 - 4 * 5 / 8.5, BDT_Solv.Strm.OutV(1), 6)
+        Assert.Equal(60 - 2.25 * (25 / 4.5 - 5 / 8.5), BDT_Solv.Strm.OutV(2), 6)
+        Assert.Equal(BDT_Solv.Strm.OutV(2), BDT_Solv.Strm.OutV(3), 6)
+    End Sub
+
 End Class

@@ -260,4 +260,32 @@ Public Class SolverTests
         Assert.Equal(BDT_Solv.Strm.OutV(2), BDT_Solv.Strm.OutV(3), 6)
     End Sub
 
+    ' Element balance: an element that makes 0.1 of the water's mass flows with each stream
+    ' (DerivIR_M: sign 0.1 at the flow), and the variable that gives its content moves the element
+    ' flow in proportion (DerivIR_V: sign dConc / A). Heated node: the heat flow S3 leaves N1 with
+    ' its enthalpy 1 (DerivHNS_M: -1 at its flow).
+    <Fact>
+    Public Sub JacobianBuilders_ElementAndHeatEntries()
+        SolverTask.Build()
+        BDT.A.n = 1 : RedimPresAux(1)
+        BDT.A.ID(1) = "H%" : BDT.A.Tp(1) = ValTP.M : BDT.A.InV(1) = 10 : BDT.A.MErr(1) = 1
+        BDT.EnS(3) = 1
+        BDT.HNode.n = 1 : RedimPresHNodes1(1) : RedimPresHNodes2(1, 3) : BDT.HNode.Node(1) = 1
+        Assert.Equal(0, Prepare())
+        ELM.n = 1 : RedimPresElems(1, 1, ELM) : ELM.ID(1) = "H" : ELM.Frac(1, 1) = 0.1 : ELM.Aux(1, 1) = 1
+        ReDim SLV.IX(1, SLV.NX) : ReDim SLV.GX(10) : SLV.KGX = 1 : SLV.iEQ = 1
+        Dim X = Function(c As Integer) If(SLV.IX(1, c) = 0, 0.0, SLV.GX(SLV.IX(1, c)))
+        Dim CV() As Double = Nothing
+        Dim Flw As Double = -GetEFlowStream(2, 1, False, CV)
+        Assert.Equal(-6.0, Flw, 9)
+        DerivIR_M(-1, 2, 1, Flw, True)
+        Assert.Equal(-0.1, X(SLV.iHmot(2)), 6)
+        DerivIR_V(1, 1, 1, 1, 10.0, True)
+        Assert.Equal(1.0, X(SLV.iRuz(1)), 9)
+        Dim Err As Boolean
+        DerivHNS_M(1, 3, 1, 0, Err)
+        Assert.False(Err)
+        Assert.Equal(-1.0, X(SLV.iHmot(3)), 6)
+    End Sub
+
 End Class

@@ -69,7 +69,7 @@ Public Class frmPinch
             Dim AllLinks As Boolean
             ' Merging works on a copy, so L_Exch2D stays unchanged for later runs.
             CopyMatr(L_Exch2D, ExNo2D)
-            MergeMatrices(ExNo2D, L_HNode2D, AllLinks)
+            ExNo2D = MergeMatrices(ExNo2D, L_HNode2D, AllLinks)
         ElseIf chkE.Checked Then
             CopyMatr(L_Exch2D, ExNo2D)
         ElseIf chkN.Checked Then

@@ -1,6 +1,41 @@
+Imports System.Reflection
 Imports System.Windows.Forms
 
 Public Class ThermoTests
+
+    ' The program's state these tests change, put back by Restore.
+    Private Shared SavedBDT As TypeBDT, SavedData As String, SavedFch As TypeFCH
+
+    ''' <summary>
+    ''' A task of one gas stream AIR (76.7 % nitrogen, 23.3 % oxygen by mass) whose components
+    ''' the chemical database DATA/RFCH.ACCDB describes, as frmComp leaves it (InitFchVariables).
+    ''' </summary>
+    Private Shared Sub BuildAirTask()
+        TestApp.Start()
+        SavedBDT = CloneObj(BDT) : SavedData = PathTo.Data : SavedFch = FCH
+        PathTo.Data = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\DATA\"
+        InitReconVariables() : InitSolverVariables()
+        BDT.U = New TypeU
+        DefaultUnits()
+        BDT.C.n = 2 : RedimPresComps(1, 2)
+        BDT.C.ID(1) = "N2" : BDT.C.DtbID(1) = "Nitrogen"
+        BDT.C.ID(2) = "O2" : BDT.C.DtbID(2) = "Oxygen"
+        BDT.Node.n = 0 : RedimPresNodes(0)
+        BDT.Strm.n = 1 : RedimPresStrms(1) : RedimPresIncid(1, 0)
+        BDT.Strm.ID(1) = "AIR" : BDT.MS(1) = 1
+        BDT.FlowBas(1) = BDT.BalBas : BDT.ConcBas(1) = BDT.BalBas
+        BDT.C.Tp(1, 1) = ValTP.f : BDT.C.InV(1, 1) = 76.7 : BDT.C.OutV(1, 1) = 76.7
+        BDT.C.Tp(1, 2) = ValTP.f : BDT.C.InV(1, 2) = 23.3 : BDT.C.OutV(1, 2) = 23.3
+        FCH.Dbs = Nothing
+        InitFchVariables()
+    End Sub
+
+    Private Shared Sub Restore()
+        InitFchVariables()
+        FCH = SavedFch : FCH.Dbs = Nothing
+        BDT = SavedBDT : PathTo.Data = SavedData
+        InitFchVariables()
+    End Sub
 
     ' IAPWS-IF97 verification points (the release's tables 5, 15, 33, 35, 42) as the program's
     ' water model functions give them, in Pa, K, J/kg, J/(kg K) and kg/m3.
@@ -37,6 +72,101 @@ Public Class ThermoTests
         Assert.Equal(2777100, GetEnthWater(-1, 0, 1000000, 0, 0, CErr), 100.0)
         Dim XE As Double, Dens As Double
         Assert.Equal(0.00089, GetViscWater(-3, 298.15, 100000, 0, XE, Dens, CErr), 6)
+        ' Above the critical pressure there is no saturation line.
+        GetST(0, -1, 25000000, CErr)
+        Assert.True(CErr)
+    End Sub
+
+    ' Accessories > steam at saturation: in the mode that computes the temperature, a pressure
+    ' and a wetness typed in give the saturation state; a negative pressure is incalculable.
+    <Fact>
+    Public Sub SteamAtSaturation_ShowsTheStateOfATypedPressure()
+        TestApp.Start()
+        Dim OldU As TypeU = BDT.U
+        BDT.U.Temp = "C" : BDT.U.Pres = "KPA" : BDT.U.Wetn = "%" : BDT.U.Spen = "J/KG" : BDT.U.Dens = "KG/M^3"
+        Dim F As New frmH2O
+        Try
+            F.Show()
+            F.optF1.Checked = True
+            TypeInto(F, "txtP", "1000")
+            TypeInto(F, "txtX", "100")
+            Assert.Equal("179.886", F.lblV3.Text)
+            Assert.Equal(762554, Val(F.lblV7.Text), 0)
+            Assert.Equal(2138.1, Val(F.lblV8.Text), 1)
+            Assert.Equal(887.5, Val(F.lblV9.Text), 1)
+            TypeInto(F, "txtX", "0")
+            Assert.Equal(2777120, Val(F.lblV7.Text), 0)
+            Assert.Equal(5.145, Val(F.lblV9.Text), 3)
+            TypeInto(F, "txtP", "-5")
+            Assert.Equal("incalculable", F.lblV3.Text)
+            Assert.Equal("incalculable", F.lblV7.Text)
+        Finally
+            F.Close()
+            BDT.U = OldU
+        End Try
+    End Sub
+
+    ''' <summary>The text typed into one of frmH2O's boxes, ending with the key's release.</summary>
+    Private Shared Sub TypeInto(ByVal F As frmH2O, ByVal Box As String, ByVal Text As String)
+        Dim Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        DirectCast(GetType(frmH2O).GetProperty(Box, Flags).GetValue(F), TextBox).Text = Text
+        GetType(frmH2O).GetMethod(Box & "_KeyUp", Flags).Invoke(F, {Nothing, New KeyEventArgs(Keys.D0)})
+    End Sub
+
+    ' A gas stream's density (ideal gas, -15) and enthalpy (ideal gas, -8) from its components'
+    ' molecular weights and heat capacities in the database; a model that needs API2005.dll,
+    ' absent here, ends in its error instead.
+    <Fact>
+    Public Sub GasStream_DensityAndEnthalpyComeFromTheDatabase()
+        BuildAirTask()
+        Try
+            Dim CErr As Boolean, W As Double
+            ' 101325 Pa · 28.851 kg/kmol / (8314.46 J/(kmol K) · 300 K)
+            Assert.Equal(1.172, GetStrmDens(1, -15, 300, 101325, 0, W, CErr), 3)
+            Assert.False(CErr)
+            Assert.Equal(28.014, BDT.C.MW(1), 3) : Assert.Equal(31.998, BDT.C.MW(2), 3)
+            ' Air takes about 1.01 kJ/(kg K) between 300 and 400 K.
+            Dim H300 As Double = GetStrmEnth(1, -8, 300, 101325, 0, CErr)
+            Assert.False(CErr)
+            Dim H400 As Double = GetStrmEnth(1, -8, 400, 101325, 0, CErr)
+            Assert.Equal(101600, H400 - H300, 100.0)
+            ' Soave-Redlich-Kwong needs API2005.dll: an error, no exception.
+            Assert.Equal(0, GetStrmDens(1, -13, 300, 101325, 0, W, CErr))
+            Assert.True(CErr)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
+    ' The conversions between mass, mole and volume fractions that the property models use.
+    <Fact>
+    Public Sub FractionConversions()
+        Dim X() As Double = {0, 20, 30, 50}
+        ReconcConc(X)
+        Assert.Equal({0, 0.2, 0.3, 0.5}, X)
+        BuildAirTask()
+        Try
+            Dim xMole() As Double = Nothing, MWm As Double, OK As Boolean, CErr As Boolean
+            BDT.C.MW(1) = 28.014 : BDT.C.MW(2) = 31.998 : BDT.C.MwOK = True
+            MasToMolFract({0, 0.767, 0.233}, xMole, MWm, OK)
+            Assert.True(OK)
+            Assert.Equal(0.789916, xMole(1), 6) : Assert.Equal(28.851, MWm, 3)
+            ' Mass fractions of the stream itself (its concentrations in %), through mole fractions.
+            Dim xMas() As Double = Nothing
+            CalcMassFractions(1, xMas, CErr)
+            Assert.False(CErr)
+            Assert.Equal(0.767, xMas(1), 6)
+            ' Ideal-gas volume fractions at one T and P are the mole fractions.
+            VolToMolFract(1, -15, 300, 101325, 0, False, {0, 0.79, 0.21}, xMole, MWm, CErr)
+            Assert.False(CErr)
+            Assert.Equal(0.79, xMole(1), 6)
+            ' A component without a molecular weight and a share of the mass: no conversion.
+            BDT.C.MW(2) = 0
+            MasToMolFract({0, 0.767, 0.233}, xMole, MWm, OK)
+            Assert.False(OK)
+        Finally
+            Restore()
+        End Try
     End Sub
 
 End Class

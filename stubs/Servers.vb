@@ -119,6 +119,7 @@ Namespace StandIns
             If s.Contains("OVATION") Then Return "OPH"
             If s.Contains(".NET FRAMEWORK DATA PROVIDER") Then Return "MSQL"
             If s.Contains("DBASE") Then Return "DBF"
+            If s.Contains("EXTENDED PROPERTIES=""EXCEL") Then Return "XLS"
             Return ""
         End Function
 
@@ -143,6 +144,7 @@ Namespace StandIns
         Public Function OpenServer(connStr As String) As SqliteConnection
             Select Case ServerKind(connStr)
                 Case "DBF" : Return DbaseFolder.Open(ConnPart(connStr, "Data Source"))
+                Case "XLS" : Return ExcelBook.Open(ConnPart(connStr, "Data Source"))
                 Case "IP21" : Return OpenDatabase(ConnPart(connStr, "Host"))
                 Case "MSQL" : Return OpenDatabase(ConnPart(connStr, "Data Source", "Server", "DSN"))
                 Case Else : Return OpenDatabase(ConnPart(connStr, "Server", "Data Source"))
@@ -158,7 +160,7 @@ Namespace StandIns
             Dim connStr As String = cn.ConnectionString
             Select Case ServerKind(connStr)
                 Case "" : Return Nothing
-                Case "DBF" : Return OpenServer(connStr)
+                Case "DBF", "XLS" : Return OpenServer(connStr)
                 Case Else : Return New ServerConnection(connStr, OpenServer(connStr))
             End Select
         End Function

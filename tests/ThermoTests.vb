@@ -7,10 +7,11 @@ Public Class ThermoTests
     Private Shared SavedBDT As TypeBDT, SavedData As String, SavedFch As TypeFCH
 
     ''' <summary>
-    ''' A task of one gas stream AIR (76.7 % nitrogen, 23.3 % oxygen by mass) whose components
-    ''' the chemical database DATA/RFCH.ACCDB describes, as frmComp leaves it (InitFchVariables).
+    ''' A task of one stream of two components (by default AIR, 76.7 % nitrogen and 23.3 % oxygen by
+    ''' mass) that the chemical database DATA/RFCH.ACCDB describes, as frmComp leaves it.
     ''' </summary>
-    Private Shared Sub BuildAirTask()
+    Private Shared Sub BuildTask(Optional ByVal Comp1 As String = "Nitrogen", Optional ByVal Comp2 As String = "Oxygen",
+                                    Optional ByVal Share1 As Double = 76.7)
         TestApp.Start()
         SavedBDT = CloneObj(BDT) : SavedData = PathTo.Data : SavedFch = FCH
         PathTo.Data = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\DATA\"
@@ -18,14 +19,14 @@ Public Class ThermoTests
         BDT.U = New TypeU
         DefaultUnits()
         BDT.C.n = 2 : RedimPresComps(1, 2)
-        BDT.C.ID(1) = "N2" : BDT.C.DtbID(1) = "Nitrogen"
-        BDT.C.ID(2) = "O2" : BDT.C.DtbID(2) = "Oxygen"
+        BDT.C.ID(1) = "C1" : BDT.C.DtbID(1) = Comp1
+        BDT.C.ID(2) = "C2" : BDT.C.DtbID(2) = Comp2
         BDT.Node.n = 0 : RedimPresNodes(0)
         BDT.Strm.n = 1 : RedimPresStrms(1) : RedimPresIncid(1, 0)
         BDT.Strm.ID(1) = "AIR" : BDT.MS(1) = 1
         BDT.FlowBas(1) = BDT.BalBas : BDT.ConcBas(1) = BDT.BalBas
-        BDT.C.Tp(1, 1) = ValTP.f : BDT.C.InV(1, 1) = 76.7 : BDT.C.OutV(1, 1) = 76.7
-        BDT.C.Tp(1, 2) = ValTP.f : BDT.C.InV(1, 2) = 23.3 : BDT.C.OutV(1, 2) = 23.3
+        BDT.C.Tp(1, 1) = ValTP.f : BDT.C.InV(1, 1) = Share1 : BDT.C.OutV(1, 1) = Share1
+        BDT.C.Tp(1, 2) = ValTP.f : BDT.C.InV(1, 2) = 100 - Share1 : BDT.C.OutV(1, 2) = 100 - Share1
         FCH.Dbs = Nothing
         InitFchVariables()
     End Sub
@@ -118,7 +119,7 @@ Public Class ThermoTests
     ' absent here, ends in its error instead.
     <Fact>
     Public Sub GasStream_DensityAndEnthalpyComeFromTheDatabase()
-        BuildAirTask()
+        BuildTask()
         Try
             Dim CErr As Boolean, W As Double
             ' 101325 Pa · 28.851 kg/kmol / (8314.46 J/(kmol K) · 300 K)
@@ -144,7 +145,7 @@ Public Class ThermoTests
         Dim X() As Double = {0, 20, 30, 50}
         ReconcConc(X)
         Assert.Equal({0, 0.2, 0.3, 0.5}, X)
-        BuildAirTask()
+        BuildTask()
         Try
             Dim xMole() As Double = Nothing, MWm As Double, OK As Boolean, CErr As Boolean
             BDT.C.MW(1) = 28.014 : BDT.C.MW(2) = 31.998 : BDT.C.MwOK = True
@@ -164,6 +165,30 @@ Public Class ThermoTests
             BDT.C.MW(2) = 0
             MasToMolFract({0, 0.767, 0.233}, xMole, MWm, OK)
             Assert.False(OK)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
+    ' The stream phase check's data: Wilson pairs (T in C, P in mmHg in the workbook) and
+    ' Chao-Seader parameters of the task's components, read from DATA/Wilson.XLS and ChaoSead.XLS
+    ' through the Excel provider; the flash of an equimolar methanol-water feed at 1 atm then
+    ' finds its bubble point below its dew point.
+    <Fact>
+    Public Sub PhaseCheck_ReadsItsWorkbooks()
+        BuildTask("Methanol", "Water", 64)
+        Try
+            Dim W As TWilson, CS As TChaoSead
+            ProvideWilsonForTask(W)
+            Assert.Equal(2, W.n)
+            Assert.Equal("Methanol", W.Nm1(1)) : Assert.Equal(0.37808, W.L12(1)) : Assert.Equal(1.12, W.L21(1))
+            Assert.Equal(337.85, W.T(1), 6) : Assert.Equal(101325, W.P(1), 0.5)
+            ProvideChaoSeadForTask(CS)
+            Assert.Equal(2, CS.n)
+            Dim T0, P0, X0, H0, TDew, TBubble As Double, ErrNum As Integer
+            InitFeed(1, "H", 343.15, 101325, 101325, T0, P0, X0, H0, TDew, TBubble, ErrNum)
+            Assert.Equal(0, ErrNum)
+            Assert.InRange(TBubble, 330, 350) : Assert.InRange(TDew, TBubble, 373.15)
         Finally
             Restore()
         End Try

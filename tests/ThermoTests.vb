@@ -194,4 +194,25 @@ Public Class ThermoTests
         End Try
     End Sub
 
+    ' Heats of combustion from heats of formation (frmFchC): the flue gases that App_Start lists
+    ' (FG.ID) are looked up in the database; methane burns to 50.0 (lower) and 55.5 MJ/kg
+    ' (higher), carbon monoxide, which forms no water, to 10.1 MJ/kg both.
+    <Fact>
+    Public Sub CombustionHeats_FromTheFormationHeatsOfTheFlueGases()
+        BuildTask()
+        Dim OldFG As Boolean = FG.Known
+        Try
+            FG.Known = False
+            Dim FHeat, Lower, Higher As Double, ErrNum As Integer
+            Assert.True(IsTableCHeatCalc("9", FHeat, Lower, Higher, ErrNum))
+            Assert.Equal(-74870, FHeat)
+            Assert.Equal(50008, Lower, 0) : Assert.Equal(55495, Higher, 0)
+            Assert.True(IsTableCHeatCalc("7", FHeat, Lower, Higher, ErrNum))
+            Assert.Equal(10103, Lower, 0) : Assert.Equal(Lower, Higher)
+        Finally
+            FG.Known = OldFG
+            Restore()
+        End Try
+    End Sub
+
 End Class

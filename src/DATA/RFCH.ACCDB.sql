@@ -3,7 +3,8 @@
 -- (GetAccessTableCols, GetAccessTableIdxCols) as stubs/OleDb.vb translates it for SQLite.
 -- Units as the program reads them: CHEMCOMP.MW and CHEMELEM.AW kg/kmol; CRIT.TC K, PC MPa (ReadReconCrit);
 -- VAPORCP ideal-gas Cp = A + B T + C T^2 + D T^3 + E T^4 in J/(mol K), T in K (ProvideCompTHP);
--- FHEAT.HEAT standard heat of formation at 298.15 K in kJ/mol (Water liquid, the others gas).
+-- FHEAT.HEAT standard heat of formation at 298.15 K in kJ/mol (Water liquid, the others gas). Every flue gas of
+-- G_FGasComps (App_Start) is a compound here, as GetFGasFHeat reads them all.
 -- Sources: standard atomic weights (IUPAC); critical constants, acentric factors, Cp coefficients and heats of
 -- formation as tabulated in Reid, Prausnitz and Poling, The Properties of Gases and Liquids; water's critical
 -- point from IAPWS. Air is the mixture of its main components by mole fraction.
@@ -82,6 +83,8 @@ INSERT INTO ELEM (IDX,IDX2,ID,ATOMS) VALUES (17,7,'F',2);
 INSERT INTO ELEM (IDX,IDX2,ID,ATOMS) VALUES (19,1,'H',4);
 INSERT INTO ELEM (IDX,IDX2,ID,ATOMS) VALUES (19,2,'C',1);
 INSERT INTO ELEM (IDX,IDX2,ID,ATOMS) VALUES (19,4,'O',1);
+INSERT INTO ELEM (IDX,IDX2,ID,ATOMS) VALUES (20,8,'BR',2);
+INSERT INTO ELEM (IDX,IDX2,ID,ATOMS) VALUES (21,9,'I',2);
 INSERT INTO CRIT (IDX,NAME,TC,PC,ZC,OMEGA) VALUES (1,'Water',647.096,22.064,0.229,0.344);
 INSERT INTO CRIT (IDX,NAME,TC,PC,ZC,OMEGA) VALUES (2,'Steam',647.096,22.064,0.229,0.344);
 INSERT INTO CRIT (IDX,NAME,TC,PC,ZC,OMEGA) VALUES (3,'Nitrogen',126.2,3.398,0.289,0.037);
@@ -136,8 +139,12 @@ INSERT INTO FHEAT (IDX,NAME,HEAT) VALUES (15,'Hydrogen sulfide',-20.63);
 INSERT INTO FHEAT (IDX,NAME,HEAT) VALUES (16,'Chlorine',0.0);
 INSERT INTO FHEAT (IDX,NAME,HEAT) VALUES (17,'Fluorine',0.0);
 INSERT INTO FHEAT (IDX,NAME,HEAT) VALUES (19,'Methanol',-200.94);
+INSERT INTO FHEAT (IDX,NAME,HEAT) VALUES (20,'Bromine',30.91);
+INSERT INTO FHEAT (IDX,NAME,HEAT) VALUES (21,'Iodine',62.42);
 INSERT INTO CHEMCOMP (COUNT,NAME,CAS,MW,TYPE,TP_DESC,USER_DEF,FORMULA) VALUES (18,'Air','',28.965,-1,'Mixture',0,'');
 INSERT INTO CHEMCOMP (COUNT,NAME,CAS,MW,TYPE,TP_DESC,USER_DEF,FORMULA) VALUES (19,'Methanol','67-56-1',32.042,0,'Alcohol',0,'CH4O');
+INSERT INTO CHEMCOMP (COUNT,NAME,CAS,MW,TYPE,TP_DESC,USER_DEF,FORMULA) VALUES (20,'Bromine','7726-95-6',159.808,0,'Inorganic',0,'Br2');
+INSERT INTO CHEMCOMP (COUNT,NAME,CAS,MW,TYPE,TP_DESC,USER_DEF,FORMULA) VALUES (21,'Iodine','7553-56-2',253.808,0,'Inorganic',0,'I2');
 INSERT INTO MIX (IDX,IDX2,NAME,FRACT) VALUES (18,3,'Nitrogen',0.7809);
 INSERT INTO MIX (IDX,IDX2,NAME,FRACT) VALUES (18,4,'Oxygen',0.2095);
 INSERT INTO MIX (IDX,IDX2,NAME,FRACT) VALUES (18,6,'Argon',0.0093);

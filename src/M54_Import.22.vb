@@ -344,6 +344,8 @@ Partial Module M54_Import
                   ' src.Cnn is joined directly to the file name, so it must end with a path
                   ' separator.
                   DbfName = src.Cnn(idx) & src.VTAB(idx) & ".DBF"
+                  DbfPath = src.Cnn(idx)
+                  strTab = src.VTAB(idx)
                Else
                   ' The second character of VTAB selects the dated file name and folder.
                   Dim chL As String = Mid(src.VTAB(idx), 2, 1)
@@ -501,7 +503,8 @@ Partial Module M54_Import
                End If
                SrcAccessible = True
 
-               GetSQLTableColumns("DBO", strTab, src.Ole(idx), Columns, ColTypes)
+               ' The SQL Server reader (TOP 1, DBO.) is not MySQL; the provider's column list is.
+               ReadColumnNames(src.Ole(idx), strTab, Columns, ColTypes)
 
             Case Else
          End Select

@@ -1267,6 +1267,7 @@ Partial Class frmGUI
         'mnuAccessories11
         '
         Me.mnuAccessories11.Name = "mnuAccessories11"
+        Me.mnuAccessories11.Text = "Steam at saturation"
         '
         'mnuOptions
         '

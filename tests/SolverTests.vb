@@ -153,7 +153,8 @@ Public Class SolverTests
         End Try
         Dim Rows As String() = File.ReadAllLines(Mca)
         For Trial As Integer = 1 To 10
-            Assert.Contains(Rows, Function(r) r.StartsWith(Trial.ToString.PadLeft(10)))
+            Dim Head As String = Trial.ToString.PadLeft(10)
+            Assert.Contains(Rows, Function(r) r.StartsWith(Head))
         Next
         Assert.Contains(Rows, Function(r) r.Contains("Qmin-CRIT") AndAlso r.Contains("3.840"))
         Assert.False(G_MonteCarlo)

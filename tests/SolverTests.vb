@@ -289,4 +289,161 @@ Public Class SolverTests
         Assert.Equal(-1.0, X(SLV.iHmot(3)), 6)
     End Sub
 
+    ' Two components, three nodes (a copy of the example task: mixer, separator, tank; the
+    ' measured flows and compositions do not balance). With quadratic programming the solver
+    ' reaches the weighted least-squares optimum, checked by an independent Lagrange-Newton
+    ' solution of the same equations (component balances, sum of fractions = 1): QMIN 3.551.
+    <Fact>
+    Public Sub TwoComponents_SQP_ReachesTheLeastSquaresOptimum()
+        SolverTask.Build()
+        File.WriteAllLines(WRK.Path & "EXAMPLE.BDT", {
+            """11.0.1""",
+            "[TITLE]",
+            """Example: mixer, separator and tank; the measured flows do not balance""",
+            "[UNITS]",
+            """KG/S"",""%"",""C"",""KJ"",""KPA"",""M"",""KG/M^3"",""PAS"",""%"",""M^3"",""J/KG"",""KG"",""KMOL"",""1""",
+            "[ATMPRES]",
+            "101.325",
+            "[COMPONENTS]",
+            "2",
+            """H2O"",""Water"","""","""",0",
+            """ETOH"",""Ethanol"","""","""",0",
+            "[STREAMS]",
+            "6",
+            """S1"",""Feed A"",""M"",10,0.4,"""","""","""",0,1,1,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """M"",80,1,"""","""","""",0,0,""""",
+            """M"",20,1,"""","""","""",0,0,""""",
+            """S2"",""Feed B"",""M"",5,0.25,"""","""","""",0,1,2,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """M"",5,0.5,"""","""","""",0,0,""""",
+            """M"",95,1,"""","""","""",0,0,""""",
+            """S3"",""Mixed feed"",""M"",15.4,0.5,"""","""","""",1,2,3,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """S4"",""Top product"",""M"",7.7,0.35,"""","""","""",2,3,4,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """M"",80,2,"""","""","""",0,0,""""",
+            """S5"",""Bottoms"",""M"",7.3,0.3,"""","""","""",2,0,5,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """M"",90,2,"""","""","""",0,0,""""",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """S6"",""Product"",""M"",7.5,0.35,"""","""","""",3,0,6,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """M"",80,2,"""","""","""",0,0,""""",
+            "[NODES]",
+            "3",
+            """ENVIRON"","""",0,0,0,""""",
+            """N1"",""Mixer"",1,0,0,""""",
+            """N2"",""Separator"",1,0,0,""""",
+            """N3"",""Product tank"",1,0,0,""""",
+            "[REACTIONS]",
+            "0",
+            "[REACTORS]",
+            "0",
+            "[TEMPERATURES]",
+            "0",
+            "[PRESSURES]",
+            "0",
+            "[WETNESSES]",
+            "0",
+            "[ROUGHNESSES]",
+            "0",
+            "[AUXILIARIES]",
+            "0",
+            "[FUNCTIONS]",
+            "0",
+            "[EXCHANGERS]",
+            "1",
+            """E1"",""Feed preheater"",25,1,0,"""","""",0,""""",
+            "2,0,0,0,0,0,0,0,0",
+            "5,0,0,0,0,0,0,0,0",
+            "[HEATNODES]",
+            "0",
+            "[EQUATIONS]",
+            "0",
+            "[GROUPS]",
+            "0",
+            "[YIELDS]",
+            "0",
+            "[COMMENTS]",
+            "1",
+            """S1 + S2 <> S3 <> S4 + S5""",
+            "[STRMLAYOUT]",
+            """S1"",1,90,120",
+            "1,40,120,140,120",
+            """S2"",1,105,220",
+            "2,40,220,170,220",
+            "170,220,170,150",
+            """S3"",1,250,130",
+            "1,200,130,300,130",
+            """S4"",1,330,85",
+            "2,330,110,330,60",
+            "330,60,440,60",
+            """S5"",1,450,140",
+            "1,360,140,540,140",
+            """S6"",1,535,60",
+            "1,500,60,570,60",
+            "[NODELAYOUT]",
+            """N1"",140,110,200,150",
+            """N2"",300,110,360,150",
+            """N3"",440,40,500,80",
+            "[EXCHLAYOUT]",
+            """E1"",440,200,20",
+            "[COMMLAYOUT]",
+            """S1 + S2 <> S3 <> S4 + S5"",200,20",
+            "[IMAGLAYOUT]",
+            """"",0,0,0,0",
+            "[INTERVALS]",
+            """0""",
+            "60",
+            "[TARGET]",
+            """""",
+            "[QMINTAG]",
+            """""",
+            "[LASTIMPORT]",
+            """""",
+            "[OUTOFEXPORT]",
+            "0,0,0,0,0,0,0,0,0,0,0,0,0,0",
+            "0,0,0,0"})
+        WRK.JustName = "EXAMPLE"
+        Assert.True(Task_Load())
+        DefResultFiles(WRK.Path, WRK.JustName) : RF.LOG = WRK.Path & "RECON.LOG"
+        SLV.BilSlo = 1 : SLV.BilTep = 0 : SLV.SQPD = 1 : SLV.SQP = 3
+        TSK.AutoMode = True
+        Try
+            Assert.Equal(0, RunBase(0))
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Assert.Equal(3.551, SLV.QMIN, 3)
+        Dim Expected() As Double = {10.007, 5.058, 15.065, 7.637, 7.428, 7.637}
+        For s As Integer = 1 To 6
+            Assert.Equal(Expected(s - 1), BDT_Solv.Strm.OutV(s), 2)
+        Next s
+        Assert.Equal(79.94, BDT_Solv.C.OutV(1, 1), 2)
+        Assert.Equal(54.78, BDT_Solv.C.OutV(3, 1), 2)
+    End Sub
+
 End Class

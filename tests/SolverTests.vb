@@ -62,6 +62,12 @@ Public Class SolverTests
             Assert.Equal(-1, AnalSen(RF.SEN, 1, "S3"))
             Dim Sen As String = File.ReadAllText(RF.SEN)
             Assert.Matches("S1 +0.265", Sen) : Assert.Matches("S2 +-0.265", Sen) : Assert.Matches("S4 +0.735", Sen)
+            ' The same rows to Excel (RunProp and RunSen offer it after the report).
+            SenExcel()
+            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo((G_Exc.PathXLS & G_Exc.NameXLS).Replace("\", "/")))
+                Dim Cells = Pkg.Workbook.Worksheets("SEN").Cells.Select(Function(c) c.Text).ToList()
+                Assert.Contains("MF  S4", Cells) : Assert.Contains("0.735", Cells)
+            End Using
         Finally
             TSK.DLLMode = False
         End Try
@@ -147,10 +153,297 @@ Public Class SolverTests
         End Try
         Dim Rows As String() = File.ReadAllLines(Mca)
         For Trial As Integer = 1 To 10
-            Assert.Contains(Rows, Function(r) r.StartsWith(Trial.ToString.PadLeft(10)))
+            Dim Head As String = Trial.ToString.PadLeft(10)
+            Assert.Contains(Rows, Function(r) r.StartsWith(Head))
         Next
         Assert.Contains(Rows, Function(r) r.Contains("Qmin-CRIT") AndAlso r.Contains("3.840"))
         Assert.False(G_MonteCarlo)
+    End Sub
+
+    ' Variants (Pro: the test begins behind the edition check): Solver > Variants, New, Open,
+    ' change S1 to 104 and save, run the variant (S1 reconciled to 104 - 4 * 9 / 8.5), compare it
+    ' with the base task in the comparison workbook.
+    <Fact>
+    Public Sub Variant_IsCreatedRunAndCompared()
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB")
+        TSK.AppVersion = 3
+        Try
+            ' As Solver > Variants prepares them (frmGUI Solver_Click 19).
+            BDT_Curr = CloneObj(BDT) : BDT_Curr2 = CloneObj(BDT)
+            RememberTask()
+            WorkMode.wMode = 7 : WorkMode.OMode = 1800
+            Dim Sames(-1, -1) As String
+            VariantsAsBase(Nothing, Sames)
+            ClearValuesInAllVariants()
+            Using Vari As New frmVari
+                Vari.Show()
+                Vari.txtHeader.Text = "More feed" : Vari.cboParam.SelectedIndex = 0
+                Vari.cmdNew.PerformClick()
+                Assert.Equal(1, GetMaxVariantID(False))
+                Vari.List1.SelectedIndex = 0
+                Vari.cmdOpen.PerformClick()
+            End Using
+            Assert.Equal(1, BDT.Vari.ID)
+            ' The edit and the save that IsVariantSaved does once its question is answered.
+            BDT.Strm.InV(1) = 104
+            SaveVariant()
+            Dim Rows(-1, -1) As String
+            Variant2Array(1, Rows)
+            Assert.Equal("S1", Rows(0, 8)) : Assert.Equal("104", Rows(0, 10))
+            Dim OK As Boolean
+            RunVariant(1, Nothing, OK)
+            Assert.True(OK)
+            Assert.Equal(104 - 4 * 9 / 8.5, BDT_Solv.Strm.OutV(1), 6)
+            Dim Started As Date = Now.AddSeconds(-1)
+            Using Vari As New frmVari
+                Vari.Show()
+                Vari.List1.SelectedIndex = 0
+                Vari.cmdCompare.PerformClick()
+            End Using
+            Dim Book As String = (G_Exc.PathXLS & G_Exc.NameXLS).Replace("\", "/")
+            Assert.True(File.GetLastWriteTime(Book) >= Started)
+            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+                Dim Cells = Pkg.Workbook.Worksheets.SelectMany(Function(w) w.Cells.Select(Function(c) c.Text)).ToList()
+                Assert.Contains("S1", Cells) : Assert.Contains("104", Cells)
+            End Using
+        Finally
+            TSK.AppVersion = 0
+            WorkMode.wMode = 0 : G_VariMode = False
+        End Try
+    End Sub
+
+    ' Simulations as the automatic run (/A=AS) starts them: simulation 1 sets S1 to 100 and 110
+    ' and reads S2 and S3; each scenario is solved (S2 = 60 + 2.25 (S1 - 95) / 8.5) and the table
+    ' goes to <task>@S1.XLSX.
+    <Fact>
+    Public Sub Simulations_SolveEachScenario()
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@S1.CFG")
+        SIM_Save(1, "INPUT", "S<S1>") : SIM_Save(1, "OUTPUT", "S<S2>,S<S3>")
+        File.WriteAllLines(WRK.Path & WRK.JustName & "@S1.DAT", {"S<S1>", "100", "110"})
+        Dim Book As String = Path.Combine(WRK.Path, WRK.JustName & "@S1.XLSX")
+        File.Delete(Book)
+        TSK.AutoMode = True : SEL.SelID = "1"
+        Try
+            RunSimulations()
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+            Dim Values = Pkg.Workbook.Worksheets.SelectMany(Function(w) w.Cells.Select(Function(c) c.Value)).
+                OfType(Of Object).Select(Function(v) Val(CStr(v))).ToList()
+            Assert.Contains(Values, Function(v) Math.Abs(v - (60 + 2.25 * 5 / 8.5)) < 0.001)
+            Assert.Contains(Values, Function(v) Math.Abs(v - (60 + 2.25 * 15 / 8.5)) < 0.001)
+        End Using
+        ' The task's own data are back after the scenarios.
+        Assert.Equal(100.0, BDT.Strm.InV(1))
+    End Sub
+
+    ' A user equation S2 - S3 = 0 ([S<2>]-[S<3>] as the task stores it) joins the node balance:
+    ' A = [1 -1 -1; 0 1 -1], r = (5, 25), A S A' = diag(8.5, 4.5), so x = m - S A' (r1/8.5, r2/4.5).
+    <Fact>
+    Public Sub UserEquation_JoinsTheReconciliation()
+        SolverTask.Build()
+        BDT.UDE.n = 1 : RedimPresUDE(1)
+        BDT.UDE.ID(1) = "U1" : BDT.UDE.Body(1) = "[S<2>]-[S<3>]" : BDT.UDE.Used(1) = 1
+        BDT_Init = CloneObj(BDT)
+        SLV.UzivVyp = 1
+        TSK.AutoMode = True
+        Try
+            Assert.Equal(0, RunBase(0))
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Assert.Equal(2, SLV.NEQ)
+        Assert.Equal(100 - 4 * 5 / 8.5, BDT_Solv.Strm.OutV(1), 6)
+        Assert.Equal(60 - 2.25 * (25 / 4.5 - 5 / 8.5), BDT_Solv.Strm.OutV(2), 6)
+        Assert.Equal(BDT_Solv.Strm.OutV(2), BDT_Solv.Strm.OutV(3), 6)
+    End Sub
+
+    ' Element balance: an element that makes 0.1 of the water's mass flows with each stream
+    ' (DerivIR_M: sign 0.1 at the flow), and the variable that gives its content moves the element
+    ' flow in proportion (DerivIR_V: sign dConc / A). Heated node: the heat flow S3 leaves N1 with
+    ' its enthalpy 1 (DerivHNS_M: -1 at its flow).
+    <Fact>
+    Public Sub JacobianBuilders_ElementAndHeatEntries()
+        SolverTask.Build()
+        BDT.A.n = 1 : RedimPresAux(1)
+        BDT.A.ID(1) = "H%" : BDT.A.Tp(1) = ValTP.M : BDT.A.InV(1) = 10 : BDT.A.MErr(1) = 1
+        BDT.EnS(3) = 1
+        BDT.HNode.n = 1 : RedimPresHNodes1(1) : RedimPresHNodes2(1, 3) : BDT.HNode.Node(1) = 1
+        Assert.Equal(0, Prepare())
+        ELM.n = 1 : RedimPresElems(1, 1, ELM) : ELM.ID(1) = "H" : ELM.Frac(1, 1) = 0.1 : ELM.Aux(1, 1) = 1
+        ReDim SLV.IX(1, SLV.NX) : ReDim SLV.GX(10) : SLV.KGX = 1 : SLV.iEQ = 1
+        Dim X = Function(c As Integer) If(SLV.IX(1, c) = 0, 0.0, SLV.GX(SLV.IX(1, c)))
+        Dim CV() As Double = Nothing
+        Dim Flw As Double = -GetEFlowStream(2, 1, False, CV)
+        Assert.Equal(-6.0, Flw, 9)
+        DerivIR_M(-1, 2, 1, Flw, True)
+        Assert.Equal(-0.1, X(SLV.iHmot(2)), 6)
+        DerivIR_V(1, 1, 1, 1, 10.0, True)
+        Assert.Equal(1.0, X(SLV.iRuz(1)), 9)
+        Dim Err As Boolean
+        DerivHNS_M(1, 3, 1, 0, Err)
+        Assert.False(Err)
+        Assert.Equal(-1.0, X(SLV.iHmot(3)), 6)
+    End Sub
+
+    ' Two components, three nodes (a copy of the example task: mixer, separator, tank; the
+    ' measured flows and compositions do not balance). With quadratic programming the solver
+    ' reaches the weighted least-squares optimum, checked by an independent Lagrange-Newton
+    ' solution of the same equations (component balances, sum of fractions = 1): QMIN 3.551.
+    <Fact>
+    Public Sub TwoComponents_SQP_ReachesTheLeastSquaresOptimum()
+        SolverTask.Build()
+        File.WriteAllLines(WRK.Path & "EXAMPLE.BDT", {
+            """11.0.1""",
+            "[TITLE]",
+            """Example: mixer, separator and tank; the measured flows do not balance""",
+            "[UNITS]",
+            """KG/S"",""%"",""C"",""KJ"",""KPA"",""M"",""KG/M^3"",""PAS"",""%"",""M^3"",""J/KG"",""KG"",""KMOL"",""1""",
+            "[ATMPRES]",
+            "101.325",
+            "[COMPONENTS]",
+            "2",
+            """H2O"",""Water"","""","""",0",
+            """ETOH"",""Ethanol"","""","""",0",
+            "[STREAMS]",
+            "6",
+            """S1"",""Feed A"",""M"",10,0.4,"""","""","""",0,1,1,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """M"",80,1,"""","""","""",0,0,""""",
+            """M"",20,1,"""","""","""",0,0,""""",
+            """S2"",""Feed B"",""M"",5,0.25,"""","""","""",0,1,2,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """M"",5,0.5,"""","""","""",0,0,""""",
+            """M"",95,1,"""","""","""",0,0,""""",
+            """S3"",""Mixed feed"",""M"",15.4,0.5,"""","""","""",1,2,3,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """S4"",""Top product"",""M"",7.7,0.35,"""","""","""",2,3,4,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """M"",80,2,"""","""","""",0,0,""""",
+            """S5"",""Bottoms"",""M"",7.3,0.3,"""","""","""",2,0,5,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """M"",90,2,"""","""","""",0,0,""""",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """S6"",""Product"",""M"",7.5,0.35,"""","""","""",3,0,6,0,0,0,0,0,0,"""",0,""""",
+            "0",
+            "0",
+            "0",
+            "0,0",
+            """N"",0,0,"""","""","""",0,0,""""",
+            """M"",80,2,"""","""","""",0,0,""""",
+            "[NODES]",
+            "3",
+            """ENVIRON"","""",0,0,0,""""",
+            """N1"",""Mixer"",1,0,0,""""",
+            """N2"",""Separator"",1,0,0,""""",
+            """N3"",""Product tank"",1,0,0,""""",
+            "[REACTIONS]",
+            "0",
+            "[REACTORS]",
+            "0",
+            "[TEMPERATURES]",
+            "0",
+            "[PRESSURES]",
+            "0",
+            "[WETNESSES]",
+            "0",
+            "[ROUGHNESSES]",
+            "0",
+            "[AUXILIARIES]",
+            "0",
+            "[FUNCTIONS]",
+            "0",
+            "[EXCHANGERS]",
+            "1",
+            """E1"",""Feed preheater"",25,1,0,"""","""",0,""""",
+            "2,0,0,0,0,0,0,0,0",
+            "5,0,0,0,0,0,0,0,0",
+            "[HEATNODES]",
+            "0",
+            "[EQUATIONS]",
+            "0",
+            "[GROUPS]",
+            "0",
+            "[YIELDS]",
+            "0",
+            "[COMMENTS]",
+            "1",
+            """S1 + S2 <> S3 <> S4 + S5""",
+            "[STRMLAYOUT]",
+            """S1"",1,90,120",
+            "1,40,120,140,120",
+            """S2"",1,105,220",
+            "2,40,220,170,220",
+            "170,220,170,150",
+            """S3"",1,250,130",
+            "1,200,130,300,130",
+            """S4"",1,330,85",
+            "2,330,110,330,60",
+            "330,60,440,60",
+            """S5"",1,450,140",
+            "1,360,140,540,140",
+            """S6"",1,535,60",
+            "1,500,60,570,60",
+            "[NODELAYOUT]",
+            """N1"",140,110,200,150",
+            """N2"",300,110,360,150",
+            """N3"",440,40,500,80",
+            "[EXCHLAYOUT]",
+            """E1"",440,200,20",
+            "[COMMLAYOUT]",
+            """S1 + S2 <> S3 <> S4 + S5"",200,20",
+            "[IMAGLAYOUT]",
+            """"",0,0,0,0",
+            "[INTERVALS]",
+            """0""",
+            "60",
+            "[TARGET]",
+            """""",
+            "[QMINTAG]",
+            """""",
+            "[LASTIMPORT]",
+            """""",
+            "[OUTOFEXPORT]",
+            "0,0,0,0,0,0,0,0,0,0,0,0,0,0",
+            "0,0,0,0"})
+        WRK.JustName = "EXAMPLE"
+        Assert.True(Task_Load())
+        DefResultFiles(WRK.Path, WRK.JustName) : RF.LOG = WRK.Path & "RECON.LOG"
+        SLV.BilSlo = 1 : SLV.BilTep = 0 : SLV.SQPD = 1 : SLV.SQP = 3
+        TSK.AutoMode = True
+        Try
+            Assert.Equal(0, RunBase(0))
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Assert.Equal(3.551, SLV.QMIN, 3)
+        Dim Expected() As Double = {10.007, 5.058, 15.065, 7.637, 7.428, 7.637}
+        For s As Integer = 1 To 6
+            Assert.Equal(Expected(s - 1), BDT_Solv.Strm.OutV(s), 2)
+        Next s
+        Assert.Equal(79.94, BDT_Solv.C.OutV(1, 1), 2)
+        Assert.Equal(54.78, BDT_Solv.C.OutV(3, 1), 2)
     End Sub
 
 End Class

@@ -1119,7 +1119,7 @@ Err:
         ' entry for each column.
         Dim sHeaders() As String = {Msg(121, -1), Msg(184, -1), Msg(124, -1), Msg(1626, -1), Msg(205, -1), "MaxDif", "NewVal", "Dif"}
         For i As Integer = 0 To nC
-            Grd.Columns(i).Width = FaktorMax * MaxLen(i)
+            Grd.Columns(i).Width = Math.Max(Grd.Columns(i).MinimumWidth, CInt(FaktorMax * MaxLen(i)))
             Grd.Columns(i).HeaderText = sHeaders(i)
             ' A column with MaxLen 0 is hidden.
             Grd.Columns(i).Visible = MaxLen(i) > 0

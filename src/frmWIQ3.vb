@@ -487,7 +487,7 @@ Exit_Sub:
             '---Use the last WIQ period which immediately precedes NewestDate:
             If BDT.BalTime2 <> "" Then
                 BDT.BalTime1 = GetBalTime1(BDT.BalTime2)
-                strTemp = IsoDateTimeStr(GetWinDate(BDT.BalTime1, False))
+                strTemp = IsoDateTimeStr(GetWinDateTime(BDT.BalTime1, False))
                 NewestDate = CDate(strTemp)
             End If
             ' With no timestamp found, only one stamp is offered, and it is the one just derived.

@@ -6,6 +6,11 @@ Public Class WiqTests
 
     Private ReadOnly Dialogs As New WiqDialogs
 
+    ''' <summary>A click on a control that has no PerformClick (a picture used as a button).</summary>
+    Private Shared Sub Click(ByVal C As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(C, {EventArgs.Empty})
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Dialogs.Dispose()
         ImportData.Finish()
@@ -71,7 +76,8 @@ Public Class WiqTests
         RunErrMan(TaskFile)
 
         ' the imported value of FI-S3 is the suspect of the gross-error report
-        Assert.Matches("MF\s+S3\s.*FI-S3\s+20\.000", File.ReadAllText(RF_Auto.GER))
+        Dim Ger As String = File.ReadAllText(RF_Auto.GER)
+        Assert.True(Text.RegularExpressions.Regex.IsMatch(Ger, "MF\s+S3\s.*FI-S3\s+20\.000"), Ger & File.ReadAllText(RF.LOG))
         Assert.DoesNotContain(Dialogs.Texts, Function(t) t.Contains("Error number"))
         WRK.Path = WorkDir & "\TASK\" : WRK.JustName = "ERRTASK"
         Assert.True(Task_Load())
@@ -81,6 +87,100 @@ Public Class WiqTests
         Assert.True(HasTaskTypeChanges(Changes))
         Assert.Equal({"S2|F|FI-S3 fouled", "S3|N|FI-S3 fouled"}, Enumerable.Range(0, Changes.GetLength(0)).Select(Function(r) Changes(r, 1) & "|" & Changes(r, 5) & "|" & Changes(r, 4)).OrderBy(Function(x) x))
         CloseHistory(True)
+    End Sub
+    ''' <summary>
+    ''' Solver > what-if, as a rank-7 user of a licence that shows it: the open task's data base (an SQL Server source) and
+    ''' variant are chosen, S1 made an input and S2 an output; the tool reads the hour's values from the source, solves
+    ''' the base case and the variant (S2 computed there), solves the what-if case with S1 raised by 10 and writes the
+    ''' comparison report.
+    ''' </summary>
+    <Fact>
+    Public Sub WhatIf_SolvesBaseVariantAndWhatIfAndReports()
+        ImportData.Start()
+        PathTo.App = WorkDir & "\" : DerivePaths()
+        My.Computer.FileSystem.CopyDirectory(TestApp.AppDir & "DATA", WorkDir & "\DATA", True)
+        If Directory.Exists(WorkDir & "\TASK") Then Directory.Delete(WorkDir & "\TASK", True)
+        MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "WIQSRV.DB"))
+        Dim SrcForm = DefineSource("SQL", "WIQDB", "PLANT", "sa", "WIQSRV", "pw", NarrowBoxes())
+        SrcForm.cmdCheck.PerformClick()
+        SrcForm.Close()
+        MakeTask("WIQDB")
+        WRK.Path = WorkDir & "\TASK\" : WRK.JustName = "WIQTASK"
+        Directory.CreateDirectory(WRK.Path)
+        BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
+        TSK.AutoMode = False
+        Dim G As frmGUI = TestApp.MainWindow()
+        PrevRuns_Load(PathTo.Conf & "RECON.TSK")
+        G.mnuTask3.PerformClick()
+        ' variant 1: S2 unmeasured
+        Assert.True(AreVariantsCreated(Nothing))
+        Assert.True(IsVariOpen())
+        SaveTabVariant(1, "S2 computed", 0)
+        SaveVari2Row(1, "S", 2, "S2", 0, "", GetVarUnit("S", 2), ValTP.n, "", "", "")
+        CloseVariants()
+        TSK.LicensedTo = "FABRIKAM" : USR.ID = "PLANNER" : USR.Rank = "7" : RGT.UserRank = 7
+        G.SetAllMenus()
+        Assert.True(G.mnuSolver21.Available)
+
+        Dim Pick As String = "", Labels As String = "", Grid1 As New List(Of String), Grid2 As New List(Of String)
+        Dim Rows = Function(D As DataGridView) D.Rows.Cast(Of DataGridViewRow).Select(Function(R) CStr(R.Cells(1).Value) & "|" & CStr(R.Cells(3).Value) & "|" & CStr(R.Cells(6).Value))
+        Dialogs.OnForm = Sub(F As Form)
+                             Select Case True
+                                 Case TypeOf F Is frmWIQ
+                                     Dim W = DirectCast(F, frmWIQ)
+                                     Pick = "WIQDB" : W.cmdData.PerformClick()
+                                     Pick = "1" : W.cmdVari.PerformClick()
+                                     Labels = W.lblData.Text & "|" & W.lblVari.Text
+                                     W.cmdInputs.PerformClick()
+                                     W.cmdOutputs.PerformClick()
+                                     Click(W.imgCalc)
+                                     W.Close()
+                                 Case TypeOf F Is frmSelec
+                                     Dim L = DirectCast(F, frmSelec).lvwTag0
+                                     L.Items.Cast(Of ListViewItem).First(Function(x) x.Text = Pick).Selected = True
+                                     DirectCast(F, frmSelec).TakeItem()
+                                 Case TypeOf F Is frmWIQ1
+                                     Dim W1 = DirectCast(F, frmWIQ1)
+                                     For i As Integer = 0 To W1.lstCheck.Items.Count - 1
+                                         W1.lstCheck.SetItemChecked(i, W1.lstCheck.Items(i).ToString.Contains("S1 "))
+                                     Next
+                                     W1.cmdAddAll.PerformClick()
+                                     W1.cmdOK.PerformClick()
+                                 Case TypeOf F Is frmWIQ2
+                                     Dim W2 = DirectCast(F, frmWIQ2)
+                                     For i As Integer = 0 To W2.lstCheck.Items.Count - 1
+                                         W2.lstCheck.SetItemChecked(i, True)
+                                     Next
+                                     W2.cmdAddAll.PerformClick()
+                                     W2.cmdOK.PerformClick()
+                                 Case TypeOf F Is frmWIQ3
+                                     Dim W3 = DirectCast(F, frmWIQ3)
+                                     W3.grdEdit1.CurrentCell = W3.grdEdit1.Rows(0).Cells(6)
+                                     W3.grdEdit1.Rows(0).Cells(6).Value = (Val(W3.grdEdit1.Rows(0).Cells(3).Value) + 10).ToString
+                                     W3.cmdStart.PerformClick()
+                                     Grid1.AddRange(Rows(W3.grdEdit1)) : Grid2.AddRange(Rows(W3.grdEdit2))
+                                     W3.cmdExcel.PerformClick()
+                                     F.Close()
+                                 Case Else
+                                     F.Close()
+                             End Select
+                         End Sub
+        G.mnuSolver21.PerformClick()
+
+        Assert.DoesNotContain(Dialogs.Texts, Function(t) t.StartsWith("EXCEPTION") OrElse t.Contains("Error number"))
+        Assert.Equal("WIQDB  [WIQSRV]|1  [S2 computed]", Labels)
+        ' base case from the hour's averages 100, 60, 35; the what-if case with the variant: S2 = S1 - S3
+        Assert.Equal({"S1|98.333|108.33"}, Grid1)
+        Assert.Single(Grid2)
+        Dim S2 As String() = Grid2(0).Split("|"c)
+        Assert.Equal({"S2", "61.667"}, S2.Take(2))
+        Assert.InRange(Val(S2(2)), 108.33 - 35 - 0.1, 108.33 - 35 + 0.1)
+        Using P As New OfficeOpenXml.ExcelPackage(New FileInfo(Path.Combine(WorkDir, "USER", "PRINT.XLSX")))
+            Dim Cells = P.Workbook.Worksheets("WIQ").Cells.Select(Function(c) CStr(c.Value)).ToList
+            Assert.Contains("EDITED", Cells) : Assert.Contains("CHANGED", Cells)
+            Assert.Contains("108.33", Cells) : Assert.Contains(S2(2), Cells)
+        End Using
+        Assert.Contains("[WIQ]" & vbLf & "DTB=WIQDB" & vbLf & "VARI=1", File.ReadAllText(WRK.Path & "WIQTASK.CFG").Replace(vbCr, ""))
     End Sub
 End Class
 
@@ -113,6 +213,8 @@ Public Class WiqDialogs
         ElseIf OnForm IsNot Nothing Then
             Dim Top = Open.LastOrDefault(Function(f) f.Modal)
             If Top Is Nothing OrElse Handled.Contains(Top) Then Exit Sub
+            ' a form is handed on only once shown: its Load may still be running (and pumping messages)
+            If Not CBool(GetType(Form).GetField("shown_raised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Top)) Then Exit Sub
             Handled.Add(Top)
             Top.BeginInvoke(New Action(Sub()
                                            Try

@@ -619,7 +619,7 @@ Module M61_WIQ
                 OutDate = OutDate
             Case 1 To 60                '...Minutes
                 OutDate = DateAdd("h", Hour(RawDate), OutDate)
-                OutDate = DateAdd("n", Minute(RawDate) \ BDT.BalStep * BDT.BalStep, OutDate)
+                OutDate = DateAdd("n", (Minute(RawDate) \ BDT.BalStep) * BDT.BalStep, OutDate)
 
             Case Else
         End Select

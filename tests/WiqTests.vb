@@ -1,6 +1,10 @@
 Imports System.IO
 Imports System.Windows.Forms
 
+''' <summary>
+''' The what-if tool and ErrMan, behind the licence checks: each test starts as ImportData does (Professional edition,
+''' a source list of its own in ImportData.WorkDir) and drives the program's dialogs through WiqDialogs.
+''' </summary>
 Public Class WiqTests
     Implements IDisposable
 
@@ -181,6 +185,20 @@ Public Class WiqTests
             Assert.Contains("108.33", Cells) : Assert.Contains(S2(2), Cells)
         End Using
         Assert.Contains("[WIQ]" & vbLf & "DTB=WIQDB" & vbLf & "VARI=1", File.ReadAllText(WRK.Path & "WIQTASK.CFG").Replace(vbCr, ""))
+    End Sub
+End Class
+
+''' <summary>The time rules the what-if tool reads its base period by.</summary>
+Public Class WiqRuleTests
+
+    <Fact>
+    Public Sub BasePeriodStartsAtTheBalanceStepBeforeTheTime()
+        TestApp.Start()
+        BDT.BalStep = 15
+        Assert.Equal(#5/4/2024 11:15:00 AM#, RoundBegDate(#5/4/2024 11:28:40 AM#))
+        BDT.BalStep = 1440
+        Assert.Equal(#5/4/2024#, RoundBegDate(#5/4/2024 11:28:40 AM#))
+        TestApp.Start()
     End Sub
 End Class
 

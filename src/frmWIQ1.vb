@@ -652,7 +652,6 @@ Bye:
         ds1 = ds
         ds1.AcceptChanges()
         '
-        grdEdit1.DataSource = bs1    'BindingSource --> Grid
         bs1.DataSource = ds1.Tables(0) 'Recordsource --> BindingSource
         grdEdit1.DataSource = bs1
         grdEdit1.Update()

@@ -923,7 +923,6 @@ Namespace Torlafen.Net
    ' edits.
    ds2.AcceptChanges()
 
-   grdEdit2.DataSource = bs2
    bs2.DataSource = ds2.Tables(0)
    grdEdit2.DataSource = bs2
    grdEdit2.Update()

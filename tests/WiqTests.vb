@@ -94,9 +94,9 @@ Public Class WiqTests
     End Sub
     ''' <summary>
     ''' Solver > what-if, as a rank-7 user of a licence that shows it: the open task's data base (an SQL Server source) and
-    ''' variant are chosen, S1 made an input and S2 an output; the tool reads the hour's values from the source, solves
-    ''' the base case and the variant (S2 computed there), solves the what-if case with S1 raised by 10 and writes the
-    ''' comparison report.
+    ''' variant are chosen, S1 made an input (MaxDif 5) and S2 an output; the tool reads the hour's values from the
+    ''' source, solves the base case and the variant (S2 computed there), solves the what-if case with S1 raised (within
+    ''' its MaxDif) and writes the comparison report.
     ''' </summary>
     <Fact>
     Public Sub WhatIf_SolvesBaseVariantAndWhatIfAndReports()
@@ -149,6 +149,8 @@ Public Class WiqTests
                                          W1.lstCheck.SetItemChecked(i, W1.lstCheck.Items(i).ToString.Contains("S1 "))
                                      Next
                                      W1.cmdAddAll.PerformClick()
+                                     W1.grdEdit1.CurrentCell = W1.grdEdit1.Rows(0).Cells(5)
+                                     W1.grdEdit1.Rows(0).Cells(5).Value = "5"
                                      W1.cmdOK.PerformClick()
                                  Case TypeOf F Is frmWIQ2
                                      Dim W2 = DirectCast(F, frmWIQ2)
@@ -171,18 +173,20 @@ Public Class WiqTests
                          End Sub
         G.mnuSolver21.PerformClick()
 
-        Assert.DoesNotContain(Dialogs.Texts, Function(t) t.StartsWith("EXCEPTION") OrElse t.Contains("Error number"))
+        Assert.True(Not Dialogs.Texts.Any(Function(t) t.StartsWith("EXCEPTION") OrElse t.Contains("Error number")), String.Join(vbLf, Dialogs.Texts))
         Assert.Equal("WIQDB  [WIQSRV]|1  [S2 computed]", Labels)
         ' base case from the hour's averages 100, 60, 35; the what-if case with the variant: S2 = S1 - S3
-        Assert.Equal({"S1|98.333|108.33"}, Grid1)
+        ' S1 is raised by 10, but its MaxDif of 5 holds it to 103.33
+        Assert.Contains(Dialogs.Texts, Function(t) t.Contains("Adjusted value:  103.33"))
+        Assert.Equal({"S1|98.333|103.33"}, Grid1)
         Assert.Single(Grid2)
         Dim S2 As String() = Grid2(0).Split("|"c)
         Assert.Equal({"S2", "61.667"}, S2.Take(2))
-        Assert.InRange(Val(S2(2)), 108.33 - 35 - 0.1, 108.33 - 35 + 0.1)
+        Assert.InRange(Val(S2(2)), 103.33 - 35 - 0.1, 103.33 - 35 + 0.1)
         Using P As New OfficeOpenXml.ExcelPackage(New FileInfo(Path.Combine(WorkDir, "USER", "PRINT.XLSX")))
             Dim Cells = P.Workbook.Worksheets("WIQ").Cells.Select(Function(c) CStr(c.Value)).ToList
             Assert.Contains("EDITED", Cells) : Assert.Contains("CHANGED", Cells)
-            Assert.Contains("108.33", Cells) : Assert.Contains(S2(2), Cells)
+            Assert.Contains("103.33", Cells) : Assert.Contains(S2(2), Cells)
         End Using
         Assert.Contains("[WIQ]" & vbLf & "DTB=WIQDB" & vbLf & "VARI=1", File.ReadAllText(WRK.Path & "WIQTASK.CFG").Replace(vbCr, ""))
     End Sub

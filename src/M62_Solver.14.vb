@@ -15,6 +15,134 @@ L0:
             AddSquare = 1.0E+308
         End If
     End Function
+    ''' <summary>
+    ''' Runs the native elimination on SLV and returns its error flag.
+    ''' </summary>
+    Public Function CalcElim() As Integer
+        Dim PrevTime As Date
+        Dim MaxTIx As Integer
+        Dim MaxTIy As Integer
+        Dim ErrorOccured As Short
+
+        Dim SLV_NEQ As Short
+        Dim SLV_NX As Short
+        Dim SLV_NY As Short
+        Dim SLV_nSP As Short
+        Dim SLV_nNOV As Short
+        Dim SLV_IterX As Short
+        Dim SLV_HMY As Short
+        Dim SLV_iPY() As Short
+        Dim SLV_iPX() As Short
+        Dim SLV_iSP() As Short
+        Dim SLV_IX(,) As Integer
+        Dim SLV_IY(,) As Integer
+        Dim i As Integer
+        Dim j As Integer
+
+        On Error GoTo ErrHdl
+
+        PrevTime = Now
+
+        ' Upper bounds, not lengths, are handed to the library as the iGX and iGY counts.
+        MaxTIx = SLV.iGX.GetUpperBound(0)
+        MaxTIy = SLV.iGY.GetUpperBound(0)
+
+        'Crear array temporal que contiene a SLV.Xxx de manera que archivo no depende de redimensionamiento de array pasados a función
+
+        SLV_NEQ = SLV.NEQ
+        SLV_NX = SLV.NX
+        SLV_NY = SLV.NY
+        SLV_nSP = SLV.nSP
+        SLV_nNOV = SLV.nNOV
+        SLV_IterX = SLV.IterX
+        SLV_HMY = SLV.HMY
+
+        ReDim SLV_iPY(SLV.iPY.GetUpperBound(0))
+        ReDim SLV_iPX(SLV.iPX.GetUpperBound(0))
+        ReDim SLV_iSP(SLV.iSP.GetUpperBound(0))
+
+        For i = 0 To SLV.iPY.GetUpperBound(0)
+            SLV_iPY(i) = SLV.iPY(i)
+        Next i
+        For i = 0 To SLV.iPX.GetUpperBound(0)
+            SLV_iPX(i) = SLV.iPX(i)
+        Next i
+        For i = 0 To SLV.iSP.GetUpperBound(0)
+            SLV_iSP(i) = SLV.iSP(i)
+        Next i
+
+        ReDim SLV_IX(SLV.IX.GetUpperBound(1), SLV.IX.GetUpperBound(0))
+        ReDim SLV_IY(SLV.IY.GetUpperBound(1), SLV.IY.GetUpperBound(0))
+        For i = 0 To SLV.IX.GetUpperBound(0)
+            For j = 0 To SLV.IX.GetUpperBound(1)
+                ' Each matrix is copied transposed, so the library receives IX(i, j) at position
+                ' (j, i). The copy back further down swaps the indices again and restores the
+                ' original shape.
+                SLV_IX(j, i) = SLV.IX(i, j)
+            Next j
+        Next i
+        For i = 0 To SLV.IY.GetUpperBound(0)
+            For j = 0 To SLV.IY.GetUpperBound(1)
+                SLV_IY(j, i) = SLV.IY(i, j)
+            Next j
+        Next i
+
+
+        ' Array arguments pass their first element by reference, so the library works on the array
+        ' storage from there. The scalar counts are also by reference and may come back changed,
+        ' so every copied value is written back to SLV afterwards. GX, GY, GC, GCres, iGX and iGY
+        ' are passed straight from SLV and are not copied.
+        PROCELIM(SLV_NEQ, SLV_NX, SLV_NY, SLV.KGX, SLV.KGY, SLV_nSP, SLV_nNOV, _
+        SLV_IterX, SLV_HMY, MaxTIx, MaxTIy, SLV.EpsA, SLV.EpsR, SLV_iPY(0), SLV.iGX(0), SLV.iGY(0), _
+        SLV_iPX(0), SLV_iSP(0), SLV.GX(0), SLV.GY(0), SLV.GC(0), SLV.GCres(0), _
+        SLV_IX(0, 0), SLV_IY(0, 0), ErrorOccured)
+
+        SLV.NEQ = SLV_NEQ
+        SLV.NX = SLV_NX
+        SLV.NY = SLV_NY
+        SLV.nSP = SLV_nSP
+        SLV.nNOV = SLV_nNOV
+        SLV.IterX = SLV_IterX
+        SLV.HMY = SLV_HMY
+
+        ReDim SLV.iPY(SLV_iPY.GetUpperBound(0))
+        ReDim SLV.iPX(SLV_iPX.GetUpperBound(0))
+        ReDim SLV.iSP(SLV_iSP.GetUpperBound(0))
+
+        For i = 0 To SLV.iPY.GetUpperBound(0)
+            SLV.iPY(i) = SLV_iPY(i)
+        Next i
+        For i = 0 To SLV.iPX.GetUpperBound(0)
+            SLV.iPX(i) = SLV_iPX(i)
+        Next i
+        For i = 0 To SLV.iSP.GetUpperBound(0)
+            SLV.iSP(i) = SLV_iSP(i)
+        Next i
+
+        ReDim SLV.IX(SLV_IX.GetUpperBound(1), SLV_IX.GetUpperBound(0))
+        ReDim SLV.IY(SLV_IY.GetUpperBound(1), SLV_IY.GetUpperBound(0))
+        For i = 0 To SLV_IX.GetUpperBound(0)
+            For j = 0 To SLV_IX.GetUpperBound(1)
+                SLV.IX(j, i) = SLV_IX(i, j)
+            Next j
+        Next i
+        For i = 0 To SLV_IY.GetUpperBound(0)
+            For j = 0 To SLV_IY.GetUpperBound(1)
+                SLV.IY(j, i) = SLV_IY(i, j)
+            Next j
+        Next i
+
+        CalcElim = ErrorOccured
+
+        Exit Function
+ErrHdl:
+        ' A runtime error returns the negated error number. A negative result therefore comes from
+        ' this wrapper, while other values are the library's own ErrorOccured flag.
+        If Err.Number > 0 Then
+            CalcElim = -(Err.Number)
+        End If
+
+    End Function
     Public Sub TakeVirtResults(Optional ByVal ToTaskUnits As Boolean = False)
         Dim i As Integer
         Dim j As Integer
@@ -570,5 +698,11 @@ L0:
 
     End Function
 
+    ''' <summary>
+    ''' Counts and position arrays are Short in the library signature, so CalcElim copies them into
+    ''' Short locals for the call.
+    ''' </summary>
+    Public Declare Sub PROCELIM Lib "RECONSLV.dll" _
+    (ByRef SLV_NEQ As Short, ByRef SLV_NX As Short, ByRef SLV_NY As Short, ByRef SLV_KGX As Integer, ByRef SLV_KGY As Integer, ByRef SLV_NSP As Short, ByRef SLV_NNOV As Short, ByRef SLV_IterX As Short, ByRef SLV_HMY As Short, ByRef IGXcount As Integer, ByRef IGYcount As Integer, ByRef SLV_EpsA As Double, ByRef SLV_EpsR As Double, ByRef vSLV_iPY As Short, ByRef vSLV_iGX As Integer, ByRef vSLV_iGY As Integer, ByRef vSLV_iPX As Short, ByRef vSLV_iSP As Short, ByRef vSLV_GX As Double, ByRef vSLV_GY As Double, ByRef vSLV_GC As Double, ByRef vSLV_GCres As Double, ByRef aSLV_IX As Integer, ByRef aSLV_IY As Integer, ByRef ErrOut As Short)
 End Module
 End Namespace

@@ -303,9 +303,9 @@ Partial Module M03_Declar2
 
                 ' App_Stop clears TSK.ErrNumber to 0, so the stop code 9 has to be set after it.
                 ' App_Stop also resets AppVersion to 0, so the steps after this block still run,
-                ' with limits for version 0. The caller sees the 9 and stops: the program's own
-                ' start ends, a library caller (OpenTask, CyclicRun) returns it.
+                ' with limits for version 0.
                 Call App_Stop()
+                Call App_End()
                 TSK.ErrNumber = 9
             End If
 

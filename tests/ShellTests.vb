@@ -168,19 +168,6 @@ Public Class ShellTests
         Assert.False(IsDataPumpingRequired("/A=PUMP /sN=SRC /tN=SRC /fN=MAP.TXT", Proc, D1, D2, Stp, Src, Trg, Fil, Per, Avg, Rec))
     End Sub
 
-    ''' <summary>
-    ''' Started for a task (an automatic run) without a licence, App_Start logs its refusal and
-    ''' returns the stop code 9 to its caller instead of ending the process.
-    ''' </summary>
-    <Fact>
-    Public Sub AutomaticStartWithoutLicenceReturnsTheStopCode()
-        Dim TaskFile As String = TestApp.AppDir & "TASK\REFUSED.BDT"
-        App_Start(TaskFile)
-        Assert.Equal(9, TSK.ErrNumber)
-        Assert.Equal(0, TSK.AppVersion)
-        Assert.Contains("Professional version required for an automatic mode", IO.File.ReadAllText(RF.LOG))
-    End Sub
-
     <Fact>
     Public Sub FileDialogPatternsListBothCases()
         Assert.Equal("Tasks (*.bdt) |*.bdt;*.BDT", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("Tasks (*.bdt) |*.bdt"))

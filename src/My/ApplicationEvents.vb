@@ -8,9 +8,8 @@ Namespace My
         ''' <summary>
         ''' The start: the command line, its short forms turned into switches (UpdateCommand), then
         ''' App_Start and the main window. A /A= mode first passes App_Start as an automatic run,
-        ''' which refuses an edition without it, logs why and gives TSK.ErrNumber 9, and the start
-        ''' ends; else it does its job and ends without the main window, except the logins RM and
-        ''' PDIS, which open it.
+        ''' which refuses an edition without it, logs why and ends the program; else it does its
+        ''' job and ends without the main window, except the logins RM and PDIS, which open it.
         ''' </summary>
         Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As StartupEventArgs) Handles Me.Startup
             AddHandler System.Windows.Forms.Application.ThreadException, AddressOf UI_ThreadException
@@ -30,7 +29,6 @@ Namespace My
                     Dim Required As Boolean = IsCalculationRequired(G_CommandLine, ParAC, WRK, USR)
                     If WRK.JustName <> "" Then TaskFile = OnDisk(WRK.Path & WRK.JustName & WRK.Ext)
                     App_Start(TaskFile)
-                    If TSK.ErrNumber = 9 Then Exit Select
                     If Required Then
                         G_ExportPref = ParAC.ExportPref : G_StatusMax = ParAC.StatusMax
                         G_NoImport = ParAC.NoImport : G_NoExport = ParAC.NoExport : G_NoHistory = ParAC.NoHistory
@@ -42,21 +40,18 @@ Namespace My
                     Dim Required As Boolean = IsSimulationRequired(G_CommandLine, Path, Name, Ext, SimID)
                     If Name <> "" Then TaskFile = OnDisk(Path & Name & Ext)
                     App_Start(TaskFile)
-                    If TSK.ErrNumber = 9 Then Exit Select
                     If Required AndAlso Task_Load() Then
                         SEL.SelID = SimID
                         RunSimulations()
                     End If
                 Case "AR"
                     App_Start(TaskFile)
-                    If TSK.ErrNumber = 9 Then Exit Select
                     Dim UserTemp() As String = Nothing
                     If IsReportingRequired(G_CommandLine, UserTemp) Then
                         If G_EPPlus Then AutoReportsEPPlus() Else AutoReports()
                     End If
                 Case "PUMP"
                     App_Start(TaskFile)
-                    If TSK.ErrNumber = 9 Then Exit Select
                     Dim ProcID As String = "", BegDate As String = "", EndDate As String = "", SrcID As String = "", TrgID As String = "", FileID As String = ""
                     Dim StepMinutes, PerStamp As Integer, AvgVal, RecVal As Boolean
                     If IsDataPumpingRequired(G_CommandLine, ProcID, BegDate, EndDate, StepMinutes, SrcID, TrgID, FileID, PerStamp, AvgVal, RecVal) Then
@@ -64,7 +59,6 @@ Namespace My
                     End If
                 Case "RM"
                     App_Start(TaskFile)
-                    If TSK.ErrNumber = 9 Then Exit Select
                     Dim UserName As String = "", UserPass As String = "", UserLang As String = "", UserRank As String = ""
                     If IsRunningUnderRM(G_CommandLine, UserName, UserPass, UserLang) Then
                         App_Start("")
@@ -73,7 +67,6 @@ Namespace My
                     End If
                 Case "PDIS"
                     App_Start(TaskFile)
-                    If TSK.ErrNumber = 9 Then Exit Select
                     Dim UserName As String = "", UserRank As String = "", UserLang As String = "", PDISPath As String = ""
                     If IsRunningUnderPDIS(G_CommandLine, UserName, UserRank, UserLang, PDISPath) Then
                         USR.ID = UserName : USR.Rank = UserRank : USR.Lang = CInt(Val(UserLang))

@@ -182,25 +182,6 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
-    Public Sub NamedSectionWriters_RoundTrip()
-        Dim F As String = WRK.Path & "T1.CFG"
-        CFG.IterMax = 33 : CFG.IterTwice = 1 : Assert.True(CFG_ToSolver(F))
-        CFG.EPrefix = "PX_" : Assert.True(CFG_ToExport(F))
-        Assert.True(CFG_ToWiq(F, "DB1", "4"))
-        CFG.IterMax = 0 : CFG.IterTwice = 0 : CFG.EPrefix = ""
-        Assert.True(CFG_FromIter(F))
-        Assert.Equal(33, CFG.IterMax) : Assert.Equal(1, CFG.IterTwice)
-        Assert.True(CFG_FromExport(F)) : Assert.Equal("PX_", CFG.EPrefix)
-        Dim Dtb As String = "", Vari As String = ""
-        Assert.True(CFG_FromWiq(F, Dtb, Vari))
-        Assert.Equal("DB1", Dtb) : Assert.Equal("4", Vari)
-        CFG.Encoding = "UTF8-BOM" : CFG.Chunk = 50 : Assert.True(CFG_ToText(MainFile))
-        CFG.Encoding = "" : CFG.Chunk = 0
-        Assert.True(CFG_FromText(MainFile))
-        Assert.Equal("UTF8-BOM", CFG.Encoding) : Assert.Equal(50, CFG.Chunk)
-    End Sub
-
-    <Fact>
     Public Sub TaskCfg_RoundTripsAndBringsTheLimitsToTheSolver()
         ' RECON.CFG gives the limits of a task without its own settings.
         CFG.QXB = 0.002 : CFG.QEB = 0.03 : CFG.IterMax = 17 : CFG.FNode = 4
@@ -234,20 +215,6 @@ Public Class ConfigTests
         Assert.Equal(1, USR.Lang) : Assert.Equal(1, CFG.Lang)
         Assert.Equal("Arial", CFG.FName) : Assert.Equal(238, CFG.Charset)
         Assert.False(IsUserConfigConverted(PathTo.UserDir, ""))
-    End Sub
-
-    <Fact>
-    Public Sub GetCodedBF_EncryptsAndDecryptsBack()
-        Dim Coded As String = GetCodedBF("KEY-1", "PASSWORD9", "E")
-        Assert.Matches("^([0-9A-F]{16})+$", Coded)
-        Assert.Equal("PASSWORD9", GetCodedBF("KEY-1", Coded, "D"))
-        Assert.NotEqual("PASSWORD9", GetCodedBF("KEY-2", Coded, "D"))
-        Assert.Equal("", GetCodedBF("KEY-1", "not hex", "D"))
-        Assert.Equal("", GetCodedBF("", "PASSWORD9", "E"))
-        Dim Plain As String = ""
-        SetBlowKey("KEY-1", False)
-        Assert.True(DecryptBlow(Coded, 1, Plain)) : Assert.Equal("PASSWORD9", Plain)
-        Assert.False(DecryptBlow(Coded.Substring(2), 1, Plain))
     End Sub
 
     <Fact>

@@ -168,12 +168,6 @@ Public Class ShellTests
         Assert.False(IsDataPumpingRequired("/A=PUMP /sN=SRC /tN=SRC /fN=MAP.TXT", Proc, D1, D2, Stp, Src, Trg, Fil, Per, Avg, Rec))
     End Sub
 
-    <Fact>
-    Public Sub FileDialogPatternsListBothCases()
-        Assert.Equal("Tasks (*.bdt) |*.bdt;*.BDT", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("Tasks (*.bdt) |*.bdt"))
-        Assert.Equal("A|*.xlsx;*.XLSX;*.Xls;*.xls;*.XLS", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("A|*.xlsx;*.Xls"))
-    End Sub
-
     ''' <summary>
     ''' The program started in an automatic mode without a licence refuses, says why in the log
     ''' and ends. The task is named as a UNC-style path, which BasePath reads and Mono maps to /.

@@ -530,13 +530,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return New Range(Me, 1, 1, MaxRows, MaxCols, 2)
             End Get
         End Property
-        Public ReadOnly Property UsedRange As Range
-            Get
-                Dim d = Inner.Dimension
-                If d Is Nothing Then Return Cells(1, 1)
-                Return New Range(Me, d.Start.Row, d.Start.Column, d.End.Row, d.End.Column)
-            End Get
-        End Property
         Public Function Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Range Implements _Worksheet.Range
             Dim r1 As Range = If(TypeOf Cell1 Is Range, CType(Cell1, Range), Cells.Sub(CStr(Cell1)))
             If Not Given(Cell2) Then Return r1
@@ -560,11 +553,6 @@ Namespace Microsoft.Office.Interop.Excel
             Get
                 If _page Is Nothing Then _page = New PageSetup(Me)
                 Return _page
-            End Get
-        End Property
-        Public ReadOnly Property ProtectContents As Boolean
-            Get
-                Return Inner.Protection.IsProtected
             End Get
         End Property
         Public Sub Activate()
@@ -679,11 +667,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property EntireColumn As Range
             Get
                 Return New Range(_ws, 1, _c1, MaxRows, _c2, 2)
-            End Get
-        End Property
-        Public ReadOnly Property EntireRow As Range
-            Get
-                Return New Range(_ws, _r1, 1, _r2, MaxCols, 1)
             End Get
         End Property
         Public ReadOnly Property Worksheet As Worksheet
@@ -960,9 +943,6 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
         Public Sub Merge(Optional Across As Object = Nothing)
             Block.Merge = True
-        End Sub
-        Public Sub UnMerge()
-            Block.Merge = False
         End Sub
         Public Sub AutoFit()
             Dim r2, c2 As Integer
@@ -1516,9 +1496,6 @@ Namespace Microsoft.Office.Interop.Excel
                                  Optional Width As Object = Nothing, Optional Height As Object = Nothing) As Shape
             Return AddShape(3, If(Given(Left), CDbl(Left), 0), If(Given(Top), CDbl(Top), 0), If(Given(Width), CDbl(Width), 360), If(Given(Height), CDbl(Height), 216), True)
         End Function
-        Public Function AddTextbox(Orientation As Object, Left As Double, Top As Double, Width As Double, Height As Double) As Shape
-            Return AddShape(17, Left, Top, Width, Height)
-        End Function
         Public Function AddShape(Type As Object, Left As Double, Top As Double, Width As Double, Height As Double) As Shape
             Return AddShape(CInt(Type), Left, Top, Width, Height)
         End Function
@@ -1573,16 +1550,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return Part("TextFrame")
             End Get
         End Property
-        Public ReadOnly Property TextFrame2 As ShapePart
-            Get
-                Return Part("TextFrame2")
-            End Get
-        End Property
-        Public ReadOnly Property TextRange As ShapePart
-            Get
-                Return Part("TextRange")
-            End Get
-        End Property
         Public ReadOnly Property Characters(Optional Start As Object = Nothing, Optional Length As Object = Nothing) As ShapePart
             Get
                 Return Part("Characters")
@@ -1603,19 +1570,8 @@ Namespace Microsoft.Office.Interop.Excel
                 Return Part("TickLabels")
             End Get
         End Property
-        Public ReadOnly Property ConnectorFormat As ShapePart
-            Get
-                Return Part("ConnectorFormat")
-            End Get
-        End Property
-        Public ReadOnly Property ShapeStyle As ShapePart
-            Get
-                Return Part("ShapeStyle")
-            End Get
-        End Property
         Public Property Visible As Object
         Public Property RGB As Object
-        Public Property ObjectThemeColor As Object
         Public Property Transparency As Object
         Public Property Weight As Object
         Public Property DashStyle As Object
@@ -1631,10 +1587,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property HasTitle As Object
         Public Property HasMajorGridlines As Object
         Public Property HasMinorGridlines As Object
-        Public Property MinimumScale As Object
-        Public Property MaximumScale As Object
-        Public Property MinimumScaleIsAuto As Object
-        Public Property MaximumScaleIsAuto As Object
         Public Property AutoScaleFont As Object
         Public Property HorizontalAlignment As Object
         Public Property VerticalAlignment As Object
@@ -1646,12 +1598,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property XValues As Object
         Public Property Values As Object
         Public Property ChartType As Object
-        Public Property MarkerStyle As Object
         Public Property AutoSize As Object
-        Public Sub BeginConnect(ConnectedShape As Object, ConnectionSite As Object)
-        End Sub
-        Public Sub EndConnect(ConnectedShape As Object, ConnectionSite As Object)
-        End Sub
         Public Sub Delete()
         End Sub
         Public Sub [Select](Optional Replace As Object = Nothing)
@@ -1742,8 +1689,6 @@ Namespace Microsoft.Office.Interop.Excel
             If Given(Index) Then Return _series(CInt(Index) - 1)
             Return New SeriesCollection(_series)
         End Function
-        Public Sub SetSourceData(Source As Object, Optional PlotBy As Object = Nothing)
-        End Sub
         Public Function Location(Where As Object, Optional Name As Object = Nothing) As Chart
             Return Me
         End Function

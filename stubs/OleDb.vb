@@ -863,7 +863,6 @@ Namespace System.Data.OleDb
         Inherits DbDataAdapter
 
         Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
-        Public Event RowUpdated As EventHandler(Of RowUpdatedEventArgs)
 
         Public Sub New()
         End Sub
@@ -913,9 +912,6 @@ Namespace System.Data.OleDb
         Protected Overrides Sub OnRowUpdating(value As RowUpdatingEventArgs)
             RaiseEvent RowUpdating(Me, value)
         End Sub
-        Protected Overrides Sub OnRowUpdated(value As RowUpdatedEventArgs)
-            RaiseEvent RowUpdated(Me, value)
-        End Sub
     End Class
 
     Public NotInheritable Class OleDbCommandBuilder
@@ -937,14 +933,8 @@ Namespace System.Data.OleDb
                 MyBase.DataAdapter = value
             End Set
         End Property
-        Public Shadows Function GetInsertCommand() As OleDbCommand
-            Return DirectCast(MyBase.GetInsertCommand(), OleDbCommand)
-        End Function
         Public Shadows Function GetUpdateCommand() As OleDbCommand
             Return DirectCast(MyBase.GetUpdateCommand(), OleDbCommand)
-        End Function
-        Public Shadows Function GetDeleteCommand() As OleDbCommand
-            Return DirectCast(MyBase.GetDeleteCommand(), OleDbCommand)
         End Function
         Protected Overrides Sub ApplyParameterInfo(parameter As DbParameter, datarow As DataRow, statementType As StatementType, whereClause As Boolean)
             DirectCast(parameter, OleDbParameter).OleDbType = CType(CInt(datarow("ProviderType")), OleDbType)

@@ -98,10 +98,6 @@ Namespace Spire.Xls
             Return ms.ToArray()
         End Function
     End Class
-    Public Class Worksheet
-    End Class
-    Public Class CellRange
-    End Class
     Public Enum FileFormat
         PDF
         Html

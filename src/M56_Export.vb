@@ -146,9 +146,8 @@ Module M56_Export
                     If Not MdbTabPresent(src.Ole(IdxS), strTab) Then Mess = Msg(1427, -1) & strTab & "'" : Return False
                 Case SourceTP.Excel
                     If Not FilePresent(src.Cnn(IdxS)) Then Mess = Msg(1283, -1) & " '" & src.Cnn(IdxS) & "' " & Msg(488, -1) : Return False
-                    If G_Bits <> 32 Then
-                        If Not IsEPPlusSheet(src.Cnn(IdxS), strTab, True, False) Then Mess = Msg(1284, -1) & strTab & "'" : Return False
-                    Else
+                    ' Outside a 32-bit process the workbook is written through EPPlus, which adds a missing sheet.
+                    If G_Bits = 32 Then
                         If src.Ole(IdxS) Is Nothing AndAlso Not IsExcelOpen(IdxS) Then Mess = Msg(406, -1) & " - " & src.Cnn(IdxS) : Return False
                         If Not XlsSheetPresent(src.Ole(IdxS), GetTargetSheet(IdxT)) Then Mess = Msg(1284, -1) & strTab & "'" : Return False
                     End If

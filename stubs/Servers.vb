@@ -55,7 +55,7 @@ Namespace StandIns
         Public Function OpenDatabase(ByVal strServer As String) As SqliteConnection
             Dim f As String = DataFile(strServer, ".DB")
             If f = "" Then Throw New IOException("Server '" & HostName(strServer) & "' does not exist or access denied.")
-            Dim cnn As New SqliteConnection("Data Source=" & f)
+            Dim cnn As New SqliteConnection("Data Source=" & f & ";Pooling=False")
             cnn.Open()
             AddFunctions(cnn)
             Return cnn

@@ -87,7 +87,7 @@ Public Module ImportData
         If Names Is Nothing Then Names = {"VTAB", "D", "TAG", "V", "TAGS", "TAG", "UNIT"}
         If File.Exists(FilePath) Then File.Delete(FilePath)
         Dim Q1 As String = If(Status = "", "", ", " & Status & ", GOODNESS"), Q2 As String = If(Status = "", "", ", 192, 0")
-        Using c As New SqliteConnection("Data Source=" & FilePath)
+        Using c As New SqliteConnection("Data Source=" & FilePath & ";Pooling=False")
             c.Open()
             Using cmd = c.CreateCommand()
                 cmd.CommandText = String.Format("CREATE TABLE {0} ({1} DATETIME, {2} TEXT, {3} DOUBLE{7}); CREATE TABLE {4} ({5} TEXT, {6} TEXT)",
@@ -184,7 +184,7 @@ Public Module ImportData
 
     ''' <summary>A historian spoken to in SQL (IP.21, Ovation): History(name, ts, value) of the readings, its tags in All_Tags(name) and cfg_pt_name(id, name), their units in pt_attrib(id, engineering_units).</summary>
     Public Sub MakeHistoryDb(ByVal FilePath As String)
-        Using c As New SqliteConnection("Data Source=" & FilePath)
+        Using c As New SqliteConnection("Data Source=" & FilePath & ";Pooling=False")
             c.Open()
             Using cmd = c.CreateCommand()
                 cmd.CommandText = "CREATE TABLE History (name TEXT, ts DATETIME, value DOUBLE); CREATE TABLE All_Tags (name TEXT); " &
@@ -229,6 +229,42 @@ Public Module ImportData
         Application.DoEvents()
         Return f
     End Function
+
+    ''' <summary>
+    ''' Enters an export target in the target screen as a user does: the source of the same ID, Plus, the table, the
+    ''' prefix of the reconciled values typed into its box with "_" between prefix and tag, then OK.
+    ''' </summary>
+    Public Sub DefineTarget(ByVal ID As String, ByVal Table As String, ByVal CalcPrefix As String)
+        Dim f As New frmTrg
+        f.Show()
+        Application.DoEvents()
+        f.lstSources.SelectedIndex = f.lstSources.Items.IndexOf(ID)
+        f.cmdPlus.PerformClick()
+        f.txtTable4.Text = Table
+        f.txtCode21.Text = CalcPrefix
+        ' Typing in the prefix box: the target takes the text when the key comes up.
+        GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.txtCode21, {New KeyEventArgs(Keys.R)})
+        f.cboDelim2.SelectedIndex = f.cboDelim2.Items.IndexOf("_")
+        f.optPrefix2.Checked = True
+        f.cmdOK.PerformClick()
+        f.Close()
+    End Sub
+
+    ''' <summary>The task of MakeTask with its values imported from an Access source and reconciled, each stream exported under its tag.</summary>
+    Public Sub MakeSolvedTask()
+        Dim f As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(f)
+        DefineSource("MDB", "ACC1", f, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        Dim Mess As String = ""
+        Assert.True(ImportTask(Mess), Mess & LogText())
+        For s As Integer = 1 To 3
+            SetVarExpRef("S", s, 0, Tags(s - 1) & "[" & GetVarUnit("S", s) & "]")
+        Next s
+        Assert.Equal(0, RunBase(0))
+        ' Reconciled: the node balances (the readings, 100 = 60 + 35 + 5, do not).
+        Assert.Equal(BDT.Strm.OutV(1), BDT.Strm.OutV(2) + BDT.Strm.OutV(3), 6)
+    End Sub
 
     Public Function NarrowBoxes() As Dictionary(Of Integer, String)
         Return New Dictionary(Of Integer, String) From {{10, "VTAB"}, {11, "TAG"}, {12, "D"}, {13, "V"}, {20, "TAGS"}, {21, "TAG"}, {25, "UNIT"}}

@@ -111,4 +111,52 @@ Public Class ImportTests
         MakeHistoryDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "OPHDS.DB"))
         CheckListImport(DefineSource("OPH", "OPH1", "OPHDS", "reader", "plant", "secret"), "OPH1")
     End Sub
+
+    ''' <summary>The reconciled streams go to an Access target: one row per stream, "R_" and its tag, at the end of the hour.</summary>
+    <Fact>
+    Public Sub ExportToAccessTarget()
+        MakeSolvedTask()
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+        MakeNarrowDb(f, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+        DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        BDT.ExpTarget = "TRG1"
+        RunExport(Nothing, False)
+        Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & f & ";Pooling=False")
+            c.Open()
+            For s As Integer = 1 To 3
+                Dim cmd = c.CreateCommand()
+                cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='R_" & Tags(s - 1) & "' AND D='" & BalEnd.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+                Assert.Equal(BDT.Strm.OutV(s), CDbl(cmd.ExecuteScalar()), 4)
+            Next s
+        End Using
+    End Sub
+
+    ''' <summary>The reconciled streams go to an Excel target: rows of time, tag and value on the target sheet.</summary>
+    <Fact>
+    Public Sub ExportToExcelTarget()
+        MakeSolvedTask()
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.XLSX")
+        MakeNarrowWorkbook(f)
+        DefineSource("XLS", "TRG2", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "VTAB"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG2", "RESULTS", "R")
+        BDT.ExpTarget = "TRG2"
+        RunExport(Nothing, False)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(f))
+            Dim ws = p.Workbook.Worksheets("RESULTS")
+            Assert.NotNull(ws)
+            For s As Integer = 1 To 3
+                Dim Found As Boolean = False
+                For r As Integer = 2 To ws.Dimension.End.Row
+                    If ws.Cells(r, 2).Text = "R_" & Tags(s - 1) Then
+                        Found = True
+                        Dim t As Object = ws.Cells(r, 1).Value
+                        Assert.Equal(BalEnd, If(TypeOf t Is Double, Date.FromOADate(CDbl(t)), CDate(t)))
+                        Assert.Equal(BDT.Strm.OutV(s), CDbl(ws.Cells(r, 3).Value), 4)
+                    End If
+                Next r
+                Assert.True(Found, "R_" & Tags(s - 1))
+            Next s
+        End Using
+    End Sub
 End Class

@@ -244,4 +244,115 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The export-tag editor on node N1: a tag typed for S2 is kept by OK (the empty unit stands
+    ''' for the task's unit) and shown on the editor's sheet. The editor refuses an unmeasured
+    ''' composition without an estimate, so S3's composition gets one.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportTagEditor_KeepsATag()
+        SolveExample()
+        Dim F As frmExp = Nothing
+        Try
+            UserFolders()
+            TSK.AppVersion = 3
+            For C As Integer = 1 To BDT.C.n : BDT.C.InV(3, C) = 50 : Next
+            PAR.TabIdx = 2 : PAR.VarIdx = 1 : PAR.VarTP = "S"
+            F = New frmExp()
+            F.Show()
+            Application.DoEvents()
+            Dim Row As DataGridViewRow = F.grdImp.Rows.Cast(Of DataGridViewRow).First(Function(R) CStr(R.Cells(0).Value) = "S2")
+            Row.Cells(5).Value = "FI102"
+            F.cmdExcel.PerformClick()
+            Using P As New ExcelPackage(Written())
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("S")
+                Dim R As Integer = RowOf(Ws, "S2")
+                Assert.Equal("FI102", Ws.Cells(R, 12).Text)
+                Assert.Equal(BDT.U.Flow, Ws.Cells(R, 13).Text)
+            End Using
+            F.cmdOK.PerformClick()
+            Assert.Equal(DialogResult.OK, F.DialogResult)
+            Assert.Equal("FI102[]", BDT.Strm.ExpTag(2))
+        Finally
+            If F IsNot Nothing Then F.Close()
+            Reset()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the edition check: results stored in the history for a day, a yield of node N1, and
+    ''' the yield report of that day made in the yields window (its file name proposed in the
+    ''' InputBox).
+    ''' </summary>
+    <Fact>
+    Public Sub YieldReport_IsMadeFromHistory()
+        SolveExample("14.12.2026")
+        Dim F As frmYld = Nothing
+        Try
+            TSK.AppVersion = 3
+            Assert.True(IsHistRecSaved(Nothing, False))
+            BDT.Yield.n = 1 : UpdateArrays()
+            BDT.Yield.ID(1) = "Y1"
+            Dim MembPos As Integer
+            AddYieldMember(1, "N", "1", "", MembPos)
+            UserFolders()
+            PAR.TabIdx = 0
+            F = New frmYld()
+            F.Show()
+            Application.DoEvents()
+            F.lstBooks0.SetSelected(0, True)
+            F.ListSheets(0)
+            Assert.Equal("N1", F.lstSheets0.Items(0).ToString)
+            F.lblOpening20.Text = "14.12.2026 00:00"
+            F.lblClosing20.Text = "14.12.2026 23:00"
+            Dim Done As Boolean
+            AcceptDialogs(Function() Done)
+            F.CreateReports()
+            Done = True
+            Using P As New ExcelPackage(New FileInfo(PathTo.UserYield & "YIELDS1261214.XLSX"))
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("Y1")
+                ' The daily flow of the feed S1 from the history (KG/DAY).
+                Assert.Equal(BDT_Hist.Strm.OutV(1) * 86400, CDbl(Ws.Cells(RowOf(Ws, "S1", 2), 3).Value), 0)
+            End Using
+        Finally
+            If F IsNot Nothing Then F.Close()
+            Reset()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the edition check: the production info of node N1 stored in the history for the
+    ''' balance time, read back by the dialog and written to a sheet.
+    ''' </summary>
+    <Fact>
+    Public Sub NodeInfo_IsKeptInHistory()
+        SolveExample("14.12.2026")
+        Dim F As frmProd = Nothing
+        Try
+            TSK.AppVersion = 3
+            Assert.True(IsHistRecSaved(Nothing, False))
+            PAR.VarIdx = 1
+            F = New frmProd()
+            F.Show() : Application.DoEvents()
+            F.Option11.Checked = True
+            F.Text110.Text = "12.5" : F.Text115.Text = "note"
+            F.cmdOK.PerformClick()
+            F.Close()
+            F = New frmProd()
+            F.Show() : Application.DoEvents()
+            Assert.True(F.Option11.Checked)
+            Assert.Equal("12.5", F.Text110.Text)
+            Assert.Equal("note", F.Text115.Text)
+            UserFolders()
+            F.cmdExcel.PerformClick()
+            Using P As New ExcelPackage(Written())
+                Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("NODE")
+                Assert.Equal("12.5", Ws.Cells(RowOf(Ws, F.Label110.Text), 2).Text)
+            End Using
+        Finally
+            If F IsNot Nothing Then F.Close()
+            Reset()
+        End Try
+    End Sub
+
 End Class

@@ -159,4 +159,52 @@ Public Class ImportTests
             Next s
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The import settings screen for the whole task: one row per stream with its source and tag. A click on a tag cell
+    ''' lists the tags of the row's source in the selector; the tag picked there becomes the stream's import reference.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportSettingsScreen()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db)
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        PAR.TabIdx = 0 : PAR.VarTP = "S" : PAR.VarIdx = 0
+        Dim f As New frmImp
+        f.Show()
+        Windows.Forms.Application.DoEvents()
+        Assert.Equal(3, f.grdImp.Rows.Count)
+        Assert.Equal("S1", CStr(f.grdImp.Rows(0).Cells(0).Value))
+        Assert.Equal("ACC1", CStr(f.grdImp.Rows(0).Cells(4).Value))
+        Assert.Equal(Tags(0), CStr(f.grdImp.Rows(0).Cells(5).Value))
+        ' The user picks TI-T1 for S2 in the selector, which shows the source's tags.
+        Dim Listed As New List(Of String)
+        Dim Pick As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Pick.Tick, Sub()
+                                  For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                      If TypeOf Frm Is frmSelec Then
+                                          Pick.Stop()
+                                          Dim Sel = DirectCast(Frm, frmSelec)
+                                          For Each It As Windows.Forms.ListViewItem In Sel.lvwTag0.Items
+                                              Listed.Add(It.Text)
+                                              If It.Text = Tags(3) Then It.Selected = True
+                                          Next
+                                          Sel.TakeItem()
+                                          Exit For
+                                      End If
+                                  Next
+                              End Sub
+        Pick.Start()
+        GetType(Windows.Forms.DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.grdImp, {New Windows.Forms.DataGridViewCellEventArgs(5, 1)})
+        Pick.Stop()
+        Assert.Equal(Tags.OrderBy(Function(t) t).ToList(), Listed)
+        f.cmdOK.PerformClick()
+        Assert.Equal(Windows.Forms.DialogResult.OK, f.DialogResult)
+        f.Close()
+        Dim SrcID As String = "", Tag As String = ""
+        IMP_Unpack(BDT.Strm.ImpRef(2), "", SrcID, Tag, "", "", "", "")
+        Assert.Equal("ACC1", SrcID)
+        Assert.Equal(Tags(3), Tag)
+    End Sub
 End Class

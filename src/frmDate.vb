@@ -42,9 +42,8 @@ Public Class frmDate
             TM.DateOnly = False
         End If
 
-        ' DateValue needs at least 10 characters. A shorter value raises an error, which jumps to
-        ' L0.
-        MyDate = TM.DateValue.Substring(0, 10)
+        ' An empty DateValue (DefineDate without a date) gives today below.
+        MyDate = Strings.Left(TM.DateValue, 10)
         MyHour = TM.HourValue
 
         ' In minute mode or for a start time, 24:00 is not kept. Date and hour are both re-read
@@ -308,7 +307,8 @@ L0:
         ElseIf tmp > Calendar1.MaxDate Then
             tmp = Calendar1.MaxDate : ErrBeep()
         End If
-        Calendar1.SetDate(tmp)
+        ' Mono raises DateChanged even for the date already set, which would call this again.
+        If tmp.Date <> Calendar1.SelectionStart.Date Then Calendar1.SetDate(tmp)
 
         lblHour2.Text = iHour.ToString("00")
         lblDate2.Text = GetAppDate(tmp) & " " & lblHour2.Text & ":" & lblMinutes2.Text

@@ -207,4 +207,36 @@ Public Class ImportTests
         Assert.Equal("ACC1", SrcID)
         Assert.Equal(Tags(3), Tag)
     End Sub
+
+    ''' <summary>
+    ''' The balance time an interactive import asks for (frmDate): one hour forward from the proposed end, confirmed,
+    ''' gives the next hour; without a proposed date the picker starts from today.
+    ''' </summary>
+    <Fact>
+    Public Sub BalanceTimePicker()
+        Dim Answer As New Windows.Forms.Timer With {.Interval = 100}
+        Dim Steps As Integer = 0
+        AddHandler Answer.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                        If TypeOf Frm Is frmDate Then
+                                            Answer.Stop()
+                                            Dim D = DirectCast(Frm, frmDate)
+                                            For k As Integer = 1 To Steps
+                                                D.cmdRight.PerformClick()
+                                            Next
+                                            D.cmdOK.PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        BDT.BalStep = 60 : BDT.DayHour1 = "0"
+        Dim T As String = GetAppDateTimeShort(BalEnd)
+        Steps = 1 : Answer.Start()
+        Assert.True(IsEndTimeSet(T))
+        Assert.Equal(GetAppDateTimeShort(BalEnd.AddHours(1)), Left(T, 16))
+        Dim D0 As String = ""
+        Steps = 0 : Answer.Start()
+        Assert.True(DefineDate("", False, True, D0))
+        Assert.Equal(GetAppDate(Today), Left(D0, 10))
+    End Sub
 End Class

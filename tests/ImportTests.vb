@@ -121,6 +121,16 @@ Public Class ImportTests
         DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
         DefineTarget("TRG1", "RESULTS", "R")
         BDT.ExpTarget = "TRG1"
+        ' The preview (Solver > export preview) lists the rows without writing them.
+        Dim Ok As Boolean
+        RunExportPreview(Nothing, Ok)
+        Assert.True(Ok)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Txt As String = String.Join(";", p.Workbook.Worksheets(1).Cells.Select(Function(c) c.Text))
+            For s As Integer = 1 To 3
+                Assert.Contains("R_" & Tags(s - 1), Txt)
+            Next s
+        End Using
         RunExport(Nothing, False)
         Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & f & ";Pooling=False")
             c.Open()

@@ -291,4 +291,49 @@ Public Class ImportTests
             File.Copy(Saved, AppList, True)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Oracle TNS info in the source screen, shown when an Oracle client is installed: the entries of tnsnames.ora
+    ''' (TNS_ADMIN) and the one of the alias typed.
+    ''' </summary>
+    <Fact>
+    Public Sub OracleTnsInfo()
+        Dim Dir As String = Path.Combine(WorkDir, "TNS")
+        Directory.CreateDirectory(Dir)
+        File.WriteAllLines(Path.Combine(Dir, "tnsnames.ora"), {"# plant databases",
+            "PLANT = (DESCRIPTION = (ADDRESS = (PROTOCOL = TCP)(HOST = orahost)(PORT = 1522)) (CONNECT_DATA = (SERVICE_NAME = PLANTSVC)))",
+            "LAB = (DESCRIPTION = (ADDRESS = (PROTOCOL = TCP)(HOST = labhost)(PORT = 1521)) (CONNECT_DATA = (SID = LABDB)))"})
+        Dim OldTns As String = Environment.GetEnvironmentVariable("TNS_ADMIN"), OldClient As Boolean = G_OraClient
+        Environment.SetEnvironmentVariable("TNS_ADMIN", Dir)
+        G_OraClient = True
+        Dim Shown As String = ""
+        Dim Reader As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Reader.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                        If TypeOf Frm Is frmBrow Then
+                                            Reader.Stop()
+                                            Shown = String.Join(vbLf, G_BrowLines)
+                                            Frm.Close()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        Try
+            Dim f As New frmSrc
+            f.Show()
+            For i As Integer = 0 To f.tabSource.TabPages.Count - 1
+                If f.tabSource.TabPages(i).Name = "ORA" Then f.tabSource.SelectedIndex = i
+            Next
+            f.txtGrid1.Text = "PLANT"
+            Reader.Start()
+            f.cmdOraInfo.PerformClick()
+            f.Close()
+        Finally
+            Environment.SetEnvironmentVariable("TNS_ADMIN", OldTns)
+            G_OraClient = OldClient
+        End Try
+        Assert.Contains("Alias: LAB, Host: labhost, Port: 1521, SID: LABDB, Service: LABDB", Shown)
+        Assert.Contains("Alias ""PLANT""", Shown)
+        Assert.Contains("Alias: PLANT, Host: orahost, Port: 1522, SID: PLANTSVC, Service: PLANTSVC", Shown)
+    End Sub
 End Class

@@ -244,14 +244,16 @@ Partial Module M54_Import
 
         ' An empty path means the default task folder; an empty name below means every .BDT file
         ' in it.
-        TaskPath = UCase(Trim(TaskPath))
+        ' Names keep their letter case for the file system (it may tell case); the comparisons
+        ' below are in upper case.
+        TaskPath = Trim(TaskPath)
         If TaskPath = "" Then
             TaskPath = PathTo.Task
         End If
 
         TaskPath = SlashAddition(TaskPath)
 
-        JustName = UCase(Trim(JustName))
+        JustName = Trim(JustName)
         If JustName = "" Then
             JustName = "*"
         End If
@@ -276,7 +278,7 @@ Partial Module M54_Import
             ' When the single named task is the one already loaded, it is edited in memory:
             ' Task_Load is skipped, nothing is written to disk, and the edited state is neither
             ' reloaded nor reset afterwards.
-            ErrCount = ((TaskPath = WRK.Path) And (JustName = WRK.JustName))
+            ErrCount = ((UCase(TaskPath) = WRK.Path) And (UCase(JustName) = WRK.JustName))
         End If
 
         WRK.Path = TaskPath
@@ -425,17 +427,20 @@ Partial Module M54_Import
 
         strSql = "SELECT " + OldColumn + "," + NewColumn + " FROM " + "[" + strSh + "] "
 
-        FileToArray(BookPath, JustBook & ".XLS", strSql, aDBMatrix)
+        ' The book found above is read (.XLS, .XLSX or .XLSM), on the connection already open.
+        ReadArray(Ole, strSql, aDBMatrix, True)
 
         ' An empty first cell is taken as an empty sheet; otherwise column 0 gives old names and
-        ' column 1 new names, row for row.
+        ' column 1 new names, row for row, from index 1 (UpdateImportParams2 looks names up from 1);
+        ' entry 0 repeats the first row and only tells that a mapping exists.
         If aDBMatrix(0, 0) <> "" Then
-            ReDim OldTagNm(UBound(aDBMatrix))
-            ReDim NewTagNm(UBound(aDBMatrix))
+            ReDim OldTagNm(UBound(aDBMatrix) + 1)
+            ReDim NewTagNm(UBound(aDBMatrix) + 1)
             For i = 0 To UBound(aDBMatrix)
-                NewTagNm(i) = aDBMatrix(i, 1)
-                OldTagNm(i) = aDBMatrix(i, 0)
+                NewTagNm(i + 1) = aDBMatrix(i, 1)
+                OldTagNm(i + 1) = aDBMatrix(i, 0)
             Next i
+            OldTagNm(0) = OldTagNm(1) : NewTagNm(0) = NewTagNm(1)
         End If
 
         Ole = Nothing

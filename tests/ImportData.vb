@@ -19,13 +19,34 @@ Public Module ImportData
         Return Readings(i).Average()
     End Function
 
+    ''' <summary>
+    ''' A folder of this test process alone (suites of several work trees may run at once); folders left by ended
+    ''' processes are removed the first time.
+    ''' </summary>
     Public ReadOnly Property WorkDir As String
         Get
-            Dim d As String = Path.Combine(Path.GetTempPath(), "importtests")
-            Directory.CreateDirectory(d)
-            Return d
+            If mWorkDir Is Nothing Then
+                For Each old In Directory.GetDirectories(Path.GetTempPath(), "importtests-*")
+                    Dim pid As Integer
+                    If Integer.TryParse(Path.GetFileName(old).Substring(12), pid) AndAlso Not IsAlive(pid) Then
+                        Try : Directory.Delete(old, True) : Catch : End Try
+                    End If
+                Next
+                mWorkDir = Path.Combine(Path.GetTempPath(), "importtests-" & Process.GetCurrentProcess().Id)
+            End If
+            Directory.CreateDirectory(mWorkDir)
+            Return mWorkDir
         End Get
     End Property
+    Private mWorkDir As String
+
+    Private Function IsAlive(pid As Integer) As Boolean
+        Try
+            Return Not Process.GetProcessById(pid).HasExited
+        Catch
+            Return False
+        End Try
+    End Function
 
     ''' <summary>Start behind the edition check, with messages to the log, an empty source list and a fresh server folder.</summary>
     Private Saved As (AppVersion As Integer, AutoMode As Boolean, AutoTime2 As String, Conf As String, Log As String)

@@ -171,6 +171,64 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' En-bloc change of the import references (frmImpST): the task's references move to another source, and the tags
+    ''' of a mapping workbook (old and new column; the file dialog gives the book) are renamed; the task file keeps them.
+    ''' </summary>
+    <Fact>
+    Public Sub BulkChangeOfSourceAndTags()
+        MakeTask("ACC1")
+        Assert.True(BDT_Save(WRK.Path & WRK.JustName & ".BDT"))
+        Using p As New OfficeOpenXml.ExcelPackage()
+            Dim ws = p.Workbook.Worksheets.Add("MAP")
+            ws.Cells("A1:B3").Value = New Object(,) {{"OLDTAG", "NEWTAG"}, {Tags(0), "FI-101"}, {Tags(3), "TI-301"}}
+            p.SaveAs(New FileInfo(Path.Combine(WorkDir, "MAP.XLSX")))
+        End Using
+        Dim f As New frmImpST
+        f.Show()
+        For Each Fld In {("L_BookPath", WorkDir & "\"), ("L_JustBook", "MAP")}
+            GetType(frmImpST).GetField(Fld.Item1, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, Fld.Item2)
+        Next
+        f.txtFile.Text = WorkDir & "\MAP.XLS"
+        f.cboSheet.Items.Add("MAP") : f.cboSheet.SelectedIndex = 0
+        Assert.True(f.cboNewColumn.Items.Contains("NEWTAG"))
+        f.cboOldColumn.Text = "OLDTAG" : f.cboNewColumn.Text = "NEWTAG"
+        f.txtOldSource.Text = "ACC1" : f.txtNewSource.Text = "ACC2"
+        f.SetControls()
+        f.cmdOK.PerformClick()
+        f.Close()
+        Assert.Contains(Msg(2071, -1), LogText())
+        Assert.True(Task_Load())
+        Dim Src As String = "", Tag As String = ""
+        For Each Ref In {(BDT.Strm.ImpRef(1), "FI-101"), (BDT.Strm.ImpRef(2), Tags(1)), (BDT.T.ImpRef(1), "TI-301")}
+            IMP_Unpack(Ref.Item1, "", Src, Tag, "", "", "", "")
+            Assert.Equal(("ACC2", Ref.Item2), (Src, Tag))
+        Next
+    End Sub
+
+    ''' <summary>En-bloc change of an import unit (frmImpMU): the streams' references change unit, the temperature's stay.</summary>
+    <Fact>
+    Public Sub BulkChangeOfImportUnit()
+        MakeTask("ACC1")
+        Dim Src As String = "", Tag As String = "", Unit As String = "", TUnit As String = ""
+        IMP_Unpack(BDT.T.ImpRef(1), "", Src, Tag, TUnit, "", "", "")
+        IMP_Unpack(BDT.Strm.ImpRef(1), "", Src, Tag, Unit, "", "", "")
+        Assert.NotEqual("KG/H", Unit.ToUpper())
+        Dim f As New frmImpMU
+        f.Show()
+        f.txtOldUnit.Text = Unit : f.txtNewUnit.Text = "KG/H"
+        f.SetControls()
+        f.cmdOK.PerformClick()
+        f.Close()
+        Assert.Contains(Msg(2071, -1), LogText())
+        For s As Integer = 1 To 3
+            IMP_Unpack(BDT.Strm.ImpRef(s), "", Src, Tag, Unit, "", "", "")
+            Assert.Equal((Tags(s - 1), "KG/H"), (Tag, Unit))
+        Next s
+        IMP_Unpack(BDT.T.ImpRef(1), "", Src, Tag, Unit, "", "", "")
+        Assert.Equal(TUnit, Unit)
+    End Sub
+
+    ''' <summary>
     ''' The import settings screen for the whole task: one row per stream with its source and tag. A click on a tag cell
     ''' lists the tags of the row's source in the selector; the tag picked there becomes the stream's import reference.
     ''' </summary>

@@ -9,24 +9,27 @@ Imports OfficeOpenXml
 <Collection("Program state")>
 Public Class ExcelReportTests
 
-    Private Shared ReadOnly TaskDir As String = Path.Combine(Path.GetTempPath(), "exceltask")
+    ' A folder of its own for each test's task, history and user folders (other worktrees run
+    ' these tests at the same time), removed by Reset.
+    Private Shared TaskDir As String
 
     ''' <summary>
     ''' The example task in a folder of its own, loaded by Task_Load and solved by RunBase; BDT then
     ''' holds the solved task as Solver > reports takes it (BDT_Hist). Messages go to the log.
     ''' </summary>
-    Private Shared Sub SolveExample(Optional ByVal BalTime1 As String = "")
+    Private Shared Sub SolveExample(Optional ByVal BalTime1 As String = "", Optional ByVal Prepare As Action = Nothing)
         TestApp.Start()
+        TaskDir = Path.Combine(Path.GetTempPath(), "exceltask" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(TaskDir)
-        For Each Old As String In Directory.GetFiles(TaskDir) : File.Delete(Old) : Next
         File.Copy(Path.Combine(TestApp.AppDir.TrimEnd("\"c), "TASK", "EXAMPLE.BDT"), Path.Combine(TaskDir, "EXAMPLE.BDT"))
         WRK.Path = TaskDir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"
         Assert.True(Task_Load())
         TSK.AutoMode = True
         If BalTime1 <> "" Then
             BDT.BalStep = 1440 : BDT.BalTime1 = BalTime1 : BDT.BalTime2 = GetBalTime2(BalTime1)
-            BDT_Init = CloneObj(BDT)
         End If
+        If Prepare IsNot Nothing Then Prepare()
+        BDT_Init = CloneObj(BDT)
         Assert.Equal(0, RunBase(0))
         BDT = CloneObj(BDT_Hist)
     End Sub
@@ -35,14 +38,16 @@ Public Class ExcelReportTests
     ''' A user folder of the tests (PRINT, REPORT, YIELD below it), as the login makes it.
     ''' </summary>
     Private Shared Sub UserFolders()
-        USR.ID = "TESTER" : PathTo.User = Path.Combine(Path.GetTempPath(), "excelusers") & "\"
+        USR.ID = "TESTER" : PathTo.User = Path.Combine(TaskDir, "USERS") & "\"
         DefSubdirsForUserDir()
-        For Each Dir As String In {PathTo.UserDir, PathTo.UserPrint, PathTo.UserReport, PathTo.UserYield}
-            For Each Old As String In Directory.GetFiles(Dir) : File.Delete(Old) : Next
-        Next
     End Sub
 
     Private Shared Sub Reset()
+        CloseHistory(True)
+        Try
+            Directory.Delete(TaskDir, True)
+        Catch ex As IOException
+        End Try
         TSK.AutoMode = False : TSK.AppVersion = 0
         USR.ID = "" : PathTo.User = TestApp.AppDir & "USER\" : PathTo.UserDir = "" : PathTo.UserPrint = "" : PathTo.UserReport = "" : PathTo.UserYield = ""
     End Sub
@@ -59,12 +64,21 @@ Public Class ExcelReportTests
 
     ''' <summary>
     ''' Accepts each modal dialog that opens (an InputBox keeps its proposed text) until Finished.
+    ''' A dialog is accepted a tick after it was first seen, once its texts are in place (an
+    ''' InputBox accepted at once can give an empty answer). Answers are typed, in turn, into the
+    ''' dialogs that have a text box.
     ''' </summary>
-    Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean))
+    Private Shared Sub AcceptDialogs(ByVal Finished As Func(Of Boolean), ByVal ParamArray Answers() As String)
         Dim T As New Timer() With {.Interval = 200}
+        Dim Seen As New HashSet(Of Form)
+        Dim Typed As New Queue(Of String)(Answers)
         AddHandler T.Tick, Sub()
                                For Each Frm As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If Frm.Modal AndAlso Frm.AcceptButton IsNot Nothing Then Frm.AcceptButton.PerformClick()
+                                   If Not Frm.Modal OrElse Frm.AcceptButton Is Nothing Then Continue For
+                                   If Not Seen.Contains(Frm) Then Seen.Add(Frm) : Continue For
+                                   Dim Box As TextBox = Frm.Controls.OfType(Of TextBox).FirstOrDefault()
+                                   If Box IsNot Nothing AndAlso Typed.Count > 0 Then Box.Text = Typed.Dequeue()
+                                   Frm.AcceptButton.PerformClick()
                                Next
                                If Finished() Then T.Stop()
                            End Sub
@@ -102,12 +116,19 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A task with a report equation (Used 3) gets its template when it is solved; the automatic
+    ''' report of Solver > reports fills it for the balance day.
+    ''' </summary>
     <Fact>
     Public Sub AutomaticReport_FillsTheTaskTemplate()
-        SolveExample("14.12.2026")
+        SolveExample("14.12.2026", Sub()
+                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
+                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
+                                   End Sub)
         Try
             Dim Tmpt As String = WRK.Path & WRK.JustName & "~TMPT.XLSX"
-            Assert.True(IsEPPlusTemplate(Tmpt, "REPORT", True))
+            Assert.True(File.Exists(Tmpt))
             Using P As New ExcelPackage(New FileInfo(Tmpt))
                 P.Workbook.Worksheets("REPORT").Cells("A5").Value = "#D:DPC#"
                 P.Workbook.Worksheets("REPORT").Cells("A6").Value = "#U:[MF<S3>]#"
@@ -203,9 +224,9 @@ Public Class ExcelReportTests
     End Sub
 
     ''' <summary>
-    ''' Behind the edition check: a template group made as tab 2 makes it (the file of the group
-    ''' with one sheet), then produced from tab 0 for a day: the report goes to the report folder
-    ''' under the group's name with the closing date's code.
+    ''' Behind the edition check: a template group made on tab 2 (its name and its sheet's typed),
+    ''' its references written into the sheet, then the group produced on tab 0 for a day: the
+    ''' report goes to the report folder under the group's name with the closing date's code.
     ''' </summary>
     <Fact>
     Public Sub ReportManager_MakesAndProducesAGroup()
@@ -215,8 +236,18 @@ Public Class ExcelReportTests
             TSK.AppVersion = 3
             UserFolders()
             G_PathToXltAct = PathTo.UserDir
+            PAR.TabIdx = 2 : PAR.wMode = 0
+            F = New frmRep2()
+            F.Show()
+            Application.DoEvents()
+            Dim Done As Boolean
+            AcceptDialogs(Function() Done, "Daily", "FLOWS")
+            F.cmdNew.PerformClick()
+            Done = True
+            Assert.Equal("DAILY~TMPT", F.lstBooks2.Items(0).ToString)
+            Assert.Equal("FLOWS", F.lstSheets2.Items(0).ToString)
+            F.Close()
             Dim Tmpt As String = PathTo.UserDir & "DAILY~TMPT.XLSX"
-            Assert.True(IsEPPlusTemplate(Tmpt, "FLOWS", False))
             Using P As New ExcelPackage(New FileInfo(Tmpt))
                 P.Workbook.Worksheets("FLOWS").Cells("A1").Value = "#D:DPC#"
                 P.Workbook.Worksheets("FLOWS").Cells("A2").Value = "#U:[MF<S1>]#"

@@ -8,7 +8,7 @@ Partial Public Class frmFchC
 
     Inherits System.Windows.Forms.Form
 
-    Private Sub Form_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Form_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim FoundNew As Boolean
         On Error GoTo Err_ 'Form_Load
 
@@ -146,7 +146,7 @@ Err_:
         GoTo Exit_Sub
     End Sub
 
-    Private Sub Form_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Form_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         Dim W1, W2, formMinW As Integer
 
         ' Resize is ignored until loading has finished and after a failed load, so the grids are
@@ -209,7 +209,7 @@ Err_:
 
     End Sub
 
-    Private Sub Form_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub Form_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         Dim ex As Exception
 
         CloseFCH()

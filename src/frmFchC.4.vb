@@ -528,10 +528,10 @@ Partial Public Class frmFchC
             ' 85 and MW 90.
             GW2 = .Width - 17
             .RowHeadersVisible = False
-            .Columns("COUNT").Width = 0.0001 * GW2
+            .Columns("COUNT").Width = .Columns("COUNT").MinimumWidth
             .Columns("NAME").Width = 0.48 * GW2
             .Columns("CAS").Width = 0.17 * GW2
-            .Columns("TYPE").Width = 0.0001 * GW2
+            .Columns("TYPE").Width = .Columns("TYPE").MinimumWidth
             .Columns("TP_DESC").Width = 0.17 * GW2
             .Columns("MW").Width = 0.18 * GW2
             .Columns("COUNT").Visible = False
@@ -547,7 +547,7 @@ Partial Public Class frmFchC
             Dim GW2 As Integer
             GW2 = .Width - 17
             .RowHeadersVisible = False
-            .Columns("IDX2").Width = 0.001 * GW2
+            .Columns("IDX2").Width = .Columns("IDX2").MinimumWidth
             .Columns("NAME").Width = 0.7 * GW2
             .Columns("FRACT").Width = 0.299 * GW2
             .Columns("IDX2").Visible = False

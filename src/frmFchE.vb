@@ -484,10 +484,10 @@ errHandler:
             ' The visible shares add up to 1.0. With a grid 417 wide, CWidth is 400, and NAME, ID,
             ' TP_DESC and AW get 192, 68, 68 and 72. COUNT and TYPE get a near-zero share and are
             ' hidden as well.
-            .Columns("COUNT").Width = 0.0001 * CWidth
+            .Columns("COUNT").Width = .Columns("COUNT").MinimumWidth
             .Columns("NAME").Width = 0.48 * CWidth
             .Columns("ID").Width = 0.17 * CWidth
-            .Columns("TYPE").Width = 0.0001 * CWidth
+            .Columns("TYPE").Width = .Columns("TYPE").MinimumWidth
             .Columns("TP_DESC").Width = 0.17 * CWidth
             .Columns("AW").Width = 0.18 * CWidth
             .Columns("COUNT").Visible = False

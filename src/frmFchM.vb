@@ -932,10 +932,10 @@ Error_Handler:
             ' and are hidden.
             Dim lWidth As Integer = .Width - 16
             .RowHeadersVisible = False
-            .Columns("COUNT").Width = 0.0001 * lWidth
+            .Columns("COUNT").Width = .Columns("COUNT").MinimumWidth
             .Columns("NAME").Width = 0.49 * lWidth
             .Columns("CAS").Width = 0.17 * lWidth
-            .Columns("TYPE").Width = 0.0001 * lWidth
+            .Columns("TYPE").Width = .Columns("TYPE").MinimumWidth
             .Columns("TP_DESC").Width = 0.17 * lWidth
             .Columns("MW").Width = 0.18 * lWidth
             '
@@ -949,7 +949,7 @@ Error_Handler:
             If .Columns.Count = 0 Then Exit Sub
             Dim lWidth As Integer = .Width - 16
             .RowHeadersVisible = False
-            .Columns("IDX2").Width = 0.001 * lWidth
+            .Columns("IDX2").Width = .Columns("IDX2").MinimumWidth
             .Columns("NAME").Width = 0.679 * lWidth
             .Columns("FRACT").Width = 0.32 * lWidth
             '

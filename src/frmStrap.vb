@@ -1242,7 +1242,7 @@ Sub ResizeCols()
             .Columns("YUNIT").Width = 0.2 * intWIDTH
             ' Only tank tables use the Y-dead column. Other tables hide it and give YUNIT the
             ' extra 0.1.
-            .Columns("VDEAD").Width = 0.001 * intWIDTH
+            .Columns("VDEAD").Width = .Columns("VDEAD").MinimumWidth
             .Columns("VDEAD").Visible = False
         End If
 
@@ -1848,6 +1848,8 @@ Sub AddNewItem(ByVal strMCounter As String, ByVal strMName As String, ByVal NewV
     If SaveNew(0, strMCounter, "", NewVals) Then Exit Sub
 
     FillGrid()
+    ' The grids were sized for the rows there were; the first table of an empty list needs room.
+    Form_Resize(Nothing, Nothing)
 
     L_ColIdx = 0
     UpdateGrid()

@@ -775,5 +775,512 @@ Partial Public Class frmUDE
 
     End Sub
 
+
+    ' ******************************************************************************************
+    '   LIST OF EQUATIONS AND WORKING AREA
+    '
+    ' The working area edits BDT directly: L_EqPos is the equation shown (0 while the boxes are
+    ' filled from code, or for a new equation not yet in the task). A new equation joins the task
+    ' once it has a name and a code (AcceptCurrent). The boxes' Tags keep what Undo puts back;
+    ' FormClosed rolls the whole task back unless the dialog ends with OK.
+    '
+    Private Sub lstEquation_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstEquation.SelectedIndexChanged
+        If IgnoreClick Then Exit Sub
+        If lstEquation.SelectedIndex < 0 Then Exit Sub
+        ShowEquation(GetVectorIdx(1, lstEquation.SelectedItem.ToString, BDT.UDE.ID))
+    End Sub
+
+    Private Sub ShowEquation(ByVal EqPos As Integer)
+        L_EqPos = 0
+        If EqPos > 0 Then
+            txtName.Text = BDT.UDE.ID(EqPos)
+            txtDesc.Text = BDT.UDE.Desc(EqPos)
+            txtCode.Text = ConvertReferences(BDT.UDE.Body(EqPos), False)
+            chkInUse.Checked = (BDT.UDE.Used(EqPos) = 1)
+            lblUsed.Text = GetTypeDesc(BDT.UDE.ID(EqPos))
+            lblUsed.Tag = BDT.UDE.Used(EqPos)
+        End If
+        txtName.Tag = txtName.Text
+        txtDesc.Tag = txtDesc.Text
+        txtCode.Tag = txtCode.Text
+        lblRHS2.Text = "= 0"
+        L_EqPos = EqPos
+        lstEquation.Tag = Str(EqPos)
+        cmdUndo.Enabled = False
+        SetControls()
+    End Sub
+
+    ''' <summary>
+    ''' The Used value of an equation of this tab: 0 preprocessing, 1 or 2 model equation in or out
+    ''' of use, 3 postprocessing.
+    ''' </summary>
+    Private Function UsedOfTab() As Integer
+        Select Case PAR.TabIdx
+            Case 0 : Return 0
+            Case 1 : Return If(chkInUse.Checked, 1, 2)
+            Case Else : Return 3
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Takes a new equation of the working area into the task once it has a name and a code.
+    ''' </summary>
+    Private Sub AcceptCurrent()
+        If L_EqPos > 0 OrElse Not IsCurrUDEOK() Then Exit Sub
+        If GetVectorIdx(1, Trim(txtName.Text), BDT.UDE.ID) > 0 Then Exit Sub
+        Dim EqPos As Integer
+        AddEquation(txtName.Text, txtDesc.Text, ConvertReferences(txtCode.Text, True), UsedOfTab(), EqPos)
+        If EqPos = 0 Then Exit Sub
+        FillListUDE(lstEquation, PAR.TabIdx)
+        IgnoreClickOld = IgnoreClick
+        IgnoreClick = True
+        lstEquation.SelectedIndex = GetListboxIdx(BDT.UDE.ID(EqPos), lstEquation)
+        IgnoreClick = IgnoreClickOld
+        L_EqPos = EqPos
+        lstEquation.Tag = Str(EqPos)
+        lblUsed.Text = GetTypeDesc(BDT.UDE.ID(EqPos))
+        SetControls()
+    End Sub
+
+    ''' <summary>
+    ''' The equation of the working area may be kept: it has a name used by no other equation and
+    ''' a code whose brackets are complete and whose references name variables of the task. An
+    ''' empty new equation is no edit.
+    ''' </summary>
+    Private Function IsEquationAccepted() As Boolean
+        If L_EqPos = 0 AndAlso Trim(txtName.Text & txtCode.Text) = "" Then Return True
+        Dim Capt As String = Msg(229, -1) & " " & Trim(txtName.Text) & ":"
+        If Not IsCurrUDEOK() Then
+            ShowError(Msg(423, -1) & vbCrLf & Msg(424, -1), Capt)
+            Return False
+        End If
+        Dim Pos As Integer = GetVectorIdx(1, Trim(txtName.Text), BDT.UDE.ID)
+        If Pos > 0 AndAlso Pos <> L_EqPos Then
+            ShowError(Msg(233, -1), Capt)
+            txtName.Focus()
+            Return False
+        End If
+        Dim Mess As String = CheckStructure(txtCode.Text)
+        ' A reference to a variable the task does not have turns into position 0 and does not come
+        ' back by the same name.
+        Dim Code As String = ReplaceCode(UCase(OdstranBileZnaky(txtCode.Text)), ",", ".")
+        If Mess = "" AndAlso ConvertReferences(ConvertReferences(Code, True), False) <> Code Then Mess = Msg(424, -1)
+        If Mess <> "" Then
+            ShowError(Msg(423, -1) & vbCrLf & Mess, Capt)
+            txtCode.Focus()
+            Return False
+        End If
+        Return True
+    End Function
+
+    Private Sub txtName_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtName.KeyPress
+        Dim KeyAscii As Integer = Asc(e.KeyChar)
+        AllowedKeys("NAME", KeyAscii)
+        e.KeyChar = Chr(KeyAscii)
+    End Sub
+
+    Private Sub txtName_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtName.KeyUp
+        ' A name that another equation has already is marked at once; OK refuses it.
+        Dim Pos As Integer = GetVectorIdx(1, Trim(txtName.Text), BDT.UDE.ID)
+        txtName.ForeColor = If(Pos > 0 AndAlso Pos <> L_EqPos, Color.Red, SystemColors.WindowText)
+    End Sub
+
+    Private Sub txtName_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtName.TextChanged
+        If L_EqPos < 1 Then Exit Sub
+        BDT.UDE.ID(L_EqPos) = Trim(txtName.Text)
+        If lstEquation.SelectedIndex > -1 Then
+            IgnoreClickOld = IgnoreClick
+            IgnoreClick = True
+            lstEquation.Items(lstEquation.SelectedIndex) = BDT.UDE.ID(L_EqPos)
+            IgnoreClick = IgnoreClickOld
+        End If
+        cmdUndo.Enabled = True
+    End Sub
+
+    Private Sub txtDesc_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtDesc.KeyPress
+        Dim KeyAscii As Integer = Asc(e.KeyChar)
+        AllowedKeys("DESC", KeyAscii)
+        e.KeyChar = Chr(KeyAscii)
+    End Sub
+
+    Private Sub txtDesc_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDesc.TextChanged
+        If L_EqPos < 1 Then Exit Sub
+        BDT.UDE.Desc(L_EqPos) = txtDesc.Text
+        cmdUndo.Enabled = True
+    End Sub
+
+    Private Sub txtCode_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtCode.KeyDown
+        L_KeyCode = e.KeyCode
+        L_Shift = If(e.Shift, 1, 0)
+    End Sub
+
+    Private Sub txtCode_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCode.KeyPress
+        Dim KeyAscii As Integer = Asc(e.KeyChar)
+        AllowedKeys("DESC", KeyAscii)
+        e.KeyChar = Chr(KeyAscii)
+    End Sub
+
+    Private Sub txtCode_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtCode.KeyUp
+        ' Enter checks the equation; a new one joins the task as soon as it has a name and a code.
+        If L_KeyCode = Keys.Return AndAlso L_Shift = 0 Then
+            cmdCheck.PerformClick()
+        Else
+            AcceptCurrent()
+        End If
+        L_KeyCode = 0
+    End Sub
+
+    Private Sub txtCode_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtCode.TextChanged
+        If L_EqPos < 1 Then Exit Sub
+        BDT.UDE.Body(L_EqPos) = ConvertReferences(txtCode.Text, True)
+        lblRHS2.Text = "= 0"
+        cmdUndo.Enabled = True
+    End Sub
+
+    Private Sub chkInUse_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkInUse.CheckedChanged
+        If L_EqPos < 1 OrElse PAR.TabIdx <> 1 Then Exit Sub
+        BDT.UDE.Used(L_EqPos) = UsedOfTab()
+    End Sub
+
+    Private Sub chkInUse_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkInUse.Click
+        If L_EqPos > 0 Then cmdUndo.Enabled = True
+    End Sub
+
+    Private Sub cmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAdd.Click
+        ' The equation being written is kept first; the working area then takes a new one under a
+        ' free name UE1, UE2 ...
+        If Not IsEquationAccepted() Then Exit Sub
+        AcceptCurrent()
+        If IsLimitReached("UE") Then Exit Sub
+        Dim i As Integer = 1
+        Do While GetVectorIdx(1, "UE" & i, BDT.UDE.ID) > 0
+            i += 1
+        Loop
+        IgnoreClickOld = IgnoreClick
+        IgnoreClick = True
+        lstEquation.SelectedIndex = -1
+        IgnoreClick = IgnoreClickOld
+        L_EqPos = 0
+        txtName.Text = "UE" & i
+        txtDesc.Text = ""
+        txtCode.Text = ""
+        chkInUse.Checked = True
+        lblUsed.Text = ""
+        ShowEquation(0)
+        txtCode.Focus()
+    End Sub
+
+    Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
+        If L_EqPos < 1 Then Exit Sub
+        Dim RatePos, ConcPos As Integer, Tp As String = "", Tp2 As String = ""
+        If Not IsUserEquationFree(L_EqPos, RatePos, ConcPos, Tp, Tp2) Then
+            VariableInUse("UE", BDT.UDE.ID(L_EqPos), Tp)
+            Exit Sub
+        End If
+        If MsgBox(Msg(1106, -1) & BDT.UDE.ID(L_EqPos) & "' ?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Me.Text) <> MsgBoxResult.Yes Then Exit Sub
+        Dim Idx As Integer = lstEquation.SelectedIndex
+        DelEquation(L_EqPos)
+        L_EqPos = 0
+        FillListUDE(lstEquation, PAR.TabIdx)
+        If lstEquation.Items.Count = 0 Then
+            txtName.Text = "" : txtDesc.Text = "" : txtCode.Text = "" : lblUsed.Text = ""
+            ShowEquation(0)
+        Else
+            lstEquation.SelectedIndex = Math.Min(Math.Max(Idx, 0), lstEquation.Items.Count - 1)
+        End If
+    End Sub
+
+    Private Sub cmdUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUp.Click
+        If lstEquation.SelectedIndex > 0 Then lstEquation.SelectedIndex -= 1
+    End Sub
+
+    Private Sub cmdDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDown.Click
+        If lstEquation.SelectedIndex < lstEquation.Items.Count - 1 Then lstEquation.SelectedIndex += 1
+    End Sub
+
+    Private Sub cmdInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdInfo.Click
+        If L_EqPos < 1 Then ErrBeep() : Exit Sub
+        WhereVarUsed("UE", L_EqPos)
+    End Sub
+
+    Private Sub cmdClip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClip.Click
+        If Trim(txtCode.Text) = "" Then ErrBeep() : Exit Sub
+        Clipboard.SetText(txtCode.Text)
+    End Sub
+
+    Private Sub cmdUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUndo.Click
+        ' Puts back the equation as it was when it was chosen in the list.
+        txtName.Text = txtName.Tag.ToString
+        txtDesc.Text = txtDesc.Tag.ToString
+        txtCode.Text = txtCode.Tag.ToString
+        If L_EqPos > 0 Then
+            BDT.UDE.Used(L_EqPos) = CInt(lblUsed.Tag)
+            ShowEquation(L_EqPos)
+        End If
+        cmdUndo.Enabled = False
+    End Sub
+
+    Private Sub cmdCheck_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCheck.Click
+        ' The brackets and references are checked, then the equation is evaluated on the input
+        ' values; its value is shown beside the code.
+        If Not IsEquationAccepted() Then Exit Sub
+        AcceptCurrent()
+        ShowValue(lblTest.Text, True, True)
+    End Sub
+
+    Private Sub cmdCalc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCalc.Click
+        If Not IsEquationAccepted() Then Exit Sub
+        ShowValue(lblRHS.Text, True, False)
+    End Sub
+
+    Private Sub cmdCalcC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCalcC.Click
+        ' The reconciled values exist only in a solved task.
+        If Not BDT.Solved Then ErrBeep() : Exit Sub
+        If Not IsEquationAccepted() Then Exit Sub
+        ShowValue(lblRHS.Text, False, False)
+    End Sub
+
+    Private Sub ShowValue(ByVal Title As String, ByVal FromInputs As Boolean, ByVal ErrorOnly As Boolean)
+        Dim Value As String = "", ErrNum As Integer
+        CalculateUDE(Title, Trim(txtName.Text), txtCode.Text, (PAR.TabIdx = 1), FromInputs, Value, ErrorOnly, ErrNum)
+        lblRHS2.Text = If(ErrNum = 0 AndAlso Trim(Value) <> "", "= " & Trim(Value), "= ?")
+    End Sub
+
+    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
+        If Not IsEquationAccepted() Then Exit Sub
+        AcceptCurrent()
+        SEL.ForUDF = False
+        CloseStraps()
+        TSK.TaskChanged = IsBDTChanged(BDT_Old, "", Nothing)
+        If TSK.TaskChanged Then
+            FrmChanged = True
+            BDT.Solved = False
+        End If
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+    End Sub
+
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+    End Sub
+
+    Private Sub cmdHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHelp.Click
+        ShowHelpByID(Me, Me.Tag.ToString)
+    End Sub
+
+    Private Sub cmdExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExcel.Click
+        ' The equations of this tab, one column each: ID, description, code.
+        Dim n As Integer = lstEquation.Items.Count
+        If n = 0 Then ErrBeep() : Exit Sub
+        Dim Arr(2, n - 1) As String
+        For j As Integer = 0 To n - 1
+            Dim Pos As Integer = GetVectorIdx(1, lstEquation.Items(j).ToString, BDT.UDE.ID)
+            Arr(0, j) = BDT.UDE.ID(Pos)
+            Arr(1, j) = BDT.UDE.Desc(Pos)
+            Arr(2, j) = ConvertReferences(BDT.UDE.Body(Pos), False)
+        Next
+        Dim sTit() As String = {"", lblEquation.Text, lblDesc.Text, lblCode.Text}
+        Dim sSeq() As String = {"", "@", "@", "@"}
+        PrepareExcelPath("PRINT")
+        SaveExcelSheets(Me, {Me.Text}, {Msg(229, 0)}, {sTit}, {sSeq}, {Arr}, 7)
+    End Sub
+
+    ' ******************************************************************************************
+    '   FUNCTIONS, TABLES AND BUILDERS
+    '
+    Private Sub cmdSP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSP.Click
+        ' Saturated steam pressure at a temperature: [SP<T>].
+        Dim Code As String = "", Pos As Integer
+        If Not QtySelected("T", Code, Pos) Then Exit Sub
+        Code_Append("[SP<" & GetSubstring(Code, "<", ">") & ">]")
+    End Sub
+
+    Private Sub cmdST_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdST.Click
+        ' Saturated steam temperature at a pressure: [ST<P>].
+        Dim Code As String = "", Pos As Integer
+        If Not QtySelected("P", Code, Pos) Then Exit Sub
+        Code_Append("[ST<" & GetSubstring(Code, "<", ">") & ">]")
+    End Sub
+
+    Private Sub cmdRE_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRE.Click
+        ' Extent of a reaction of a reactor node: [NR<node:reaction>].
+        Dim Node As String = "", Pos As Integer
+        If Not QtySelected("RN", Node, Pos) Then Exit Sub
+        SEL.DstTP = "NR"
+        SEL.SelID = ""
+        SEL.SelPos = GetRNodePos(GetSubstring(Node, "<", ">"))
+        Dim F As New frmSelec
+        If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
+        Code_Append(MergeCodes("NR", Node, "<" & SEL.SelID & ">"))
+    End Sub
+
+    Private Sub cmdLMTD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLMTD.Click
+        ' Logarithmic mean temperature difference of the hot inlet and outlet and the cold inlet
+        ' and outlet temperatures: [LMTD<TH1:TH2:TC1:TC2>].
+        Dim IDs(3) As String, Code As String = "", Pos As Integer
+        Dim TPs() As String = {"TH1", "TH2", "TC1", "TC2"}
+        For i As Integer = 0 To 3
+            If Not QtySelected(TPs(i), Code, Pos) Then Exit Sub
+            IDs(i) = GetSubstring(Code, "<", ">")
+        Next
+        Code_Append("[LMTD<" & String.Join(":", IDs) & ">]")
+    End Sub
+
+    Private Sub cmdPS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPS.Click
+        ' Sensitivity of a computed variable to a measured one in the solved task:
+        ' [PSEN<type:ID:ID2:type:ID:ID2>].
+        If Not BDT.Solved Then ErrBeep() : Exit Sub
+        Dim Parts(5) As String
+        For k As Integer = 0 To 1
+            SEL.DstTP = If(k = 0, "PS", "PSM")
+            SEL.SelID = ""
+            Dim F As New frmSelec
+            If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
+            Dim VarTP As String = "", VarID As String = "", VarIdx As Integer
+            If k = 0 Then
+                ' A computed variable comes as its item description, e.g. "C   H2O<S3>".
+                DemountItemDesc(SEL.SelID, VarTP, VarID, VarIdx)
+                If VarTP = "C" OrElse VarTP = "NR" Then VarID = GetSubstring(VarID, "<", ">") & ":" & Trim(Strings.Left(VarID, InStr(VarID & "<", "<") - 1))
+            Else
+                ' frmSelec gives a measured variable's kind in SEL.DstTP, and "S3:H2O" for C and NR.
+                VarTP = SEL.DstTP
+                VarID = SEL.SelID
+            End If
+            Dim IDs() As String = (VarID & ":").Split(":"c)
+            Parts(3 * k) = VarTP
+            Parts(3 * k + 1) = IDs(0)
+            Parts(3 * k + 2) = IDs(1)
+        Next
+        Code_Append("[PSEN<" & String.Join(":", Parts) & ">]")
+    End Sub
+
+    Private Sub cmdBest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBest.Click
+        ' Average of several measurements of one kind: [AVG([T<T1>];[T<T2>]...)]; the choice of
+        ' variables ends with Cancel.
+        SEL.DstTP = "TASKVAR"
+        SEL.SelID = ""
+        Dim F As New frmSelec
+        If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
+        Dim VarTP As String = SEL.SelID, Codes As New List(Of String), Code As String = "", Pos As Integer
+        Do While QtySelected(VarTP, Code, Pos)
+            If Not Codes.Contains(Code) Then Codes.Add(Code)
+        Loop
+        If Codes.Count < 2 Then ErrBeep() : Exit Sub
+        Code_Append("[AVG(" & String.Join(";", Codes) & ")]")
+    End Sub
+
+    Private Sub cmdBest2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBest2.Click
+        ' One quantity read by several meters (tags) of a data source, averaged over the balance
+        ' period: [AVGT([source]:[tag1;tag2...]:[unit])].
+        SEL.DstTP = "DS"
+        SEL.SelID = ""
+        Dim F As New frmSelec
+        If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
+        Dim SrcID As String = SEL.SelID, Tags As New List(Of String)
+        Do
+            SEL.DstTP = "TL"
+            SEL.SelID = ""
+            F = New frmSelec
+            If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Do
+            If Not Tags.Contains(SEL.SelID) Then Tags.Add(SEL.SelID)
+        Loop
+        If Tags.Count = 0 Then ErrBeep() : Exit Sub
+        SEL.DstTP = "TASKVAR"
+        SEL.SelID = ""
+        F = New frmSelec
+        If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
+        Code_Append("[AVGT([" & SrcID & "]:[" & String.Join(";", Tags) & "]:[" & GetTaskUnit(SEL.SelID, False) & "])]")
+    End Sub
+
+    ''' <summary>
+    ''' A value read from a table of DATA\STRAPS.ACCDB: the tables of the kind (0 tanks, 1
+    ''' densities, 2 viscosities, 3 auxiliary) are shown for editing, then a table and its argument
+    ''' are chosen and [Mark table&lt;argument&gt;] is inserted.
+    ''' </summary>
+    Private Sub TableValue(ByVal TabIdx As Integer, ByVal TableTP As String, ByVal Mark As String, ByVal ArgTP As String)
+        Dim PAR_Saved As TypePAR = CloneObj(PAR)
+        PAR.TabIdx = TabIdx
+        Dim FS As New frmStrap
+        FS.ShowDialog()
+        PAR = CloneObj(PAR_Saved)
+        CloseStraps()
+        SEL.DstTP = TableTP
+        SEL.SelID = ""
+        Dim F As New frmSelec
+        If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
+        Dim TableID As String = SEL.SelID
+        If ArgTP = "" Then ArgTP = GetStrapVarType(TableID, "AUX", True)
+        Dim Code As String = "", Pos As Integer
+        If ArgTP = "" OrElse Not QtySelected(ArgTP, Code, Pos) Then Exit Sub
+        Code_Append("[" & Mark & TableID & "<" & GetSubstring(Code, "<", ">") & ">]")
+    End Sub
+
+    Private Sub cmdStrp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStrp.Click
+        TableValue(0, "STRP", "@", "V")
+    End Sub
+
+    Private Sub cmdMD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdMD.Click
+        TableValue(1, "DENS", "&", "T")
+    End Sub
+
+    Private Sub cmdMDV_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdMDV.Click
+        TableValue(2, "VISC", "~", "T")
+    End Sub
+
+    Private Sub cmdAT_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAT.Click
+        TableValue(3, "AUX", "#", "")
+    End Sub
+
+    ''' <summary>
+    ''' A heat node chosen for the turbine builders (G_XNodePos, G_XNodeID).
+    ''' </summary>
+    Private Function IsHeatNodeSelected() As Boolean
+        Dim Code As String = "", Pos As Integer
+        If Not QtySelected("HN", Code, Pos) Then Return False
+        G_XNodeID = GetSubstring(Code, "<", ">")
+        G_XNodePos = GetVectorIdx(1, GetVectorIdx(1, G_XNodeID, BDT.Node.ID), BDT.HNode.Node)
+        Return G_XNodePos > 0
+    End Function
+
+    ''' <summary>
+    ''' A turbine equation built in frmTE or frmStod (TE slot 0) is taken into the task and shown.
+    ''' </summary>
+    Private Sub TakeBuiltEquation(ByVal Builder As Form)
+        TE.Initialize()
+        TE.ID(0) = txtName.Text
+        TE.Desc(0) = txtDesc.Text
+        TE.UDE(0) = txtCode.Text
+        If Builder.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso TE.ID(0) <> "" Then
+            Dim EqPos As Integer = GetVectorIdx(1, TE.ID(0), BDT.UDE.ID)
+            If EqPos > 0 Then
+                UpdateEquation(TE.ID(0), TE.Desc(0), TE.UDE(0), BDT.UDE.Used(EqPos), EqPos)
+            ElseIf L_EqPos > 0 Then
+                RenameEquation(BDT.UDE.ID(L_EqPos), TE.ID(0))
+                UpdateEquation(TE.ID(0), TE.Desc(0), TE.UDE(0), BDT.UDE.Used(L_EqPos), EqPos)
+            Else
+                AddEquation(TE.ID(0), TE.Desc(0), TE.UDE(0), UsedOfTab(), EqPos)
+            End If
+            FillListUDE(lstEquation, PAR.TabIdx)
+            IgnoreClickOld = IgnoreClick
+            IgnoreClick = True
+            lstEquation.SelectedIndex = GetListboxIdx(TE.ID(0), lstEquation)
+            IgnoreClick = IgnoreClickOld
+            ShowEquation(EqPos)
+        End If
+        TE.Initialize()
+    End Sub
+
+    Private Sub cmdTE_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdTE.Click
+        ' An isentropic efficiency equation ([IEE(...)]) shown in the working area is edited as it
+        ' is; otherwise it is built for the streams of a chosen heat node.
+        G_XNodeID = ""
+        If InStr(UCase(txtCode.Text), "[IEE(") = 0 AndAlso Not IsHeatNodeSelected() Then Exit Sub
+        TakeBuiltEquation(New frmTE)
+    End Sub
+
+    Private Sub cmdStod_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStod.Click
+        If Not IsHeatNodeSelected() Then Exit Sub
+        TakeBuiltEquation(New frmStod)
+    End Sub
+
 End Class
 End Namespace

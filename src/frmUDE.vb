@@ -69,8 +69,8 @@ Partial Public Class frmUDE
     End Function
 
     ''' <summary>
-    ''' The equations of one tab: 0 user functions (Used 0), 1 equations in and out of use (Used
-    ''' 1 and 2), 2 and 3 those whose Used value is the tab number.
+    ''' The equations of one tab, as CountUdes counts them: 0 preprocessing functions (Used 0 and
+    ''' -1), 1 model equations in and out of use (Used 1 and 2), 2 postprocessing (Used 3).
     ''' </summary>
     Private Sub FillListUDE(ByVal TheList As ListBox, ByVal TabIdx As Integer)
         IgnoreClickOld = IgnoreClick
@@ -78,7 +78,13 @@ Partial Public Class frmUDE
         TheList.Items.Clear()
         For i As Integer = 1 To BDT.UDE.n
             Dim Used As Integer = BDT.UDE.Used(i)
-            If Used = TabIdx OrElse (TabIdx = 1 AndAlso Used = 2) Then TheList.Items.Add(BDT.UDE.ID(i))
+            Dim OfTab As Boolean
+            Select Case TabIdx
+                Case 0 : OfTab = (Used = 0 OrElse Used = -1)
+                Case 1 : OfTab = (Used = 1 OrElse Used = 2)
+                Case Else : OfTab = (Used = 3)
+            End Select
+            If OfTab Then TheList.Items.Add(BDT.UDE.ID(i))
         Next
         IgnoreClick = IgnoreClickOld
     End Sub

@@ -1,0 +1,121 @@
+Imports System.IO
+Imports System.Windows.Forms
+
+''' <summary>
+''' The example task as the editors' tests open it, and a way to act in a dialog that the
+''' program's own code opens modally: a timer of the dialog's message loop finds the open form
+''' of the given type and runs the test's action on it (typing into its grids, pressing its
+''' buttons).
+''' </summary>
+Public Module EditorTask
+
+    ''' <summary>
+    ''' Loads a fresh copy of TASK\EXAMPLE.BDT (2 components, 3 nodes, 6 streams, 1 exchanger)
+    ''' as Program > Open does, and draws it.
+    ''' </summary>
+    Public Sub LoadExample()
+        TestApp.Start()
+        Dim Dir As String = Path.Combine(Path.GetTempPath(), "editortask")
+        Directory.CreateDirectory(Dir)
+        File.Copy(TestApp.AppDir & "TASK/EXAMPLE.BDT", Path.Combine(Dir, "EXAMPLE.BDT"), True)
+        WRK.Path = Dir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"
+        Assert.True(Task_Load())
+        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI)
+        ZM.X1 = 0 : ZM.Y1 = 0 : ZM.FactX = 1 : ZM.FactY = 1
+        WorkMode.wMode = 0 : WorkMode.OMode = 0
+        DrawSchema(False)
+    End Sub
+
+    ''' <summary>
+    ''' Runs Act on the first open form of type T once the program has shown it. The form is
+    ''' activated first, as a window manager does when the dialog comes up (Xvfb has none, and
+    ''' several editors take grid edits only once Activated has run).
+    ''' </summary>
+    Public Sub OnDialog(Of T As Form)(ByVal Act As Action(Of T))
+        Dim Tm As New Timer With {.Interval = 50}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As Form In Application.OpenForms
+                                    If TypeOf F Is T AndAlso F.Visible Then
+                                        Tm.Stop() : Tm.Dispose()
+                                        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F, {EventArgs.Empty})
+                                        Act(CType(F, T))
+                                        Exit Sub
+                                    End If
+                                Next
+                            End Sub
+        Tm.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next message box (MsgBox) that the program shows with the button of Answer.
+    ''' </summary>
+    Public Sub AnswerMessage(ByVal Answer As DialogResult)
+        Dim Tm As New Timer With {.Interval = 50}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As Form In Application.OpenForms
+                                    If F.GetType().Name <> "MessageBoxForm" OrElse Not F.Visible Then Continue For
+                                    For Each B As Control In F.Controls
+                                        If TypeOf B Is Button AndAlso B.Text.Replace("&", "") = Answer.ToString() Then
+                                            Tm.Stop() : Tm.Dispose()
+                                            CType(B, Button).PerformClick()
+                                            Exit Sub
+                                        End If
+                                    Next
+                                Next
+                            End Sub
+        Tm.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Types a value into a grid cell as a user does: the cell becomes current, its editing box
+    ''' gets the text between a key going down and up, and the edit is committed.
+    ''' </summary>
+    Public Sub TypeInto(ByVal Grd As DataGridView, ByVal Row As Integer, ByVal Col As Integer, ByVal Text As String)
+        Grd.CurrentCell = Grd.Rows(Row).Cells(Col)
+        Grd.BeginEdit(True)
+        Dim Box As Control = Grd.EditingControl
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(Box, {New KeyEventArgs(Keys.End)})
+        Box.Text = Text
+        GetType(Control).GetMethod("OnKeyUp", Flags).Invoke(Box, {New KeyEventArgs(Keys.End)})
+        Grd.NotifyCurrentCellDirty(True)
+        Grd.EndEdit()
+    End Sub
+
+    ''' <summary>
+    ''' Picks the rows IDs, one in each of the next selection lists (frmSelec) that the program
+    ''' opens.
+    ''' </summary>
+    Public Sub PickInSelec(ByVal ParamArray IDs() As String)
+        Dim Done As New List(Of Form)
+        Dim Tm As New Timer With {.Interval = 50}
+        AddHandler Tm.Tick, Sub()
+                                For Each F As Form In Application.OpenForms
+                                    If Not TypeOf F Is frmSelec OrElse Not F.Visible OrElse Done.Contains(F) Then Continue For
+                                    Done.Add(F)
+                                    If Done.Count = IDs.Length Then Tm.Stop() : Tm.Dispose()
+                                    For Each Item As ListViewItem In CType(F, frmSelec).lvwTag0.Items
+                                        Item.Selected = (Trim(Item.Text) = IDs(Done.Count - 1))
+                                    Next
+                                    CType(F, frmSelec).TakeItem()
+                                    Exit Sub
+                                Next
+                            End Sub
+        Tm.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Keeps a copy of a database of the application's DATA folder; the returned action puts it
+    ''' back.
+    ''' </summary>
+    Public Function KeepDataFile(ByVal Name As String) As Action
+        Dim TheFile As String = Path.Combine(TestApp.AppDir.TrimEnd("\"c), "DATA", Name)
+        Dim Copy As String = TheFile & ".kept"
+        File.Copy(TheFile, Copy, True)
+        Return Sub()
+                   CloseStraps() : CloseFCH()
+                   File.Copy(Copy, TheFile, True) : File.Delete(Copy)
+               End Sub
+    End Function
+
+End Module

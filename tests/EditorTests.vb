@@ -1,0 +1,323 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' The task editors as the main window opens them (Accessories, ItemParams, Program >
+''' Administration): what OK keeps, what Cancel drops, and the rules that refuse an edit.
+''' </summary>
+Public Class EditorTests
+
+    Public Sub New()
+        EditorTask.LoadExample()
+    End Sub
+
+    ' ------------------------------------------------------------------ components, reactions
+
+    <Fact>
+    Public Sub ComponentAddedInTheComponentsEditor()
+        OnDialog(Of frmComp)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdComp, 2, 0, "MEOH")
+                                 TypeInto(F.grdComp, 2, 1, "Methanol")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefCompounds())
+        Assert.Equal(3, BDT.C.n)
+        Assert.Equal("MEOH", BDT.C.ID(3))
+        Assert.Equal("Methanol", BDT.C.Desc(3))
+    End Sub
+
+    <Fact>
+    Public Sub ComponentWithATakenIDRefused()
+        Dim StillOpen As Boolean
+        OnDialog(Of frmComp)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdComp, 2, 0, "H2O")
+                                 AnswerMessage(DialogResult.OK)
+                                 F.cmdOK.PerformClick()
+                                 StillOpen = F.Visible AndAlso F.DialogResult <> DialogResult.OK
+                                 AnswerMessage(DialogResult.Yes)
+                                 F.cmdCancel.PerformClick()
+                             End Sub)
+        Assert.False(DefCompounds())
+        Assert.True(StillOpen)
+        Assert.Equal(2, BDT.C.n)
+    End Sub
+
+    <Fact>
+    Public Sub ReactionDefinedInTheReactionsEditor()
+        OnDialog(Of frmReac)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdReac2, 0, 1, "-10")
+                                 TypeInto(F.grdReac2, 1, 1, "10")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefReactions())
+        Assert.Equal(1, BDT.Reac.n)
+        Assert.Equal("R1", BDT.Reac.ID(1))
+        Assert.Equal(-10.0, BDT.Reac.SC(1, 1))
+        Assert.Equal(10.0, BDT.Reac.SC(1, 2))
+    End Sub
+
+    <Fact>
+    Public Sub UnbalancedReactionRefused()
+        Dim StillOpen As Boolean
+        OnDialog(Of frmReac)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdReac2, 0, 1, "-10")
+                                 TypeInto(F.grdReac2, 1, 1, "5")
+                                 AnswerMessage(DialogResult.OK)
+                                 F.cmdOK.PerformClick()
+                                 StillOpen = F.Visible AndAlso F.DialogResult <> DialogResult.OK
+                                 AnswerMessage(DialogResult.Yes)
+                                 F.cmdCancel.PerformClick()
+                             End Sub)
+        Assert.False(DefReactions())
+        Assert.True(StillOpen)
+        Assert.Equal(0, BDT.Reac.n)
+    End Sub
+
+    <Fact>
+    Public Sub TemperatureAddedInTheVariableList()
+        OnDialog(Of frmList)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdVar, 0, 3, "80")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefAuxiliaries("T"))
+        Assert.Equal(1, BDT.T.n)
+        Assert.Equal("T1", BDT.T.ID(1))
+        Assert.Equal(ValTP.f, BDT.T.Tp(1))
+        Assert.Equal(80.0, BDT.T.InV(1))
+    End Sub
+
+    ' ------------------------------------------------------------------ nodes, streams, exchangers
+
+    <Fact>
+    Public Sub NodeEditKeptAfterOKAndDroppedAfterCancel()
+        OnDialog(Of frmNode)(Sub(F)
+                                 F.txtNodeDesc.Text = "Mixer edited"
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        SEL.SelID = "N1"
+        MainWindow().ItemParams("N", 1)
+        Assert.Equal("Mixer edited", BDT.Node.Desc(1))
+
+        OnDialog(Of frmNode)(Sub(F)
+                                 F.txtNodeDesc.Text = "Mixer cancelled"
+                                 AnswerMessage(DialogResult.Yes)
+                                 F.cmdCancel.PerformClick()
+                             End Sub)
+        MainWindow().ItemParams("N", 1)
+        Assert.Equal("Mixer edited", BDT.Node.Desc(1))
+    End Sub
+
+    <Fact>
+    Public Sub NodeRenamedToAnotherNodesIDRefused()
+        Dim StillOpen As Boolean
+        OnDialog(Of frmNode)(Sub(F)
+                                 F.txtNodeID.Text = "N2"
+                                 AnswerMessage(DialogResult.OK)
+                                 F.cmdOK.PerformClick()
+                                 StillOpen = F.Visible AndAlso F.DialogResult <> DialogResult.OK
+                                 AnswerMessage(DialogResult.Yes)
+                                 F.cmdCancel.PerformClick()
+                             End Sub)
+        SEL.SelID = "N1"
+        MainWindow().ItemParams("N", 1)
+        Assert.True(StillOpen)
+        Assert.Equal("N1", BDT.Node.ID(1))
+    End Sub
+
+    <Fact>
+    Public Sub StreamEditKeptAfterOK()
+        OnDialog(Of frmStrm)(Sub(F)
+                                 TypeInto(F.grdRate, 0, 3, "17")
+                                 TypeInto(F.grdConc, 0, 3, "60")
+                                 TypeInto(F.grdConc, 1, 3, "40")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        SEL.SelID = "S3"
+        MainWindow().ItemParams("S", 3)
+        Assert.Equal(17.0, BDT.Strm.InV(3))
+        Assert.Equal(60.0, BDT.C.InV(3, 1))
+        Assert.Equal(40.0, BDT.C.InV(3, 2))
+    End Sub
+
+    <Fact>
+    Public Sub StreamEditDroppedAfterCancel()
+        Dim Before As Double = BDT.Strm.InV(3)
+        OnDialog(Of frmStrm)(Sub(F)
+                                 TypeInto(F.grdRate, 0, 3, "17")
+                                 AnswerMessage(DialogResult.Yes)
+                                 F.cmdCancel.PerformClick()
+                             End Sub)
+        SEL.SelID = "S3"
+        MainWindow().ItemParams("S", 3)
+        Assert.Equal(Before, BDT.Strm.InV(3))
+    End Sub
+
+    <Fact>
+    Public Sub StreamWithUnknownConcentrationsAndNoEstimateRefused()
+        ' S3's concentrations are unknown (N) with the value 0: the solver needs an estimate.
+        Dim StillOpen As Boolean
+        OnDialog(Of frmStrm)(Sub(F)
+                                 TypeInto(F.grdRate, 0, 3, "17")
+                                 F.grdConc.CurrentCell = F.grdConc.Rows(0).Cells(0)
+                                 AnswerMessage(DialogResult.OK)
+                                 F.cmdOK.PerformClick()
+                                 StillOpen = F.Visible AndAlso F.DialogResult <> DialogResult.OK
+                                 AnswerMessage(DialogResult.Yes)
+                                 F.cmdCancel.PerformClick()
+                             End Sub)
+        SEL.SelID = "S3"
+        MainWindow().ItemParams("S", 3)
+        Assert.True(StillOpen)
+        Assert.Equal(0.0, BDT.C.InV(3, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ExchangerEditKeptAfterOKOnceItsStreamsHaveModels()
+        ' Without a heat function and a temperature at each end, OK is refused.
+        Dim Refused As Boolean
+        WorkMode.wMode = 4
+        OnDialog(Of frmExch)(Sub(F)
+                                 F.txtArea.Text = "30"
+                                 AnswerMessage(DialogResult.OK)
+                                 F.cmdOK.PerformClick()
+                                 Refused = F.Visible AndAlso F.DialogResult <> DialogResult.OK
+                                 AnswerMessage(DialogResult.Yes)
+                                 F.cmdCancel.PerformClick()
+                             End Sub)
+        SEL.SelID = "E1"
+        MainWindow().ItemParams("E", 1)
+        Assert.True(Refused)
+        Assert.Equal(25.0, BDT.Exch.Area(1))
+
+        ' Brine (the built-in function -10) and the temperatures T1 and T2 at both ends.
+        BDT.T.n = 2 : UpdateArrays()
+        BDT.T.ID(1) = "T1" : BDT.T.Tp(1) = ValTP.f : BDT.T.InV(1) = 80
+        BDT.T.ID(2) = "T2" : BDT.T.Tp(2) = ValTP.f : BDT.T.InV(2) = 40
+        BDT.Exch.HI(1, 0) = -10 : BDT.Exch.HO(1, 0) = -10 : BDT.Exch.CI(1, 0) = -10 : BDT.Exch.CO(1, 0) = -10
+        BDT.Exch.HI(1, 1) = 1 : BDT.Exch.HO(1, 1) = 2 : BDT.Exch.CI(1, 1) = 2 : BDT.Exch.CO(1, 1) = 1
+        OnDialog(Of frmExch)(Sub(F)
+                                 F.txtArea.Text = "30"
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        MainWindow().ItemParams("E", 1)
+        Assert.Equal(30.0, BDT.Exch.Area(1))
+    End Sub
+
+    ' ------------------------------------------------------------------ user equations, tables
+
+    <Fact>
+    Public Sub UserEquationWrittenCheckedAndKept()
+        Dim Result As String = ""
+        OnDialog(Of frmUDE)(Sub(F)
+                                F.cmdAdd.PerformClick()
+                                F.txtDesc.Text = "Mixer balance"
+                                F.txtCode.Text = "[S<S1>]+[S<S2>]-[S<S3>]"
+                                F.cmdCheck.PerformClick()
+                                Result = F.lblRHS2.Text
+                                F.cmdOK.PerformClick()
+                            End Sub)
+        MainWindow().AccessoriesUE_Click(1)
+        Assert.Equal(1, BDT.UDE.n)
+        Assert.Equal("UE1", BDT.UDE.ID(1))
+        Assert.Equal("[S<1>]+[S<2>]-[S<3>]", BDT.UDE.Body(1))
+        Assert.Equal(1, BDT.UDE.Used(1))
+        Assert.Equal("= " & Trim(Str(BDT.Strm.InV(1) + BDT.Strm.InV(2) - BDT.Strm.InV(3))), Result)
+    End Sub
+
+    <Fact>
+    Public Sub UserEquationWithUnknownVariableOrTakenNameRefusedAndAllDroppedAfterCancel()
+        Dim Refused(1) As Boolean
+        OnDialog(Of frmUDE)(Sub(F)
+                                F.cmdAdd.PerformClick()
+                                F.txtCode.Text = "[S<S1>]-[S<S9>]"
+                                AnswerMessage(DialogResult.OK)
+                                F.cmdOK.PerformClick()
+                                Refused(0) = F.Visible AndAlso F.DialogResult <> DialogResult.OK
+                                F.txtCode.Text = "[S<S1>]-[S<S3>]"
+                                F.cmdAdd.PerformClick()
+                                F.txtName.Text = "UE1"
+                                F.txtCode.Text = "[S<S2>]"
+                                AnswerMessage(DialogResult.OK)
+                                F.cmdOK.PerformClick()
+                                Refused(1) = F.Visible AndAlso F.DialogResult <> DialogResult.OK
+                                AnswerMessage(DialogResult.Yes)
+                                F.cmdCancel.PerformClick()
+                            End Sub)
+        MainWindow().AccessoriesUE_Click(1)
+        Assert.Equal({True, True}, Refused)
+        Assert.Equal(0, BDT.UDE.n)
+    End Sub
+
+    <Fact>
+    Public Sub StrappingTableFilledAndReadByAnEquation()
+        Dim PutBack As Action = KeepDataFile("STRAPS.ACCDB")
+        Try
+            BDT.A.n = 1 : UpdateArrays()
+            BDT.A.ID(1) = "L1" : BDT.A.Tp(1) = ValTP.f : BDT.A.InV(1) = 1.5
+            Dim Result As String = ""
+            OnDialog(Of frmUDE)(Sub(F)
+                                    F.cmdAdd.PerformClick()
+                                    OnDialog(Of frmStrap)(Sub(S)
+                                                              S.Text10.Text = "TKT" : S.Text11.Text = "Test tank"
+                                                              S.Text12.Text = "M" : S.Text13.Text = "M^3"
+                                                              S.cmdNew.PerformClick()
+                                                              S.Text19.Focus()
+                                                              S.Text19.Text = "1" : S.Text110.Text = "10" : S.cmdNew.PerformClick()
+                                                              S.Text19.Text = "2" : S.Text110.Text = "20" : S.cmdNew.PerformClick()
+                                                              S.cmdClose.PerformClick()
+                                                          End Sub)
+                                    PickInSelec("TKT", "L1")
+                                    F.cmdStrp.PerformClick()
+                                    F.cmdCheck.PerformClick()
+                                    Result = F.lblRHS2.Text
+                                    F.cmdOK.PerformClick()
+                                End Sub)
+            MainWindow().AccessoriesUE_Click(1)
+            Assert.Equal("[@TKT<1>]", BDT.UDE.Body(1))
+            Assert.Equal("= 15", Result)
+        Finally
+            PutBack()
+        End Try
+    End Sub
+
+    ' ------------------------------------------------------------------ chemical database
+
+    <Fact>
+    Public Sub CompoundAddedToTheChemicalDatabase()
+        ' Program > Administration is the administrator's (a licensed login): the test begins
+        ' behind that check.
+        Dim PutBack As Action = KeepDataFile("RFCH.ACCDB")
+        Try
+            Dim Rows(1) As Integer
+            USR.ID = "ADMIN"
+            MainWindow().SetMenuProgram()
+            OnDialog(Of frmFchC)(Sub(F)
+                                     Rows(0) = F.Grid.Rows.Count
+                                     F.Text10.Text = "" : F.Text11.Text = "Methanol" : F.Text12.Text = "67-56-1"
+                                     F.Combo14.SelectedIndex = 0
+                                     F.cmdNew.PerformClick()
+                                     Rows(1) = F.Grid.Rows.Count
+                                     F.cmdClose.PerformClick()
+                                 End Sub)
+            MainWindow().mnuProgramAdmin5.PerformClick()
+            Assert.Equal(Rows(0) + 1, Rows(1))
+            Assert.Equal("67-56-1", GetCompCAS("Methanol"))
+        Finally
+            PutBack()
+        End Try
+    End Sub
+
+    Private Shared Function GetCompCAS(ByVal Name As String) As String
+        Dim Data(,) As String = New String(0, 0) {}
+        FileToArray(PathTo.Data, "RFCH.ACCDB", "SELECT NAME,CAS FROM CHEMCOMP", Data)
+        For i As Integer = 0 To UBound(Data)
+            If Data(i, 0) = Name Then Return Data(i, 1)
+        Next
+        Return Nothing
+    End Function
+
+End Class

@@ -49,9 +49,6 @@ Public Module ImportData
         StandIns.ServerStandIn.DataFolder = Path.Combine(WorkDir, "SERVERS")
         If Directory.Exists(StandIns.ServerStandIn.DataFolder) Then Directory.Delete(StandIns.ServerStandIn.DataFolder, True)
         Directory.CreateDirectory(StandIns.ServerStandIn.DataFolder)
-        Dim Cn As Type = GetType(StandIns.ServerStandIn).Assembly.GetType("System.Data.OleDb.OleDbConnection")
-        Dim Open As [Delegate] = [Delegate].CreateDelegate(Cn.GetField("OpenOther").FieldType, GetType(StandIns.ServerStandIn).GetMethod("OpenOther"))
-        Cn.GetField("OpenOther").SetValue(Nothing, Open)
     End Sub
 
     ''' <summary>Puts back what Start changed: edition, unattended mode, paths; closes the sources.</summary>
@@ -81,21 +78,29 @@ Public Module ImportData
         File.WriteAllLines(Path.Combine(StandIns.ServerStandIn.DataFolder, Server & ".CSV"), Lines)
     End Sub
 
-    ''' <summary>An SQLite file with the narrow table VTAB(D, TAG, V) of the readings and TAGS(TAG, UNIT).</summary>
-    Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Extra As String = "")
+    ''' <summary>
+    ''' An SQLite file with the narrow table of the readings, VTAB(D, TAG, V) unless Names gives the table and its time,
+    ''' tag and value columns, then the tag table and its tag and unit columns (TAGS(TAG, UNIT) by default). With
+    ''' Status, the readings table also has that status column (192) and a GOODNESS column (0) to filter it by.
+    ''' </summary>
+    Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Names() As String = Nothing, Optional ByVal Status As String = "")
+        If Names Is Nothing Then Names = {"VTAB", "D", "TAG", "V", "TAGS", "TAG", "UNIT"}
         If File.Exists(FilePath) Then File.Delete(FilePath)
+        Dim Q1 As String = If(Status = "", "", ", " & Status & ", GOODNESS"), Q2 As String = If(Status = "", "", ", 192, 0")
         Using c As New SqliteConnection("Data Source=" & FilePath)
             c.Open()
             Using cmd = c.CreateCommand()
-                cmd.CommandText = "CREATE TABLE VTAB (D DATETIME, TAG TEXT, V DOUBLE" & Extra & "); CREATE TABLE TAGS (TAG TEXT, UNIT TEXT)"
+                cmd.CommandText = String.Format("CREATE TABLE {0} ({1} DATETIME, {2} TEXT, {3} DOUBLE{7}); CREATE TABLE {4} ({5} TEXT, {6} TEXT)",
+                                                Names(0), Names(1), Names(2), Names(3), Names(4), Names(5), Names(6), Q1.Replace("GOODNESS", "GOODNESS INTEGER"))
                 cmd.ExecuteNonQuery()
                 For i As Integer = 0 To Tags.Length - 1
                     For k As Integer = 0 To Readings(i).Length - 1
                         cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture,
-                            "INSERT INTO VTAB (D, TAG, V) VALUES ('{0:yyyy-MM-dd HH:mm:ss}', '{1}', {2})", ReadingTime(k), Tags(i), Readings(i)(k))
+                            "INSERT INTO {0} ({1}, {2}, {3}{4}) VALUES ('{5:yyyy-MM-dd HH:mm:ss}', '{6}', {7}{8})",
+                            Names(0), Names(1), Names(2), Names(3), Q1, ReadingTime(k), Tags(i), Readings(i)(k), Q2)
                         cmd.ExecuteNonQuery()
                     Next k
-                    cmd.CommandText = "INSERT INTO TAGS VALUES ('" & Tags(i) & "', '" & If(i = 3, "C", "T/H") & "')"
+                    cmd.CommandText = "INSERT INTO " & Names(4) & " VALUES ('" & Tags(i) & "', '" & If(i = 3, "C", "T/H") & "')"
                     cmd.ExecuteNonQuery()
                 Next i
             End Using
@@ -135,6 +140,67 @@ Public Module ImportData
         Next i
         Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
         File.WriteAllLines(FilePath, Lines)
+    End Sub
+
+    ''' <summary>A dBase III table: character fields (name, length) and a numeric value field V when given.</summary>
+    Public Sub WriteDbf(ByVal FilePath As String, ByVal Fields() As String, ByVal Lengths() As Integer, ByVal Rows As List(Of String()))
+        Dim Enc = Text.Encoding.ASCII
+        Dim RecLen As Integer = 1 + Lengths.Sum()
+        Dim HdrLen As Integer = 32 + 32 * Fields.Length + 1
+        Using w As New BinaryWriter(File.Create(FilePath))
+            w.Write(CByte(3)) : w.Write(CByte(124)) : w.Write(CByte(5)) : w.Write(CByte(4))
+            w.Write(Rows.Count) : w.Write(CShort(HdrLen)) : w.Write(CShort(RecLen)) : w.Write(New Byte(19) {})
+            For i As Integer = 0 To Fields.Length - 1
+                Dim Name(10) As Byte
+                Enc.GetBytes(Fields(i)).CopyTo(Name, 0)
+                w.Write(Name) : w.Write(CByte(Asc(If(Fields(i) = "V", "N", "C")))) : w.Write(New Byte(3) {})
+                w.Write(CByte(Lengths(i))) : w.Write(CByte(If(Fields(i) = "V", 3, 0))) : w.Write(New Byte(13) {})
+            Next i
+            w.Write(CByte(&HD))
+            For Each r In Rows
+                w.Write(CByte(&H20))
+                For i As Integer = 0 To Fields.Length - 1
+                    Dim v As String = If(Fields(i) = "V", r(i).PadLeft(Lengths(i)), r(i).PadRight(Lengths(i)))
+                    w.Write(Enc.GetBytes(v.Substring(0, Lengths(i))))
+                Next i
+            Next r
+            w.Write(CByte(&H1A))
+        End Using
+    End Sub
+
+    ''' <summary>dBase files in a folder: VTAB.DBF (D, TAG, V) of the readings and TAGS.DBF (TAG, UNIT).</summary>
+    Public Sub MakeNarrowDbf(ByVal Folder As String)
+        Directory.CreateDirectory(Folder)
+        Dim Rows As New List(Of String()), TagRows As New List(Of String())
+        For i As Integer = 0 To Tags.Length - 1
+            For k As Integer = 0 To Readings(i).Length - 1
+                Rows.Add({ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss"), Tags(i), Readings(i)(k).ToString("0.000", Globalization.CultureInfo.InvariantCulture)})
+            Next k
+            TagRows.Add({Tags(i), If(i = 3, "C", "T/H")})
+        Next i
+        WriteDbf(Path.Combine(Folder, "VTAB.DBF"), {"D", "TAG", "V"}, {19, 10, 12}, Rows)
+        WriteDbf(Path.Combine(Folder, "TAGS.DBF"), {"TAG", "UNIT"}, {10, 8}, TagRows)
+    End Sub
+
+    ''' <summary>A historian spoken to in SQL (IP.21, Ovation): History(name, ts, value) of the readings, its tags in All_Tags(name) and cfg_pt_name(id, name), their units in pt_attrib(id, engineering_units).</summary>
+    Public Sub MakeHistoryDb(ByVal FilePath As String)
+        Using c As New SqliteConnection("Data Source=" & FilePath)
+            c.Open()
+            Using cmd = c.CreateCommand()
+                cmd.CommandText = "CREATE TABLE History (name TEXT, ts DATETIME, value DOUBLE); CREATE TABLE All_Tags (name TEXT); " &
+                                  "CREATE TABLE cfg_pt_name (id INTEGER, name TEXT); CREATE TABLE pt_attrib (id INTEGER, engineering_units TEXT)"
+                cmd.ExecuteNonQuery()
+                For i As Integer = 0 To Tags.Length - 1
+                    For k As Integer = 0 To Readings(i).Length - 1
+                        cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO History VALUES ('{0}', '{1:yyyy-MM-dd HH:mm:ss}', {2})", Tags(i), ReadingTime(k), Readings(i)(k))
+                        cmd.ExecuteNonQuery()
+                    Next k
+                    cmd.CommandText = "INSERT INTO All_Tags VALUES ('" & Tags(i) & "'); INSERT INTO cfg_pt_name VALUES (" & i & ", '" & Tags(i) & "'); " &
+                                      "INSERT INTO pt_attrib VALUES (" & i & ", '" & If(i = 3, "C", "T/H") & "')"
+                    cmd.ExecuteNonQuery()
+                Next i
+            End Using
+        End Using
     End Sub
 
     ''' <summary>

@@ -297,7 +297,7 @@ Public Class EditorTests
             MainWindow().SetMenuProgram()
             OnDialog(Of frmFchC)(Sub(F)
                                      Rows(0) = F.Grid.Rows.Count
-                                     F.Text10.Text = "" : F.Text11.Text = "Methanol" : F.Text12.Text = "67-56-1"
+                                     F.Text10.Text = "" : F.Text11.Text = "Acetone" : F.Text12.Text = "67-64-1"
                                      F.Combo14.SelectedIndex = 0
                                      F.cmdNew.PerformClick()
                                      Rows(1) = F.Grid.Rows.Count
@@ -305,7 +305,7 @@ Public Class EditorTests
                                  End Sub)
             MainWindow().mnuProgramAdmin5.PerformClick()
             Assert.Equal(Rows(0) + 1, Rows(1))
-            Assert.Equal("67-56-1", GetCompCAS("Methanol"))
+            Assert.Equal("67-64-1", GetCompCAS("Acetone"))
         Finally
             PutBack()
         End Try

@@ -111,4 +111,287 @@ Public Class ImportTests
         MakeHistoryDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "OPHDS.DB"))
         CheckListImport(DefineSource("OPH", "OPH1", "OPHDS", "reader", "plant", "secret"), "OPH1")
     End Sub
+
+    ''' <summary>The reconciled streams go to an Access target: one row per stream, "R_" and its tag, at the end of the hour.</summary>
+    <Fact>
+    Public Sub ExportToAccessTarget()
+        MakeSolvedTask()
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+        MakeNarrowDb(f, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+        DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        BDT.ExpTarget = "TRG1"
+        ' The preview (Solver > export preview) lists the rows without writing them.
+        Dim Ok As Boolean
+        RunExportPreview(Nothing, Ok)
+        Assert.True(Ok)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Txt As String = String.Join(";", p.Workbook.Worksheets(1).Cells.Select(Function(c) c.Text))
+            For s As Integer = 1 To 3
+                Assert.Contains("R_" & Tags(s - 1), Txt)
+            Next s
+        End Using
+        RunExport(Nothing, False)
+        Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & f & ";Pooling=False")
+            c.Open()
+            For s As Integer = 1 To 3
+                Dim cmd = c.CreateCommand()
+                cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='R_" & Tags(s - 1) & "' AND D='" & BalEnd.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+                Assert.Equal(BDT.Strm.OutV(s), CDbl(cmd.ExecuteScalar()), 4)
+            Next s
+        End Using
+    End Sub
+
+    ''' <summary>The reconciled streams go to an Excel target: rows of time, tag and value on the target sheet.</summary>
+    <Fact>
+    Public Sub ExportToExcelTarget()
+        MakeSolvedTask()
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.XLSX")
+        MakeNarrowWorkbook(f)
+        DefineSource("XLS", "TRG2", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "VTAB"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG2", "RESULTS", "R")
+        BDT.ExpTarget = "TRG2"
+        RunExport(Nothing, False)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(f))
+            Dim ws = p.Workbook.Worksheets("RESULTS")
+            Assert.NotNull(ws)
+            For s As Integer = 1 To 3
+                Dim Found As Boolean = False
+                For r As Integer = 2 To ws.Dimension.End.Row
+                    If ws.Cells(r, 2).Text = "R_" & Tags(s - 1) Then
+                        Found = True
+                        Dim t As Object = ws.Cells(r, 1).Value
+                        Assert.Equal(BalEnd, If(TypeOf t Is Double, Date.FromOADate(CDbl(t)), CDate(t)))
+                        Assert.Equal(BDT.Strm.OutV(s), CDbl(ws.Cells(r, 3).Value), 4)
+                    End If
+                Next r
+                Assert.True(Found, "R_" & Tags(s - 1))
+            Next s
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' En-bloc change of the import references (frmImpST): the task's references move to another source, and the tags
+    ''' of a mapping workbook (old and new column; the file dialog gives the book) are renamed; the task file keeps them.
+    ''' </summary>
+    <Fact>
+    Public Sub BulkChangeOfSourceAndTags()
+        MakeTask("ACC1")
+        Assert.True(BDT_Save(WRK.Path & WRK.JustName & ".BDT"))
+        Using p As New OfficeOpenXml.ExcelPackage()
+            Dim ws = p.Workbook.Worksheets.Add("MAP")
+            ws.Cells("A1:B3").Value = New Object(,) {{"OLDTAG", "NEWTAG"}, {Tags(0), "FI-101"}, {Tags(3), "TI-301"}}
+            p.SaveAs(New FileInfo(Path.Combine(WorkDir, "MAP.XLSX")))
+        End Using
+        Dim f As New frmImpST
+        f.Show()
+        For Each Fld In {("L_BookPath", WorkDir & "\"), ("L_JustBook", "MAP")}
+            GetType(frmImpST).GetField(Fld.Item1, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, Fld.Item2)
+        Next
+        f.txtFile.Text = WorkDir & "\MAP.XLS"
+        f.cboSheet.Items.Add("MAP") : f.cboSheet.SelectedIndex = 0
+        Assert.True(f.cboNewColumn.Items.Contains("NEWTAG"))
+        f.cboOldColumn.Text = "OLDTAG" : f.cboNewColumn.Text = "NEWTAG"
+        f.txtOldSource.Text = "ACC1" : f.txtNewSource.Text = "ACC2"
+        f.SetControls()
+        f.cmdOK.PerformClick()
+        f.Close()
+        Assert.Contains(Msg(2071, -1), LogText())
+        Assert.True(Task_Load())
+        Dim Src As String = "", Tag As String = ""
+        For Each Ref In {(BDT.Strm.ImpRef(1), "FI-101"), (BDT.Strm.ImpRef(2), Tags(1)), (BDT.T.ImpRef(1), "TI-301")}
+            IMP_Unpack(Ref.Item1, "", Src, Tag, "", "", "", "")
+            Assert.Equal(("ACC2", Ref.Item2), (Src, Tag))
+        Next
+    End Sub
+
+    ''' <summary>En-bloc change of an import unit (frmImpMU): the streams' references change unit, the temperature's stay.</summary>
+    <Fact>
+    Public Sub BulkChangeOfImportUnit()
+        MakeTask("ACC1")
+        Dim Src As String = "", Tag As String = "", Unit As String = "", TUnit As String = ""
+        IMP_Unpack(BDT.T.ImpRef(1), "", Src, Tag, TUnit, "", "", "")
+        IMP_Unpack(BDT.Strm.ImpRef(1), "", Src, Tag, Unit, "", "", "")
+        Assert.NotEqual("KG/H", Unit.ToUpper())
+        Dim f As New frmImpMU
+        f.Show()
+        f.txtOldUnit.Text = Unit : f.txtNewUnit.Text = "KG/H"
+        f.SetControls()
+        f.cmdOK.PerformClick()
+        f.Close()
+        Assert.Contains(Msg(2071, -1), LogText())
+        For s As Integer = 1 To 3
+            IMP_Unpack(BDT.Strm.ImpRef(s), "", Src, Tag, Unit, "", "", "")
+            Assert.Equal((Tags(s - 1), "KG/H"), (Tag, Unit))
+        Next s
+        IMP_Unpack(BDT.T.ImpRef(1), "", Src, Tag, Unit, "", "", "")
+        Assert.Equal(TUnit, Unit)
+    End Sub
+
+    ''' <summary>
+    ''' The import settings screen for the whole task: one row per stream with its source and tag. A click on a tag cell
+    ''' lists the tags of the row's source in the selector; the tag picked there becomes the stream's import reference.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportSettingsScreen()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db)
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        PAR.TabIdx = 0 : PAR.VarTP = "S" : PAR.VarIdx = 0
+        Dim f As New frmImp
+        f.Show()
+        Windows.Forms.Application.DoEvents()
+        Assert.Equal(3, f.grdImp.Rows.Count)
+        Assert.Equal("S1", CStr(f.grdImp.Rows(0).Cells(0).Value))
+        Assert.Equal("ACC1", CStr(f.grdImp.Rows(0).Cells(4).Value))
+        Assert.Equal(Tags(0), CStr(f.grdImp.Rows(0).Cells(5).Value))
+        ' The user picks TI-T1 for S2 in the selector, which shows the source's tags.
+        Dim Listed As New List(Of String)
+        Dim Pick As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Pick.Tick, Sub()
+                                  For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                      If TypeOf Frm Is frmSelec Then
+                                          Pick.Stop()
+                                          Dim Sel = DirectCast(Frm, frmSelec)
+                                          For Each It As Windows.Forms.ListViewItem In Sel.lvwTag0.Items
+                                              Listed.Add(It.Text)
+                                              If It.Text = Tags(3) Then It.Selected = True
+                                          Next
+                                          Sel.TakeItem()
+                                          Exit For
+                                      End If
+                                  Next
+                              End Sub
+        Pick.Start()
+        GetType(Windows.Forms.DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.grdImp, {New Windows.Forms.DataGridViewCellEventArgs(5, 1)})
+        Pick.Stop()
+        Assert.Equal(Tags.OrderBy(Function(t) t).ToList(), Listed)
+        f.cmdOK.PerformClick()
+        Assert.Equal(Windows.Forms.DialogResult.OK, f.DialogResult)
+        f.Close()
+        Dim SrcID As String = "", Tag As String = ""
+        IMP_Unpack(BDT.Strm.ImpRef(2), "", SrcID, Tag, "", "", "", "")
+        Assert.Equal("ACC1", SrcID)
+        Assert.Equal(Tags(3), Tag)
+    End Sub
+
+    ''' <summary>
+    ''' The balance time an interactive import asks for (frmDate): one hour forward from the proposed end, confirmed,
+    ''' gives the next hour; without a proposed date the picker starts from today.
+    ''' </summary>
+    <Fact>
+    Public Sub BalanceTimePicker()
+        Dim Answer As New Windows.Forms.Timer With {.Interval = 100}
+        Dim Steps As Integer = 0
+        AddHandler Answer.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                        If TypeOf Frm Is frmDate Then
+                                            Answer.Stop()
+                                            Dim D = DirectCast(Frm, frmDate)
+                                            For k As Integer = 1 To Steps
+                                                D.cmdRight.PerformClick()
+                                            Next
+                                            D.cmdOK.PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        BDT.BalStep = 60 : BDT.DayHour1 = "0"
+        Dim T As String = GetAppDateTimeShort(BalEnd)
+        Steps = 1 : Answer.Start()
+        Assert.True(IsEndTimeSet(T))
+        Assert.Equal(GetAppDateTimeShort(BalEnd.AddHours(1)), Left(T, 16))
+        Dim D0 As String = ""
+        Steps = 0 : Answer.Start()
+        Assert.True(DefineDate("", False, True, D0))
+        Assert.Equal(GetAppDate(Today), Left(D0, 10))
+    End Sub
+
+    ''' <summary>
+    ''' Data pumping (/A=PUMP): the mapping file sends each source tag to a target tag; one hour of averages goes from the
+    ''' Access source to the Access target, and the run is logged beside the mapping file. Pumping works on the
+    ''' program's own source list.
+    ''' </summary>
+    <Fact>
+    Public Sub PumpingFromSourceToTarget()
+        Dim AppList As String = Path.Combine(TestApp.AppDir.TrimEnd("\"c), "CONF", "DSOURCES.ACCDB")
+        Dim Saved As String = Path.Combine(WorkDir, "DSOURCES.SAVED")
+        File.Copy(AppList, Saved, True)
+        Try
+            PathTo.Conf = TestApp.AppDir & "CONF\"
+            Dim Cnn = GetOleDbConnection("MDB", PathTo.Conf & "DSOURCES.ACCDB", "", "", "")
+            ExecuteDML(Cnn, "DELETE FROM SOURCES", False) : ExecuteDML(Cnn, "DELETE FROM TARGETS", False) : Cnn.Close()
+            Dim Db As String = Path.Combine(WorkDir, "PLANT.ACCDB"), Res As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+            MakeNarrowDb(Db)
+            MakeNarrowDb(Res, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+            DefineSource("MDB", "ACC1", Db, Boxes:=NarrowBoxes()).Close()
+            DefineSource("MDB", "TRG1", Res, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+            DefineTarget("TRG1", "RESULTS", "")
+            Dim Map As String = Path.Combine(WorkDir, "PUMP.TXT")
+            File.WriteAllLines(Map, {Tags(0) & ";P-" & Tags(0), Tags(3) & ";P-" & Tags(3)})
+            CloseSources() : CloseTargets()
+            ' The step that starts at the given time is pumped: 09:00 gives the hour ending at BalEnd.
+            Dim Start As String = GetAppDateTimeShort(BalEnd.AddHours(-1))
+            RunPumping(Start, Start, 60, "ACC1", "TRG1", Map, 0, True, False)
+            Dim Log As String = File.ReadAllText(Path.Combine(WorkDir, "PUMP.ERR"))
+            Assert.Contains("Exported values:  2", Log)
+            Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Res & ";Pooling=False")
+                c.Open()
+                For Each i In {0, 3}
+                    Dim cmd = c.CreateCommand()
+                    cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='P-" & Tags(i) & "' AND D='" & BalEnd.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+                    Assert.Equal(Average(i), CDbl(cmd.ExecuteScalar()), 6)
+                Next
+            End Using
+        Finally
+            CloseSources() : CloseTargets()
+            File.Copy(Saved, AppList, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Oracle TNS info in the source screen, shown when an Oracle client is installed: the entries of tnsnames.ora
+    ''' (TNS_ADMIN) and the one of the alias typed.
+    ''' </summary>
+    <Fact>
+    Public Sub OracleTnsInfo()
+        Dim Dir As String = Path.Combine(WorkDir, "TNS")
+        Directory.CreateDirectory(Dir)
+        File.WriteAllLines(Path.Combine(Dir, "tnsnames.ora"), {"# plant databases",
+            "PLANT = (DESCRIPTION = (ADDRESS = (PROTOCOL = TCP)(HOST = orahost)(PORT = 1522)) (CONNECT_DATA = (SERVICE_NAME = PLANTSVC)))",
+            "LAB = (DESCRIPTION = (ADDRESS = (PROTOCOL = TCP)(HOST = labhost)(PORT = 1521)) (CONNECT_DATA = (SID = LABDB)))"})
+        Dim OldTns As String = Environment.GetEnvironmentVariable("TNS_ADMIN"), OldClient As Boolean = G_OraClient
+        Environment.SetEnvironmentVariable("TNS_ADMIN", Dir)
+        G_OraClient = True
+        Dim Shown As String = ""
+        Dim Reader As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Reader.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                        If TypeOf Frm Is frmBrow Then
+                                            Reader.Stop()
+                                            Shown = String.Join(vbLf, G_BrowLines)
+                                            Frm.Close()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        Try
+            Dim f As New frmSrc
+            f.Show()
+            For i As Integer = 0 To f.tabSource.TabPages.Count - 1
+                If f.tabSource.TabPages(i).Name = "ORA" Then f.tabSource.SelectedIndex = i
+            Next
+            f.txtGrid1.Text = "PLANT"
+            Reader.Start()
+            f.cmdOraInfo.PerformClick()
+            f.Close()
+        Finally
+            Environment.SetEnvironmentVariable("TNS_ADMIN", OldTns)
+            G_OraClient = OldClient
+        End Try
+        Assert.Contains("Alias: LAB, Host: labhost, Port: 1521, SID: LABDB, Service: LABDB", Shown)
+        Assert.Contains("Alias ""PLANT""", Shown)
+        Assert.Contains("Alias: PLANT, Host: orahost, Port: 1522, SID: PLANTSVC, Service: PLANTSVC", Shown)
+    End Sub
 End Class

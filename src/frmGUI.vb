@@ -1,4 +1,4 @@
-﻿Imports System.Math
+Imports System.Math
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Threading

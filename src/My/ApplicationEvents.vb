@@ -83,7 +83,6 @@ Namespace My
         ''' </summary>
         Private Shared Sub UI_ThreadException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
             Try
-                Console.Error.WriteLine(e.Exception.ToString())
                 SaveDebug("Unhandled: " & e.Exception.ToString())
                 ShowError(e.Exception.Message, GetTaskCapt(False, True))
             Catch

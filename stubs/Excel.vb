@@ -1120,10 +1120,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
         ' OLE colour (blue in the high byte).
-        Public Property Color As Object
-            Get
-                Return 0
-            End Get
+        Public WriteOnly Property Color As Object
             Set(v As Object)
                 _f.Color.SetColor(System.Drawing.ColorTranslator.FromOle(CInt(v)))
             End Set

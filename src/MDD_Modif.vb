@@ -898,8 +898,7 @@ L0:
 
     ''' <summary>
     ''' Returns 0 on success, otherwise the code of the stage that failed: 1 unknown file or
-    ''' variant, 2 path, 3 task load, 7 defaults, TSK.ErrNumber 9 from App_Start, or a negated error
-    ''' number from the handler.
+    ''' variant, 2 path, 3 task load, 7 defaults, or a negated error number from the handler.
     ''' </summary>
     Public Function OpenTask(FullName As String, Optional UseDefaults As Boolean = True, Optional ByRef ErrMess As String = "") As Integer
     On Error GoTo L0
@@ -948,7 +947,6 @@ L0:
         End If
 
         App_Start(FullName)
-        If TSK.ErrNumber = 9 Then Return TSK.ErrNumber
         OpenTask = 3
         If Not Task_Load() Then
             AppendMessage(OpenTask, "Task load failed")

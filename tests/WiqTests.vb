@@ -15,6 +15,18 @@ Public Class WiqTests
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(C, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>
+    ''' ImportData.WorkDir as the program's folder of the task: its CONF (the sources, the empty database templates) and
+    ''' DATA beside TASK; the task folder starts empty.
+    ''' </summary>
+    Private Shared Sub MakeAppFolder()
+        My.Computer.FileSystem.CopyDirectory(TestApp.AppDir & "DATA", WorkDir & "\DATA", True)
+        For Each Template In {"Empty.ACCDB", "TEMP_HST.ACCDB"}
+            File.Copy(TestApp.AppDir & "CONF\" & Template, WorkDir & "\CONF\" & Template, True)
+        Next
+        If Directory.Exists(WorkDir & "\TASK") Then Directory.Delete(WorkDir & "\TASK", True)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Dialogs.Dispose()
         ImportData.Finish()
@@ -29,10 +41,7 @@ Public Class WiqTests
     <Fact>
     Public Sub ErrMan_ImportsEliminatesAndEditsTheTypes()
         ImportData.Start()
-        ' the task's own application folder: TASK beside CONF (with the sources) and DATA
-        My.Computer.FileSystem.CopyDirectory(TestApp.AppDir & "DATA", WorkDir & "\DATA", True)
-        File.Copy(TestApp.AppDir & "CONF\TEMP_HST.ACCDB", WorkDir & "\CONF\TEMP_HST.ACCDB", True)
-        If Directory.Exists(WorkDir & "\TASK") Then Directory.Delete(WorkDir & "\TASK", True)
+        MakeAppFolder()
         Dim Acc As String = Path.Combine(WorkDir, "ERRMAN.ACCDB")
         MakeNarrowDb(Acc)
         Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Acc)
@@ -101,9 +110,8 @@ Public Class WiqTests
     <Fact>
     Public Sub WhatIf_SolvesBaseVariantAndWhatIfAndReports()
         ImportData.Start()
+        MakeAppFolder()
         PathTo.App = WorkDir & "\" : DerivePaths()
-        My.Computer.FileSystem.CopyDirectory(TestApp.AppDir & "DATA", WorkDir & "\DATA", True)
-        If Directory.Exists(WorkDir & "\TASK") Then Directory.Delete(WorkDir & "\TASK", True)
         MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "WIQSRV.DB"))
         Dim SrcForm = DefineSource("SQL", "WIQDB", "PLANT", "sa", "WIQSRV", "pw", NarrowBoxes())
         SrcForm.cmdCheck.PerformClick()
@@ -113,8 +121,11 @@ Public Class WiqTests
         Directory.CreateDirectory(WRK.Path)
         BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
         TSK.AutoMode = False
+        TSK.LicensedTo = "FABRIKAM" : USR.ID = "PLANNER" : USR.Rank = "7" : RGT.UserRank = 7
         Dim G As frmGUI = TestApp.MainWindow()
         PrevRuns_Load(PathTo.Conf & "RECON.TSK")
+        G.SetAllMenus()
+        Assert.True(G.mnuTask3.Enabled)
         G.mnuTask3.PerformClick()
         ' variant 1: S2 unmeasured
         Assert.True(AreVariantsCreated(Nothing))
@@ -122,7 +133,6 @@ Public Class WiqTests
         SaveTabVariant(1, "S2 computed", 0)
         SaveVari2Row(1, "S", 2, "S2", 0, "", GetVarUnit("S", 2), ValTP.n, "", "", "")
         CloseVariants()
-        TSK.LicensedTo = "FABRIKAM" : USR.ID = "PLANNER" : USR.Rank = "7" : RGT.UserRank = 7
         G.SetAllMenus()
         Assert.True(G.mnuSolver21.Available)
 
@@ -174,7 +184,7 @@ Public Class WiqTests
         G.mnuSolver21.PerformClick()
 
         Assert.True(Not Dialogs.Texts.Any(Function(t) t.StartsWith("EXCEPTION") OrElse t.Contains("Error number")), String.Join(vbLf, Dialogs.Texts))
-        Assert.Equal("WIQDB  [WIQSRV]|1  [S2 computed]", Labels)
+        Assert.True(Labels = "WIQDB  [WIQSRV]|1  [S2 computed]", Labels & "|" & String.Join(vbLf, Dialogs.Texts))
         ' base case from the hour's averages 100, 60, 35; the what-if case with the variant: S2 = S1 - S3
         ' S1 is raised by 10, but its MaxDif of 5 holds it to 103.33
         Assert.Contains(Dialogs.Texts, Function(t) t.Contains("Adjusted value:  103.33"))

@@ -96,7 +96,7 @@ L0:
     tp = SlashAddition(tp)
     ' A bare name is looked for in the TASK folder under the startup path.
     If tp = "" Then 'only the task name input
-      tp = SlashAddition(UCase(App_StartupPath())) + "TASK\"
+      tp = SlashAddition(App_StartupPath()) + "TASK\"
     End If
     'Here tp finally points to the task diretory
     TaskPath = tp  'Return the result

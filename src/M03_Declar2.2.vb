@@ -500,7 +500,7 @@ Partial Module M03_Declar2
                                 TrgID = OptVct(j)
                         '-------------------------------------------------------------------------------------------
                             Case 6  'DATABASE INPUT FILE
-                                FileID = OptVct(j)
+                                FileID = OnDisk(OptVct(j))
                         '-------------------------------------------------------------------------------------------
                             Case 7  ' Period stamp
                                 PerStamp = Val(OptVct(j))
@@ -515,6 +515,7 @@ Partial Module M03_Declar2
                             Case 10   ' Remote path
                                 ' This changes PathTo.App for the whole program even if the later
                                 ' checks fail. An unknown path is ignored.
+                                OptVct(j) = OnDisk(OptVct(j))
                                 If PathPresent(OptVct(j)) Then
                                     WrkDir = SlashAddition(OptVct(j))
                                     PathTo.App = WrkDir

@@ -98,8 +98,10 @@ Partial Module M03_Declar2
                     Case 11 '"nD"
                         G_AutoRepDays = Val(ValArr(j))
                     Case 12 '"dT","Path to .xlt"
+                        ValArr(j) = OnDisk(ValArr(j))
                         If PathPresent(ValArr(j)) Then G_AutoPathToXltAct = SlashAddition(ValArr(j))
                     Case 13 '"dR","Path to .xls"
+                        ValArr(j) = OnDisk(ValArr(j))
                         If PathPresent(ValArr(j)) Then G_AutoPathToXlsAct = SlashAddition(ValArr(j))
                     Case 14  '"t","Templates list (spread)"
                         LineDemount(ValArr(j), UserTemp, ":", "")
@@ -110,6 +112,7 @@ Partial Module M03_Declar2
                     Case 15 '"nP","no print"
                         G_AutoRepPrint = False
                     Case 16 '"pA","Application path"
+                        ValArr(j) = OnDisk(ValArr(j))
                         If PathPresent(ValArr(j)) Then out = SlashAddition(ValArr(j))
                 End Select
             End If
@@ -315,8 +318,9 @@ Partial Module M03_Declar2
         ' A leading "/" is dropped so the first switch is read as a key like the others.
         If Left(CmdLine, 1) = "/" Then CmdLine = Mid(CmdLine, 2)
         ' The whole line is uppercased here, so values come back uppercase too; callers compare
-        ' against "AR", "AS" and "SHARED" in upper case for this reason.
-        LineDemount(UCase(CmdLine), Keys, "/", "")
+        ' against "AR", "AS" and "SHARED" in upper case for this reason. A switch begins after a
+        ' blank, so a path that holds slashes (as on Linux) stays one value.
+        LineDemount(UCase(CmdLine), Keys, " /", "")
         If Not IsArrayOK(Keys) Then Exit Sub
         Dim n As Integer = UBound(Keys)
         If n = 0 Then Exit Sub

@@ -83,6 +83,25 @@ Namespace Torlafen.Net
             Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         End Function
 
+        ''' <summary>
+        ''' The file or folder as it is spelled on disk. UpdateCommand and CommandParser upper-case the
+        ''' command line, which a file system that tells case apart does not find.
+        ''' </summary>
+        Public Function OnDisk(ByVal ThePath As String) As String
+            If IO.File.Exists(ThePath) OrElse IO.Directory.Exists(ThePath) Then Return ThePath
+            Dim Found As String = If(ThePath.StartsWith("\") OrElse ThePath.StartsWith("/"), "/", "")
+            For Each Part As String In ThePath.Replace("\", "/").Split("/"c)
+                If Part = "" Then Continue For
+                Dim Dir As String = If(Found = "", ".", Found)
+                Dim Match As String = Nothing
+                If IO.Directory.Exists(Dir) Then
+                    Match = IO.Directory.GetFileSystemEntries(Dir).Select(Function(E) IO.Path.GetFileName(E)).FirstOrDefault(Function(N) String.Equals(N, Part, StringComparison.OrdinalIgnoreCase))
+                End If
+                Found = IO.Path.Combine(Found, If(Match, Part))
+            Next
+            Return Found
+        End Function
+
         Function App_ProductName() As String
             Return System.Windows.Forms.Application.ProductName
         End Function

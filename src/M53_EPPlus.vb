@@ -2431,8 +2431,9 @@ Module M53_EPPlus
                             If ws.Dimension IsNot Nothing Then
                                 ' Find out whether a sheet is included in the report
                                 Dim TmptIndex As Integer = GetVectorIdx(1, shName, G_SelTemplates)
-                                ' Sheets not listed in G_SelTemplates are removed from the report.
-                                If TmptIndex < 1 Then
+                                ' Sheets not listed in G_SelTemplates are removed from the report;
+                                ' an empty list (several groups, the automatic report) keeps them all.
+                                If TmptIndex < 1 AndAlso UBound(G_SelTemplates) > 0 Then
                                     package.Workbook.Worksheets.Delete(iSheet)
                                 Else
                                     PassBDT = GetPass(0, True)

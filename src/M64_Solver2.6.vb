@@ -118,7 +118,8 @@ Partial Module M64_Solver2
         Dim L As TypeSLV
         Dim dofs(,) As String = New String(-1, -1) {}
         On Error GoTo EH
-        TaskFullName = UCase(Trim(TaskFullName))
+        ' The name keeps its spelling, for file systems that tell case apart.
+        TaskFullName = Trim(TaskFullName)
         BegDate = UCase(Trim(BegDate))
         EndDate = UCase(Trim(EndDate))
         StepMinutes = Math.Abs(StepMinutes)
@@ -131,8 +132,8 @@ Partial Module M64_Solver2
         ErrNum = 2
         ' The name must contain TASK, or failing that USER, at position 4 or later, else the run
         ' ends with ErrNum 2.
-        i = InStr(TaskFullName, "TASK")
-        If i < 4 Then i = InStr(TaskFullName, "USER")
+        i = InStr(UCase(TaskFullName), "TASK")
+        If i < 4 Then i = InStr(UCase(TaskFullName), "USER")
         If i < 4 Then Exit Sub
         '
         ErrNum = 4
@@ -223,7 +224,8 @@ Partial Module M64_Solver2
                 ' Solved and Status change only when the run succeeds; otherwise they keep the
                 ' previous step's values, or False and -1 on the first step, and ResWarnings still
                 ' receives that Status.
-                Solved = BDT.Solved
+                ' The solved task: a library run (DLLMode) leaves BDT at its inputs.
+                Solved = BDT_Hist.Solved
                 Status = GetMinQ()
                 TimeBeg = "Calculations completed"
                 If Not TSK.DLLMode Then TimeBeg = Msg(1508, -1)

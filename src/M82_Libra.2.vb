@@ -440,7 +440,7 @@ Partial Module M82_Libra
         If TempFullName = "" Then Exit Function
         ' Only paths containing a drive colon or a double backslash are handled; a relative
         ' "dir\file" returns "".
-        If InStr(TempFullName, ":") = 0 And InStr(TempFullName, "\\") = 0 Then
+        If InStr(TempFullName, ":") = 0 And InStr(TempFullName, "\\") = 0 And Left(TempFullName, 1) <> "/" Then
             Exit Function
         End If
         ' The scan stops at position 3, so "C:\file" becomes "C:" and gets its backslash back

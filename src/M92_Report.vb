@@ -203,7 +203,8 @@ Partial Module M92_Report
             strTempDir = PathTo.App + "SHARED\" '8.4.31.3
         End If
         ReDim UserTemp(0)
-        ObsahDir(strTempDir, "*.XLT", UserTemp, 0)
+        ' EPPlus reports from the group templates that the report manager lists (frmRep2).
+        ObsahDir(strTempDir, If(G_EPPlus, "*~TMPT.XLSX", "*.XLT"), UserTemp, 0)
         ' The loop walks backwards so that deleting an item does not shift entries that are still
         ' unvisited.
         For i = UBound(UserTemp) To 1 Step -1

@@ -911,7 +911,8 @@ L0:
         Dim ID As Integer
 
         OpenTask = 1 : ErrMess = "Unknown file"
-        FullName = UCase(Trim(FullName))
+        ' The name keeps its spelling, for file systems that tell case apart.
+        FullName = Trim(FullName)
         If FullName = "" Then
             AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")
             Exit Function
@@ -939,8 +940,8 @@ L0:
         OpenTask = 2
         ' The uppercased path must contain TASK or USER at position 4 or later, and InStr gives 0
         ' when the text is absent. For example, C:\TASK\... finds it at 4.
-        ecd = InStr(FullName, "TASK")
-        If ecd < 4 Then ecd = InStr(FullName, "USER")
+        ecd = InStr(UCase(FullName), "TASK")
+        If ecd < 4 Then ecd = InStr(UCase(FullName), "USER")
         If ecd < 4 Then
             ErrMess = "Inappropriate path"
             AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")

@@ -16,11 +16,18 @@ Namespace My
             AddHandler System.Windows.Forms.Application.ThreadException, AddressOf UI_ThreadException
             G_CommandLineOrig = Interaction.Command()
             G_CommandLine = UpdateCommand(G_CommandLineOrig)
+            If Not RunCommandLine() Then e.Cancel = True
+        End Sub
+
+        ''' <summary>
+        ''' Does what G_CommandLine asks (the start's work above); True when the main window is
+        ''' to open.
+        ''' </summary>
+        Friend Shared Function RunCommandLine() As Boolean
             Dim Proc As String = GetProcessRequired(G_CommandLine) & ""
             If Proc = "" Then
                 App_Start("")
-                If WhatIfStarted() OrElse ErrManStarted(G_CommandLine) Then e.Cancel = True
-                Exit Sub
+                Return Not (WhatIfStarted() OrElse ErrManStarted(G_CommandLine))
             End If
 
             Dim TaskFile As String = App_StartupPath() & "\TASK\" & Proc
@@ -44,6 +51,8 @@ Namespace My
                     App_Start(TaskFile)
                     If TSK.ErrNumber = 9 Then Exit Select
                     If Required AndAlso Task_Load() Then
+                        ' The balances the task holds are solved, as in an automatic calculation.
+                        SetAutoRunParams(0, 1, 1)
                         SEL.SelID = SimID
                         RunSimulations()
                     End If
@@ -52,7 +61,19 @@ Namespace My
                     If TSK.ErrNumber = 9 Then Exit Select
                     Dim UserTemp() As String = Nothing
                     If IsReportingRequired(G_CommandLine, UserTemp) Then
-                        If G_EPPlus Then AutoReportsEPPlus() Else AutoReports()
+                        ' The templates named or found are the report groups, all of them run.
+                        G_GroupName = UserTemp.Select(Function(T) BaseName(T)).ToArray()
+                        If G_EPPlus Then
+                            ' As AutoReports runs them, through the EPPlus group run.
+                            G_SelGroup = Enumerable.Repeat(True, UBound(G_GroupName)).ToArray()
+                            ReDim G_SelGroupName(UBound(G_GroupName)), G_SelTemplates(0), G_NewRepGroup(0), MessLine(0)
+                            G_PathToXltAct = G_AutoPathToXltAct : G_PathToXlsAct = G_AutoPathToXlsAct
+                            AppendDateCode = G_AppendDateCode
+                            Dim StartAN As Date = If(G_AutoRepDays = 0, GetMonth1st(G_AutoPeriodEnd, 0), DateAdd(DateInterval.Day, -G_AutoRepDays + 1, G_AutoPeriodEnd))
+                            RunReportEPPLus(StartAN, G_AutoPeriodEnd, UBound(G_GroupName))
+                        Else
+                            AutoReports()
+                        End If
                     End If
                 Case "PUMP"
                     App_Start(TaskFile)
@@ -69,7 +90,7 @@ Namespace My
                     If IsRunningUnderRM(G_CommandLine, UserName, UserPass, UserLang) Then
                         App_Start("")
                         ConfirmUser(UserName, UserPass, UserRank, UserLang)
-                        Exit Sub
+                        Return True
                     End If
                 Case "PDIS"
                     App_Start(TaskFile)
@@ -77,12 +98,14 @@ Namespace My
                     Dim UserName As String = "", UserRank As String = "", UserLang As String = "", PDISPath As String = ""
                     If IsRunningUnderPDIS(G_CommandLine, UserName, UserRank, UserLang, PDISPath) Then
                         USR.ID = UserName : USR.Rank = UserRank : USR.Lang = CInt(Val(UserLang))
-                        Exit Sub
+                        ' The host's user is registered as a confirmed login is (ConfirmUser).
+                        AcceptRegistration() : DefSubdirsForUserDir()
+                        Return True
                     End If
             End Select
             App_Stop()
-            e.Cancel = True
-        End Sub
+            Return False
+        End Function
 
         ''' <summary>
         ''' An error that no handler of the window caught is logged and shown, and the program goes
@@ -96,25 +119,6 @@ Namespace My
             Catch
             End Try
         End Sub
-
-        ''' <summary>
-        ''' The file as it is spelled on disk. UpdateCommand and CommandParser upper-case the
-        ''' command line, which a file system that tells case apart does not find.
-        ''' </summary>
-        Private Shared Function OnDisk(ByVal ThePath As String) As String
-            If IO.File.Exists(ThePath) Then Return ThePath
-            Dim Found As String = If(ThePath.StartsWith("\") OrElse ThePath.StartsWith("/"), "/", "")
-            For Each Part As String In ThePath.Replace("\", "/").Split("/"c)
-                If Part = "" Then Continue For
-                Dim Dir As String = If(Found = "", ".", Found)
-                Dim Match As String = Nothing
-                If IO.Directory.Exists(Dir) Then
-                    Match = IO.Directory.GetFileSystemEntries(Dir).Select(Function(E) IO.Path.GetFileName(E)).FirstOrDefault(Function(N) String.Equals(N, Part, StringComparison.OrdinalIgnoreCase))
-                End If
-                Found = IO.Path.Combine(Found, If(Match, Part))
-            Next
-            Return Found
-        End Function
 
     End Class
 

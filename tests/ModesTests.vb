@@ -1,0 +1,227 @@
+Imports System.Data
+Imports System.IO
+Imports OfficeOpenXml
+
+''' <summary>
+''' The automatic modes of the command line, run by the start's own work (RunCommandLine), and
+''' the library calls. Each test begins behind the licence check: it sets the Professional
+''' edition in memory, as CheckLicense leaves it for a valid licence file. The files a test makes
+''' in the program's folders go again at its end.
+''' </summary>
+Public Class ModesTests
+    Implements IDisposable
+
+    Private ReadOnly AppDir As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+    Private ReadOnly Before As New HashSet(Of String)
+
+    Public Sub New()
+        TestApp.Start()
+        For Each F In AllFiles().Concat(Directory.GetDirectories(Path.Combine(AppDir, "USER")))
+            Before.Add(F)
+        Next
+        TSK.AppVersion = 3 : TSK.LicensedTo = "Test"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseHistory(True)
+        For Each F In AllFiles().Where(Function(x) Not Before.Contains(x))
+            File.Delete(F)
+        Next
+        For Each D In Directory.GetDirectories(Path.Combine(AppDir, "USER")).Where(Function(x) Not Before.Contains(x))
+            Directory.Delete(D, True)
+        Next
+    End Sub
+
+    Private Function AllFiles() As IEnumerable(Of String)
+        Return From D In {"TASK", "LOGBOOK", "SHARED"}
+               Where Directory.Exists(Path.Combine(AppDir, D))
+               From F In Directory.GetFiles(Path.Combine(AppDir, D), "*", SearchOption.AllDirectories)
+               Select F
+    End Function
+
+    ''' <summary>
+    ''' A copy of the example task in the program's TASK folder, where a task named alone on the
+    ''' command line is looked for.
+    ''' </summary>
+    Private Function TaskCopy(ByVal Name As String) As String
+        Dim TaskFile As String = Path.Combine(AppDir, "TASK", Name & ".BDT")
+        File.Copy(Path.Combine(AppDir, "TASK", "EXAMPLE.BDT"), TaskFile, True)
+        WRK.Path = Path.GetDirectoryName(TaskFile) & "\" : WRK.JustName = Name : WRK.Ext = ".BDT"
+        Return TaskFile
+    End Function
+
+    ''' <summary>
+    ''' A path as the command line takes it: with backslashes (a slash after a blank starts a
+    ''' switch), which Mono maps back.
+    ''' </summary>
+    Private Shared Function Arg(ByVal TheFile As String) As String
+        Return "\\" & TheFile.TrimStart("/"c).Replace("/", "\")
+    End Function
+
+    ''' <summary>
+    ''' The start's work for the command line given (My.MyApplication.RunCommandLine); True when
+    ''' the main window is to open.
+    ''' </summary>
+    Private Shared Function Run(ByVal CmdLine As String) As Boolean
+        G_CommandLineOrig = CmdLine
+        G_CommandLine = UpdateCommand(CmdLine)
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+        Return CBool(GetType(frmGUI).Assembly.GetType("My.MyApplication").GetMethod("RunCommandLine", Flags).Invoke(Nothing, Nothing))
+    End Function
+
+    Private Function LogOf(ByVal Name As String) As String
+        Return File.ReadAllText(Path.Combine(AppDir, "LOGBOOK", Date.Today.ToString("yyyyMMdd") & "_" & Name & ".LOG"))
+    End Function
+
+    ''' <summary>
+    ''' The short form "task date step -NOE" (UpdateCommand: /A=AC /tN= /d1= /dS= /nE): the hour
+    ''' from the date is imported, reconciled and stored in the task's history; the mixer N1
+    ''' balances (S1 + S2 = S3) in the stored values.
+    ''' </summary>
+    <Fact>
+    Public Sub AutomaticCalculation_StoresTheReconciledHourInTheHistory()
+        TaskCopy("MODESAC")
+        Assert.True(Task_Load())
+        Assert.True(IsHistCreated())
+        CloseHistory(True)
+        Assert.False(Run("modesac 01.01.2024 60 -noe"))
+        Dim Cnn = GetOleDbConnection("MDB", WRK.Path & "MODESAC.ACCDB")
+        Dim Rows = GetDataset(Cnn, "SELECT H.QNM,H2.DTM,H2.MVAL,H2.RVAL FROM HIST2 H2, HIST H WHERE H2.IDX=H.COUNT AND H.QTP='MF'").Tables(0).Rows.Cast(Of DataRow)()
+        Cnn.Close()
+        Assert.All(Rows, Sub(R) Assert.Equal(#1/1/2024#, CDate(R("DTM"))))
+        Dim Rec = Rows.ToDictionary(Function(R) CStr(R("QNM")), Function(R) CDbl(R("RVAL")))
+        Assert.Equal(10.0, CDbl(Rows.First(Function(R) CStr(R("QNM")) = "S1")("MVAL")))
+        Assert.NotEqual(10.0, Rec("S1"))
+        Assert.Equal(Rec("S1") + Rec("S2"), Rec("S3"), 6)
+        Dim Log As String = LogOf("MODESAC")
+        Assert.Contains("[01.01.2024 00:00; 01.01.2024 01:00)", Log)
+        Assert.DoesNotContain("[01.01.2024 01:00;", Log)
+    End Sub
+
+    ''' <summary>
+    ''' /A=AS: simulation 1 of the task (S1 set to 10 and 12, S1 to S3 read) is solved scenario by
+    ''' scenario as an automatic calculation solves the task; its table goes to &lt;task&gt;@S1.XLSX.
+    ''' </summary>
+    <Fact>
+    Public Sub AutomaticSimulation_SolvesEachScenario()
+        Dim TaskFile As String = TaskCopy("MODESAS")
+        SIM_Save(1, "INPUT", "S<S1>") : SIM_Save(1, "OUTPUT", "S<S1>,S<S2>,S<S3>")
+        File.WriteAllLines(WRK.Path & "MODESAS@S1.DAT", {"10", "12"})
+        Assert.False(Run("/A=AS /tN=" & Arg(TaskFile) & " /sN=1"))
+        Using P As New ExcelPackage(New FileInfo(Path.Combine(AppDir, "TASK", "MODESAS@S1.XLSX")))
+            Dim Ws As ExcelWorksheet = P.Workbook.Worksheets(1)
+            Dim Scenario = Function(N As String) Enumerable.Range(1, Ws.Dimension.End.Row).First(Function(R) Ws.Cells(R, 1).Text = N)
+            Dim Out = Function(R As Integer, C As Integer) CDbl(Ws.Cells(R, C).Value)
+            For Each R In {Scenario("1"), Scenario("2")}
+                Assert.Equal(Out(R, 3) + Out(R, 4), Out(R, 5), 3)
+            Next
+            Assert.True(Out(Scenario("2"), 3) > Out(Scenario("1"), 3))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' /A=AR /eD /t=&lt;group&gt; /pA=&lt;program folder&gt;: the report group of the shared
+    ''' templates is made for the period that ends yesterday, into SHARED\REPORT.
+    ''' </summary>
+    <Fact>
+    Public Sub AutomaticReport_MakesTheGroupForYesterday()
+        Using P As New ExcelPackage(New FileInfo(Path.Combine(AppDir, "SHARED", "MODESAR~TMPT.XLSX")))
+            P.Workbook.Worksheets.Add("FLOWS").Cells("A1").Value = "#D:DPC#"
+            P.Save()
+        End Using
+        Assert.False(Run("/A=AR /eD /t=MODESAR~TMPT /pA=" & Arg(AppDir)))
+        Using P As New ExcelPackage(New FileInfo(Path.Combine(AppDir, "SHARED", "REPORT", "MODESAR.XLSX")))
+            Assert.Equal(GetAppDate(Date.Today.AddDays(-1)), P.Workbook.Worksheets("FLOWS").Cells("A1").Text)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The remote login RECON_USER:/RECON_PASS: (/A=RM) opens the main window with the user
+    ''' logged in; a wrong password opens it without a user.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoteLogin_LogsTheUserIn()
+        Assert.True(Run("RECON_USER:admin RECON_PASS:admin RECON_LANG:0"))
+        Assert.Equal("ADMIN", USR.ID)
+        Assert.True(RGT.Admin)
+        TestApp.Start()
+        TSK.AppVersion = 3
+        Assert.True(Run("RECON_USER:admin RECON_PASS:wrong"))
+        Assert.True(String.IsNullOrEmpty(USR.ID))
+    End Sub
+
+    ''' <summary>
+    ''' /A=PDIS: the host names the user and his rank; the main window opens with him registered
+    ''' and his own folders made.
+    ''' </summary>
+    <Fact>
+    Public Sub HostStart_RegistersTheHostsUser()
+        Assert.True(Run("/A=PDIS /uN=OPER /uR=5 /uL=0"))
+        Assert.Equal("OPER", USR.ID)
+        Assert.Equal(5, RGT.UserRank)
+        Assert.True(Directory.Exists(PathTo.UserPrint))
+    End Sub
+
+    ''' <summary>
+    ''' A library caller (TSK.DLLMode) opens the task, then solves it by CalculateModel and by
+    ''' RunModel.
+    ''' </summary>
+    <Fact>
+    Public Sub Library_OpenTaskAndCalculateModel()
+        Dim TaskFile As String = TaskCopy("MODESLIB")
+        TSK.DLLMode = True
+        Assert.Equal(0, OpenTask(TaskFile))
+        Assert.Equal(6, BDT.Strm.n)
+        Dim ErrNum As Integer = -1, Solved As Boolean, Status As Double, Iterations As Integer
+        Assert.Equal(0, CalculateModel(Nothing, Nothing, 0, ErrNum, Solved, Status, Iterations))
+        Assert.True(Solved) : Assert.InRange(Status, 0.0, 1.0) : Assert.True(Iterations > 0)
+        Assert.Equal(BDT.Strm.OutV(1) + BDT.Strm.OutV(2), BDT.Strm.OutV(3), 6)
+        Assert.NotEqual(BDT.Strm.InV(1), BDT.Strm.OutV(1))
+        BDT.Solved = False
+        Assert.Equal(0, RunModel())
+        Assert.True(BDT.Solved)
+    End Sub
+
+    ''' <summary>
+    ''' CyclicRun called by a library: each hour of the period is solved and logged, and the caller
+    ''' gets the last hour's result.
+    ''' </summary>
+    <Fact>
+    Public Sub Library_CyclicRunSolvesEachStep()
+        Dim TaskFile As String = TaskCopy("MODESCYC")
+        TSK.DLLMode = True
+        Dim ErrNum As Integer = -1, Solved As Boolean, Status As Double
+        CyclicRun(0, TaskFile, "01.01.2024 00:00", "01.01.2024 01:00", 60, ErrNum, Solved, Status)
+        Assert.Equal(0, ErrNum)
+        Assert.True(Solved)
+        Assert.InRange(Status, 0.0, 1.0)
+        Dim Log As String = LogOf("MODESCYC")
+        Assert.Contains("[01.01.2024 00:00; 01.01.2024 01:00)", Log)
+        Assert.Contains("[01.01.2024 01:00; 01.01.2024 02:00)", Log)
+    End Sub
+
+    ''' <summary>
+    ''' The codes a library caller gets: 1 no such task, 2 a task outside a TASK or USER folder,
+    ''' 4 a period in the future, 9 without the Professional edition (its reason in the log).
+    ''' </summary>
+    <Fact>
+    Public Sub Library_CallsReturnTheirErrorCodes()
+        TSK.DLLMode = True
+        Dim TaskFile As String = TaskCopy("MODESERR")
+        Assert.Equal(1, OpenTask(Path.Combine(AppDir, "TASK", "NOSUCH.BDT")))
+        Dim Outside As String = Path.Combine(Path.GetTempPath(), "MODESERR.BDT")
+        File.Copy(TaskFile, Outside, True)
+        Try
+            Assert.Equal(2, OpenTask(Outside))
+        Finally
+            File.Delete(Outside)
+        End Try
+        Dim ErrNum As Integer, Solved As Boolean, Status As Double
+        CyclicRun(0, TaskFile, GetAppDateTimeShort(Now.AddDays(1), True), "", 60, ErrNum, Solved, Status)
+        Assert.Equal(4, ErrNum)
+        TSK.AppVersion = 0 : TSK.DLLMode = True
+        Assert.Equal(9, OpenTask(TaskFile))
+        Assert.Contains("Professional version required for a library mode", LogOf("MODESERR"))
+    End Sub
+
+End Class

@@ -118,7 +118,6 @@ Partial Module M64_Solver2
         Dim L As TypeSLV
         Dim dofs(,) As String = New String(-1, -1) {}
         On Error GoTo EH
-        ' The name keeps its spelling, for file systems that tell case apart.
         TaskFullName = Trim(TaskFullName)
         BegDate = UCase(Trim(BegDate))
         EndDate = UCase(Trim(EndDate))

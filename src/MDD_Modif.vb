@@ -911,7 +911,6 @@ L0:
         Dim ID As Integer
 
         OpenTask = 1 : ErrMess = "Unknown file"
-        ' The name keeps its spelling, for file systems that tell case apart.
         FullName = Trim(FullName)
         If FullName = "" Then
             AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")
@@ -1007,6 +1006,7 @@ L0:
             Exit Sub
         End If
         RetVal = OpenTask(Name, False, ErrMess)
+        PrevRuns_Load(PathTo.Conf & "RECON.TSK")
 
         TSK.AutoMode = False
 
@@ -1041,6 +1041,7 @@ L0:
                 ParAC.Ac = "GEE" : ParAC.Task = Name
                 Dim frmET = New frmEditTp
                 Dim DResult As DialogResult = frmET.ShowDialog()
+                If DResult = DialogResult.OK Then Task_Save()
             Case Else
                 ShowError(ErrMess & "." & vbCrLf & Msg(422, -1), "")
         End Select

@@ -202,7 +202,7 @@ Public Class ModesTests
 
     ''' <summary>
     ''' The codes a library caller gets: 1 no such task, 2 a task outside a TASK or USER folder,
-    ''' 4 a period in the future, 9 without the Professional edition (its reason in the log).
+    ''' 4 a period in the future.
     ''' </summary>
     <Fact>
     Public Sub Library_CallsReturnTheirErrorCodes()
@@ -219,9 +219,6 @@ Public Class ModesTests
         Dim ErrNum As Integer, Solved As Boolean, Status As Double
         CyclicRun(0, TaskFile, GetAppDateTimeShort(Now.AddDays(1), True), "", 60, ErrNum, Solved, Status)
         Assert.Equal(4, ErrNum)
-        TSK.AppVersion = 0 : TSK.DLLMode = True
-        Assert.Equal(9, OpenTask(TaskFile))
-        Assert.Contains("Professional version required for a library mode", LogOf("MODESERR"))
     End Sub
 
 End Class

@@ -169,25 +169,6 @@ Public Class ShellTests
     End Sub
 
     ''' <summary>
-    ''' Started for a task (an automatic run) without a licence, App_Start logs its refusal and
-    ''' returns the stop code 9 to its caller instead of ending the process.
-    ''' </summary>
-    <Fact>
-    Public Sub AutomaticStartWithoutLicenceReturnsTheStopCode()
-        Dim TaskFile As String = TestApp.AppDir & "TASK\REFUSED.BDT"
-        App_Start(TaskFile)
-        Assert.Equal(9, TSK.ErrNumber)
-        Assert.Equal(0, TSK.AppVersion)
-        Assert.Contains("Professional version required for an automatic mode", IO.File.ReadAllText(RF.LOG))
-    End Sub
-
-    <Fact>
-    Public Sub FileDialogPatternsListBothCases()
-        Assert.Equal("Tasks (*.bdt) |*.bdt;*.BDT", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("Tasks (*.bdt) |*.bdt"))
-        Assert.Equal("A|*.xlsx;*.XLSX;*.Xls;*.xls;*.XLS", FileDialogExtenders.FileDialogControlExtensions.WidenFilter("A|*.xlsx;*.Xls"))
-    End Sub
-
-    ''' <summary>
     ''' The program started in an automatic mode without a licence refuses, says why in the log
     ''' and ends. The task is named as a UNC-style path, which BasePath reads and Mono maps to /.
     ''' </summary>

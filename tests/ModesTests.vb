@@ -13,6 +13,7 @@ Public Class ModesTests
 
     Private ReadOnly AppDir As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
     Private ReadOnly Before As New HashSet(Of String)
+    Private SavedList As String
 
     Public Sub New()
         TestApp.Start()
@@ -23,7 +24,8 @@ Public Class ModesTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        CloseHistory(True)
+        CloseHistory(True) : CloseSources() : CloseTargets()
+        If SavedList IsNot Nothing Then File.Copy(SavedList, Path.Combine(AppDir, "CONF", "DSOURCES.ACCDB"), True)
         For Each F In AllFiles().Where(Function(x) Not Before.Contains(x))
             File.Delete(F)
         Next
@@ -59,6 +61,36 @@ Public Class ModesTests
     End Function
 
     ''' <summary>
+    ''' The program's own source list (the modes read it) holds the Access source ACC1 of the
+    ''' import tests' readings and the Access target TRG1, whose database is returned; the list
+    ''' is put back at the end of the test.
+    ''' </summary>
+    Private Function UseSourceAndTarget() As String
+        SavedList = Path.Combine(WorkDir, "DSOURCES.MODES")
+        File.Copy(Path.Combine(AppDir, "CONF", "DSOURCES.ACCDB"), SavedList, True)
+        PathTo.Conf = TestApp.AppDir & "CONF\"
+        Dim Cnn = GetOleDbConnection("MDB", PathTo.Conf & "DSOURCES.ACCDB", "", "", "")
+        ExecuteDML(Cnn, "DELETE FROM SOURCES", False) : ExecuteDML(Cnn, "DELETE FROM TARGETS", False) : Cnn.Close()
+        Dim Db As String = Path.Combine(WorkDir, "PLANT.ACCDB"), Res As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+        MakeNarrowDb(Db)
+        MakeNarrowDb(Res, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+        DefineSource("MDB", "ACC1", Db, Boxes:=NarrowBoxes()).Close()
+        DefineSource("MDB", "TRG1", Res, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        CloseSources() : CloseTargets()
+        Return Res
+    End Function
+
+    Private Shared Function TargetValue(ByVal Res As String, ByVal Tag As String, ByVal Dtm As Date) As Double
+        Using C As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Res & ";Pooling=False")
+            C.Open()
+            Dim Cmd = C.CreateCommand()
+            Cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='" & Tag & "' AND D='" & Dtm.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+            Return CDbl(Cmd.ExecuteScalar())
+        End Using
+    End Function
+
+    ''' <summary>
     ''' The start's work for the command line given (My.MyApplication.RunCommandLine); True when
     ''' the main window is to open.
     ''' </summary>
@@ -74,28 +106,35 @@ Public Class ModesTests
     End Function
 
     ''' <summary>
-    ''' The short form "task date step -NOE" (UpdateCommand: /A=AC /tN= /d1= /dS= /nE): the hour
-    ''' from the date is imported, reconciled and stored in the task's history; the mixer N1
-    ''' balances (S1 + S2 = S3) in the stored values.
+    ''' /A=AC for one hour: the task's measured values are imported from its source, reconciled,
+    ''' stored in its history and exported to its target. The short form "task step -NOE" names
+    ''' a task of the program's TASK folder.
     ''' </summary>
     <Fact>
-    Public Sub AutomaticCalculation_StoresTheReconciledHourInTheHistory()
-        TaskCopy("MODESAC")
-        Assert.True(Task_Load())
+    Public Sub AutomaticCalculation_ImportsReconcilesStoresAndExports()
+        ImportData.Start()
+        Dim Res As String = UseSourceAndTarget()
+        MakeTask("ACC1")
+        For s As Integer = 1 To 3
+            SetVarExpRef("S", s, 0, Tags(s - 1) & "[" & GetVarUnit("S", s) & "]")
+        Next s
+        BDT.ExpTarget = "TRG1"
+        WRK.Path = Path.Combine(AppDir, "TASK") & "\" : WRK.JustName = "MODESAC"
+        Assert.True(BDT_Save(WRK.Path & "MODESAC.BDT"))
         Assert.True(IsHistCreated())
         CloseHistory(True)
-        Assert.False(Run("modesac 01.01.2024 60 -noe"))
-        Dim Cnn = GetOleDbConnection("MDB", WRK.Path & "MODESAC.ACCDB")
+        Assert.Equal("/A=AC /tN=" & App_StartupPath() & "\TASK\MODESAC.BDT /dS=60 /nE", UpdateCommand("modesac 60 -noe"))
+        TSK.AppVersion = 3
+        Assert.False(Run("/A=AC /tN=" & Arg(WRK.Path & "MODESAC.BDT") & " /d1=" & GetAppDateTimeShort(BalEnd.AddHours(-1))))
+        Dim Cnn = GetOleDbConnection("MDB", Path.Combine(AppDir, "TASK", "MODESAC.ACCDB"))
         Dim Rows = GetDataset(Cnn, "SELECT H.QNM,H2.DTM,H2.MVAL,H2.RVAL FROM HIST2 H2, HIST H WHERE H2.IDX=H.COUNT AND H.QTP='MF'").Tables(0).Rows.Cast(Of DataRow)()
         Cnn.Close()
-        Assert.All(Rows, Sub(R) Assert.Equal(#1/1/2024#, CDate(R("DTM"))))
+        Assert.All(Rows, Sub(R) Assert.Equal(BalEnd.AddHours(-1), CDate(R("DTM"))))
         Dim Rec = Rows.ToDictionary(Function(R) CStr(R("QNM")), Function(R) CDbl(R("RVAL")))
-        Assert.Equal(10.0, CDbl(Rows.First(Function(R) CStr(R("QNM")) = "S1")("MVAL")))
-        Assert.NotEqual(10.0, Rec("S1"))
-        Assert.Equal(Rec("S1") + Rec("S2"), Rec("S3"), 6)
-        Dim Log As String = LogOf("MODESAC")
-        Assert.Contains("[01.01.2024 00:00; 01.01.2024 01:00)", Log)
-        Assert.DoesNotContain("[01.01.2024 01:00;", Log)
+        Assert.Equal(Average(0), CDbl(Rows.First(Function(R) CStr(R("QNM")) = "S1")("MVAL")), 6)
+        Assert.Equal(Rec("S1"), Rec("S2") + Rec("S3"), 6)
+        Assert.NotEqual(Average(0), Rec("S1"))
+        Assert.Equal(Rec("S1"), TargetValue(Res, "R_" & Tags(0), BalEnd), 4)
     End Sub
 
     ''' <summary>
@@ -133,6 +172,23 @@ Public Class ModesTests
         Using P As New ExcelPackage(New FileInfo(Path.Combine(AppDir, "SHARED", "REPORT", "MODESAR.XLSX")))
             Assert.Equal(GetAppDate(Date.Today.AddDays(-1)), P.Workbook.Worksheets("FLOWS").Cells("A1").Text)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' /A=PUMP: the hour from /d1 of each tag the mapping file names goes from the source to the
+    ''' target (averages, /aV); the mapping file is found whatever the case the command line gives
+    ''' its name in.
+    ''' </summary>
+    <Fact>
+    Public Sub DataPump_SendsTheMappedTagsToTheTarget()
+        ImportData.Start()
+        Dim Res As String = UseSourceAndTarget()
+        Dim Map As String = Path.Combine(WorkDir, "modes.map")
+        File.WriteAllLines(Map, {Tags(0) & ";P-" & Tags(0)})
+        TSK.AppVersion = 3
+        Assert.False(Run("/A=PUMP /d1=" & GetAppDateTimeShort(BalEnd.AddHours(-1)) & " /tS=60 /sN=acc1 /tN=trg1 /fN=" & Arg(Map) & " /aV"))
+        Assert.Contains("Exported values:  1", File.ReadAllText(Path.Combine(WorkDir, "modes.ERR")))
+        Assert.Equal(Average(0), TargetValue(Res, "P-" & Tags(0), BalEnd), 6)
     End Sub
 
     ''' <summary>

@@ -267,7 +267,9 @@ Partial Module M03_Declar2
                 WrdVal = Trim(WrkVct(j))
                 If WrdVal <> "" Then
 
-                    If IsAppInt(WrdVal, BufLen) Then
+                    ' IsAppInt takes any text as 0, so the word must be a number itself: "-NOE"
+                    ' after a date was read as a one-minute step and lost its switch.
+                    If IsNumeric(WrdVal) AndAlso IsAppInt(WrdVal, BufLen) Then
 
                         ' The interval is clamped to 1..1440 minutes, a whole day at most. Only
                         ' the first integer word is used.

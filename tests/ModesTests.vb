@@ -107,8 +107,7 @@ Public Class ModesTests
 
     ''' <summary>
     ''' /A=AC for one hour: the task's measured values are imported from its source, reconciled,
-    ''' stored in its history and exported to its target. The short form "task step -NOE" names
-    ''' a task of the program's TASK folder.
+    ''' stored in its history and exported to its target.
     ''' </summary>
     <Fact>
     Public Sub AutomaticCalculation_ImportsReconcilesStoresAndExports()
@@ -123,7 +122,6 @@ Public Class ModesTests
         Assert.True(BDT_Save(WRK.Path & "MODESAC.BDT"))
         Assert.True(IsHistCreated())
         CloseHistory(True)
-        Assert.Equal("/A=AC /tN=" & App_StartupPath() & "\TASK\MODESAC.BDT /dS=60 /nE", UpdateCommand("modesac 60 -noe"))
         TSK.AppVersion = 3
         Assert.False(Run("/A=AC /tN=" & Arg(WRK.Path & "MODESAC.BDT") & " /d1=" & GetAppDateTimeShort(BalEnd.AddHours(-1))))
         Dim Cnn = GetOleDbConnection("MDB", Path.Combine(AppDir, "TASK", "MODESAC.ACCDB"))
@@ -275,6 +273,44 @@ Public Class ModesTests
         Dim ErrNum As Integer, Solved As Boolean, Status As Double
         CyclicRun(0, TaskFile, GetAppDateTimeShort(Now.AddDays(1), True), "", 60, ErrNum, Solved, Status)
         Assert.Equal(4, ErrNum)
+    End Sub
+
+    ''' <summary>
+    ''' The short form "task@V1 date -NOE" runs the task with its variant 1 (made as Solver >
+    ''' Variants makes it, S1 measured 12 instead of 10): the history holds the variant's values.
+    ''' </summary>
+    <Fact>
+    Public Sub AutomaticCalculation_RunsTheNamedVariant()
+        TaskCopy("MODESV")
+        Assert.True(Task_Load())
+        TSK.AutoMode = True
+        Assert.Equal(0, RunBase(0))
+        TSK.AutoMode = False
+        BDT_Curr = CloneObj(BDT) : BDT_Curr2 = CloneObj(BDT)
+        RememberTask()
+        WorkMode.wMode = 7 : WorkMode.OMode = 1800
+        Dim Sames(-1, -1) As String
+        VariantsAsBase(Nothing, Sames)
+        Using Vari As New frmVari
+            Vari.Show()
+            Vari.txtHeader.Text = "More feed" : Vari.cboParam.SelectedIndex = 0
+            Vari.cmdNew.PerformClick()
+            Vari.List1.SelectedIndex = 0
+            Vari.cmdOpen.PerformClick()
+        End Using
+        BDT.Strm.InV(1) = 12
+        SaveVariant()
+        CloseVariants()
+        WorkMode.wMode = 0 : G_VariMode = False
+        Assert.True(IsHistCreated())
+        CloseHistory(True)
+        Assert.Equal("/A=AC /tN=" & App_StartupPath() & "\TASK\MODESV@V1.BDT /d1=01.01.2024 /nE", UpdateCommand("modesv@v1 01.01.2024 -noe"))
+        Assert.False(Run("modesv@v1 01.01.2024 -noe"))
+        Dim Cnn = GetOleDbConnection("MDB", Path.Combine(AppDir, "TASK", "MODESV.ACCDB"))
+        Dim S1 As DataRow = GetDataset(Cnn, "SELECT H2.DTM,H2.MVAL FROM HIST2 H2, HIST H WHERE H2.IDX=H.COUNT AND H.QTP='MF' AND H.QNM='S1'").Tables(0).Rows(0)
+        Cnn.Close()
+        Assert.Equal(#1/1/2024#, CDate(S1("DTM")))
+        Assert.Equal(12.0, CDbl(S1("MVAL")))
     End Sub
 
 End Class

@@ -34,13 +34,16 @@ Namespace My
                 Case "AC"
                     ParAC.Ac = Proc
                     Dim Required As Boolean = IsCalculationRequired(G_CommandLine, ParAC, WRK, USR)
+                    ' A variant is named as <task>@V<n>: the task runs with variant n.
+                    Dim VID As Integer
+                    CutOffVID(WRK.JustName, VID)
                     If WRK.JustName <> "" Then TaskFile = OnDisk(WRK.Path & WRK.JustName & WRK.Ext)
                     App_Start(TaskFile)
                     If Required Then
                         G_ExportPref = ParAC.ExportPref : G_StatusMax = ParAC.StatusMax
                         G_NoImport = ParAC.NoImport : G_NoExport = ParAC.NoExport : G_NoHistory = ParAC.NoHistory
                         Dim ErrNum As Integer, Solved As Boolean, Status As Double
-                        CyclicRun(0, TaskFile, ParAC.BegDate, ParAC.EndDate, ParAC.StepMinutes, ErrNum, Solved, Status)
+                        CyclicRun(VID, TaskFile, ParAC.BegDate, ParAC.EndDate, ParAC.StepMinutes, ErrNum, Solved, Status)
                     End If
                 Case "AS"
                     Dim Path As String = "", Name As String = "", Ext As String = "", SimID As String = ""

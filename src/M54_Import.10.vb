@@ -105,7 +105,9 @@ Partial Module M54_Import
                     errIdx = True
                 End If
             End If
+            ' The reason goes to the log the check shows (RF.LOG).
             If Mess <> "" Then
+                AppendToFile(RF.LOG, Mess)
             End If
             If Mess2 <> "" Then
                 SaveDebug(Mess2 & vbCrLf)

@@ -229,6 +229,48 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' Check sources (import settings screen): the task's sources answer; when a reference names a source the list no
+    ''' longer holds, the check fails and the log it shows says so.
+    ''' </summary>
+    <Fact>
+    Public Sub CheckTaskSources()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db)
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        PAR.TabIdx = 0 : PAR.VarTP = "S" : PAR.VarIdx = 0
+        Dim f As New frmImp
+        f.Show()
+        f.cmdCheck.PerformClick()
+        Assert.Contains(Msg(2070, -1), LogText())
+        Dim Good As String = BDT.T.ImpRef(1)
+        BDT.T.ImpRef(1) = IMP_Pack("GONE", Tags(3), GetVarUnit("T", 1), "", "", "")
+        Dim Shown As String = ""
+        Dim Reader As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Reader.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                        If TypeOf Frm Is frmBrow Then
+                                            Reader.Stop()
+                                            Try
+                                                Shown = String.Join(vbLf, DirectCast(Frm, frmBrow).lstFile.Items.Cast(Of Object).Select(Function(o) CStr(o)))
+                                            Catch ex As Exception
+                                                Shown = ex.ToString()
+                                            End Try
+                                            Frm.Close()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        Reader.Start()
+        f.cmdCheck.PerformClick()
+        Reader.Stop()
+        BDT.T.ImpRef(1) = Good
+        f.Close()
+        Assert.Contains(Msg(1924, -1), Shown)
+        Assert.Contains("GONE", Shown)
+    End Sub
+
+    ''' <summary>
     ''' The import settings screen for the whole task: one row per stream with its source and tag. A click on a tag cell
     ''' lists the tags of the row's source in the selector; the tag picked there becomes the stream's import reference.
     ''' </summary>

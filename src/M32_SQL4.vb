@@ -405,20 +405,19 @@ Module M32_SQL4
         Dim SQLCmd As String
 
         Call CalcImportDates(Idx, DTM2, DTM1, DTM2)
-        ' The IN server is queried through SQL Server, which takes dates as quoted ISO text.
-        strDT1 = "'" & IsoDateTimeStr(DTM1) & "'"
-        strDT2 = "'" & IsoDateTimeStr(DTM2) & "'"
+        strDT1 = USDateTimeStr(DTM1)
+        strDT2 = USDateTimeStr(DTM2)
 
         If Not blnLastVal Then
             SQLCmd = "SELECT " & AgrFun & "(" & src.VCOL(Idx) & ") FROM " & src.VTAB(Idx) & " WHERE " &
                      src.QCOL(Idx) & ">=" & src.QVAL(Idx) & " AND " &
-                     src.DCOL(Idx) & ">=" & strDT1 & " AND " &
-                     src.DCOL(Idx) & "<" & strDT2 & " AND " &
+                     src.DCOL(Idx) & ">=#" & strDT1 & "# AND " &
+                     src.DCOL(Idx) & "<#" & strDT2 & "# AND " &
                      src.TCOL(Idx) & "='" & strTag & "' AND wwRetrievalMode='CYCLIC' "
         Else
             SQLCmd = "SELECT TOP 1 " & src.VCOL(Idx) & " FROM " & src.VTAB(Idx) & " WHERE " &
                      src.QCOL(Idx) & ">=" & src.QVAL(Idx) & " AND " &
-                     src.DCOL(Idx) & "<" & strDT2 & " AND " &
+                     src.DCOL(Idx) & "<#" & strDT2 & "# AND " &
                      src.TCOL(Idx) & "='" & strTag & "' AND wwRetrievalMode='CYCLIC' " &
                      " ORDER BY " & src.DCOL(Idx) & " DESC "
         End If
@@ -455,8 +454,7 @@ Module M32_SQL4
         strDT1 = GetIP21TimeFormat(DTM1)
         strDT2 = GetIP21TimeFormat(DTM2)
 
-        ' The reader takes the first column, so the average comes first.
-        SQLCmd = "SELECT avg,name,ts FROM Aggregates WHERE name='" & strTag & "' AND ts BETWEEN '" & strDT1 & "' AND '" & strDT2 & "' AND period=" & strPeriod & "; "
+        SQLCmd = "SELECT name,ts,avg FROM Aggregates WHERE name='" & strTag & "' AND ts BETWEEN '" & strDT1 & "' AND '" & strDT2 & "' AND period=" & strPeriod & "; "
 
         GetIP21ServerCommonMValSQL = SQLCmd
 

@@ -136,7 +136,7 @@ ErrHandler:
         Else
             s = s & " s"
         End If
-        ShowInfo(Process & " = " & s)
+        MsgBox(Process & " = " & s)
     End Sub
 
 

@@ -114,42 +114,6 @@ Partial Module M54_Import
         Return True
     End Function
 
-    ''' <summary>
-    ''' Makeup of an import: each value the import left missing takes back the type, value and error stored
-    ''' in OrigSet (ORI_Pack). Entries without OrigSet stay missing.
-    ''' </summary>
-    Public Function ORI_UnpackMissing() As Boolean
-        Dim i As Integer, j As Integer
-        On Error GoTo ErrH
-        For i = 1 To BDT.Strm.n
-            If IsValMissing(BDT.Strm.InV(i)) And BDT.Strm.OrigSet(i) <> "" Then
-                AnalOriginalPar("S", i, BDT.Strm.OrigSet(i), BDT.Strm.Tp(i), BDT.Strm.InV(i), BDT.Strm.MErr(i))
-            End If
-            If AreCompsBalanced(i) Then
-                For j = 1 To BDT.C.n
-                    If IsValMissing(BDT.C.InV(i, j)) And BDT.C.OrigSet(i, j) <> "" Then
-                        AnalOriginalPar("C", i, BDT.C.OrigSet(i, j), BDT.C.Tp(i, j), BDT.C.InV(i, j), BDT.C.MErr(i, j))
-                    End If
-                Next j
-            End If
-        Next i
-        ORI_UnpackMissingVars("T", BDT.T)
-        ORI_UnpackMissingVars("P", BDT.P)
-        ORI_UnpackMissingVars("X", BDT.X)
-        ORI_UnpackMissingVars("EPS", BDT.Eps)
-        ORI_UnpackMissingVars("V", BDT.A)
-ErrH:
-        Return Err.Number = 0
-    End Function
-
-    Private Sub ORI_UnpackMissingVars(ByVal ParTp As String, ByRef TypV As TypeV)
-        For i As Integer = 1 To TypV.n
-            If IsValMissing(TypV.InV(i)) And TypV.OrigSet(i) <> "" Then
-                AnalOriginalPar(ParTp, i, TypV.OrigSet(i), TypV.Tp(i), TypV.InV(i), TypV.MErr(i))
-            End If
-        Next i
-    End Sub
-
 #Region "Cleaunup Functions"
 
     Public Sub CloseSources()

@@ -267,7 +267,8 @@ Partial Module M54_Import
           End If
           
           If intMakeup > 0 Then
-            If Not ORI_UnpackMissing() Then
+            ' Every value takes back its original; PassTagParams below puts the imported ones over them again.
+            If Not ORI_Unpack() Then
               Mess = Msg(420, -1) & " -> " & Msg(1507, -1)
               AppendToFile(RF.LOG, Mess)
               BDT = CType(CloneObj(TmpBDT), TypeBDT)

@@ -739,7 +739,10 @@ RET1:
       strExcel = GetIP21ServerCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
       ' The command text is built for this tag and time, then run on the OLE connection stored for
       ' the index.
-      strMVal = RetrieveStrValue(src.Ole(Idx), strExcel, False, blnSuccess)
+      ' The query gives name, ts and avg: the value is the third column.
+      Dim Row() As String = Nothing
+      ReadSingleRow(src.Ole(Idx), strExcel, Row, blnSuccess)
+      If Row IsNot Nothing AndAlso UBound(Row) >= 2 Then strMVal = Row(2)
       '----------------------------------------------------------------------------------------------------
     Else ' = DATA_MDB, = DATA_DS
       ErrBeep() : ErrBeep() : ErrBeep() : Exit Sub

@@ -195,7 +195,9 @@ Namespace StandIns
         End Function
 
         Public Function TransactSql(sql As String) As String
-            If Regex.IsMatch(sql, "#\s*\d{1,4}[/.-]\d{1,2}[/.-]\d{1,4}") Then Throw New InvalidOperationException("Incorrect syntax near '#'.")
+            ' Dates the program writes as #MM/dd/yyyy HH:mm:ss# (Jet style) are taken as the quoted text SQL Server compares.
+            sql = Regex.Replace(sql, "#(\s*\d{1,4}[/.-]\d{1,2}[/.-]\d{1,4}[^#]*)#",
+                                Function(m) "'" & Date.Parse(m.Groups(1).Value.Trim(), CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss") & "'")
             sql = Regex.Replace(sql, "\bCONVERT\s*\(\s*(\w+)\s*,", "CONVERT('$1',", RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "\bINFORMATION_SCHEMA\.TABLES\b", "(SELECT upper(name) AS TABLE_NAME FROM sqlite_master WHERE type='table')", RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "\bINFORMATION_SCHEMA\.COLUMNS\b", Regex.Replace(ColumnsView, "\b(table_name|column_name|data_type)\b", Function(m) m.Value.ToUpperInvariant()), RegexOptions.IgnoreCase)

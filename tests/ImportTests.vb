@@ -32,7 +32,10 @@ Public Class ImportTests
         Next
         MakeTask(ID)
         Dim Mess As String = ""
-        Assert.True(ImportTask(Mess), BDT.Strm.ImpRef(1) & " " & BDT.T.ImpRef(1) & " " & Mess & LogText())
+        ' An Excel import shows the time it took in a message box.
+        Using Boxes As New BoxAnswerer()
+            Assert.True(ImportTask(Mess), BDT.Strm.ImpRef(1) & " " & BDT.T.ImpRef(1) & " " & Mess & LogText())
+        End Using
         AssertImported()
     End Sub
 

@@ -83,6 +83,14 @@ Public Module EditorTask
     End Sub
 
     ''' <summary>
+    ''' Clicks a grid cell as a user does: the cell becomes current and the grid's CellClick runs.
+    ''' </summary>
+    Public Sub ClickCell(ByVal Grd As DataGridView, ByVal Row As Integer, ByVal Col As Integer)
+        Grd.CurrentCell = Grd.Rows(Row).Cells(Col)
+        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Grd, {New DataGridViewCellEventArgs(Col, Row)})
+    End Sub
+
+    ''' <summary>
     ''' Picks the rows IDs, one in each of the next selection lists (frmSelec) that the program
     ''' opens.
     ''' </summary>

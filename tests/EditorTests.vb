@@ -207,6 +207,65 @@ Public Class EditorTests
         Assert.Equal(30.0, BDT.Exch.Area(1))
     End Sub
 
+    <Fact>
+    Public Sub NodeDescriptionEditedInTheIDTable()
+        OnDialog(Of frmEdit)(Sub(F)
+                                 TypeInto(F.grdEdit, 0, 1, "Mixer edited")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        MainWindow().Nodes_Click(16)
+        Assert.Equal("Mixer edited", BDT.Node.Desc(1))
+    End Sub
+
+    <Fact>
+    Public Sub HeatNodeGetsAModelAndTemperatureForEachStream()
+        BDT.T.n = 1 : UpdateArrays()
+        BDT.T.ID(1) = "T1" : BDT.T.Tp(1) = ValTP.f : BDT.T.InV(1) = 50
+        OnDialog(Of frmNodeH)(Sub(F)
+                                  PickInSelec("N1")
+                                  F.cmdAdd.PerformClick()
+                                  For r As Integer = 0 To F.Grid2.Rows.Count - 1
+                                      PickInSelec("BRINE(T)") : ClickCell(F.Grid2, r, 1)
+                                      PickInSelec("T1") : ClickCell(F.Grid2, r, 2)
+                                  Next
+                                  F.cmdOK.PerformClick()
+                              End Sub)
+        MainWindow().Nodes_Click(6)
+        Assert.Equal(1, BDT.HNode.n)
+        Assert.Equal(1, BDT.HNode.Node(1))
+        For j As Integer = 1 To BDT.Node.nInS(1)
+            Assert.Equal({-10, 1}, {BDT.HNode.Func(1, j, 0), BDT.HNode.Func(1, j, 1)})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ReactionAssignedToAReactorNode()
+        BDT.Reac.n = 1 : UpdateArrays()
+        BDT.Reac.ID(1) = "R1" : BDT.Reac.SC(1, 1) = -1 : BDT.Reac.SC(1, 2) = 1
+        OnDialog(Of frmNodeR)(Sub(F)
+                                  PickInSelec("N2", "R1")
+                                  F.cmdAdd.PerformClick()
+                                  F.cmdAdd2.PerformClick()
+                                  F.cmdOK.PerformClick()
+                              End Sub)
+        MainWindow().Nodes_Click(7)
+        Assert.Equal(1, BDT.RNode.n)
+        Assert.Equal({2, 1, 1}, {BDT.RNode.Node(1), BDT.RNode.NR(1), BDT.RNode.Reac(1, 1)})
+    End Sub
+
+    <Fact>
+    Public Sub HeatFunctionAdded()
+        OnDialog(Of frmFunc)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdFunc2, 0, 1, "4.18")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefFunctions())
+        Assert.Equal(1, BDT.F.n)
+        Assert.Equal("F1", BDT.F.ID(1))
+        Assert.Equal(4.18, BDT.F.Coef(1, 1))
+    End Sub
+
     ' ------------------------------------------------------------------ user equations, tables
 
     <Fact>

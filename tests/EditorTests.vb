@@ -98,7 +98,7 @@ Public Class EditorTests
                                  F.txtNodeDesc.Text = "Mixer edited"
                                  F.cmdOK.PerformClick()
                              End Sub)
-        SEL.SelID = "N1"
+        SEL.SelID = "N1" : WorkMode.wMode = 2
         MainWindow().ItemParams("N", 1)
         Assert.Equal("Mixer edited", BDT.Node.Desc(1))
 
@@ -122,7 +122,7 @@ Public Class EditorTests
                                  AnswerMessage(DialogResult.Yes)
                                  F.cmdCancel.PerformClick()
                              End Sub)
-        SEL.SelID = "N1"
+        SEL.SelID = "N1" : WorkMode.wMode = 2
         MainWindow().ItemParams("N", 1)
         Assert.True(StillOpen)
         Assert.Equal("N1", BDT.Node.ID(1))
@@ -136,7 +136,7 @@ Public Class EditorTests
                                  TypeInto(F.grdConc, 1, 3, "40")
                                  F.cmdOK.PerformClick()
                              End Sub)
-        SEL.SelID = "S3"
+        SEL.SelID = "S3" : WorkMode.wMode = 3
         MainWindow().ItemParams("S", 3)
         Assert.Equal(17.0, BDT.Strm.InV(3))
         Assert.Equal(60.0, BDT.C.InV(3, 1))
@@ -151,7 +151,7 @@ Public Class EditorTests
                                  AnswerMessage(DialogResult.Yes)
                                  F.cmdCancel.PerformClick()
                              End Sub)
-        SEL.SelID = "S3"
+        SEL.SelID = "S3" : WorkMode.wMode = 3
         MainWindow().ItemParams("S", 3)
         Assert.Equal(Before, BDT.Strm.InV(3))
     End Sub
@@ -169,7 +169,7 @@ Public Class EditorTests
                                  AnswerMessage(DialogResult.Yes)
                                  F.cmdCancel.PerformClick()
                              End Sub)
-        SEL.SelID = "S3"
+        SEL.SelID = "S3" : WorkMode.wMode = 3
         MainWindow().ItemParams("S", 3)
         Assert.True(StillOpen)
         Assert.Equal(0.0, BDT.C.InV(3, 1))

@@ -267,7 +267,9 @@ Partial Module M03_Declar2
                 WrdVal = Trim(WrkVct(j))
                 If WrdVal <> "" Then
 
-                    If IsAppInt(WrdVal, BufLen) Then
+                    ' IsAppInt takes any text as 0, so the word must be a number itself: "-NOE"
+                    ' after a date was read as a one-minute step and lost its switch.
+                    If IsNumeric(WrdVal) AndAlso IsAppInt(WrdVal, BufLen) Then
 
                         ' The interval is clamped to 1..1440 minutes, a whole day at most. Only
                         ' the first integer word is used.
@@ -500,7 +502,7 @@ Partial Module M03_Declar2
                                 TrgID = OptVct(j)
                         '-------------------------------------------------------------------------------------------
                             Case 6  'DATABASE INPUT FILE
-                                FileID = OptVct(j)
+                                FileID = OnDisk(OptVct(j))
                         '-------------------------------------------------------------------------------------------
                             Case 7  ' Period stamp
                                 PerStamp = Val(OptVct(j))
@@ -515,6 +517,7 @@ Partial Module M03_Declar2
                             Case 10   ' Remote path
                                 ' This changes PathTo.App for the whole program even if the later
                                 ' checks fail. An unknown path is ignored.
+                                OptVct(j) = OnDisk(OptVct(j))
                                 If PathPresent(OptVct(j)) Then
                                     WrkDir = SlashAddition(OptVct(j))
                                     PathTo.App = WrkDir

@@ -223,7 +223,8 @@ Partial Module M64_Solver2
                 ' Solved and Status change only when the run succeeds; otherwise they keep the
                 ' previous step's values, or False and -1 on the first step, and ResWarnings still
                 ' receives that Status.
-                Solved = BDT.Solved
+                ' The solved task: a library run (DLLMode) leaves BDT at its inputs.
+                Solved = BDT_Hist.Solved
                 Status = GetMinQ()
                 TimeBeg = "Calculations completed"
                 If Not TSK.DLLMode Then TimeBeg = Msg(1508, -1)

@@ -44,7 +44,7 @@ Public Class WiqTests
         MakeAppFolder()
         Dim Acc As String = Path.Combine(WorkDir, "ERRMAN.ACCDB")
         MakeNarrowDb(Acc)
-        Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Acc)
+        Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Acc & ";Pooling=False")
             c.Open()
             Using cmd = c.CreateCommand()
                 ' a gross error: FI-S3 reads 15 too low
@@ -101,6 +101,7 @@ Public Class WiqTests
         Assert.Equal({"S2|F|FI-S3 fouled", "S3|N|FI-S3 fouled"}, Enumerable.Range(0, Changes.GetLength(0)).Select(Function(r) Changes(r, 1) & "|" & Changes(r, 5) & "|" & Changes(r, 4)).OrderBy(Function(x) x))
         CloseHistory(True)
     End Sub
+
     ''' <summary>
     ''' Solver > what-if, as a rank-7 user of a licence that shows it: the open task's data base (an SQL Server source) and
     ''' variant are chosen, S1 made an input (MaxDif 5) and S2 an output; the tool reads the hour's values from the

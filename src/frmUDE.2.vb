@@ -630,6 +630,8 @@ Partial Public Class frmUDE
             If Not (QtySelected("HTC", ExchID2, Pos0)) Then
                 Exit Sub
             Else
+                ' The choice comes back as a reference, [HTC<E1>]; the exchanger is its ID.
+                ExchID2 = GetSubstring(ExchID2, "<", ">")
                 ExchAux2 = 0
                 ExchTP2 = "HTC"
             End If

@@ -312,6 +312,24 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub ExchangerHeatTransferEquationBuilt()
+        BDT.T.n = 2 : UpdateArrays()
+        BDT.T.ID(1) = "T1" : BDT.T.Tp(1) = ValTP.f : BDT.T.InV(1) = 80
+        BDT.T.ID(2) = "T2" : BDT.T.Tp(2) = ValTP.f : BDT.T.InV(2) = 40
+        BDT.Exch.HI(1, 1) = 1 : BDT.Exch.HO(1, 1) = 2 : BDT.Exch.CI(1, 1) = 2 : BDT.Exch.CO(1, 1) = 1
+        OnDialog(Of frmUDE)(Sub(F)
+                                PickInSelec("E1")
+                                OnDialog(Of frmHTC3)(Sub(H) H.cmdOK.PerformClick())
+                                F.cmdHTC.PerformClick()
+                                F.cmdOK.PerformClick()
+                            End Sub)
+        MainWindow().AccessoriesUE_Click(1)
+        Assert.Equal(1, BDT.UDE.n)
+        Assert.Equal("HTC_E1", BDT.UDE.ID(1))
+        Assert.Equal("[HTC<1>]-[Q<1>]/(25*[LMTD<1:2:2:1>])", BDT.UDE.Body(1))
+    End Sub
+
+    <Fact>
     Public Sub StrappingTableFilledAndReadByAnEquation()
         Dim PutBack As Action = KeepDataFile("STRAPS.ACCDB")
         Try

@@ -95,15 +95,18 @@ Public Module EditorTask
     ''' opens.
     ''' </summary>
     Public Sub PickInSelec(ByVal ParamArray IDs() As String)
-        Dim Done As New List(Of Form)
+        Dim Picked As Integer, Showing As Form = Nothing
         Dim Tm As New Timer With {.Interval = 50}
         AddHandler Tm.Tick, Sub()
+                                ' A form may be shown again for the next choice once it has closed.
+                                If Showing IsNot Nothing AndAlso Not Showing.Visible Then Showing = Nothing
                                 For Each F As Form In Application.OpenForms
-                                    If Not TypeOf F Is frmSelec OrElse Not F.Visible OrElse Done.Contains(F) Then Continue For
-                                    Done.Add(F)
-                                    If Done.Count = IDs.Length Then Tm.Stop() : Tm.Dispose()
+                                    If Not TypeOf F Is frmSelec OrElse Not F.Visible OrElse F Is Showing Then Continue For
+                                    Showing = F
+                                    Picked += 1
+                                    If Picked = IDs.Length Then Tm.Stop() : Tm.Dispose()
                                     For Each Item As ListViewItem In CType(F, frmSelec).lvwTag0.Items
-                                        Item.Selected = (Trim(Item.Text) = IDs(Done.Count - 1))
+                                        Item.Selected = (Trim(Item.Text) = IDs(Picked - 1))
                                     Next
                                     CType(F, frmSelec).TakeItem()
                                     Exit Sub

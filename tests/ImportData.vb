@@ -59,9 +59,12 @@ Public Module ImportData
         RF.LOG = Path.Combine(WorkDir, "IMPORT.LOG")
         File.WriteAllText(RF.LOG, "")
         CloseSources()
-        ' A source list of its own: an empty copy of the program's DSOURCES.ACCDB.
+        ' A configuration folder of its own: a copy of the program's (templates such as Empty.ACCDB), with an empty
+        ' source list.
         Directory.CreateDirectory(Path.Combine(WorkDir, "CONF"))
-        File.Copy(Path.Combine(TestApp.AppDir.TrimEnd("\"c), "CONF", "DSOURCES.ACCDB"), Path.Combine(WorkDir, "CONF", "DSOURCES.ACCDB"), True)
+        For Each f In Directory.GetFiles(Path.Combine(TestApp.AppDir.TrimEnd("\"c), "CONF"))
+            File.Copy(f, Path.Combine(WorkDir, "CONF", Path.GetFileName(f)), True)
+        Next
         PathTo.Conf = WorkDir & "\CONF\"
         Dim cnn = GetOleDbConnection("MDB", PathTo.Conf & "DSOURCES.ACCDB", "", "", "")
         ExecuteDML(cnn, "DELETE FROM SOURCES", False)

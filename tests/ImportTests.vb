@@ -174,6 +174,57 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' Task > Import > values in the main window, as a user runs it: the balance time is confirmed in the picker, the
+    ''' hour's values come in from the Access source, the imports are listed on a sheet, and a box says they were entered.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportFromTheTaskMenu()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db)
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
+        TSK.AutoMode = False
+        Dim Boxes As New List(Of String)
+        Dim Answer As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Answer.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                        If TypeOf Frm Is frmDate Then
+                                            DirectCast(Frm, frmDate).cmdOK.PerformClick()
+                                            Exit For
+                                        ElseIf Frm.Visible AndAlso Frm.GetType().Name.Contains("MessageBox") Then
+                                            Boxes.Add(CStr(Frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetValue(Frm)))
+                                            Frm.Controls.OfType(Of Windows.Forms.Button)().First().PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        Dim G As frmGUI = TestApp.MainWindow()
+        USR.ID = "TESTER"
+        G.SetAllMenus()
+        Assert.True(G.mnuTaskImport4.Enabled)
+        Answer.Start()
+        Try
+            G.mnuTaskImport4.PerformClick()
+        Finally
+            Answer.Stop()
+        End Try
+        AssertImported()
+        Assert.Equal(GetAppDateTimeShort(BalEnd), Left(BDT.BalTime2, 16))
+        Assert.False(BDT.Solved)
+        ' Asked first whether to list the imports (yes: the listing sheet), then told the values were entered.
+        Assert.Equal(2, Boxes.Count)
+        Assert.Contains(Msg(1659, -1), Boxes(0))
+        Assert.Contains(Msg(1159, -1), Boxes(1))
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Txt As String = String.Join(";", p.Workbook.Worksheets(Msg(1666, -1)).Cells.Select(Function(c) c.Text))
+            For Each t In Tags
+                Assert.Contains(t, Txt)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' En-bloc change of the import references (frmImpST): the task's references move to another source, and the tags
     ''' of a mapping workbook (old and new column; the file dialog gives the book) are renamed; the task file keeps them.
     ''' </summary>

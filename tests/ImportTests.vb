@@ -363,6 +363,16 @@ Public Class ImportTests
         GetType(Windows.Forms.DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.grdImp, {New Windows.Forms.DataGridViewCellEventArgs(5, 1)})
         Pick.Stop()
         Assert.Equal(Tags.OrderBy(Function(t) t).ToList(), Listed)
+        ' The Excel button lists the settings of every tab on sheets.
+        Dim Clicked As Date = Date.UtcNow.AddSeconds(-1)
+        f.cmdExcel.PerformClick()
+        Assert.True(File.GetLastWriteTimeUtc(G_Exc.PathXLS & G_Exc.NameXLS) >= Clicked)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Txt As String = String.Join(";", p.Workbook.Worksheets.SelectMany(Function(w) w.Cells.Select(Function(c) c.Text)))
+            For Each t In {"S1", "S3", "ACC1", Tags(0), Tags(3)}
+                Assert.Contains(t, Txt)
+            Next
+        End Using
         f.cmdOK.PerformClick()
         Assert.Equal(Windows.Forms.DialogResult.OK, f.DialogResult)
         f.Close()

@@ -115,6 +115,27 @@ Public Class ImportTests
         CheckListImport(DefineSource("OPH", "OPH1", "OPHDS", "reader", "plant", "secret"), "OPH1")
     End Sub
 
+    ''' <summary>The check of a source whose server does not answer (no data file for it) fails and says why; no tag is listed.</summary>
+    <Fact>
+    Public Sub SourceCheckFailsWithoutItsServer()
+        Dim Log0 As Integer = LogText().Length
+        Using Boxes As New BoxAnswerer()
+            ' Saving asks whether to keep a source that does not answer: yes.
+            Dim frm = DefineSource("SQL", "SQL9", "PLANT", "reader", "NOSRV", "secret", NarrowBoxes())
+            frm.cmdCheck.PerformClick()
+            frm.Close()
+            Dim Said As String = String.Join(vbLf, Boxes.Texts) & LogText().Substring(Log0)
+            Assert.DoesNotContain(Msg(1399, -1), Said)
+            Assert.Contains("SQL9", Said)
+            Assert.Contains("'NOSRV' does not exist", LogText().Substring(Log0))
+        End Using
+        ReadSources("", "")
+        Dim Idx As Integer = GetSourceIdx("SQL9")
+        ReDim ImpTag(src.n)
+        LoadTagList(Idx)
+        Assert.True(ImpTag(Idx).XTAG Is Nothing OrElse String.Join("", ImpTag(Idx).XTAG.Cast(Of String)) = "")
+    End Sub
+
     ''' <summary>The reconciled streams go to an Access target: one row per stream, "R_" and its tag, at the end of the hour.</summary>
     <Fact>
     Public Sub ExportToAccessTarget()

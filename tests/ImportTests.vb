@@ -115,6 +115,27 @@ Public Class ImportTests
         CheckListImport(DefineSource("OPH", "OPH1", "OPHDS", "reader", "plant", "secret"), "OPH1")
     End Sub
 
+    ''' <summary>The check of a source whose server does not answer (no data file for it) fails and says why; no tag is listed.</summary>
+    <Fact>
+    Public Sub SourceCheckFailsWithoutItsServer()
+        Dim Log0 As Integer = LogText().Length
+        Using Boxes As New BoxAnswerer()
+            ' Saving asks whether to keep a source that does not answer: yes.
+            Dim frm = DefineSource("SQL", "SQL9", "PLANT", "reader", "NOSRV", "secret", NarrowBoxes())
+            frm.cmdCheck.PerformClick()
+            frm.Close()
+            Dim Said As String = String.Join(vbLf, Boxes.Texts) & LogText().Substring(Log0)
+            Assert.DoesNotContain(Msg(1399, -1), Said)
+            Assert.Contains("SQL9", Said)
+            Assert.Contains("'NOSRV' does not exist", LogText().Substring(Log0))
+        End Using
+        ReadSources("", "")
+        Dim Idx As Integer = GetSourceIdx("SQL9")
+        ReDim ImpTag(src.n)
+        LoadTagList(Idx)
+        Assert.True(ImpTag(Idx).XTAG Is Nothing OrElse String.Join("", ImpTag(Idx).XTAG.Cast(Of String)) = "")
+    End Sub
+
     ''' <summary>The reconciled streams go to an Access target: one row per stream, "R_" and its tag, at the end of the hour.</summary>
     <Fact>
     Public Sub ExportToAccessTarget()
@@ -170,6 +191,57 @@ Public Class ImportTests
                 Next r
                 Assert.True(Found, "R_" & Tags(s - 1))
             Next s
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Task > Import > values in the main window, as a user runs it: the balance time is confirmed in the picker, the
+    ''' hour's values come in from the Access source, the imports are listed on a sheet, and a box says they were entered.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportFromTheTaskMenu()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db)
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
+        TSK.AutoMode = False
+        Dim Boxes As New List(Of String)
+        Dim Answer As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Answer.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                        If TypeOf Frm Is frmDate Then
+                                            DirectCast(Frm, frmDate).cmdOK.PerformClick()
+                                            Exit For
+                                        ElseIf Frm.Visible AndAlso Frm.GetType().Name.Contains("MessageBox") Then
+                                            Boxes.Add(CStr(Frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetValue(Frm)))
+                                            Frm.Controls.OfType(Of Windows.Forms.Button)().First().PerformClick()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        Dim G As frmGUI = TestApp.MainWindow()
+        USR.ID = "TESTER"
+        G.SetAllMenus()
+        Assert.True(G.mnuTaskImport4.Enabled)
+        Answer.Start()
+        Try
+            G.mnuTaskImport4.PerformClick()
+        Finally
+            Answer.Stop()
+        End Try
+        AssertImported()
+        Assert.Equal(GetAppDateTimeShort(BalEnd), Left(BDT.BalTime2, 16))
+        Assert.False(BDT.Solved)
+        ' Asked first whether to list the imports (yes: the listing sheet), then told the values were entered.
+        Assert.Equal(2, Boxes.Count)
+        Assert.Contains(Msg(1659, -1), Boxes(0))
+        Assert.Contains(Msg(1159, -1), Boxes(1))
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Txt As String = String.Join(";", p.Workbook.Worksheets(Msg(1666, -1)).Cells.Select(Function(c) c.Text))
+            For Each t In Tags
+                Assert.Contains(t, Txt)
+            Next
         End Using
     End Sub
 
@@ -312,6 +384,16 @@ Public Class ImportTests
         GetType(Windows.Forms.DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.grdImp, {New Windows.Forms.DataGridViewCellEventArgs(5, 1)})
         Pick.Stop()
         Assert.Equal(Tags.OrderBy(Function(t) t).ToList(), Listed)
+        ' The Excel button lists the settings of every tab on sheets.
+        Dim Clicked As Date = Date.UtcNow.AddSeconds(-1)
+        f.cmdExcel.PerformClick()
+        Assert.True(File.GetLastWriteTimeUtc(G_Exc.PathXLS & G_Exc.NameXLS) >= Clicked)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Txt As String = String.Join(";", p.Workbook.Worksheets.SelectMany(Function(w) w.Cells.Select(Function(c) c.Text)))
+            For Each t In {"S1", "S3", "ACC1", Tags(0), Tags(3)}
+                Assert.Contains(t, Txt)
+            Next
+        End Using
         f.cmdOK.PerformClick()
         Assert.Equal(Windows.Forms.DialogResult.OK, f.DialogResult)
         f.Close()

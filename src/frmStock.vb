@@ -22,8 +22,8 @@ Public Class frmStock
         grdValues.RowHeadersVisible = False
         grdValues.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
         grdValues.Columns.Add("colName", Msg(1001, -1))
-        grdValues.Columns.Add("colUnit", Msg(276, -1))
-        grdValues.Columns.Add("colValue", Msg(721, -1))
+        grdValues.Columns.Add("colUnit", Msg(721, -1))
+        grdValues.Columns.Add("colValue", Msg(1626, -1))
         grdValues.Columns(0).ReadOnly = True
         grdValues.Columns(1).ReadOnly = True
         cmdOK.SetBounds(440, 324, 90, 28) : cmdOK.Text = "OK"

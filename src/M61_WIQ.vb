@@ -714,7 +714,7 @@ Module M61_WIQ
 
         '...Test data source
         K = UBound(strTagName)
-        Rtrn = IsSourceOK_Tags(IdxS, EndTime, SQL1, src.Cnn(IdxS), ErrMess)
+        Rtrn = IsSourceOK_Tags(IdxS, EndTime, "", src.Cnn(IdxS), ErrMess)
         If Rtrn = False Then
             ReDim dblValue(K)
             ErrMess = "Data source """ & src.ID(IdxS) & """ not open !"

@@ -127,7 +127,7 @@ Module M46_Group
             Array2D(a - 1, 0) = BDT.Reac.ID(BDT.RNode.Reac(Pos, b))
             Array2D(a - 1, 1) = BDT.Reac.Desc(BDT.RNode.Reac(Pos, b))
             Array2D(a - 1, 2) = ValTP.n
-            Array2D(a - 1, 3) = GetVarUnit("RE", 0)
+            Array2D(a - 1, 3) = GetVarUnit("RE")
 
         Next a
 
@@ -152,7 +152,7 @@ Module M46_Group
         Array2D(0, 0) = 1
         Array2D(0, 1) = Msg(2082)
         Array2D(0, 2) = ValTP.n
-        Array2D(0, 3) = GetVarUnit("MF", 0)
+        Array2D(0, 3) = GetVarUnit("MF")
 
         Array2D(1, 0) = 2
         Array2D(1, 1) = Msg(2083)

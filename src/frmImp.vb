@@ -64,7 +64,7 @@ Public Class frmImp
 
         CursorWait2Current()
         Try
-            Font = GetFontObj(Font, CFG.Charset, CFG.FName, 0)
+            Font = GetFontObj(Font, CFG.Charset, CFG.FName)
             G_LoadErr = False
 
             TaskChangedOld = TSK.TaskChanged
@@ -1419,7 +1419,7 @@ ExitFunc:
                             ' On invalid data, the position goes back to the previous stream and
                             ' its row, so the user stays on the data that failed.
                             L_RatePos = L_RatePos_Old       'odkreslamy tabele
-                            L_RowIdx = GetArrayIdx(0, BDT.Strm.ID(L_RatePos), Rate2D, 0)
+                            L_RowIdx = GetArrayIdx(0, BDT.Strm.ID(L_RatePos), Rate2D)
                         End If
                     ElseIf PAR.VarTP = "IMB" Then
                         AcceptImbals(L_RatePos_Old)                      'akceptacja danych dla bilansu strumieniowego (wpisanie strumienia z <stream> do RAM)
@@ -2052,8 +2052,8 @@ LBL_ERROR:
             Case 99                        'Table
 
                 strImp = Rate2D(RowIndex, ColIndex)
-                strSrc = GetSubstring(strImp, "[", "<", 0, 0)
-                strTarg = GetSubstring(Rate2D(RowIndex, ColIndex), "<", ">", 0, 0)
+                strSrc = GetSubstring(strImp, "[", "<")
+                strTarg = GetSubstring(Rate2D(RowIndex, ColIndex), "<", ">")
                 Select Case PAR.VarTP
                     Case "S"        'Table
                         If strSrc = "" Then
@@ -2197,8 +2197,8 @@ LBL_ERROR:
                 End If
             Case 9
                 strImp = Conc2D(RowIndex, ColIndex)
-                strSrc = GetSubstring(strImp, "[", "<", 0, 0) 'zwraca tekst od [ do <
-                strTarg = GetSubstring(Conc2D(RowIndex, ColIndex), "<", ">", 0, 0) 'zwraca tekst od < do >
+                strSrc = GetSubstring(strImp, "[", "<") 'zwraca tekst od [ do <
+                strTarg = GetSubstring(Conc2D(RowIndex, ColIndex), "<", ">") 'zwraca tekst od < do >
                 Select Case PAR.VarTP
                     Case "S"
                         If strSrc = "" Then

@@ -12,7 +12,7 @@ Dim k As Integer
         ' paths.
         On Error GoTo Errl
         CursorWait2Current()
-        Font = GetFontObj(Font, CFG.Charset, CFG.FName, 0)
+        Font = GetFontObj(Font, CFG.Charset, CFG.FName)
         FrmChanged = False
         L_Activated = False
         IgnoreClick = False
@@ -22,7 +22,7 @@ Dim k As Integer
         ProvideSources(B, NS)
         Q = PathTo.Conf & "DSOURCES.ACCDB"
         ' If ProvideSources returns no connection, the local DSOURCES.ACCDB is opened instead.
-        If B Is Nothing Then B = GetOleDbConnection("MDB", Q, "", "", "")
+        If B Is Nothing Then B = GetOleDbConnection("MDB", Q)
         ReDim optFormat(1), optBasis(5), optTimestamp(2)
         optFormat(0) = optFormat0 : optFormat(1) = optFormat1
         optTimestamp(0) = optTimestamp0 : optTimestamp(1) = optTimestamp1 : optTimestamp(2) = optTimestamp2

@@ -356,9 +356,9 @@ Partial Public Class frmSrc
         ' free, the last candidate, suffix 255, is returned.
         For i = 1 To 255
             S = FreeNm & CStr(i)
-            FreeNo = GetArrayIdx(0, S, FreeSources, 0)
+            FreeNo = GetArrayIdx(0, S, FreeSources)
             If FreeNo < 0 Then
-                FreeNo = GetArrayIdx(0, S, Grid2D, 0)
+                FreeNo = GetArrayIdx(0, S, Grid2D)
                 If FreeNo < 0 Then Exit For
             End If
         Next

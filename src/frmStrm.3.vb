@@ -416,7 +416,7 @@ Partial Public Class frmStrm
             TotalMW = TotalMW + MWCompVal(i) * CompMW(i)
         Next
         '------------------------------------------------------------------------------
-        Dim CBasTxt As String = GetSubstring(lblCVal1.Text, "[", "]", 0, 0)
+        Dim CBasTxt As String = GetSubstring(lblCVal1.Text, "[", "]")
         'the mixture given in %w
         For i = 0 To Count
             ' Base 0 example: 50 and 50 with MW 18 and 44 gives 50*18/(900+2200) = 0.29. A TotalMW

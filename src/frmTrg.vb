@@ -27,7 +27,7 @@ Public Class frmTrg
         ' restores the cursor.
         On Error GoTo PROC_EXIT
         Call CursorWait2Current()
-        Font = GetFontObj(Font, CFG.Charset, CFG.FName, 0)
+        Font = GetFontObj(Font, CFG.Charset, CFG.FName)
 
         ' Resize fires while the form is being built. While this flag is False, frmTrg_Resize
         ' returns at once, so the layout code never runs on half-set controls.
@@ -999,7 +999,7 @@ PROC_EXIT:
             j = GetArrayIdx(0, TRG.ID(i), SRCp, 0)
             If j >= 0 Then
                 'ij's are equal always if nothing is deleted before from BDSOURCES.SOURCES
-                k = GetArrayIdx(0, TRG.ID(i), TRGp, 0) + 1
+                k = GetArrayIdx(0, TRG.ID(i), TRGp) + 1
                 If k > 0 Then
                     r = SaveTarget(i, TRG.ID(i))         'IF target is founded THEN frmTrg.UPDATE (one record)
                 Else

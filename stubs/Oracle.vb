@@ -11,8 +11,6 @@ Namespace Oracle.ManagedDataAccess.Client
         Private mConn As String = ""
         Friend Inner As SqliteConnection
 
-        Public Sub New()
-        End Sub
         Public Sub New(connectionString As String)
             mConn = connectionString
         End Sub
@@ -60,7 +58,7 @@ Namespace Oracle.ManagedDataAccess.Client
             Try
                 Inner = ServerStandIn.OpenDatabase(DataSource)
             Catch ex As Exception
-                Throw New OracleException("ORA-12154: TNS:could not resolve the connect identifier specified (" & ex.Message & ")")
+                Throw New InvalidOperationException("ORA-12154: TNS:could not resolve the connect identifier specified (" & ex.Message & ")", ex)
             End Try
         End Sub
         Public Overrides Sub Close()
@@ -80,13 +78,6 @@ Namespace Oracle.ManagedDataAccess.Client
         Public Shadows Function CreateCommand() As OracleCommand
             Return New OracleCommand("", Me)
         End Function
-    End Class
-
-    Public Class OracleException
-        Inherits DbException
-        Public Sub New(message As String)
-            MyBase.New(message)
-        End Sub
     End Class
 
     Public Class OracleTransaction
@@ -126,11 +117,6 @@ Namespace Oracle.ManagedDataAccess.Client
         Private mConn As OracleConnection
         Private ReadOnly mParams As New OracleParameterCollection
 
-        Public Sub New()
-        End Sub
-        Public Sub New(cmdText As String)
-            CommandText = cmdText
-        End Sub
         Public Sub New(cmdText As String, conn As OracleConnection)
             CommandText = cmdText : mConn = conn
         End Sub
@@ -209,25 +195,14 @@ Namespace Oracle.ManagedDataAccess.Client
 
     Public Class OracleDataAdapter
         Inherits DbDataAdapter
-        Public Sub New()
-        End Sub
         Public Sub New(cmd As OracleCommand)
             SelectCommand = cmd
-        End Sub
-        Public Sub New(sql As String, conn As OracleConnection)
-            SelectCommand = New OracleCommand(sql, conn)
         End Sub
     End Class
 
     Public Class OracleClientFactory
         Inherits DbProviderFactory
         Public Shared ReadOnly Instance As New OracleClientFactory
-        Public Overrides Function CreateConnection() As DbConnection
-            Return New OracleConnection()
-        End Function
-        Public Overrides Function CreateCommand() As DbCommand
-            Return New OracleCommand()
-        End Function
     End Class
 End Namespace
 Namespace Oracle.ManagedDataAccess.Types

@@ -6,27 +6,17 @@ Imports StandIns
 Namespace PISDK
     Public Enum BoundaryTypeConstants
         btInside = 0
-        btOutside = 1
-        btInterpolated = 2
     End Enum
     Public Enum FilteredViewConstants
-        fvRemoveFiltered = 0
         fvShowFilteredState = 1
     End Enum
     Public Enum RetrievalTypeConstants
-        rtAuto = 0
         rtAtOrBefore = 1
-        rtBefore = 2
-        rtAtOrAfter = 3
-        rtAfter = 4
     End Enum
     Public Enum DataMergeConstants
-        dmErrorDuplicates = 0
-        dmInsertDuplicates = 1
         dmReplaceDuplicates = 2
     End Enum
     Public Enum DataRemovalConstants
-        drRemoveFirstOnly = 0
         drRemoveAll = 1
     End Enum
 
@@ -101,8 +91,8 @@ Namespace PISDK
     End Class
 
     Public Interface IPIData2
-        Function RecordedValues(StartTime As Object, EndTime As Object, Optional BoundaryType As BoundaryTypeConstants = BoundaryTypeConstants.btInside,
-                                Optional FilterExp As String = "", Optional ShowFiltered As FilteredViewConstants = FilteredViewConstants.fvRemoveFiltered) As PIValues
+        Function RecordedValues(StartTime As Object, EndTime As Object, BoundaryType As BoundaryTypeConstants,
+                                FilterExp As String, ShowFiltered As FilteredViewConstants) As PIValues
         Function ArcValue(TimeStamp As Object, Mode As RetrievalTypeConstants, Optional AsyncStatus As Object = Nothing) As PIValue
     End Interface
 
@@ -114,8 +104,8 @@ Namespace PISDK
             mData = d : mTag = tag
         End Sub
 
-        Public Function RecordedValues(StartTime As Object, EndTime As Object, Optional BoundaryType As BoundaryTypeConstants = BoundaryTypeConstants.btInside,
-                                       Optional FilterExp As String = "", Optional ShowFiltered As FilteredViewConstants = FilteredViewConstants.fvRemoveFiltered) As PIValues Implements IPIData2.RecordedValues
+        Public Function RecordedValues(StartTime As Object, EndTime As Object, BoundaryType As BoundaryTypeConstants,
+                                       FilterExp As String, ShowFiltered As FilteredViewConstants) As PIValues Implements IPIData2.RecordedValues
             Dim v As New PIValues
             For Each s In mData.Recorded(mTag, CDate(StartTime), CDate(EndTime))
                 v.Add(New PIValue(s.Value, s.Time))
@@ -129,11 +119,11 @@ Namespace PISDK
             Return New PIValue(s.Value, s.Time)
         End Function
 
-        Public Sub UpdateValue(NewValue As Object, TimeStamp As Object, Optional MergeType As DataMergeConstants = DataMergeConstants.dmErrorDuplicates, Optional AsyncStatus As Object = Nothing)
+        Public Sub UpdateValue(NewValue As Object, TimeStamp As Object, MergeType As DataMergeConstants, Optional AsyncStatus As Object = Nothing)
             mData.Put(mTag, CDate(TimeStamp), CDbl(Val(CStr(NewValue))))
         End Sub
 
-        Public Sub RemoveValues(StartTime As Object, EndTime As Object, Optional RemovalType As DataRemovalConstants = DataRemovalConstants.drRemoveAll, Optional AsyncStatus As Object = Nothing)
+        Public Sub RemoveValues(StartTime As Object, EndTime As Object, RemovalType As DataRemovalConstants, Optional AsyncStatus As Object = Nothing)
             mData.Remove(mTag, CDate(StartTime), CDate(EndTime))
         End Sub
     End Class

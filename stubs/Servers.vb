@@ -124,10 +124,6 @@ Namespace StandIns
             Return ""
         End Function
 
-        Public Function IsServerConnection(connStr As String) As Boolean
-            Return ServerKind(connStr) <> ""
-        End Function
-
         Private Function ConnPart(connStr As String, ParamArray keys() As String) As String
             For Each part As String In If(connStr, "").Split(";"c)
                 Dim i As Integer = part.IndexOf("="c)

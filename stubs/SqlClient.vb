@@ -7,7 +7,6 @@ Imports StandIns
 
 Namespace System.Data.SqlClient
     Public Enum SqlBulkCopyOptions
-        [Default] = 0
         KeepIdentity = 1
     End Enum
 

@@ -267,8 +267,8 @@ Partial Module M03_Declar2
                 WrdVal = Trim(WrkVct(j))
                 If WrdVal <> "" Then
 
-                    ' IsAppInt takes any text as 0, so the word must be a number itself: "-NOE"
-                    ' after a date was read as a one-minute step and lost its switch.
+                    ' Only a numeric word is the step (IsAppInt takes any text as 0), so a switch
+                    ' such as "-NOE" after the date stays a switch.
                     If IsNumeric(WrdVal) AndAlso IsAppInt(WrdVal, BufLen) Then
 
                         ' The interval is clamped to 1..1440 minutes, a whole day at most. Only

@@ -15,7 +15,7 @@ Public Module EditorTask
     ''' </summary>
     Public Sub LoadExample()
         TestApp.Start()
-        Dim Dir As String = Path.Combine(Path.GetTempPath(), "editortask")
+        Dim Dir As String = Path.Combine(ImportData.WorkDir, "EDITOR")
         Directory.CreateDirectory(Dir)
         File.Copy(TestApp.AppDir & "TASK/EXAMPLE.BDT", Path.Combine(Dir, "EXAMPLE.BDT"), True)
         WRK.Path = Dir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"

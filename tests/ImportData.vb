@@ -344,32 +344,6 @@ Public Module ImportData
         Assert.Equal(Average(3), BDT.T.InV(1), 6)
     End Sub
 
-    ''' <summary>Answers the message boxes the program shows while it lives (their first button, Yes or OK), as a user does.</summary>
-    Public Class BoxAnswerer
-        Implements IDisposable
-        Private ReadOnly Tick As New Timer With {.Interval = 100}
-        Public ReadOnly Texts As New List(Of String)
-
-        Public Sub New()
-            AddHandler Tick.Tick, Sub()
-                                      For Each f As Form In Application.OpenForms
-                                          If f.Visible AndAlso f.GetType().Name.Contains("MessageBox") Then
-                                              Texts.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.GetValue(f)))
-                                              Dim b = f.Controls.OfType(Of Button)().FirstOrDefault()
-                                              If b IsNot Nothing Then b.PerformClick() Else f.Close()
-                                              Exit For
-                                          End If
-                                      Next
-                                  End Sub
-            Tick.Start()
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Tick.Stop()
-            Tick.Dispose()
-        End Sub
-    End Class
-
     Public Function LogText() As String
         Return File.ReadAllText(RF.LOG)
     End Function

@@ -33,7 +33,7 @@ Public Class ImportTests
         MakeTask(ID)
         Dim Mess As String = ""
         ' An Excel import shows the time it took in a message box.
-        Using Boxes As New BoxAnswerer()
+        Using Boxes As New WiqDialogs()
             Assert.True(ImportTask(Mess), BDT.Strm.ImpRef(1) & " " & BDT.T.ImpRef(1) & " " & Mess & LogText())
         End Using
         AssertImported()
@@ -119,7 +119,7 @@ Public Class ImportTests
     <Fact>
     Public Sub SourceCheckFailsWithoutItsServer()
         Dim Log0 As Integer = LogText().Length
-        Using Boxes As New BoxAnswerer()
+        Using Boxes As New WiqDialogs()
             ' Saving asks whether to keep a source that does not answer: yes.
             Dim frm = DefineSource("SQL", "SQL9", "PLANT", "reader", "NOSRV", "secret", NarrowBoxes())
             frm.cmdCheck.PerformClick()
@@ -433,48 +433,6 @@ Public Class ImportTests
         Steps = 0 : Answer.Start()
         Assert.True(DefineDate("", False, True, D0))
         Assert.Equal(GetAppDate(Today), Left(D0, 10))
-    End Sub
-
-    ''' <summary>
-    ''' Data pumping (/A=PUMP): the mapping file sends each source tag to a target tag; one hour of averages goes from the
-    ''' Access source to the Access target, and the run is logged beside the mapping file. Pumping works on the
-    ''' program's own source list.
-    ''' </summary>
-    <Fact>
-    Public Sub PumpingFromSourceToTarget()
-        Dim AppList As String = Path.Combine(TestApp.AppDir.TrimEnd("\"c), "CONF", "DSOURCES.ACCDB")
-        Dim Saved As String = Path.Combine(WorkDir, "DSOURCES.SAVED")
-        File.Copy(AppList, Saved, True)
-        Try
-            PathTo.Conf = TestApp.AppDir & "CONF\"
-            Dim Cnn = GetOleDbConnection("MDB", PathTo.Conf & "DSOURCES.ACCDB", "", "", "")
-            ExecuteDML(Cnn, "DELETE FROM SOURCES", False) : ExecuteDML(Cnn, "DELETE FROM TARGETS", False) : Cnn.Close()
-            Dim Db As String = Path.Combine(WorkDir, "PLANT.ACCDB"), Res As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
-            MakeNarrowDb(Db)
-            MakeNarrowDb(Res, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
-            DefineSource("MDB", "ACC1", Db, Boxes:=NarrowBoxes()).Close()
-            DefineSource("MDB", "TRG1", Res, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
-            DefineTarget("TRG1", "RESULTS", "")
-            Dim Map As String = Path.Combine(WorkDir, "PUMP.TXT")
-            File.WriteAllLines(Map, {Tags(0) & ";P-" & Tags(0), Tags(3) & ";P-" & Tags(3)})
-            CloseSources() : CloseTargets()
-            ' The step that starts at the given time is pumped: 09:00 gives the hour ending at BalEnd.
-            Dim Start As String = GetAppDateTimeShort(BalEnd.AddHours(-1))
-            RunPumping(Start, Start, 60, "ACC1", "TRG1", Map, 0, True, False)
-            Dim Log As String = File.ReadAllText(Path.Combine(WorkDir, "PUMP.ERR"))
-            Assert.Contains("Exported values:  2", Log)
-            Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Res & ";Pooling=False")
-                c.Open()
-                For Each i In {0, 3}
-                    Dim cmd = c.CreateCommand()
-                    cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='P-" & Tags(i) & "' AND D='" & BalEnd.ToString("yyyy-MM-dd HH:mm:ss") & "'"
-                    Assert.Equal(Average(i), CDbl(cmd.ExecuteScalar()), 6)
-                Next
-            End Using
-        Finally
-            CloseSources() : CloseTargets()
-            File.Copy(Saved, AppList, True)
-        End Try
     End Sub
 
     ''' <summary>

@@ -263,7 +263,7 @@ Public Class ModesTests
         TSK.DLLMode = True
         Dim TaskFile As String = TaskCopy("MODESERR")
         Assert.Equal(1, OpenTask(Path.Combine(AppDir, "TASK", "NOSUCH.BDT")))
-        Dim Outside As String = Path.Combine(Path.GetTempPath(), "MODESERR.BDT")
+        Dim Outside As String = Path.Combine(WorkDir, "MODESERR.BDT")
         File.Copy(TaskFile, Outside, True)
         Try
             Assert.Equal(2, OpenTask(Outside))

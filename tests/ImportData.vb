@@ -119,17 +119,35 @@ Public Module ImportData
                 cmd.ExecuteNonQuery()
                 For i As Integer = 0 To Tags.Length - 1
                     For k As Integer = 0 To Readings(i).Length - 1
-                        cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture,
-                            "INSERT INTO {0} ({1}, {2}, {3}{4}) VALUES ('{5:yyyy-MM-dd HH:mm:ss}', '{6}', {7}{8})",
-                            Names(0), Names(1), Names(2), Names(3), Q1, ReadingTime(k), Tags(i), Readings(i)(k), Q2)
-                        cmd.ExecuteNonQuery()
+                        cmd.CommandText = String.Format("INSERT INTO {0} ({1}, {2}, {3}{4}) VALUES (@t, @tag, @v{5})",
+                                                        Names(0), Names(1), Names(2), Names(3), Q1, Q2)
+                        Run(cmd, ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss"), Tags(i), Readings(i)(k))
                     Next k
-                    cmd.CommandText = "INSERT INTO " & Names(4) & " VALUES ('" & Tags(i) & "', '" & If(i = 3, "C", "T/H") & "')"
-                    cmd.ExecuteNonQuery()
+                    cmd.CommandText = "INSERT INTO " & Names(4) & " VALUES (@tag, @t)"
+                    Run(cmd, If(i = 3, "C", "T/H"), Tags(i))
                 Next i
             End Using
         End Using
     End Sub
+
+    ''' <summary>Runs the command with the values @t, @tag and @v (those given).</summary>
+    Private Sub Run(ByVal cmd As SqliteCommand, ByVal T As String, ByVal Tag As String, Optional ByVal V As Object = Nothing)
+        cmd.Parameters.Clear()
+        cmd.Parameters.AddWithValue("@t", T) : cmd.Parameters.AddWithValue("@tag", Tag)
+        If V IsNot Nothing Then cmd.Parameters.AddWithValue("@v", V)
+        cmd.ExecuteNonQuery()
+    End Sub
+
+    ''' <summary>The value of Tag at Dtm in the table RESULTS (D, TAG, V) of an export target's database.</summary>
+    Public Function TargetValue(ByVal Res As String, ByVal Tag As String, ByVal Dtm As Date) As Double
+        Using C As New SqliteConnection("Data Source=" & Res & ";Pooling=False")
+            C.Open()
+            Dim Cmd = C.CreateCommand()
+            Cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG=@tag AND D=@t"
+            Cmd.Parameters.AddWithValue("@tag", Tag) : Cmd.Parameters.AddWithValue("@t", Dtm.ToString("yyyy-MM-dd HH:mm:ss"))
+            Return CDbl(Cmd.ExecuteScalar())
+        End Using
+    End Function
 
     ''' <summary>A workbook with the narrow sheet VTAB (D, TAG, V) of the readings and the sheet TAGS (TAG, UNIT).</summary>
     Public Sub MakeNarrowWorkbook(ByVal FilePath As String)
@@ -216,12 +234,11 @@ Public Module ImportData
                 cmd.ExecuteNonQuery()
                 For i As Integer = 0 To Tags.Length - 1
                     For k As Integer = 0 To Readings(i).Length - 1
-                        cmd.CommandText = String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO History VALUES ('{0}', '{1:yyyy-MM-dd HH:mm:ss}', {2})", Tags(i), ReadingTime(k), Readings(i)(k))
-                        cmd.ExecuteNonQuery()
+                        cmd.CommandText = "INSERT INTO History VALUES (@tag, @t, @v)"
+                        Run(cmd, ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss"), Tags(i), Readings(i)(k))
                     Next k
-                    cmd.CommandText = "INSERT INTO All_Tags VALUES ('" & Tags(i) & "'); INSERT INTO cfg_pt_name VALUES (" & i & ", '" & Tags(i) & "'); " &
-                                      "INSERT INTO pt_attrib VALUES (" & i & ", '" & If(i = 3, "C", "T/H") & "')"
-                    cmd.ExecuteNonQuery()
+                    cmd.CommandText = "INSERT INTO All_Tags VALUES (@tag); INSERT INTO cfg_pt_name VALUES (@v, @tag); INSERT INTO pt_attrib VALUES (@v, @t)"
+                    Run(cmd, If(i = 3, "C", "T/H"), Tags(i), i)
                 Next i
             End Using
         End Using

@@ -156,14 +156,9 @@ Public Class ImportTests
             Next s
         End Using
         RunExport(Nothing, False)
-        Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & f & ";Pooling=False")
-            c.Open()
-            For s As Integer = 1 To 3
-                Dim cmd = c.CreateCommand()
-                cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='R_" & Tags(s - 1) & "' AND D='" & BalEnd.ToString("yyyy-MM-dd HH:mm:ss") & "'"
-                Assert.Equal(BDT.Strm.OutV(s), CDbl(cmd.ExecuteScalar()), 4)
-            Next s
-        End Using
+        For s As Integer = 1 To 3
+            Assert.Equal(BDT.Strm.OutV(s), TargetValue(f, "R_" & Tags(s - 1), BalEnd), 4)
+        Next s
     End Sub
 
     ''' <summary>The reconciled streams go to an Excel target: rows of time, tag and value on the target sheet.</summary>

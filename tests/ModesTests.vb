@@ -81,15 +81,6 @@ Public Class ModesTests
         Return Res
     End Function
 
-    Private Shared Function TargetValue(ByVal Res As String, ByVal Tag As String, ByVal Dtm As Date) As Double
-        Using C As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Res & ";Pooling=False")
-            C.Open()
-            Dim Cmd = C.CreateCommand()
-            Cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='" & Tag & "' AND D='" & Dtm.ToString("yyyy-MM-dd HH:mm:ss") & "'"
-            Return CDbl(Cmd.ExecuteScalar())
-        End Using
-    End Function
-
     ''' <summary>
     ''' The start's work for the command line given (My.MyApplication.RunCommandLine); True when
     ''' the main window is to open.

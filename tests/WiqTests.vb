@@ -48,7 +48,8 @@ Public Class WiqTests
             c.Open()
             Using cmd = c.CreateCommand()
                 ' a gross error: FI-S3 reads 15 too low
-                cmd.CommandText = "UPDATE VTAB SET V = V - 15 WHERE TAG = 'FI-S3'"
+                cmd.CommandText = "UPDATE VTAB SET V = V - 15 WHERE TAG = @tag"
+                cmd.Parameters.AddWithValue("@tag", "FI-S3")
                 cmd.ExecuteNonQuery()
             End Using
         End Using

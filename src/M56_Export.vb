@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.Data.OleDb
-
 Namespace Torlafen.Net
 ''' <summary>Time stamp kinds of a target's rows: src.FMT 0 is one row per tag and time, 1 a wide table.</summary>
 Public Enum ETimeFlag
@@ -61,23 +59,6 @@ Module M56_Export
         If BDT.Exch.n > 0 Then Return "Q"
         Return ""
     End Function
-
-    ''' <summary>Stores the export reference ("Tag[Unit]") of a variable.</summary>
-    Public Sub SetVarExpRef(ByVal VarTP As String, ByVal Idx As Integer, ByVal Idx2 As Integer, ByVal strRef As String)
-        Select Case VarTP
-            Case "S", "MF", "HF", "M" : BDT.Strm.ExpTag(Idx) = strRef
-            Case "C" : BDT.C.ExpTag(Idx, Idx2) = strRef
-            Case "T" : BDT.T.ExpTag(Idx) = strRef
-            Case "P" : BDT.P.ExpTag(Idx) = strRef
-            Case "X" : BDT.X.ExpTag(Idx) = strRef
-            Case "EPS" : BDT.Eps.ExpTag(Idx) = strRef
-            Case "V" : BDT.A.ExpTag(Idx) = strRef
-            Case "RE" : BDT.RNode.ExpTagRE(Idx, Idx2) = strRef
-            Case "Q" : BDT.Exch.ExpTagQ(Idx) = strRef
-            Case "HTC" : BDT.Exch.ExpTagHTC(Idx) = strRef
-            Case "QMIN" : BDT.ExpQmin = strRef
-        End Select
-    End Sub
 
     ''' <summary>
     ''' The variables that go to the export target, one per column: rows 0 to 5 are the variable ID, description, unit,

@@ -300,7 +300,7 @@ Public Module ImportData
         Dim Mess As String = ""
         Assert.True(ImportTask(Mess), Mess & LogText())
         For s As Integer = 1 To 3
-            SetVarExpRef("S", s, 0, Tags(s - 1) & "[" & GetVarUnit("S", s) & "]")
+            BDT.Strm.ExpTag(s) = Tags(s - 1) & "[" & GetVarUnit("S", s) & "]"
         Next s
         Assert.Equal(0, RunBase(0))
         ' Reconciled: the node balances (the readings, 100 = 60 + 35 + 5, do not).

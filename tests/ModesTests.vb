@@ -106,7 +106,7 @@ Public Class ModesTests
         Dim Res As String = UseSourceAndTarget()
         MakeTask("ACC1")
         For s As Integer = 1 To 3
-            SetVarExpRef("S", s, 0, Tags(s - 1) & "[" & GetVarUnit("S", s) & "]")
+            BDT.Strm.ExpTag(s) = Tags(s - 1) & "[" & GetVarUnit("S", s) & "]"
         Next s
         BDT.ExpTarget = "TRG1"
         WRK.Path = Path.Combine(AppDir, "TASK") & "\" : WRK.JustName = "MODESAC"

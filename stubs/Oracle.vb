@@ -7,49 +7,19 @@ Imports StandIns
 
 Namespace Oracle.ManagedDataAccess.Client
     Public Class OracleConnection
-        Inherits DbConnection
-        Private mConn As String = ""
-        Friend Inner As SqliteConnection
+        Inherits ServerConnection
 
         Public Sub New(connectionString As String)
-            mConn = connectionString
+            MyBase.New(connectionString, Nothing)
         End Sub
-
-        Public Overrides Property ConnectionString As String
-            Get
-                Return mConn
-            End Get
-            Set(value As String)
-                mConn = value
-            End Set
-        End Property
-
-        Private Function Part(key As String) As String
-            For Each p As String In mConn.Split(";"c)
-                Dim i As Integer = p.IndexOf("="c)
-                If i > 0 AndAlso String.Equals(p.Substring(0, i).Trim(), key, StringComparison.OrdinalIgnoreCase) Then Return p.Substring(i + 1).Trim()
-            Next
-            Return ""
-        End Function
 
         Public Overrides ReadOnly Property DataSource As String
             Get
-                Return Part("Data Source")
-            End Get
-        End Property
-        Public Overrides ReadOnly Property Database As String
-            Get
-                Return Part("User ID")
-            End Get
-        End Property
-        Public Overrides ReadOnly Property ServerVersion As String
-            Get
-                Return "19.0.0.0.0"
-            End Get
-        End Property
-        Public Overrides ReadOnly Property State As ConnectionState
-            Get
-                Return If(Inner Is Nothing, ConnectionState.Closed, Inner.State)
+                For Each p As String In ConnectionString.Split(";"c)
+                    Dim i As Integer = p.IndexOf("="c)
+                    If i > 0 AndAlso String.Equals(p.Substring(0, i).Trim(), "Data Source", StringComparison.OrdinalIgnoreCase) Then Return p.Substring(i + 1).Trim()
+                Next
+                Return ""
             End Get
         End Property
 
@@ -60,11 +30,6 @@ Namespace Oracle.ManagedDataAccess.Client
             Catch ex As Exception
                 Throw New InvalidOperationException("ORA-12154: TNS:could not resolve the connect identifier specified (" & ex.Message & ")", ex)
             End Try
-        End Sub
-        Public Overrides Sub Close()
-            If Inner IsNot Nothing Then Inner.Close() : Inner = Nothing
-        End Sub
-        Public Overrides Sub ChangeDatabase(databaseName As String)
         End Sub
         Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As DbTransaction
             Return New OracleTransaction(Me, Inner.BeginTransaction())

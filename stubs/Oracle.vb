@@ -7,51 +7,19 @@ Imports StandIns
 
 Namespace Oracle.ManagedDataAccess.Client
     Public Class OracleConnection
-        Inherits DbConnection
-        Private mConn As String = ""
-        Friend Inner As SqliteConnection
+        Inherits ServerConnection
 
-        Public Sub New()
-        End Sub
         Public Sub New(connectionString As String)
-            mConn = connectionString
+            MyBase.New(connectionString, Nothing)
         End Sub
-
-        Public Overrides Property ConnectionString As String
-            Get
-                Return mConn
-            End Get
-            Set(value As String)
-                mConn = value
-            End Set
-        End Property
-
-        Private Function Part(key As String) As String
-            For Each p As String In mConn.Split(";"c)
-                Dim i As Integer = p.IndexOf("="c)
-                If i > 0 AndAlso String.Equals(p.Substring(0, i).Trim(), key, StringComparison.OrdinalIgnoreCase) Then Return p.Substring(i + 1).Trim()
-            Next
-            Return ""
-        End Function
 
         Public Overrides ReadOnly Property DataSource As String
             Get
-                Return Part("Data Source")
-            End Get
-        End Property
-        Public Overrides ReadOnly Property Database As String
-            Get
-                Return Part("User ID")
-            End Get
-        End Property
-        Public Overrides ReadOnly Property ServerVersion As String
-            Get
-                Return "19.0.0.0.0"
-            End Get
-        End Property
-        Public Overrides ReadOnly Property State As ConnectionState
-            Get
-                Return If(Inner Is Nothing, ConnectionState.Closed, Inner.State)
+                For Each p As String In ConnectionString.Split(";"c)
+                    Dim i As Integer = p.IndexOf("="c)
+                    If i > 0 AndAlso String.Equals(p.Substring(0, i).Trim(), "Data Source", StringComparison.OrdinalIgnoreCase) Then Return p.Substring(i + 1).Trim()
+                Next
+                Return ""
             End Get
         End Property
 
@@ -60,13 +28,8 @@ Namespace Oracle.ManagedDataAccess.Client
             Try
                 Inner = ServerStandIn.OpenDatabase(DataSource)
             Catch ex As Exception
-                Throw New OracleException("ORA-12154: TNS:could not resolve the connect identifier specified (" & ex.Message & ")")
+                Throw New InvalidOperationException("ORA-12154: TNS:could not resolve the connect identifier specified (" & ex.Message & ")", ex)
             End Try
-        End Sub
-        Public Overrides Sub Close()
-            If Inner IsNot Nothing Then Inner.Close() : Inner = Nothing
-        End Sub
-        Public Overrides Sub ChangeDatabase(databaseName As String)
         End Sub
         Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As DbTransaction
             Return New OracleTransaction(Me, Inner.BeginTransaction())
@@ -80,13 +43,6 @@ Namespace Oracle.ManagedDataAccess.Client
         Public Shadows Function CreateCommand() As OracleCommand
             Return New OracleCommand("", Me)
         End Function
-    End Class
-
-    Public Class OracleException
-        Inherits DbException
-        Public Sub New(message As String)
-            MyBase.New(message)
-        End Sub
     End Class
 
     Public Class OracleTransaction
@@ -126,11 +82,6 @@ Namespace Oracle.ManagedDataAccess.Client
         Private mConn As OracleConnection
         Private ReadOnly mParams As New OracleParameterCollection
 
-        Public Sub New()
-        End Sub
-        Public Sub New(cmdText As String)
-            CommandText = cmdText
-        End Sub
         Public Sub New(cmdText As String, conn As OracleConnection)
             CommandText = cmdText : mConn = conn
         End Sub
@@ -209,25 +160,14 @@ Namespace Oracle.ManagedDataAccess.Client
 
     Public Class OracleDataAdapter
         Inherits DbDataAdapter
-        Public Sub New()
-        End Sub
         Public Sub New(cmd As OracleCommand)
             SelectCommand = cmd
-        End Sub
-        Public Sub New(sql As String, conn As OracleConnection)
-            SelectCommand = New OracleCommand(sql, conn)
         End Sub
     End Class
 
     Public Class OracleClientFactory
         Inherits DbProviderFactory
         Public Shared ReadOnly Instance As New OracleClientFactory
-        Public Overrides Function CreateConnection() As DbConnection
-            Return New OracleConnection()
-        End Function
-        Public Overrides Function CreateCommand() As DbCommand
-            Return New OracleCommand()
-        End Function
     End Class
 End Namespace
 Namespace Oracle.ManagedDataAccess.Types

@@ -81,15 +81,6 @@ Public Class ModesTests
         Return Res
     End Function
 
-    Private Shared Function TargetValue(ByVal Res As String, ByVal Tag As String, ByVal Dtm As Date) As Double
-        Using C As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Res & ";Pooling=False")
-            C.Open()
-            Dim Cmd = C.CreateCommand()
-            Cmd.CommandText = "SELECT V FROM RESULTS WHERE TAG='" & Tag & "' AND D='" & Dtm.ToString("yyyy-MM-dd HH:mm:ss") & "'"
-            Return CDbl(Cmd.ExecuteScalar())
-        End Using
-    End Function
-
     ''' <summary>
     ''' The start's work for the command line given (My.MyApplication.RunCommandLine); True when
     ''' the main window is to open.
@@ -115,7 +106,7 @@ Public Class ModesTests
         Dim Res As String = UseSourceAndTarget()
         MakeTask("ACC1")
         For s As Integer = 1 To 3
-            SetVarExpRef("S", s, 0, Tags(s - 1) & "[" & GetVarUnit("S", s) & "]")
+            BDT.Strm.ExpTag(s) = Tags(s - 1) & "[" & GetVarUnit("S", s) & "]"
         Next s
         BDT.ExpTarget = "TRG1"
         WRK.Path = Path.Combine(AppDir, "TASK") & "\" : WRK.JustName = "MODESAC"
@@ -263,7 +254,7 @@ Public Class ModesTests
         TSK.DLLMode = True
         Dim TaskFile As String = TaskCopy("MODESERR")
         Assert.Equal(1, OpenTask(Path.Combine(AppDir, "TASK", "NOSUCH.BDT")))
-        Dim Outside As String = Path.Combine(Path.GetTempPath(), "MODESERR.BDT")
+        Dim Outside As String = Path.Combine(WorkDir, "MODESERR.BDT")
         File.Copy(TaskFile, Outside, True)
         Try
             Assert.Equal(2, OpenTask(Outside))

@@ -613,7 +613,7 @@ LError:
         If VectorsOrdered(Part, PartDbl, 1) Then   'calculate median:
             ' Even count: mean of the two middle items (n = 4 uses items 2 and 3). Odd count: the
             ' middle item (n = 5 uses item 3).
-            If iUdeNum \ 2 * 2 = iUdeNum Then
+            If (iUdeNum \ 2) * 2 = iUdeNum Then
                 dblMed = (PartDbl(iUdeNum \ 2) + PartDbl(iUdeNum \ 2 + 1)) / 2
             Else
                 dblMed = PartDbl(iUdeNum \ 2 + 1)

@@ -253,7 +253,7 @@ errHandler:
         WRK.JustName = wrn
     End Sub
     Private Sub cmdHelp_Click(sender As Object, e As EventArgs) Handles cmdHelp.Click
-        ShowHelpByID(Me, Me.Tag.ToString())
+        ShowHelpByID(Me, CStr(Me.Tag))
     End Sub
     '
     Private Sub Text11_GotFocus(sender As Object, e As EventArgs) Handles Text11.GotFocus

@@ -45,7 +45,7 @@ L0:
     Private Sub cmdHelp_Click(eventSender As Object, eventArgs As EventArgs) Handles cmdHelp.Click
 
 
-        ShowHelpByID(Me, Me.Tag.ToString())
+        ShowHelpByID(Me, CStr(Me.Tag))
 
     End Sub
     Private Sub cboHeat_SelectedIndexChanged(eventSender As Object, eventArgs As EventArgs) Handles cboHeat.SelectedIndexChanged

@@ -234,7 +234,7 @@ Partial Public Class frmStrm
     End Sub
 
     Private Sub cmdHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHelp.Click
-        ShowHelpByID(Me, Me.Tag.ToString)
+        ShowHelpByID(Me, CStr(Me.Tag))
     End Sub
 
     Private Sub cboStrmType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboStrmType.SelectedIndexChanged

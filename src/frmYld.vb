@@ -710,7 +710,7 @@ ErrorHandler:
         End Select
     End Sub
     Private Sub cmdHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHelp.Click
-        ShowHelpByID(Me, Me.Tag.ToString)
+        ShowHelpByID(Me, CStr(Me.Tag))
     End Sub
     Sub SetRepButtons()
         Select Case PAR.TabIdx

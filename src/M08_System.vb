@@ -329,6 +329,15 @@ Public Module M08_System
     ''' prefix. They reach the solver (SLV), the drawing (DRW) and the history (SQL).
     ''' </summary>
     Public Sub TaskCFG_Defaults()
+        ' A solver key that RECON.CFG lacks takes the program's default, not the value of the
+        ' task opened before.
+        Dim Kept As TypeCFG = CFG
+        CFG_Defaults()
+        Dim Def As TypeCFG = CFG
+        CFG = Kept
+        CFG.QXB = Def.QXB : CFG.QEB = Def.QEB : CFG.QNH = Def.QNH : CFG.SQP = Def.SQP : CFG.SQPD = Def.SQPD
+        CFG.IterMax = Def.IterMax : CFG.IterTwice = Def.IterTwice : CFG.EpsA = Def.EpsA : CFG.EpsR = Def.EpsR
+        CFG.StatusMax = Def.StatusMax
         Dim T As Dictionary(Of String, String) = CFG_Table(PathTo.Conf & "RECON.CFG")
         If T IsNot Nothing Then
             CFG_TakeSolver(T)

@@ -204,6 +204,17 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub TaskCfg_OfATaskWithoutOneKeepsNoLimitOfTheTaskBefore()
+        File.WriteAllLines(MainFile, {"[SOLVER]", "QXB=.002"})
+        Dim Before As String = WRK.Path & "T0.CFG"
+        File.WriteAllLines(Before, {"[SOLVER]", "ITERMAX=40", "QEB=.0001"})
+        Assert.True(TaskCFG_From(Before))
+        Assert.Equal(40, SLV.IterMax)
+        Assert.True(TaskCFG_From(WRK.Path & "T1.CFG"))
+        Assert.Equal(10, SLV.IterMax) : Assert.Equal(0.01, SLV.QEB) : Assert.Equal(0.002, SLV.QXB)
+    End Sub
+
+    <Fact>
     Public Sub UserCfg_IsMadeForANewUserAndReadBack()
         USR.ID = "JOE" : USR.Lang = 3 : ADM.FName = "Arial" : ADM.Charset = 238
         PathTo.UserDir = PathTo.User & "JOE\" : Directory.CreateDirectory(Path.Combine(AppDir, "USER", "JOE"))

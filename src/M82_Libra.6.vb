@@ -603,15 +603,11 @@ ByVal intDelimPos As Integer) As String
         ' Text without a comma is read with "." as the decimal point. Any comma switches to the
         ' current culture, so "1,5" means 1.5 only where the comma is the decimal separator.
         If strVal.IndexOf(",") < 0 Then
-            Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
+            Return Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
 System.Globalization.CultureInfo.InvariantCulture, dbl)
-            ' The result reports only that the text was not empty. Unparsable text returns True
-            ' with dbl left at 0 by TryParse.
-            Return strVal <> ""
         Else
-            Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
+            Return Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
 System.Globalization.CultureInfo.CurrentCulture, dbl)
-            Return strVal <> ""
         End If
     End Function
 

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Leftover gaps: the median that [AVG(...)] takes of an even number of readings and the Help
-''' button of an editor that gets no help topic.
+''' button of an editor that gets no help topic; readings that are not numbers.
 ''' </summary>
 Public Class GapsTests
 
@@ -51,6 +51,15 @@ Public Class GapsTests
             WorkMode.wMode = 0
             Directory.Delete(Dir, True)
         End Try
+    End Sub
+
+    ' A tag's readings are averaged as the rows of a source are imported (GetAgrValue): a
+    ' reading that is not a number ("Bad") is left out, not counted as 0.
+    <Fact>
+    Public Sub AverageOfReadingsSkipsTextThatIsNoNumber()
+        Dim OK As Boolean
+        Assert.Equal("15", GetAgrValue(0, "AVG", False, {"10", "Bad", "20"}, OK))
+        Assert.True(OK)
     End Sub
 
 End Class

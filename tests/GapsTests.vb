@@ -3,7 +3,8 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Leftover gaps: the median that [AVG(...)] takes of an even number of readings and the Help
-''' button of an editor that gets no help topic; readings that are not numbers.
+''' button of an editor that gets no help topic; readings that are not numbers; a variant run
+''' and closed through the Variants menu.
 ''' </summary>
 Public Class GapsTests
 
@@ -60,6 +61,53 @@ Public Class GapsTests
         Dim OK As Boolean
         Assert.Equal("15", GetAgrValue(0, "AVG", False, {"10", "Bad", "20"}, OK))
         Assert.True(OK)
+    End Sub
+
+    ' Variants (Pro: the test begins behind the edition check), through the menus: Solver >
+    ' Variants opens the variant editor (New, Open), S1 is raised to 104, Variants > Run > Start
+    ' saves and solves the variant (S1 reconciled to 104 - 4 * 9 / 8.5), Variants > Close puts
+    ' the task back.
+    <Fact>
+    Public Sub VariantRunFromItsMenuAndClosed()
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB")
+        TSK.AppVersion = 3 : TSK.AutoMode = False : WorkMode.wMode = 0
+        USR.ID = "PLANNER" : RGT.UserRank = 7
+        Dim G As frmGUI = MainWindow()
+        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI)
+        Try
+            Using D As New WiqDialogs
+                D.OnForm = Sub(F As Form)
+                               If TypeOf F Is frmVari Then
+                                   Dim V = DirectCast(F, frmVari)
+                                   V.txtHeader.Text = "More feed" : V.cboParam.SelectedIndex = 0
+                                   V.cmdNew.PerformClick()
+                                   V.List1.SelectedIndex = 0
+                                   V.cmdOpen.PerformClick()
+                               ElseIf TypeOf F Is frmSolver Then
+                                   DirectCast(F, frmSolver).cmdOK.PerformClick()
+                               Else
+                                   F.Close()
+                               End If
+                           End Sub
+                G.SetAllMenus()
+                G.mnuSolver19.PerformClick()
+                Assert.True(G_VariMode)
+                Assert.Equal(1, BDT.Vari.ID)
+                BDT.Strm.InV(1) = 104
+                G.SetAllMenus() : G.SetMenuVariants()
+                G.mnuVariSolver0.PerformClick()
+                Assert.Equal(104 - 4 * 9 / 8.5, BDT_Solv.Strm.OutV(1), 6)
+                Assert.Equal("3", CStr(G.mnuVariSolver0.Tag))
+                G.mnuVariants8.PerformClick()
+                Assert.False(G_VariMode)
+                Assert.Equal(100.0, BDT.Strm.InV(1))
+                Assert.False(D.Texts.Any(Function(t) t.StartsWith("EXCEPTION") OrElse t.Contains("Error")), String.Join(vbLf, D.Texts))
+            End Using
+        Finally
+            TSK.AppVersion = 0
+            WorkMode.wMode = 0 : G_VariMode = False
+        End Try
     End Sub
 
 End Class

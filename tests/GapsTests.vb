@@ -54,13 +54,24 @@ Public Class GapsTests
         End Try
     End Sub
 
-    ' A tag's readings are averaged as the rows of a source are imported (GetAgrValue): a
-    ' reading that is not a number ("Bad") is left out, not counted as 0.
+    ' Text that is not a number is no value: a tag's reading "Bad" is left out of the average
+    ' taken as the rows of a source are imported (GetAgrValue), not counted as 0; the header
+    ' line of a simulation's scenario table (<task>@S1.DAT) is no scenario.
     <Fact>
-    Public Sub AverageOfReadingsSkipsTextThatIsNoNumber()
+    Public Sub TextThatIsNoNumberIsNoValue()
         Dim OK As Boolean
         Assert.Equal("15", GetAgrValue(0, "AVG", False, {"10", "Bad", "20"}, OK))
         Assert.True(OK)
+        Directory.CreateDirectory(Dir)
+        Try
+            WRK.Path = Dir & "\" : WRK.JustName = "SIMTASK"
+            File.WriteAllLines(Path.Combine(Dir, "SIMTASK@S1.DAT"), {"S<S1>", "100", "110"})
+            Dim SimData(,) As String = Nothing
+            SimulationsArray2("1", SimData)
+            Assert.Equal({"100", "110"}, SimData.Cast(Of String)())
+        Finally
+            Directory.Delete(Dir, True)
+        End Try
     End Sub
 
     ' Variants (Pro: the test begins behind the edition check), through the menus: Solver >

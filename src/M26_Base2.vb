@@ -276,7 +276,7 @@ Module M26_Base2
          src.USR(I) = Arr2D(I - 1, 2)
          src.SRV(I) = Arr2D(I - 1, 3)
          'source
-         src.PSW(I) = GetCodedBF("ENCRYPTION_KEY_PLACEHOLDER", Arr2D(I - 1, 4), "D")
+         src.PSW(I) = GetCodedBF("http://www.vendor.example", Arr2D(I - 1, 4), "D")
          src.VTAB(I) = Arr2D(I - 1, 5)
          src.TCOL(I) = Arr2D(I - 1, 6)
          src.DCOL(I) = Arr2D(I - 1, 7)

@@ -1,0 +1,26 @@
+''' <summary>
+''' Faults found in the final check of issues 2, 4, 5 and 6.
+''' </summary>
+Public Class Verify2Tests
+    Implements IDisposable
+
+    Public Sub New()
+        ImportData.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ImportData.Finish()
+    End Sub
+
+    ''' <summary>
+    ''' A source's password, stored Blowfish-coded in DSOURCES.ACCDB, reads back as typed.
+    ''' </summary>
+    <Fact>
+    Public Sub SourcePasswordReadsBackAsSaved()
+        MakeNarrowDb(IO.Path.Combine(StandIns.ServerStandIn.DataFolder, "SQLSRV.DB"))
+        DefineSource("SQL", "SQLPW", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes()).Close()
+        ReadSources("", "")
+        Assert.Equal("secret", src.PSW(GetSourceIdx("SQLPW")))
+    End Sub
+
+End Class

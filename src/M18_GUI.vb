@@ -498,10 +498,11 @@ Partial Module M18_GUI
             Exit Sub
         Else
             Dim rad As Double
-            rad = Math.Sqrt((newBox.X1 - X) * (newBox.X1 - X) + (newBox.Y1 - Y) * (newBox.Y1 - Y))
-            GUI.rCirc(BDT.Exch.n) = rad
+            ' The release point is a window point; newBox counts from below the menu bar.
+            rad = Math.Sqrt((newBox.X1 - X) * (newBox.X1 - X) + (newBox.Y1 - (Y - G_MenuH)) * (newBox.Y1 - (Y - G_MenuH)))
+            GUI.rCirc(BDT.Exch.n) = rad / ZM.FactX
             ' Screen to drawing units: ZM.X1 + screen / FactX. With ZM.X1=50, FactX=2 and screen
-            ' 100 the result is 100. The radius is stored without this conversion.
+            ' 100 the result is 100; the radius is divided by FactX alike.
             GUI.xCTR(BDT.Exch.n) = ZM.X1 + newBox.X1 / ZM.FactX
             GUI.yCTR(BDT.Exch.n) = ZM.Y1 + newBox.Y1 / ZM.FactY
             DrawExch(BDT.Exch.n, DRW.FNode, 0)

@@ -288,8 +288,9 @@ Partial Public Class frmGUI
                 ' from a point on the box.
                 If XOLD < CInt(X1) Then XOLD = X1
                 If XOLD > CInt(X2) Then XOLD = X2
-                If YOLD < CInt(Y1) Then YOLD = Y1
-                If YOLD > CInt(Y2) Then YOLD = Y2
+                ' The frame is in drawing-area coordinates, the pointer's Y counts the menu bar.
+                If YOLD < CInt(Y1) + G_MenuH Then YOLD = Y1 + G_MenuH
+                If YOLD > CInt(Y2) + G_MenuH Then YOLD = Y2 + G_MenuH
             Case Else : ErrBeep()
         End Select
 

@@ -1,0 +1,89 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+
+''' <summary>
+''' Schema editing with the mouse as the main window's own handlers take it: the menu item picks
+''' the mode, presses, moves and releases go to the window, and the dialogs the program opens are
+''' answered. Runs on the example task.
+''' </summary>
+Public Class Gui3Tests
+
+    Public Sub New()
+        EditorTask.LoadExample()
+    End Sub
+
+    Private Shared Sub Mouse(ByVal F As frmGUI, ByVal Handler As String, ByVal X As Integer, ByVal Y As Integer)
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        GetType(Control).GetMethod(Handler, Flags).Invoke(F, {New MouseEventArgs(MouseButtons.Left, 1, X, Y + G_MenuH, 0)})
+    End Sub
+
+    Private Shared Sub Drag(ByVal F As frmGUI, ByVal X1 As Integer, ByVal Y1 As Integer, ByVal X2 As Integer, ByVal Y2 As Integer)
+        Mouse(F, "OnMouseDown", X1, Y1)
+        Mouse(F, "OnMouseMove", (X1 + X2) \ 2, (Y1 + Y2) \ 2)
+        Mouse(F, "OnMouseMove", X2, Y2)
+        Mouse(F, "OnMouseUp", X2, Y2)
+    End Sub
+
+    ''' <summary>
+    ''' A stream from N3's lower edge, bent once, to N2's right edge: named and accepted in its
+    ''' editor, it joins the task with its segments and is saved.
+    ''' </summary>
+    <Fact>
+    Public Sub StreamDrawnBetweenTwoNodes()
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.DescForm()
+        F.SetAllMenus()
+        F.mnuStreams0.PerformClick()
+        OnDialog(Of frmName)(Sub(D) D.cmdOK.PerformClick())
+        OnDialog(Of frmStrm)(Sub(D) D.cmdOK.PerformClick())
+        For Each P As Point In {New Point(470, 79), New Point(470, 130), New Point(359, 130)}
+            Drag(F, P.X, P.Y, P.X, P.Y)
+        Next
+        Assert.Equal(7, BDT.Strm.n)
+        Assert.Equal("S7", BDT.Strm.ID(7))
+        Assert.Equal("N3", BDT.Node.ID(BDT.SN1(7)))
+        Assert.Equal("N2", BDT.Node.ID(BDT.SN2(7)))
+        Assert.Equal(2, GUI.PPL(7))
+        Assert.Equal(130.0, GUI.Y2F(7, 1), 0)
+        Task_Save()
+        Assert.Contains("""S7"",1,", IO.File.ReadAllText(WRK.Path.Replace("\", "/") & "EXAMPLE.BDT"))
+    End Sub
+
+    ''' <summary>
+    ''' At zoom 2, an exchanger drawn from its centre out by 50 pixels gets the radius 25, and a
+    ''' note dragged by (60, 40) pixels moves by (30, 20) in the task.
+    ''' </summary>
+    <Fact>
+    Public Sub ExchangerAndNoteTakeThePointersSize()
+        Dim F As frmGUI = TestApp.MainWindow()
+        BDT.T.n = 2 : UpdateArrays()
+        BDT.T.ID(1) = "T1" : BDT.T.Tp(1) = ValTP.f : BDT.T.ID(2) = "T2" : BDT.T.Tp(2) = ValTP.f
+        ZM.FactX = 2 : ZM.FactY = 2
+        F.SetAllMenus()
+        F.mnuExchangers0.PerformClick()
+        OnDialog(Of frmName)(Sub(D) D.cmdOK.PerformClick())
+        OnDialog(Of frmExch)(Sub(D)
+                                 D.txtArea.Text = "10"
+                                 PickInSelec("S2", "S5", "IG(T)", "T1", "IG(T)", "T2", "IG(T)", "T2", "IG(T)", "T1")
+                                 D.cmdHotStrm.PerformClick() : D.cmdColdStrm.PerformClick()
+                                 For Row As Integer = 0 To 1
+                                     ClickCell(D.grdExcH, Row, 1) : ClickCell(D.grdExcH, Row, 2)
+                                 Next
+                                 For Row As Integer = 0 To 1
+                                     ClickCell(D.grdExcC, Row, 1) : ClickCell(D.grdExcC, Row, 2)
+                                 Next
+                                 D.cmdOK.PerformClick()
+                             End Sub)
+        Drag(F, 600, 300, 630, 340)
+        Assert.Equal(2, BDT.Exch.n)
+        Assert.Equal(25.0, GUI.rCirc(2), 1)
+        Assert.Equal(300.0, GUI.xCTR(2), 1)
+
+        F.mnuDesc1.PerformClick()
+        Dim X As Double = GUI.X1D(1), Y As Double = GUI.Y1D(1)
+        Drag(F, CInt(X * 2), CInt(Y * 2), CInt(X * 2) + 60, CInt(Y * 2) + 40)
+        Assert.Equal(X + 30, GUI.X1D(1), 0)
+        Assert.Equal(Y + 20, GUI.Y1D(1), 0)
+    End Sub
+
+End Class

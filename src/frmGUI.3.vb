@@ -551,12 +551,10 @@ Partial Public Class frmGUI
 		Val = GetMax(Val, vsbGui.Minimum)
 		vsbGui.Value = Val : vsbGui.Tag = Trim(vsbGui.Value.ToString)
 
-		' Maxima are stored only while maximized. HScrollChanged uses them as the base for both
-		' window states.
-		If Me.WindowState = FormWindowState.Maximized Then
-			G_hsbGuiMax = hsbGui.Maximum
-			G_vsbGuiMax = vsbGui.Maximum
-		End If
+		' The maxima do not depend on the window's size; the scroll handlers use them as the base
+		' for both window states (under Mono the window may never report Maximized).
+		G_hsbGuiMax = hsbGui.Maximum
+		G_vsbGuiMax = vsbGui.Maximum
 
 		L_DontScroll = False
 

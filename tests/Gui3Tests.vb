@@ -86,4 +86,18 @@ Public Class Gui3Tests
         Assert.Equal(Y + 20, GUI.Y1D(1), 0)
     End Sub
 
+    ''' <summary>
+    ''' The horizontal scroll bar moves the view by the step of its thumb, also in a window that is
+    ''' not maximized (under Mono's Xvfb the main window never is).
+    ''' </summary>
+    <Fact>
+    Public Sub ScrollBarMovesTheView()
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.WindowState = FormWindowState.Normal
+        ZM.NScreens = 5 : ZM.MenuPres = 1
+        F.GUI_SetScrolls()
+        F.hsbGui.Value = 200
+        Assert.Equal(200.0, ZM.X1, 0)
+    End Sub
+
 End Class

@@ -2,8 +2,6 @@ Namespace Torlafen.Net
 Partial Public Class frmImp1
     Inherits System.Windows.Forms.Form
 
-    Private Property comboBox As System.Windows.Forms.ComboBox
-
     ''' <summary>
     ''' Runs its body only on the first activation. Resize is skipped until L_Activated is set, so
     ''' this is where the first layout happens.

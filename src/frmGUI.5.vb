@@ -305,12 +305,13 @@ L0:
     End Sub
 
     Public Sub SetMenuTaskImport()
-        ' Ns counts streams and all measured items. Items 4, 6 and 7 need at least one.
+        ' Ns counts streams and all measured items. Items 4, 6, 7 and 9 need at least one.
         Dim Ns As Integer = BDT.Strm.n + BDT.T.n + BDT.P.n + BDT.X.n + BDT.nEnS + BDT.A.n
         mnuTaskImport0.Enabled = mnuTask8.Enabled
         mnuTaskImport1.Enabled = mnuTask8.Enabled
         mnuTaskImport3.Enabled = mnuTask8.Enabled
         mnuTaskImport4.Enabled = mnuTask8.Enabled And Ns > 0
+        mnuTaskImport9.Enabled = mnuTask8.Enabled And Ns > 0
         mnuTaskImport6.Enabled = mnuTask8.Enabled And Ns > 0
         mnuTaskImport7.Enabled = mnuTask8.Enabled And Ns > 0
     End Sub

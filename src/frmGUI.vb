@@ -699,11 +699,11 @@ Partial Public Class frmGUI
 
     ''' <summary>
     ''' Import: 0 the import settings of the whole task (frmImp), 1 sources and tags renamed en
-    ''' bloc (frmImpST), 3 an import unit changed (frmImpMU), 4 the measured values imported for a
+    ''' bloc (frmImpST), 3 an import unit changed (frmImpMU), 4 and 9 the measured values imported for a
     ''' balance time, 6 the import report, 7 the check of the task's sources.
     ''' </summary>
     Private Sub mnuTaskImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuTaskImport0.Click, mnuTaskImport1.Click,
-            mnuTaskImport3.Click, mnuTaskImport4.Click, mnuTaskImport6.Click, mnuTaskImport7.Click
+            mnuTaskImport3.Click, mnuTaskImport4.Click, mnuTaskImport6.Click, mnuTaskImport7.Click, mnuTaskImport9.Click
         Dim Res As DialogResult
         Select Case ItemIndex(sender, "mnuTaskImport")
             Case 0
@@ -711,7 +711,7 @@ Partial Public Class frmGUI
                 Res = New frmImp().ShowDialog(Me)
             Case 1 : Res = New frmImpST().ShowDialog(Me)
             Case 3 : Res = New frmImpMU().ShowDialog(Me)
-            Case 4
+            Case 4, 9
                 Dim Mess As String = "", Entered As Boolean
                 Dim Imported As Boolean = IsImportOK(Me, 0, 0, False, Mess)
                 VerifyImpValues(Imported, 0, Entered, Mess)

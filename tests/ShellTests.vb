@@ -191,4 +191,31 @@ Public Class ShellTests
         Assert.Contains("Professional version required for an automatic mode", IO.File.ReadAllText(LogFile))
     End Sub
 
+    ''' <summary>
+    ''' Task > Import > From PI (item 9) behind the edition check, as a user runs it: the task's references name a PI
+    ''' source, the balance time is confirmed in the picker, and the hour's values come in from the PI server.
+    ''' </summary>
+    <Fact>
+    Public Sub TaskImportItem9ImportsThePIValues()
+        ImportData.Start()
+        Try
+            MakeHistorian("PISRV")
+            Dim Boxes As New Dictionary(Of Integer, String) From {{10, "PI"}, {11, "TAG"}, {12, "TIME"}, {13, "VALUE"}}
+            DefineSource("PIS", "PI1", "", Srv:="PISRV", Boxes:=Boxes).Close()
+            MakeTask("PI1")
+            BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
+            TSK.AutoMode = False
+            Dim G As frmGUI = TestApp.MainWindow()
+            USR.ID = "TESTER"
+            G.SetAllMenus()
+            Assert.True(G.mnuTaskImport9.Enabled)
+            Using Answers As New WiqDialogs With {.OnForm = Sub(Frm) If TypeOf Frm Is frmDate Then DirectCast(Frm, frmDate).cmdOK.PerformClick()}
+                G.mnuTaskImport9.PerformClick()
+            End Using
+            AssertImported()
+        Finally
+            ImportData.Finish()
+        End Try
+    End Sub
+
 End Class

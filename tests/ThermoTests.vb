@@ -67,15 +67,29 @@ Public Class ThermoTests
         ' Region 5 at 0.5 MPa, 1500 K.
         Assert.Equal(5219768.55, GetEnthWater(-3, 1500, 500000, 0, 0, CErr), 0)
         Assert.Equal(9654.08875, GetEntroWater3(1500, 500000, X, ErrNum) * 1000, 3)
-        ' Saturated liquid and vapour at 1 MPa (steam tables: 762.5 and 2777.1 kJ/kg), and the
+        ' Saturated liquid and vapour at 1 MPa (IF97: 762.68 kJ/kg; steam tables: 2777.1 kJ/kg), and the
         ' viscosity of liquid water at 25 °C, 0.1 MPa (IAPWS 2008: 890.0 µPa s).
-        Assert.Equal(762510, GetEnthWater(-1, 0, 1000000, 1, 0, CErr), 100.0)
+        Assert.Equal(762683, GetEnthWater(-1, 0, 1000000, 1, 0, CErr), 100.0)
         Assert.Equal(2777100, GetEnthWater(-1, 0, 1000000, 0, 0, CErr), 100.0)
         Dim XE As Double, Dens As Double
         Assert.Equal(0.00089, GetViscWater(-3, 298.15, 100000, 0, XE, Dens, CErr), 6)
         ' Above the critical pressure there is no saturation line.
         GetST(0, -1, 25000000, CErr)
         Assert.True(CErr)
+    End Sub
+
+    ' Liquid water at 3 MPa, 500 K through the program's steam calls (IF97 table 5: h 975.542 kJ/kg,
+    ' v 0.00120242 m3/kg, s 2.58042 kJ/(kg K), cp 4.65581 kJ/(kg K)); every region-1 term counts here.
+    <Fact>
+    Public Sub Steam_LiquidAt500K3MPa_MatchesIF97()
+        TestApp.Start()
+        Dim H, V, X, S, Visc, Cp As Double, Reg As Integer
+        Assert.Equal(0, CalcSteam3(3000000, 500, H, V, X, Reg, S))
+        Assert.Equal(975.542, H, 3)
+        Assert.Equal(0.00120242, V, 8)
+        Assert.Equal(2.58042, S, 5)
+        Assert.Equal(0, CalcSteam3X(3000000, 500, V, X, Visc, Cp, Reg, S))
+        Assert.Equal(4.65581, Cp, 5)
     End Sub
 
     ' Accessories > steam at saturation: in the mode that computes the temperature, a pressure
@@ -92,9 +106,9 @@ Public Class ThermoTests
             TypeInto(F, "txtP", "1000")
             TypeInto(F, "txtX", "100")
             Assert.Equal("179.886", F.lblV3.Text)
-            Assert.Equal(762554, Val(F.lblV7.Text), 0)
-            Assert.Equal(2138.1, Val(F.lblV8.Text), 1)
-            Assert.Equal(887.5, Val(F.lblV9.Text), 1)
+            Assert.Equal(762683, Val(F.lblV7.Text), 0)
+            Assert.Equal(2138.4, Val(F.lblV8.Text), 1)
+            Assert.Equal(887.1, Val(F.lblV9.Text), 1)
             TypeInto(F, "txtX", "0")
             Assert.Equal(2777120, Val(F.lblV7.Text), 0)
             Assert.Equal(5.145, Val(F.lblV9.Text), 3)

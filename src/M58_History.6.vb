@@ -469,6 +469,7 @@ Finished:
         Dim In2dA(,) As String, Out2DA(,) As String, Sum2DA(,) As String
         Dim Flow As Double, Flow2 As Double
         Dim EBImbalM As Double, EBImbalF As Double
+        Dim SumIn() As Double, SumOut() As Double
 
         ' Lets pending window messages run before the wait cursor is shown.
         Windows.Forms.Application.DoEvents()
@@ -501,8 +502,6 @@ Finished:
             Next Col
 
         Next Row
-        In2d(RngRow, 1) = Round(Val(In2d(RngRow, 1)))
-        In2d(RngRow, 2) = Round(Val(In2d(RngRow, 2)))
 
         RngRow = UBound(Out2D, 1)
 
@@ -525,14 +524,19 @@ Finished:
                 Out2D(RngRow, Col) = PutDot(Out2D(RngRow, Col))
             Next Col
         Next Row
-        Out2D(RngRow, 1) = Round(Val(Out2D(RngRow, 1)))
-        Out2D(RngRow, 2) = Round(Val(Out2D(RngRow, 2)))
 
+        ' The flows are summed as numbers, as the node's own balance sums them (the rows hold
+        ' rounded texts); only the totals shown are rounded.
+        Call NodeCBal2(NodePos, InputVals, False, In2dA, Out2DA, Sum2DA, SumIn, SumOut)
         n = UBound(In2d, 1)
-        EBImbalM = Val(In2d(n, 1))
-        EBImbalF = Val(Out2D(RngRow, 1))
+        EBImbalM = SumIn(0)
+        EBImbalF = SumOut(0)
         dblIn = Val(In2d(n, 2))
         dblOut = Val(Out2D(RngRow, 2))
+        In2d(n, 1) = Round(EBImbalM)
+        In2d(n, 2) = Round(dblIn)
+        Out2D(RngRow, 1) = Round(EBImbalF)
+        Out2D(RngRow, 2) = Round(dblOut)
         Call NodeImbal(0, EBImbalM, EBImbalF, dblIn, dblOut, AbsImbal, RelImbal, Sum2D)
 
         RestoreCursor()

@@ -223,6 +223,34 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ' System > Data > Balance, reconciled values, on the reconciled example: the plant's inlets
+    ' and outlets are the same 15.06 kg/s; the totals are the flows' sums, not the sums of the
+    ' rounded rows (7.40 + 7.67, 10.0 + 5.02), and the error is zero.
+    <Fact>
+    Public Sub EnvironmentBalance_OfTheReconciledExampleIsZero()
+        SolveExample()
+        Dim Rows As New List(Of String)
+        Dim T As New Timer() With {.Interval = 200}
+        AddHandler T.Tick, Sub()
+                               Dim F As frmBal = Application.OpenForms.OfType(Of frmBal).FirstOrDefault()
+                               If F Is Nothing Then Exit Sub
+                               T.Stop()
+                               F.optData1.Checked = True
+                               For Each G As DataGridView In {F.grdIn, F.grdOut, F.grdSum}
+                                   Rows.Add(String.Join(" ", G.Rows.Cast(Of DataGridViewRow).Select(Function(R) R.Cells(1).FormattedValue)))
+                               Next
+                               F.Close()
+                           End Sub
+        Try
+            T.Start()
+            TestApp.MainWindow().mnuSystemData7.PerformClick()
+            Assert.Equal({"7.40 7.67 15.1", "10.0 5.02 15.1", "0"}, Rows)
+        Finally
+            T.Stop()
+            Reset()
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Behind the edition check: a template group made on tab 2 (its name and its sheet's typed),
     ''' its references written into the sheet, then the group produced on tab 0 for a day: the

@@ -269,10 +269,11 @@ Sub ConvertXlsxToHtml(ByVal reportXlsx As String, ByRef reportHtml As String)
     Dim aExcWB As New Spire.Xls.Workbook
     aExcWB.LoadFromFile(reportXlsx)
 
-    Dim reportName As String = M02_Declar.G_Exc.JustNameXLS
-    If Not IsReportKilled(Nothing, ".HTML") Then ErrBeep()
-    reportHtml = M02_Declar.G_Exc.PathXLS & reportName & ".HTML"        'new HTML
+    ' The HTML and the PDF are named from the workbook converted, beside it.
+    reportHtml = Path.ChangeExtension(reportXlsx, ".HTML")        'new HTML
     aExcWB.SaveToFile(reportHtml, Spire.Xls.FileFormat.Html)             'vyrobi htmlpre vsetky worksheets !!!
+
+    aExcWB.SaveToFile(Path.ChangeExtension(reportXlsx, ".PDF"), Spire.Xls.FileFormat.PDF)      'vyrobi pdf pre vsetky worksheets !!!
 End Sub
     'ok:
 Sub SaveSheetsHTML(ByVal Frm As Form, ByVal vTitle() As String, ByVal vSheet() As String, ByVal aaCol()() As String,

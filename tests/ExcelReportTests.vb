@@ -146,6 +146,30 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Results to Excel and HTML, then the automatic report, shown without an Excel viewer: the
+    ''' report's HTML and PDF are written beside its workbook, and PRINT.HTML keeps the results.
+    ''' </summary>
+    <Fact>
+    Public Sub ShownReport_IsConvertedBesideItsWorkbook()
+        SolveExample("14.12.2026", Sub()
+                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
+                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
+                                   End Sub)
+        Try
+            UserFolders()
+            TestApp.MainWindow().SolverReport_Click(0)
+            Dim PrintHtml As String = Path.Combine(G_Exc.PathXLS, G_Exc.JustNameXLS & ".HTML")
+            Dim Results As String = File.ReadAllText(PrintHtml)
+            TestApp.MainWindow().SolverReport_Click(4)
+            Assert.Equal(Results, File.ReadAllText(PrintHtml))
+            Assert.Contains("REPORT", File.ReadAllText(WRK.Path & WRK.JustName & ".HTML"))
+            Assert.True(File.Exists(WRK.Path & WRK.JustName & ".PDF"))
+        Finally
+            Reset()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReviewSheets_ShowTheTaskNumbers()
         SolveExample()

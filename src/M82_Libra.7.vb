@@ -716,14 +716,6 @@ L0:
 
     Public Function IsFileOpen(excelPath As String) As Boolean
 
-        Try
-            Dim xlApp As New Microsoft.Office.Interop.Excel.Application
-            xlApp.Visible = True
-            xlApp.Workbooks.Open(excelPath)
-            Return True
-        Catch ex As Exception
-        End Try
-
         Dim blnOpen As Boolean = False
         Dim fs As FileStream = Nothing
 

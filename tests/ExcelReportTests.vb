@@ -170,6 +170,24 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Solver > Reports > Report template: the task's template, which nothing holds open, is
+    ''' shown as any workbook is without an Excel viewer, as HTML beside it.
+    ''' </summary>
+    <Fact>
+    Public Sub ReportTemplate_IsShown()
+        SolveExample("14.12.2026", Sub()
+                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
+                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
+                                   End Sub)
+        Try
+            TestApp.MainWindow().SolverReport_Click(3)
+            Assert.Contains("REPORT", File.ReadAllText(WRK.Path & WRK.JustName & "~TMPT.HTML"))
+        Finally
+            Reset()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReviewSheets_ShowTheTaskNumbers()
         SolveExample()

@@ -185,7 +185,7 @@ Function AnalProp(ByVal strFile As String, ByVal intParIdx As Integer, ByVal str
       Call RedimPreserveStr2(strPrint, intRows, 2)
       Call SortAndOrderArray(0, strPrint, 0)
       PropRows = CType(strPrint.Clone(), String(,))
-      PropTitle = {UCase(Msg(1043, -1)) & ": " & PomVarName, Msg(1035, -1), "%", Msg(124, -1)}
+      PropTitle = {UCase(Msg(1043, -1)) & ": " & Trim(PomWher), Msg(1035, -1), "%", Msg(124, -1)}
 
      'Prepare
       ReDim Tmp(intRows)
@@ -439,7 +439,7 @@ Function AnalSen(ByVal strFile As String, ByVal intParIdx As Integer, ByVal strM
     ReDim strNoteTmp(-1, -1)
     PomError0 = AnalSen2(intParIdx, intRows, PomVarUT, PomVarFact, strNoteTmp)
     SenRows = CType(strNoteTmp.Clone(), String(,))
-    SenTitle = {UCase(Msg(1064, -1)) & ": " & PomVarName, Msg(1035, -1), Msg(1046, -1), Msg(164, -1), Msg(124, -1)}
+    SenTitle = {UCase(Msg(1064, -1)) & ": " & Trim(PomWher), Msg(1035, -1), Msg(1046, -1), Msg(164, -1), Msg(124, -1)}
     ' AnalSen2 returns True (-1) only when at least one row was filled, so with no rows nothing is
     ' printed between the headers.
     If PomError0 = True Then

@@ -188,6 +188,28 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Property estimation and sensitivity of the computed S3, to Excel (RunProp and RunSen offer
+    ''' it after the report): each sheet's title names the variable.
+    ''' </summary>
+    <Fact>
+    Public Sub AnalysisSheets_NameTheirVariable()
+        Assert.Equal(0, SolverTask.Solve(True))
+        BDT = CloneObj(BDT_Anal)
+        TSK.DLLMode = True
+        Try
+            For Each Run In {Tuple.Create(1043, "PRP"), Tuple.Create(1064, "SEN")}
+                If Run.Item2 = "PRP" Then AnalProp(RF.PRP, 1, "S3") : PropExcel() Else AnalSen(RF.SEN, 1, "S3") : SenExcel()
+                Using P As New ExcelPackage(Written())
+                    Dim Cells = P.Workbook.Worksheets(Run.Item2).Cells.Select(Function(c) c.Text)
+                    Assert.Contains(UCase(Msg(Run.Item1, -1)) & ": S3", Cells)
+                End Using
+            Next
+        Finally
+            TSK.DLLMode = False
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReviewSheets_ShowTheTaskNumbers()
         SolveExample()

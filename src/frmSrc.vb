@@ -73,10 +73,10 @@ Partial Public Class frmSrc
     Private L_Activated As Boolean
     Private SRC_Old As M02_Declar.TypeSRC
     ''' <summary>
-    ''' Both arrays are Nothing until they are assigned, so a character check that uses them before
-    ''' then throws NullReferenceException.
+    ''' The characters the file box refuses: a folder's path (dBase, text) and a file's full path
+    ''' (Access, Excel) alike may hold none of the characters invalid in a path.
     ''' </summary>
-    Private L_InvalidPathChars() As Char, L_InvalidFileChars() As Char
+    Private L_InvalidPathChars() As Char = IO.Path.GetInvalidPathChars(), L_InvalidFileChars() As Char = IO.Path.GetInvalidPathChars()
     ''' <summary>
     ''' This array is Nothing until it is assigned.
     ''' </summary>

@@ -210,6 +210,44 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Behind the edition check: Program > Administration > Data sources, a workbook's and a text
+    ''' folder's path typed key by key into the file box of the Excel and Text tabs.
+    ''' </summary>
+    <Fact>
+    Public Sub SourceFileBox_TakesATypedPath()
+        ImportData.Start()
+        Dim Typed As New List(Of String)
+        Dim T As New Timer() With {.Interval = 200}
+        AddHandler T.Tick, Sub()
+                               Dim F As frmSrc = Application.OpenForms.OfType(Of frmSrc).FirstOrDefault()
+                               If F Is Nothing Then Exit Sub
+                               T.Stop()
+                               Try
+                                   For Each Tab As String In {"XLS", "TXT"}
+                                       F.tabSource.SelectedTab = F.tabSource.TabPages(Tab)
+                                       Dim Text As String = ""
+                                       For Each Key As Char In "C:\DATA\PLANT.XLSX"
+                                           Dim E As New KeyPressEventArgs(Key)
+                                           GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.txtGrid1, {E})
+                                           Text &= E.KeyChar
+                                       Next
+                                       Typed.Add(Text)
+                                   Next
+                               Finally
+                                   F.Close()
+                               End Try
+                           End Sub
+        Try
+            T.Start()
+            TestApp.MainWindow().mnuProgramAdmin8.PerformClick()
+            Assert.Equal({"C:\DATA\PLANT.XLSX", "C:\DATA\PLANT.XLSX"}, Typed)
+        Finally
+            T.Stop()
+            ImportData.Finish()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReviewSheets_ShowTheTaskNumbers()
         SolveExample()

@@ -1932,7 +1932,7 @@ LBL_ERROR:
                                 ' basis.
                                 If BDT.EnS(intTarg) = 1 _
                                     Then strCmp = GetHFlowUnit(BDT.U.Flow, BDT.U.Heat) _
-                                    Else strCmp = GetStreamUnit(SEL.DstTP, BDT.FlowBas(intTarg))
+                                    Else strCmp = GetStreamUnit(SEL.DstTP, BDT.FlowBas(intTarg), False)
                             End If
                             ' With BalBas 4, the unit list is "CTU" no matter which stream symbol
                             ' applies.
@@ -1981,7 +1981,7 @@ LBL_ERROR:
                                     SEL.SelID = Trim(Str(BDT.FlowBas(intTarg)))
                                     DLOGmanipulacja = SelectDialogForm.ShowDialog()
                                     If DLOGmanipulacja = Windows.Forms.DialogResult.Cancel Then Exit Sub
-                                    strCmp = GetStreamUnit(GetStrmSymbol(intTarg), Val(SEL.SelID))
+                                    strCmp = GetStreamUnit(GetStrmSymbol(intTarg), Val(SEL.SelID), False)
                                     SEL.SelID = strCmp
                                     SEL.DstTP = GetStrmSymbol(intTarg) & "U*"
                                 Else
@@ -2115,10 +2115,9 @@ LBL_ERROR:
         '===== updatowaie importa w RAM
         If Trim(Rate2D(RowIndex, 4)) = "" Then                                  'Źródło
         ElseIf Trim(Rate2D(RowIndex, 5)) = "" Then                              'Tag
-        ElseIf Trim(Rate2D(RowIndex, 6)) = "" Then                              'Jm
         Else
-            ' The packed import reference is rebuilt only once source, tag and unit are all
-            ' filled.
+            ' The packed import reference is rebuilt once source and tag are filled; a blank unit
+            ' takes the variable's task unit there.
             Update_Ref(L_RatePos, RowIndex)                                     'L_RatePos ustawiane w FillConc() w celu znalezienia odpowiedniego vectora <RE> i <T>
         End If
 

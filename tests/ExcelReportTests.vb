@@ -248,6 +248,59 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Behind the edition check: Task > Import > Import settings. The source and the tag picked in
+    ''' the selector for a stream without an import reference are kept, with the task's unit, when
+    ''' its unit cell is left blank: after OK the stream imports the average of its tag. Another
+    ''' stream's unit cell, after the flow basis choice ("&lt;...&gt;", mass), lists the task's mass
+    ''' flow units.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportSettings_KeepAPickedSourceAndTag()
+        ImportData.Start()
+        Try
+            Dim Db As String = Path.Combine(ImportData.WorkDir, "PLANT.ACCDB")
+            MakeNarrowDb(Db)
+            DefineSource("MDB", "ACC1", Db, Boxes:=NarrowBoxes()).Close()
+            MakeTask("ACC1")
+            BDT.Strm.ImpRef(3) = "" : BDT.Strm.Desc = {"", "", "", ""}
+            PAR.TabIdx = 0 : PAR.VarTP = "S" : PAR.VarIdx = 0
+            Dim F As New frmImp
+            F.Show()
+            Application.DoEvents()
+            ' What each selector that opens is given: the item picked, or "" to read it and close.
+            Dim Picks As New Queue(Of String)({"ACC1", Tags(2), "<...>", Nothing, ""})
+            Dim Listed As New List(Of String)
+            Dim T As New Timer() With {.Interval = 100}
+            AddHandler T.Tick, Sub()
+                                   Dim Sel As frmSelec = Application.OpenForms.OfType(Of frmSelec).FirstOrDefault()
+                                   If Sel Is Nothing OrElse Not Sel.Visible Then Exit Sub
+                                   Dim Pick As String = Picks.Dequeue()
+                                   Listed.Clear()
+                                   For Each It As ListViewItem In Sel.lvwTag0.Items
+                                       Listed.Add(It.Text)
+                                       If Pick IsNot Nothing Then It.Selected = (It.Text = Pick)
+                                   Next
+                                   If Pick = "" AndAlso Pick IsNot Nothing Then Sel.Close() Else Sel.TakeItem()
+                               End Sub
+            T.Start()
+            For Each Cell In {(4, 2), (5, 2), (6, 1)}
+                GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.grdImp, {New DataGridViewCellEventArgs(Cell.Item1, Cell.Item2)})
+            Next
+            T.Stop()
+            Assert.Contains(BDT.U.Flow, Listed)
+            F.cmdOK.PerformClick()
+            F.Close()
+            Dim SrcID As String = "", Tag As String = "", Unit As String = ""
+            IMP_Unpack(BDT.Strm.ImpRef(3), "", SrcID, Tag, Unit, "", "", "")
+            Assert.Equal(("ACC1", Tags(2), BDT.U.Flow), (SrcID, Tag, Unit))
+            Assert.True(ImportTask(""))
+            Assert.Equal(Average(2), BDT.Strm.InV(3), 6)
+        Finally
+            ImportData.Finish()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReviewSheets_ShowTheTaskNumbers()
         SolveExample()

@@ -211,8 +211,8 @@ Public Class ExcelReportTests
     End Sub
 
     ''' <summary>
-    ''' Behind the edition check: Program > Administration > Data sources, a workbook's and a text
-    ''' folder's path typed key by key into the file box of the Excel and Text tabs.
+    ''' Behind the edition check, as the administrator: Program > Administration > Data sources, a
+    ''' path typed key by key into the file box of the Excel and Text tabs.
     ''' </summary>
     <Fact>
     Public Sub SourceFileBox_TakesATypedPath()
@@ -238,12 +238,18 @@ Public Class ExcelReportTests
                                    F.Close()
                                End Try
                            End Sub
+        Dim G As frmGUI = TestApp.MainWindow()
         Try
+            USR.ID = "ADMIN"
+            G.SetAllMenus()
+            Assert.True(G.mnuProgramAdmin8.Enabled)
             T.Start()
-            TestApp.MainWindow().mnuProgramAdmin8.PerformClick()
+            G.mnuProgramAdmin8.PerformClick()
             Assert.Equal({"C:\DATA\PLANT.XLSX", "C:\DATA\PLANT.XLSX"}, Typed)
         Finally
             T.Stop()
+            USR.ID = ""
+            G.SetAllMenus()
             ImportData.Finish()
         End Try
     End Sub

@@ -146,6 +146,167 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Results to Excel and HTML, then the automatic report, shown without an Excel viewer: the
+    ''' report's HTML and PDF are written beside its workbook, and PRINT.HTML keeps the results.
+    ''' </summary>
+    <Fact>
+    Public Sub ShownReport_IsConvertedBesideItsWorkbook()
+        SolveExample("14.12.2026", Sub()
+                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
+                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
+                                   End Sub)
+        Try
+            UserFolders()
+            TestApp.MainWindow().SolverReport_Click(0)
+            Dim PrintHtml As String = Path.Combine(G_Exc.PathXLS, G_Exc.JustNameXLS & ".HTML")
+            Dim Results As String = File.ReadAllText(PrintHtml)
+            TestApp.MainWindow().SolverReport_Click(4)
+            Assert.Equal(Results, File.ReadAllText(PrintHtml))
+            Assert.Contains("REPORT", File.ReadAllText(WRK.Path & WRK.JustName & ".HTML"))
+            Assert.True(File.Exists(WRK.Path & WRK.JustName & ".PDF"))
+        Finally
+            Reset()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Solver > Reports > Report template: the task's template, which nothing holds open, is
+    ''' shown as any workbook is without an Excel viewer, as HTML beside it.
+    ''' </summary>
+    <Fact>
+    Public Sub ReportTemplate_IsShown()
+        SolveExample("14.12.2026", Sub()
+                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
+                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
+                                   End Sub)
+        Try
+            TestApp.MainWindow().SolverReport_Click(3)
+            Assert.Contains("REPORT", File.ReadAllText(WRK.Path & WRK.JustName & "~TMPT.HTML"))
+        Finally
+            Reset()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Property estimation and sensitivity of the computed S3, to Excel (RunProp and RunSen offer
+    ''' it after the report): each sheet's title names the variable.
+    ''' </summary>
+    <Fact>
+    Public Sub AnalysisSheets_NameTheirVariable()
+        Assert.Equal(0, SolverTask.Solve(True))
+        BDT = CloneObj(BDT_Anal)
+        TSK.DLLMode = True
+        Try
+            For Each Run In {Tuple.Create(1043, "PRP"), Tuple.Create(1064, "SEN")}
+                If Run.Item2 = "PRP" Then AnalProp(RF.PRP, 1, "S3") : PropExcel() Else AnalSen(RF.SEN, 1, "S3") : SenExcel()
+                Using P As New ExcelPackage(Written())
+                    Dim Cells = P.Workbook.Worksheets(Run.Item2).Cells.Select(Function(c) c.Text)
+                    Assert.Contains(UCase(Msg(Run.Item1, -1)) & ": S3", Cells)
+                End Using
+            Next
+        Finally
+            TSK.DLLMode = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the edition check, as the administrator: Program > Administration > Data sources, a
+    ''' path typed key by key into the file box of the Excel and Text tabs.
+    ''' </summary>
+    <Fact>
+    Public Sub SourceFileBox_TakesATypedPath()
+        ImportData.Start()
+        Dim Typed As New List(Of String)
+        Dim T As New Timer() With {.Interval = 200}
+        AddHandler T.Tick, Sub()
+                               Dim F As frmSrc = Application.OpenForms.OfType(Of frmSrc).FirstOrDefault()
+                               If F Is Nothing Then Exit Sub
+                               T.Stop()
+                               Try
+                                   For Each Tab As String In {"XLS", "TXT"}
+                                       F.tabSource.SelectedTab = F.tabSource.TabPages(Tab)
+                                       Dim Text As String = ""
+                                       For Each Key As Char In "C:\DATA\PLANT.XLSX"
+                                           Dim E As New KeyPressEventArgs(Key)
+                                           GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.txtGrid1, {E})
+                                           Text &= E.KeyChar
+                                       Next
+                                       Typed.Add(Text)
+                                   Next
+                               Finally
+                                   F.Close()
+                               End Try
+                           End Sub
+        Dim G As frmGUI = TestApp.MainWindow()
+        Try
+            USR.ID = "ADMIN"
+            G.SetAllMenus()
+            Assert.True(G.mnuProgramAdmin8.Enabled)
+            T.Start()
+            G.mnuProgramAdmin8.PerformClick()
+            Assert.Equal({"C:\DATA\PLANT.XLSX", "C:\DATA\PLANT.XLSX"}, Typed)
+        Finally
+            T.Stop()
+            USR.ID = ""
+            G.SetAllMenus()
+            ImportData.Finish()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the edition check: Task > Import > Import settings. The source and the tag picked in
+    ''' the selector for a stream without an import reference are kept, with the task's unit, when
+    ''' its unit cell is left blank: after OK the stream imports the average of its tag. Another
+    ''' stream's unit cell, after the flow basis choice ("&lt;...&gt;", mass), lists the task's mass
+    ''' flow units.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportSettings_KeepAPickedSourceAndTag()
+        ImportData.Start()
+        Try
+            Dim Db As String = Path.Combine(ImportData.WorkDir, "PLANT.ACCDB")
+            MakeNarrowDb(Db)
+            DefineSource("MDB", "ACC1", Db, Boxes:=NarrowBoxes()).Close()
+            MakeTask("ACC1")
+            BDT.Strm.ImpRef(3) = "" : BDT.Strm.Desc = {"", "", "", ""}
+            PAR.TabIdx = 0 : PAR.VarTP = "S" : PAR.VarIdx = 0
+            Dim F As New frmImp
+            F.Show()
+            Application.DoEvents()
+            ' What each selector that opens is given: the item picked, or "" to read it and close.
+            Dim Picks As New Queue(Of String)({"ACC1", Tags(2), "<...>", Nothing, ""})
+            Dim Listed As New List(Of String)
+            Dim T As New Timer() With {.Interval = 100}
+            AddHandler T.Tick, Sub()
+                                   Dim Sel As frmSelec = Application.OpenForms.OfType(Of frmSelec).FirstOrDefault()
+                                   If Sel Is Nothing OrElse Not Sel.Visible Then Exit Sub
+                                   Dim Pick As String = Picks.Dequeue()
+                                   Listed.Clear()
+                                   For Each It As ListViewItem In Sel.lvwTag0.Items
+                                       Listed.Add(It.Text)
+                                       If Pick IsNot Nothing Then It.Selected = (It.Text = Pick)
+                                   Next
+                                   If Pick = "" AndAlso Pick IsNot Nothing Then Sel.Close() Else Sel.TakeItem()
+                               End Sub
+            T.Start()
+            For Each Cell In {(4, 2), (5, 2), (6, 1)}
+                GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.grdImp, {New DataGridViewCellEventArgs(Cell.Item1, Cell.Item2)})
+            Next
+            T.Stop()
+            Assert.Contains(BDT.U.Flow, Listed)
+            F.cmdOK.PerformClick()
+            F.Close()
+            Dim SrcID As String = "", Tag As String = "", Unit As String = ""
+            IMP_Unpack(BDT.Strm.ImpRef(3), "", SrcID, Tag, Unit, "", "", "")
+            Assert.Equal(("ACC1", Tags(2), BDT.U.Flow), (SrcID, Tag, Unit))
+            Assert.True(ImportTask(""))
+            Assert.Equal(Average(2), BDT.Strm.InV(3), 6)
+        Finally
+            ImportData.Finish()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReviewSheets_ShowTheTaskNumbers()
         SolveExample()
@@ -219,6 +380,34 @@ Public Class ExcelReportTests
             Assert.Equal(BDT.Strm.OutV(3), CDbl(F.grdOut.Rows(0).Cells(1).Value), 1)
         Finally
             F.Close()
+            Reset()
+        End Try
+    End Sub
+
+    ' System > Data > Balance, reconciled values, on the reconciled example: the plant's inlets
+    ' and outlets are the same 15.06 kg/s; the totals are the flows' sums, not the sums of the
+    ' rounded rows (7.40 + 7.67, 10.0 + 5.02), and the error is zero.
+    <Fact>
+    Public Sub EnvironmentBalance_OfTheReconciledExampleIsZero()
+        SolveExample()
+        Dim Rows As New List(Of String)
+        Dim T As New Timer() With {.Interval = 200}
+        AddHandler T.Tick, Sub()
+                               Dim F As frmBal = Application.OpenForms.OfType(Of frmBal).FirstOrDefault()
+                               If F Is Nothing Then Exit Sub
+                               T.Stop()
+                               F.optData1.Checked = True
+                               For Each G As DataGridView In {F.grdIn, F.grdOut, F.grdSum}
+                                   Rows.Add(String.Join(" ", G.Rows.Cast(Of DataGridViewRow).Select(Function(R) R.Cells(1).FormattedValue)))
+                               Next
+                               F.Close()
+                           End Sub
+        Try
+            T.Start()
+            TestApp.MainWindow().mnuSystemData7.PerformClick()
+            Assert.Equal({"7.40 7.67 15.1", "10.0 5.02 15.1", "0"}, Rows)
+        Finally
+            T.Stop()
             Reset()
         End Try
     End Sub

@@ -283,7 +283,7 @@ Partial Module M05_Common
         Array2D(0, 0) = "0.001"
         Array2D(0, 1) = Msg(1726, -1) ' = "1/1000 - very precise work, hard to satisfy)"
         Array2D(1, 0) = "0.01"
-        Array2D(1, 1) = PrunedText(Msg(1660, -1), "&") '        = "1/100 - reasonable level of precision"
+        Array2D(1, 1) = Msg(1727, -1) '        = "1/100 - reasonable level of precision"
         Array2D(2, 0) = "0.05"
         Array2D(2, 1) = Msg(2295, -1) '        = "5/100 - reasonable level of precision"
         Array2D(3, 0) = "0.1"

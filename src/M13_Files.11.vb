@@ -23,7 +23,7 @@ Namespace Torlafen.Net
 				G_SB.PrintLine(FileNum, " ")
 				G_SB.PrintLine(FileNum, " " + PutSpaces(UCase(Msg(1666))))
 				G_SB.PrintLine(FileNum, " ")
-				Ln2 = FmtTxt(Msg(184), MaxLen + 1, True) & FmtTxt(Msg(121), 5, True) & FmtTxt(Msg(164), 11, True) & FmtTxt(Msg(202), 33, True) & FmtTxt(Msg(205), 11, True) & FmtTxt(Msg(2127), MaxLen + 5, True)
+				Ln2 = FmtTxt(Msg(184), MaxLen + 1, True) & FmtTxt(Msg(121), 5, True) & FmtTxt(Msg(953), 11, True) & FmtTxt(Msg(202), 33, True) & FmtTxt(Msg(205), 11, True) & FmtTxt(Msg(2127), MaxLen + 5, True)
 				G_SB.PrintLine(FileNum, " " + Ln2)
 				G_SB.PrintLine(FileNum, " " & New String("-"c, Len(Ln2)))
 			End If

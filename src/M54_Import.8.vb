@@ -182,7 +182,7 @@ Partial Module M54_Import
             Case 6
                 GetQminDesc = Msg(2028, -1)
             Case 7
-                GetQminDesc = Msg(1073, -1)
+                GetQminDesc = Msg(2029, -1)
             Case 8
                 GetQminDesc = Msg(2051, -1)
             Case 9

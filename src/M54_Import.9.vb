@@ -210,7 +210,7 @@ Partial Module M54_Import
         BDT.BalTime1 = GetBalTime1(BDT.BalTime2)
         APP_DoEvents()
         CursorWait2Current()
-        strS = Msg(1401, -1) & ": " & Msg(1879, -1) & " ..."
+        strS = Msg(460, -1) & ": " & Msg(1879, -1) & " ..."
         If Frm IsNot Nothing Then GUI_MessBar(strS, 4)
         ' Under G_NoCalc one available source is enough; otherwise every source must be available.
         If FromIdx = 0 Then
@@ -325,7 +325,7 @@ Partial Module M54_Import
     
     ' With no missing and no zero values, the user is asked before exporting.
     If G_Miss2D(0, 0) = "" AndAlso G_Zero2D(0, 0) = "" Then
-      If Not AnswerIsYes(Msg(963, -1), Msg(1659, -1) & " ?", 1) Then Return
+      If Not AnswerIsYes(Msg(963, -1), PrunedText(Msg(1090, -1), "&") & " ?", 1) Then Return
     End If
     
     Dim ImpTime As String = GetBalInterval2(BDT.BalTime2)

@@ -525,7 +525,7 @@ Err_Renamed:
                                     IsHistStorageDefined = True
                                 End If
                             Else
-                                Mess = Msg(979, -1) & " " & src.ID(p) & ": " & vbCrLf & Msg(1428, -1) & DBSourceName & "' !"
+                                Mess = Msg(719, -1) & " " & src.ID(p) & ": " & vbCrLf & Msg(1428, -1) & DBSourceName & "' !"
                             End If
                         Else
                             Mess = Msg(881, -1) & " " & src.ID(p) & " ! "

@@ -677,7 +677,7 @@ ErrLbl:
         If CSng(SLV.SRatio) = CSng(Val("0.001")) Then
             Me.Text += " (" & Msg(1726, -1) & ")"
         ElseIf CSng(SLV.SRatio) = CSng(Val("0.01")) Then
-            Me.Text += " (" & PrunedText(Msg(1660, -1), "&") & ")"
+            Me.Text += " (" & Msg(1727, -1) & ")"
         ElseIf CSng(SLV.SRatio) = CSng(Val("0.05")) Then
             Me.Text += " (" & Msg(2295, -1) & ")"
         ElseIf CSng(SLV.SRatio) = CSng(Val("0.1")) Then

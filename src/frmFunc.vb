@@ -988,7 +988,7 @@ L0:
             ' Rebuilt on every selection, so columns and rows are cleared first.
             .Columns.Clear()
             .Rows.Clear()
-            .Columns.Add(GetTextColumn("ID", Msg(456), ""))
+            .Columns.Add(GetTextColumn("ID", Msg(963), ""))
             .Columns.Add(GetTextColumn("X", Msg(724), Msg(143))) 'ENth0, table of use
             .Columns.Add(GetButtonColumn("V", Msg(833), Msg(1740)))     'select variable name
             .Columns(0).ReadOnly = True

@@ -386,7 +386,7 @@ Partial Public Class frmGUI
         End If
 
         Dim strTitle As String = Msg(1043).ToUpper
-        Dim tAnswer As String = PrunedText2(M11_DESC2.Msg(697) & ":" & vbCrLf & Msg(2281), "&") & " ?"
+        Dim tAnswer As String = PrunedText2(Msg(1464), "&") & " ?"
 
         If AnswerIsYes(strTitle, tAnswer) Then Call PropExcel()
 
@@ -429,7 +429,7 @@ Partial Public Class frmGUI
             End Select
         End If
 
-        Dim tAnswer As String = PrunedText2(M11_DESC2.Msg(697) & ":" & vbCrLf & Msg(2281), "&") & " ?"
+        Dim tAnswer As String = PrunedText2(Msg(1464), "&") & " ?"
         If AnswerIsYes(Msg(1064), tAnswer) Then Call SenExcel()
 
         BDT = CloneObj(tmpBDT)

@@ -58,7 +58,7 @@ Public Class frmHTC3
         For Each Cbo As ComboBox In cboTemp
             If Cbo.SelectedIndex < 0 Then ErrBeep() : Cbo.Focus() : Exit Sub
         Next
-        If Not IsGTZero(Area) Then ErrBeep() : ShowError(Msg(850, -1) & " = 0", Text) : Exit Sub
+        If Not IsGTZero(Area) Then ErrBeep() : ShowError(Msg(214, -1) & " = 0", Text) : Exit Sub
         Dim LMTD As String = "[LMTD<" & cboTemp(0).Text & ":" & cboTemp(1).Text & ":" & cboTemp(2).Text & ":" & cboTemp(3).Text & ">]"
         Dim A As String = PutDot(Trim(Str(Area)))
         Dim Body As String

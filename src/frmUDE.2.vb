@@ -866,7 +866,7 @@ Partial Public Class frmUDE
         ' A reference to a variable the task does not have turns into position 0 and does not come
         ' back by the same name.
         Dim Code As String = ReplaceCode(UCase(OdstranBileZnaky(txtCode.Text)), ",", ".")
-        If Mess = "" AndAlso ConvertReferences(ConvertReferences(Code, True), False) <> Code Then Mess = Msg(424, -1)
+        If Mess = "" AndAlso ConvertReferences(ConvertReferences(Code, True), False) <> Code Then Mess = Msg(1279, -1)
         If Mess <> "" Then
             ShowError(Msg(423, -1) & vbCrLf & Mess, Capt)
             txtCode.Focus()

@@ -230,7 +230,7 @@ Public Class ImportTests
         Assert.False(BDT.Solved)
         ' Asked first whether to list the imports (yes: the listing sheet), then told the values were entered.
         Assert.Equal(2, Boxes.Count)
-        Assert.Contains(Msg(1659, -1), Boxes(0))
+        Assert.Contains(PrunedText(Msg(1090, -1), "&"), Boxes(0))
         Assert.Contains(Msg(1159, -1), Boxes(1))
         Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
             Dim Txt As String = String.Join(";", p.Workbook.Worksheets(Msg(1666, -1)).Cells.Select(Function(c) c.Text))

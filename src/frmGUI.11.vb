@@ -179,6 +179,7 @@ Partial Public Class frmGUI
 
 Ex:
         BDT = CloneObj(BDT_Save)
+        SetMenuSolver()
     End Sub
 
 

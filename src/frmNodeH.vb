@@ -315,7 +315,7 @@ L0:
                 iSgn = Math.Sign(BDT.Node.InS(BDT.HNode.Node(IVar), j))
                 ' Only streams whose EnS entry is zero are checked here.
                 If BDT.EnS(iST) = 0 Then
-                    StrID = BDT.Strm.ID(iST) + "' :" + vbNewLine
+                    StrID = " '" + BDT.Strm.ID(iST) + "' :" + vbNewLine
                     If BDT.HNode.Func(IVar, j, 0) > 0 Then
                         IHF = 0
                         EHF = Trim(BDT.F.ID(BDT.HNode.Func(IVar, j, 0)))
@@ -479,7 +479,7 @@ E_nHNode:
     End Sub
     Public Sub DescForm()
         '   Beschreibung der Controls auf der Form
-        L_Title = Msg(1848, -1)
+        L_Title = Msg(252, -1)
 
         Text = GetTaskCapt(False, True) + " [" + L_Title + "]"
         Text = GetTaskCapt(True, True)

@@ -100,7 +100,7 @@ Partial Public Class frmUDE
         cmdUp.Left = cmdAdd.Left
         cmdDown.Left = cmdAdd.Left
         cmdClip.Left = cmdAdd.Left
-        cmdClip.Top = cmdDown.Top
+        cmdClip.Top = cmdDown.Top + cmdDown.Height + 1
         lblEquation.Left = cmdAdd.Left + cmdAdd.Width + 9
         txtName.Left = lblEquation.Left
         lblCode.Left = lblEquation.Left

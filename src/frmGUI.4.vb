@@ -64,10 +64,10 @@ Partial Public Class frmGUI
     Public Function WorkScreen() As Boolean
         Dim HFact, VFact As Double
 
-        If ZM.MenuPres = 3 Then Return False
+        If ZM.MenuPres = 4 Then Return False
         Call FullAreaParams(HFact, VFact)
         WorkMode = CloneObj(L_PrevNWorkMode)
-        ZM.MenuPres = 3
+        ZM.MenuPres = 4
         GUIHelpLine(Msg(1722))
         Call DrawSchema(False)
         ZM.Scrollbars = False
@@ -102,7 +102,7 @@ Partial Public Class frmGUI
             CalcImageSize(Idx, Idy, 800, 600)
 
 
-            ' WorkScreen returns False when MenuPres is already 3. Setting 1 here makes it always
+            ' WorkScreen returns False when MenuPres is already 4. Setting 1 here makes it always
             ' recompute the full-area layout for the new image.
             ZM.MenuPres = 1
             If Not WorkScreen() Then ErrBeep()

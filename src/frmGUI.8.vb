@@ -634,7 +634,7 @@ ErrExit:
                 If OldW <= 0 OrElse NewBox.Width <= 0 Then ErrBeep() : Exit Sub
                 ResizeSchema(If(L_ToLayout = 1, 1, 0), NewBox.Width / OldW, ZM.LimX1, ZM.LimY1)
                 WorkMode = CloneObj(L_PrevNWorkMode)
-                ZM.MenuPres = 1
+                ZM.MenuPres = 4
                 TSK.TaskChanged = True
                 MeasureSchema() : DrawSchema(False) : SetMenuSystemZoom()
                 CursorDefault2Current()

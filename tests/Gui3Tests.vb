@@ -100,4 +100,31 @@ Public Class Gui3Tests
         Assert.Equal(200.0, ZM.X1, 0)
     End Sub
 
+    ''' <summary>
+    ''' System > Zoom > Whole working area ticks itself, and Move area can then be chosen. After
+    ''' System > Layout > Whole schema (a press, then a press where the box ends) the whole area
+    ''' is still shown and ticked, and Normal size brings the normal scale back.
+    ''' </summary>
+    <Fact>
+    Public Sub ZoomTicksTheViewShown()
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.GUI_Form_Resize()
+        F.SetAllMenus()
+        F.mnuSystemZoom4.PerformClick()
+        Assert.True(F.mnuSystemZoom4.Checked)
+        F.mnuSystemZoom3.PerformClick()
+        Assert.True(F.mnuSystemZoom3.Checked)
+        F.GUI_Click(13)
+
+        F.mnuSystemZoom1.PerformClick()
+        F.mnuSystemLayout0.PerformClick()
+        Drag(F, 100, 100, 100, 100)
+        Drag(F, 200, 150, 200, 150)
+        Assert.True(F.mnuSystemZoom4.Checked)
+        Dim Whole As Double = ZM.FactX
+        F.mnuSystemZoom1.PerformClick()
+        Assert.True(F.mnuSystemZoom1.Checked)
+        Assert.NotEqual(Whole, ZM.FactX)
+    End Sub
+
 End Class

@@ -190,7 +190,7 @@ Partial Module M05_Common
       If GasPos + WatPos <= 0 Then
         Continue For
       End If
-      Dim frW As Double = GetFraction(BDT.U.Conc, BDT.C.InV(BDT.MS(i), GasPos), 1)
+      Dim frW As Double = GetFraction(BDT.U.Conc, BDT.C.InV(BDT.MS(i), WatPos), 1)
       Dim frS As Double = GetFraction(BDT.U.Conc, BDT.C.InV(BDT.MS(i), GasPos), 1)
       If IsEQZero(1 - frW) Or IsEQZero(1 - frS) Then
         Continue For

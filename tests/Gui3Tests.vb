@@ -127,4 +127,39 @@ Public Class Gui3Tests
         Assert.NotEqual(Whole, ZM.FactX)
     End Sub
 
+    ''' <summary>
+    ''' User equations > Component: Mol(dry) on a task whose water is the database's Water: the
+    ''' builder's stream list holds the streams with some water and not only water (S1, S2, S5).
+    ''' </summary>
+    <Fact>
+    Public Sub DryBasisBuilderListsTheWaterStreams()
+        Dim TaskFile As String = WRK.Path.Replace("\", "/") & "EXAMPLE.BDT"
+        IO.File.WriteAllText(TaskFile, IO.File.ReadAllText(TaskFile).Replace("""H2O"",""Water"","""",", """H2O"",""Water"",""Water"","))
+        Assert.True(Task_Load())
+        Assert.Equal(1, GetWaterPos())
+        Dim Listed As New List(Of String), Picked As String = ""
+        Using Boxes As New WiqDialogs
+            OnDialog(Of frmUDE)(Sub(U)
+                                    OnDialog(Of frmConc)(Sub(C)
+                                                             OnDialog(Of frmSelec)(Sub(S)
+                                                                                       For Each Item As ListViewItem In S.lvwTag0.Items
+                                                                                           Listed.Add(Trim(Item.Text))
+                                                                                       Next
+                                                                                       S.lvwTag0.Items(0).Selected = True
+                                                                                       S.TakeItem()
+                                                                                   End Sub)
+                                                             C.cmdStrm.PerformClick()
+                                                             Picked = C.txtStrm.Text
+                                                             C.cmdCancel.PerformClick()
+                                                         End Sub)
+                                    U.cmdDry.PerformClick()
+                                    U.cmdCancel.PerformClick()
+                                End Sub)
+            MainWindow().AccessoriesUE_Click(1)
+            Assert.Empty(Boxes.Texts)
+        End Using
+        Assert.Equal({"S1", "S2", "S5"}, Listed)
+        Assert.Equal("S1", Picked)
+    End Sub
+
 End Class

@@ -1565,7 +1565,7 @@ lblError:
 
     'Lines:112
     Function GetBadNum_Txt(ByVal objTxt() As TextBox, ByVal vntToCheck() As Integer, _
-                ByVal vntMin() As Object, ByVal vntMax() As Object, ByVal blnBad As Boolean) As String()
+                ByVal vntMin() As Object, ByVal vntMax() As Object, ByRef blnBad As Boolean) As String()
 
         '!!!!!TEXT BOXES PASSED ARE ALL VISIBLE AND NOT VISIBLE WHICH ARE NOT IN ORDER WITH ALL !!!!!
         '!!!!! ELEMENTS PRESENT ONE TEXTBOX POSITION ON FRM IN TEXTBOXES ARRAY AND ONE COORDINATE !!!!!

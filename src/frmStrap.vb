@@ -1516,13 +1516,13 @@ Function IsRecordOK(ByVal intPart As Integer) As Boolean
                 msgERR2 = GetBadNum_Txt(Text1, {9, 10}, {strYMIN, strDENS_YMIN},
                                                 {strYMAX, strDENS_YMAX}, blBAD2)
 
-                '--- Compares with stored value
-                frmTEXT = Msg(1827) '--- Value is inconsistent with ascendant order of values:
                 ' For tank tables only, the X/Y pair is checked again with the Y bounds replaced
                 ' by the stored YVAL values found for this table around the new X. A value must
                 ' therefore fit between its neighbours, not merely inside the header's range. The
                 ' first range result is replaced only when it passed.
                 If blBAD2 = False And PAR.TabIdx = 0 Then
+                    '--- Compares with stored value
+                    frmTEXT = Msg(1827) '--- Value is inconsistent with ascendant order of values:
                     strKey = .Cells(0).Value.ToString
                     dblXVAL = Val(Text1(9).Text)
 

@@ -162,4 +162,42 @@ Public Class Gui3Tests
         Assert.Equal("S1", Picked)
     End Sub
 
+    ''' <summary>
+    ''' A tank table limited to level 0-10 and volume 0-100 (User equations > Strapping table):
+    ''' the pair 12 / 120 is refused with the editor's message and not stored; 1 / 10 is stored.
+    ''' </summary>
+    <Fact>
+    Public Sub StrappingPairOutsideTheTableRangeRefused()
+        Dim PutBack As Action = KeepDataFile("STRAPS.ACCDB")
+        Try
+            Dim Rows(1) As Integer
+            Using Boxes As New WiqDialogs
+                OnDialog(Of frmUDE)(Sub(U)
+                                        OnDialog(Of frmStrap)(Sub(S)
+                                                                  S.Text10.Text = "TKR" : S.Text11.Text = "Limited tank"
+                                                                  S.Text12.Text = "M" : S.Text13.Text = "M^3"
+                                                                  S.Text15.Text = "0" : S.Text16.Text = "10"
+                                                                  S.Text17.Text = "0" : S.Text18.Text = "100"
+                                                                  S.cmdNew.PerformClick()
+                                                                  S.Text19.Focus()
+                                                                  S.Text19.Text = "1" : S.Text110.Text = "10" : S.cmdNew.PerformClick()
+                                                                  Rows(0) = S.Grid2.Rows.Count
+                                                                  S.Text19.Text = "12" : S.Text110.Text = "120" : S.cmdNew.PerformClick()
+                                                                  Rows(1) = S.Grid2.Rows.Count
+                                                                  S.cmdClose.PerformClick()
+                                                              End Sub)
+                                        OnDialog(Of frmSelec)(Sub(S) S.Close())
+                                        U.cmdStrp.PerformClick()
+                                        U.cmdCancel.PerformClick()
+                                    End Sub)
+                MainWindow().AccessoriesUE_Click(1)
+                Assert.Equal(1, Boxes.Texts.Count)
+                Assert.Contains(Msg(3, -1), Boxes.Texts(0))
+            End Using
+            Assert.Equal({1, 1}, Rows)
+        Finally
+            PutBack()
+        End Try
+    End Sub
+
 End Class

@@ -100,4 +100,104 @@ Public Class Gui3Tests
         Assert.Equal(200.0, ZM.X1, 0)
     End Sub
 
+    ''' <summary>
+    ''' System > Zoom > Whole working area ticks itself, and Move area can then be chosen. After
+    ''' System > Layout > Whole schema (a press, then a press where the box ends) the whole area
+    ''' is still shown and ticked, and Normal size brings the normal scale back.
+    ''' </summary>
+    <Fact>
+    Public Sub ZoomTicksTheViewShown()
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.GUI_Form_Resize()
+        F.SetAllMenus()
+        F.mnuSystemZoom4.PerformClick()
+        Assert.True(F.mnuSystemZoom4.Checked)
+        F.mnuSystemZoom3.PerformClick()
+        Assert.True(F.mnuSystemZoom3.Checked)
+        F.GUI_Click(13)
+
+        F.mnuSystemZoom1.PerformClick()
+        F.mnuSystemLayout0.PerformClick()
+        Drag(F, 100, 100, 100, 100)
+        Drag(F, 200, 150, 200, 150)
+        Assert.True(F.mnuSystemZoom4.Checked)
+        Dim Whole As Double = ZM.FactX
+        F.mnuSystemZoom1.PerformClick()
+        Assert.True(F.mnuSystemZoom1.Checked)
+        Assert.NotEqual(Whole, ZM.FactX)
+    End Sub
+
+    ''' <summary>
+    ''' User equations > Component: Mol(dry) on a task whose water is the database's Water: the
+    ''' builder's stream list holds the streams with some water and not only water (S1, S2, S5).
+    ''' </summary>
+    <Fact>
+    Public Sub DryBasisBuilderListsTheWaterStreams()
+        Dim TaskFile As String = WRK.Path.Replace("\", "/") & "EXAMPLE.BDT"
+        IO.File.WriteAllText(TaskFile, IO.File.ReadAllText(TaskFile).Replace("""H2O"",""Water"","""",", """H2O"",""Water"",""Water"","))
+        Assert.True(Task_Load())
+        Assert.Equal(1, GetWaterPos())
+        Dim Listed As New List(Of String), Picked As String = ""
+        Using Boxes As New WiqDialogs
+            OnDialog(Of frmUDE)(Sub(U)
+                                    OnDialog(Of frmConc)(Sub(C)
+                                                             OnDialog(Of frmSelec)(Sub(S)
+                                                                                       For Each Item As ListViewItem In S.lvwTag0.Items
+                                                                                           Listed.Add(Trim(Item.Text))
+                                                                                       Next
+                                                                                       S.lvwTag0.Items(0).Selected = True
+                                                                                       S.TakeItem()
+                                                                                   End Sub)
+                                                             C.cmdStrm.PerformClick()
+                                                             Picked = C.txtStrm.Text
+                                                             C.cmdCancel.PerformClick()
+                                                         End Sub)
+                                    U.cmdDry.PerformClick()
+                                    U.cmdCancel.PerformClick()
+                                End Sub)
+            MainWindow().AccessoriesUE_Click(1)
+            Assert.Empty(Boxes.Texts)
+        End Using
+        Assert.Equal({"S1", "S2", "S5"}, Listed)
+        Assert.Equal("S1", Picked)
+    End Sub
+
+    ''' <summary>
+    ''' A tank table limited to level 0-10 and volume 0-100 (User equations > Strapping table):
+    ''' the pair 12 / 120 is refused with the editor's message and not stored; 1 / 10 is stored.
+    ''' </summary>
+    <Fact>
+    Public Sub StrappingPairOutsideTheTableRangeRefused()
+        Dim PutBack As Action = KeepDataFile("STRAPS.ACCDB")
+        Try
+            Dim Rows(1) As Integer
+            Using Boxes As New WiqDialogs
+                OnDialog(Of frmUDE)(Sub(U)
+                                        OnDialog(Of frmStrap)(Sub(S)
+                                                                  S.Text10.Text = "TKR" : S.Text11.Text = "Limited tank"
+                                                                  S.Text12.Text = "M" : S.Text13.Text = "M^3"
+                                                                  S.Text15.Text = "0" : S.Text16.Text = "10"
+                                                                  S.Text17.Text = "0" : S.Text18.Text = "100"
+                                                                  S.cmdNew.PerformClick()
+                                                                  S.Text19.Focus()
+                                                                  S.Text19.Text = "1" : S.Text110.Text = "10" : S.cmdNew.PerformClick()
+                                                                  Rows(0) = S.Grid2.Rows.Count
+                                                                  S.Text19.Text = "12" : S.Text110.Text = "120" : S.cmdNew.PerformClick()
+                                                                  Rows(1) = S.Grid2.Rows.Count
+                                                                  S.cmdClose.PerformClick()
+                                                              End Sub)
+                                        OnDialog(Of frmSelec)(Sub(S) S.Close())
+                                        U.cmdStrp.PerformClick()
+                                        U.cmdCancel.PerformClick()
+                                    End Sub)
+                MainWindow().AccessoriesUE_Click(1)
+                Assert.Equal(1, Boxes.Texts.Count)
+                Assert.Contains(Msg(3, -1), Boxes.Texts(0))
+            End Using
+            Assert.Equal({1, 1}, Rows)
+        Finally
+            PutBack()
+        End Try
+    End Sub
+
 End Class

@@ -315,7 +315,7 @@ L0:
                 iSgn = Math.Sign(BDT.Node.InS(BDT.HNode.Node(IVar), j))
                 ' Only streams whose EnS entry is zero are checked here.
                 If BDT.EnS(iST) = 0 Then
-                    StrID = " '" + BDT.Strm.ID(iST) + "' :" + vbNewLine
+                    StrID = BDT.Strm.ID(iST) + "' :" + vbNewLine
                     If BDT.HNode.Func(IVar, j, 0) > 0 Then
                         IHF = 0
                         EHF = Trim(BDT.F.ID(BDT.HNode.Func(IVar, j, 0)))

@@ -158,10 +158,11 @@ Public Class EditorTests
 
     <Fact>
     Public Sub StreamWithUnknownConcentrationsAndNoEstimateRefused()
-        ' S3's concentrations are unknown (N) with the value 0: the solver needs an estimate.
+        ' S3's concentrations are unknown (N); its water's estimate typed as 0: the solver needs an estimate.
         Dim StillOpen As Boolean
         OnDialog(Of frmStrm)(Sub(F)
                                  TypeInto(F.grdRate, 0, 3, "17")
+                                 TypeInto(F.grdConc, 0, 3, "0")
                                  F.grdConc.CurrentCell = F.grdConc.Rows(0).Cells(0)
                                  AnswerMessage(DialogResult.OK)
                                  F.cmdOK.PerformClick()
@@ -172,7 +173,7 @@ Public Class EditorTests
         SEL.SelID = "S3" : WorkMode.wMode = 3
         MainWindow().ItemParams("S", 3)
         Assert.True(StillOpen)
-        Assert.Equal(0.0, BDT.C.InV(3, 1))
+        Assert.Equal(55.0, BDT.C.InV(3, 1))
     End Sub
 
     <Fact>

@@ -430,6 +430,39 @@ Public Class ImportTests
         Assert.Equal(GetAppDate(Today), Left(D0, 10))
     End Sub
 
+    ''' <summary>The example task opened in this test's folder, drawn, with the main window's menus set for a user, not unattended.</summary>
+    Private Function OpenExample() As frmGUI
+        File.Copy(TestApp.AppDir & "TASK/EXAMPLE.BDT", Path.Combine(WorkDir, "EXAMPLE.BDT"), True)
+        WRK.Path = WorkDir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"
+        Assert.True(Task_Load())
+        ZM.X1 = 0 : ZM.Y1 = 0 : ZM.FactX = 1 : ZM.FactY = 1
+        WorkMode.wMode = 0 : WorkMode.OMode = 0
+        DrawSchema(False)
+        TSK.AutoMode = False : USR.ID = "TESTER"
+        Dim G As frmGUI = TestApp.MainWindow()
+        G.SetAllMenus()
+        Return G
+    End Function
+
+    ''' <summary>Task > Import > import settings on the example: OK passes the checks (the unmeasured concentrations have guesses).</summary>
+    <Fact>
+    Public Sub ExamplePassesImportSettings()
+        Dim G As frmGUI = OpenExample()
+        Dim Result As Windows.Forms.DialogResult
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmImp)
+                               If F Is Nothing Then Exit Sub
+                               F.cmdOK.PerformClick()
+                               Result = F.DialogResult
+                               If F.Visible Then F.cmdCancel.PerformClick()
+                           End Sub
+            G.mnuTaskImport0.PerformClick()
+            Assert.Empty(Boxes.Texts)
+        End Using
+        Assert.Equal(Windows.Forms.DialogResult.OK, Result)
+    End Sub
+
     ''' <summary>
     ''' Oracle TNS info in the source screen, shown when an Oracle client is installed: the entries of tnsnames.ora
     ''' (TNS_ADMIN) and the one of the alias typed.

@@ -140,7 +140,8 @@ Partial Module M54_Import
                     End If
                 Next i
         End Select
-        For i = 1 To UBound(Names)
+        ' An object's list comes sorted from 0; the task's list leaves 0 empty.
+        For i = 0 To UBound(Names)
             If Trim(Names(i)) <> "" Then Rows.Add(Names(i))
         Next i
         ReDim Arr2D(Math.Max(Rows.Count - 1, 0), If(blnImport, 9, 6))

@@ -444,6 +444,24 @@ Public Class ImportTests
         Return G
     End Function
 
+    ''' <summary>A right-click on the schema at (X, Y), then the item Item of the menu it opens (shown, then taken off the window).</summary>
+    Private Shared Sub RightClickItem(ByVal G As frmGUI, ByVal X As Integer, ByVal Y As Integer, ByVal Item As String)
+        Dim Menu As Windows.Forms.ContextMenuStrip = Nothing
+        Dim Shown As EventHandler = Sub() If G.ContextMenuStrip IsNot Nothing Then Menu = G.ContextMenuStrip
+        AddHandler G.ContextMenuStripChanged, Shown
+        GetType(Windows.Forms.Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(G, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Right, 1, X, Y + G_MenuH, 0)})
+        RemoveHandler G.ContextMenuStripChanged, Shown
+        Menu.Close()
+        Dim It = Menu.Items.OfType(Of Windows.Forms.ToolStripMenuItem).Single(Function(m) m.Name = Item)
+        Assert.True(It.Enabled, Item)
+        It.PerformClick()
+    End Sub
+
+    ''' <summary>The rows (first column) of an import or export tag screen's grid.</summary>
+    Private Shared Function GridNames(ByVal Grd As Windows.Forms.DataGridView) As List(Of String)
+        Return Grd.Rows.Cast(Of Windows.Forms.DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+    End Function
+
     ''' <summary>Task > Import > import settings on the example: OK passes the checks (the unmeasured concentrations have guesses).</summary>
     <Fact>
     Public Sub ExamplePassesImportSettings()
@@ -461,6 +479,44 @@ Public Class ImportTests
             Assert.Empty(Boxes.Texts)
         End Using
         Assert.Equal(Windows.Forms.DialogResult.OK, Result)
+    End Sub
+
+    ''' <summary>The exchanger's import tags (right-click on E1): a row for each of its streams, S2 and S5.</summary>
+    <Fact>
+    Public Sub ExchangerImportTagsListEachStream()
+        Dim G As frmGUI = OpenExample()
+        Dim Rows As List(Of String) = Nothing
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmImp)
+                               If F Is Nothing Then Exit Sub
+                               Rows = GridNames(F.grdImp)
+                               F.cmdCancel.PerformClick()
+                           End Sub
+            RightClickItem(G, 440, 200, "mnuExchangers7")
+        End Using
+        Assert.Equal({"S2", "S5"}, Rows)
+    End Sub
+
+    ''' <summary>A stream's import and export tags (right-click on S3): both screens open with the stream's row.</summary>
+    <Fact>
+    Public Sub StreamImportAndExportTagsListTheStream()
+        Dim G As frmGUI = OpenExample()
+        Dim Rows As New List(Of String)
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               If TypeOf Frm Is frmImp Then
+                                   Rows.AddRange(GridNames(DirectCast(Frm, frmImp).grdImp))
+                                   DirectCast(Frm, frmImp).cmdCancel.PerformClick()
+                               ElseIf TypeOf Frm Is frmExp Then
+                                   Rows.AddRange(GridNames(DirectCast(Frm, frmExp).grdImp))
+                                   DirectCast(Frm, frmExp).cmdCancel.PerformClick()
+                               End If
+                           End Sub
+            RightClickItem(G, 250, 130, "mnuStreams8")
+            RightClickItem(G, 250, 130, "mnuStreams9")
+        End Using
+        Assert.Equal({"S3", "S3"}, Rows)
     End Sub
 
     ''' <summary>

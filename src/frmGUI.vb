@@ -654,6 +654,8 @@ Partial Public Class frmGUI
                 SEL.SelID = BDT.ExpTarget
                 If New frmSelec().ShowDialog(Me) = DialogResult.OK Then
                     BDT.ExpTarget = If(SEL.SelID Like "<*>", "", SEL.SelID)
+                    ' The export and the reports take the solved copy; the target chosen is theirs too.
+                    BDT_Hist.ExpTarget = BDT.ExpTarget
                     TSK.TaskChanged = True
                     DescMenuTask9()
                 End If

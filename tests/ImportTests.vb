@@ -520,6 +520,45 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' The task of MakeSolvedTask solved (its task file exists, as RunBase needs; the caller removes it), its Access target
+    ''' TRG1 chosen afterwards in Task > Export target.
+    ''' </summary>
+    Private Function ChooseTargetAfterSolving() As frmGUI
+        File.WriteAllText(Path.Combine(WorkDir, "IMPTASK.BDT"), "")
+        MakeSolvedTask()
+        Assert.True(BDT.Solved)
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+        MakeNarrowDb(f, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+        DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        TSK.AutoMode = False : USR.ID = "TESTER"
+        Dim G As frmGUI = TestApp.MainWindow()
+        G.SetAllMenus()
+        PickInSelec("TRG1")
+        G.mnuTask9.PerformClick()
+        Assert.Equal("TRG1", BDT.ExpTarget)
+        Return G
+    End Function
+
+    ''' <summary>Solver > Export > to the target, confirmed, after the target was chosen: the reconciled streams reach it.</summary>
+    <Fact>
+    Public Sub ExportToTheTargetChosenAfterSolving()
+        Try
+            Dim G As frmGUI = ChooseTargetAfterSolving()
+            Assert.True(G.mnuSolverExport1.Enabled)
+            Using Boxes As New WiqDialogs()
+                G.mnuSolverExport1.PerformClick()
+            End Using
+            For s As Integer = 1 To 3
+                Assert.True(BDT.Strm.OutV(s) > 30)
+                Assert.Equal(BDT.Strm.OutV(s), TargetValue(Path.Combine(WorkDir, "RESULTS.ACCDB"), "R_" & Tags(s - 1), BalEnd), 4)
+            Next s
+        Finally
+            File.Delete(Path.Combine(WorkDir, "IMPTASK.BDT"))
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Oracle TNS info in the source screen, shown when an Oracle client is installed: the entries of tnsnames.ora
     ''' (TNS_ADMIN) and the one of the alias typed.
     ''' </summary>

@@ -330,7 +330,7 @@ Module M56_Export
             Arr2D(4, i) = Descs(i)
             Arr2D(5, i) = TRG.VTAB(IdxT)
         Next i
-        Dim Headers() As String = {"", Msg(1206, -1), Msg(952, -1), Msg(1973, -1), Msg(205, -1), Msg(1084, -1), Msg(1622, -1)}
+        Dim Headers() As String = {"", Msg(2086, -1), Msg(953, -1), Msg(1626, -1), Msg(721, -1), Msg(124, -1), Msg(1622, -1)}
         Dim Formats(6) As String
         Dim strTitle As String = Msg(1622, -1) & " " & BDT.ExpTarget & ": " & GetBalInterval2(BDT.BalTime2)
         PrepareExcelPath(G_ExpFile)

@@ -558,6 +558,26 @@ Public Class ImportTests
         End Try
     End Sub
 
+    ''' <summary>Solver > Export > preview: the sheet's columns are headed time stamp, tag, value, unit and description.</summary>
+    <Fact>
+    Public Sub ExportPreviewHeadsItsColumns()
+        Try
+            Dim G As frmGUI = ChooseTargetAfterSolving()
+            Using Boxes As New WiqDialogs()
+                G.mnuSolverExport0.PerformClick()
+            End Using
+            Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+                Dim Cells As List(Of String) = p.Workbook.Worksheets(1).Cells.Select(Function(c) c.Text).ToList()
+                For Each Head In {Msg(2086, -1), Msg(953, -1), Msg(1626, -1), Msg(721, -1), Msg(124, -1)}
+                    Assert.Contains(Head, Cells)
+                Next
+                Assert.DoesNotContain(Msg(1206, -1), Cells)
+            End Using
+        Finally
+            File.Delete(Path.Combine(WorkDir, "IMPTASK.BDT"))
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Oracle TNS info in the source screen, shown when an Oracle client is installed: the entries of tnsnames.ora
     ''' (TNS_ADMIN) and the one of the alias typed.

@@ -782,15 +782,16 @@ L0:
         blnSuccess = Not strMVal = ""
 
       Case True
-        ' The last-value scan has no time window. It starts from the date of row 2 whatever that
-        ' row's tag, and because of <= a later row with an equal time wins. Non-numbers and
-        ' missing values are skipped.
+        ' The last reading of the step's window, kept as above: STAMP 0 [DTM1, DTM2), else
+        ' (DTM1, DTM2]. The scan starts from the date of row 2 whatever that row's tag, and
+        ' because of <= a later row with an equal time wins. Non-numbers and missing values are
+        ' skipped.
         dtmLast = GetWinDateTime(TSRC(IdxS).Data(2, iDtmCol), False)
         For i = 2 To nRows
           strRowTag = TSRC(IdxS).Data(i, iTagCol).ToUpper()
           If strRowTag = TheTag Then
             dtmRow = GetWinDateTime(TSRC(IdxS).Data(i, iDtmCol), False)
-            If dtmLast <= dtmRow Then
+            If dtmLast <= dtmRow AndAlso If(src.STAMP(IdxS) = 0, dtmRow >= DTM1 AndAlso dtmRow < DTM2, dtmRow > DTM1 AndAlso dtmRow <= DTM2) Then
               strVal = Trim(OdstranBileZnaky(TSRC(IdxS).Data(i, iValCol)))
               If IsAppDbl(strVal, dblVal) AndAlso Not IsValMissing(dblVal) Then
                 strMVal = strVal

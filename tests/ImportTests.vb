@@ -579,6 +579,43 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' /A=PUMP from a text source without /aV, as the command line starts it: the hour's step takes the tag's last
+    ''' reading of that hour (09:30), not a later one of the file (10:30). The sources are the program's own list then.
+    ''' </summary>
+    <Fact>
+    Public Sub DataPumpTakesTheLastReadingOfItsStep()
+        Dim List As String = TestApp.AppDir & "CONF/DSOURCES.ACCDB", Kept As String = Path.Combine(WorkDir, "DSOURCES.PUMP")
+        File.Copy(List, Kept, True)
+        Try
+            PathTo.Conf = TestApp.AppDir & "CONF\"
+            Dim Cnn = GetOleDbConnection("MDB", PathTo.Conf & "DSOURCES.ACCDB", "", "", "")
+            ExecuteDML(Cnn, "DELETE FROM SOURCES", False) : ExecuteDML(Cnn, "DELETE FROM TARGETS", False) : Cnn.Close()
+            Dim Txt As String = Path.Combine(WorkDir, "TXT", "PLANT.CSV")
+            MakeNarrowText(Txt)
+            File.AppendAllLines(Txt, {GetAppDateTime(BalEnd.AddMinutes(30), False) & ";" & Tags(0) & ";500"})
+            Dim Boxes = NarrowBoxes()
+            Boxes(10) = "PLANT"
+            DefineSource("TXT", "TXT1", WorkDir & "\TXT\", Boxes:=Boxes).Close()
+            Dim Res As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+            MakeNarrowDb(Res, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+            DefineSource("MDB", "TRG1", Res, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+            DefineTarget("TRG1", "RESULTS", "R")
+            CloseSources() : CloseTargets()
+            Dim Map As String = Path.Combine(WorkDir, "pump.map")
+            File.WriteAllLines(Map, {Tags(0) & ";P-" & Tags(0)})
+            TSK.AppVersion = 3 : TSK.LicensedTo = "Test"
+            G_CommandLineOrig = "/A=PUMP /d1=" & GetAppDateTimeShort(BalEnd.AddHours(-1)) & " /tS=60 /sN=txt1 /tN=trg1 /fN=\\" & Map.TrimStart("/"c).Replace("/", "\")
+            G_CommandLine = UpdateCommand(G_CommandLineOrig)
+            Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+            GetType(frmGUI).Assembly.GetType("My.MyApplication").GetMethod("RunCommandLine", Flags).Invoke(Nothing, Nothing)
+            Assert.Equal(Readings(0)(1), TargetValue(Res, "P-" & Tags(0), BalEnd), 6)
+        Finally
+            CloseSources() : CloseTargets()
+            File.Copy(Kept, List, True)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Oracle TNS info in the source screen, shown when an Oracle client is installed: the entries of tnsnames.ora
     ''' (TNS_ADMIN) and the one of the alias typed.
     ''' </summary>

@@ -485,6 +485,10 @@ Public Class frmHistTp
         cboTask.DataSource = Nothing
         cboTask.Items.Clear()
         cboTask.Items.Add("<Insert model ?>")
+        ' lblMeasure holds ten characters in the combo's monospaced font, so its width divided by
+        ' ten is one character. With the designer sizes, (622 - 30) / 48 * 10 = 123.3, and CInt
+        ' makes that 123 columns for each list row (and for the header, listed models or not).
+        L_FullLen = CInt((cboTask.Width - 30) / lblMeasure.Width * 10)
 
         If TaskID(0, 0) = "" Then
             MaxLen0 = -1
@@ -493,10 +497,6 @@ Public Class frmHistTp
 
         Dim k1 As Integer
         MeasureLength(TaskID, L_MaxLen, False)
-        ' lblMeasure holds ten characters in the combo's monospaced font, so its width divided by
-        ' ten is one character. With the designer sizes, (622 - 30) / 48 * 10 = 123.3, and CInt
-        ' makes that 123 columns for each list row.
-        L_FullLen = CInt((cboTask.Width - 30) / lblMeasure.Width * 10)
         k1 = L_FullLen - (L_MaxLen(0) + 2)
 
         Dim AllModel As Boolean

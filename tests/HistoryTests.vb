@@ -171,6 +171,24 @@ Public Class HistoryTests
         Assert.Equal(102.5, CDbl(t.Rows(0)("RVAL")))
     End Sub
 
+    ''' <summary>
+    ''' Task > history > type history with the task's own (Access) history, no SQL Server history chosen: the screen
+    ''' says that it needs one (its history database) and closes, with no error from its loading.
+    ''' </summary>
+    <Fact>
+    Public Sub TypeHistoryWithoutAnSqlServerHistorySaysSo()
+        ' A user of full rights (rank 7): the screen asks the others to log in first.
+        USR.Rank = "7"
+        ' Each dialog is activated as a window manager does when it comes up (Xvfb has none).
+        Dialogs.OnForm = Sub(Frm As Form) GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Frm, {EventArgs.Empty})
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        F.mnuTaskHistory6.PerformClick()
+        Assert.Contains(Dialogs.Texts, Function(x) x.EndsWith(Msg(1174, -1)))
+        Assert.Contains(Dialogs.Texts, Function(x) x.EndsWith("Database (SQL Server) not selected !"))
+        Assert.DoesNotContain(Dialogs.Texts, Function(x) x.Contains("frmHistTp_Load"))
+    End Sub
+
     ''' <summary>Every cell value of a workbook, read with the program's EPPlus.</summary>
     Private Shared Function CellValues(ByVal Book As String) As List(Of Object)
         Dim Values As New List(Of Object)
@@ -209,7 +227,7 @@ Public Class HistoryTests
             Dim Open = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList
             Dim Box = Open.FirstOrDefault(Function(f) f.GetType.Name.Contains("MessageBox"))
             If Box IsNot Nothing Then
-                Texts.Add(Box.Text)
+                Texts.Add(Box.Text & ": " & CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(Box)))
                 Dim Buttons = Controls(Box).OfType(Of Button).ToList
                 Dim B = If(Buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = "Yes"), Buttons.FirstOrDefault())
                 If B IsNot Nothing Then B.PerformClick() Else Box.Close()

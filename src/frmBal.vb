@@ -922,7 +922,7 @@ Partial Public Class frmBal
                         ' cold In - Out makes absorbed heat positive. For cold 500 to 700, LMTD 20
                         ' and Area 5: -(500 - 700) / 20 / 5 = 2 before RecalcHTC.
                         HtcVal = -(M_In - M_Out) / DLMTD / BDT.Exch.Area(ExchPos)
-                        HtcVal = RecalcHTC(MFu, BDT.U.HTC, HtcVal)
+                        HtcVal = RecalcHTC(MFu, GetTaskUnit("HTC", False), HtcVal)
                         ws_HTC = Round(HtcVal)
                         ws_LMTD = Round(DLMTD)
                         ws_minDT = Round(minDT)
@@ -933,7 +933,7 @@ Partial Public Class frmBal
                     If IsNonZero(DLMTD) Then
                         HtcVal = -(M_In - M_Out) / DLMTD / BDT.Exch.Area(ExchPos)
 
-                        HtcVal = RecalcHTC(MFu, BDT.U.HTC, HtcVal)
+                        HtcVal = RecalcHTC(MFu, GetTaskUnit("HTC", False), HtcVal)
 
                         ws_HTC = Round(HtcVal)
                         ws_LMTD = Round(DLMTD)

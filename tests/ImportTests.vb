@@ -445,7 +445,7 @@ Public Class ImportTests
     End Function
 
     ''' <summary>A right-click on the schema at (X, Y), then the item Item of the menu it opens (shown, then taken off the window).</summary>
-    Private Shared Sub RightClickItem(ByVal G As frmGUI, ByVal X As Integer, ByVal Y As Integer, ByVal Item As String)
+    Friend Shared Sub RightClickItem(ByVal G As frmGUI, ByVal X As Integer, ByVal Y As Integer, ByVal Item As String)
         Dim Menu As Windows.Forms.ContextMenuStrip = Nothing
         Dim Shown As EventHandler = Sub() If G.ContextMenuStrip IsNot Nothing Then Menu = G.ContextMenuStrip
         AddHandler G.ContextMenuStripChanged, Shown

@@ -171,6 +171,67 @@ Public Class HistoryTests
         Assert.Equal(102.5, CDbl(t.Rows(0)("RVAL")))
     End Sub
 
+    ''' <summary>
+    ''' Task > history > type history with the task's own (Access) history, no SQL Server history chosen: the screen
+    ''' says that it needs one (its history database) and closes, with no error from its loading.
+    ''' </summary>
+    <Fact>
+    Public Sub TypeHistoryWithoutAnSqlServerHistorySaysSo()
+        ' A user of full rights (rank 7): the screen asks the others to log in first.
+        USR.Rank = "7"
+        ' Each dialog is activated as a window manager does when it comes up (Xvfb has none).
+        Dialogs.OnForm = Sub(Frm As Form) GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Frm, {EventArgs.Empty})
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        F.mnuTaskHistory6.PerformClick()
+        Assert.Contains(Dialogs.Texts, Function(x) x.EndsWith(Msg(1174, -1)))
+        Assert.Contains(Dialogs.Texts, Function(x) x.EndsWith("Database (SQL Server) not selected !"))
+        Assert.DoesNotContain(Dialogs.Texts, Function(x) x.Contains("frmHistTp_Load"))
+    End Sub
+
+    ''' <summary>
+    ''' The exchanger's balance window (right-click on E1 > balance, reconciled values) after the example is reconciled
+    ''' with its heat balance (E1 between S2 and S5; water, H2OL(T,P), at 300 kPa; T1-T4 measured at its ends): the heat
+    ''' transfer coefficient stands in the label's unit as the task's .RES prints it.
+    ''' </summary>
+    <Fact>
+    Public Sub ExchangerBalanceShowsTheCoefficientOfTheResults()
+        EditorTask.LoadExample()
+        BDT.T.n = 4 : BDT.P.n = 1 : UpdateArrays()
+        Dim Measured() As Double = {0, 80, 45, 20, 44}
+        For k As Integer = 1 To 4
+            BDT.T.ID(k) = "T" & k : BDT.T.Tp(k) = ValTP.M : BDT.T.InV(k) = Measured(k) : BDT.T.MErr(k) = 1
+        Next k
+        BDT.P.ID(1) = "P1" : BDT.P.Tp(1) = ValTP.f : BDT.P.InV(1) = 300
+        BDT.Exch.HI(1, 0) = -4 : BDT.Exch.HO(1, 0) = -4 : BDT.Exch.CI(1, 0) = -4 : BDT.Exch.CO(1, 0) = -4
+        BDT.Exch.HI(1, 1) = 1 : BDT.Exch.HO(1, 1) = 2 : BDT.Exch.CI(1, 1) = 3 : BDT.Exch.CO(1, 1) = 4
+        BDT.Exch.HI(1, 2) = 1 : BDT.Exch.HO(1, 2) = 1 : BDT.Exch.CI(1, 2) = 1 : BDT.Exch.CO(1, 2) = 1
+        BDT.Exch.BAL(1) = 1
+        BDT_Init = CloneObj(BDT)
+        SLV.BilTep = 1
+        TSK.AutoMode = True
+        Try
+            Assert.Equal(0, RunBase(0))
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Assert.True(BDT.Solved)
+        Dim Line As String = File.ReadAllLines(RF.Res.Replace("\", "/")).Last(Function(l) l.TrimStart().StartsWith("E1 "))
+        Dim Printed As Double = Val(Line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Last())
+        Assert.True(Printed > 100, Line)
+        Dim Shown As String = Nothing
+        Dialogs.OnForm = Sub(Frm As Form)
+                             Dim B = TryCast(Frm, frmBal)
+                             If B Is Nothing Then Exit Sub
+                             B.optData1.PerformClick()
+                             Shown = B.lblHTC.Text
+                             B.Close()
+                         End Sub
+        ImportTests.RightClickItem(TestApp.MainWindow(), 440, 200, "mnuExchangers6")
+        Assert.StartsWith(Msg(1290, -1) & GetShortUnitJ(GetTaskUnit("HTC", True)), Shown)
+        Assert.Equal(Printed, Val(Shown.Substring(Shown.LastIndexOf(":") + 1)), 0)
+    End Sub
+
     ''' <summary>Every cell value of a workbook, read with the program's EPPlus.</summary>
     Private Shared Function CellValues(ByVal Book As String) As List(Of Object)
         Dim Values As New List(Of Object)
@@ -209,7 +270,7 @@ Public Class HistoryTests
             Dim Open = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList
             Dim Box = Open.FirstOrDefault(Function(f) f.GetType.Name.Contains("MessageBox"))
             If Box IsNot Nothing Then
-                Texts.Add(Box.Text)
+                Texts.Add(Box.Text & ": " & CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(Box)))
                 Dim Buttons = Controls(Box).OfType(Of Button).ToList
                 Dim B = If(Buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = "Yes"), Buttons.FirstOrDefault())
                 If B IsNot Nothing Then B.PerformClick() Else Box.Close()

@@ -430,6 +430,191 @@ Public Class ImportTests
         Assert.Equal(GetAppDate(Today), Left(D0, 10))
     End Sub
 
+    ''' <summary>The example task opened in this test's folder, drawn, with the main window's menus set for a user, not unattended.</summary>
+    Private Function OpenExample() As frmGUI
+        File.Copy(TestApp.AppDir & "TASK/EXAMPLE.BDT", Path.Combine(WorkDir, "EXAMPLE.BDT"), True)
+        WRK.Path = WorkDir & "\" : WRK.JustName = "EXAMPLE" : WRK.Ext = ".BDT"
+        Assert.True(Task_Load())
+        ZM.X1 = 0 : ZM.Y1 = 0 : ZM.FactX = 1 : ZM.FactY = 1
+        WorkMode.wMode = 0 : WorkMode.OMode = 0
+        DrawSchema(False)
+        TSK.AutoMode = False : USR.ID = "TESTER"
+        Dim G As frmGUI = TestApp.MainWindow()
+        G.SetAllMenus()
+        Return G
+    End Function
+
+    ''' <summary>A right-click on the schema at (X, Y), then the item Item of the menu it opens (shown, then taken off the window).</summary>
+    Friend Shared Sub RightClickItem(ByVal G As frmGUI, ByVal X As Integer, ByVal Y As Integer, ByVal Item As String)
+        Dim Menu As Windows.Forms.ContextMenuStrip = Nothing
+        Dim Shown As EventHandler = Sub() If G.ContextMenuStrip IsNot Nothing Then Menu = G.ContextMenuStrip
+        AddHandler G.ContextMenuStripChanged, Shown
+        GetType(Windows.Forms.Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(G, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Right, 1, X, Y + G_MenuH, 0)})
+        RemoveHandler G.ContextMenuStripChanged, Shown
+        Menu.Close()
+        Dim It = Menu.Items.OfType(Of Windows.Forms.ToolStripMenuItem).Single(Function(m) m.Name = Item)
+        Assert.True(It.Enabled, Item)
+        It.PerformClick()
+    End Sub
+
+    ''' <summary>The rows (first column) of an import or export tag screen's grid.</summary>
+    Private Shared Function GridNames(ByVal Grd As Windows.Forms.DataGridView) As List(Of String)
+        Return Grd.Rows.Cast(Of Windows.Forms.DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+    End Function
+
+    ''' <summary>Task > Import > import settings on the example: OK passes the checks (the unmeasured concentrations have guesses).</summary>
+    <Fact>
+    Public Sub ExamplePassesImportSettings()
+        Dim G As frmGUI = OpenExample()
+        Dim Result As Windows.Forms.DialogResult
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmImp)
+                               If F Is Nothing Then Exit Sub
+                               F.cmdOK.PerformClick()
+                               Result = F.DialogResult
+                               If F.Visible Then F.cmdCancel.PerformClick()
+                           End Sub
+            G.mnuTaskImport0.PerformClick()
+            Assert.Empty(Boxes.Texts)
+        End Using
+        Assert.Equal(Windows.Forms.DialogResult.OK, Result)
+    End Sub
+
+    ''' <summary>The exchanger's import tags (right-click on E1): a row for each of its streams, S2 and S5.</summary>
+    <Fact>
+    Public Sub ExchangerImportTagsListEachStream()
+        Dim G As frmGUI = OpenExample()
+        Dim Rows As List(Of String) = Nothing
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmImp)
+                               If F Is Nothing Then Exit Sub
+                               Rows = GridNames(F.grdImp)
+                               F.cmdCancel.PerformClick()
+                           End Sub
+            RightClickItem(G, 440, 200, "mnuExchangers7")
+        End Using
+        Assert.Equal({"S2", "S5"}, Rows)
+    End Sub
+
+    ''' <summary>A stream's import and export tags (right-click on S3): both screens open with the stream's row.</summary>
+    <Fact>
+    Public Sub StreamImportAndExportTagsListTheStream()
+        Dim G As frmGUI = OpenExample()
+        Dim Rows As New List(Of String)
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               If TypeOf Frm Is frmImp Then
+                                   Rows.AddRange(GridNames(DirectCast(Frm, frmImp).grdImp))
+                                   DirectCast(Frm, frmImp).cmdCancel.PerformClick()
+                               ElseIf TypeOf Frm Is frmExp Then
+                                   Rows.AddRange(GridNames(DirectCast(Frm, frmExp).grdImp))
+                                   DirectCast(Frm, frmExp).cmdCancel.PerformClick()
+                               End If
+                           End Sub
+            RightClickItem(G, 250, 130, "mnuStreams8")
+            RightClickItem(G, 250, 130, "mnuStreams9")
+        End Using
+        Assert.Equal({"S3", "S3"}, Rows)
+    End Sub
+
+    ''' <summary>
+    ''' The task of MakeSolvedTask solved (its task file exists, as RunBase needs; the caller removes it), its Access target
+    ''' TRG1 chosen afterwards in Task > Export target.
+    ''' </summary>
+    Private Function ChooseTargetAfterSolving() As frmGUI
+        File.WriteAllText(Path.Combine(WorkDir, "IMPTASK.BDT"), "")
+        MakeSolvedTask()
+        Assert.True(BDT.Solved)
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+        MakeNarrowDb(f, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+        DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        TSK.AutoMode = False : USR.ID = "TESTER"
+        Dim G As frmGUI = TestApp.MainWindow()
+        G.SetAllMenus()
+        PickInSelec("TRG1")
+        G.mnuTask9.PerformClick()
+        Assert.Equal("TRG1", BDT.ExpTarget)
+        Return G
+    End Function
+
+    ''' <summary>Solver > Export > to the target, confirmed, after the target was chosen: the reconciled streams reach it.</summary>
+    <Fact>
+    Public Sub ExportToTheTargetChosenAfterSolving()
+        Try
+            Dim G As frmGUI = ChooseTargetAfterSolving()
+            Assert.True(G.mnuSolverExport1.Enabled)
+            Using Boxes As New WiqDialogs()
+                G.mnuSolverExport1.PerformClick()
+            End Using
+            For s As Integer = 1 To 3
+                Assert.True(BDT.Strm.OutV(s) > 30)
+                Assert.Equal(BDT.Strm.OutV(s), TargetValue(Path.Combine(WorkDir, "RESULTS.ACCDB"), "R_" & Tags(s - 1), BalEnd), 4)
+            Next s
+        Finally
+            File.Delete(Path.Combine(WorkDir, "IMPTASK.BDT"))
+        End Try
+    End Sub
+
+    ''' <summary>Solver > Export > preview: the sheet's columns are headed time stamp, tag, value, unit and description.</summary>
+    <Fact>
+    Public Sub ExportPreviewHeadsItsColumns()
+        Try
+            Dim G As frmGUI = ChooseTargetAfterSolving()
+            Using Boxes As New WiqDialogs()
+                G.mnuSolverExport0.PerformClick()
+            End Using
+            Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+                Dim Cells As List(Of String) = p.Workbook.Worksheets(1).Cells.Select(Function(c) c.Text).ToList()
+                For Each Head In {"Time stamp", "Tag", "Value", "Unit", "Description"}
+                    Assert.Contains(Head, Cells)
+                Next
+                Assert.DoesNotContain(Msg(1206, -1), Cells)
+            End Using
+        Finally
+            File.Delete(Path.Combine(WorkDir, "IMPTASK.BDT"))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' /A=PUMP from a text source without /aV, as the command line starts it: the hour's step takes the tag's last
+    ''' reading of that hour (09:30), not a later one of the file (10:30). The sources are the program's own list then.
+    ''' </summary>
+    <Fact>
+    Public Sub DataPumpTakesTheLastReadingOfItsStep()
+        Dim List As String = TestApp.AppDir & "CONF/DSOURCES.ACCDB", Kept As String = Path.Combine(WorkDir, "DSOURCES.PUMP")
+        File.Copy(List, Kept, True)
+        Try
+            PathTo.Conf = TestApp.AppDir & "CONF\"
+            Dim Cnn = GetOleDbConnection("MDB", PathTo.Conf & "DSOURCES.ACCDB", "", "", "")
+            ExecuteDML(Cnn, "DELETE FROM SOURCES", False) : ExecuteDML(Cnn, "DELETE FROM TARGETS", False) : Cnn.Close()
+            Dim Txt As String = Path.Combine(WorkDir, "TXT", "PLANT.CSV")
+            MakeNarrowText(Txt)
+            File.AppendAllLines(Txt, {GetAppDateTime(BalEnd.AddMinutes(30), False) & ";" & Tags(0) & ";500"})
+            Dim Boxes = NarrowBoxes()
+            Boxes(10) = "PLANT"
+            DefineSource("TXT", "TXT1", WorkDir & "\TXT\", Boxes:=Boxes).Close()
+            Dim Res As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+            MakeNarrowDb(Res, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+            DefineSource("MDB", "TRG1", Res, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+            DefineTarget("TRG1", "RESULTS", "R")
+            CloseSources() : CloseTargets()
+            Dim Map As String = Path.Combine(WorkDir, "pump.map")
+            File.WriteAllLines(Map, {Tags(0) & ";P-" & Tags(0)})
+            TSK.AppVersion = 3 : TSK.LicensedTo = "Test"
+            G_CommandLineOrig = "/A=PUMP /d1=" & GetAppDateTimeShort(BalEnd.AddHours(-1)) & " /tS=60 /sN=txt1 /tN=trg1 /fN=\\" & Map.TrimStart("/"c).Replace("/", "\")
+            G_CommandLine = UpdateCommand(G_CommandLineOrig)
+            Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+            GetType(frmGUI).Assembly.GetType("My.MyApplication").GetMethod("RunCommandLine", Flags).Invoke(Nothing, Nothing)
+            Assert.Equal(Readings(0)(1), TargetValue(Res, "P-" & Tags(0), BalEnd), 6)
+        Finally
+            CloseSources() : CloseTargets()
+            File.Copy(Kept, List, True)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Oracle TNS info in the source screen, shown when an Oracle client is installed: the entries of tnsnames.ora
     ''' (TNS_ADMIN) and the one of the alias typed.

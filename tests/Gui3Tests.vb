@@ -129,7 +129,7 @@ Public Class Gui3Tests
 
     ''' <summary>
     ''' User equations > Component: Mol(dry) on a task whose water is the database's Water: the
-    ''' builder's stream list holds the streams with some water and not only water (S1, S2, S5).
+    ''' builder's stream list holds the streams with some water and not only water (in the example, every stream: each holds water with its guess).
     ''' </summary>
     <Fact>
     Public Sub DryBasisBuilderListsTheWaterStreams()
@@ -158,7 +158,7 @@ Public Class Gui3Tests
             MainWindow().AccessoriesUE_Click(1)
             Assert.Empty(Boxes.Texts)
         End Using
-        Assert.Equal({"S1", "S2", "S5"}, Listed)
+        Assert.Equal({"S1", "S2", "S3", "S4", "S5", "S6"}, Listed)
         Assert.Equal("S1", Picked)
     End Sub
 

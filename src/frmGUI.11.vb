@@ -457,7 +457,7 @@ Ex:
                 BrowseText(RF_Vari.Res)
 
             Case 6 'WARNINGS
-                BrowseText(RF.Wrn)
+                BrowseText(RF_Vari.Wrn)
 
             Case 4 'ERROR
 

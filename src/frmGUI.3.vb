@@ -348,6 +348,7 @@ Partial Public Class frmGUI
 
         mnuVariSolver8.Text = mnuSolver8.Text
         mnuVariSolver9.Text = mnuSolver9.Text
+        mnuVariSolver10.Text = mnuSolver10.Text
         mnuVariSolver11.Text = mnuSolver11.Text
         mnuVariSolver12.Text = mnuSolver12.Text
         mnuVariSolver13.Text = mnuSolver13.Text

@@ -121,4 +121,58 @@ Public Class GapsTests
         End Try
     End Sub
 
+    ' Variants > Run > Warnings shows the variant's warnings (<task>@V.WRN, beside the
+    ' variant's results), not the base task's <task>.WRN; both files are there after the base
+    ' solve and the variant's (S1 raised to 104, the measured flows then 9 out of balance).
+    <Fact>
+    Public Sub VariantWarningsAreTheVariants()
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB") : File.Delete(WRK.Path & WRK.JustName & "@V.WRN")
+        Assert.True(File.Exists(WRK.Path & WRK.JustName & ".WRN"))
+        TSK.AppVersion = 3 : TSK.AutoMode = False : WorkMode.wMode = 0
+        USR.ID = "PLANNER" : RGT.UserRank = 7
+        Dim G As frmGUI = MainWindow()
+        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI)
+        Dim Shown As String = ""
+        Try
+            Using D As New WiqDialogs
+                D.OnForm = Sub(F As Form)
+                               If TypeOf F Is frmVari Then
+                                   Dim V = DirectCast(F, frmVari)
+                                   V.txtHeader.Text = "More feed" : V.cboParam.SelectedIndex = 0
+                                   V.cmdNew.PerformClick()
+                                   V.List1.SelectedIndex = 0
+                                   V.cmdOpen.PerformClick()
+                               ElseIf TypeOf F Is frmSolver Then
+                                   DirectCast(F, frmSolver).cmdOK.PerformClick()
+                               Else
+                                   If TypeOf F Is frmBrow Then Shown = G_BrowFile
+                                   F.Close()
+                               End If
+                           End Sub
+                G.SetAllMenus()
+                G.mnuSolver19.PerformClick()
+                BDT.Strm.InV(1) = 104
+                G.SetAllMenus() : G.SetMenuVariants()
+                G.mnuVariSolver0.PerformClick()
+                Assert.True(G.mnuVariSolver6.Enabled)
+                G.mnuVariSolver6.PerformClick()
+                Assert.Equal(WRK.Path & WRK.JustName & "@V.WRN", Shown)
+            End Using
+        Finally
+            TSK.AppVersion = 0
+            WorkMode.wMode = 0 : G_VariMode = False
+        End Try
+    End Sub
+
+    ' Every item of Variants > Run has a caption, the extended analysis (item 10) too: each is
+    ' that of the same item of the Solver menu.
+    <Fact>
+    Public Sub VariantRunItemsAreCaptioned()
+        Dim G As frmGUI = MainWindow()
+        G.DescForm()
+        Assert.Equal(G.mnuSolver10.Text, G.mnuVariSolver10.Text)
+        Assert.All(G.mnuVariants3.DropDownItems.OfType(Of ToolStripMenuItem), Sub(M) Assert.NotEqual("", M.Text))
+    End Sub
+
 End Class

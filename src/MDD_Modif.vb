@@ -1029,7 +1029,7 @@ L0:
             If Not ShowEditType() Then
                 Exit Sub
             End If
-        Else
+        ElseIf RetVal <> 0 Then
             AppendToFile(RF.LOG, $"Opening task {WRK.JustName} failed")
         End If
         ' After an import the user must first confirm in ShowEditType. Any code not listed shows

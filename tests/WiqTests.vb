@@ -104,6 +104,33 @@ Public Class WiqTests
     End Sub
 
     ''' <summary>
+    ''' ErrMan started on a task named on its command line (as ErrManStarted reads it: no task open, so no import): the
+    ''' task opens in the TP table editor, and the log tells of no failure to open it.
+    ''' </summary>
+    <Fact>
+    Public Sub ErrMan_TaskOnTheCommandLineOpensWithoutAFailureLogged()
+        ImportData.Start()
+        MakeAppFolder()
+        MakeTask("ACC1")
+        WRK.Path = WorkDir & "\TASK\" : WRK.JustName = "ERRTASK"
+        Directory.CreateDirectory(WRK.Path)
+        Dim TaskFile As String = WRK.Path & "ERRTASK.BDT"
+        Assert.True(BDT_Save(TaskFile))
+        TSK.AutoMode = False
+        Dim Shown As New List(Of String)
+        Dialogs.OnForm = Sub(F As Form)
+                             Shown.Add(F.GetType.Name)
+                             F.Close()
+                         End Sub
+        Assert.False(IsCalculationRequired(TaskFile, ParAC, WRK, USR))
+        RunErrMan(TaskFile)
+
+        Assert.Equal({"frmEditTp"}, Shown)
+        Assert.Equal("ERRTASK", WRK.JustName)
+        Assert.DoesNotContain("failed", File.ReadAllText(RF.LOG))
+    End Sub
+
+    ''' <summary>
     ''' Solver > what-if, as a rank-7 user of a licence that shows it: the open task's data base (an SQL Server source) and
     ''' variant are chosen, S1 made an input (MaxDif 5) and S2 an output; the tool reads the hour's values from the
     ''' source, solves the base case and the variant (S2 computed there), solves the what-if case with S1 raised (within

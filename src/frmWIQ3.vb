@@ -1080,11 +1080,10 @@ Err_Exit:
                     ' Differences below 1E-6 in size are shown as exactly 0, so FormatRow leaves
                     ' those rows white.
                     If IsLEZero(Math.Abs(dif) - 0.000001) Then dif = 0
-                    dif = RoundOff(dif, numFmt - 2)
                 End If
                 row.Item("Type") = yBase : row.Item("Name") = tBase
-                ' NewVal is OldVal plus the rounded Dif. For example, with OldVal 50 and a what-if
-                ' change from 50 to 52.5, Dif is 2.5 and NewVal is 52.5.
+                ' NewVal is OldVal plus Dif to five significant digits (the Dif column shows three). For
+                ' example, with OldVal 50 and a what-if change from 50 to 52.5, Dif is 2.5 and NewVal is 52.5.
                 row.Item("OldVal") = RoundOff(xBase, numFmt) : row.Item("NewVal") = RoundOff(xBase + dif, numFmt)
                 row.Item("Dif") = RoundOff(dif, numFmt - 2)
 

@@ -131,13 +131,10 @@ Public Class WiqTests
     End Sub
 
     ''' <summary>
-    ''' Solver > what-if, as a rank-7 user of a licence that shows it: the open task's data base (an SQL Server source) and
-    ''' variant are chosen, S1 made an input (MaxDif 5) and S2 an output; the tool reads the hour's values from the
-    ''' source, solves the base case and the variant (S2 computed there), solves the what-if case with S1 raised (within
-    ''' its MaxDif) and writes the comparison report.
+    ''' The task of the what-if tests, open in the main window: S1 - S2 - S3 = 0 with its data base an SQL Server source
+    ''' (the hour's readings of MakeNarrowDb) and variant 1, S2 unmeasured; the licensee that shows Solver > what-if.
     ''' </summary>
-    <Fact>
-    Public Sub WhatIf_SolvesBaseVariantAndWhatIfAndReports()
+    Private Function MakeWhatIfTask() As frmGUI
         ImportData.Start()
         MakeAppFolder()
         PathTo.App = WorkDir & "\" : DerivePaths()
@@ -164,9 +161,16 @@ Public Class WiqTests
         CloseVariants()
         G.SetAllMenus()
         Assert.True(G.mnuSolver21.Available)
+        Return G
+    End Function
 
-        Dim Pick As String = "", Labels As String = "", Grid1 As New List(Of String), Grid2 As New List(Of String)
-        Dim Rows = Function(D As DataGridView) D.Rows.Cast(Of DataGridViewRow).Select(Function(R) CStr(R.Cells(1).Value) & "|" & CStr(R.Cells(3).Value) & "|" & CStr(R.Cells(6).Value))
+    ''' <summary>
+    ''' Solver > what-if as a user runs it: the data base and variant 1 are chosen, S1 made an input (MaxDif 5) and S2
+    ''' an output; S1's new value is its old one plus Raise, Start solves, and Solved sees the what-if screen then.
+    ''' Gives the labels of the chosen data base and variant.
+    ''' </summary>
+    Private Function RunWhatIf(ByVal G As frmGUI, ByVal Raise As Double, ByVal Solved As Action(Of frmWIQ3)) As String
+        Dim Pick As String = "", Labels As String = ""
         Dialogs.OnForm = Sub(F As Form)
                              Select Case True
                                  Case TypeOf F Is frmWIQ
@@ -201,16 +205,33 @@ Public Class WiqTests
                                  Case TypeOf F Is frmWIQ3
                                      Dim W3 = DirectCast(F, frmWIQ3)
                                      W3.grdEdit1.CurrentCell = W3.grdEdit1.Rows(0).Cells(6)
-                                     W3.grdEdit1.Rows(0).Cells(6).Value = (Val(W3.grdEdit1.Rows(0).Cells(3).Value) + 10).ToString
+                                     W3.grdEdit1.Rows(0).Cells(6).Value = (Val(W3.grdEdit1.Rows(0).Cells(3).Value) + Raise).ToString
                                      W3.cmdStart.PerformClick()
-                                     Grid1.AddRange(Rows(W3.grdEdit1)) : Grid2.AddRange(Rows(W3.grdEdit2))
-                                     W3.cmdExcel.PerformClick()
+                                     Solved(W3)
                                      F.Close()
                                  Case Else
                                      F.Close()
                              End Select
                          End Sub
         G.mnuSolver21.PerformClick()
+        Return Labels
+    End Function
+
+    ''' <summary>
+    ''' Solver > what-if, as a rank-7 user of a licence that shows it: the open task's data base (an SQL Server source) and
+    ''' variant are chosen, S1 made an input (MaxDif 5) and S2 an output; the tool reads the hour's values from the
+    ''' source, solves the base case and the variant (S2 computed there), solves the what-if case with S1 raised (within
+    ''' its MaxDif) and writes the comparison report.
+    ''' </summary>
+    <Fact>
+    Public Sub WhatIf_SolvesBaseVariantAndWhatIfAndReports()
+        Dim G As frmGUI = MakeWhatIfTask()
+        Dim Grid1 As New List(Of String), Grid2 As New List(Of String)
+        Dim Rows = Function(D As DataGridView) D.Rows.Cast(Of DataGridViewRow).Select(Function(R) CStr(R.Cells(1).Value) & "|" & CStr(R.Cells(3).Value) & "|" & CStr(R.Cells(6).Value))
+        Dim Labels As String = RunWhatIf(G, 10, Sub(W3)
+                                                    Grid1.AddRange(Rows(W3.grdEdit1)) : Grid2.AddRange(Rows(W3.grdEdit2))
+                                                    W3.cmdExcel.PerformClick()
+                                                End Sub)
 
         Assert.True(Not Dialogs.Texts.Any(Function(t) t.StartsWith("EXCEPTION") OrElse t.Contains("Error number")), String.Join(vbLf, Dialogs.Texts))
         Assert.True(Labels = "WIQDB  [WIQSRV]|1  [S2 computed]", Labels & "|" & String.Join(vbLf, Dialogs.Texts))
@@ -228,6 +249,23 @@ Public Class WiqTests
             Assert.Contains("103.33", Cells) : Assert.Contains(S2(2), Cells)
         End Using
         Assert.Contains("[WIQ]" & vbLf & "DTB=WIQDB" & vbLf & "VARI=1", File.ReadAllText(WRK.Path & "WIQTASK.CFG").Replace(vbCr, ""))
+    End Sub
+
+    ''' <summary>
+    ''' The what-if output is the variant's solve: with S2 unmeasured the variant gives S2 = S1 - S3 exactly, so S1 raised
+    ''' by 2 (98.333 to 100.333, S3 measured 35) shows S2 65.333, the value solved, to five digits (it showed the old
+    ''' value plus the change rounded to three digits, 61.667 + 3.67 = 65.337).
+    ''' </summary>
+    <Fact>
+    Public Sub WhatIf_OutputIsTheVariantSolve()
+        Dim G As frmGUI = MakeWhatIfTask()
+        Dim Shown As String = "", Solved As Double
+        RunWhatIf(G, 2, Sub(W3)
+                            Shown = CStr(W3.grdEdit2.Rows(0).Cells(6).Value)
+                            Solved = BDT.Strm.OutV(2)
+                        End Sub)
+        Assert.Equal(100 - 5 / 3 + 2 - 35, Solved, 9)
+        Assert.Equal("65.333", Shown)
     End Sub
 End Class
 

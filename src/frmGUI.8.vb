@@ -397,7 +397,9 @@ ErrExit:
                         Call SetColor_Desc(L_ActDesc)
                         Call DrawDescLabel(L_ActDesc)
 
-                        GUIRefresh() : TSK.TaskChanged = True
+                        ' A solved task is drawn from its solved copy, which keeps the old text:
+                        ' the results are dropped, as after a node or stream rename.
+                        BDT.Solved = False : TSK.TaskChanged = True : DrawSchema(False)
                     End If
                 End If
 

@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
 
@@ -173,6 +174,51 @@ Public Class GapsTests
         G.DescForm()
         Assert.Equal(G.mnuSolver10.Text, G.mnuVariSolver10.Text)
         Assert.All(G.mnuVariants3.DropDownItems.OfType(Of ToolStripMenuItem), Sub(M) Assert.NotEqual("", M.Text))
+    End Sub
+
+    ' A note edited on a solved task (right-click on it > Edit note) keeps its new text when the
+    ' schema is drawn again (Move note): the schema of a solved task is drawn from its solved
+    ' copy, which kept the old text.
+    <Fact>
+    Public Sub EditedNoteKeepsItsTextAfterARedraw()
+        EditorTask.LoadExample()
+        TSK.AutoMode = True : Assert.Equal(0, RunBase(0)) : TSK.AutoMode = False
+        Assert.True(BDT.Solved)
+        Dim G As frmGUI = MainWindow()
+        G.SetAllMenus() : DrawSchema(False)
+        Dim X1, Y1, X2, Y2 As Single
+        DescFramePosition(1, 0, X1, Y1, X2, Y2)
+        Dim Note = Function() As String
+                       Dim Bmp As Bitmap = CType(G.BackgroundImage, Bitmap)
+                       Dim Px As New System.Text.StringBuilder
+                       For y As Integer = CInt(Y1) - 2 To CInt(Y2) + 2
+                           For x As Integer = CInt(X1) - 2 To CInt(X2) + 2
+                               Px.Append(Bmp.GetPixel(x, y + G_MenuH).ToArgb).Append(",")
+                           Next
+                       Next
+                       Return Px.ToString
+                   End Function
+        Dim Before As String = Note()
+        Dim Popup As ContextMenuStrip = Nothing
+        AddHandler G.ContextMenuStripChanged, Sub() If G.ContextMenuStrip IsNot Nothing Then Popup = G.ContextMenuStrip
+        Dim Press = Sub(Handler As String, B As MouseButtons)
+                        GetType(Control).GetMethod(Handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(G, {New MouseEventArgs(B, 1, CInt((X1 + X2) / 2), CInt((Y1 + Y2) / 2) + G_MenuH, 0)})
+                    End Sub
+        Press("OnMouseDown", MouseButtons.Right)
+        OnDialog(Of frmRenam)(Sub(D)
+                                  D.txtNew.Text = "Edited note"
+                                  D.cmdOK.PerformClick()
+                              End Sub)
+        Popup.Items.Cast(Of ToolStripItem).First(Function(M) M.Name = "mnuDesc3").PerformClick()
+        Popup.Close()
+        Assert.Equal("Edited note", BDT.Com.Txt(1))
+        Dim Edited As String = Note()
+        Assert.True(Before <> Edited, "the note is not drawn with its new text")
+        ' Move note, released where it was pressed: the schema is drawn again.
+        G.mnuDesc1.PerformClick()
+        Press("OnMouseDown", MouseButtons.Left) : Press("OnMouseMove", MouseButtons.Left) : Press("OnMouseUp", MouseButtons.Left)
+        Assert.Equal("Edited note", BDT.Com.Txt(1))
+        Assert.True(Edited = Note(), "the note is drawn with its old text again")
     End Sub
 
 End Class

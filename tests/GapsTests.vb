@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
 
@@ -119,6 +120,105 @@ Public Class GapsTests
             TSK.AppVersion = 0
             WorkMode.wMode = 0 : G_VariMode = False
         End Try
+    End Sub
+
+    ' Variants > Run > Warnings shows the variant's warnings (<task>@V.WRN, beside the
+    ' variant's results), not the base task's <task>.WRN; both files are there after the base
+    ' solve and the variant's (S1 raised to 104, the measured flows then 9 out of balance).
+    <Fact>
+    Public Sub VariantWarningsAreTheVariants()
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB") : File.Delete(WRK.Path & WRK.JustName & "@V.WRN")
+        Assert.True(File.Exists(WRK.Path & WRK.JustName & ".WRN"))
+        TSK.AppVersion = 3 : TSK.AutoMode = False : WorkMode.wMode = 0
+        USR.ID = "PLANNER" : RGT.UserRank = 7
+        Dim G As frmGUI = MainWindow()
+        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI)
+        Dim Shown As String = ""
+        Try
+            Using D As New WiqDialogs
+                D.OnForm = Sub(F As Form)
+                               If TypeOf F Is frmVari Then
+                                   Dim V = DirectCast(F, frmVari)
+                                   V.txtHeader.Text = "More feed" : V.cboParam.SelectedIndex = 0
+                                   V.cmdNew.PerformClick()
+                                   V.List1.SelectedIndex = 0
+                                   V.cmdOpen.PerformClick()
+                               ElseIf TypeOf F Is frmSolver Then
+                                   DirectCast(F, frmSolver).cmdOK.PerformClick()
+                               Else
+                                   If TypeOf F Is frmBrow Then Shown = G_BrowFile
+                                   F.Close()
+                               End If
+                           End Sub
+                G.SetAllMenus()
+                G.mnuSolver19.PerformClick()
+                BDT.Strm.InV(1) = 104
+                G.SetAllMenus() : G.SetMenuVariants()
+                G.mnuVariSolver0.PerformClick()
+                Assert.True(G.mnuVariSolver6.Enabled)
+                G.mnuVariSolver6.PerformClick()
+                Assert.Equal(WRK.Path & WRK.JustName & "@V.WRN", Shown)
+            End Using
+        Finally
+            TSK.AppVersion = 0
+            WorkMode.wMode = 0 : G_VariMode = False
+        End Try
+    End Sub
+
+    ' Every item of Variants > Run has a caption, the extended analysis (item 10) too: each is
+    ' that of the same item of the Solver menu.
+    <Fact>
+    Public Sub VariantRunItemsAreCaptioned()
+        Dim G As frmGUI = MainWindow()
+        G.DescForm()
+        Assert.Equal(G.mnuSolver10.Text, G.mnuVariSolver10.Text)
+        Assert.All(G.mnuVariants3.DropDownItems.OfType(Of ToolStripMenuItem), Sub(M) Assert.NotEqual("", M.Text))
+    End Sub
+
+    ' A note edited on a solved task (right-click on it > Edit note) keeps its new text when the
+    ' schema is drawn again (Move note): the schema of a solved task is drawn from its solved
+    ' copy, which kept the old text.
+    <Fact>
+    Public Sub EditedNoteKeepsItsTextAfterARedraw()
+        EditorTask.LoadExample()
+        TSK.AutoMode = True : Assert.Equal(0, RunBase(0)) : TSK.AutoMode = False
+        Assert.True(BDT.Solved)
+        Dim G As frmGUI = MainWindow()
+        G.SetAllMenus() : DrawSchema(False)
+        Dim X1, Y1, X2, Y2 As Single
+        DescFramePosition(1, 0, X1, Y1, X2, Y2)
+        Dim Note = Function() As String
+                       Dim Bmp As Bitmap = CType(G.BackgroundImage, Bitmap)
+                       Dim Px As New System.Text.StringBuilder
+                       For y As Integer = CInt(Y1) - 2 To CInt(Y2) + 2
+                           For x As Integer = CInt(X1) - 2 To CInt(X2) + 2
+                               Px.Append(Bmp.GetPixel(x, y + G_MenuH).ToArgb).Append(",")
+                           Next
+                       Next
+                       Return Px.ToString
+                   End Function
+        Dim Before As String = Note()
+        Dim Popup As ContextMenuStrip = Nothing
+        AddHandler G.ContextMenuStripChanged, Sub() If G.ContextMenuStrip IsNot Nothing Then Popup = G.ContextMenuStrip
+        Dim Press = Sub(Handler As String, B As MouseButtons)
+                        GetType(Control).GetMethod(Handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(G, {New MouseEventArgs(B, 1, CInt((X1 + X2) / 2), CInt((Y1 + Y2) / 2) + G_MenuH, 0)})
+                    End Sub
+        Press("OnMouseDown", MouseButtons.Right)
+        OnDialog(Of frmRenam)(Sub(D)
+                                  D.txtNew.Text = "Edited note"
+                                  D.cmdOK.PerformClick()
+                              End Sub)
+        Popup.Items.Cast(Of ToolStripItem).First(Function(M) M.Name = "mnuDesc3").PerformClick()
+        Popup.Close()
+        Assert.Equal("Edited note", BDT.Com.Txt(1))
+        Dim Edited As String = Note()
+        Assert.True(Before <> Edited, "the note is not drawn with its new text")
+        ' Move note, released where it was pressed: the schema is drawn again.
+        G.mnuDesc1.PerformClick()
+        Press("OnMouseDown", MouseButtons.Left) : Press("OnMouseMove", MouseButtons.Left) : Press("OnMouseUp", MouseButtons.Left)
+        Assert.Equal("Edited note", BDT.Com.Txt(1))
+        Assert.True(Edited = Note(), "the note is drawn with its old text again")
     End Sub
 
 End Class

@@ -546,7 +546,7 @@ Finished:
     ''' Arrays passed ByVal still share their elements with the caller, so the filled cells are seen
     ''' there.
     ''' </summary>
-    Sub EnviCBal(ByVal NodePos As Integer, ByVal In2d As String(,), ByVal Out2D As String(,), ByVal Sum2D As String(,), ByVal InputVals As Boolean)
+    Sub EnviCBal(ByVal NodePos As Integer, ByVal In2d As String(,), ByVal Out2D As String(,), ByRef Sum2D As String(,), ByVal InputVals As Boolean)
 
         Dim n As Integer
         Dim Col As Integer
@@ -560,6 +560,9 @@ Finished:
         StoreCursor()
         CursorWait2Current()
 
+        ' The amounts are summed as numbers, as the node's own balance sums them (the rows hold
+        ' rounded texts); only the totals shown are rounded. Sum2D is sized anew for both rows.
+        Call NodeCBal2(NodePos, InputVals, False, In2dA, Out2DA, Sum2D, dblIn, dblOut)
         RngRow = UBound(In2d, 1)
         For Col = 1 To NCo
             In2d(RngRow, Col) = "0"
@@ -580,7 +583,7 @@ Finished:
             Next Col
         Next Row
         For Col = 1 To NCo
-            In2d(RngRow, Col) = Round(Val(In2d(RngRow, Col)))
+            In2d(RngRow, Col) = Round(dblIn(Col - 1))
         Next Col
 
         ' Keeps the inlet totals row before RngRow is reused for the outlets.
@@ -604,15 +607,9 @@ Finished:
             Next Col
         Next Row
         For Col = 1 To NCo
-            Out2D(RngRow, Col) = Round(Val(Out2D(RngRow, Col)))
+            Out2D(RngRow, Col) = Round(dblOut(Col - 1))
         Next Col
 
-        ReDim dblIn(NCo)
-        ReDim dblOut(NCo)
-        For Col = 1 To NCo
-            dblIn(Col) = Val(In2d(n, Col))
-            dblOut(Col) = Val(Out2D(RngRow, Col))
-        Next Col
         Call NodeCImbal(0, dblIn, dblOut, Sum2D)
 
         RestoreCursor()

@@ -29,9 +29,14 @@ Partial Module M58_History
         Dim varSTPos As Integer
         Dim varEnPos As Integer
         Dim Maxcol As Integer
+        Dim SumIn() As Double, SumOut() As Double
 
         StoreCursor()
         CursorWait2Current()
+
+        ' The element amounts are summed as numbers, as the node's own balance sums them (the rows
+        ' hold rounded texts).
+        NodeEBal(NodePos, Reconciled, Pred2, Eps1, SumIn, SumOut, InputVals)
 
         'Add values from all input streams
         Maxcol = UBound(In2d, 1)
@@ -59,9 +64,8 @@ Partial Module M58_History
             Next i
         Next Pos
         For i = 1 To ncol
-            ' Totals are rounded only once, after all rows are summed, so rounding errors do not
-            ' build up per stream.
-            In2d(Maxcol, i) = Round(Val(In2d(Maxcol, i)))
+            ' Only the totals shown are rounded.
+            In2d(Maxcol, i) = Round(SumIn(i - 1))
         Next i
 
         'Now sum values from all output streams
@@ -84,11 +88,11 @@ Partial Module M58_History
             Next i
         Next Pos
         For i = 1 To ncol
-            Out2D(Maxcol, i) = Round(Val(Out2D(Maxcol, i)))
+            Out2D(Maxcol, i) = Round(SumOut(i - 1))
         Next i
 
         'Third calculate the node imbalance
-        NodeEImbal(0, SumMC1, SumMC2, Sum2D)
+        NodeEImbal(0, SumIn, SumOut, Sum2D)
 
         RestoreCursor()
 

@@ -413,6 +413,66 @@ Public Class ExcelReportTests
     End Sub
 
     ''' <summary>
+    ''' System > Data > Balance of the solved example, reconciled values, components or elements
+    ''' (Choose picks the option): the totals rows of the inlets and the outlets and the error
+    ''' row, each as its cells' texts.
+    ''' </summary>
+    Private Shared Function EnvironmentTotals(ByVal Choose As Func(Of frmBal, RadioButton)) As List(Of String)
+        Dim Rows As New List(Of String)
+        Dim T As New Timer() With {.Interval = 200}
+        AddHandler T.Tick, Sub()
+                               Dim F As frmBal = Application.OpenForms.OfType(Of frmBal).FirstOrDefault()
+                               If F Is Nothing Then Exit Sub
+                               T.Stop()
+                               Try
+                                   F.optData1.Checked = True
+                                   Choose(F).Checked = True
+                                   For Each G As DataGridView In {F.grdIn, F.grdOut, F.grdSum}
+                                       Dim R As DataGridViewRow = G.Rows(If(G Is F.grdSum, 0, G.Rows.Count - 1))
+                                       Rows.Add(String.Join(" ", R.Cells.Cast(Of DataGridViewCell).Skip(1).Select(Function(C) C.FormattedValue)))
+                                   Next
+                               Finally
+                                   F.Close()
+                               End Try
+                           End Sub
+        Try
+            T.Start()
+            TestApp.MainWindow().mnuSystemData7.PerformClick()
+            Return Rows
+        Finally
+            T.Stop()
+            Reset()
+        End Try
+    End Function
+
+    ' The same per component, the example solved with component balancing (the solver's
+    ' default for two components) and without heat balance: the plant takes in as much water
+    ' and ethanol as it gives out (8.25 and 6.81 kg/s), and the error row is zero. (The inlet
+    ' totals were added onto the node's own, 30.2, the errors stood one column right, and a
+    ' closed balance ended in an index out of range.)
+    <Fact>
+    Public Sub EnvironmentComponentBalance_OfTheReconciledExampleIsZero()
+        SolveExample(Prepare:=Sub()
+                                  SLV.BilSlo = 1 : SLV.BilTep = 0
+                              End Sub)
+        Assert.Equal({"15.1 8.25 6.81", "15.1 8.25 6.81", "0 0 0"}, EnvironmentTotals(Function(F) F.optBalance1))
+    End Sub
+
+    ' The same per element (H, C, O), the example's components linked to the chemical database
+    ' (water, ethanol) in its task file. (The inlet totals were doubled, 30.2, and the outlet
+    ' carbon the sum of the rounded rows, 3.56.)
+    <Fact>
+    Public Sub EnvironmentElementBalance_OfTheReconciledExampleIsZero()
+        SolveExample(Prepare:=Sub()
+                                  Dim Task As String = Path.Combine(TaskDir, "EXAMPLE.BDT")
+                                  File.WriteAllText(Task, File.ReadAllText(Task).Replace("""Water"","""",", """Water"",""Water"",").Replace("""Ethanol"","""",", """Ethanol"",""Ethanol"","))
+                                  Assert.True(Task_Load())
+                                  SLV.BilSlo = 1 : SLV.BilTep = 0
+                              End Sub)
+        Assert.Equal({"15.1 1.82 3.55 9.69", "15.1 1.82 3.55 9.69", "0 0 0 0"}, EnvironmentTotals(Function(F) F.optBalance2))
+    End Sub
+
+    ''' <summary>
     ''' Behind the edition check: a template group made on tab 2 (its name and its sheet's typed),
     ''' its references written into the sheet, then the group produced on tab 0 for a day: the
     ''' report goes to the report folder under the group's name with the closing date's code.

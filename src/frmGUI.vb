@@ -608,14 +608,14 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' Backup copies the configuration, the recent-task list and the user list to .BAK files;
-    ''' restore puts them back.
+    ''' Backup copies the configuration, the recent-task list and the user list each to its own
+    ''' .BAK file (RECON.CFG.BAK ...); restore puts each back.
     ''' </summary>
     Private Sub SettingsBackup(ByVal ToBackup As Boolean)
         For Each TheFile As String In {PathTo.Conf & "RECON.CFG", PathTo.Conf & "RECON.TSK", PathTo.User & "RUSERS.XML"}
-            Dim BakFile As String = System.IO.Path.ChangeExtension(TheFile, ".BAK")
+            Dim BakFile As String = TheFile & ".BAK"
             If ToBackup Then
-                If FilePresent(TheFile) Then FileBackUp(TheFile, ".BAK")
+                If FilePresent(TheFile) Then FileBackUp(TheFile, System.IO.Path.GetExtension(TheFile) & ".BAK")
             ElseIf FilePresent(BakFile) Then
                 System.IO.File.Copy(BakFile, TheFile, True)
             End If

@@ -255,6 +255,24 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub Settings_BackedUpAndRestoredEachToItsFile()
+        ' Program > Administration > Backup and Restore, by the administrator.
+        CFG.IterMax = 17 : Assert.True(MainCFG_To(MainFile))
+        File.WriteAllLines(PathTo.Conf & "RECON.TSK", {PathTo.App & "TASK\T1.BDT"})
+        USR.ID = "ADMIN"
+        Dim G As frmGUI = MainWindow()
+        G.DescForm() : G.SetMenuProgram() ' the menu texts and items as the window's start leaves them
+        EditorTask.AnswerMessage(Windows.Forms.DialogResult.OK)
+        G.mnuProgramAdmin9.PerformClick()
+        CFG.IterMax = 3 : Assert.True(MainCFG_To(MainFile))
+        File.WriteAllLines(PathTo.Conf & "RECON.TSK", {PathTo.App & "TASK\T2.BDT"})
+        EditorTask.AnswerMessage(Windows.Forms.DialogResult.OK)
+        G.mnuProgramAdmin10.PerformClick()
+        Assert.Equal(17, CFG.IterMax)
+        Assert.Equal({PathTo.App & "TASK\T1.BDT"}, File.ReadAllLines(PathTo.Conf & "RECON.TSK"))
+    End Sub
+
+    <Fact>
     Public Sub WithoutLicence_LiteLimitsApply()
         TSK.AppVersion = 3
         CheckLicense()

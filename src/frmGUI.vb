@@ -589,7 +589,7 @@ Partial Public Class frmGUI
         Dim Res As DialogResult
         Select Case ItemIndex(sender, "mnuProgramAdmin")
             Case 0
-                Res = New frmLogin2().ShowDialog(Me)
+                Res = New frmLogin2 With {.SwitchUser = True}.ShowDialog(Me)
                 If Res = DialogResult.OK AndAlso User_Registered() Then DescForm()
             Case 1 : Res = New frmLogin2().ShowDialog(Me)
             Case 2 : Res = New frmUsers().ShowDialog(Me)

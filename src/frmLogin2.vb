@@ -3,6 +3,11 @@ Option Explicit On
 Namespace Torlafen.Net
 Public Class frmLogin2
     Dim Attempts As Integer
+    ''' <summary>
+    ''' Switch user (Program > Administration): the user name is typed, and a confirmed login of
+    ''' that user closes the dialog with OK instead of going on to the new password.
+    ''' </summary>
+    Public SwitchUser As Boolean
     '-------------------------------------------------------------------------------------------------- FLogin2.Load
     Private Sub frmLogin2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Attempts = 1
@@ -17,7 +22,8 @@ Public Class frmLogin2
         SetTooltipText(Me.txtNewPass1, Msg(1422, -1), True) 'New password
         SetTooltipText(Me.txtNewPass2, Msg(1423, -1), True) 'New password confirmation
         '--------------------------------------------------------------------------------------------- other texts
-        Me.txtUsername.Text = USR.ID
+        Me.txtUsername.Text = If(SwitchUser, "", USR.ID)
+        Me.txtUsername.Enabled = SwitchUser
         Me.txtPass.Text = ""
 
         Me.fraNewPass.Text = Msg(1453, -1) & ":" 'New user:
@@ -77,6 +83,8 @@ Public Class frmLogin2
                 If IsUserConfirmed(RegisteredItem, TextPass, "", "") = False Then
                     MsgBox("Registration failed - try again !")
                     Attempts += 1
+                ElseIf SwitchUser Then
+                    DialogResult = System.Windows.Forms.DialogResult.OK
                 Else
                     Me.fraPass.Enabled = False
                     Me.fraNewPass.Enabled = True

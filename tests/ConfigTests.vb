@@ -273,6 +273,32 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub SwitchUser_LogsInAnotherUserOfTheList()
+        ' Program > Administration > Switch user: JOE of the user list logs in with his password.
+        MakeUsersReady()
+        USR.ID = "ADMIN"
+        Dim G As frmGUI = MainWindow()
+        G.SetMenuProgram()
+        EditorTask.OnDialog(Of frmUsers)(Sub(F)
+                                              F.Controls.Find("TextBox1", True)(0).Text = "joe"
+                                              F.AddRecord()
+                                              F.Close()
+                                          End Sub)
+        G.mnuProgramAdmin2.PerformClick()
+        Dim NameBox As Boolean
+        EditorTask.OnDialog(Of frmLogin2)(Sub(F)
+                                               NameBox = F.txtUsername.Enabled
+                                               If NameBox Then F.txtUsername.Text = "joe" : F.txtPass.Text = "joe" : F.cmdOK.PerformClick()
+                                               If F.DialogResult <> Windows.Forms.DialogResult.OK Then F.cmdCancel.PerformClick()
+                                           End Sub)
+        G.mnuProgramAdmin0.PerformClick()
+        Assert.True(NameBox, "the user name can be typed")
+        Assert.Equal("JOE", USR.ID)
+        Assert.Equal(PathTo.User & "JOE\RUSER.CFG", USR.CFG)
+        Assert.Contains("JOE", G.lblUser.Text)
+    End Sub
+
+    <Fact>
     Public Sub WithoutLicence_LiteLimitsApply()
         TSK.AppVersion = 3
         CheckLicense()

@@ -299,6 +299,25 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub AutomaticCalculation_WithABadDateLogsTheError()
+        ' /A=AC on a copy of the example (Professional: the edition raised in memory).
+        Dim Dir As String = TestApp.AppDir.TrimEnd("\"c)
+        Dim TaskFile As String = Path.Combine(Dir, "TASK", "CFGAC.BDT")
+        Dim LogFile As String = Path.Combine(Dir, "LOGBOOK", Date.Today.ToString("yyyyMMdd") & "_CFGAC.LOG")
+        File.Copy(Path.Combine(Dir, "TASK", "EXAMPLE.BDT"), TaskFile, True)
+        TSK.AppVersion = 3 : TSK.LicensedTo = "Test"
+        Try
+            G_CommandLine = UpdateCommand("/A=AC /tN=\\" & TaskFile.TrimStart("/"c).Replace("/", "\") & " /d1=31.13.2026")
+            GetType(frmGUI).Assembly.GetType("My.MyApplication").GetMethod("RunCommandLine", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+            Assert.Contains(ErrDescDLL(4), File.ReadAllText(LogFile))
+        Finally
+            For Each F As String In Directory.GetFiles(Path.Combine(Dir, "TASK"), "CFGAC*").Concat({LogFile})
+                File.Delete(F)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WithoutLicence_LiteLimitsApply()
         TSK.AppVersion = 3
         CheckLicense()

@@ -44,6 +44,8 @@ Namespace My
                         G_NoImport = ParAC.NoImport : G_NoExport = ParAC.NoExport : G_NoHistory = ParAC.NoHistory
                         Dim ErrNum As Integer, Solved As Boolean, Status As Double
                         CyclicRun(VID, TaskFile, ParAC.BegDate, ParAC.EndDate, ParAC.StepMinutes, ErrNum, Solved, Status)
+                        ' The error goes to the log; a task that did not load (3) CyclicRun logs itself.
+                        If ErrNum <> 3 Then AppendMessage(ErrNum)
                     End If
                 Case "AS"
                     Dim Path As String = "", Name As String = "", Ext As String = "", SimID As String = ""

@@ -440,13 +440,18 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' The task's comment file &lt;task&gt;.TXT, made empty when missing.
+    ''' The task's comment file &lt;task&gt;.TXT, made empty when missing, edited in Notepad; where
+    ''' Notepad can't start, it is shown in the text viewer.
     ''' </summary>
     Public Sub OpenCommentFile()
         If WRK.JustName = "" Then ErrBeep() : Exit Sub
         Dim TheFile As String = WRK.Path & WRK.JustName & ".TXT"
         If Not FilePresent(TheFile) Then System.IO.File.WriteAllText(TheFile, "")
-        BrowseText(TheFile)
+        Try
+            OpenAndCheckNotepad(TheFile)
+        Catch
+            BrowseText(TheFile)
+        End Try
     End Sub
 
     ''' <summary>

@@ -214,6 +214,7 @@ Partial Public Class frmGUI
 
 		Select Case Index
 			Case 0
+				RF.LOG = RF.Err
 				StartError(RF.LOG, True, PutSpaces(Msg(712, -1)))
 				APP_DoEvents()
 				' During a variant or Monte Carlo run this resets the task and variant data

@@ -28,6 +28,7 @@ Partial Public Class frmGUI
             Case 1 'TASK
             Case 2 'SOURCES
             Case 3 'ERRORS
+                RF.LOG = RF.Err
                 StartError(RF.LOG, True, Msg(712, -1))
                 ' The log's length is taken before the checks run. If the checks add nothing to
                 ' it, the task counts as error-free and only an info box is shown. Otherwise a

@@ -176,6 +176,16 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub TaskCheckRightAfterTheStartReportsNoErrors()
+        ' System > Task check before any solve has given the log its file.
+        Using D As New WiqDialogs
+            MainWindow().SetAllMenus()
+            MainWindow().mnuSystem7.PerformClick()
+            Assert.Equal({GetTaskCapt(False, True) & ": " & Msg(774, -1)}, D.Texts)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExchangerEditKeptAfterOKOnceItsStreamsHaveModels()
         ' Without a heat function and a temperature at each end, OK is refused.
         Dim Refused As Boolean

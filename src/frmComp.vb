@@ -527,6 +527,12 @@ Public Class frmComp
         ' The count comes from the L_Comp rows that AcceptComponents has just refreshed.
         BDT.C.n = UBound(L_Comp) + 1
         UpdateArrays()
+        ' A new component gets the stream editor's default in every stream: type f, value 0, error 0.
+        For i As Integer = 1 To BDT.Strm.n
+            For j As Integer = 1 To BDT.C.n
+                If BDT.C.Tp(i, j) = "" Then BDT.C.Tp(i, j) = ValTP.f : BDT.C.InV(i, j) = 0 : BDT.C.MErr(i, j) = 0
+            Next
+        Next
         TSK.TaskChanged = IsBDTChanged(BDT_Old, "", Nothing)
 
         If TSK.TaskChanged Then

@@ -27,6 +27,32 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub ComponentAddedInTheComponentsEditorAndTheTaskReconciled()
+        ' The new component's concentrations take the stream editor's default (f, 0, 0) in every
+        ' stream, so Solver > Reconcile accepts the task.
+        OnDialog(Of frmComp)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdComp, 2, 0, "MEOH")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefCompounds())
+        Using D As New WiqDialogs
+            D.OnForm = Sub(F As Form)
+                           If TypeOf F Is frmSolver Then
+                               DirectCast(F, frmSolver).chkHeat.Checked = False
+                               DirectCast(F, frmSolver).cmdOK.PerformClick()
+                           Else
+                               F.Close()
+                           End If
+                       End Sub
+            MainWindow().SetAllMenus()
+            MainWindow().mnuSolver0.PerformClick()
+            Assert.True(BDT_Solv.Solved, String.Join(vbLf, D.Texts))
+        End Using
+        Assert.Equal(ValTP.f, BDT.C.Tp(1, 3))
+    End Sub
+
+    <Fact>
     Public Sub ComponentWithATakenIDRefused()
         Dim StillOpen As Boolean
         OnDialog(Of frmComp)(Sub(F)

@@ -23,11 +23,11 @@ Module M34_Grid
         If blnExitSub Then Return True
 
         ' The cell is deselected first so no highlight stays on success. On error it is reselected
-        ' and the current cell is scrolled into view before the blocking message box.
+        ' and the current cell, if any, is scrolled into view before the blocking message box.
         Grd.Rows(RowIdx).Cells(ColIdx).Selected = False
         If Mess <> "" And ShowError Then
             Grd.Rows(RowIdx).Cells(ColIdx).Selected = True
-            Grd.FirstDisplayedCell = Grd.CurrentCell
+            If Grd.CurrentCell IsNot Nothing Then Grd.FirstDisplayedCell = Grd.CurrentCell
             ErrBeep()
             MsgBox(Mess, MsgBoxStyle.Critical, Capt)
         End If
@@ -313,7 +313,7 @@ Module M34_Grid
         Grd.Rows(RowIdx).Cells(ColIdx).Selected = False
         If Mess <> "" And ShowError Then
             Grd.Rows(RowIdx).Cells(ColIdx).Selected = True
-            Grd.FirstDisplayedCell = Grd.CurrentCell
+            If Grd.CurrentCell IsNot Nothing Then Grd.FirstDisplayedCell = Grd.CurrentCell
             ErrBeep()
             MsgBox(Mess, MsgBoxStyle.Critical, Capt)
         End If
@@ -751,7 +751,7 @@ Module M34_Grid
 Err:
         ShowError(Err1, "")
         Grd.Rows(idx).Cells(ColIdx).Selected = True
-        Grd.FirstDisplayedCell = Grd.CurrentCell
+        If Grd.CurrentCell IsNot Nothing Then Grd.FirstDisplayedCell = Grd.CurrentCell
         Grd.Focus()
     End Sub
 

@@ -188,7 +188,6 @@ Public Class EditorTests
         Dim StillOpen As Boolean
         OnDialog(Of frmStrm)(Sub(F)
                                  TypeInto(F.grdRate, 0, 3, "17")
-                                 F.grdConc.CurrentCell = F.grdConc.Rows(0).Cells(0)
                                  AnswerMessage(DialogResult.OK)
                                  F.cmdOK.PerformClick()
                                  StillOpen = F.Visible AndAlso F.DialogResult <> DialogResult.OK

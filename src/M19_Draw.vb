@@ -97,6 +97,9 @@ Module M19_Draw
 
             'draw nodes
             For i = 1 To BDT.Node.n
+                ' A node with a picture chosen in frmPict is drawn as that picture (DrawNode clears
+                ' the flag after it).
+                ZM.NodePict = BDT.Node.Pict(i) > 0
                 Call DrawNode(i, DRW.FNode, bHist4DataPresent, False)
 
                 ' The mark is drawn after the node so it stays on top.

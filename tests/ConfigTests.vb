@@ -311,7 +311,7 @@ Public Class ConfigTests
             GetType(frmGUI).Assembly.GetType("My.MyApplication").GetMethod("RunCommandLine", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
             Assert.Contains(ErrDescDLL(4), File.ReadAllText(LogFile))
         Finally
-            For Each F As String In Directory.GetFiles(Path.Combine(Dir, "TASK"), "CFGAC*").Concat({LogFile})
+            For Each F As String In Directory.GetFiles(Path.Combine(Dir, "TASK"), "CFGAC*").Concat(Directory.GetFiles(Path.Combine(Dir, "LOGBOOK"), "*CFGAC*"))
                 File.Delete(F)
             Next
         End Try

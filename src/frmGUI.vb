@@ -440,13 +440,18 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' The task's comment file &lt;task&gt;.TXT, made empty when missing.
+    ''' The task's comment file &lt;task&gt;.TXT, made empty when missing, edited in Notepad; where
+    ''' Notepad can't start, it is shown in the text viewer.
     ''' </summary>
     Public Sub OpenCommentFile()
         If WRK.JustName = "" Then ErrBeep() : Exit Sub
         Dim TheFile As String = WRK.Path & WRK.JustName & ".TXT"
         If Not FilePresent(TheFile) Then System.IO.File.WriteAllText(TheFile, "")
-        BrowseText(TheFile)
+        Try
+            OpenAndCheckNotepad(TheFile)
+        Catch
+            BrowseText(TheFile)
+        End Try
     End Sub
 
     ''' <summary>
@@ -589,7 +594,7 @@ Partial Public Class frmGUI
         Dim Res As DialogResult
         Select Case ItemIndex(sender, "mnuProgramAdmin")
             Case 0
-                Res = New frmLogin2().ShowDialog(Me)
+                Res = New frmLogin2 With {.SwitchUser = True}.ShowDialog(Me)
                 If Res = DialogResult.OK AndAlso User_Registered() Then DescForm()
             Case 1 : Res = New frmLogin2().ShowDialog(Me)
             Case 2 : Res = New frmUsers().ShowDialog(Me)
@@ -608,14 +613,14 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' Backup copies the configuration, the recent-task list and the user list to .BAK files;
-    ''' restore puts them back.
+    ''' Backup copies the configuration, the recent-task list and the user list each to its own
+    ''' .BAK file (RECON.CFG.BAK ...); restore puts each back.
     ''' </summary>
     Private Sub SettingsBackup(ByVal ToBackup As Boolean)
         For Each TheFile As String In {PathTo.Conf & "RECON.CFG", PathTo.Conf & "RECON.TSK", PathTo.User & "RUSERS.XML"}
-            Dim BakFile As String = System.IO.Path.ChangeExtension(TheFile, ".BAK")
+            Dim BakFile As String = TheFile & ".BAK"
             If ToBackup Then
-                If FilePresent(TheFile) Then FileBackUp(TheFile, ".BAK")
+                If FilePresent(TheFile) Then FileBackUp(TheFile, System.IO.Path.GetExtension(TheFile) & ".BAK")
             ElseIf FilePresent(BakFile) Then
                 System.IO.File.Copy(BakFile, TheFile, True)
             End If

@@ -255,6 +255,69 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub Settings_BackedUpAndRestoredEachToItsFile()
+        ' Program > Administration > Backup and Restore, by the administrator.
+        CFG.IterMax = 17 : Assert.True(MainCFG_To(MainFile))
+        File.WriteAllLines(PathTo.Conf & "RECON.TSK", {PathTo.App & "TASK\T1.BDT"})
+        USR.ID = "ADMIN"
+        Dim G As frmGUI = MainWindow()
+        G.DescForm() : G.SetMenuProgram() ' the menu texts and items as the window's start leaves them
+        EditorTask.AnswerMessage(Windows.Forms.DialogResult.OK)
+        G.mnuProgramAdmin9.PerformClick()
+        CFG.IterMax = 3 : Assert.True(MainCFG_To(MainFile))
+        File.WriteAllLines(PathTo.Conf & "RECON.TSK", {PathTo.App & "TASK\T2.BDT"})
+        EditorTask.AnswerMessage(Windows.Forms.DialogResult.OK)
+        G.mnuProgramAdmin10.PerformClick()
+        Assert.Equal(17, CFG.IterMax)
+        Assert.Equal({PathTo.App & "TASK\T1.BDT"}, File.ReadAllLines(PathTo.Conf & "RECON.TSK"))
+    End Sub
+
+    <Fact>
+    Public Sub SwitchUser_LogsInAnotherUserOfTheList()
+        ' Program > Administration > Switch user: JOE of the user list logs in with his password.
+        MakeUsersReady()
+        USR.ID = "ADMIN"
+        Dim G As frmGUI = MainWindow()
+        G.SetMenuProgram()
+        EditorTask.OnDialog(Of frmUsers)(Sub(F)
+                                              F.Controls.Find("TextBox1", True)(0).Text = "joe"
+                                              F.AddRecord()
+                                              F.Close()
+                                          End Sub)
+        G.mnuProgramAdmin2.PerformClick()
+        Dim NameBox As Boolean
+        EditorTask.OnDialog(Of frmLogin2)(Sub(F)
+                                               NameBox = F.txtUsername.Enabled
+                                               If NameBox Then F.txtUsername.Text = "joe" : F.txtPass.Text = "joe" : F.cmdOK.PerformClick()
+                                               If F.DialogResult <> Windows.Forms.DialogResult.OK Then F.cmdCancel.PerformClick()
+                                           End Sub)
+        G.mnuProgramAdmin0.PerformClick()
+        Assert.True(NameBox, "the user name can be typed")
+        Assert.Equal("JOE", USR.ID)
+        Assert.Equal(PathTo.User & "JOE\RUSER.CFG", USR.CFG)
+        Assert.Contains("JOE", G.lblUser.Text)
+    End Sub
+
+    <Fact>
+    Public Sub AutomaticCalculation_WithABadDateLogsTheError()
+        ' /A=AC on a copy of the example (Professional: the edition raised in memory).
+        Dim Dir As String = TestApp.AppDir.TrimEnd("\"c)
+        Dim TaskFile As String = Path.Combine(Dir, "TASK", "CFGAC.BDT")
+        Dim LogFile As String = Path.Combine(Dir, "LOGBOOK", Date.Today.ToString("yyyyMMdd") & "_CFGAC.LOG")
+        File.Copy(Path.Combine(Dir, "TASK", "EXAMPLE.BDT"), TaskFile, True)
+        TSK.AppVersion = 3 : TSK.LicensedTo = "Test"
+        Try
+            G_CommandLine = UpdateCommand("/A=AC /tN=\\" & TaskFile.TrimStart("/"c).Replace("/", "\") & " /d1=31.13.2026")
+            GetType(frmGUI).Assembly.GetType("My.MyApplication").GetMethod("RunCommandLine", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+            Assert.Contains(ErrDescDLL(4), File.ReadAllText(LogFile))
+        Finally
+            For Each F As String In Directory.GetFiles(Path.Combine(Dir, "TASK"), "CFGAC*").Concat(Directory.GetFiles(Path.Combine(Dir, "LOGBOOK"), "*CFGAC*"))
+                File.Delete(F)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WithoutLicence_LiteLimitsApply()
         TSK.AppVersion = 3
         CheckLicense()

@@ -27,6 +27,32 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub ComponentAddedInTheComponentsEditorAndTheTaskReconciled()
+        ' The new component's concentrations take the stream editor's default (f, 0, 0) in every
+        ' stream, so Solver > Reconcile accepts the task.
+        OnDialog(Of frmComp)(Sub(F)
+                                 F.cmdAdd.PerformClick()
+                                 TypeInto(F.grdComp, 2, 0, "MEOH")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefCompounds())
+        Using D As New WiqDialogs
+            D.OnForm = Sub(F As Form)
+                           If TypeOf F Is frmSolver Then
+                               DirectCast(F, frmSolver).chkHeat.Checked = False
+                               DirectCast(F, frmSolver).cmdOK.PerformClick()
+                           Else
+                               F.Close()
+                           End If
+                       End Sub
+            MainWindow().SetAllMenus()
+            MainWindow().mnuSolver0.PerformClick()
+            Assert.True(BDT_Solv.Solved, String.Join(vbLf, D.Texts))
+        End Using
+        Assert.Equal(ValTP.f, BDT.C.Tp(1, 3))
+    End Sub
+
+    <Fact>
     Public Sub ComponentWithATakenIDRefused()
         Dim StillOpen As Boolean
         OnDialog(Of frmComp)(Sub(F)
@@ -163,7 +189,6 @@ Public Class EditorTests
         OnDialog(Of frmStrm)(Sub(F)
                                  TypeInto(F.grdRate, 0, 3, "17")
                                  TypeInto(F.grdConc, 0, 3, "0")
-                                 F.grdConc.CurrentCell = F.grdConc.Rows(0).Cells(0)
                                  AnswerMessage(DialogResult.OK)
                                  F.cmdOK.PerformClick()
                                  StillOpen = F.Visible AndAlso F.DialogResult <> DialogResult.OK
@@ -174,6 +199,16 @@ Public Class EditorTests
         MainWindow().ItemParams("S", 3)
         Assert.True(StillOpen)
         Assert.Equal(55.0, BDT.C.InV(3, 1))
+    End Sub
+
+    <Fact>
+    Public Sub TaskCheckRightAfterTheStartReportsNoErrors()
+        ' System > Task check before any solve has given the log its file.
+        Using D As New WiqDialogs
+            MainWindow().SetAllMenus()
+            MainWindow().mnuSystem7.PerformClick()
+            Assert.Equal({GetTaskCapt(False, True) & ": " & Msg(774, -1)}, D.Texts)
+        End Using
     End Sub
 
     <Fact>

@@ -184,11 +184,14 @@ Public Class EditorTests
 
     <Fact>
     Public Sub StreamWithUnknownConcentrationsAndNoEstimateRefused()
-        ' S3's concentrations are unknown (N); its water's estimate typed as 0: the solver needs an estimate.
+        ' S3's concentrations are unknown (N) and have no estimates (0), as in a task saved so; only
+        ' its flow is typed, so the concentration grid has no current cell: the solver needs an estimate.
+        Dim TaskFile As String = WRK.Path.Replace("\", "/") & "EXAMPLE.BDT"
+        File.WriteAllText(TaskFile, File.ReadAllText(TaskFile).Replace("""N"",55,0,", """N"",0,0,").Replace("""N"",45,0,", """N"",0,0,"))
+        Assert.True(Task_Load())
         Dim StillOpen As Boolean
         OnDialog(Of frmStrm)(Sub(F)
                                  TypeInto(F.grdRate, 0, 3, "17")
-                                 TypeInto(F.grdConc, 0, 3, "0")
                                  AnswerMessage(DialogResult.OK)
                                  F.cmdOK.PerformClick()
                                  StillOpen = F.Visible AndAlso F.DialogResult <> DialogResult.OK
@@ -198,7 +201,7 @@ Public Class EditorTests
         SEL.SelID = "S3" : WorkMode.wMode = 3
         MainWindow().ItemParams("S", 3)
         Assert.True(StillOpen)
-        Assert.Equal(55.0, BDT.C.InV(3, 1))
+        Assert.Equal(0.0, BDT.C.InV(3, 1))
     End Sub
 
     <Fact>

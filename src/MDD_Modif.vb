@@ -610,8 +610,8 @@ L0:
 
     Public Sub TasksWithHistory(SqlID As String, ByRef Task(,) As String)
         If SqlID = "" Then Exit Sub
-        ' Sets SQL.HServer and HDB.Ole for the chosen server. If HIST5 is missing, SQL.HServer is
-        ' cleared and Task is left unchanged.
+        ' Sets SQL.HServer and HDB.Ole for the chosen server. If it holds no history or HIST5 is
+        ' missing, SQL.HServer is cleared and Task is left unchanged, as it is when no task is listed.
         HDB.Accessible = True
         Dim sErr As String = ""
         If IsHistStorageDefined("SQL", SqlID, sErr) Then
@@ -623,7 +623,7 @@ L0:
 
         Dim DetiTab As String
         DetiTab = HTab("HIST5")
-        If Not SqlTabPresent(HDB.Server.Ole(1), DetiTab) Then
+        If Not HDB.Accessible OrElse Not SqlTabPresent(HDB.Server.Ole(1), DetiTab) Then
             ErrBeep()
             SQL.HServer = ""
             Exit Sub

@@ -12,6 +12,7 @@ Public Class HistoryTests
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "dbhist" & Guid.NewGuid.ToString("N")) & "/"
     Private ReadOnly Dialogs As New Answerer
     Private ReadOnly OldPrint As String
+    Private SqlSource As Boolean
 
     Public Sub New()
         SolverTask.Build()
@@ -26,6 +27,7 @@ Public Class HistoryTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Dialogs.Dispose()
+        If SqlSource Then ImportData.Finish()
         CloseHistory(True)
         TSK.AppVersion = 0 : USR.ID = "" : PathTo.UserPrint = OldPrint
         WRK.Path = "" : WRK.JustName = ""
@@ -187,6 +189,71 @@ Public Class HistoryTests
         Assert.Contains(Dialogs.Texts, Function(x) x.EndsWith(Msg(1174, -1)))
         Assert.Contains(Dialogs.Texts, Function(x) x.EndsWith("Database (SQL Server) not selected !"))
         Assert.DoesNotContain(Dialogs.Texts, Function(x) x.Contains("frmHistTp_Load"))
+    End Sub
+
+    ''' <summary>
+    ''' The SQL Server source SQLHIST entered in the source screen as a user enters it (ImportData: a source list of its
+    ''' own), its server HISTSRV serving the readings and History (the DDL and rows of its history tables, if any); the
+    ''' user has full rights (rank 7), and messages are shown.
+    ''' </summary>
+    Private Sub DefineSqlSource(ByVal History As String)
+        ImportData.Start() : SqlSource = True
+        ' the program's folder is ImportData's, so that its CONF (the source list) stays when the screen derives the paths
+        PathTo.App = WorkDir & "\" : DerivePaths()
+        Dim Db As String = Path.Combine(StandIns.ServerStandIn.DataFolder, "HISTSRV.DB")
+        MakeNarrowDb(Db)
+        If History <> "" Then
+            Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Db & ";Pooling=False")
+                c.Open()
+                Using cmd = c.CreateCommand()
+                    cmd.CommandText = History
+                    cmd.ExecuteNonQuery()
+                End Using
+            End Using
+        End If
+        DefineSource("SQL", "SQLHIST", "PLANT", "sa", "HISTSRV", "pw", Boxes:=NarrowBoxes()).Close()
+        TSK.AutoMode = False : USR.ID = "TEST" : USR.Rank = "7"
+    End Sub
+
+    ''' <summary>The history tables of an SQL Server history, its task list RECONHIST1 empty.</summary>
+    Private Const SqlHistory As String =
+        "CREATE TABLE RECONHIST ([COUNT] integer PRIMARY KEY AUTOINCREMENT, QTP text, QID integer, QNM text, CID integer, CNM text, TID integer);" &
+        "CREATE TABLE RECONHIST1 ([COUNT] integer PRIMARY KEY AUTOINCREMENT, TASKNM text, TASKDSC text, TASKPRFX text, USR text, DTM datetime, BDT text);" &
+        "CREATE TABLE RECONHIST5 (IDX integer, NUM integer, DTM datetime, USR text, QUT text, MTP text, MVAL double, MERR double, COMM text, DTM2 datetime, USR2 text);"
+
+    ''' <summary>
+    ''' Opens the type history by Open (the menu, or ErrMan's start), choosing SQLHIST when it asks for its history
+    ''' database; gives the rows of its list of models, read once the screen is shown, and then quits it.
+    ''' </summary>
+    Private Function TypeHistoryModels(ByVal Open As Action) As List(Of String)
+        Dim Models As List(Of String) = Nothing
+        Dialogs.OnForm = Sub(Frm As Form)
+                             If TypeOf Frm Is frmSelec Then
+                                 DirectCast(Frm, frmSelec).lvwTag0.Items.Cast(Of ListViewItem).First(Function(x) x.Text = "SQLHIST").Selected = True
+                                 DirectCast(Frm, frmSelec).TakeItem()
+                             ElseIf TypeOf Frm Is frmHistTp AndAlso CBool(GetType(Form).GetField("shown_raised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Frm)) Then
+                                 Dim H = DirectCast(Frm, frmHistTp)
+                                 Models = H.cboTask.Items.Cast(Of Object).Select(Function(x) H.cboTask.GetItemText(x).Trim()).ToList
+                                 H.cmdClose.PerformClick()
+                             End If
+                         End Sub
+        Open()
+        Return Models
+    End Function
+
+    ''' <summary>
+    ''' Task > history > type history, choosing an SQL Server source that holds no history (no RECONHIST): the screen
+    ''' opens with no model listed, as for a history without the type-history table, not in the 'frmHistTp_Load' box.
+    ''' </summary>
+    <Fact>
+    Public Sub TypeHistoryOfAnSqlSourceWithoutHistoryOpens()
+        DefineSqlSource("")
+        WRK.Path = Dir : WRK.JustName = "HTASK"
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        Dim Models = TypeHistoryModels(Sub() F.mnuTaskHistory6.PerformClick())
+        Assert.DoesNotContain(Dialogs.Texts, Function(x) x.Contains("frmHistTp_Load"))
+        Assert.Equal({"<Insert model ?>"}, Models)
     End Sub
 
     ''' <summary>

@@ -632,7 +632,7 @@ L0:
         HDB.Sql = GetTaskListSQL()
 
         HDB.Dst = GetHistSnap(HDB.Sql, 0)
-        ReadAllCols(HDB.Dst, Task)
+        If GetLength(HDB.Dst) > 0 Then ReadAllCols(HDB.Dst, Task)
     End Sub
 
     Public Function GetTaskListSQL() As String

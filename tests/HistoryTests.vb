@@ -257,6 +257,18 @@ Public Class HistoryTests
     End Sub
 
     ''' <summary>
+    ''' ErrMan started without a task (RunErrMan as ErrManStarted calls it, past its checks), choosing an SQL Server
+    ''' history that holds no task yet: the type history opens to insert one, not in the 'frmHistTp_Load' box.
+    ''' </summary>
+    <Fact>
+    Public Sub ErrManWithoutATaskOpensTheTypeHistoryOfAnEmptySqlHistory()
+        DefineSqlSource(SqlHistory)
+        Dim Models = TypeHistoryModels(Sub() RunErrMan(""))
+        Assert.DoesNotContain(Dialogs.Texts, Function(x) x.Contains("frmHistTp_Load"))
+        Assert.Equal({"<Insert model ?>"}, Models)
+    End Sub
+
+    ''' <summary>
     ''' The exchanger's balance window (right-click on E1 > balance, reconciled values) after the example is reconciled
     ''' with its heat balance (E1 between S2 and S5; water, H2OL(T,P), at 300 kPa; T1-T4 measured at its ends): the heat
     ''' transfer coefficient stands in the label's unit as the task's .RES prints it.

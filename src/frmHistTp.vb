@@ -98,7 +98,10 @@ Public Class frmHistTp
             ' list would start opening a model.
             IgnoreClick = True
             Dim nRow As Integer = 1
+            ' FillTaskCombo clears WRK.JustName, so the open task's name is put back after it.
+            Dim JustName As String = WRK.JustName
             FillTaskCombo(cboTask, L_Task, nRow)
+            WRK.JustName = JustName
             IgnoreClick = False
             FillHeader(nRow, lblHeader)
 

@@ -269,6 +269,25 @@ Public Class HistoryTests
     End Sub
 
     ''' <summary>
+    ''' Task > history > type history of an SQL Server history that lists the model PLANT (its original type kept in
+    ''' RECONHIST5): after Quit the open task HTASK is still the main window's, with its menus.
+    ''' </summary>
+    <Fact>
+    Public Sub TypeHistoryListingModelsKeepsTheOpenTask()
+        DefineSqlSource(SqlHistory &
+                        "INSERT INTO RECONHIST1 (TASKNM,TASKDSC,TASKPRFX,USR,DTM,BDT) VALUES('PLANT','','','TEST','2024-05-04 10:00:00','" & Dir.TrimEnd("/"c) & "');" &
+                        "INSERT INTO RECONHIST (QTP,QID,QNM,CID,CNM,TID) VALUES('MF',1,'S1',0,'',1);" &
+                        "INSERT INTO RECONHIST5 (IDX,NUM,DTM,USR,QUT,MTP,MVAL,MERR,COMM) VALUES(1,0,'2024-05-04 10:00:00','TEST','kg/s','M',100,2,'');")
+        WRK.Path = Dir : WRK.JustName = "HTASK"
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        Dim Models = TypeHistoryModels(Sub() F.mnuTaskHistory6.PerformClick())
+        Assert.StartsWith("PLANT ", Models.Last)
+        Assert.Equal("HTASK", WRK.JustName)
+        Assert.True(F.mnuSystem.Available)
+    End Sub
+
+    ''' <summary>
     ''' The exchanger's balance window (right-click on E1 > balance, reconciled values) after the example is reconciled
     ''' with its heat balance (E1 between S2 and S5; water, H2OL(T,P), at 300 kPa; T1-T4 measured at its ends): the heat
     ''' transfer coefficient stands in the label's unit as the task's .RES prints it.

@@ -75,9 +75,10 @@ Public Module ImportData
         Directory.CreateDirectory(StandIns.ServerStandIn.DataFolder)
     End Sub
 
-    ''' <summary>Puts back what Start changed: edition, unattended mode, paths; closes the sources.</summary>
+    ''' <summary>Puts back what Start changed: edition, unattended mode, paths; closes the sources and removes the saved task.</summary>
     Public Sub Finish()
         CloseSources()
+        KillFile(Path.Combine(WorkDir, "IMPTASK.BDT"))
         TSK.AppVersion = Saved.AppVersion : TSK.AutoMode = Saved.AutoMode : TSK.AutoTime2 = Saved.AutoTime2
         PathTo.Conf = Saved.Conf : RF.LOG = Saved.Log
     End Sub
@@ -291,8 +292,11 @@ Public Module ImportData
         f.Close()
     End Sub
 
-    ''' <summary>The task of MakeTask with its values imported from an Access source and reconciled, each stream exported under its tag.</summary>
-    Public Sub MakeSolvedTask()
+    ''' <summary>
+    ''' The task of MakeTask with its values imported from an Access source, each stream exported under its tag, saved as
+    ''' the program saves a task (IMPTASK.BDT, which Finish removes) and reconciled. Returns the reconciled flows of S1 to S3.
+    ''' </summary>
+    Public Function MakeSolvedTask() As Double()
         Dim f As String = Path.Combine(WorkDir, "PLANT.ACCDB")
         MakeNarrowDb(f)
         DefineSource("MDB", "ACC1", f, Boxes:=NarrowBoxes()).Close()
@@ -302,10 +306,14 @@ Public Module ImportData
         For s As Integer = 1 To 3
             BDT.Strm.ExpTag(s) = Tags(s - 1) & "[" & GetVarUnit("S", s) & "]"
         Next s
+        Task_Save()
         Assert.Equal(0, RunBase(0))
-        ' Reconciled: the node balances (the readings, 100 = 60 + 35 + 5, do not).
+        Assert.True(BDT.Solved)
+        ' Reconciled: the node balances (the readings, 100 = 60 + 35 + 5, do not) and S1 moves down from its reading.
         Assert.Equal(BDT.Strm.OutV(1), BDT.Strm.OutV(2) + BDT.Strm.OutV(3), 6)
-    End Sub
+        Assert.InRange(BDT.Strm.OutV(1), 96.0, Average(0) - 0.01)
+        Return {BDT.Strm.OutV(1), BDT.Strm.OutV(2), BDT.Strm.OutV(3)}
+    End Function
 
     Public Function NarrowBoxes() As Dictionary(Of Integer, String)
         Return New Dictionary(Of Integer, String) From {{10, "VTAB"}, {11, "TAG"}, {12, "D"}, {13, "V"}, {20, "TAGS"}, {21, "TAG"}, {25, "UNIT"}}

@@ -139,7 +139,7 @@ Public Class ImportTests
     ''' <summary>The reconciled streams go to an Access target: one row per stream, "R_" and its tag, at the end of the hour.</summary>
     <Fact>
     Public Sub ExportToAccessTarget()
-        MakeSolvedTask()
+        Dim Rec() As Double = MakeSolvedTask()
         Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
         MakeNarrowDb(f, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
         DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
@@ -157,14 +157,14 @@ Public Class ImportTests
         End Using
         RunExport(Nothing, False)
         For s As Integer = 1 To 3
-            Assert.Equal(BDT.Strm.OutV(s), TargetValue(f, "R_" & Tags(s - 1), BalEnd), 4)
+            Assert.Equal(Rec(s - 1), TargetValue(f, "R_" & Tags(s - 1), BalEnd), 4)
         Next s
     End Sub
 
     ''' <summary>The reconciled streams go to an Excel target: rows of time, tag and value on the target sheet.</summary>
     <Fact>
     Public Sub ExportToExcelTarget()
-        MakeSolvedTask()
+        Dim Rec() As Double = MakeSolvedTask()
         Dim f As String = Path.Combine(WorkDir, "RESULTS.XLSX")
         MakeNarrowWorkbook(f)
         DefineSource("XLS", "TRG2", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "VTAB"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
@@ -181,7 +181,7 @@ Public Class ImportTests
                         Found = True
                         Dim t As Object = ws.Cells(r, 1).Value
                         Assert.Equal(BalEnd, If(TypeOf t Is Double, Date.FromOADate(CDbl(t)), CDate(t)))
-                        Assert.Equal(BDT.Strm.OutV(s), CDbl(ws.Cells(r, 3).Value), 4)
+                        Assert.Equal(Rec(s - 1), CDbl(ws.Cells(r, 3).Value), 4)
                     End If
                 Next r
                 Assert.True(Found, "R_" & Tags(s - 1))
@@ -520,13 +520,10 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
-    ''' The task of MakeSolvedTask solved (its task file exists, as RunBase needs; the caller removes it), its Access target
-    ''' TRG1 chosen afterwards in Task > Export target.
+    ''' The task of MakeSolvedTask, its Access target TRG1 chosen afterwards in Task > Export target.
     ''' </summary>
     Private Function ChooseTargetAfterSolving() As frmGUI
-        File.WriteAllText(Path.Combine(WorkDir, "IMPTASK.BDT"), "")
         MakeSolvedTask()
-        Assert.True(BDT.Solved)
         Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
         MakeNarrowDb(f, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
         DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
@@ -543,39 +540,31 @@ Public Class ImportTests
     ''' <summary>Solver > Export > to the target, confirmed, after the target was chosen: the reconciled streams reach it.</summary>
     <Fact>
     Public Sub ExportToTheTargetChosenAfterSolving()
-        Try
-            Dim G As frmGUI = ChooseTargetAfterSolving()
-            Assert.True(G.mnuSolverExport1.Enabled)
-            Using Boxes As New WiqDialogs()
-                G.mnuSolverExport1.PerformClick()
-            End Using
-            For s As Integer = 1 To 3
-                Assert.True(BDT.Strm.OutV(s) > 30)
-                Assert.Equal(BDT.Strm.OutV(s), TargetValue(Path.Combine(WorkDir, "RESULTS.ACCDB"), "R_" & Tags(s - 1), BalEnd), 4)
-            Next s
-        Finally
-            File.Delete(Path.Combine(WorkDir, "IMPTASK.BDT"))
-        End Try
+        Dim G As frmGUI = ChooseTargetAfterSolving()
+        Assert.True(G.mnuSolverExport1.Enabled)
+        Using Boxes As New WiqDialogs()
+            G.mnuSolverExport1.PerformClick()
+        End Using
+        For s As Integer = 1 To 3
+            Assert.True(BDT.Strm.OutV(s) > 30)
+            Assert.Equal(BDT.Strm.OutV(s), TargetValue(Path.Combine(WorkDir, "RESULTS.ACCDB"), "R_" & Tags(s - 1), BalEnd), 4)
+        Next s
     End Sub
 
     ''' <summary>Solver > Export > preview: the sheet's columns are headed time stamp, tag, value, unit and description.</summary>
     <Fact>
     Public Sub ExportPreviewHeadsItsColumns()
-        Try
-            Dim G As frmGUI = ChooseTargetAfterSolving()
-            Using Boxes As New WiqDialogs()
-                G.mnuSolverExport0.PerformClick()
-            End Using
-            Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
-                Dim Cells As List(Of String) = p.Workbook.Worksheets(1).Cells.Select(Function(c) c.Text).ToList()
-                For Each Head In {"Time stamp", "Tag", "Value", "Unit", "Description"}
-                    Assert.Contains(Head, Cells)
-                Next
-                Assert.DoesNotContain(Msg(1206, -1), Cells)
-            End Using
-        Finally
-            File.Delete(Path.Combine(WorkDir, "IMPTASK.BDT"))
-        End Try
+        Dim G As frmGUI = ChooseTargetAfterSolving()
+        Using Boxes As New WiqDialogs()
+            G.mnuSolverExport0.PerformClick()
+        End Using
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Cells As List(Of String) = p.Workbook.Worksheets(1).Cells.Select(Function(c) c.Text).ToList()
+            For Each Head In {"Time stamp", "Tag", "Value", "Unit", "Description"}
+                Assert.Contains(Head, Cells)
+            Next
+            Assert.DoesNotContain(Msg(1206, -1), Cells)
+        End Using
     End Sub
 
     ''' <summary>

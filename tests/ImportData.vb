@@ -308,7 +308,7 @@ Public Module ImportData
         Next s
         Task_Save()
         Assert.Equal(0, RunBase(0))
-        Assert.True(BDT.Solved)
+        Assert.True(BDT.Solved And SLV.TaskSolved)
         ' Reconciled: the node balances (the readings, 100 = 60 + 35 + 5, do not) and S1 moves down from its reading.
         Assert.Equal(BDT.Strm.OutV(1), BDT.Strm.OutV(2) + BDT.Strm.OutV(3), 6)
         Assert.InRange(BDT.Strm.OutV(1), 96.0, Average(0) - 0.01)
@@ -327,6 +327,8 @@ Public Module ImportData
         InitReconVariables() : InitSolverVariables()
         BDT.BalStep = 60
         DefaultUnits()
+        ' The settings of a new task (the solver's limits), as Task_Create takes them.
+        TaskCFG_Defaults()
         BDT.C.n = 1 : RedimPresComps(3, 1)
         BDT.C.ID(1) = "WATER" : BDT.C.DtbID(1) = "WATER" : BDT.C.MW(1) = 18.015
         BDT.Node.n = 1 : RedimPresNodes(1)

@@ -2257,10 +2257,9 @@ LBL_ERROR:
         '===== updatowaie importa w RAM
         If Trim(Conc2D(RowIndex, 4)) = "" Then                                  'Źródło
         ElseIf Trim(Conc2D(RowIndex, 5)) = "" Then                              'Tag
-        ElseIf Trim(Conc2D(RowIndex, 6)) = "" Then                              'Jm
         Else
-            ' The concentration import reference is rebuilt only once source, tag and unit are all
-            ' filled.
+            ' The concentration import reference is rebuilt once source and tag are filled; a blank
+            ' unit takes the task's concentration unit there.
             UpdateC_Ref(L_RatePos, RowIndex)
         End If
 

@@ -481,6 +481,41 @@ Public Class ImportTests
         Assert.Equal(Windows.Forms.DialogResult.OK, Result)
     End Sub
 
+    ''' <summary>
+    ''' Task > Import > import settings on the example: the source and the tag picked in the selectors for S1's first
+    ''' component, its unit cell left blank, are kept after OK with the task's concentration unit.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportSettingsKeepAPickedConcentrationSourceAndTag()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db)
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        Dim G As frmGUI = OpenExample()
+        Dim Picks As New Queue(Of String)({"ACC1", Tags(3)})
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               If TypeOf Frm Is frmSelec Then
+                                   Dim Pick As String = Picks.Dequeue()
+                                   For Each It As Windows.Forms.ListViewItem In DirectCast(Frm, frmSelec).lvwTag0.Items
+                                       It.Selected = (It.Text = Pick)
+                                   Next
+                                   DirectCast(Frm, frmSelec).TakeItem()
+                               ElseIf TypeOf Frm Is frmImp Then
+                                   Dim F = DirectCast(Frm, frmImp)
+                                   For Each Col In {4, 5}
+                                       GetType(Windows.Forms.DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.grdImpC, {New Windows.Forms.DataGridViewCellEventArgs(Col, 0)})
+                                   Next
+                                   F.cmdOK.PerformClick()
+                               End If
+                           End Sub
+            G.mnuTaskImport0.PerformClick()
+            Assert.Empty(Boxes.Texts)
+        End Using
+        Dim SrcID As String = "", Tag As String = "", Unit As String = ""
+        IMP_Unpack(BDT.C.ImpRef(1, 1), "", SrcID, Tag, Unit, "", "", "")
+        Assert.Equal(("ACC1", Tags(3), UCase(BDT.U.Conc)), (SrcID, Tag, Unit))
+    End Sub
+
     ''' <summary>The exchanger's import tags (right-click on E1): a row for each of its streams, S2 and S5.</summary>
     <Fact>
     Public Sub ExchangerImportTagsListEachStream()

@@ -116,16 +116,19 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>A report equation R1 (Used 3) on S3's flow, which gives the task its report template.</summary>
+    Private Shared Sub AddReportEquation()
+        BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
+        BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
+    End Sub
+
     ''' <summary>
     ''' A task with a report equation (Used 3) gets its template when it is solved; the automatic
     ''' report of Solver > reports fills it for the balance day.
     ''' </summary>
     <Fact>
     Public Sub AutomaticReport_FillsTheTaskTemplate()
-        SolveExample("14.12.2026", Sub()
-                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
-                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
-                                   End Sub)
+        SolveExample("14.12.2026", AddressOf AddReportEquation)
         Try
             Dim Tmpt As String = WRK.Path & WRK.JustName & "~TMPT.XLSX"
             Assert.True(File.Exists(Tmpt))
@@ -152,10 +155,7 @@ Public Class ExcelReportTests
     ''' </summary>
     <Fact>
     Public Sub ShownReport_IsConvertedBesideItsWorkbook()
-        SolveExample("14.12.2026", Sub()
-                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
-                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
-                                   End Sub)
+        SolveExample("14.12.2026", AddressOf AddReportEquation)
         Try
             UserFolders()
             TestApp.MainWindow().SolverReport_Click(0)
@@ -176,10 +176,7 @@ Public Class ExcelReportTests
     ''' </summary>
     <Fact>
     Public Sub ReportTemplate_IsShown()
-        SolveExample("14.12.2026", Sub()
-                                       BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}
-                                       BDT.UDE.Body = {"", "[MF<S3>]"} : BDT.UDE.Used = {0, 3}
-                                   End Sub)
+        SolveExample("14.12.2026", AddressOf AddReportEquation)
         Try
             TestApp.MainWindow().SolverReport_Click(3)
             Assert.Contains("REPORT", File.ReadAllText(WRK.Path & WRK.JustName & "~TMPT.HTML"))

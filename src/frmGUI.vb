@@ -699,7 +699,12 @@ Partial Public Class frmGUI
                     CloseHistory(True)
                     KillHistoryFile(WRK.Path, WRK.JustName)
                 End If
-            Case 6 : Dim Res As DialogResult = New frmHistTp().ShowDialog(Me)
+            Case 6
+                ' The type history lists its models on its own history server (SQL.HServer, HDB); the task
+                ' open before it, unless another was opened there, gets its own history settings back.
+                Dim Task0 As String = WRK.Path & WRK.JustName, HServer0 As String = SQL.HServer, HDB0 As TypeHDB = HDB
+                Dim Res As DialogResult = New frmHistTp().ShowDialog(Me)
+                If WRK.Path & WRK.JustName = Task0 Then SQL.HServer = HServer0 : HDB = HDB0
         End Select
         SetAllMenus()
     End Sub

@@ -288,6 +288,27 @@ Public Class HistoryTests
     End Sub
 
     ''' <summary>
+    ''' Task > history > type history of the SQL Server history that lists PLANT, the open task HTASK having its own
+    ''' (Access) history: after Quit the task's history is still that one, with the Task > history menu it had.
+    ''' </summary>
+    <Fact>
+    Public Sub TypeHistoryLeavesTheOpenTasksHistorySettings()
+        DefineSqlSource(SqlHistory &
+                        "INSERT INTO RECONHIST1 (TASKNM,TASKDSC,TASKPRFX,USR,DTM,BDT) VALUES('PLANT','','','TEST','2024-05-04 10:00:00','" & Dir.TrimEnd("/"c) & "');" &
+                        "INSERT INTO RECONHIST (QTP,QID,QNM,CID,CNM,TID) VALUES('MF',1,'S1',0,'',1);" &
+                        "INSERT INTO RECONHIST5 (IDX,NUM,DTM,USR,QUT,MTP,MVAL,MERR,COMM) VALUES(1,0,'2024-05-04 10:00:00','TEST','kg/s','M',100,2,'');")
+        WRK.Path = Dir : WRK.JustName = "HTASK"
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        F.mnuTaskHistory0.PerformClick()
+        F.SetAllMenus()
+        Dim Items = {F.mnuTaskHistory0, F.mnuTaskHistory1, F.mnuTaskHistory2, F.mnuTaskHistory3, F.mnuTaskHistory4}
+        Dim Before = (M02_Declar.SQL.HServer, HDB.TaskIdx, String.Join(",", Items.Select(Function(x) x.Enabled)))
+        Assert.StartsWith("PLANT ", TypeHistoryModels(Sub() F.mnuTaskHistory6.PerformClick()).Last)
+        Assert.Equal(Before, (M02_Declar.SQL.HServer, HDB.TaskIdx, String.Join(",", Items.Select(Function(x) x.Enabled))))
+    End Sub
+
+    ''' <summary>
     ''' The exchanger's balance window (right-click on E1 > balance, reconciled values) after the example is reconciled
     ''' with its heat balance (E1 between S2 and S5; water, H2OL(T,P), at 300 kPa; T1-T4 measured at its ends): the heat
     ''' transfer coefficient stands in the label's unit as the task's .RES prints it.

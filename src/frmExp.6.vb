@@ -133,6 +133,8 @@ Partial Public Class frmExp
         Target = BDT.ExpTarget
         Desc = Rate2D(intRow, 5)
         Uni = Rate2D(intRow, 6)
+        ' A blank unit is the variable's task unit, as the export tags listing shows it.
+        If Trim(Uni) = "" Then Uni = GetVarUnit(PAR.VarTP, RatePos)
         Ref = ""
         ' For "V", a unit of "1" counts as missing, and the auxiliary unit found from the ID
         ' replaces it when there is one.
@@ -147,6 +149,7 @@ Partial Public Class frmExp
             ' empty reference, which clears the tag.
             Ref = Desc & "[" & UCase(Uni) & "]"
             Rate2D(intRow, 6) = Uni
+            grdImp.Rows(intRow).Cells(6).Value = Uni
         End If
         SetVarExpRef(PAR.VarTP, RatePos, 0, Ref)
         SetButtons()

@@ -586,6 +586,51 @@ Public Class ImportTests
         Next s
     End Sub
 
+    ''' <summary>
+    ''' An export tag typed for S3 of the example (right-click > Export tags), its unit cell left blank: the cell shows
+    ''' the stream's task unit, and Solver > Export > to the target sends S3's reconciled flow under that tag.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportTagTypedWithoutAUnitSendsTheReconciledFlow()
+        Dim G As frmGUI = OpenExample()
+        Dim Res As String = Path.Combine(WorkDir, "RESULTS.ACCDB"), Unit As String = ""
+        MakeNarrowDb(Res, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+        DefineSource("MDB", "TRG1", Res, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        PickInSelec("TRG1")
+        G.mnuTask9.PerformClick()
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmExp)
+                               If F Is Nothing Then Exit Sub
+                               ClickCell(F.grdImp, 0, 5)
+                               TypeInto(F.grdImp, 0, 5, "FI-303")
+                               Unit = CStr(F.grdImp.Rows(0).Cells(6).Value)
+                               F.cmdOK.PerformClick()
+                           End Sub
+            RightClickItem(G, 250, 130, "mnuStreams9")
+            Assert.Empty(Boxes.Texts)
+        End Using
+        ' The balance hour, as an import's date picker sets it.
+        BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
+        Using Boxes As New WiqDialogs()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmSolver)
+                               If F Is Nothing Then Frm.Close() : Exit Sub
+                               F.chkHeat.Checked = False
+                               F.cmdOK.PerformClick()
+                           End Sub
+            G.mnuSolver0.PerformClick()
+        End Using
+        Using Boxes As New WiqDialogs()
+            ' A failed export shows its log (RECON.ERR), closed here.
+            Boxes.OnForm = Sub(Frm) Frm.Close()
+            G.mnuSolverExport1.PerformClick()
+        End Using
+        Assert.Equal(BDT.Strm.OutV(3), TargetValue(Res, "R_FI-303", BalEnd), 4)
+        Assert.Equal(GetVarUnit("S", 3), Unit)
+    End Sub
+
     ''' <summary>Solver > Export > preview: the sheet's columns are headed time stamp, tag, value, unit and description.</summary>
     <Fact>
     Public Sub ExportPreviewHeadsItsColumns()

@@ -525,8 +525,8 @@ Public Class ExcelReportTests
     End Sub
 
     ''' <summary>
-    ''' The export-tag editor on node N1: a tag typed for S2 is kept by OK (the empty unit stands
-    ''' for the task's unit) and shown on the editor's sheet. The editor refuses an unmeasured
+    ''' The export-tag editor on node N1: a tag typed for S2 is kept by OK (a unit left blank becomes
+    ''' the task's unit) and shown on the editor's sheet. The editor refuses an unmeasured
     ''' composition without an estimate, so S3's composition gets one.
     ''' </summary>
     <Fact>
@@ -552,7 +552,7 @@ Public Class ExcelReportTests
             End Using
             F.cmdOK.PerformClick()
             Assert.Equal(DialogResult.OK, F.DialogResult)
-            Assert.Equal("FI102[]", BDT.Strm.ExpTag(2))
+            Assert.Equal("FI102[" & BDT.U.Flow & "]", BDT.Strm.ExpTag(2))
         Finally
             If F IsNot Nothing Then F.Close()
             Reset()

@@ -75,33 +75,48 @@ Public Class GapsTests
         End Try
     End Sub
 
+    ' The base task solved, without the files of an earlier variant, and the Professional edition
+    ' raised in memory for a planner (the tests begin behind the edition check).
+    Private Shared Function SolvedForVariants() As frmGUI
+        Assert.Equal(0, SolverTask.Solve())
+        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB") : File.Delete(WRK.Path & WRK.JustName & "@V.WRN")
+        TSK.AppVersion = 3 : TSK.AutoMode = False : WorkMode.wMode = 0
+        USR.ID = "PLANNER" : RGT.UserRank = 7
+        Dim G As frmGUI = MainWindow()
+        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI)
+        Return G
+    End Function
+
+    ' The variant editor makes the variant "More feed" and opens it, the solver dialog runs, and any
+    ' other form is handed to Other, then closed.
+    Private Shared Function VariantDialogs(Optional ByVal Other As Action(Of Form) = Nothing) As WiqDialogs
+        Dim D As New WiqDialogs
+        D.OnForm = Sub(F As Form)
+                       If TypeOf F Is frmVari Then
+                           Dim V = DirectCast(F, frmVari)
+                           V.txtHeader.Text = "More feed" : V.cboParam.SelectedIndex = 0
+                           V.cmdNew.PerformClick()
+                           V.List1.SelectedIndex = 0
+                           V.cmdOpen.PerformClick()
+                       ElseIf TypeOf F Is frmSolver Then
+                           DirectCast(F, frmSolver).cmdOK.PerformClick()
+                       Else
+                           If Other IsNot Nothing Then Other(F)
+                           F.Close()
+                       End If
+                   End Sub
+        Return D
+    End Function
+
     ' Variants (Pro: the test begins behind the edition check), through the menus: Solver >
     ' Variants opens the variant editor (New, Open), S1 is raised to 104, Variants > Run > Start
     ' saves and solves the variant (S1 reconciled to 104 - 4 * 9 / 8.5), Variants > Close puts
     ' the task back.
     <Fact>
     Public Sub VariantRunFromItsMenuAndClosed()
-        Assert.Equal(0, SolverTask.Solve())
-        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB")
-        TSK.AppVersion = 3 : TSK.AutoMode = False : WorkMode.wMode = 0
-        USR.ID = "PLANNER" : RGT.UserRank = 7
-        Dim G As frmGUI = MainWindow()
-        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI)
+        Dim G As frmGUI = SolvedForVariants()
         Try
-            Using D As New WiqDialogs
-                D.OnForm = Sub(F As Form)
-                               If TypeOf F Is frmVari Then
-                                   Dim V = DirectCast(F, frmVari)
-                                   V.txtHeader.Text = "More feed" : V.cboParam.SelectedIndex = 0
-                                   V.cmdNew.PerformClick()
-                                   V.List1.SelectedIndex = 0
-                                   V.cmdOpen.PerformClick()
-                               ElseIf TypeOf F Is frmSolver Then
-                                   DirectCast(F, frmSolver).cmdOK.PerformClick()
-                               Else
-                                   F.Close()
-                               End If
-                           End Sub
+            Using D As WiqDialogs = VariantDialogs()
                 G.SetAllMenus()
                 G.mnuSolver19.PerformClick()
                 Assert.True(G_VariMode)
@@ -127,30 +142,11 @@ Public Class GapsTests
     ' solve and the variant's (S1 raised to 104, the measured flows then 9 out of balance).
     <Fact>
     Public Sub VariantWarningsAreTheVariants()
-        Assert.Equal(0, SolverTask.Solve())
-        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB") : File.Delete(WRK.Path & WRK.JustName & "@V.WRN")
+        Dim G As frmGUI = SolvedForVariants()
         Assert.True(File.Exists(WRK.Path & WRK.JustName & ".WRN"))
-        TSK.AppVersion = 3 : TSK.AutoMode = False : WorkMode.wMode = 0
-        USR.ID = "PLANNER" : RGT.UserRank = 7
-        Dim G As frmGUI = MainWindow()
-        BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI)
         Dim Shown As String = ""
         Try
-            Using D As New WiqDialogs
-                D.OnForm = Sub(F As Form)
-                               If TypeOf F Is frmVari Then
-                                   Dim V = DirectCast(F, frmVari)
-                                   V.txtHeader.Text = "More feed" : V.cboParam.SelectedIndex = 0
-                                   V.cmdNew.PerformClick()
-                                   V.List1.SelectedIndex = 0
-                                   V.cmdOpen.PerformClick()
-                               ElseIf TypeOf F Is frmSolver Then
-                                   DirectCast(F, frmSolver).cmdOK.PerformClick()
-                               Else
-                                   If TypeOf F Is frmBrow Then Shown = G_BrowFile
-                                   F.Close()
-                               End If
-                           End Sub
+            Using D As WiqDialogs = VariantDialogs(Sub(F) If TypeOf F Is frmBrow Then Shown = G_BrowFile)
                 G.SetAllMenus()
                 G.mnuSolver19.PerformClick()
                 BDT.Strm.InV(1) = 104

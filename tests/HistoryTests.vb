@@ -269,11 +269,10 @@ Public Class HistoryTests
     End Sub
 
     ''' <summary>
-    ''' Task > history > type history of an SQL Server history that lists the model PLANT (its original type kept in
-    ''' RECONHIST5): after Quit the open task HTASK is still the main window's, with its menus.
+    ''' The SQL Server history SQLHIST listing the model PLANT (its original type kept in RECONHIST5), and the task
+    ''' HTASK open in the main window.
     ''' </summary>
-    <Fact>
-    Public Sub TypeHistoryListingModelsKeepsTheOpenTask()
+    Private Function HTaskBesidePlantHistory() As frmGUI
         DefineSqlSource(SqlHistory &
                         "INSERT INTO RECONHIST1 (TASKNM,TASKDSC,TASKPRFX,USR,DTM,BDT) VALUES('PLANT','','','TEST','2024-05-04 10:00:00','" & Dir.TrimEnd("/"c) & "');" &
                         "INSERT INTO RECONHIST (QTP,QID,QNM,CID,CNM,TID) VALUES('MF',1,'S1',0,'',1);" &
@@ -281,6 +280,16 @@ Public Class HistoryTests
         WRK.Path = Dir : WRK.JustName = "HTASK"
         Dim F As frmGUI = TestApp.MainWindow()
         F.SetAllMenus()
+        Return F
+    End Function
+
+    ''' <summary>
+    ''' Task > history > type history of an SQL Server history that lists the model PLANT (its original type kept in
+    ''' RECONHIST5): after Quit the open task HTASK is still the main window's, with its menus.
+    ''' </summary>
+    <Fact>
+    Public Sub TypeHistoryListingModelsKeepsTheOpenTask()
+        Dim F As frmGUI = HTaskBesidePlantHistory()
         Dim Models = TypeHistoryModels(Sub() F.mnuTaskHistory6.PerformClick())
         Assert.StartsWith("PLANT ", Models.Last)
         Assert.Equal("HTASK", WRK.JustName)
@@ -293,13 +302,7 @@ Public Class HistoryTests
     ''' </summary>
     <Fact>
     Public Sub TypeHistoryLeavesTheOpenTasksHistorySettings()
-        DefineSqlSource(SqlHistory &
-                        "INSERT INTO RECONHIST1 (TASKNM,TASKDSC,TASKPRFX,USR,DTM,BDT) VALUES('PLANT','','','TEST','2024-05-04 10:00:00','" & Dir.TrimEnd("/"c) & "');" &
-                        "INSERT INTO RECONHIST (QTP,QID,QNM,CID,CNM,TID) VALUES('MF',1,'S1',0,'',1);" &
-                        "INSERT INTO RECONHIST5 (IDX,NUM,DTM,USR,QUT,MTP,MVAL,MERR,COMM) VALUES(1,0,'2024-05-04 10:00:00','TEST','kg/s','M',100,2,'');")
-        WRK.Path = Dir : WRK.JustName = "HTASK"
-        Dim F As frmGUI = TestApp.MainWindow()
-        F.SetAllMenus()
+        Dim F As frmGUI = HTaskBesidePlantHistory()
         F.mnuTaskHistory0.PerformClick()
         F.SetAllMenus()
         Dim Items = {F.mnuTaskHistory0, F.mnuTaskHistory1, F.mnuTaskHistory2, F.mnuTaskHistory3, F.mnuTaskHistory4}

@@ -192,7 +192,8 @@ Module M12_Forms
                             intWMode = 2
                         End If
                     Case RGT.UserRank > 3
-                        intWMode = 1      '#15 SP
+                        ' A stream being drawn (OMode 1xx) or rerouted (3xx, 4xx) stays in mode 3.
+                        If intWMode <> 3 OrElse Array.IndexOf({1, 3, 4}, WorkMode.OMode \ 100) < 0 Then intWMode = 1      '#15 SP
                 End Select
             End If
             ' These two overrides run last and in this order. A positive ZM.TrackComp (6) wins

@@ -130,20 +130,30 @@ Partial Public Class frmGUI
     End Sub
 
     ''' <summary>
-    ''' Escape ends the current drawing or editing mode, F1 shows the help of the main window.
+    ''' F1 shows the help of the main window.
     ''' </summary>
     Private Sub frmGUI_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
-            Case Keys.Escape
-                If mnuInterrupt.Visible Then mnuInterrupt.PerformClick() : Exit Sub
-                ScratchEditation(L_ActStrm)
-                If WorkMode.wMode <> 6 AndAlso WorkMode.wMode <> 7 Then WorkMode.wMode = 0
-                WorkMode.OMode = 0
-                GUI_ModeMess()
-                DrawSchema(False)
             Case Keys.F1
                 ShowHelpByID(Me, G_HelpKeyWord)
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' Escape interrupts a run, else ends the current drawing or editing mode.
+    ''' </summary>
+    Private Sub frmGUI_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Me.KeyPress
+        Dim KeyAscii As Integer
+
+        KeyAscii = Asc(e.KeyChar)
+        If KeyAscii = 27 Then
+            If mnuInterrupt.Visible Then mnuInterrupt.PerformClick() : Exit Sub
+            ScratchEditation(L_ActStrm)
+            If WorkMode.wMode <> 6 AndAlso WorkMode.wMode <> 7 Then WorkMode.wMode = 0
+            WorkMode.OMode = 0
+            GUI_ModeMess()
+            DrawSchema(False)
+        End If
     End Sub
 
     ''' <summary>
@@ -625,7 +635,7 @@ Partial Public Class frmGUI
                 System.IO.File.Copy(BakFile, TheFile, True)
             End If
         Next
-        If Not ToBackup Then ReadMainConfig()
+        If Not ToBackup Then ReadMainConfig() : PrevRuns_Fill(PathTo.Conf & "RECON.TSK")
         ShowInfo(CType(If(ToBackup, mnuProgramAdmin9, mnuProgramAdmin10), ToolStripMenuItem).Text.Replace("&", ""), GetAppCapt(False))
     End Sub
 

@@ -169,7 +169,7 @@ Public Class frmNode
         ' a row index above 0; otherwise the box stays empty.
         txtPictName.Text = ""
         PAR.TabIdx = BDT.Node.Pict(PAR.VarIdx)
-        Dim Idx As Integer = GetArrayIdx(0, CStr(PAR.TabIdx), L_Pict2D)
+        Dim Idx As Integer = GetArrayIdx(0, Str(PAR.TabIdx), L_Pict2D)
         If Idx > 0 Then
             txtPictName.Text = L_Pict2D(Idx, 1)
         End If

@@ -75,7 +75,7 @@ Public Class frmStod
         For i = 0 To UBound(L_Strm, 1)
             ' Only H2O rows are used. The first letter of the stream name marks inlet "i" or
             ' outlet "o", and Mid drops it for display.
-            Select Case X(i, 1).Substring(0, 3)
+            Select Case Mid(X(i, 1), 1, 3)
                 Case "H2O"
                     Select Case L_Strm(i).Substring(0, 1)
                         Case "i"

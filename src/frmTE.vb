@@ -98,9 +98,9 @@ Public Class frmTE
     Next i
 
     For i = 0 To UBound(L_Strm)
-      ' Column 1 must hold at least three characters or Substring throws; only H2O streams are
-      ' listed, and the first letter of the stream name picks the side.
-      Select Case (Strm2D(i, 1)).Substring(0, 3)
+      ' Only H2O streams are listed (a shorter model name, e.g. a heat function's, is none), and
+      ' the first letter of the stream name picks the side.
+      Select Case Mid$(Strm2D(i, 1), 1, 3)
         Case "H2O"
           If L_Strm(i).Substring(0, 1) = "i" Then
             ' Mid$ from position 2 drops the one-letter side marker.

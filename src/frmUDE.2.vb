@@ -1137,10 +1137,10 @@ Partial Public Class frmUDE
             SEL.SelID = ""
             Dim F As New frmSelec
             If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
-            Dim VarTP As String = "", VarID As String = "", VarIdx As Integer
+            Dim VarTP As String = "", VarID As String = ""
             If k = 0 Then
                 ' A computed variable comes as its item description, e.g. "C   H2O<S3>".
-                DemountItemDesc(SEL.SelID, VarTP, VarID, VarIdx)
+                LineSplitting(UCase(SEL.SelID), " ", VarTP, VarID)
                 If VarTP = "C" OrElse VarTP = "NR" Then VarID = GetSubstring(VarID, "<", ">") & ":" & Trim(Strings.Left(VarID, InStr(VarID & "<", "<") - 1))
             Else
                 ' frmSelec gives a measured variable's kind in SEL.DstTP, and "S3:H2O" for C and NR.

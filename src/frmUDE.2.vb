@@ -1177,7 +1177,10 @@ Partial Public Class frmUDE
         SEL.SelID = ""
         Dim F As New frmSelec
         If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Sub
-        Dim SrcID As String = SEL.SelID, Tags As New List(Of String)
+        Dim SrcID As String = SEL.SelID, Tags As New List(Of String), SrcIdx As Integer = GetSourceIdx(SEL.SelID)
+        ' The tag picker lists G_ImpTag: the chosen source's tags, loaded as the import settings do.
+        LoadTagList(SrcIdx)
+        G_ImpTag = CloneObj(ImpTag(SrcIdx))
         Do
             SEL.DstTP = "TL"
             SEL.SelID = ""
@@ -1185,6 +1188,7 @@ Partial Public Class frmUDE
             If F.ShowDialog() <> Windows.Forms.DialogResult.OK OrElse SEL.SelID = "" Then Exit Do
             If Not Tags.Contains(SEL.SelID) Then Tags.Add(SEL.SelID)
         Loop
+        G_ImpTag = CloneObj(ImpVal_Init)
         If Tags.Count = 0 Then ErrBeep() : Exit Sub
         SEL.DstTP = "TASKVAR"
         SEL.SelID = ""

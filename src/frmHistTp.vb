@@ -985,6 +985,10 @@ Public Class frmHistTp
         Dim EFL As frmElim
         EFL = New frmElim()
         EFL.ShowDialog()
+        ' The model is entered in the type history with its original types, as frmElim enters it before a first change:
+        ' the task is loaded again, now with its storage on the history server.
+        Task_Load()
+        SaveHist5Rec(Now, "original", "original", 0)
 
         ' Error elimination may have changed the stored history, so the list is rebuilt from the
         ' database. The model is then found again by name, not by its old position.

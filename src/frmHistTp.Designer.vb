@@ -210,7 +210,7 @@ Partial Class frmHistTp
         Me.lblRights.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(238, Byte))
         Me.lblRights.Name = "lblRights"
         Me.lblRights.Size = New System.Drawing.Size(103, 33)
-        Me.lblRights.Text = "Rghts:"
+        Me.lblRights.Text = "Rights:"
         Me.lblRights.TextAlign = System.Drawing.ContentAlignment.BottomLeft
         '
         'lblRank

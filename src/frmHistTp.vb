@@ -60,6 +60,7 @@ Public Class frmHistTp
         Problem = ""
 
         G_CurForm = Me
+        Me.Text = PrunedText(Msg(695, -1), "&").Replace("...", "")    ' the menu item: Type history
 
         Try
 
@@ -795,7 +796,7 @@ Public Class frmHistTp
             ' Declining leaves the model's configuration unchanged and stops. Accepting rewrites
             ' DTB to the database chosen on this screen.
             If Not AnswerIsYes(Capt + ":", Mess, 2) Then
-                Capt = "Model """ & WRK.JustName & """:"
+                Capt = "Model """ & WRK.JustName & """"
                 Mess = "Historical database: " & Source & vbNewLine
                 Mess = Mess & "Can't continue due to improper historical database."
                 MsgBox(Mess, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Capt + ":")
@@ -878,7 +879,7 @@ Public Class frmHistTp
 
         InitMess = "Model """ & WRK.JustName & """" & vbNewLine
         InitMess = InitMess & "Path """ & WRK.Path & """" & vbNewLine & vbNewLine
-        Capt = lblTitle.Text & ":"
+        Capt = lblTitle.Text
 
         If Not ProperHistory(InitMess, Capt, False) Then Exit Sub
 

@@ -60,6 +60,7 @@ Public Class frmHistTp
         Problem = ""
 
         G_CurForm = Me
+        Me.Text = PrunedText(Msg(695, -1), "&").Replace("...", "")    ' the menu item: Type history
 
         Try
 
@@ -795,7 +796,7 @@ Public Class frmHistTp
             ' Declining leaves the model's configuration unchanged and stops. Accepting rewrites
             ' DTB to the database chosen on this screen.
             If Not AnswerIsYes(Capt + ":", Mess, 2) Then
-                Capt = "Model """ & WRK.JustName & """:"
+                Capt = "Model """ & WRK.JustName & """"
                 Mess = "Historical database: " & Source & vbNewLine
                 Mess = Mess & "Can't continue due to improper historical database."
                 MsgBox(Mess, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Capt + ":")
@@ -878,7 +879,7 @@ Public Class frmHistTp
 
         InitMess = "Model """ & WRK.JustName & """" & vbNewLine
         InitMess = InitMess & "Path """ & WRK.Path & """" & vbNewLine & vbNewLine
-        Capt = lblTitle.Text & ":"
+        Capt = lblTitle.Text
 
         If Not ProperHistory(InitMess, Capt, False) Then Exit Sub
 
@@ -985,6 +986,10 @@ Public Class frmHistTp
         Dim EFL As frmElim
         EFL = New frmElim()
         EFL.ShowDialog()
+        ' The model is entered in the type history with its original types, as frmElim enters it before a first change:
+        ' the task is loaded again, now with its storage on the history server.
+        Task_Load()
+        SaveHist5Rec(Now, "original", "original", 0)
 
         ' Error elimination may have changed the stored history, so the list is rebuilt from the
         ' database. The model is then found again by name, not by its old position.

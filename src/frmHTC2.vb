@@ -19,7 +19,7 @@ Public Class frmHTC2
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False : MinimizeBox = False
         StartPosition = FormStartPosition.CenterParent
-        Dim Capts() As String = {Msg(284, -1), Msg(285, -1), Msg(152, -1)}
+        Dim Capts() As String = {Msg(229, -1), Msg(124, -1), Msg(376, -1)}
         Dim Boxes() As Control = {txtName, txtDesc, cboExch}
         For i As Integer = 0 To Boxes.Length - 1
             Controls.Add(New Label With {.Text = Capts(i), .AutoSize = True, .Location = New Point(10, 14 + i * 28)})

@@ -21,7 +21,7 @@ Public Class frmHTC3
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False : MinimizeBox = False
         StartPosition = FormStartPosition.CenterParent
-        Dim Capts() As String = {Msg(284, -1), Msg(285, -1), "T hot in", "T hot out", "T cold in", "T cold out"}
+        Dim Capts() As String = {Msg(229, -1), Msg(124, -1), "T hot in", "T hot out", "T cold in", "T cold out"}
         Dim Boxes() As Control = {txtName, txtDesc, cboTemp(0), cboTemp(1), cboTemp(2), cboTemp(3)}
         For i As Integer = 0 To Boxes.Length - 1
             Controls.Add(New Label With {.Text = Capts(i), .AutoSize = True, .Location = New Point(10, 14 + i * 28)})

@@ -550,7 +550,7 @@ Path_004:
             Sit = MsgBoxStyle.YesNo Or MsgBoxStyle.Question
         End If
         Mess = Mess & Msg(1796) & ": " & GetHistoryName() & vbCrLf
-        Mess = Mess & Msg(592)
+        Mess = Mess & Msg(606)
 
         Prof = MsgBox(Mess, Sit, GetTaskCapt(False, True))
         If Prof = MsgBoxResult.Yes Then
@@ -925,7 +925,7 @@ Path_004:
             MinQ = GetMinQ()
 
             Mess = Msg(482) & ": " & GetBalInterval2(BDT.BalTime2) & vbCrLf 'Readings for solving  
-            Mess = Mess & Msg(278) & ": " & Str(MinQ) & vbCrLf
+            Mess = Mess & Msg(555) & ": " & Str(MinQ) & vbCrLf
             StatusMax = SLV.StatusMax
             ' Without a maximum status this is a plain Yes/No question, defaulting to No when MinQ
             ' exceeds 1.

@@ -404,7 +404,7 @@ RXJ2:
         PrintLine(FileNum, "  " & FmtTxt(M11_DESC2.Msg(2338, -1), 12, True, "", 0) & "= " & M11_DESC2.Msg(1039, -1))
         PrintLine(FileNum, "  " & Space(14) & M11_DESC2.Msg(1040, -1))
         PrintLine(FileNum, "  " & FmtTxt(M11_DESC2.Msg(1131, -1), 12, True, "", 0) & "= " & M11_DESC2.Msg(1167, -1))
-        PrintLine(FileNum, "  " & FmtTxt(M11_DESC2.Msg(2339, -1), 12, True, "", 0) & "= " & M11_DESC2.Msg(952, -1))
+        PrintLine(FileNum, "  " & FmtTxt(M11_DESC2.Msg(2339, -1), 12, True, "", 0) & "= " & M11_DESC2.Msg(2905, -1))
         PrintLine(FileNum, "  " & FmtTxt(M11_DESC2.Msg(1133, -1), 12, True, "", 0) & "= " & M11_DESC2.Msg(210, -1))
         PrintLine(FileNum, "  " & FmtTxt(M11_DESC2.Msg(1139, -1), 12, True, "", 0) & "= " & M11_DESC2.Msg(211, -1))
         PrintLine(FileNum, "  " & FmtTxt(M11_DESC2.Msg(1140, -1), 12, True, "", 0) & "= " & M11_DESC2.Msg(211, -1) & " minus " & M11_DESC2.Msg(210, -1))

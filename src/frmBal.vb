@@ -1034,7 +1034,7 @@ ErrPath2:
         optData(0).Text = Msg(433, -1) 'Raw Data"
         optData(1).Text = Msg(434, -1) 'Reconciled Data"
 
-        fraBalance.Text = Msg(482, -1) + ":"
+        fraBalance.Text = Msg(439, -1) + ":"
         optBalance(0).Text = Msg(163, -1) 'Flowrates"
 
         Dim IsReac, IsReac2, IsExch As Integer

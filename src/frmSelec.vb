@@ -781,11 +781,11 @@ Partial Public Class frmSelec
     Public Function GetSelCapt(ByVal strPrompt As String) As String
         '=============================
         Dim L_StrRes As String
-        L_StrRes = Msg(1789) & ": "
+        L_StrRes = Msg(634)
 
 
         strPrompt = GetSelCapt2()
-        If strPrompt <> "" Then L_StrRes = L_StrRes & " " & Trim(strPrompt)
+        If strPrompt <> "" Then L_StrRes = L_StrRes & ": " & Trim(strPrompt)
 
 
         Return L_StrRes
@@ -942,7 +942,7 @@ Partial Public Class frmSelec
                 L_StrRes = "Printer"
             Case "SFT"
                 L_StrRes = Msg(2122)
-            Case "SQL"
+            Case "SQL", "SQL-"
                 L_StrRes = "SQL Server"
             Case "HST"
                 L_StrRes = "History"

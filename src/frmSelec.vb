@@ -781,7 +781,7 @@ Partial Public Class frmSelec
     Public Function GetSelCapt(ByVal strPrompt As String) As String
         '=============================
         Dim L_StrRes As String
-        L_StrRes = Msg(634)
+        L_StrRes = Msg(1789)
 
 
         strPrompt = GetSelCapt2()

@@ -304,9 +304,9 @@ Partial Module M18_GUI
         ' Node 1 takes precedence. Node 2 supplies the T, P, X and V positions only when node 1 is
         ' not an enthalpy node.
         If H1 > 0 Then
-            TakeNodeParams(StrmPos, iH1, iP1, iT1, iV1, iX1)     'Extract variable positions and info
+            TakeNodeParams(StrmPos, iH1, iV1, iT1, iP1, iX1)     'Extract variable positions and info
         ElseIf H2 > 0 Then
-            TakeNodeParams(StrmPos, iH2, iP1, iT1, iV1, iX1)
+            TakeNodeParams(StrmPos, iH2, iV1, iT1, iP1, iX1)
         End If
 
         ' Indexed like the rows of vntInfo. Index 0 is not used.

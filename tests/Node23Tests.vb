@@ -1,0 +1,79 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' The example with N2 made a heat node in its editor (Nodes > heat nodes), its streams S3, S4,
+''' S5 given water H2OL(T,P) at T1, T2, T3 (measured) and P1 (fixed, 300 kPa).
+''' </summary>
+Public Class Node23Tests
+
+    Public Sub New()
+        EditorTask.LoadExample()
+        BDT.T.n = 3 : BDT.P.n = 1 : UpdateArrays()
+        For k As Integer = 1 To 3
+            BDT.T.ID(k) = "T" & k : BDT.T.Tp(k) = ValTP.M : BDT.T.InV(k) = {50, 45, 55}(k - 1) : BDT.T.MErr(k) = 1
+        Next k
+        BDT.P.ID(1) = "P1" : BDT.P.Tp(1) = ValTP.f : BDT.P.InV(1) = 300
+    End Sub
+
+    ''' <summary>Opens the heat node editor, makes N2 a heat node, fills Rows of its streams and does Act.</summary>
+    Private Sub EditHeatNode(ByVal Rows As Integer, ByVal Act As Action(Of frmNodeH))
+        OnDialog(Of frmNodeH)(Sub(F)
+                                  PickInSelec("N2")
+                                  F.cmdAdd.PerformClick()
+                                  For r As Integer = 0 To Rows - 1
+                                      For c As Integer = 1 To 3
+                                          PickInSelec({"H2OL(T,P)", "T" & r + 1, "P1"}(c - 1)) : ClickCell(F.Grid2, r, c)
+                                      Next
+                                  Next
+                                  Act(F)
+                              End Sub)
+        MainWindow().Nodes_Click(6)
+    End Sub
+
+    ''' <summary>
+    ''' Only S3 filled, its Pressure cell left current: OK shows the check's message about S4 and
+    ''' the editor stays open (the grid was rebuilt with the current cell in a removed column,
+    ''' and Mono's painting ended the program).
+    ''' </summary>
+    <Fact>
+    Public Sub HeatNodeCheckShowsItsMessageWithThePressureCellCurrent()
+        Dim StillOpen As Boolean
+        Using D As New WiqDialogs
+            EditHeatNode(1, Sub(F)
+                                F.cmdOK.PerformClick()
+                                For k As Integer = 1 To 20 : Application.DoEvents() : Threading.Thread.Sleep(20) : Next
+                                StillOpen = F.Visible AndAlso F.DialogResult = DialogResult.None
+                                F.cmdCancel.PerformClick()
+                            End Sub)
+            Assert.True(StillOpen)
+            Assert.Contains("S4", String.Join(vbLf, D.Texts))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Reconciled with the heat balance, System > Show values > Pressures: S3's bubble shows its
+    ''' pressure P1 (the heat function's position was taken for the pressure's).
+    ''' </summary>
+    <Fact>
+    Public Sub HeatNodeStreamShowsItsPressure()
+        EditHeatNode(3, Sub(F) F.cmdOK.PerformClick())
+        Using D As New WiqDialogs
+            D.OnForm = Sub(F As Form)
+                           If TypeOf F Is frmSolver Then
+                               DirectCast(F, frmSolver).chkHeat.Checked = True
+                               DirectCast(F, frmSolver).cmdOK.PerformClick()
+                           Else
+                               F.Close()
+                           End If
+                       End Sub
+            MainWindow().SetAllMenus()
+            MainWindow().mnuSolver0.PerformClick()
+            Assert.True(BDT.Solved, String.Join(vbLf, D.Texts))
+        End Using
+        MainWindow().mnuSystem12.PerformClick()
+        Dim Info(,) As String = Nothing, Colors() As Integer = Nothing
+        FillStrmInfo(3, False, Info, Colors)
+        Assert.Equal(" 300.0  " & BDT.U.Pres, Info(1, 1))
+    End Sub
+
+End Class

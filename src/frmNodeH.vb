@@ -607,6 +607,7 @@ E_nHNode:
     End Sub
     Public Sub CreateColumns2()
         With Grid2
+            .CurrentCell = Nothing
             .Columns.Clear()
             .Rows.Clear()
 

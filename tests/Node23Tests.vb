@@ -22,7 +22,7 @@ Public Class Node23Tests
                                   F.cmdAdd.PerformClick()
                                   For r As Integer = 0 To Rows - 1
                                       For c As Integer = 1 To 3
-                                          PickInSelec({"H2OL(T,P)", "T" & r + 1, "P1"}(c - 1)) : ClickCell(F.Grid2, r, c)
+                                          PickInSelec({"H2OL(T,P)", "T" & r + 1, "P1"}(c - 1)) : PressCell(F.Grid2, r, c)
                                       Next
                                   Next
                                   Act(F)
@@ -31,19 +31,30 @@ Public Class Node23Tests
     End Sub
 
     ''' <summary>
+    ''' Presses the mouse on a cell of the grid as a user does (Mono's grid makes it current and raises
+    ''' CellClick on the press); the release goes to the selection list that the click opens.
+    ''' </summary>
+    Private Sub PressCell(ByVal G As DataGridView, ByVal Row As Integer, ByVal Col As Integer)
+        Dim R As Drawing.Rectangle = G.GetCellDisplayRectangle(Col, Row, False)
+        GetType(DataGridView).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(G, {New MouseEventArgs(MouseButtons.Left, 1, R.X + R.Width \ 2, R.Y + R.Height \ 2, 0)})
+    End Sub
+
+    ''' <summary>
     ''' Only S3 filled, its Pressure cell left current: OK shows the check's message about S4 and
-    ''' the editor stays open (the grid was rebuilt with the current cell in a removed column,
-    ''' and Mono's painting ended the program).
+    ''' the editor stays open (the grid's rebuild left the pressed Pressure button: Mono's
+    ''' ArgumentOutOfRangeException, then its painting ended the program).
     ''' </summary>
     <Fact>
     Public Sub HeatNodeCheckShowsItsMessageWithThePressureCellCurrent()
         Dim StillOpen As Boolean
         Using D As New WiqDialogs
             EditHeatNode(1, Sub(F)
-                                F.cmdOK.PerformClick()
-                                For k As Integer = 1 To 20 : Application.DoEvents() : Threading.Thread.Sleep(20) : Next
-                                StillOpen = F.Visible AndAlso F.DialogResult = DialogResult.None
-                                F.cmdCancel.PerformClick()
+                                Try
+                                    F.cmdOK.PerformClick()
+                                    StillOpen = F.Visible AndAlso F.DialogResult = DialogResult.None
+                                Finally
+                                    F.cmdCancel.PerformClick()
+                                End Try
                             End Sub)
             Assert.True(StillOpen)
             Assert.Contains("S4", String.Join(vbLf, D.Texts))

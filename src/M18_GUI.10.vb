@@ -151,8 +151,8 @@ Partial Module M18_GUI
 		ToEx = Msg(800, -1) & " " & Msg(2354, -1) & vbCrLf & Msg(162, -1)
 		Ans = MsgBox(ToEx, MsgBoxStyle.Question + MsgBoxStyle.YesNo, Msg(2353, -1)) : If Ans = vbNo Then Exit Sub
 		Dim BDr As TypeBDT : BDr = CloneObj(BDT)
-		' On failure BDT returns to its state before preprocessing. On success it keeps the
-		' preprocessed values, and BDr is the reference for the differences read below.
+		' On failure BDT returns to its state before preprocessing. On success BDr is the reference
+		' for the differences read below, and BDT is put back from it once the sheet is made.
 		If Not RunPreprocess() Then BDT = CloneObj(BDr) : Exit Sub
 		Dim ShortNa(), DesNa() As String : ShortNa = {} : DesNa = {}
 		Dim S(,) As String = {}, T(,) As String = {}, P(,) As String = {}, X(,) As String = {}
@@ -205,6 +205,7 @@ Partial Module M18_GUI
 		End If
 		PrepareExcelPath("PRINT")
 		If LastElement > -1 Then SaveExcelSheets(Frm, DataN, DataNb, MxH, MxF, MxA, 7)	' Save the Excel/CSV file
+		BDT = CloneObj(BDr)
 	End Sub
 	Public Sub ImbalsToExcel(ByVal Frm As Form)
 		Dim I As Integer

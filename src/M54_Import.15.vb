@@ -739,9 +739,10 @@ L0:
 
         ' ISO date strings sort in time order, so sorting them as text sorts them by time.
         SortVector(0, arrDtm, arrIdx)
+        Dim arrDtm0() As String = arrDtm.Clone(), arrVal0() As String = arrVal.Clone()
         For i = 0 To nVal
           nRows = arrIdx(i)
-          arrVal(i) = arrVal(nRows)
+          arrDtm(i) = arrDtm0(nRows) : arrVal(i) = arrVal0(nRows)
         Next
 
         nOK = -1
@@ -783,10 +784,9 @@ L0:
 
       Case True
         ' The last reading of the step's window, kept as above: STAMP 0 [DTM1, DTM2), else
-        ' (DTM1, DTM2]. The scan starts from the date of row 2 whatever that row's tag, and
-        ' because of <= a later row with an equal time wins. Non-numbers and missing values are
-        ' skipped.
-        dtmLast = GetWinDateTime(TSRC(IdxS).Data(2, iDtmCol), False)
+        ' (DTM1, DTM2]. Rows may come in any time order; because of <= a later row with an equal
+        ' time wins. Non-numbers and missing values are skipped.
+        dtmLast = Date.MinValue
         For i = 2 To nRows
           strRowTag = TSRC(IdxS).Data(i, iTagCol).ToUpper()
           If strRowTag = TheTag Then

@@ -129,4 +129,24 @@ Public Module EditorTask
                End Sub
     End Function
 
+    ''' <summary>
+    ''' Solver > Reconcile as a user runs it: the solver window with the heat balance on or off, Run, and every other
+    ''' window it opens closed. Returns the texts of the message boxes shown.
+    ''' </summary>
+    Public Function SolveFromMenu(ByVal Heat As Boolean) As String
+        Using D As New WiqDialogs
+            D.OnForm = Sub(F As Form)
+                           If TypeOf F Is frmSolver Then
+                               DirectCast(F, frmSolver).chkHeat.Checked = Heat
+                               DirectCast(F, frmSolver).cmdOK.PerformClick()
+                           Else
+                               F.Close()
+                           End If
+                       End Sub
+            MainWindow().SetAllMenus()
+            MainWindow().mnuSolver0.PerformClick()
+            Return String.Join(vbLf, D.Texts)
+        End Using
+    End Function
+
 End Module

@@ -36,19 +36,8 @@ Public Class EditorTests
                                  F.cmdOK.PerformClick()
                              End Sub)
         Assert.True(DefCompounds())
-        Using D As New WiqDialogs
-            D.OnForm = Sub(F As Form)
-                           If TypeOf F Is frmSolver Then
-                               DirectCast(F, frmSolver).chkHeat.Checked = False
-                               DirectCast(F, frmSolver).cmdOK.PerformClick()
-                           Else
-                               F.Close()
-                           End If
-                       End Sub
-            MainWindow().SetAllMenus()
-            MainWindow().mnuSolver0.PerformClick()
-            Assert.True(BDT_Solv.Solved, String.Join(vbLf, D.Texts))
-        End Using
+        Dim Boxes As String = SolveFromMenu(False)
+        Assert.True(BDT_Solv.Solved, Boxes)
         Assert.Equal(ValTP.f, BDT.C.Tp(1, 3))
     End Sub
 

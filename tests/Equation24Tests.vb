@@ -39,6 +39,23 @@ Public Class Equation24Tests
         Return D
     End Function
 
+    Private Code As String = "", Res As String = ""
+
+    ''' <summary>
+    ''' In the equations window: Add, the builder's button, then Check and Cancel; the code written and the check's
+    ''' result are kept in Code and Res.
+    ''' </summary>
+    Private Function Written(ByVal Builder As Action(Of frmUDE)) As Action(Of frmUDE)
+        Return Sub(U)
+                   U.cmdAdd.PerformClick()
+                   Builder(U)
+                   Code = U.txtCode.Text
+                   U.cmdCheck.PerformClick()
+                   Res = U.lblRHS2.Text
+                   U.cmdCancel.PerformClick()
+               End Sub
+    End Function
+
     ''' <summary>
     ''' N1 of the example made a heat node: S1 and S3 of the steam model H2O(T,P), S2 of the heat
     ''' function F1. Both builders open with S1 in and S3 out; S2 is in neither list.
@@ -68,15 +85,7 @@ Public Class Equation24Tests
     <Fact>
     Public Sub ParametricSensitivityOfAConcentration()
         EditorTask.LoadExample() : TSK.AppVersion = 3
-        Dim Code As String = "", Res As String = ""
-        Using Boxes As WiqDialogs = Dialogs({"C   H2O<S3>", "C   H2O<S1>"}, Sub(U)
-                                                                                 U.cmdAdd.PerformClick()
-                                                                                 U.cmdPS.PerformClick()
-                                                                                 Code = U.txtCode.Text
-                                                                                 U.cmdCheck.PerformClick()
-                                                                                 Res = U.lblRHS2.Text
-                                                                                 U.cmdCancel.PerformClick()
-                                                                             End Sub)
+        Using Boxes As WiqDialogs = Dialogs({"C   H2O<S3>", "C   H2O<S1>"}, Written(Sub(U) U.cmdPS.PerformClick()))
             MainWindow().SetAllMenus()
             MainWindow().mnuSolver0.PerformClick()
             Assert.True(BDT_Solv.Solved, String.Join(vbLf, Boxes.Texts))
@@ -98,16 +107,9 @@ Public Class Equation24Tests
             MakeNarrowDb(Db)
             DefineSource("MDB", "ACC1", Db, Boxes:=NarrowBoxes()).Close()
             MakeTask("ACC1")
-            Dim Mess As String = "", Code As String = "", Res As String = ""
+            Dim Mess As String = ""
             Assert.True(ImportTask(Mess), Mess)
-            Using Boxes As WiqDialogs = Dialogs({"ACC1", Tags(0), Tags(1), "", "MF"}, Sub(U)
-                                                                                          U.cmdAdd.PerformClick()
-                                                                                          U.cmdBest2.PerformClick()
-                                                                                          Code = U.txtCode.Text
-                                                                                          U.cmdCheck.PerformClick()
-                                                                                          Res = U.lblRHS2.Text
-                                                                                          U.cmdCancel.PerformClick()
-                                                                                      End Sub)
+            Using Boxes As WiqDialogs = Dialogs({"ACC1", Tags(0), Tags(1), "", "MF"}, Written(Sub(U) U.cmdBest2.PerformClick()))
                 MainWindow().AccessoriesUE_Click(1)
             End Using
             Assert.Equal(String.Join(",", Tags), Listed.ElementAtOrDefault(1))

@@ -25,12 +25,9 @@ Public Class Gui3Tests
     End Sub
 
     ''' <summary>
-    ''' A stream from N3's lower edge, bent once, to N2's right edge: named and accepted in its
-    ''' editor, it joins the task with its segments and is saved.
+    ''' Streams > Add stream, its name and editor accepted, and a click on N3's lower edge, a bend and N2's right edge.
     ''' </summary>
-    <Fact>
-    Public Sub StreamDrawnBetweenTwoNodes()
-        Dim F As frmGUI = TestApp.MainWindow()
+    Private Shared Sub DrawStream(ByVal F As frmGUI)
         F.DescForm()
         F.SetAllMenus()
         F.mnuStreams0.PerformClick()
@@ -40,6 +37,16 @@ Public Class Gui3Tests
             Drag(F, P.X, P.Y, P.X, P.Y)
         Next
         Assert.Equal(7, BDT.Strm.n)
+    End Sub
+
+    ''' <summary>
+    ''' A stream from N3's lower edge, bent once, to N2's right edge: named and accepted in its
+    ''' editor, it joins the task with its segments and is saved.
+    ''' </summary>
+    <Fact>
+    Public Sub StreamDrawnBetweenTwoNodes()
+        Dim F As frmGUI = TestApp.MainWindow()
+        DrawStream(F)
         Assert.Equal("S7", BDT.Strm.ID(7))
         Assert.Equal("N3", BDT.Node.ID(BDT.SN1(7)))
         Assert.Equal("N2", BDT.Node.ID(BDT.SN2(7)))
@@ -47,6 +54,28 @@ Public Class Gui3Tests
         Assert.Equal(130.0, GUI.Y2F(7, 1), 0)
         Task_Save()
         Assert.Contains("""S7"",1,", IO.File.ReadAllText(WRK.Path.Replace("\", "/") & "EXAMPLE.BDT"))
+    End Sub
+
+    ''' <summary>
+    ''' In the Professional edition (raised in memory: the test begins behind the edition check), for a user of rank 7,
+    ''' Streams > Add stream keeps its mode over the clicks of a stream, and Streams > Reroute over those that lay it
+    ''' anew (the stream, a lower bend, N2 again).
+    ''' </summary>
+    <Fact>
+    Public Sub StreamDrawnAndReroutedAtRank7()
+        TSK.AppVersion = 3 : USR.ID = "PLANNER" : RGT.UserRank = 7
+        Try
+            Dim F As frmGUI = TestApp.MainWindow()
+            DrawStream(F)
+            Assert.Equal("N2", BDT.Node.ID(BDT.SN2(7)))
+            F.mnuStreams3.PerformClick()
+            For Each P As Point In {New Point(470, 105), New Point(470, 160), New Point(359, 130)}
+                Drag(F, P.X, P.Y, P.X, P.Y)
+            Next
+            Assert.Equal(160.0, GUI.Y2F(7, 1), 0)
+        Finally
+            TSK.AppVersion = 0 : WorkMode.wMode = 0
+        End Try
     End Sub
 
     ''' <summary>

@@ -650,9 +650,12 @@ Public Class ImportTests
     ''' <summary>
     ''' /A=PUMP from a text source without /aV, as the command line starts it: the hour's step takes the tag's last
     ''' reading of that hour (09:30), not a later one of the file (10:30). The sources are the program's own list then.
+    ''' With the file's rows newest first (the later reading on top), the import takes the same averages too.
     ''' </summary>
-    <Fact>
-    Public Sub DataPumpTakesTheLastReadingOfItsStep()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub DataPumpTakesTheLastReadingOfItsStep(ByVal NewestFirst As Boolean)
         Dim List As String = TestApp.AppDir & "CONF/DSOURCES.ACCDB", Kept As String = Path.Combine(WorkDir, "DSOURCES.PUMP")
         File.Copy(List, Kept, True)
         Try
@@ -661,10 +664,16 @@ Public Class ImportTests
             ExecuteDML(Cnn, "DELETE FROM SOURCES", False) : ExecuteDML(Cnn, "DELETE FROM TARGETS", False) : Cnn.Close()
             Dim Txt As String = Path.Combine(WorkDir, "TXT", "PLANT.CSV")
             MakeNarrowText(Txt)
-            File.AppendAllLines(Txt, {GetAppDateTime(BalEnd.AddMinutes(30), False) & ";" & Tags(0) & ";500"})
+            Dim L As String() = File.ReadAllLines(Txt), Late As String = GetAppDateTime(BalEnd.AddMinutes(30), False) & ";" & Tags(0) & ";500"
+            File.WriteAllLines(Txt, If(NewestFirst, {L(0), Late}.Concat(L.Skip(1).Reverse()), L.Concat({Late})))
             Dim Boxes = NarrowBoxes()
             Boxes(10) = "PLANT"
             DefineSource("TXT", "TXT1", WorkDir & "\TXT\", Boxes:=Boxes).Close()
+            If NewestFirst Then
+                MakeTask("TXT1")
+                Assert.True(ImportTask(""), LogText())
+                AssertImported()
+            End If
             Dim Res As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
             MakeNarrowDb(Res, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
             DefineSource("MDB", "TRG1", Res, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()

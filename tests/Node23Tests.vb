@@ -68,19 +68,8 @@ Public Class Node23Tests
     <Fact>
     Public Sub HeatNodeStreamShowsItsPressure()
         EditHeatNode(3, Sub(F) F.cmdOK.PerformClick())
-        Using D As New WiqDialogs
-            D.OnForm = Sub(F As Form)
-                           If TypeOf F Is frmSolver Then
-                               DirectCast(F, frmSolver).chkHeat.Checked = True
-                               DirectCast(F, frmSolver).cmdOK.PerformClick()
-                           Else
-                               F.Close()
-                           End If
-                       End Sub
-            MainWindow().SetAllMenus()
-            MainWindow().mnuSolver0.PerformClick()
-            Assert.True(BDT.Solved, String.Join(vbLf, D.Texts))
-        End Using
+        Dim Boxes As String = SolveFromMenu(True)
+        Assert.True(BDT.Solved, Boxes)
         MainWindow().mnuSystem12.PerformClick()
         Dim Info(,) As String = Nothing, Colors() As Integer = Nothing
         FillStrmInfo(3, False, Info, Colors)

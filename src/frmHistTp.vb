@@ -312,6 +312,7 @@ Public Class frmHistTp
         InitMess = "Model """ & BaseName(FileBDT) & """" & vbNewLine
         InitMess = InitMess & "Path """ & BasePath(FileBDT) & """" & vbNewLine & vbNewLine
         Txt = "Model """ & WRK.JustName & """"
+        Idx = GetRowIdx(0, WRK.JustName, L_Task, 0)
         If L_Task(Idx, 1) <> "" Then Txt &= " (" & L_Task(Idx, 1) & ")"
 
         TaskOK = FilePresent(FileBDT)
@@ -1011,7 +1012,7 @@ Public Class frmHistTp
         End If
 
         IgnoreClick = True
-        cboTask.SelectedIndex = GetObjectVal(RowIdx, cboTask)
+        cboTask.SelectedIndex = cboTask.FindStringExact(SlozRadekKomba(L_Task, RowIdx, MaxLen0))
         IgnoreClick = False
 
     End Sub

@@ -268,15 +268,19 @@ Public Class HistoryTests
         Assert.Equal({"<Insert model ?>"}, Models)
     End Sub
 
+    ''' <summary>The rows that list the model PLANT ("Plant model", its file missing from Dir) with its original type.</summary>
+    Private Function PlantHistory() As String
+        Return "INSERT INTO RECONHIST1 (TASKNM,TASKDSC,TASKPRFX,USR,DTM,BDT) VALUES('PLANT','Plant model','','TEST','2024-05-04 10:00:00','" & Dir.TrimEnd("/"c) & "');" &
+               "INSERT INTO RECONHIST (QTP,QID,QNM,CID,CNM,TID) VALUES('MF',1,'S1',0,'',1);" &
+               "INSERT INTO RECONHIST5 (IDX,NUM,DTM,USR,QUT,MTP,MVAL,MERR,COMM) VALUES(1,0,'2024-05-04 10:00:00','TEST','kg/s','M',100,2,'');"
+    End Function
+
     ''' <summary>
     ''' The SQL Server history SQLHIST listing the model PLANT (its original type kept in RECONHIST5), and the task
     ''' HTASK open in the main window.
     ''' </summary>
     Private Function HTaskBesidePlantHistory() As frmGUI
-        DefineSqlSource(SqlHistory &
-                        "INSERT INTO RECONHIST1 (TASKNM,TASKDSC,TASKPRFX,USR,DTM,BDT) VALUES('PLANT','','','TEST','2024-05-04 10:00:00','" & Dir.TrimEnd("/"c) & "');" &
-                        "INSERT INTO RECONHIST (QTP,QID,QNM,CID,CNM,TID) VALUES('MF',1,'S1',0,'',1);" &
-                        "INSERT INTO RECONHIST5 (IDX,NUM,DTM,USR,QUT,MTP,MVAL,MERR,COMM) VALUES(1,0,'2024-05-04 10:00:00','TEST','kg/s','M',100,2,'');")
+        DefineSqlSource(SqlHistory & PlantHistory())
         WRK.Path = Dir : WRK.JustName = "HTASK"
         Dim F As frmGUI = TestApp.MainWindow()
         F.SetAllMenus()
@@ -373,21 +377,22 @@ Public Class HistoryTests
     End Function
 
     ''' <summary>
-    ''' The empty SQL Server history SQLHIST (with RECONHIST2, where the model's values go); ImportData's task, its
-    ''' flows 1 = 1 + 1 measured within 0.5 (a gross error), saved and open. "&lt;Insert model ?&gt;" opens it, moves its
-    ''' storage to SQLHIST, solves it and opens the gross-error elimination; after Close the model is listed, and the
-    ''' history tables hold it.
+    ''' The SQL Server history SQLHIST listing PLANT (described, its file gone), with RECONHIST2, where the model's values
+    ''' go; ImportData's task, its flows 1 = 1 + 1 measured within 0.5 (a gross error), saved and open. "&lt;Another
+    ''' model ?&gt;" opens it, moves its storage to SQLHIST, solves it and opens the gross-error elimination; after Close
+    ''' the model is listed and selected, and the history tables hold it. PLANT then chosen and Calc asks under its own
+    ''' description.
     ''' </summary>
     <Fact>
     Public Sub InsertedModelIsListedAndStoredInTheSqlHistory()
         DefineSqlSource(SqlHistory &
-            "CREATE TABLE RECONHIST2 (IDX integer, DTM datetime, CD integer, QUT text, MTP text, MTAG text, MVAL double, RVAL double, MERR double);")
+            "CREATE TABLE RECONHIST2 (IDX integer, DTM datetime, CD integer, QUT text, MTP text, MTAG text, MVAL double, RVAL double, MERR double);" & PlantHistory())
         My.Computer.FileSystem.CopyDirectory(TestApp.AppDir & "DATA", WorkDir & "\DATA", True)
         MakeTask("SQLHIST")
         For s As Integer = 1 To 3 : BDT.Strm.MErr(s) = 0.5 : Next
         BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
         Task_Save()
-        Dim Models As List(Of String) = Nothing
+        Dim Models As List(Of String) = Nothing, Selected As String = Nothing
         Dialogs.OnForm = New Action(Of Form)(
             Sub(Frm As Form)
                 If TypeOf Frm Is frmSelec Then
@@ -396,8 +401,11 @@ Public Class HistoryTests
                 ElseIf TypeOf Frm Is frmHistTp Then
                     If Not CBool(GetType(Form).GetField("shown_raised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Frm)) Then Exit Sub
                     Dim T = DirectCast(Frm, frmHistTp)
-                    T.cboTask.SelectedIndex = 0
+                    T.cboTask.SelectedIndex = 1 : T.cboTask.SelectedIndex = 0 ' PLANT, then "<Another model ?>"
                     Models = T.cboTask.Items.Cast(Of Object).Select(Function(x) T.cboTask.GetItemText(x).Trim()).ToList
+                    Selected = T.cboTask.Text
+                    T.cboTask.SelectedIndex = T.cboTask.FindString("PLANT")
+                    GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(T.imgCalc, {EventArgs.Empty})
                     T.cmdClose.PerformClick()
                 ElseIf TypeOf Frm Is frmElim Then
                     DirectCast(Frm, frmElim).cmdClose.PerformClick()
@@ -412,6 +420,8 @@ Public Class HistoryTests
         F.mnuTaskHistory6.PerformClick()
         Assert.DoesNotContain(Dialogs.Texts, Function(x) x.StartsWith("EXCEPTION"))
         Assert.Contains(Models, Function(x) x.StartsWith("IMPTASK "))
+        Assert.StartsWith("IMPTASK ", Selected)
+        Assert.Contains(Dialogs.Texts, Function(x) x.StartsWith("Model ""PLANT"" (Plant model):"))
         Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & IO.Path.Combine(StandIns.ServerStandIn.DataFolder, "HISTSRV.DB") & ";Pooling=False")
             c.Open()
             For Each Table In {"RECONHIST1", "RECONHIST", "RECONHIST5"}

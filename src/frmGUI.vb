@@ -792,8 +792,10 @@ Partial Public Class frmGUI
         ' The task as loaded or made is the last saved state that System > Revert goes back to.
         BDT_Prev = CloneObj(BDT) : GUI_Prev = CloneObj(GUI) : WRK_Prev = CloneObj(WRK)
         DescForm()
-        ' As after the window's load: work mode, drawing sizes the task left at zero, menus.
-        GUI_Form_Load()
+        ' As after the window's load: work mode, drawing sizes the task left at zero, menus. The
+        ' steps of the window's first activation follow here, so the next activation (as a dialog
+        ' goes) does not measure the schema again over a blank picture.
+        GUI_Form_Load() : L_Activated = True
         Panel1.Visible = False
         MeasureSchema()
         ZM.MenuPres = 1

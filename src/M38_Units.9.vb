@@ -30,6 +30,9 @@ Partial Module M38_Units
             Case "EPS", "L"
                 uFact = uFactL
                 MBUnit = BaseUnit(VarTP)
+            Case "Q"
+                uFact = uFactHF
+                MBUnit = BaseUnit(VarTP)
             Case "V"
                 uFact = 1
                 MBUnit = "1"

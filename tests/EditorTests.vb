@@ -357,6 +357,27 @@ Public Class EditorTests
         Assert.Equal("[HTC<1>]-[Q<1>]/(25*[LMTD<1:2:2:1>])", BDT.UDE.Body(1))
     End Sub
 
+    ''' <summary>
+    ''' The equation written for E1 holds on the reconciled example (E1 without shell passes: pass factor 1) as the
+    ''' reconciled-values button computes it: [Q<E1>] comes in the basic unit, as [HTC<E1>] and a heat-flux stream do.
+    ''' </summary>
+    <Fact>
+    Public Sub ExchangerHeatTransferEquationHoldsOnTheSolvedTask()
+        HistoryTests.SolveExampleWithItsExchanger(0)
+        Dim Result As String = ""
+        OnDialog(Of frmUDE)(Sub(F)
+                                PickInSelec("E1")
+                                OnDialog(Of frmHTC3)(Sub(H) H.cmdOK.PerformClick())
+                                F.cmdHTC.PerformClick()
+                                AnswerMessage(DialogResult.OK)
+                                F.cmdCalcC.PerformClick()
+                                Result = F.lblRHS2.Text
+                                F.cmdOK.PerformClick()
+                            End Sub)
+        MainWindow().AccessoriesUE_Click(1)
+        Assert.True(Math.Abs(Val(Mid(Result, 3))) < 0.001, Result)
+    End Sub
+
     <Fact>
     Public Sub StrappingTableFilledAndReadByAnEquation()
         Dim PutBack As Action = KeepDataFile("STRAPS.ACCDB")

@@ -318,26 +318,7 @@ Public Class HistoryTests
     ''' </summary>
     <Fact>
     Public Sub ExchangerBalanceShowsTheCoefficientOfTheResults()
-        EditorTask.LoadExample()
-        BDT.T.n = 4 : BDT.P.n = 1 : UpdateArrays()
-        Dim Measured() As Double = {0, 80, 45, 20, 44}
-        For k As Integer = 1 To 4
-            BDT.T.ID(k) = "T" & k : BDT.T.Tp(k) = ValTP.M : BDT.T.InV(k) = Measured(k) : BDT.T.MErr(k) = 1
-        Next k
-        BDT.P.ID(1) = "P1" : BDT.P.Tp(1) = ValTP.f : BDT.P.InV(1) = 300
-        BDT.Exch.HI(1, 0) = -4 : BDT.Exch.HO(1, 0) = -4 : BDT.Exch.CI(1, 0) = -4 : BDT.Exch.CO(1, 0) = -4
-        BDT.Exch.HI(1, 1) = 1 : BDT.Exch.HO(1, 1) = 2 : BDT.Exch.CI(1, 1) = 3 : BDT.Exch.CO(1, 1) = 4
-        BDT.Exch.HI(1, 2) = 1 : BDT.Exch.HO(1, 2) = 1 : BDT.Exch.CI(1, 2) = 1 : BDT.Exch.CO(1, 2) = 1
-        BDT.Exch.BAL(1) = 1
-        BDT_Init = CloneObj(BDT)
-        SLV.BilTep = 1
-        TSK.AutoMode = True
-        Try
-            Assert.Equal(0, RunBase(0))
-        Finally
-            TSK.AutoMode = False
-        End Try
-        Assert.True(BDT.Solved)
+        SolveExampleWithItsExchanger()
         Dim Line As String = File.ReadAllLines(RF.Res.Replace("\", "/")).Last(Function(l) l.TrimStart().StartsWith("E1 "))
         Dim Printed As Double = Val(Line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Last())
         Assert.True(Printed > 100, Line)
@@ -352,6 +333,30 @@ Public Class HistoryTests
         ImportTests.RightClickItem(TestApp.MainWindow(), 440, 200, "mnuExchangers6")
         Assert.StartsWith(Msg(1290, -1) & GetShortUnitJ(GetTaskUnit("HTC", True)), Shown)
         Assert.Equal(Printed, Val(Shown.Substring(Shown.LastIndexOf(":") + 1)), 0)
+    End Sub
+
+    ''' <summary>The example reconciled with E1's heat balance, as the test above describes it; E1 with Passes shell passes.</summary>
+    Friend Shared Sub SolveExampleWithItsExchanger(Optional ByVal Passes As Integer = 1)
+        EditorTask.LoadExample()
+        BDT.T.n = 4 : BDT.P.n = 1 : UpdateArrays()
+        Dim Measured() As Double = {0, 80, 45, 20, 44}
+        For k As Integer = 1 To 4
+            BDT.T.ID(k) = "T" & k : BDT.T.Tp(k) = ValTP.M : BDT.T.InV(k) = Measured(k) : BDT.T.MErr(k) = 1
+        Next k
+        BDT.P.ID(1) = "P1" : BDT.P.Tp(1) = ValTP.f : BDT.P.InV(1) = 300
+        BDT.Exch.HI(1, 0) = -4 : BDT.Exch.HO(1, 0) = -4 : BDT.Exch.CI(1, 0) = -4 : BDT.Exch.CO(1, 0) = -4
+        BDT.Exch.HI(1, 1) = 1 : BDT.Exch.HO(1, 1) = 2 : BDT.Exch.CI(1, 1) = 3 : BDT.Exch.CO(1, 1) = 4
+        BDT.Exch.HI(1, 2) = 1 : BDT.Exch.HO(1, 2) = 1 : BDT.Exch.CI(1, 2) = 1 : BDT.Exch.CO(1, 2) = 1
+        BDT.Exch.BAL(1) = 1 : BDT.Exch.Pass(1) = Passes
+        BDT_Init = CloneObj(BDT)
+        SLV.BilTep = 1
+        TSK.AutoMode = True
+        Try
+            Assert.Equal(0, RunBase(0))
+        Finally
+            TSK.AutoMode = False
+        End Try
+        Assert.True(BDT.Solved)
     End Sub
 
     ''' <summary>Every cell value of a workbook, read with the program's EPPlus.</summary>

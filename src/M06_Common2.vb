@@ -203,8 +203,8 @@ lblEnd:
             If PathTo.UserDir <> "" Then
                 ' With private tasks on, a start path outside the user directory is replaced by
                 ' the user directory and the name is cleared. The test is a case-insensitive
-                ' substring match.
-                If InStr(strCurPath.ToUpper, PathTo.UserDir.ToUpper) = 0 Then
+                ' substring match that takes "/" and "\" alike.
+                If InStr(Replace(strCurPath.ToUpper, "/", "\"), Replace(PathTo.UserDir.ToUpper, "/", "\")) = 0 Then
                     strCurPath = PathTo.UserDir
                     strCurName = ""
                 End If
@@ -228,7 +228,7 @@ lblEnd:
             If PathTo.UserDir <> "" Then
                 ' The selection is checked again because the user can browse out of the user
                 ' directory in the dialog. A rejected selection clears WRK.JustName.
-                If InStr(WRK.Path.ToUpper, PathTo.UserDir.ToUpper) = 0 Then
+                If InStr(Replace(WRK.Path.ToUpper, "/", "\"), Replace(PathTo.UserDir.ToUpper, "/", "\")) = 0 Then
                     ErrBeep()
                     Dim strMsg As String = Msg(856, -1) & ": " & vbNewLine & WRK.Path
                     'Assume selected task from other directory than users Task directory

@@ -184,11 +184,12 @@ Module M12_Forms
                     Case RGT.UserRank = 1
                         intWMode = 6    'administrator      '#15 SP
                     Case RGT.UserRank = 3
-                        ' Rank 3 gets mode 2 only when working in its own user directory. Anywhere
+                        ' Rank 3 gets mode 2 only when working in its own user directory (either
+                        ' separator), where a stream being drawn or rerouted stays in mode 3. Anywhere
                         ' else it gets mode 6.
-                        If WRK.Path <> PathTo.UserDir Then
+                        If Replace(WRK.Path, "/", "\") <> Replace(PathTo.UserDir, "/", "\") Then
                             intWMode = 6    'enduser
-                        Else
+                        ElseIf intWMode <> 3 OrElse Array.IndexOf({1, 3, 4}, WorkMode.OMode \ 100) < 0 Then
                             intWMode = 2
                         End If
                     Case RGT.UserRank > 3

@@ -25,6 +25,16 @@ Public Class Gui3Tests
     End Sub
 
     ''' <summary>
+    ''' Clicks at the task's points where the schema shows them at the current zoom.
+    ''' </summary>
+    Private Shared Sub ClickAt(ByVal F As frmGUI, ByVal ParamArray Points() As Point)
+        For Each P As Point In Points
+            Dim X As Integer = CInt((P.X - ZM.X1) * ZM.FactX), Y As Integer = CInt((P.Y - ZM.Y1) * ZM.FactY)
+            Drag(F, X, Y, X, Y)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Streams > Add stream, its name and editor accepted, and a click on N3's lower edge, a bend and N2's right edge.
     ''' </summary>
     Private Shared Sub DrawStream(ByVal F As frmGUI)
@@ -33,9 +43,7 @@ Public Class Gui3Tests
         F.mnuStreams0.PerformClick()
         OnDialog(Of frmName)(Sub(D) D.cmdOK.PerformClick())
         OnDialog(Of frmStrm)(Sub(D) D.cmdOK.PerformClick())
-        For Each P As Point In {New Point(470, 79), New Point(470, 130), New Point(359, 130)}
-            Drag(F, P.X, P.Y, P.X, P.Y)
-        Next
+        ClickAt(F, New Point(470, 79), New Point(470, 130), New Point(359, 130))
         Assert.Equal(7, BDT.Strm.n)
     End Sub
 
@@ -57,23 +65,38 @@ Public Class Gui3Tests
     End Sub
 
     ''' <summary>
-    ''' In the Professional edition (raised in memory: the test begins behind the edition check), for a user of rank 7,
-    ''' Streams > Add stream keeps its mode over the clicks of a stream, and Streams > Reroute over those that lay it
-    ''' anew (the stream, a lower bend, N2 again).
+    ''' In the Professional edition (raised in memory: the test begins behind the edition check), for a user of rank 7
+    ''' or 3 logged in, who opens the example in the own folder (Task > Open), Streams > Add stream keeps its mode over
+    ''' the clicks of a stream, and Streams > Reroute over those that lay it anew (the stream, a lower bend, N2 again).
     ''' </summary>
-    <Fact>
-    Public Sub StreamDrawnAndReroutedAtRank7()
-        TSK.AppVersion = 3 : USR.ID = "PLANNER" : RGT.UserRank = 7
+    <Theory>
+    <InlineData(7)>
+    <InlineData(3)>
+    Public Sub StreamDrawnAndReroutedInTheOwnFolder(ByVal Rank As Integer)
+        TSK.AppVersion = 3 : USR.ID = "PLANNER" : USR.Rank = CStr(Rank)
+        Dim Answer As New Timer With {.Interval = 300}
         Try
+            AcceptRegistration() : DefSubdirsForUserDir()
+            Dim Task As String = PathTo.UserDir.Replace("\", "/") & "EXAMPLE.BDT"
+            IO.File.Copy(TestApp.AppDir.Replace("\", "/") & "TASK/EXAMPLE.BDT", Task, True)
+            AddHandler Answer.Tick, Sub()
+                                        For Each D As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                            TaskFileTests.AnswerFileDialog(D, Task)
+                                            ' A click that lost the stream's mode opens a new node.
+                                            If TypeOf D Is frmNode AndAlso D.Visible Then CType(D, frmNode).cmdCancel.PerformClick()
+                                        Next
+                                    End Sub
+            Answer.Start()
             Dim F As frmGUI = TestApp.MainWindow()
+            F.mnuTask1.PerformClick()
+            Assert.Equal(Task, WRK.Path.Replace("\", "/") & WRK.JustName & ".BDT")
             DrawStream(F)
             Assert.Equal("N2", BDT.Node.ID(BDT.SN2(7)))
             F.mnuStreams3.PerformClick()
-            For Each P As Point In {New Point(470, 105), New Point(470, 160), New Point(359, 130)}
-                Drag(F, P.X, P.Y, P.X, P.Y)
-            Next
+            ClickAt(F, New Point(470, 105), New Point(470, 160), New Point(359, 130))
             Assert.Equal(160.0, GUI.Y2F(7, 1), 0)
         Finally
+            Answer.Stop()
             TSK.AppVersion = 0 : WorkMode.wMode = 0
         End Try
     End Sub

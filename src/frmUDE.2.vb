@@ -1147,6 +1147,8 @@ Partial Public Class frmUDE
                 VarTP = SEL.DstTP
                 VarID = SEL.SelID
             End If
+            ' A stream's flow (MF, HF, M) is an S in PSEN, for its evaluation and its checks.
+            If IsVarStream(VarTP) Then VarTP = "S"
             Dim IDs() As String = (VarID & ":").Split(":"c)
             Parts(3 * k) = VarTP
             Parts(3 * k + 1) = IDs(0)

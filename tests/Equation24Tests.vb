@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' User equations (Accessories > User equations) with their builders, behind the edition check:
-''' turbine and Stodola on a heat node with a heat function, PS on a concentration, Best2 on a
+''' turbine and Stodola on a heat node with a heat function, PS on a concentration and a flow, Best2 on a
 ''' source's tags.
 ''' </summary>
 Public Class Equation24Tests
@@ -93,6 +93,30 @@ Public Class Equation24Tests
         End Using
         Assert.Equal("[PSEN<C:S3:H2O:C:S1:H2O>]", Code)
         Assert.InRange(Val(Mid(Res, 3)), 0.2, 0.22)
+    End Sub
+
+    ''' <summary>
+    ''' PS on a flow, S3 of the example left unmeasured: its computed flow against the measured one
+    ''' of S1 is written with S and gives the sensitivity of the typed [PSEN&lt;S:S3::MF:S1:&gt;], not 0.
+    ''' </summary>
+    <Fact>
+    Public Sub ParametricSensitivityOfAFlow()
+        EditorTask.LoadExample() : TSK.AppVersion = 3
+        Dim TaskFile As String = WRK.Path.Replace("\", "/") & "EXAMPLE.BDT"
+        File.WriteAllText(TaskFile, File.ReadAllText(TaskFile).Replace("""Mixed feed"",""M""", """Mixed feed"",""N"""))
+        Assert.True(Task_Load())
+        Dim Typed As String = ""
+        Using Boxes As WiqDialogs = Dialogs({"MF  S3", "MF  S1"}, Written(Sub(U)
+                                                                           U.txtCode.Text = "[PSEN<S:S3::MF:S1:>]" : U.cmdCheck.PerformClick() : Typed = U.lblRHS2.Text
+                                                                           U.txtCode.Text = "" : U.cmdPS.PerformClick()
+                                                                       End Sub))
+            MainWindow().SetAllMenus()
+            MainWindow().mnuSolver0.PerformClick()
+            MainWindow().AccessoriesUE_Click(1)
+        End Using
+        Assert.Equal("[PSEN<S:S3::S:S1:>]", Code)
+        Assert.NotEqual(0, Val(Mid(Res, 3)))
+        Assert.Equal(Typed, Res)
     End Sub
 
     ''' <summary>

@@ -66,14 +66,12 @@ Partial Module M38_Units
         ' 0.001 gives 1E-6.
         BDT.Exch.Area(i) = RecalcVAL(BDT.Exch.Area(i), uFactL ^ 2, 0.0, ToBasicSI)
         If ToBasicSI Then
-            ' The two helpers are called with opposite argument orders. RecalcTD gets the user
-            ' unit first here, while RecalcHTC gets the base unit first. Keep each order as it
-            ' stands when editing either branch.
+            ' Both helpers convert from their first unit to their second: the user unit first here.
             BDT.Exch.LMTD(i) = RecalcTD(BDT.U.Temp, BaseUnit("T"), BDT.Exch.LMTD(i))
-            BDT.Exch.HTC(i) = RecalcHTC(BaseUnit("HTC"), BDT.U.HTC, BDT.Exch.HTC(i))
+            BDT.Exch.HTC(i) = RecalcHTC(BDT.U.HTC, BaseUnit("HTC"), BDT.Exch.HTC(i))
         Else
             BDT.Exch.LMTD(i) = RecalcTD(BaseUnit("T"), BDT.U.Temp, BDT.Exch.LMTD(i))
-            BDT.Exch.HTC(i) = RecalcHTC(BDT.U.HTC, BaseUnit("HTC"), BDT.Exch.HTC(i))
+            BDT.Exch.HTC(i) = RecalcHTC(BaseUnit("HTC"), BDT.U.HTC, BDT.Exch.HTC(i))
         End If
         BDT.Exch.Q(i) *= BDT.StockFact
         BDT.Exch.QC(i) *= BDT.StockFact

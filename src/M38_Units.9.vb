@@ -33,6 +33,9 @@ Partial Module M38_Units
             Case "Q"
                 uFact = uFactHF
                 MBUnit = BaseUnit(VarTP)
+            Case "HTC"
+                uFact = RecalcHTC(BDT.U.HTC, BaseUnit(VarTP), 1.0)
+                MBUnit = BaseUnit(VarTP)
             Case "V"
                 uFact = 1
                 MBUnit = "1"

@@ -79,7 +79,10 @@ Public Class ImportTests
     <Fact>
     Public Sub SqlServerSource()
         MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "SQLSRV.DB"))
-        CheckListImport(DefineSource("SQL", "SQL1", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes()), "SQL1")
+        Dim frm = DefineSource("SQL", "SQL1", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes())
+        ' the server went into the box headed "Server", the database into the one headed "Database" (issue 30)
+        Assert.Equal({"Database", "Server"}, {frm.lblGrid1.Text, frm.lblGrid3.Text})
+        CheckListImport(frm, "SQL1")
     End Sub
     ''' <summary>The IN server's layout is the one the source screen proposes (MVALUES, TAGNAME, DATUM, CASKONV, MUNITS).</summary>
     <Fact>

@@ -358,12 +358,22 @@ Public Class EditorTests
     End Sub
 
     ''' <summary>
-    ''' The equation written for E1 holds on the reconciled example (E1 without shell passes: pass factor 1) as the
-    ''' reconciled-values button computes it: [Q<E1>] comes in the basic unit, as [HTC<E1>] and a heat-flux stream do.
+    ''' The equation written for E1 holds on the reconciled example (E1 without shell passes: pass factor 1), its heat
+    ''' transfer coefficient unit KJ/S/M^2/K (Options > Units) and solved again, as the reconciled-values button computes
+    ''' it: [Q<E1>] comes in the basic unit, as [HTC<E1>] and a heat-flux stream do.
     ''' </summary>
     <Fact>
     Public Sub ExchangerHeatTransferEquationHoldsOnTheSolvedTask()
         HistoryTests.SolveExampleWithItsExchanger(0)
+        ' Export tags is the Professional edition's: a planner (rank 7) behind the licence check.
+        TSK.AppVersion = 3 : USR.ID = "PLANNER" : RGT.UserRank = 7
+        OnDialog(Of frmUnits)(Sub(U)
+                                  U.cboHTC.SelectedItem = "KJ/S/M^2/K"
+                                  AnswerMessage(DialogResult.Yes)
+                                  U.cmdOK.PerformClick()
+                              End Sub)
+        MainWindow().mnuOptions4.PerformClick()
+        Assert.True(BDT_Solv.Solved, SolveFromMenu(True))
         Dim Result As String = ""
         OnDialog(Of frmUDE)(Sub(F)
                                 PickInSelec("E1")
@@ -376,6 +386,14 @@ Public Class EditorTests
                             End Sub)
         MainWindow().AccessoriesUE_Click(1)
         Assert.True(Math.Abs(Val(Mid(Result, 3))) < 0.001, Result)
+        ' E1's export tags show its coefficient in the task's unit.
+        OnDialog(Of frmExp)(Sub(X)
+                                X.tabImp.SelectedIndex = X.tabImp.TabPages.IndexOfKey("HTC")
+                                Result = CStr(X.grdImp.Rows(0).Cells(2).Value)
+                                X.cmdCancel.PerformClick()
+                            End Sub)
+        ImportTests.RightClickItem(MainWindow(), 440, 200, "mnuExchangers8")
+        Assert.Equal(0.919, Val(Result), 3)
     End Sub
 
     <Fact>

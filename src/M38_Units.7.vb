@@ -361,7 +361,8 @@ Partial Module M38_Units
     End Function
 
     Function GetHtcUnit(HeatUt As String, RateUt As String, LengUt As String, TempUt As String) As String
-        GetHtcUnit = GetHtcBaseUnit()
+        ' The task's HTC unit (Options > Units), in which ApplyUnits_Exch leaves BDT.Exch.HTC; the basic one while unset.
+        GetHtcUnit = If(BDT.U.HTC = "", GetHtcBaseUnit(), BDT.U.HTC)
     End Function
     Function GetHtcBaseUnit() As String
         Dim sV1 As String = ""

@@ -367,13 +367,7 @@ Public Class EditorTests
         HistoryTests.SolveExampleWithItsExchanger(0)
         ' Export tags is the Professional edition's: a planner (rank 7) behind the licence check.
         TSK.AppVersion = 3 : USR.ID = "PLANNER" : RGT.UserRank = 7
-        OnDialog(Of frmUnits)(Sub(U)
-                                  U.cboHTC.SelectedItem = "KJ/S/M^2/K"
-                                  AnswerMessage(DialogResult.Yes)
-                                  U.cmdOK.PerformClick()
-                              End Sub)
-        MainWindow().mnuOptions4.PerformClick()
-        Assert.True(BDT_Solv.Solved, SolveFromMenu(True))
+        Htc30Tests.SolveAgainInKJ()
         Dim Result As String = ""
         OnDialog(Of frmUDE)(Sub(F)
                                 PickInSelec("E1")

@@ -19,13 +19,7 @@ Public Class Htc30Tests
         HistoryTests.SolveExampleWithItsExchanger(0)
         SolveFromMenu(True)
         Dim Basic As Double = BDT.Exch.HTC(1)
-        OnDialog(Of frmUnits)(Sub(F)
-                                  F.cboHTC.SelectedItem = "KJ/S/M^2/K"
-                                  AnswerMessage(DialogResult.Yes)
-                                  F.cmdOK.PerformClick()
-                              End Sub)
-        MainWindow().mnuOptions4.PerformClick()
-        SolveFromMenu(True)
+        SolveAgainInKJ()
         Using D As New WiqDialogs
             D.OnForm = Sub(Frm As Form) Frm.Close()
             MainWindow().mnuSolverReport0.PerformClick()
@@ -36,6 +30,17 @@ Public Class Htc30Tests
             Assert.Equal("[KJ/S/M^2/K]", Ws.Cells(R, 8).Text)
             Assert.Equal(Basic / 1000, CDbl(Ws.Cells(R, 6).Value), 4)
         End Using
+    End Sub
+
+    ''' <summary>Options > Units: the heat transfer coefficient in KJ/S/M^2/K, kept (Yes); then Solver > Reconcile again.</summary>
+    Friend Shared Sub SolveAgainInKJ()
+        OnDialog(Of frmUnits)(Sub(F)
+                                  F.cboHTC.SelectedItem = "KJ/S/M^2/K"
+                                  AnswerMessage(DialogResult.Yes)
+                                  F.cmdOK.PerformClick()
+                              End Sub)
+        MainWindow().mnuOptions4.PerformClick()
+        Assert.True(BDT_Solv.Solved, SolveFromMenu(True))
     End Sub
 
 End Class

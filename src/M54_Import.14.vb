@@ -598,11 +598,11 @@ ErrHandler:
         'Reading values from the values array
         If Not (src.SQLite(Idx) Is Nothing) Then
             ' The cache is used only when it has 11 columns and a timestamp in row 0, column 10. A
-            ' difference of up to 1 s from the normalized timestamp is tolerated.
+            ' difference of up to 1 s from the start of DTM2's import period is tolerated.
             If src.SQLite(Idx).GetUpperBound(1) = 10 Then
                 strTs = src.SQLite(Idx)(0, 10)
                 If strTs IsNot Nothing Then
-                    TsD = NormalizeTs(CDate(strTs))
+                    CalcImportDates(Idx, DTM2, TsD, DTM2)
                     strDif = DateDiff("s", CDate(strTs), (TsD))
                     'Ignoring small difference between fetched and requested values
                     If Math.Abs(CLng(strDif)) <= 1 Then blnRdy = vbTrue

@@ -20,6 +20,8 @@ Partial Module M54_Import
     strMVal = ""
     blnSuccess = False
 
+    ' The SQLite route takes the period from the requested time itself.
+    Dim DTMR As Date = DTM2
     CalcImportDates(Idx, DTM2, DTM1, DTM2)
 
     blnSQLite = False
@@ -68,7 +70,7 @@ Partial Module M54_Import
 
       ' With a ready cache every outcome returns here. An unknown tag or function ends with
       ' blnSuccess False and no other read is tried.
-      OKArr = IsValueArrayReady(Idx, DTM2)
+      OKArr = IsValueArrayReady(Idx, DTMR)
       If OKArr Then
         ArrN = GetArrayIdx(0, strTag, src.SQLite(Idx), 0)
         If ArrN > -1 Then
@@ -86,7 +88,7 @@ Partial Module M54_Import
       src.SQLite(Idx) = Nothing
       Dim t0 As Date = Now()
 
-      Call ReadExcelValsViaSQLite(Idx, strTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
+      Call ReadExcelValsViaSQLite(Idx, strTag, DTMR, blnLastVal, AgrFun, strMVal, blnSuccess)
 
       ViewElapsedTime($"ReadExcelValsSQLite {src.ID(Idx)} ", t0)
 

@@ -15,6 +15,11 @@ Public Module ImportData
     ''' <summary>Readings of each tag in the hour; their average is what an import must give.</summary>
     Public ReadOnly Readings()() As Double = {New Double() {98, 102}, New Double() {61, 59}, New Double() {34, 36}, New Double() {80, 84}}
 
+    ''' <summary>Reading k of tag i: those of the test hour, then those of each later hour, 10 above those of the hour before.</summary>
+    Public Function Reading(i As Integer, k As Integer) As Double
+        Return Readings(i)(k Mod Readings(i).Length) + 10 * (k \ Readings(i).Length)
+    End Function
+
     Public Function Average(i As Integer) As Double
         Return Readings(i).Average()
     End Function
@@ -106,9 +111,10 @@ Public Module ImportData
     ''' <summary>
     ''' An SQLite file with the narrow table of the readings, VTAB(D, TAG, V) unless Names gives the table and its time,
     ''' tag and value columns, then the tag table and its tag and unit columns (TAGS(TAG, UNIT) by default). With
-    ''' Status, the readings table also has that status column (192) and a GOODNESS column (0) to filter it by.
+    ''' Status, the readings table also has that status column (192) and a GOODNESS column (0) to filter it by. With
+    ''' Hours, the later hours' readings too (Reading).
     ''' </summary>
-    Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Names() As String = Nothing, Optional ByVal Status As String = "")
+    Public Sub MakeNarrowDb(ByVal FilePath As String, Optional ByVal Names() As String = Nothing, Optional ByVal Status As String = "", Optional ByVal Hours As Integer = 1)
         If Names Is Nothing Then Names = {"VTAB", "D", "TAG", "V", "TAGS", "TAG", "UNIT"}
         If File.Exists(FilePath) Then File.Delete(FilePath)
         Dim Q1 As String = If(Status = "", "", ", " & Status & ", GOODNESS"), Q2 As String = If(Status = "", "", ", 192, 0")
@@ -119,10 +125,10 @@ Public Module ImportData
                                                 Names(0), Names(1), Names(2), Names(3), Names(4), Names(5), Names(6), Q1.Replace("GOODNESS", "GOODNESS INTEGER"))
                 cmd.ExecuteNonQuery()
                 For i As Integer = 0 To Tags.Length - 1
-                    For k As Integer = 0 To Readings(i).Length - 1
+                    For k As Integer = 0 To Hours * Readings(i).Length - 1
                         cmd.CommandText = String.Format("INSERT INTO {0} ({1}, {2}, {3}{4}) VALUES (@t, @tag, @v{5})",
                                                         Names(0), Names(1), Names(2), Names(3), Q1, Q2)
-                        Run(cmd, ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss"), Tags(i), Readings(i)(k))
+                        Run(cmd, ReadingTime(k).ToString("yyyy-MM-dd HH:mm:ss"), Tags(i), Reading(i, k))
                     Next k
                     cmd.CommandText = "INSERT INTO " & Names(4) & " VALUES (@tag, @t)"
                     Run(cmd, If(i = 3, "C", "T/H"), Tags(i))
@@ -151,16 +157,16 @@ Public Module ImportData
     End Function
 
     ''' <summary>A workbook with the narrow sheet VTAB (D, TAG, V) of the readings and the sheet TAGS (TAG, UNIT).</summary>
-    Public Sub MakeNarrowWorkbook(ByVal FilePath As String)
+    Public Sub MakeNarrowWorkbook(ByVal FilePath As String, Optional ByVal Hours As Integer = 1)
         If File.Exists(FilePath) Then File.Delete(FilePath)
         Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(FilePath))
             Dim ws = p.Workbook.Worksheets.Add("VTAB")
             ws.Cells(1, 1).Value = "D" : ws.Cells(1, 2).Value = "TAG" : ws.Cells(1, 3).Value = "V"
             Dim r As Integer = 2
             For i As Integer = 0 To Tags.Length - 1
-                For k As Integer = 0 To Readings(i).Length - 1
+                For k As Integer = 0 To Hours * Readings(i).Length - 1
                     ws.Cells(r, 1).Value = ReadingTime(k) : ws.Cells(r, 1).Style.Numberformat.Format = "yyyy-mm-dd hh:mm:ss"
-                    ws.Cells(r, 2).Value = Tags(i) : ws.Cells(r, 3).Value = Readings(i)(k)
+                    ws.Cells(r, 2).Value = Tags(i) : ws.Cells(r, 3).Value = Reading(i, k)
                     r += 1
                 Next k
             Next i
@@ -252,7 +258,7 @@ Public Module ImportData
     ''' </summary>
     Public Function DefineSource(VarTP As String, ID As String, Cnn As String, Optional Usr As String = "", Optional Srv As String = "",
                                  Optional Psw As String = "", Optional Boxes As Dictionary(Of Integer, String) = Nothing,
-                                 Optional Wide As Boolean = False) As frmSrc
+                                 Optional Wide As Boolean = False, Optional Stamp As Integer = 0) As frmSrc
         Dim f As New frmSrc
         f.Show()
         Dim tab As TabControl = f.tabSource
@@ -262,6 +268,7 @@ Public Module ImportData
         Application.DoEvents()
         f.txtGrid0.Text = ID : f.txtGrid1.Text = Cnn : f.txtGrid2.Text = Usr : f.txtGrid3.Text = Srv : f.txtGrid4.Text = Psw
         If Wide Then f.optFormat1.Checked = True Else f.optFormat0.Checked = True
+        CType(f.Controls.Find("optTimestamp" & Stamp, True)(0), RadioButton).Checked = True
         If Boxes IsNot Nothing Then
             For Each kv In Boxes
                 CType(f.Controls.Find("txtSource" & kv.Key, True)(0), TextBox).Text = kv.Value
@@ -357,8 +364,8 @@ Public Module ImportData
     End Sub
 
     ''' <summary>Imports the task's measured values for the test hour, as an unattended run does.</summary>
-    Public Function ImportTask(ByRef Mess As String) As Boolean
-        TSK.AutoTime2 = GetAppDateTimeShort(BalEnd)
+    Public Function ImportTask(ByRef Mess As String, Optional ByVal HoursLater As Integer = 0) As Boolean
+        TSK.AutoTime2 = GetAppDateTimeShort(BalEnd.AddHours(HoursLater))
         BDT.BalTime2 = TSK.AutoTime2
         Return IsImportOK(Nothing, 0, 0, False, Mess)
     End Function

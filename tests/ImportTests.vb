@@ -68,7 +68,10 @@ Public Class ImportTests
     Public Sub PiSource()
         MakeHistorian("PISRV")
         Dim Boxes As New Dictionary(Of Integer, String) From {{10, "PI"}, {11, "TAG"}, {12, "TIME"}, {13, "VALUE"}}
-        CheckListImport(DefineSource("PIS", "PI1", "", Srv:="PISRV", Boxes:=Boxes), "PI1")
+        Dim frm = DefineSource("PIS", "PI1", "", Srv:="PISRV", Boxes:=Boxes)
+        ' only the second box is the server; the first is the machine, which LIMS alone uses (issue 33)
+        Assert.Equal({"Machine", "Server"}, {frm.lblGrid1.Text, frm.lblGrid3.Text})
+        CheckListImport(frm, "PI1")
     End Sub
 
     <Fact>
@@ -83,6 +86,32 @@ Public Class ImportTests
         ' the server went into the box headed "Server", the database into the one headed "Database" (issue 30)
         Assert.Equal({"Database", "Server"}, {frm.lblGrid1.Text, frm.lblGrid3.Text})
         CheckListImport(frm, "SQL1")
+    End Sub
+    ''' <summary>
+    ''' Hours imported one after another from one source, each way round: each takes its own readings, not the other
+    ''' hour's kept from before (issue 33). An Excel source with the time stamp "End" (2) reads the hour that starts at
+    ''' the time asked for, readings at its end included: 09:30 and 10:00, then 10:30.
+    ''' </summary>
+    <Theory>
+    <InlineData("SQL", 0, 0, 100, 110)>
+    <InlineData("XLS", 2, -1, 105, 112)>
+    Public Sub SourceImportsEachHourAnew(VarTP As String, Stamp As Integer, Shift As Integer, First As Double, Second As Double)
+        Dim f As String = Path.Combine(WorkDir, "PLANT2.XLSX")
+        If VarTP = "SQL" Then
+            MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "SQLSRV.DB"), Hours:=2)
+            DefineSource(VarTP, "SRC1", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes(), Stamp:=Stamp).Close()
+        Else
+            MakeNarrowWorkbook(f, Hours:=2)
+            DefineSource(VarTP, "SRC1", f, Boxes:=NarrowBoxes(), Stamp:=Stamp).Close()
+        End If
+        MakeTask("SRC1")
+        Dim Mess As String = ""
+        Using Boxes As New WiqDialogs()
+            For Each h In {0, 1, 0}
+                Assert.True(ImportTask(Mess, h + Shift), Mess & LogText())
+                Assert.Equal(If(h = 0, First, Second), BDT.Strm.InV(1), 6)
+            Next
+        End Using
     End Sub
     ''' <summary>The IN server's layout is the one the source screen proposes (MVALUES, TAGNAME, DATUM, CASKONV, MUNITS).</summary>
     <Fact>

@@ -156,7 +156,7 @@ Public Module ImportData
         End Using
     End Function
 
-    ''' <summary>A workbook with the narrow sheet VTAB (D, TAG, V) of the readings and the sheet TAGS (TAG, UNIT).</summary>
+    ''' <summary>A workbook with the narrow sheet VTAB (D, TAG, V) of the readings (with Hours, the later hours' too) and the sheet TAGS (TAG, UNIT).</summary>
     Public Sub MakeNarrowWorkbook(ByVal FilePath As String, Optional ByVal Hours As Integer = 1)
         If File.Exists(FilePath) Then File.Delete(FilePath)
         Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(FilePath))
@@ -253,8 +253,8 @@ Public Module ImportData
 
     ''' <summary>
     ''' Enters a source in the source screen as a user does: the tab of its type, the ID, connection, user, server and
-    ''' password boxes, the table and column boxes, then New. The screen checks the columns against the data before
-    ''' it saves.
+    ''' password boxes, the table and column boxes, the time stamp (Stamp), then New. The screen checks the columns
+    ''' against the data before it saves.
     ''' </summary>
     Public Function DefineSource(VarTP As String, ID As String, Cnn As String, Optional Usr As String = "", Optional Srv As String = "",
                                  Optional Psw As String = "", Optional Boxes As Dictionary(Of Integer, String) = Nothing,

@@ -734,11 +734,19 @@ Partial Public Class frmGUI
             Case 1 : Res = New frmImpST().ShowDialog(Me)
             Case 3 : Res = New frmImpMU().ShowDialog(Me)
             Case 4, 9
-                Dim Mess As String = "", Entered As Boolean
+                ' An import not entered (No to the question, Cancel in the entry window, a failure) leaves the
+                ' task as it was. IsImportOK makes the grids of missing values anew only when it reads, so an
+                ' import stopped before that asks nothing.
+                Dim Mess As String = "", Entered As Boolean, WasChanged As Boolean = TSK.TaskChanged
+                Dim Before As TypeBDT = CType(CloneObj(BDT), TypeBDT), Grids As String(,) = G_Miss2D
                 Dim Imported As Boolean = IsImportOK(Me, 0, 0, False, Mess)
-                VerifyImpValues(Imported, 0, Entered, Mess)
+                If G_Miss2D IsNot Grids Then VerifyImpValues(Imported, 0, Entered, Mess)
                 If Mess <> "" Then ShowInfo(Mess, GetTaskCapt(False, True))
-                If Entered Then BDT.Solved = False : DrawSchema(False)
+                If Entered Then
+                    BDT.Solved = False : DrawSchema(False) : Text = GetTaskCapt(True, True)
+                Else
+                    BDT = Before : TSK.TaskChanged = WasChanged
+                End If
             Case 6 : ViewImports()
             Case 7
                 StartError(RF.LOG, True, Msg(712, -1))

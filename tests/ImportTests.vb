@@ -260,6 +260,7 @@ Public Class ImportTests
         AssertImported()
         Assert.Equal(GetAppDateTimeShort(BalEnd), Left(BDT.BalTime2, 16))
         Assert.False(BDT.Solved)
+        Assert.Equal(GetTaskCapt(True, True), G.Text)
         ' Asked first whether to list the imports (yes: the listing sheet), then told the values were entered.
         Assert.Equal(2, Boxes.Count)
         Assert.Contains(PrunedText(Msg(1090, -1), "&"), Boxes(0))
@@ -270,6 +271,44 @@ Public Class ImportTests
                 Assert.Contains(t, Txt)
             Next
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Task > Import > values for the next hour, where FI-S2 has no reading, answered No at "Some values are missing":
+    ''' the task keeps its values, its period and its unchanged state. Then Cancel in the date window asks nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportAnsweredNoLeavesTheTaskAsItWas()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db, Hours:=2)
+        Using c As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & db & ";Pooling=False")
+            c.Open()
+            Using cmd = c.CreateCommand()
+                cmd.CommandText = "DELETE FROM VTAB WHERE TAG = 'FI-S2' AND D >= '" & BalEnd.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
+        TSK.AutoMode = False : TSK.TaskChanged = False
+        Dim G As frmGUI = TestApp.MainWindow()
+        USR.ID = "TESTER"
+        G.SetAllMenus()
+        For Each Cancel In {False, True}
+            Using Answers As New WiqDialogs With {.Answer = "No", .OnForm = Sub(Frm)
+                                                                                Dim D = TryCast(Frm, frmDate)
+                                                                                If D Is Nothing Then Return
+                                                                                If Cancel Then D.cmdCancel.PerformClick() : Return
+                                                                                D.cmdRight.PerformClick() : D.cmdOK.PerformClick()
+                                                                            End Sub}
+                G.mnuTaskImport4.PerformClick()
+                If Cancel Then Assert.Empty(Answers.Texts) Else Assert.Contains(Answers.Texts, Function(t) t.Contains(Msg(1169, -1)))
+            End Using
+            Assert.Equal({1.0, 1.0, 1.0, 1.0}, {BDT.Strm.InV(1), BDT.Strm.InV(2), BDT.Strm.InV(3), BDT.T.InV(1)})
+            Assert.Equal(GetAppDateTimeShort(BalEnd), Left(BDT.BalTime2, 16))
+            Assert.False(TSK.TaskChanged)
+        Next
     End Sub
 
     ''' <summary>

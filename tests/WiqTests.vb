@@ -293,6 +293,8 @@ Public Class WiqDialogs
     Private ReadOnly Handled As New HashSet(Of Form)
     Public ReadOnly Texts As New List(Of String)
     Public OnForm As Action(Of Form)
+    ''' <summary>The button a message box is answered with; the first one where it has none.</summary>
+    Public Answer As String = "Yes"
 
     Public Sub New()
         AddHandler Tick.Tick, AddressOf OnTick
@@ -307,7 +309,7 @@ Public Class WiqDialogs
             Dim Field = Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Texts.Add(Box.Text & ": " & If(Field Is Nothing, "", CStr(Field.GetValue(Box))))
             Dim Buttons = AllControls(Box).OfType(Of Button).ToList
-            Dim B = If(Buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = "Yes"), Buttons.FirstOrDefault())
+            Dim B = If(Buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = Answer), Buttons.FirstOrDefault())
             If B IsNot Nothing Then B.PerformClick() Else Box.Close()
         ElseIf OnForm IsNot Nothing Then
             Dim Top = Open.LastOrDefault(Function(f) f.Modal)

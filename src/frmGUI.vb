@@ -735,10 +735,11 @@ Partial Public Class frmGUI
             Case 3 : Res = New frmImpMU().ShowDialog(Me)
             Case 4, 9
                 ' An import not entered (No to the question, Cancel in the entry window, a failure) leaves the
-                ' task as it was. IsImportOK makes the grids of missing values anew only when it reads, so an
-                ' import stopped before that asks nothing.
+                ' task and the import report as they were. IsImportOK makes these grids anew only when it
+                ' reads, so an import stopped before that asks nothing.
                 Dim Mess As String = "", Entered As Boolean, WasChanged As Boolean = TSK.TaskChanged
                 Dim Before As TypeBDT = CType(CloneObj(BDT), TypeBDT), Grids As String(,) = G_Miss2D
+                Dim Zeros As String(,) = G_Zero2D, Report As String(,) = G_Import2D
                 Dim Imported As Boolean = IsImportOK(Me, 0, 0, False, Mess)
                 If G_Miss2D IsNot Grids Then VerifyImpValues(Imported, 0, Entered, Mess)
                 If Mess <> "" Then ShowInfo(Mess, GetTaskCapt(False, True))
@@ -746,9 +747,12 @@ Partial Public Class frmGUI
                     BDT.Solved = False : DrawSchema(False) : Text = GetTaskCapt(True, True)
                 Else
                     BDT = Before : TSK.TaskChanged = WasChanged
+                    G_Miss2D = Grids : G_Zero2D = Zeros : G_Import2D = Report
                 End If
             Case 6 : ViewImports()
             Case 7
+                ' The log and all the defined sources, as a solve takes them, also before the first solve.
+                RF.LOG = RF.Err : ReadSources("", "")
                 StartError(RF.LOG, True, Msg(712, -1))
                 If AreTaskSourcesOK("") Then ShowInfo(Msg(774, -1), GetTaskCapt(False, True)) Else BrowseText(RF.LOG)
         End Select

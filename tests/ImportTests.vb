@@ -309,6 +309,62 @@ Public Class ImportTests
             Assert.Equal(GetAppDateTimeShort(BalEnd), Left(BDT.BalTime2, 16))
             Assert.False(TSK.TaskChanged)
         Next
+        ' The hour is entered (its imports not listed), a later one answered No: Show imported values lists the rows
+        ' of the hour entered, not those of the import given up.
+        For Each Later In {False, True}
+            Using Answers As New WiqDialogs With {.Answer = "No", .OnForm = Sub(Frm)
+                                                                                Dim D = TryCast(Frm, frmDate)
+                                                                                If D Is Nothing Then Return
+                                                                                If Later Then D.cmdRight.PerformClick()
+                                                                                D.cmdOK.PerformClick()
+                                                                            End Sub}
+                G.mnuTaskImport4.PerformClick()
+            End Using
+        Next
+        AssertImported()
+        Using Answers As New WiqDialogs
+            G.mnuTaskImport6.PerformClick()
+            Assert.Contains(Answers.Texts, Function(t) t.Contains(PrunedText(Msg(1090, -1), "&")))
+        End Using
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Txt As String = String.Join(";", p.Workbook.Worksheets(Msg(1666, -1)).Cells.Select(Function(c) c.Text))
+            Assert.Contains(Tags(1), Txt)
+            Assert.DoesNotContain(Msg(1611, -1), Txt)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Task > Import > Check the sources before any solve, with the Access source's file gone: the log opens with the
+    ''' check's heading and the reason. With the file back, a box says that no errors were found.
+    ''' </summary>
+    <Fact>
+    Public Sub CheckOfUnreachableSourceOpensTheLog()
+        Dim db As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+        MakeNarrowDb(db)
+        DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
+        MakeTask("ACC1")
+        File.Delete(db)
+        ' No log yet, as at the program's start before a solve.
+        RF.LOG = "" : TSK.AutoMode = False
+        Dim G As frmGUI = TestApp.MainWindow()
+        USR.ID = "TESTER"
+        G.SetAllMenus()
+        Dim Shown As String = ""
+        Using Answers As New WiqDialogs With {.OnForm = Sub(Frm)
+                                                            If TypeOf Frm Is frmBrow Then Shown = String.Join(vbLf, DirectCast(Frm, frmBrow).lstFile.Items.Cast(Of Object))
+                                                            Frm.Close()
+                                                        End Sub}
+            G.mnuTaskImport7.PerformClick()
+            Assert.Empty(Answers.Texts)
+        End Using
+        Assert.Contains(UCase(Msg(712, -1)), Shown)
+        Assert.Contains(Msg(1157, -1) & " ACC1", Shown)
+        MakeNarrowDb(db)
+        Using Answers As New WiqDialogs
+            G.mnuTaskImport7.PerformClick()
+            Assert.Equal(1, Answers.Texts.Count)
+            Assert.Contains(Msg(774, -1), Answers.Texts(0))
+        End Using
     End Sub
 
     ''' <summary>

@@ -233,7 +233,7 @@ namespace Torlafen.Net
 					}
 				default:
 					{
-						L_KeyDownText = Text1[8].Text;
+						L_KeyDownText = Text1[7].Text;
 						break;
 					}
 			}
@@ -247,7 +247,7 @@ namespace Torlafen.Net
 
 		private void Text17_KeyUp(System.Object eventSender, KeyEventArgs eventArgs)
 		{
-			Text1[8].Text = L_KeyDownText;
+			Text1[7].Text = L_KeyDownText;
 		}
 
 		private void Text17_TextChanged(System.Object sender, EventArgs e)

@@ -92,7 +92,7 @@ Partial Public Class frmFchC
          Case Keys.Right
             Text1(8).Focus()
          Case Else
-            L_KeyDownText = Text1(8).Text
+            L_KeyDownText = Text1(7).Text
       End Select
    End Sub
 
@@ -103,8 +103,8 @@ Partial Public Class frmFchC
    End Sub
 
    Private Sub Text17_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Text17.KeyUp
-      ' Copies the text saved in KeyDown into Text1(8).
-      Text1(8).Text = L_KeyDownText
+      ' Restores the text saved in KeyDown, so keys do not change this box.
+      Text1(7).Text = L_KeyDownText
    End Sub
 
    Private Sub Text17_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Text17.TextChanged

@@ -83,6 +83,17 @@ Public Module EditorTask
     End Sub
 
     ''' <summary>
+    ''' Presses a key in a box as a user does: the key goes down, the box's text becomes what the
+    ''' key makes of it, and the key comes up.
+    ''' </summary>
+    Public Sub PressKey(ByVal Box As Control, ByVal Key As Keys, ByVal Text As String)
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(Box, {New KeyEventArgs(Key)})
+        Box.Text = Text
+        GetType(Control).GetMethod("OnKeyUp", Flags).Invoke(Box, {New KeyEventArgs(Key)})
+    End Sub
+
+    ''' <summary>
     ''' Clicks a grid cell as a user does: the cell becomes current and the grid's CellClick runs.
     ''' </summary>
     Public Sub ClickCell(ByVal Grd As DataGridView, ByVal Row As Integer, ByVal Col As Integer)

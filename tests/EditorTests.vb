@@ -430,7 +430,7 @@ Public Class EditorTests
         ' behind that check.
         Dim PutBack As Action = KeepDataFile("RFCH.ACCDB")
         Try
-            Dim Rows(1) As Integer
+            Dim Rows(1) As Integer, Element(1) As String
             USR.ID = "ADMIN"
             MainWindow().SetMenuProgram()
             OnDialog(Of frmFchC)(Sub(F)
@@ -439,11 +439,21 @@ Public Class EditorTests
                                      F.Combo14.SelectedIndex = 0
                                      F.cmdNew.PerformClick()
                                      Rows(1) = F.Grid.Rows.Count
+                                     ' The element box takes its name from the element list only: Delete
+                                     ' there leaves the name as it was.
+                                     PickInSelec("C")
+                                     F.Command17.PerformClick()
+                                     Element(0) = F.Text17.Text
+                                     F.Text17.Focus()
+                                     PressKey(F.Text17, Keys.Delete, "")
+                                     Element(1) = F.Text17.Text
                                      F.cmdClose.PerformClick()
                                  End Sub)
             MainWindow().mnuProgramAdmin5.PerformClick()
             Assert.Equal(Rows(0) + 1, Rows(1))
             Assert.Equal("67-64-1", GetCompCAS("Acetone"))
+            Assert.NotEqual("", Element(0))
+            Assert.Equal(Element(0), Element(1))
         Finally
             PutBack()
         End Try

@@ -112,7 +112,7 @@ Partial Module M58_History   'PROCS FROM HISTORY AND TABLES IN DATABASE:
 
    ''' <summary>Work modes (WorkMode.wMode) in which results are not stored or exported.</summary>
    Public Enum APPMOD
-      OPT = 6              'a variant is being calculated (frmGUI.11 sets 6 for the run)
+      OPT = 6              'a variant is being calculated (frmGUI.ReportVariantsAndTask sets 6 for the run)
    End Enum
 
    ''' <summary>Numbers of the history messages (Msg).</summary>

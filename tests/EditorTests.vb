@@ -367,7 +367,7 @@ Public Class EditorTests
         HistoryTests.SolveExampleWithItsExchanger(0)
         ' Export tags is the Professional edition's: a planner (rank 7) behind the licence check.
         TSK.AppVersion = 3 : USR.ID = "PLANNER" : RGT.UserRank = 7
-        Htc30Tests.SolveAgainInKJ()
+        HtcUnitTests.SolveAgainInKJ()
         Dim Result As String = ""
         OnDialog(Of frmUDE)(Sub(F)
                                 PickInSelec("E1")

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Faults found in the final check of issues 2, 4, 5 and 6.
 ''' </summary>
-Public Class Verify2Tests
+Public Class SourcePasswordTests
     Implements IDisposable
 
     Public Sub New()

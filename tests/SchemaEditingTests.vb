@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 ''' the mode, presses, moves and releases go to the window, and the dialogs the program opens are
 ''' answered. Runs on the example task.
 ''' </summary>
-Public Class Gui3Tests
+Public Class SchemaEditingTests
 
     Public Sub New()
         EditorTask.LoadExample()

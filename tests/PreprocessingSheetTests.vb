@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>The preprocessing sheet of System > Data.</summary>
-Public Class Data24Tests
+Public Class PreprocessingSheetTests
 
     ''' <summary>
     ''' T1 = 20 preprocessed by UE1 = [T&lt;T1&gt;]+5: System > Data > E shows 25 on its sheet and leaves T1 at 20.

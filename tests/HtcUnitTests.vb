@@ -6,7 +6,7 @@ Imports OfficeOpenXml
 ''' The exchanger's heat transfer coefficient with the task's unit for it (Options > Units) other than the basic one
 ''' (issue 30, item 2).
 ''' </summary>
-Public Class Htc30Tests
+Public Class HtcUnitTests
 
     ''' <summary>
     ''' The example reconciled (Solver > Reconcile) with E1's heat balance, its coefficient then in the basic unit

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 ''' The example with N2 made a heat node in its editor (Nodes > heat nodes), its streams S3, S4,
 ''' S5 given water H2OL(T,P) at T1, T2, T3 (measured) and P1 (fixed, 300 kPa).
 ''' </summary>
-Public Class Node23Tests
+Public Class HeatNodeTests
 
     Public Sub New()
         EditorTask.LoadExample()

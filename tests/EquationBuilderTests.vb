@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 ''' turbine and Stodola on a heat node with a heat function, PS on a concentration and a flow, Best2 on a
 ''' source's tags.
 ''' </summary>
-Public Class Equation24Tests
+Public Class EquationBuilderTests
 
     Private ReadOnly Listed As New List(Of String)
 

@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 ''' shows it: the main window, activated again as the window manager does when the dialog goes,
 ''' still shows the schema.
 ''' </summary>
-Public Class Discard27Tests
+Public Class DiscardedEquationsTests
 
     <Fact>
     Public Sub DiscardedUserEquationsLeaveTheSchemaDrawn()

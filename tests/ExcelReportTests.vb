@@ -444,9 +444,7 @@ Public Class ExcelReportTests
 
     ' The same per component, the example solved with component balancing (the solver's
     ' default for two components) and without heat balance: the plant takes in as much water
-    ' and ethanol as it gives out (8.25 and 6.81 kg/s), and the error row is zero. (The inlet
-    ' totals were added onto the node's own, 30.2, the errors stood one column right, and a
-    ' closed balance ended in an index out of range.)
+    ' and ethanol as it gives out (8.25 and 6.81 kg/s), and the error row is zero.
     <Fact>
     Public Sub EnvironmentComponentBalance_OfTheReconciledExampleIsZero()
         SolveExample(Prepare:=Sub()
@@ -456,8 +454,7 @@ Public Class ExcelReportTests
     End Sub
 
     ' The same per element (H, C, O), the example's components linked to the chemical database
-    ' (water, ethanol) in its task file. (The inlet totals were doubled, 30.2, and the outlet
-    ' carbon the sum of the rounded rows, 3.56.)
+    ' (water, ethanol) in its task file.
     <Fact>
     Public Sub EnvironmentElementBalance_OfTheReconciledExampleIsZero()
         SolveExample(Prepare:=Sub()

@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Leftover gaps: the median that [AVG(...)] takes of an even number of readings and the Help
+''' The median that [AVG(...)] takes of an even number of readings and the Help
 ''' button of an editor that gets no help topic; readings that are not numbers; a variant run
 ''' and closed through the Variants menu.
 ''' </summary>
@@ -16,8 +16,7 @@ Public Class GapsTests
         TestApp.Start()
     End Sub
 
-    ' Two readings (10 and 20) give their mean; with "\" binding looser than "*" the count 2
-    ' passed as odd and the median was the upper reading.
+    ' Two readings (10 and 20) give their mean.
     <Fact>
     Public Sub AverageOfTwoReadingsIsTheirMedian()
         InitReconVariables()

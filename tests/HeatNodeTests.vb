@@ -41,8 +41,7 @@ Public Class HeatNodeTests
 
     ''' <summary>
     ''' Only S3 filled, its Pressure cell left current: OK shows the check's message about S4 and
-    ''' the editor stays open (the grid's rebuild left the pressed Pressure button: Mono's
-    ''' ArgumentOutOfRangeException, then its painting ended the program).
+    ''' the editor stays open.
     ''' </summary>
     <Fact>
     Public Sub HeatNodeCheckShowsItsMessageWithThePressureCellCurrent()
@@ -63,7 +62,7 @@ Public Class HeatNodeTests
 
     ''' <summary>
     ''' Reconciled with the heat balance, System > Show values > Pressures: S3's bubble shows its
-    ''' pressure P1 (the heat function's position was taken for the pressure's).
+    ''' pressure P1.
     ''' </summary>
     <Fact>
     Public Sub HeatNodeStreamShowsItsPressure()

@@ -3,8 +3,7 @@ Imports System.Windows.Forms
 Imports OfficeOpenXml
 
 ''' <summary>
-''' The exchanger's heat transfer coefficient with the task's unit for it (Options > Units) other than the basic one
-''' (issue 30, item 2).
+''' The exchanger's heat transfer coefficient with the task's unit for it (Options > Units) other than the basic one.
 ''' </summary>
 Public Class HtcUnitTests
 
@@ -12,7 +11,7 @@ Public Class HtcUnitTests
     ''' The example reconciled (Solver > Reconcile) with E1's heat balance, its coefficient then in the basic unit
     ''' J/S/M^2/K; the unit set to KJ/S/M^2/K in Options > Units and the task reconciled again: Solver > reports >
     ''' results to Excel lists E1's coefficient on the HTC sheet in the unit it names there, KJ/S/M^2/K (the history
-    ''' takes the same unit and value). It named the basic unit over the value in KJ/S/M^2/K.
+    ''' takes the same unit and value).
     ''' </summary>
     <Fact>
     Public Sub ExcelResultsGiveTheCoefficientInTheUnitTheyName()

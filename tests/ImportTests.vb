@@ -69,7 +69,7 @@ Public Class ImportTests
         MakeHistorian("PISRV")
         Dim Boxes As New Dictionary(Of Integer, String) From {{10, "PI"}, {11, "TAG"}, {12, "TIME"}, {13, "VALUE"}}
         Dim frm = DefineSource("PIS", "PI1", "", Srv:="PISRV", Boxes:=Boxes)
-        ' only the second box is the server; the first is the machine, which LIMS alone uses (issue 33)
+        ' only the second box is the server; the first is the machine, which LIMS alone uses
         Assert.Equal({"Machine", "Server"}, {frm.lblGrid1.Text, frm.lblGrid3.Text})
         CheckListImport(frm, "PI1")
     End Sub
@@ -83,13 +83,13 @@ Public Class ImportTests
     Public Sub SqlServerSource()
         MakeNarrowDb(Path.Combine(StandIns.ServerStandIn.DataFolder, "SQLSRV.DB"))
         Dim frm = DefineSource("SQL", "SQL1", "PLANT", "reader", "SQLSRV", "secret", NarrowBoxes())
-        ' the server went into the box headed "Server", the database into the one headed "Database" (issue 30)
+        ' the server goes into the box headed "Server", the database into the one headed "Database"
         Assert.Equal({"Database", "Server"}, {frm.lblGrid1.Text, frm.lblGrid3.Text})
         CheckListImport(frm, "SQL1")
     End Sub
     ''' <summary>
     ''' Hours imported one after another from one source, each way round: each takes its own readings, not the other
-    ''' hour's kept from before (issue 33). An Excel source with the time stamp "End" (2) reads the hour that starts at
+    ''' hour's kept from before. An Excel source with the time stamp "End" (2) reads the hour that starts at
     ''' the time asked for, readings at its end included: 09:30 and 10:00, then 10:30.
     ''' </summary>
     <Theory>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Faults found in the final check of issues 2, 4, 5 and 6.
+''' The data sources' stored passwords.
 ''' </summary>
 Public Class SourcePasswordTests
     Implements IDisposable

@@ -253,8 +253,7 @@ Public Class WiqTests
 
     ''' <summary>
     ''' The what-if output is the variant's solve: with S2 unmeasured the variant gives S2 = S1 - S3 exactly, so S1 raised
-    ''' by 2 (98.333 to 100.333, S3 measured 35) shows S2 65.333, the value solved, to five digits (it showed the old
-    ''' value plus the change rounded to three digits, 61.667 + 3.67 = 65.337).
+    ''' by 2 (98.333 to 100.333, S3 measured 35) shows S2 65.333, the value solved, to five digits.
     ''' </summary>
     <Fact>
     Public Sub WhatIf_OutputIsTheVariantSolve()

@@ -291,7 +291,7 @@ Namespace GBHDAAutomation
             For i As Integer = 1 To NumItems
                 Dim it = ByHandle(ServerHandles.GetValue(i))
                 If it Is Nothing Then errs(i) = 1 : Continue For
-                mSrv.Data.Put(it.ItemID, CDate(TimeStamps.GetValue(i)), CDbl(Val(CStr(DataValues.GetValue(i)))))
+                mSrv.Data.Put(it.ItemID, CDate(TimeStamps.GetValue(i)), Val(CStr(DataValues.GetValue(i))))
             Next
             Errors = errs
         End Sub

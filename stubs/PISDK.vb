@@ -120,7 +120,7 @@ Namespace PISDK
         End Function
 
         Public Sub UpdateValue(NewValue As Object, TimeStamp As Object, MergeType As DataMergeConstants, Optional AsyncStatus As Object = Nothing)
-            mData.Put(mTag, CDate(TimeStamp), CDbl(Val(CStr(NewValue))))
+            mData.Put(mTag, CDate(TimeStamp), Val(CStr(NewValue)))
         End Sub
 
         Public Sub RemoveValues(StartTime As Object, EndTime As Object, RemovalType As DataRemovalConstants, Optional AsyncStatus As Object = Nothing)

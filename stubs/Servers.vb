@@ -526,7 +526,7 @@ Namespace StandIns
             Return r.GetDouble(ordinal)
         End Function
         Public Overrides Function GetEnumerator() As IEnumerator
-            Return CType(r, IEnumerable).GetEnumerator()
+            Return r.GetEnumerator()
         End Function
         Public Overrides Function GetFieldType(ordinal As Integer) As Type
             Return r.GetFieldType(ordinal)

@@ -1196,22 +1196,22 @@ Public Class ExcelImporter
 
         ' -- krok 2 --
         ' Časově vážené statistiky po blocích
-        Dim scales As Integer = uzkaTabulka.Length \ velikostBloku
+        Dim pocetBloku As Integer = uzkaTabulka.Length \ velikostBloku
 
         ' Records past the last full block take part in step 1 only. Example: 7 records with block
         ' size 2 give 3 blocks, and record 6 is never weighted. The last full block is never
         ' weighted either, because weight always goes to the block before the current one.
-        For i As Integer = 0 To scales - 1
+        For i As Integer = 0 To pocetBloku - 1
 
-            Dim ctpBlok As Integer = i * velikostBloku
-            Dim ctpHodnotaFirstWafer As DateTime = uzkaTabulka(ctpBlok).Timestamp
+            Dim poziceBloku As Integer = i * velikostBloku
+            Dim casBloku As DateTime = uzkaTabulka(poziceBloku).Timestamp
 
             ' Přeskakovat, pokud je čas stejný (dělení nulou)
             If posledniCas.HasValue Then
                 ' Only the first record's timestamp stands for the block. Example: blocks at
                 ' 10:00:00 and 10:00:30 give each numeric value of the 10:00:00 block a weight of
                 ' 30 s and add 30 to its tag's total duration.
-                Dim rozdilCasuVSekundach As Double = (ctpHodnotaFirstWafer - posledniCas.Value).TotalSeconds
+                Dim rozdilCasuVSekundach As Double = (casBloku - posledniCas.Value).TotalSeconds
 
                 ' A block at the same time as, or earlier than, the previous one adds nothing. It
                 ' still becomes the reference time for the next block, since posledniCas is set
@@ -1219,28 +1219,28 @@ Public Class ExcelImporter
                 If rozdilCasuVSekundach > 0 Then
 
                     ' Vždy pracuji s předchozím blokem
-                    Dim poziceCtpHodnotyUnderScope As Integer = (i - 1) * velikostBloku
+                    Dim pozicePredchozihoBloku As Integer = (i - 1) * velikostBloku
 
                     For j As Integer = 0 To velikostBloku - 1
 
-                        Dim rawHodnota As UzkyZaznam = uzkaTabulka(poziceCtpHodnotyUnderScope + j)
+                        Dim rawHodnota As UzkyZaznam = uzkaTabulka(pozicePredchozihoBloku + j)
 
                         If rawHodnota.Value Is DBNull.Value Then Continue For
 
                         ' The key always exists here, because step 1 added every tag in the array.
-                        Dim revorteHashStatistika As TagStatistika = statistiky(rawHodnota.Tag)
+                        Dim stat As TagStatistika = statistiky(rawHodnota.Tag)
                         Dim cteneHodnota As Double = DirectCast(rawHodnota.Value, Double)
 
-                        With revorteHashStatistika
+                        With stat
                             .SumaVazenychHodnot += cteneHodnota * rozdilCasuVSekundach
                             .CelkovaDobaVterin += rozdilCasuVSekundach
                         End With
 
                         ' Maximální rozestup mezi hodnotami
-                        If rozdilCasuVSekundach > revorteHashStatistika.MaxGapSeconds Then revorteHashStatistika.MaxGapSeconds = rozdilCasuVSekundach
+                        If rozdilCasuVSekundach > stat.MaxGapSeconds Then stat.MaxGapSeconds = rozdilCasuVSekundach
 
                         ' Minimální rozestup mezi hodnotami
-                        If rozdilCasuVSekundach < revorteHashStatistika.MinGapSeconds OrElse revorteHashStatistika.MinGapSeconds = Double.MaxValue Then revorteHashStatistika.MinGapSeconds = rozdilCasuVSekundach
+                        If rozdilCasuVSekundach < stat.MinGapSeconds OrElse stat.MinGapSeconds = Double.MaxValue Then stat.MinGapSeconds = rozdilCasuVSekundach
 
                     Next
                 End If
@@ -1248,7 +1248,7 @@ Public Class ExcelImporter
             End If
 
             ' Zapamatovat pro další interval
-            posledniCas = ctpHodnotaFirstWafer
+            posledniCas = casBloku
         Next
 
         ' Korekce pro min-max

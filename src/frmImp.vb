@@ -1197,10 +1197,10 @@ ExitFunc:
         ' information message.
         If AreTaskSourcesOK("") Then
             CursorDefault2Current()
-            Dim msherd As String = GetTaskCapt(False, True)
-            Dim msgest As String = Msg(2070)
+            Dim Capt As String = GetTaskCapt(False, True)
+            Dim Mess As String = Msg(2070)
 
-            ShowInfo(msgest, msherd)
+            ShowInfo(Mess, Capt)
         Else
             CursorDefault2Current()
             ErrBeep()
@@ -1213,13 +1213,13 @@ ExitFunc:
 
     Private Sub cmdEnbloc_Click(sender As System.Object, e As System.EventArgs) Handles cmdEnbloc.Click
         Dim srcCount As Integer
-        Dim FORMujotki As New frmImpST()
+        Dim FormST As New frmImpST()
         Dim DLOGmanipulacja As System.Windows.Forms.DialogResult
 
         srcCount = src.n
 
-        DLOGmanipulacja = FORMujotki.ShowDialog()
-        FORMujotki = Nothing
+        DLOGmanipulacja = FormST.ShowDialog()
+        FormST = Nothing
 
         ' If the source count has dropped to zero, sources are read again and ImpTag is
         ' reallocated, which also drops any cached tag lists.

@@ -210,11 +210,11 @@ Partial Module M05_Common
     '--- Delete heat node
 
         Dim i As Integer, j As Integer, k As Integer, l As Integer
-        Dim QQ As Integer
+        Dim HNodePos As Integer
 
-        If Not IsHeatNode(NodePos, QQ) Then Exit Sub
+        If Not IsHeatNode(NodePos, HNodePos) Then Exit Sub
 
-        For i = QQ + 1 To BDT.HNode.n
+        For i = HNodePos + 1 To BDT.HNode.n
             For j = 1 To BDT.Strm.n
                 ' The target row is zeroed for every stream first, so skipped inputs and slots
                 ' past the node's input count keep no old values.
@@ -237,7 +237,7 @@ Partial Module M05_Common
         ' Node is shifted only after the Func loop above, which reads HNode.Node(i) as the node of
         ' the row being moved. Shifting it first would pair each row with the next node's input
         ' streams.
-        For i = QQ + 1 To BDT.HNode.n
+        For i = HNodePos + 1 To BDT.HNode.n
             BDT.HNode.Node(i - 1) = BDT.HNode.Node(i)
         Next i
         ' The last row is left as it was; only the count drops before UpdateArrays.

@@ -1681,7 +1681,7 @@ Path_004:
             SIM_Load(SimIdx, "INPUT", strData)
             If strData <> "" Then
                 AppendToFile(SimFile, strData)
-                Dim module01 As String = ""
+                Dim ErrMess As String = ""
                 ReDim SimDef(-1)
                 LineDemount(strData, SimDef, ",", "")
                 strData = "" : IsOK = True
@@ -1691,7 +1691,7 @@ Path_004:
                 For j = 1 To UBound(SimDef)
                     SimDef(j) = "[" & SimDef(j) & "]"
                     SimDef(j) = ConvertReferences(SimDef(j), True)
-                    SimDef(j) = PutValues(SimDef(j), True, False, Not BDT.Solved, i, module01)
+                    SimDef(j) = PutValues(SimDef(j), True, False, Not BDT.Solved, i, ErrMess)
                     If i = 0 Then
                         strData = strData & "," & SimDef(j)
                     Else

@@ -201,7 +201,7 @@ Partial Public Class frmGUI
 	Private Sub Solver_Click(Index As Integer)
 		Dim Iter1 As Integer
 		Dim Txt1 As String = "", Txt2 As String = ""
-		Dim Form1 As Form
+		Dim PrevForm As Form
 		Dim BDT0 As New TypeBDT        'initialization
 		Dim Answer As Boolean       'for Control Gate
 		Dim Txt3 As String, time0 As Date
@@ -263,13 +263,13 @@ Partial Public Class frmGUI
 		End If
 		' The current form is kept so it can be put back if the solver does not start; from here
 		' the log is the error file.
-		Form1 = G_CurForm : RF.LOG = RF.Err : StartError(RF.LOG, True, "") : G_CurForm = Me
+		PrevForm = G_CurForm : RF.LOG = RF.Err : StartError(RF.LOG, True, "") : G_CurForm = Me
 
 		Select Case Index
 			Case 0 'Solver Start 
 				BDT_Vari = DirectCast(CloneObj(BDT_Init), TypeBDT)
 				If Not IsSolverStarted() Then
-					G_CurForm = Form1
+					G_CurForm = PrevForm
 					Exit Sub
 				End If
 				StartError(RF.LOG, True, "")

@@ -18,7 +18,7 @@ Public Class frmMonte
         Dim tc1 As Integer
         Dim vStr As String, fmt As String
         Dim TtlMsc As Double
-        Dim qqq As TimeSpan
+        Dim BaseRunSpan As TimeSpan
         Dim vntItems() As String
         Dim strMDB As String                                    'name of the file JustName.mdb
         '
@@ -51,8 +51,8 @@ Public Class frmMonte
         ' runs.
         If BDT.BalStep = 1440 Then ReDim Preserve L_Number(8)
         '
-        qqq = Dtm.Finish.Subtract(Dtm.start)
-        TtlMsc = qqq.TotalMilliseconds               'total milliseconds taken for base run
+        BaseRunSpan = Dtm.Finish.Subtract(Dtm.start)
+        TtlMsc = BaseRunSpan.TotalMilliseconds               'total milliseconds taken for base run
         List1.Items.Clear()
         For tc1 = 0 To UBound(L_Number)
             vStr = Space(100)
@@ -531,7 +531,7 @@ Fin:
         Dim TimStr As String = "", TimLim As String
         Dim Txt As String, Txt2 As String = ""
         Dim GEtxt As String = ""                                    'message of an unsuccessful run
-        Dim qq As Double, bb As Double
+        Dim QminAvg As Double, StatAvg As Double
         Dim JrNo As Integer, IterLim As Integer
         Dim rr As Double
         '
@@ -822,20 +822,20 @@ Fin:
         If GEcount > 0 Then
             rr = StatSum / GEcount                                             '4.2.2011
             DoRAvg = DoR / GEcount
-            qq = QminSum / GEcount                                          '12.4.2012
-            bb = StatAll / GEcount
+            QminAvg = QminSum / GEcount                                          '12.4.2012
+            StatAvg = StatAll / GEcount
             strStatMax = GetValString(StatMax, DIG, DEC)
             strStatAvg = GetValString(rr, DIG, DEC)                               '4.2.2011
-            strQminAvg = GetValString(qq, DIG, DEC)
+            strQminAvg = GetValString(QminAvg, DIG, DEC)
             StatCrit = GetValString(ColStatMax, DIG, DEC)                            '9.6.2016
             strStatCrit = GetValString(0, DIG, DEC)
             ' Average DoR divided by the average critical Qmin, e.g. 12 / 4 = 3. It stays at the
             ' formatted zero when that average is zero.
-            If IsNonZero(bb) Then strStatCrit = GetValString(DoRAvg / bb, DIG, DEC)
+            If IsNonZero(StatAvg) Then strStatCrit = GetValString(DoRAvg / StatAvg, DIG, DEC)
             '
             strDoR = GetValString(DoRAvg, DIG + DEC - 1, 1)                          '16.6.2016
             For JrNo = 1 To GEcount
-                qvar += (qmin(JrNo) - qq) ^ 2
+                qvar += (qmin(JrNo) - QminAvg) ^ 2
             Next
         End If
         '

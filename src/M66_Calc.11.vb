@@ -36,7 +36,7 @@ Partial Module M66_Calc
         DeanDixTest = (blnDeanDix1 Or blnDeanDixN)
 
         '-----------------------------------------------
-        Dim test3 As Double, test4 As Double
+        Dim Span1 As Double, SpanN As Double
         '--------------------------------------------------------------------
         DeanDixUtil = GetDeanDixon_05_r(nVals)
         '
@@ -57,41 +57,41 @@ Partial Module M66_Calc
                 blnDeanDix1 = DeanDix1 > DeanDixUtil
                 blnDeanDixN = DeanDixN > DeanDixUtil
             Case 8 To 10
-                test3 = PartDbl(nVals - 1) - PartDbl(1)
+                Span1 = PartDbl(nVals - 1) - PartDbl(1)
                 ' Here and in the cases below, when a denominator is zero the flag is not
                 ' reassigned and keeps the value set by the first pass above.
-                If IsNonZero(test3) Then
-                    DeanDix1 = (PartDbl(2) - PartDbl(1)) / test3
+                If IsNonZero(Span1) Then
+                    DeanDix1 = (PartDbl(2) - PartDbl(1)) / Span1
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                test4 = PartDbl(nVals) - PartDbl(2)
-                If IsNonZero(test4) Then
-                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 1)) / test4
+                SpanN = PartDbl(nVals) - PartDbl(2)
+                If IsNonZero(SpanN) Then
+                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 1)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil
                 End If
             Case 11 To 13
-                test3 = PartDbl(nVals - 1) - PartDbl(1)
-                If IsNonZero(test3) Then
-                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / test3
+                Span1 = PartDbl(nVals - 1) - PartDbl(1)
+                If IsNonZero(Span1) Then
+                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / Span1
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                test4 = PartDbl(nVals - 1) - PartDbl(1)
-                If IsNonZero(test4) Then
-                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / test4
+                SpanN = PartDbl(nVals - 1) - PartDbl(1)
+                If IsNonZero(SpanN) Then
+                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil
                 End If
             Case 14 To 20
-                test3 = PartDbl(nVals - 2) - PartDbl(1)
-                If IsNonZero(test3) Then
-                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / test3
+                Span1 = PartDbl(nVals - 2) - PartDbl(1)
+                If IsNonZero(Span1) Then
+                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / Span1
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                test4 = PartDbl(nVals - 2) - PartDbl(1)
-                If IsNonZero(test4) Then
-                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / test4
+                SpanN = PartDbl(nVals - 2) - PartDbl(1)
+                If IsNonZero(SpanN) Then
+                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil
                 End If
             ' Above 20 values no ratio is recomputed, so the flags and the result stay those of

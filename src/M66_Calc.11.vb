@@ -230,7 +230,7 @@ Partial Module M66_Calc
         Dim h As Integer, i As Integer, k As Integer, Med As Integer = 0
         Dim CurrTag() As String, CurrVal(), CurrMAU() As Double, Status2a As Double
         Dim dVal As Double = 8 * 10 ^ 29
-        Dim Status1 As Double, Devst As Double, Streuung As Double, sJolly As String
+        Dim Status1 As Double, Devst As Double, Streuung As Double, sOutTag As String
         Dim sOutVal As String
         Dim Mean As Double, Mean1 As Double, Mean2 As Double, VecMedian As Double, Stdev As Double
         Dim Median As Double
@@ -278,7 +278,7 @@ Partial Module M66_Calc
 
             Med = 0
             dVal = 8 * 10 ^ 29
-            sJolly = ""
+            sOutTag = ""
             If i = 0 Then
                 ' The first pass solves over all tags. A status of 1 or less ends the loop with no
                 ' tag dropped.
@@ -324,12 +324,12 @@ Partial Module M66_Calc
             End If
             '
             If Med > 0 Then
-                sJolly = CurrTag(Med)
+                sOutTag = CurrTag(Med)
                 sOutVal = Trim(Str(CurrVal(Med)))
-                Call OutlierMessage(G_UdeID, "", sJolly, sOutVal, Msg(2330, -1))
+                Call OutlierMessage(G_UdeID, "", sOutTag, sOutVal, Msg(2330, -1))
                 i = i + 1
                 SuspTag(0, 0) = (Val(SuspTag(0, 0)) + 1).ToString
-                SuspTag(i, 0) = sJolly
+                SuspTag(i, 0) = sOutTag
                 SuspTag(i, 1) = sOutVal
                 Call DelItemsVect(CurrTag, Med, 1)
                 Call DelItemsVect(CurrVal, Med, 1)

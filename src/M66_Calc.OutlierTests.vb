@@ -36,7 +36,7 @@ Partial Module M66_Calc
         DeanDixTest = (blnDeanDix1 Or blnDeanDixN)
 
         '-----------------------------------------------
-        Dim test3 As Double, test4 As Double
+        Dim Span1 As Double, SpanN As Double
         '--------------------------------------------------------------------
         DeanDixUtil = GetDeanDixon_05_r(nVals)
         '
@@ -57,41 +57,41 @@ Partial Module M66_Calc
                 blnDeanDix1 = DeanDix1 > DeanDixUtil
                 blnDeanDixN = DeanDixN > DeanDixUtil
             Case 8 To 10
-                test3 = PartDbl(nVals - 1) - PartDbl(1)
+                Span1 = PartDbl(nVals - 1) - PartDbl(1)
                 ' Here and in the cases below, when a denominator is zero the flag is not
                 ' reassigned and keeps the value set by the first pass above.
-                If IsNonZero(test3) Then
-                    DeanDix1 = (PartDbl(2) - PartDbl(1)) / test3
+                If IsNonZero(Span1) Then
+                    DeanDix1 = (PartDbl(2) - PartDbl(1)) / Span1
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                test4 = PartDbl(nVals) - PartDbl(2)
-                If IsNonZero(test4) Then
-                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 1)) / test4
+                SpanN = PartDbl(nVals) - PartDbl(2)
+                If IsNonZero(SpanN) Then
+                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 1)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil
                 End If
             Case 11 To 13
-                test3 = PartDbl(nVals - 1) - PartDbl(1)
-                If IsNonZero(test3) Then
-                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / test3
+                Span1 = PartDbl(nVals - 1) - PartDbl(1)
+                If IsNonZero(Span1) Then
+                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / Span1
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                test4 = PartDbl(nVals - 1) - PartDbl(1)
-                If IsNonZero(test4) Then
-                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / test4
+                SpanN = PartDbl(nVals - 1) - PartDbl(1)
+                If IsNonZero(SpanN) Then
+                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil
                 End If
             Case 14 To 20
-                test3 = PartDbl(nVals - 2) - PartDbl(1)
-                If IsNonZero(test3) Then
-                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / test3
+                Span1 = PartDbl(nVals - 2) - PartDbl(1)
+                If IsNonZero(Span1) Then
+                    DeanDix1 = (PartDbl(3) - PartDbl(1)) / Span1
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                test4 = PartDbl(nVals - 2) - PartDbl(1)
-                If IsNonZero(test4) Then
-                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / test4
+                SpanN = PartDbl(nVals - 2) - PartDbl(1)
+                If IsNonZero(SpanN) Then
+                    DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil
                 End If
             ' Above 20 values no ratio is recomputed, so the flags and the result stay those of
@@ -230,7 +230,7 @@ Partial Module M66_Calc
         Dim h As Integer, i As Integer, k As Integer, Med As Integer = 0
         Dim CurrTag() As String, CurrVal(), CurrMAU() As Double, Status2a As Double
         Dim dVal As Double = 8 * 10 ^ 29
-        Dim Status1 As Double, Devst As Double, Streuung As Double, sJolly As String
+        Dim Status1 As Double, Devst As Double, Streuung As Double, sOutTag As String
         Dim sOutVal As String
         Dim Mean As Double, Mean1 As Double, Mean2 As Double, VecMedian As Double, Stdev As Double
         Dim Median As Double
@@ -278,7 +278,7 @@ Partial Module M66_Calc
 
             Med = 0
             dVal = 8 * 10 ^ 29
-            sJolly = ""
+            sOutTag = ""
             If i = 0 Then
                 ' The first pass solves over all tags. A status of 1 or less ends the loop with no
                 ' tag dropped.
@@ -324,12 +324,12 @@ Partial Module M66_Calc
             End If
             '
             If Med > 0 Then
-                sJolly = CurrTag(Med)
+                sOutTag = CurrTag(Med)
                 sOutVal = Trim(Str(CurrVal(Med)))
-                Call OutlierMessage(G_UdeID, "", sJolly, sOutVal, Msg(2330, -1))
+                Call OutlierMessage(G_UdeID, "", sOutTag, sOutVal, Msg(2330, -1))
                 i = i + 1
                 SuspTag(0, 0) = (Val(SuspTag(0, 0)) + 1).ToString
-                SuspTag(i, 0) = sJolly
+                SuspTag(i, 0) = sOutTag
                 SuspTag(i, 1) = sOutVal
                 Call DelItemsVect(CurrTag, Med, 1)
                 Call DelItemsVect(CurrVal, Med, 1)

@@ -532,7 +532,7 @@ Error_Handler:
         Select Case e.KeyCode
             Case Windows.Forms.Keys.Left : Text1(5).Focus()
             Case Windows.Forms.Keys.Right : Text1(8).Focus()
-            Case Else : L_KeyDownText = Text1(8).Text
+            Case Else : L_KeyDownText = Text1(7).Text
         End Select
     End Sub
 
@@ -543,7 +543,7 @@ Error_Handler:
     End Sub
 
     Private Sub Text17_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Text17.KeyUp
-        Text1(8).Text = L_KeyDownText
+        Text1(7).Text = L_KeyDownText
     End Sub
 
     Private Sub Text17_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Text17.TextChanged

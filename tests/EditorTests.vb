@@ -459,6 +459,26 @@ Public Class EditorTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MixtureComponentKeepsItsNameOnDelete()
+        ' The mixture editor's component box takes its name from the component list only.
+        Dim Name(1) As String
+        USR.ID = "ADMIN"
+        MainWindow().SetMenuProgram()
+        OnDialog(Of frmFchM)(Sub(F)
+                                 PickInSelec("Water")
+                                 F.Command17.PerformClick()
+                                 Name(0) = F.Text17.Text
+                                 F.Text17.Focus()
+                                 PressKey(F.Text17, Keys.Delete, "")
+                                 Name(1) = F.Text17.Text
+                                 F.cmdClose.PerformClick()
+                             End Sub)
+        MainWindow().mnuProgramAdmin6.PerformClick()
+        Assert.Equal("Water", Name(0))
+        Assert.Equal(Name(0), Name(1))
+    End Sub
+
     Private Shared Function GetCompCAS(ByVal Name As String) As String
         Dim Data(,) As String = New String(0, 0) {}
         FileToArray(PathTo.Data, "RFCH.ACCDB", "SELECT NAME,CAS FROM CHEMCOMP", Data)

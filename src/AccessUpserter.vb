@@ -99,7 +99,7 @@ Public Class AccessUpserter
                                 ' OleDb binds "?" placeholders by position, not by name, so one
                                 ' parameter is added per column in the same order as the column
                                 ' list.
-                                cmdIns.Parameters.Add(New OleDbParameter())
+                                cmdIns.Parameters.Add(CreateTempParameter(col))
                             Next
 
                             ' Prepare the command once for efficiency
@@ -135,7 +135,7 @@ Public Class AccessUpserter
                         ' left unchanged.
                         If updateCandidates.Count > 0 Then
                             ' Build UPDATE statement for Access using JOIN
-                            Dim setClauses = updateCandidates.[Select](Function(c) $"[{table}].[{c}] = {quotedTemp}.[{c}]")
+                            Dim setClauses = updateCandidates.[Select](Function(c) $"{quotedTarget}.[{c}] = {quotedTemp}.[{c}]")
                             Dim onClauses = keyCols.[Select](Function(k) $"{quotedTarget}.[{k}] = {quotedTemp}.[{k}]")
 
                             ' Access accepts a joined UPDATE in this form. Because keys were
@@ -241,7 +241,7 @@ Public Class AccessUpserter
             Return If(length > 255, "MEMO", "TEXT(255)")
         End If
 
-        If t Is GetType(Int32) OrElse t Is GetType(Int32) Then Return "LONG"
+        If t Is GetType(Int16) OrElse t Is GetType(Int32) Then Return "LONG"
         If t Is GetType(Int64) Then Return "LONG" ' Access has no 64-bit integer type, LONG is 32-bit. Not an ideal solution.
         If t Is GetType(Double) OrElse t Is GetType(Decimal) OrElse t Is GetType(Single) Then Return "DOUBLE"
         If t Is GetType(Date) OrElse t Is GetType(DateTime) Then Return "DATETIME"
@@ -250,6 +250,25 @@ Public Class AccessUpserter
         ' Fallback - treat as TEXT
         Return "TEXT(255)"
 
+    End Function
+
+    ''' <summary>
+    ''' Build a typed insert parameter matching the temp column type chosen by GetAccessSqlType.
+    ''' </summary>
+    Private Function CreateTempParameter(col As DataColumn) As OleDbParameter
+        Dim t = col.DataType
+
+        If t Is GetType(String) Then
+            If col.MaxLength > 255 Then Return New OleDbParameter With {.OleDbType = OleDbType.LongVarWChar, .Size = col.MaxLength}
+            Return New OleDbParameter With {.OleDbType = OleDbType.VarWChar, .Size = 255}
+        End If
+
+        If t Is GetType(Int16) OrElse t Is GetType(Int32) OrElse t Is GetType(Int64) Then Return New OleDbParameter With {.OleDbType = OleDbType.Integer}
+        If t Is GetType(Double) OrElse t Is GetType(Decimal) OrElse t Is GetType(Single) Then Return New OleDbParameter With {.OleDbType = OleDbType.Double}
+        If t Is GetType(Date) Then Return New OleDbParameter With {.OleDbType = OleDbType.Date}
+        If t Is GetType(Boolean) Then Return New OleDbParameter With {.OleDbType = OleDbType.Boolean}
+
+        Return New OleDbParameter With {.OleDbType = OleDbType.VarWChar, .Size = 255}
     End Function
 
     ''' <summary>

@@ -15,6 +15,7 @@ Public Class ClsDataGridView
         Select Case (keyData And Keys.KeyCode)
             Case Keys.[Return]
                 _Enter = True
+                If CurrentCell Is Nothing Then Return MyBase.ProcessDialogKey(keyData)
                 Dim colIndex As Integer = CurrentCell.ColumnIndex
                 Dim rowIndex As Integer = CurrentCell.RowIndex
                 If colIndex = Columns.Count - 1 AndAlso rowIndex = Rows.Count - 1 Then

@@ -15,7 +15,7 @@ Public Class ClsLabelWithBar
         ' gives an 80-pixel bar.
         Dim pctVal As Decimal = mVal / 100
         Dim barFillBrush = New SolidBrush(Me.BarColor)
-        Dim barRect As Rectangle = e.ClipRectangle
+        Dim barRect As Rectangle = Me.ClientRectangle
         Dim heightVal As Integer = Me.mbarHeight
 
         barRect.Width = barRect.Width * pctVal
@@ -26,6 +26,7 @@ Public Class ClsLabelWithBar
         barRect.Y = (barRect.Height - heightVal) / 2
         barRect.Height = heightVal
         g.FillRectangle(barFillBrush, barRect)
+        barFillBrush.Dispose()
         MyBase.OnPaint(e)
     End Sub
 

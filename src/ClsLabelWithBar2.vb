@@ -17,11 +17,11 @@ Public Class ClsLabelWithBar2
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         Dim g As Graphics = e.Graphics
-        ' For example, Value 45 fills 0.45 of the clip rectangle's width.
+        ' For example, Value 45 fills 0.45 of the item's width.
         Dim factor As Decimal = mVal / 100
         Dim sBrush As New SolidBrush(BarColor)
 
-        Dim rect As Rectangle = e.ClipRectangle
+        Dim rect As New Rectangle(0, 0, Me.Width, Me.Height)
         rect.Width = CType(rect.Width * factor, Integer)
 
         Dim height As Integer = mbarHeight
@@ -33,6 +33,7 @@ Public Class ClsLabelWithBar2
         rect.Height = height
 
         g.FillRectangle(sBrush, rect)
+        sBrush.Dispose()
         ' The base paints the text after the bar, so the text stays on top.
         MyBase.OnPaint(e)
     End Sub

@@ -75,7 +75,7 @@ Public Class ClsOraTnsHelper
 
         ' Najdeme bloky typu ALIAS = (DESCRIPTION...)
         ' Tyto bloky mají balanced závorky, ale nebudeme je počítat - to bychom museli rozebírat detailně. Místo toho najdeme blok po bloku.
-        Dim blockPattern = "(\w+)\s*=\s*\((DESCRIPTION[\s\S]*?)\)\s*(?=\w+\s*=|\z)"
+        Dim blockPattern = "([\w.\-]+)\s*=\s*\((DESCRIPTION[\s\S]*?)\)\s*(?=[\w.\-]+\s*=|\z)"
 
         ' Group 1 is the alias. Group 2 runs from DESCRIPTION up to a ')' that is followed by the
         ' next alias assignment or by the end of the text.

@@ -141,7 +141,9 @@ Public Class ClsProgress
 
         ' Vyplní pozadí kontejneru
         rectangle = _pictureBox.ClientRectangle
-        _graphics.FillRectangle(New SolidBrush(_bgColor), rectangle)
+        Using bgBrush As New SolidBrush(_bgColor)
+            _graphics.FillRectangle(bgBrush, rectangle)
+        End Using
 
         ' Pokud je vykreslován rámeček, je posunut všechen vnitřní obsah
         If _border Then
@@ -156,6 +158,7 @@ Public Class ClsProgress
             b.Width -= 3
 
             _graphics.DrawRectangle(p, b)
+            p.Dispose()
 
             ' Content starts 4 pixels in and loses 8 of width and height. A 100-pixel-wide box
             ' leaves 92 for the bar.
@@ -175,7 +178,9 @@ Public Class ClsProgress
         width = CInt((rectangle.Width * _percent / 100.0))
         ' At 50 percent of a 92-pixel inner width the bar is 46 pixels, starting from the inset X.
         rectangle.Width = width
-        _graphics.FillRectangle(New SolidBrush(_fgColor), rectangle)
+        Using fgBrush As New SolidBrush(_fgColor)
+            _graphics.FillRectangle(fgBrush, rectangle)
+        End Using
 
         ' Vyplní text ukazatele
         Dim size As SizeF = _graphics.MeasureString(_text, _font)
@@ -184,7 +189,9 @@ Public Class ClsProgress
         Dim y As Single = CSng(_pictureBox.ClientRectangle.Height / 2) - (size.Height / 2)
         Dim coordinates As New PointF(x, y)
 
-        _graphics.DrawString(_text, _font, New SolidBrush(_tColor), coordinates)
+        Using textBrush As New SolidBrush(_tColor)
+            _graphics.DrawString(_text, _font, textBrush, coordinates)
+        End Using
     End Sub
 End Class
 End Namespace

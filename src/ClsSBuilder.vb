@@ -36,7 +36,7 @@ Public Class ClsSBuilder
         ' single empty value leaves just ",", which the next line handles.
         If StrValue1.Length > 1 Then StrValue1 = StrValue1.Substring(1)
         ' A single empty value gives a blank line rather than a lone comma.
-        If StrValue1 = "," Then StrValue1 = ""
+        If Value.Length = 1 AndAlso StrValue1 = "," Then StrValue1 = ""
         sb.AppendLine(StrValue1)
     End Sub
     ''' <summary>
@@ -192,11 +192,11 @@ Public Class ClsSBuilder
             New String() {Environment.NewLine},
             System.StringSplitOptions.None)
 
-            ' With fewer than four entries, the final empty entry is kept and written as a blank
-            ' line.
+            ' The final empty entry left by a closing newline is dropped, so no blank line is
+            ' added.
             Dim maxIndex As Integer = lines.Length - 1
             ' elimina línea final vacía (si la hubiera)
-            If maxIndex > 2 AndAlso lines(maxIndex) = "" Then maxIndex -= 1
+            If lines(maxIndex) = "" Then maxIndex -= 1
             For start As Integer = 0 To maxIndex Step chunkSize
                 Dim [end] As Integer = Math.Min(start + chunkSize, maxIndex + 1)
                 For i As Integer = start To [end] - 1

@@ -111,7 +111,7 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
         If rapSchema > rapStampa Then
             scaledRatio = rectTo.Height / rectImp.Height
             rectFrom.Width = CInt(rectImp.Width * scaledRatio)
-            rectFrom.Height = CInt(rectImp.Height)
+            rectFrom.Height = CInt(rectImp.Height * scaledRatio)
         Else
             scaledRatio = rectTo.Width / rectImp.Width
             rectFrom.Height = CInt(rectImp.Height * scaledRatio)
@@ -167,6 +167,7 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
         Dim drpen As New Pen(col, 1)
         drpen.DashStyle = DashStyle.Dot
         gr.DrawRectangle(drpen, rectFrom)
+        drpen.Dispose()
         ' Blanks everything outside the frame, so drawing that overflows it does not print.
         ClearPageMargins(rectFrom, e.PageBounds)
 

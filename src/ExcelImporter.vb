@@ -30,6 +30,7 @@ Public Class ExcelImporter
     Private _timeCol As String
     Private _valCol As String
     Private _unitCol As String
+    Private _layout As String = ""
 
     ''' <summary>
     ''' Shared by all instances. Entries are never removed automatically: a changed file gets a new
@@ -138,6 +139,7 @@ Public Class ExcelImporter
         ' blnSuccess is then set True below without checking that the index holds any tags. On a
         ' miss, ImportValuesNarrow fills the index and stores a copy in the cache for the next
         ' call.
+        _layout = "narrow"
         Dim blnLoadedFromCache As Boolean = TryLoadPametovyIndexFromCache()
 
         ' !!! Krok 1: načtení a indexace
@@ -202,6 +204,7 @@ Public Class ExcelImporter
         tagImports = Nothing
         tagValues = Nothing
 
+        _layout = "wide"
         Dim blnLoadedFromCache As Boolean = TryLoadPametovyIndexFromCache()
 
         ' !!! Krok 1: načtení a indexace
@@ -496,6 +499,7 @@ Public Class ExcelImporter
     ''' </summary>
     Public Sub ImportValuesNarrow(ByRef blnSuccess As Boolean)
         ' interní načtení - nepoužívejte přímo, ale jen přes ProcessValuesNarrow
+        _layout = "narrow"
 
         blnSuccess = False
 
@@ -1273,8 +1277,8 @@ Public Class ExcelImporter
 
     ''' <summary>
     ''' Returns the strings indexed by shared-string number, or an empty array when the workbook has
-    ''' none. The array size comes from the table's uniqueCount attribute, and each t element read
-    ''' fills the next slot.
+    ''' none. The array size is the number of si items in the table, and each si item fills the
+    ''' next slot with its text runs joined, phonetic runs left out.
     ''' </summary>
     Public Function NacistSharedStrings(document As SpreadsheetDocument) As String()
         Dim sstPart = document.WorkbookPart.SharedStringTablePart
@@ -1282,16 +1286,27 @@ Public Class ExcelImporter
             Return Array.Empty(Of String)()
         End If
 
-        Dim count As Integer = Convert.ToInt32(sstPart.SharedStringTable.UniqueCount.Value)
+        Dim count As Integer = sstPart.SharedStringTable.Elements(Of SharedStringItem)().Count()
 
         Dim sst(count - 1) As String
 
         Dim i As Integer = 0
+        Dim sb As StringBuilder = Nothing
+        Dim blnPhonetic As Boolean = False
         Using textReader As OpenXmlReader = OpenXmlReader.Create(sstPart)
             While textReader.Read()
-                If textReader.ElementType = GetType(DocumentFormat.OpenXml.Spreadsheet.Text) AndAlso textReader.IsStartElement Then
-                    sst(i) = textReader.GetText()
-                    i += 1
+                If textReader.ElementType = GetType(SharedStringItem) Then
+                    If textReader.IsStartElement Then
+                        sb = New StringBuilder()
+                    ElseIf textReader.IsEndElement AndAlso sb IsNot Nothing Then
+                        If i < sst.Length Then sst(i) = sb.ToString()
+                        i += 1
+                        sb = Nothing
+                    End If
+                ElseIf textReader.ElementType = GetType(PhoneticRun) Then
+                    blnPhonetic = textReader.IsStartElement
+                ElseIf textReader.ElementType = GetType(DocumentFormat.OpenXml.Spreadsheet.Text) AndAlso textReader.IsStartElement Then
+                    If sb IsNot Nothing AndAlso Not blnPhonetic Then sb.Append(textReader.GetText())
                 End If
             End While
         End Using
@@ -1418,9 +1433,8 @@ Public Class ExcelImporter
 
     ''' <summary>
     ''' The SQLite database lives in memory only for this call, and closing the connection discards
-    ''' the TagUnit table. Results reach callers only through tagNames and tagUnits. blnSuccess is
-    ''' assigned only inside ImportUnitsClassic, so a failure before that call leaves the caller's
-    ''' value unchanged.
+    ''' the TagUnit table. Results reach callers only through tagNames and tagUnits. A failure
+    ''' before or during ImportUnitsClassic leaves blnSuccess False.
     ''' </summary>
     Public Sub ProcessUnitsClassic(ByRef blnSuccess As Boolean)
 
@@ -1458,6 +1472,7 @@ Public Class ExcelImporter
 
             Catch ex As Exception
                 Dim strMessage As String = ex.Message
+                blnSuccess = False
 
             Finally
 
@@ -1619,10 +1634,11 @@ Public Class ExcelImporter
                     uzkaTabulka(i) = uzkyZaznam
                 Next
 
-                ' The index is cached under the key built from ExcelFile and SheetName, not from
-                ' filePath and sheetName, and the key holds no time range. A later cache hit for
-                ' those properties returns this possibly filtered index.
-                InicializujPametovyIndex(uzkaTabulka)
+                ' The index is kept only in this instance and not stored in the shared cache,
+                ' because the cache key is built from ExcelFile and SheetName and holds no time range.
+                PametovyIndex = uzkaTabulka _
+                .GroupBy(Function(z) z.Tag) _
+                .ToDictionary(Function(g) g.Key, Function(g) g.ToArray)
 
                 tagNames = GetTagNamesFromIndex()
                 tagValues = GetTagLastValuesFromIndex(tagNames)
@@ -2194,7 +2210,7 @@ Public Class ExcelImporter
                                     maxColumn = Math.Max(maxColumn, col)
                                 Next
 
-                                headers = Enumerable.Repeat(String.Empty, Math.Max(maxColumn, 0)).ToList()
+                                headers = Enumerable.Repeat(String.Empty, Math.Max(maxColumn + 1, 0)).ToList()
 
                                 For Each cell As Cell In row.Elements(Of Cell)()
                                     Dim col As Integer = ExcelColumnNumber(cell.CellReference)
@@ -2467,7 +2483,7 @@ Public Class ExcelImporter
                                 If indexCol_Tag = 0 AndAlso indexCol_Unit = 0 Then Exit Sub
 
                                 ' Inicializace názvů sloupců
-                                ReDim colNames(Math.Max(dctHeaders.Keys.Count - 1, 0))
+                                ReDim colNames(If(dctHeaders.Count > 0, Math.Max(dctHeaders.Keys.Max(), 0), 0))
                                 For Each kvp As KeyValuePair(Of Integer, String) In dctHeaders
                                     colNames(kvp.Key) = kvp.Value
                                 Next
@@ -2911,8 +2927,9 @@ Public Class ExcelImporter
 
     ''' <summary>
     ''' Key layout: full path and sheet name in lower case, then file size in bytes and last-write
-    ''' ticks, joined by "|". Saving the file changes its size or time and so gives a new key. Paths
-    ''' that differ only in letter case share one entry.
+    ''' ticks, then layout and the time, tag and value column names, joined by "|". Saving the file
+    ''' changes its size or time and so gives a new key. Paths that differ only in letter case share
+    ''' one entry.
     ''' </summary>
     Private Function GetCacheKey() As String
 
@@ -2923,11 +2940,11 @@ Public Class ExcelImporter
             Dim fi As New FileInfo(_excelFile)
             ' Klíč:  plná cesta|sheetname|velikost|ticks(last write UTC)
             Dim sheetKey As String = If(_sheetName, "").ToLowerInvariant()
-            Return $"{fi.FullName.ToLowerInvariant()}|{sheetKey}|{fi.Length}|{fi.LastWriteTimeUtc.Ticks}"
+            Return $"{fi.FullName.ToLowerInvariant()}|{sheetKey}|{fi.Length}|{fi.LastWriteTimeUtc.Ticks}|{_layout}|{_timeCol}|{_tagCol}|{_valCol}"
         Catch
             ' Reached when FileInfo fails, for example for a missing file whose Length throws. The
             ' short key has no size or time part.
-            Return $"{If(_excelFile, "").ToLowerInvariant()}|{If(_sheetName, "").ToLowerInvariant()}"
+            Return $"{If(_excelFile, "").ToLowerInvariant()}|{If(_sheetName, "").ToLowerInvariant()}|{_layout}|{_timeCol}|{_tagCol}|{_valCol}"
         End Try
 
     End Function

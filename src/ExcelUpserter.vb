@@ -25,8 +25,8 @@ Public Class ExcelUpserter
             UpsertRowNarrow(ws, ts)
 
 
-            package.Save()
             package.Workbook.Calculate()
+            package.Save()
         End Using
     End Sub
     Private Sub UpsertRowNarrow(ws As ExcelWorksheet, ts As DateTime)
@@ -183,8 +183,8 @@ Public Class ExcelUpserter
             UpsertRowWide(ws, ts)
 
 
-            package.Save()
             package.Workbook.Calculate()
+            package.Save()
         End Using
     End Sub
     Private Sub UpsertRowWide(ws As ExcelWorksheet, ts As DateTime)

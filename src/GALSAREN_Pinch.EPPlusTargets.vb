@@ -83,7 +83,7 @@ Partial Module GALSAREN_Pinch
 
                     '---------------------------------------------------------------------------------
                     Dim Cell1 As String = ConvertColNumberToLetter(m) + (rSplit + 1).ToString
-                    Dim Cell2 As String = ConvertColNumberToLetter(m) + (rSplit + 1 + aArr.GetUpperBound(0) + 1).ToString
+                    Dim Cell2 As String = ConvertColNumberToLetter(m) + (rSplit + 1 + aArr.GetUpperBound(1) + 1).ToString
                     With wsT.Cells(String.Format("{0}:{1}", Cell1, Cell2))
                         .Style.Numberformat.Format = aFrm(m)
                     End With
@@ -385,7 +385,7 @@ Partial Module GALSAREN_Pinch
         Next
         chart.YAxis.MajorGridlines.Fill.Color = Color.LightGray
         chart.XAxis.MajorGridlines.Fill.Color = Color.LightGray
-        chart.YAxis.Format = "0,000"
+        chart.YAxis.Format = "0.000"
         chart.XAxis.Format = "0.000"
         chart.Title.Text = strTitle
         chart.Title.Font.Size = 12
@@ -410,9 +410,9 @@ Partial Module GALSAREN_Pinch
         row = R1
         FirstRow = -1
         LatstRow = -1
-        ' Rows where either cell is empty are passed over. The scan ends only at a row where both
-        ' are empty after at least one full pair. The range spans first to last full pair, so
-        ' half-filled rows in between stay inside it.
+        ' Rows where either cell is empty are passed over. The scan ends at a row where both are
+        ' empty after at least one full pair, or at the sheet's last row. The range spans first
+        ' to last full pair, so half-filled rows in between stay inside it.
         Do
             value0 = ws.Cells(row, C1 + 0).Value
             value1 = ws.Cells(row, C1 + 1).Value
@@ -428,7 +428,7 @@ Partial Module GALSAREN_Pinch
                 If FirstRow < 0 Then FirstRow = row
                 LatstRow = row
             End If
-            If isEmpty0 AndAlso isEmpty1 AndAlso FirstRow > 0 Then
+            If (isEmpty0 AndAlso isEmpty1 AndAlso FirstRow > 0) OrElse row >= ws.Dimension.End.Row Then
                 Exit Do
             Else
                 row += 1

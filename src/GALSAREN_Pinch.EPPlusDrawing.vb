@@ -18,7 +18,7 @@ Partial Module GALSAREN_Pinch
         ' An arrowhead is drawn only when no LineType is given.
         Dim drawArrow As Boolean = (LineType = "")
         Dim isDouble As Boolean = (LineType.ToUpper = "DOUBLE")
-        DrawGridLine(ws, col1, row1, col2, row2, objcolor, 1, eLineStyle.Solid, drawArrow, busRow)
+        DrawGridLine(ws, col1, row1, col2, row2, objcolor, 1, eLineStyle.Solid, drawArrow, busRow, isDouble)
     End Sub
 
     Public Sub DrawPinchLine(ws As ExcelWorksheet, Pocatek As String, konec As String, RGBcolor As Integer)
@@ -518,7 +518,7 @@ Partial Module GALSAREN_Pinch
         Dim cy As Double = CNT.Item2 * 2
         Dim shape1 As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid().ToString, eShapeStyle.Ellipse)
         shape1.Text = sTitle
-        shape1.Font.Color = Color.White
+        shape1.Font.Color = Color.DarkBlue
         shape1.Font.Size = 12
         shape1.TextAnchoring = eTextAnchoringType.Center
         shape1.TextAnchoringControl = True

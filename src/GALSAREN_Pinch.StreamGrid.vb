@@ -370,6 +370,8 @@ Partial Module GALSAREN_Pinch
                         ForGrid2D(indC01, 1) = Exch2D(indC02, 2)
                         ForGrid2D(indC01, 2) = Exch2D(indC02, 4)
                         ForGrid2D(indC01, 3) = Exch2D(indC02, 5)
+                        ForGrid2D(indC01, 8) = ForGrid2D(indC02, 8)
+                        ForGrid2D(indC01, 9) = ForGrid2D(indC02, 9)
                     ElseIf ForGrid2D(indC02, 4) <> "" Then
                         StrmType = "CS"
                         ForGrid2D(indC01, 4) = Exch2D(indC02, 2)
@@ -705,7 +707,7 @@ Partial Module GALSAREN_Pinch
             ReDim Df(nCC, nHC)
 
             ' spH starts from row 0. The strict > in Single keeps the first row on ties.
-            spH = Fphi(0, 1) - Fphi(0, 2)
+            spH = Fphi(0, 1) - Fphi(0, 2) : Hch = Fphi(0, 0)
             For i = 0 To nCC
                 'Searching through HC-A pairs
                 For j = 0 To nHC - 1

@@ -612,6 +612,7 @@ Partial Module GALSAREN_Pinch
 
         Dim blnAdded_RS As Boolean
         Dim blnAdded_LS As Boolean
+        Dim blnAdded As Boolean
 
         Dim ExchHS As String = ""
         Dim ExchCS As String = ""
@@ -625,17 +626,22 @@ Partial Module GALSAREN_Pinch
         ' Passes repeat until one inserts no column, up to 20 passes.
         Do While i < 20
             i += 1
+            blnAdded_RS = False
+            blnAdded_LS = False
             'Break improper pairs and exchanges from Result column to the right FirstILs
             For jCol = NL To jColTarg + 1 Step -1
-                PairOfGridExch(NetGrid, nHot, nCold, jCol, ExchHS, ExchCS, True, blnAdded_RS)
+                PairOfGridExch(NetGrid, nHot, nCold, jCol, ExchHS, ExchCS, True, blnAdded)
+                blnAdded_RS = blnAdded_RS Or blnAdded
             Next jCol
             'Break improper pairs and exchanges from Result column to the left
             For jCol = jColTarg - 1 To 5 Step -1
-                PairOfGridExch(NetGrid, nHot, nCold, jCol, ExchHS, ExchCS, True, blnAdded_LS)
+                PairOfGridExch(NetGrid, nHot, nCold, jCol, ExchHS, ExchCS, True, blnAdded)
+                blnAdded_LS = blnAdded_LS Or blnAdded
             Next jCol
             blnChanged = blnAdded_RS Or blnAdded_LS
             If blnChanged Then
                 NL = UBound(NetGrid, 2)
+                jColTarg = GetColIdx(5, G_PINCH, NetGrid, 0)
             Else
                 Exit Do
             End If

@@ -89,9 +89,9 @@ Namespace Torlafen.Net
                         ' After the swap Thot holds column 3 and Tcold holds column 2. Cold lines
                         ' run right to left, so Address(ii, 1) is the right-hand end.
                         Swap(Thot, Tcold)
-                        If IsGEZero(Thot - tpCold) Then
+                        If IsGEZero(Tcold - tpCold) Then
                             Address(ii, 1) = LastColLetter & CStr(FirstRow + i)
-                        ElseIf IsLEZero(Tcold - tpCold) Then
+                        ElseIf IsLEZero(Thot - tpCold) Then
                             Address(ii, 2) = LastColLetter & CStr(FirstRow + i)
                         End If
                         LastRowCS = FirstRow + i
@@ -116,15 +116,17 @@ Namespace Torlafen.Net
                     End If
                 Next j
             Next i
-            For i = TheColdStart - FirstRow To LastRowCS - FirstRow
-                For j = 5 To LastCol
-                    ExchID = NetGrid(i, j)
-                    If ExchID <> "" Then
-                        MapExchCS(ExchID, ii, FirstRow, FirstRowHS, TheHotEnd, _
-                                  iPinch, i, j, ForGrid2D, NetGrid, Address)
-                    End If
-                Next j
-            Next i
+            If nCold > 0 Then
+                For i = TheColdStart - FirstRow To LastRowCS - FirstRow
+                    For j = 5 To LastCol
+                        ExchID = NetGrid(i, j)
+                        If ExchID <> "" Then
+                            MapExchCS(ExchID, ii, FirstRow, FirstRowHS, TheHotEnd, _
+                                      iPinch, i, j, ForGrid2D, NetGrid, Address)
+                        End If
+                    Next j
+                Next i
+            End If
             RedimPreserveStr2(Address, ii, UBound(Address, 2))
         End Sub
         Public Sub MapExchHS(ByVal ExchID As String, ByRef ii As Integer, _

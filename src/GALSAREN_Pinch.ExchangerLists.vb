@@ -180,7 +180,7 @@ Partial Module GALSAREN_Pinch
             I2pos = GetArrayIdx_Like(0, "*>" & ExchNdNames(j), Array2D, 0)
             If I2pos < 0 Then Exit Sub 'bug identified
             SplitExchName(Array2D(I2pos, 0), ExchFirst, ExchSecond)
-            Array2D(I2pos, 0) = ">" & ExchSecond & ">ENVIRON"
+            Array2D(I2pos, 0) = ExchFirst & ">ENVIRON"
         Next
 
     End Sub

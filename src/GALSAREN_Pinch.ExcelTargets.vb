@@ -117,6 +117,7 @@ Partial Module GALSAREN_Pinch
                                 vntShe(j) = objExc.Application.ActiveSheet.Name
                             End If
                         Catch ex As Exception
+                            vntShe(j) = objExc.Application.ActiveSheet.Name
                         End Try
                     Else
                         ' A blank sheet name takes the name Excel gave, so the Sheets(name)
@@ -144,7 +145,7 @@ Partial Module GALSAREN_Pinch
                     lUpp = strForm.GetUpperBound(0)
                     For i = 1 To lUpp
                         vntCell1 = objExc.Sheets(vntShe(j)).Cells(x1, i)
-                        vntCell2 = vntCell1.Offset(arrComm.GetUpperBound(0), 1)
+                        vntCell2 = vntCell1.Offset(arrComm.GetUpperBound(1) + 1, 0)
                         objExc.Sheets(vntShe(j)).Range(vntCell1, vntCell2).Select()
                         objExc.Selection.NumberFormat = strForm(i)
                     Next

@@ -409,6 +409,7 @@ Partial Module M03_Declar2
         FileID = ""
         PerStamp = 0S
         AvgVal = False
+        RecVal = False
 
         If String.IsNullOrEmpty(CmdLine) Then
             IsDataPumpingRequired = False 'Failure

@@ -393,6 +393,7 @@ Partial Module M03_Declar2
         BDT.NColor = 0
         BDT.CColor = 0
         src.n = 0
+        TRG.n = 0
         ' n_Old is set to -1 rather than 0, so it never equals a count of zero.
         BDT.Strm.n_Old = -1
         BDT.C.n_Old = -1

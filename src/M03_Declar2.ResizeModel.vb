@@ -127,13 +127,17 @@ Partial Module M03_Declar2
         ReDim Preserve BDT.C.FHeat(nComps)
         ReDim Preserve BDT.C.NEC(nComps)
         ReDim Preserve BDT.C.CHL(nComps)
-        ' EC and ECX are sized here only when IsArrayOK fails. An array that passes keeps its
-        ' current bounds even if nComps has grown.
+        ' EC and ECX take a second bound of 0 when IsArrayOK fails. An array that passes keeps its
+        ' current second bound while its first bound follows nComps.
         If Not IsArrayOK(BDT.C.EC) Then
             M82_Libra.RedimPreserveStr2(BDT.C.EC, nComps, 0)
+        Else
+            M82_Libra.RedimPreserveStr2(BDT.C.EC, nComps, UBound(BDT.C.EC, 2))
         End If
         If Not IsArrayOK(BDT.C.ECX) Then
             M82_Libra.RedimPreserveStr2(BDT.C.ECX, nComps, 0)
+        Else
+            M82_Libra.RedimPreserveStr2(BDT.C.ECX, nComps, UBound(BDT.C.ECX, 2))
         End If
         ' Per-stream component tables are indexed by stream and then component, so both counts
         ' must be supplied even when only one changes.

@@ -142,8 +142,8 @@ Partial Module M05_Common
             BDT.T1Pipe(I) = BDT.T1Pipe(I + 1)
             BDT.T2Pipe(I) = BDT.T2Pipe(I + 1)
 
-            ' Component data is shifted only when more than one component exists.
-            If BDT.C.n > 1 Then
+            ' Component data is shifted whenever at least one component exists.
+            If BDT.C.n >= 1 Then
                 For II = 1 To BDT.C.n
                     BDT.C.Tp(I, II) = BDT.C.Tp(I + 1, II)
                     BDT.C.InV(I, II) = BDT.C.InV(I + 1, II)

@@ -527,7 +527,7 @@ Partial Module M05_Common
             ' Fallback: an exact match in any column, joined with OR. The first row found is
             ' taken.
             For Each sloupec1 As System.Data.DataColumn In Tabulka.Columns
-                conditions.Add(String.Format("{0} = '{1}'", sloupec1.ColumnName, hledanyTextFiltr))
+                conditions.Add(String.Format("Convert([{0}], 'System.String') = '{1}'", sloupec1.ColumnName, hledanyTextFiltr))
             Next
             Dim condition1 As String = String.Join(" OR ", conditions)
 

@@ -643,7 +643,7 @@ FinExit:
         If FSize < 0.01 Then
             LimitFSize = 0.01
         ElseIf FSize > 2160 Then
-            LimitFSize = 1080
+            LimitFSize = 2160
         Else
             LimitFSize = FSize
         End If

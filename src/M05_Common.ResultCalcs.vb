@@ -229,7 +229,7 @@ Partial Module M05_Common
         Dim Rhoc, Dac, Visc, Dravr As Double
         Dim Pres, Teplo, KomZ As Double
         Dim FricF, Reyn, MolWeight As Double
-        Dim IERR As Boolean
+        Dim IERR, bSnap As Boolean
         Dim BDT0 As New TypeBDT
 
 On Error GoTo EndSub
@@ -253,12 +253,13 @@ On Error GoTo EndSub
         ' The snapshot is needed because TakeVirtResults changes BDT, and the change must not
         ' outlive this call.
         BDT0 = CloneObj(BDT)
+        bSnap = True
 
         If BDT_Solv.nViA > 0 Then TakeVirtResults(False)
 
         For I = 1 To BDT.Strm.n
             Dac = 0 : Rhoc = 0 : Visc = 0 : Dravr = 0
-            FricF = 0 : Reyn = 0 : MolWeight = 0
+            FricF = 0 : Reyn = 0 : MolWeight = 0 : Teplo = 0 : Pres = 0
 
             'calculate density
             If BDT.EnS(I) = 1 Then
@@ -299,7 +300,7 @@ On Error GoTo EndSub
         Next I
 
 EndSub:
-        BDT = CloneObj(BDT0)
+        If bSnap Then BDT = CloneObj(BDT0)
 
     End Sub
 
@@ -375,7 +376,7 @@ EndSub:
         Dim Jednots As String = ""
         Dim ZNak As String
         Dim DesMJed As Integer
-        Dim fSigSel As New frmSelec
+        Using fSigSel As New frmSelec
         Dim Res As DialogResult
 
         'GET DESCRIPTION NAME OF UNIT
@@ -422,7 +423,7 @@ EndSub:
 
         SEL.SelID = Jednots
         If SEL.SelID = "" Then
-            SEL.SelID = Jednots
+            SEL.SelID = DtbUnit
         End If
         DesMJed = BDT.BalBas
 ' The unit dialog repeats until a concrete unit is chosen or the user cancels.
@@ -487,6 +488,7 @@ ChoseOtherTodo:
         End Select 'select variable type
         ' Shows the unit dialog again with the list that was just prepared.
         GoTo ChoseOtherTodo
+        End Using
 
     End Sub
 

@@ -72,7 +72,10 @@ Partial Module M05_Common
                     If VarID = VarTP Then
                         ' Val reads the leading number only, so "12:X" gives 12.
                         t1Val2 = CInt(Val(DataID))
-                        If VarPos < t1Val2 Then strTag = CStr(t1Val2 - 1).Trim
+                        If VarPos < t1Val2 Then
+                            strTag = CStr(t1Val2 - 1).Trim
+                            If Sign > 0 Then strTag = strTag & Mid(DataID, Sign)
+                        End If
                     End If
             End Select
             strRet = strRet & Left(strCode, t1 - 1) & "[" & VarID & "<" & strTag & ">]"

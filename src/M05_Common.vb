@@ -272,7 +272,7 @@ Partial Module M05_Common
             vw = Hour(TheTime) - Val(BDT.DayHour1)
             vh = BDT.BalStep \ 60
             If vh = 0 Then vh = 1
-            vw -= vw Mod vh + vh - Val(BDT.DayHour1)
+            vw -= (vw Mod vh + vh) Mod vh + vh - Val(BDT.DayHour1)
 
             newtime = TheDate.AddHours(vw). _
                                AddMinutes(Fix(0)). _

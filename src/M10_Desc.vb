@@ -76,6 +76,8 @@ Namespace Torlafen.Net
             ' ShowHelp on Frm with HelpNameSpace OK: Frm.ShowHelp() does not exist
             Dim sKey As String = objHelp.GetHelpKeyword(Frm)
             Help.ShowHelp(Frm, objHelp.HelpNamespace, HelpNavigator.TopicId, sKey)
+            objHelp.SetShowHelp(Frm, False)
+            objHelp.Dispose()
         End Sub
 
         Public Sub GUIRefreshForLib()

@@ -33,7 +33,7 @@ Namespace Torlafen.Net
             Dim vntLangVers As Integer
             vntLangVers = LangVers
             Msg = ""
-            StoreCursor()
+            Dim oldCursor As System.Windows.Forms.Cursor = System.Windows.Forms.Cursor.Current
 
             ' default check
             If vntLangVers < 0 Then
@@ -91,7 +91,7 @@ Namespace Torlafen.Net
                         Msg = "Can't continue due to missing text database '" '##1##
                 End Select
             End If
-            RestoreCursor()
+            System.Windows.Forms.Cursor.Current = oldCursor
         End Function
 
         Public Function ReadOneText(Lang As Integer,

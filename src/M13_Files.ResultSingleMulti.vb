@@ -416,6 +416,7 @@ Partial Module M13_Files
 
         For j = 1 To BDT.Strm.n
             If BDT.EnS(j) = 0 Then
+                idx1(BDT.MS(j)) = 0
                 For k = 1 To BDT.C.n
                     Dim iiii = BDT.MS(j)
                     val1 = BDT.C.OutV(BDT.MS(j), k)

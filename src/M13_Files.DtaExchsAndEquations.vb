@@ -24,9 +24,9 @@ Partial Module M13_Files
         G_SB.PrintLine(FileNum, " ")
         G_SB.PrintLine(FileNum, " " & PutSpaces(Msg(68)))
         G_SB.PrintLine(FileNum, " ")
-        ' The 15-character column equals the 4-character arrow ("->| " or "|-> ") plus the minimum
-        ' stream width of 11 used in the rows below.
-        s = FmtTxt(Msg(781), lMEXC + 1) + FmtTxt(Msg(132), 15) + FmtTxt(Msg(133), 11) + FmtTxt(Msg(134), lMT + 1) + FmtTxt(Msg(135), lMP + 1) + FmtTxt(Msg(136), lMX + 1)
+        ' The stream column equals the 4-character arrow ("->| " or "|-> ") plus the
+        ' stream width of lMSTR + 1 used in the rows below.
+        s = FmtTxt(Msg(781), lMEXC + 1) + FmtTxt(Msg(132), lMSTR + 5) + FmtTxt(Msg(133), 11) + FmtTxt(Msg(134), lMT + 1) + FmtTxt(Msg(135), lMP + 1) + FmtTxt(Msg(136), lMX + 1)
         G_SB.PrintLine(FileNum, " " & s)
         G_SB.PrintLine(FileNum, " " & New String("-"c, Len(s)))
         G_SB.PrintLine(FileNum, " ")
@@ -313,8 +313,8 @@ Partial Module M13_Files
             IMP_Unpack(BDT.Strm.ImpRef(ii), "", Ic, Ia, Ib, Id, Isp, Ir, True)
             DTA_SaveImport2(FileNum, lmUDE, BDT.Strm.ID(ii), sii, BDT.Strm.Desc(ii), Ic, Ia, Ib, Id, Isp, Ir, n)
             ' Per-component entries are written only when there is more than one component and
-            ' MS(i) equals i.
-            If Not (BDT.C.n = 1 Or BDT.MS(i) <> i) Then
+            ' MS(ii) equals ii.
+            If Not (BDT.C.n = 1 Or BDT.MS(ii) <> ii) Then
                 For iii = 1 To BDT.C.n
                     ' The component entry name is written as component ID<stream ID>.
                     s = BDT.C.ID(iii) + "<" + BDT.Strm.ID(ii) + ">"

@@ -204,7 +204,7 @@ Namespace Torlafen.Net
 
 			ReDim Array2D(0, 1)
 
-			Dim Reader_1 As Xml.XmlReader = Xml.XmlReader.Create(strFileXML)
+			Using Reader_1 As Xml.XmlReader = Xml.XmlReader.Create(strFileXML)
 			Dim DS_1 As New System.Data.DataSet
 			Dim DV_1 As System.Data.DataView
 			DS_1.ReadXml(Reader_1)
@@ -239,6 +239,7 @@ Namespace Torlafen.Net
 			Reader_1.Close()
 			DS_1.Dispose()
 			DS_1 = Nothing
+			End Using
 		End Sub
 
 		Public Function GetDependents(StrmPos As Integer, Optional MaxCount As Integer = 0) As String

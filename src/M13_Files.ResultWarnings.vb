@@ -276,7 +276,7 @@ Partial Module M13_Files
         For i = 1 To BDT.Strm.n
             L = SPOS(i)  'SPOS is index of stream in table STRD, if STRD is not sorted so, as BDT.strm list table is
             FF = GetFlowFact(L)
-            If IsLTZero(BDT.Strm.OutV(L) / FF) Then
+            If IsLTZero(ApplyFLimit("S", FlowCutLimit, BDT.Strm.OutV(L), FF)) Then
 
                 If BDT.StS(L) = 0 Then
                     If BDT.Strm.Tp(L) <> ValTP.NN Then

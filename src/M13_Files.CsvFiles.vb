@@ -31,7 +31,9 @@ Partial Module M13_Files
         Return 0
 ErrCatch:
         ' Returns 0 on success and the negated error number on failure.
-        Return -Err.Number
+        i = Err.Number
+        If iSoubor <> 0 Then FileClose(iSoubor)
+        Return -i
     End Function
 
     Public Function CSV_SaveCalcVars(ByVal VarID() As String, ByVal VarDesc() As String, _
@@ -52,7 +54,9 @@ ErrCatch:
         FileClose(iSoubor)
         Return 0
 ErrCatch:
-        Return -Err.Number
+        i = Err.Number
+        If iSoubor <> 0 Then FileClose(iSoubor)
+        Return -i
     End Function
 
 
@@ -73,7 +77,10 @@ ErrCatch:
         Next i
 ' Reached on success as well, so the file is closed on both paths.
 Err_Create:
+        i = Err.Number
+        strVal = Err.Description
         FileClose(iSoubor)
+        If i <> 0 Then Err.Raise(i, , strVal)
     End Sub
 
 End Module

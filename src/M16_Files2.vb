@@ -444,7 +444,8 @@ Path_004:
             ' the upgrade stays in memory only.
             idx = "." & Right(Trim(Str(intVersion)), 3)
             If FileBackUp(strFile, idx) = False Then ErrBeep()
-            If BDT_Save(strFile) = True Then
+            aa = BDT_Save(strFile)
+            If aa = True Then
                 KillFile(WRK.Path & WRK.JustName & ".GRT")
                 aa = True
             End If
@@ -499,7 +500,7 @@ Path_004:
     End Function
 
     '©F===============================================================================
-    Public Sub ArtificialVar(TheType As String, TheName As String, RatePos As Integer)
+    Public Sub ArtificialVar(TheType As String, TheName As String, ByRef RatePos As Integer)
 
         EnhanceVarCount(TheType)
         UpdateArrays()
@@ -920,6 +921,7 @@ Path_004:
         If TSK.AppVersion < 3 Then Exit Sub
         If SLV.BilSlo = 0 And BDT.C.n > 1 Then Exit Sub
         Dim strTrgName As String = BDT.ExpTarget
+        StatusMax = SLV.StatusMax
         '
         Try
             MinQ = GetMinQ()
@@ -967,10 +969,12 @@ Path_004:
             Exit Sub
         Catch ex As Exception
             Dim strEx As String = ex.Message
+            ShowError(strEx)
         Finally
-            ' BDT.ExpTarget is put back whether or not the export completes. Exceptions are
-            ' swallowed.
+            ' BDT.ExpTarget and SLV.StatusMax are put back whether or not the export completes.
+            ' Exceptions are reported.
             BDT.ExpTarget = strTrgName
+            SLV.StatusMax = StatusMax
         End Try
     End Sub
 
@@ -1213,7 +1217,7 @@ Path_004:
             If HDB.Accessible Then
                 HistIdx = GetHistTaskCounter(TaskName, "", "", False)
                 If TaskName = WRK.JustName Then HDB.TaskIdx = HistIdx
-                OK = (HDB.TaskIdx > 0)
+                OK = (HistIdx > 0)
                 HDB.Accessible = (HDB.Ole IsNot Nothing)
             End If
         End If
@@ -1574,8 +1578,8 @@ Path_004:
         Dim lineOut As String, Val As Double
 
         If Not IsArrayOK(ValArr) Then Exit Sub
-        ' AppendText would add to an existing file, so it is deleted first. All write errors are
-        ' swallowed.
+        ' AppendText would add to an existing file, so it is deleted first. Write errors are
+        ' reported.
         If System.IO.File.Exists(FileName) Then KillFile(FileName)
         Path = "" : delimit = ""
         Try
@@ -1605,6 +1609,8 @@ Path_004:
             Sw.Close()
 
         Catch ex As Exception
+            ErrBeep()
+            If Not TSK.AutoMode Then ShowError(ex.Message)
         End Try
 
     End Sub
@@ -1655,15 +1661,17 @@ Path_004:
                 Next i
 
             Catch ex As Exception
-                ' On failure only a beep signals it, and ValArr keeps its previous content unless
-                ' the ReDim was already reached.
+                ' On failure a beep signals it, and ValArr comes back as Nothing, as for a
+                ' missing file.
                 strError = ex.Message : ErrBeep()
+                ValArr = Nothing
             Finally
                 cnOled.Close()
             End Try
 
         Catch ex As Exception
             strError = ex.Message : ErrBeep()
+            ValArr = Nothing
         End Try
     End Sub
 
@@ -1767,13 +1775,13 @@ Path_004:
             Select Case TabIdx
                 Case 0 'INTAB'
                     If BDT.UDE.Used(Idx) = 0 Or BDT.UDE.Used(Idx) = -1 Then
-                        vntUDEs(Cntr) = BDT.UDE.ID(Idx)
+                        vntUDEs(k) = BDT.UDE.ID(Idx)
                         k += 1
                     End If
                 Case 1 'OUTAB'
                     OK = (BDT.UDE.Used(Idx) = 1 Or BDT.UDE.Used(Idx) = 2)
                     If OK Then
-                        vntUDEs(Cntr) = BDT.UDE.ID(Idx)
+                        vntUDEs(k) = BDT.UDE.ID(Idx)
                         k += 1
                     End If
                 Case 2 'REFTAB'
@@ -1781,13 +1789,13 @@ Path_004:
                     ' select the same Used = 3 entries.
                     Idx = Cntr
                     If BDT.UDE.Used(Idx) = 3 Then
-                        vntUDEs(Cntr) = BDT.UDE.ID(Idx)
+                        vntUDEs(k) = BDT.UDE.ID(Idx)
                         k += 1
                     End If
                 Case 3 'Externitems'
                     Idx = Cntr
                     If BDT.UDE.Used(Idx) = 3 Then
-                        vntUDEs(Cntr) = BDT.UDE.ID(Idx)
+                        vntUDEs(k) = BDT.UDE.ID(Idx)
                         k += 1
                     End If
             End Select

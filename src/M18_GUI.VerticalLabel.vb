@@ -128,7 +128,10 @@ Public Class VerticalLabel
 
     Private Sub reDraw()
         'calculate height and width
-        Dim realSize As Size = CreateGraphics().MeasureString(caption, Font).ToSize()
+        Dim realSize As Size
+        Using g As Graphics = CreateGraphics()
+            realSize = g.MeasureString(caption, Font).ToSize()
+        End Using
         ' Width and height are swapped because the caption is drawn sideways.
         rotatedSize = New Size(realSize.Height, realSize.Width)
         ' Minimum and maximum are equal, so the control always fits the measured caption exactly.
@@ -148,19 +151,21 @@ Public Class VerticalLabel
     Protected Overloads Overrides Sub onPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
 
         'rotate the graphics context
+        Using brush As New SolidBrush(MyBase.ForeColor)
         If upToDown Then
             ' A 90° turn maps the text's downward axis onto negative x, so drawing at y =
             ' -rotatedSize.Width (the text height) moves the caption back into the visible area,
             ' reading top to bottom.
             e.Graphics.rotateTransform(90)
-            e.Graphics.DrawString(caption, Font, New SolidBrush(MyBase.ForeColor), 0, -rotatedSize.Width)
+            e.Graphics.DrawString(caption, Font, brush, 0, -rotatedSize.Width)
         Else
             ' At 270° the text runs toward negative y, so x = -rotatedSize.Height (the text
             ' length) keeps it in view, reading bottom to top.
             e.Graphics.rotateTransform(270)
-            e.Graphics.DrawString(caption, Font, New SolidBrush(MyBase.ForeColor), -rotatedSize.Height, 0)
+            e.Graphics.DrawString(caption, Font, brush, -rotatedSize.Height, 0)
 
         End If
+        End Using
         ' Reset before the base call so Paint handlers get an unrotated surface.
         e.Graphics.ResetTransform()
         MyBase.OnPaint(e)

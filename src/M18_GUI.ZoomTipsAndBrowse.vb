@@ -712,25 +712,28 @@ Partial Module M18_GUI
         Dim I As Integer
         Dim UBNEA1 As Integer
         UBNEA1 = UBound(ExpVarArr1, 2)
-        Dim TagsA1(UBNEA1) As String
-        Dim NamesA1(UBNEA1) As String         '11dic2013
+        ' Slot 0 stays empty, as GetMatchingIDs starts at 1; an empty template (one cell) adds no tag.
+        If ExpVarArr1.Length <= 1 Then UBNEA1 = -1
+        Dim TagsA1(UBNEA1 + 1) As String
+        Dim NamesA1(UBNEA1 + 1) As String         '11dic2013
         For I = 0 To UBNEA1
             If ExpVarArr1.Length > 1 Then    '11dic2013
                 ' Nothing cells in the first table become empty strings here. Rows 0 and 2 are
                 ' read, so each table needs at least three rows.
-                TagsA1(I) = If(ExpVarArr1(0, I), "")    '8dic2008
-                NamesA1(I) = If(ExpVarArr1(2, I), "") '11dic2013     '8dic2008
+                TagsA1(I + 1) = If(ExpVarArr1(0, I), "")    '8dic2008
+                NamesA1(I + 1) = If(ExpVarArr1(2, I), "") '11dic2013     '8dic2008
             End If     '11dic2013
         Next
         'Getting Vars2 of model 2
         Dim UBNEA2 As Integer
         UBNEA2 = UBound(ExpVarArr2, 2)
-        Dim TagsA2(UBNEA2) As String
-        Dim NamesA2(UBNEA2) As String         '11dic2013
+        If ExpVarArr2.Length <= 1 Then UBNEA2 = -1
+        Dim TagsA2(UBNEA2 + 1) As String
+        Dim NamesA2(UBNEA2 + 1) As String         '11dic2013
         For I = 0 To UBNEA2
             If ExpVarArr2.Length > 1 Then
-                TagsA2(I) = ExpVarArr2(0, I)
-                NamesA2(I) = ExpVarArr2(2, I) '11dic2013
+                TagsA2(I + 1) = ExpVarArr2(0, I)
+                NamesA2(I + 1) = ExpVarArr2(2, I) '11dic2013
             End If
         Next
         'Getting matching Names in the two models

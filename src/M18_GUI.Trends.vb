@@ -37,6 +37,7 @@ Partial Module M18_GUI
         End If
         frm = New frmChart()
         Res = frm.ShowDialog()
+        frm.Dispose()
 SUB_EXIT:
         Exit Sub
     End Sub

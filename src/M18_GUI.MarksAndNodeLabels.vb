@@ -325,6 +325,9 @@ Partial Module M18_GUI
 
 
         strThisFont.Dispose()
+        pPen.Dispose()
+        pBrush.Dispose()
+        fmt.Dispose()
 
     End Sub
 
@@ -381,6 +384,7 @@ Partial Module M18_GUI
                 If TextWidth <= sngWidth Then
                     If TextHeight <= sngHeight Then
                         sngFSize = sngFSize1
+                        strThisFont.Dispose()
                         Exit For
                     End If
                 End If
@@ -781,7 +785,7 @@ Partial Module M18_GUI
         Dim LeftX As Single
         Dim TopY As Single
         Call MeasureNodeLabel(NodePos, LeftX, TopY, Angle, FSize)
-        Call PrintLabel(BDT.Node.ID(NodePos), LeftX, TopY, Angle, FSize, G_FColor)
+        Call PrintLabel(BDT.Node.ID(NodePos), LeftX, TopY, Angle, FSize, FColor)
     End Sub
 
     ''' <summary>
@@ -927,6 +931,14 @@ PEH:
         On Error GoTo PEH
         Dim i As Integer, j As Integer, ii As Integer
 
+        'Saving original values
+        Dim s0 As String = BDT.Node.ID(NodePos)
+        Dim Strip0 = NodeStrip
+        Dim x10 = GUI.X1N(NodePos)
+        Dim x20 = GUI.X2N(NodePos)
+        Dim y10 = GUI.Y1N(NodePos)
+        Dim y20 = GUI.Y2N(NodePos)
+
         ' Full width, since there is only one column.
         Dim RateX As Single = 1.0F
 
@@ -947,14 +959,6 @@ PEH:
         Dim X As Single, Y As Single, W As Single, H As Single
         Dim LeftX As Single, TopY As Single, Angle As Single, FSize As Single
         NodeFramePosition(NodePos, 0, X, Y, W, H)
-
-        'Saving original values
-        Dim s0 As String = BDT.Node.ID(NodePos)
-        Dim Strip0 = NodeStrip
-        Dim x10 = GUI.X1N(NodePos)
-        Dim x20 = GUI.X2N(NodePos)
-        Dim y10 = GUI.Y1N(NodePos)
-        Dim y20 = GUI.Y2N(NodePos)
 
         Dim InfoV = 1 + UBound(NodeInfoV, 1)
         '1st column width

@@ -519,6 +519,8 @@ Escape:
 			' released before the bitmap is returned.
 			g.ReleaseHdc(hdcThis)
 			gBmp.ReleaseHdc(hdcBitMap)         'Close it
+			g.Dispose()
+			gBmp.Dispose()
 			'
         End With
         '
@@ -598,7 +600,9 @@ Escape:
 		' The bitmap is sized to the largest client area without the menu and help bar heights. It
 		' takes the resolution of the form's Graphics.
 		MaximumClientSize(Frm, G_MenuH, G_HelpH, ScrWidth, ScrHeight)
-		GetBitmap = New Bitmap(ScrWidth, ScrHeight, Frm.CreateGraphics())
+		Using gFrm As Graphics = Frm.CreateGraphics()
+			GetBitmap = New Bitmap(ScrWidth, ScrHeight, gFrm)
+		End Using
 	End Function
 	'
 	Public Function GetBitmapMax() As Bitmap

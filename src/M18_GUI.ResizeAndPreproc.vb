@@ -80,6 +80,7 @@ Partial Module M18_GUI
         Dim size As SizeF = gr.MeasureString(Text, f)
         W = size.Width
         H = size.Height
+        f.Dispose()
     End Sub
 
     ''' <summary>
@@ -111,7 +112,9 @@ Partial Module M18_GUI
     Public Function BytesToBmp(imgByteArray() As Byte) As Bitmap
         Dim mstream As System.IO.MemoryStream = New MemoryStream(imgByteArray, 0, imgByteArray.Length)
         mstream.Write(imgByteArray, 0, imgByteArray.Length)
-        Dim bm As Bitmap = New Bitmap(mstream)
+        Dim src As Bitmap = New Bitmap(mstream)
+        Dim bm As Bitmap = New Bitmap(src)
+        src.Dispose()
         mstream.Flush()
         mstream.Dispose()
         Return bm
@@ -129,6 +132,7 @@ Partial Module M18_GUI
         ControlBmpToBytes = oMemoryStream.ToArray
         oMemoryStream.Flush()
         oMemoryStream.Dispose()
+        bm.Dispose()
     End Function
 
     ''' <summary>
@@ -372,7 +376,7 @@ Partial Module M18_GUI
 
     ''' <summary>
     ''' Appends one column per stream where component CompPos is preprocessed; jj is shared with the
-    ''' caller and the array must already have room for every appended column.
+    ''' caller and the array is grown when an appended column needs more room.
     ''' </summary>
     Public Sub DataPreprocComps(VarTP As String, CompPos As Integer, TypV As TypeC, OrigTypV As TypeC,
                                 ByRef jj As Integer, ByRef DataPreproc As String(,))
@@ -388,6 +392,7 @@ Partial Module M18_GUI
             If IsVarPrep("C", j1, CompPos) Then
                 PrepIdx = GetPrepIdx("C", j1, CompPos)
                 jj = jj + 1
+                If jj > UBound(DataPreproc, 2) Then ReDim Preserve DataPreproc(10, jj)
                 DataPreproc(0, jj) = "C<S>"
                 DataPreproc(1, jj) = TypV.ID(CompPos) & "<" & BDT.Strm.ID(j1) & ">" 'label
                 DataPreproc(2, jj) = TypV.Desc(CompPos)
@@ -463,7 +468,7 @@ Partial Module M18_GUI
                 Res(6, jj) = tpOrig
                 Res(7, jj) = CSng(vo).ToString.Replace(GetDelim, ".") 'assicurarsi che sia SEMPRE punto decimale
                 Res(8, jj) = IIf(tpOrig <> ValTP.n, v, "").ToString.Replace(GetDelim, ".")
-                Res(9, jj) = uMis
+                Res(9, jj) = uMisOrig
                 If InStr(Res(8, jj) & " ", "-") = 1 Then Res(8, jj) = Mid(Res(8, jj), 2) & "%"
                 'COMMENTI
                 CommNote = ""

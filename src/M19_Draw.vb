@@ -65,6 +65,8 @@ Module M19_Draw
             End If
 
             If gr Is Nothing Then
+                If BDT.Solved Then BDT = CType(CloneObj(SavedBDT), TypeBDT)
+                RestoreCursor()
                 Exit Sub
             End If
 
@@ -368,8 +370,8 @@ Module M19_Draw
         'no limits
         dblRelereBarr = SLV.SRatio
         ' Val always reads '.' as the decimal point, whatever the locale. The previous SRatio is
-        ' kept in dblRelereBarr and written back at errHandle, which is reached on an error or
-        ' when no variable is flagged.
+        ' kept in dblRelereBarr and written back at errHandle, which every exit below passes
+        ' through.
         SLV.SRatio = Val("0.05")
 
         'temperatures
@@ -389,7 +391,7 @@ Module M19_Draw
                     If SLV.iTep(TheVarPos) = SLV.iPX(j) Then
                         If SuspectVar("T", TheVarPos, 0, dblVal1, dblVal2, dblVal3) Then
                             IsExchSuspect = True
-                            Exit Function
+                            GoTo errHandle
                         End If
                     End If
                 Next j
@@ -411,7 +413,7 @@ Module M19_Draw
                     If SLV.iTlak(TheVarPos) = SLV.iPX(j) Then
                         If SuspectVar("P", TheVarPos, 0, dblVal1, dblVal2, dblVal3) Then
                             IsExchSuspect = True
-                            Exit Function
+                            GoTo errHandle
                         End If
                     End If
                 Next j
@@ -433,7 +435,7 @@ Module M19_Draw
                     If SLV.iVlh(TheVarPos) = SLV.iPX(j) Then
                         If SuspectVar("X", TheVarPos, 0, dblVal1, dblVal2, dblVal3) Then
                             IsExchSuspect = True
-                            Exit Function
+                            GoTo errHandle
                         End If
                     End If
                 Next j
@@ -486,7 +488,7 @@ errHandle:
         ' Find needs Sort set on the key column. A result of -1 means no row has that ID.
         dvPic.Sort = "ID"
         intRow = dvPic.Find(PicName)
-        If intRow < 0 Then Exit Sub
+        If intRow < 0 Then GoTo eh
 
         PicDesc = dvPic(intRow)("DESCR").ToString()
         PicWPX = CInt(dvPic(intRow)("WPX"))
@@ -557,7 +559,9 @@ eh:
                 .Panel1.Visible = False
 
                 ' Canvas rows start under the menu, so G_MenuH is added to the top.
-                gr.DrawImage(System.Drawing.Image.FromStream(New IO.MemoryStream(PicBytes)), XLeft, XTop + G_MenuH, XRight - XLeft, XBottom - XTop)
+                Using msPic As New IO.MemoryStream(PicBytes), imgPic As System.Drawing.Image = System.Drawing.Image.FromStream(msPic)
+                    gr.DrawImage(imgPic, XLeft, XTop + G_MenuH, XRight - XLeft, XBottom - XTop)
+                End Using
             End With
 
             UpdateLimits(GUI.X1I, GUI.Y1I, GUI.X2I, GUI.Y2I)
@@ -999,6 +1003,7 @@ eh:
 
         gr2.Dispose()
         pn.Dispose()
+        sb.Dispose()
     End Sub
 
     ''' <summary>
@@ -1324,6 +1329,7 @@ eh:
             intBacColor = G_FColor
         Else
             'negative node
+            intFrColor = CFG.BColor
             intBacColor = CFG.BColor
         End If
 
@@ -2539,6 +2545,7 @@ eh:
                 'but must be handled because length of fract is not 
                 If SFrac.n > 1 Then
                     Call DeleteSFrac(SFrac, i)
+                    i = i - 1
                 End If
             End If
         Loop

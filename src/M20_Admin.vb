@@ -19,6 +19,7 @@ Module M20_Admin
         Dim MyForm As New frmSrc
         ' ShowDialog blocks until closed, so the refresh reflects the edits.
         Dim myResult As DialogResult = MyForm.ShowDialog()
+        MyForm.Dispose()
         Frm.Refresh()
 
         CursorDefault2Current()
@@ -53,6 +54,7 @@ ERR_Handling:
 
         Dim MyForm As New frmTrg
         Dim myResult As DialogResult = MyForm.ShowDialog()
+        MyForm.Dispose()
         Frm.Refresh()
 
         CursorDefault2Current()

@@ -281,13 +281,12 @@ Module M23_XML
                 Case "LNG"
                     USR.Lang = Val(strValue)
                 Case "RNK"
-                    USR.Rank = strValue.Chars(i)
+                    USR.Rank = strValue
                 Case "PSW"
                     Dim strCipher As String
                     strCipher = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strValue, "D")
                     USR.Pass = strCipher
             End Select
-            Exit For
         Next
 
         xDoc = Nothing
@@ -476,8 +475,8 @@ Module M23_XML
             If ShowMessage Then
                 ErrBeep()
                 MsgBox("Can't delete the user ADMIN !", MsgBoxStyle.Exclamation)
-                Return False
             End If
+            Return False
         End If
 
         Dim strPath As String
@@ -563,10 +562,16 @@ L0:
 
         Dim xmlNode As XmlElement
         xmlNode = CType(xDoc.SelectSingleNode(strPath), XmlElement)
-        If xmlNode Is Nothing Then Return False
+        If xmlNode Is Nothing Then
+            fin.Close()
+            Return False
+        End If
         If ShowMessage Then
             If MsgBox("Really delete image " & strImage & " ?",
-                MsgBoxStyle.Question Or vbYesNo) <> vbYes Then Return False
+                MsgBoxStyle.Question Or vbYesNo) <> vbYes Then
+                fin.Close()
+                Return False
+            End If
         End If
         xmlNode.RemoveAll()
         xmlNode.ParentNode.RemoveChild(xmlNode)
@@ -650,6 +655,10 @@ L0:
         Dim arrVals As String() = {strImage, strDesc, strWPX, strHPX, strBytes}
 
         OneImagR = CType(xDoc.SelectSingleNode(strPath), XmlElement)
+        If OneImagR Is Nothing Then
+            fin.Close()
+            Return False
+        End If
         For i As Integer = 0 To arrPars.GetUpperBound(0)
             ElemImagP = CType(OneImagR.SelectSingleNode(arrPars(i)), XmlElement)
             If ElemImagP IsNot Nothing Then

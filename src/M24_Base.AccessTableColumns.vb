@@ -37,6 +37,7 @@ Partial Module M24_Base
                 cmd.ExecuteNonQuery()
                 cnn.Close()
             Catch ex As Exception
+                cnn.Close()
                 strMsg = ex.Message
                 ErrBeep()
                 MsgBox(strMsg, vbExclamation, System.IO.Path.GetFileName(filePath))
@@ -53,6 +54,7 @@ Partial Module M24_Base
                     cmd2.ExecuteNonQuery()
                     cnn.Close()
                 Catch ex As Exception
+                    cnn.Close()
                     strMsg = ex.Message
                     ErrBeep()
                     MsgBox(strMsg, vbExclamation, System.IO.Path.GetFileName(filePath))
@@ -110,10 +112,10 @@ Partial Module M24_Base
                 GetAccessTableCols = "ID     text(10) NOT NULL,XVAL   double   NOT NULL,YVAL   double   NOT NULL,CONSTRAINT CONSTRAINT_2 PRIMARY KEY (ID,XVAL) "
 
             Case "CHEMCOMP"
-                GetAccessTableCols = "COUNT COUNTER,NAME text(50) NOT NULL,CAS text(10),MW double,TYPE short NOT NULL,TP_DESC text(25),USER_DEF short NOT NULL,FORMULA text(50) "
+                GetAccessTableCols = "[COUNT] COUNTER,NAME text(50) NOT NULL,CAS text(10),MW double,TYPE short NOT NULL,TP_DESC text(25),USER_DEF short NOT NULL,FORMULA text(50) "
 
             Case "CHEMELEM"
-                GetAccessTableCols = "COUNT Counter,ID text(10) NOT NULL,NAME text(50) NOT NULL,TYPE short NOT NULL,TP_DESC text(25),AW double NOT NULL,USER_DEF short NOT NULL "
+                GetAccessTableCols = "[COUNT] Counter,ID text(10) NOT NULL,NAME text(50) NOT NULL,TYPE short NOT NULL,TP_DESC text(25),AW double NOT NULL,USER_DEF short NOT NULL "
 
             Case "CRIT"
                 GetAccessTableCols = "IDX short NOT NULL,NAME text(50),TC double NOT NULL,PC double NOT NULL,VC double,ZC double NOT NULL,OMEGA double NOT NULL,REMARK text(50) "
@@ -335,7 +337,8 @@ Err_Renamed:
 
         Dim mVal As String
         For Each dr In dv
-            mVal = dr.Row(strCol)
+            Dim objVal As Object = If(dv.Table.Columns.Contains(strCol), dr.Row(strCol), dr.Row(CInt(strCol)))
+            mVal = If(IsDBNull(objVal), "", CStr(objVal))
             J += 1
             mVals(J) = mVal
         Next

@@ -333,8 +333,8 @@ Partial Module M24_Base
             Dim Str = ""
             Dim Mess3 = ""
             Dim Timeout As Integer = 5
-            ' Mess3 holds the quick-test message and is what gets logged. Login errors go to Mess
-            ' and Mess2.
+            ' Mess3 holds the quick-test message, or the login error once the login fails, and is
+            ' what gets logged. Login errors go to Mess and Mess2 as well.
             Dim bTest = SqlQuickTest(Idx, Timeout, Mess3)
             Dim bOpen As Boolean
 
@@ -346,6 +346,7 @@ Partial Module M24_Base
                 If bOpen = False Then
 
                     SaveDebug("LoginSQLServer: " & Mess)
+                    Mess3 = Mess
 
                     Dim Str1 As String = Msg(881, -1) & " " '"SQL: Impossibile aprire il DataBase "
 

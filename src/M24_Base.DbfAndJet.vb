@@ -27,8 +27,6 @@ Partial Module M24_Base
         On Error GoTo ErrHand
         CursorWait2Current()
 
-        Dbs = Nothing
-
         CreateDbfTable(Dbs, IdxS, Datum, strTab)
         ' The index key follows the layout: the tag column for FMT 0, CISLO for the wide layout.
         If src.FMT(IdxS) = 0 Then
@@ -275,6 +273,7 @@ ErrHand:
         Dim sRc As String = ""
 
         Dim accApp As New Access.Application       'create instance of app
+        Try
         accApp.OpenCurrentDatabase(mdbPath, False, "")            'open the database
         Select Case accApp.CurrentProject.FileFormat
             Case Access.AcFileFormat.acFileFormatAccess2
@@ -299,12 +298,14 @@ ErrHand:
                 iRc = 12
                 sRc = "Microsoft Access ???"    'We assume 2007
         End Select  '  accApp.CurrentProject.FileFormat
+        Finally
 
         ' Access is closed without saving and the COM object released so the Access instance can
         ' exit.
         accApp.Quit(Access.AcQuitOption.acQuitSaveNone)        'close the db
         Marshal.ReleaseComObject(accApp)            'release
         accApp = Nothing
+        End Try
 
         APP_DoEvents()
 
@@ -462,6 +463,7 @@ ErrHand:
         End If
         'V tomto místě mám uloženou kopii předchozího Variants.MDB
         'Odstraním poslední od starého Variants.MDB
+        If Dtb IsNot Nothing Then Dtb.Dispose()
         Dtb = Nothing
 
         KillFile(VMDB)
@@ -516,6 +518,7 @@ ErrHand:
             End If
         Next
 
+        If Dtb IsNot Nothing Then Dtb.Dispose()
         Dtb = Nothing
 
         ' True only when the rebuilt database opens again.
@@ -554,6 +557,7 @@ ErrHand:
         Catch ex As Exception
             blnOK = False
         Finally
+            If variDB IsNot Nothing Then variDB.Dispose()
             variDB = Nothing
             CursorDefault2Current()
         End Try

@@ -39,7 +39,7 @@ Partial Module M24_Base
 
                 Dim tables As DataTable = srcConn.GetSchema("Tables")
                 For Each row As DataRow In tables.Rows
-                    If row("TABLE_TYPE").ToString = "TABLE" Then
+                    If row("TABLE_TYPE").ToString = "TABLE" OrElse row("TABLE_TYPE").ToString = "SYSTEM TABLE" Then
                         Dim tableName As String = row("TABLE_NAME").ToString
                         If Not tableName.StartsWith("MSys") Then
                             'Clone the table
@@ -105,6 +105,7 @@ Partial Module M24_Base
                         'Ignorovat: PK už existuje (případně jiný stejný název)
                     Catch ex2 As Exception
                         ErrMess = ex2.Message
+                        blnSuccess = False
                     End Try
                 Next
 
@@ -147,11 +148,11 @@ Partial Module M24_Base
                             Dim columns As New List(Of String)
 
                             ' Rows come ordered by table, index and column position, and a new
-                            ' index starts only when the name changes. The ORDER BY must stay in
-                            ' step with this grouping.
+                            ' index starts when the table or the name changes. The ORDER BY must
+                            ' stay in step with this grouping.
                             While reader.Read()
                                 Dim idxName As String = reader("IndexName").ToString()
-                                If idxName <> currentIndex AndAlso currentIndex IsNot Nothing Then
+                                If (idxName <> currentIndex OrElse reader("TableName").ToString() <> currentTable) AndAlso currentIndex IsNot Nothing Then
                                     ' Index hotový, vytvoříme
                                     CreateIndex(dstConn, currentTable, currentIndex, columns, currentUnique)
                                     columns.Clear()
@@ -190,13 +191,15 @@ Partial Module M24_Base
                 End Try
 
                 If Not fks Is Nothing Then
-                    ' Each schema row yields one constraint on a single column.
-                    For Each fkRow As DataRow In fks.Rows
-                        Dim fkName As String = fkRow("FK_NAME").ToString()
+                    ' Schema rows are grouped by relation name, so each relation yields one
+                    ' constraint over all its columns.
+                    For Each fkGrp In fks.AsEnumerable().GroupBy(Function(r) r("FK_NAME").ToString())
+                        Dim fkRow As DataRow = fkGrp.First()
+                        Dim fkName As String = fkGrp.Key
                         Dim tableName As String = fkRow("FK_TABLE_NAME").ToString()
-                        Dim columnName As String = fkRow("FK_COLUMN_NAME").ToString()
+                        Dim columnName As String = String.Join("], [", fkGrp.Select(Function(r) r("FK_COLUMN_NAME").ToString()))
                         Dim refTable As String = fkRow("PK_TABLE_NAME").ToString()
-                        Dim refColumn As String = fkRow("PK_COLUMN_NAME").ToString()
+                        Dim refColumn As String = String.Join("], [", fkGrp.Select(Function(r) r("PK_COLUMN_NAME").ToString()))
 
                         Dim sql As String = $"ALTER TABLE [{tableName}] ADD CONSTRAINT [{fkName}] " &
                                                 $"FOREIGN KEY ([{columnName}]) REFERENCES [{refTable}] ([{refColumn}])"
@@ -240,9 +243,8 @@ Partial Module M24_Base
             End Using
         End Using
 
-        ' This text always replaces whatever ErrMess held, so messages from the key and relation
-        ' steps are lost when the method gets this far, even if blnSuccess is False.
-        ErrMess = "Databáze naklonována."
+        ' This text replaces whatever ErrMess held only while blnSuccess is still True.
+        If blnSuccess Then ErrMess = "Databáze naklonována."
 
     End Sub
     Private Sub CreateIndex(ByVal conn As OleDb.OleDbConnection, ByVal tableName As String, ByVal idxName As String, ByVal colList As List(Of String), ByVal isUnique As Boolean)
@@ -386,9 +388,15 @@ Partial Module M24_Base
                 ' asks for administrator rights.
                 proc.StartInfo.UseShellExecute = False
                 proc.Start()
-                ' Blocks the calling thread until the installer exits. The exit code is not
-                ' checked, so the completion message shows for any exit.
+                ' Blocks the calling thread until the installer exits. A nonzero exit code is
+                ' reported as a failure, except 3010: installed, restart needed (/norestart).
                 proc.WaitForExit()
+                If proc.ExitCode <> 0 AndAlso proc.ExitCode <> 3010 Then
+                    ErrBeep()
+                    strMessage = "Installing """ & strIntallationFile & """ failed with exit code " & proc.ExitCode & "."
+                    MsgBox(strMessage, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly)
+                    Exit Sub
+                End If
                 strMessage = "Installation complete." + vbCrLf + "Application restart recommended."
                 MsgBox(strMessage, MsgBoxStyle.Information + MsgBoxStyle.OkOnly)
             Catch ex As Exception

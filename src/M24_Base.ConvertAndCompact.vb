@@ -454,7 +454,7 @@ Partial Module M24_Base
             ' V případě chyby informujeme uživatele
             MessageBox.Show(String.Format("Při komprimaci došlo k chybě: {0}", ex.Message), "Chyba", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' Úklid dočasné databáze
-            If File.Exists(strTempPath) Then
+            If File.Exists(strTempPath) AndAlso File.Exists(strDBPath) Then
                 File.Delete(strTempPath)
             End If
         End Try
@@ -627,7 +627,7 @@ Partial Module M24_Base
 
                 'Existuje tabulka v CILOVE ACCESS databazi?
                 Using connACCDB As New OleDbConnection(connectionStringACCDB)
-                    If Not IsTargetAccess(connMDB, myTable, blnSuccess) Then Return
+                    If Not IsTargetAccess(connACCDB, myTable, blnSuccess) Then Return
 
                     Dim destAdapter As New OleDbDataAdapter(SQLcmd, connACCDB)
                     Dim destDataSet As New DataSet
@@ -736,7 +736,7 @@ Partial Module M24_Base
                                         ' Placeholders copy every other column value from the real
                                         ' row that follows the gap; only the marker column
                                         ' differs.
-                                        Dim destValueC As Object = desRow(srcColNames(srcPosC))
+                                        Dim destValueC As Object = If(srcPosC > -1, desRow(srcColNames(srcPosC)), DBNull.Value)
 
                                         'Prvni sloupec, ktery neni Date ani Boolean, ponese znacku smazaneho radku
                                         If PosKeyCol = -1 Then
@@ -871,7 +871,7 @@ Partial Module M24_Base
                         ' Text columns take the default size when it is larger, and also when the
                         ' source had the 255 maximum and the default is smaller. Example: source
                         ' 255 and default 50 gives 50; source 40 and default 100 gives 100.
-                        If (dSize > 0 AndAlso dSize > aSize) Or (aSize = 255 AndAlso dSize < 255) Then
+                        If dSize > 0 AndAlso (dSize > aSize Or (aSize = 255 AndAlso dSize < 255)) Then
                             M98_ADONET.ResizeAccessCol(connACCDB, myTable, aName, dSize)
                         End If
                     Next
@@ -895,7 +895,7 @@ Partial Module M24_Base
                         ' no error occurred and at least one placeholder was added.
                         Dim rowIDcol As String = destColNames(PosKeyCol)
                         Dim rowIDval As String = PosKeyVal.ToString
-                        If srcColTypes(PosKeyCol) = "System.String" Then
+                        If destColTypes(PosKeyCol) = "System.String" Then
                             rowIDval = "'" & rowIDval & "'"
                         End If
 

@@ -17,7 +17,9 @@ Partial Module M24_Base
     Dim ocn As ADODB.Connection = New ADODB.Connection()
     ocn.Open(String.Format("{0};Data Source={1}", new_cnnStr, dbPath))
 
-    Dim ctlg As ADOX.Catalog = New ADOX.Catalog()
+    Dim ctlg As ADOX.Catalog = Nothing
+    Try
+    ctlg = New ADOX.Catalog()
     ctlg.ActiveConnection = ocn
 
     For Each tbl As ADOX.Table In ctlg.Tables
@@ -62,8 +64,11 @@ Partial Module M24_Base
       Next
     End If
 
-    ocn.Close()
-    ReleaseAllComObjects(ocn)
+    Finally
+      If ctlg IsNot Nothing Then ReleaseAllComObjects(ctlg)
+      ocn.Close()
+      ReleaseAllComObjects(ocn)
+    End Try
 
     Return hdrVal
   End Function
@@ -245,6 +250,9 @@ Partial Module M24_Base
         Case "System.Int32" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Integer).Value = CInt(oVal)
         Case "System.Int64" : Cmd.Parameters.Add(Column, OleDb.OleDbType.BigInt).Value = CLng(oVal)
         Case "System.Double" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Double).Value = CDbl(oVal)
+        Case "System.Decimal" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Decimal).Value = CDec(oVal)
+        Case "System.Single" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Single).Value = CSng(oVal)
+        Case "System.Byte" : Cmd.Parameters.Add(Column, OleDb.OleDbType.UnsignedTinyInt).Value = CByte(oVal)
         Case Else
       End Select
     Else
@@ -259,6 +267,9 @@ Partial Module M24_Base
         Case "System.Int32" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Integer).Value = DBNull.Value
         Case "System.Int64" : Cmd.Parameters.Add(Column, OleDb.OleDbType.BigInt).Value = DBNull.Value
         Case "System.Double" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Double).Value = DBNull.Value
+        Case "System.Decimal" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Decimal).Value = DBNull.Value
+        Case "System.Single" : Cmd.Parameters.Add(Column, OleDb.OleDbType.Single).Value = DBNull.Value
+        Case "System.Byte" : Cmd.Parameters.Add(Column, OleDb.OleDbType.UnsignedTinyInt).Value = DBNull.Value
         Case Else
       End Select
     End If

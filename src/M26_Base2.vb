@@ -32,6 +32,8 @@ Module M26_Base2
       adp.SelectCommand.Connection = cnnOLE
       dst = New DataSet
       adp.Fill(dst)
+      adp.Dispose()
+      cnnOLE.Close()
       '
       Arr2D = New String(-1, -1) {}
       ReadAllCols(dst, Arr2D)
@@ -437,6 +439,7 @@ Module M26_Base2
             Pole(J, I) = Arr2D(I, J)
          Next J
       Next I
+      PocetVet = NC + 1
       Return True
 ChybaRst:
       If Err.Number > 0 Then ShowErrorVBW("LoadRst", "")

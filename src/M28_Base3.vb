@@ -273,6 +273,7 @@ OPCrr:
             End If
         Catch ex As Exception
             ErrDesc = ex.Message
+            Mess = ErrDesc
             ErrBeep()
         End Try
         MessBar(Frm, "", 4)
@@ -468,6 +469,7 @@ LIMSrr:
         blnOk = ZalozPhdObjekt(PHDObject, ErrDesc)
         If Not blnOk Then
             ErrBeep()
+            RestoreCursor()
             Return False
         End If
 
@@ -509,9 +511,8 @@ LIMSrr:
 
         End Try
         RestoreCursor()
-        ' Success is judged by the handle, not ErrDesc. Any handle of 0 or more counts as
-        ' connected.
-        Return OPC.ServerHandle > -1
+        ' Success needs an empty ErrDesc and a handle of 0 or more.
+        Return (ErrDesc = "") AndAlso OPC.ServerHandle > -1
     End Function
 
     Public Function LoginIP21Server(strServer As String,
@@ -529,10 +530,11 @@ LIMSrr:
         Try
             Dim cs As String = GetConnectString("IP21",
                                                  strServer, "", "", "", "True", "")
-            ' The connection is built but not opened, so success shows only that OleDbConnection
-            ' accepted the connection string.
+            ' The connection is opened and closed as a test, so the caller receives it closed.
             Dim testdb As New OleDbConnection(cs)
             Cnn = testdb
+            testdb.Open()
+            testdb.Close()
         Catch ex As Exception
             Cnn = Nothing
             ErrDesc = ex.Message
@@ -835,7 +837,7 @@ LIMSrr: ErrDesc = Err.Description
                 tblName As String,
                 ByRef NameArr(,) As String)
 
-        ReDim Preserve NameArr(0 To 0, 0 To 0)
+        ReDim NameArr(0 To 0, 0 To 0)
         Dim schemaTable As DataTable
         Dim strE As String = ""
         Dim blnExcel As Boolean = IsItExcelSource(cnn.ConnectionString)

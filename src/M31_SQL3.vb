@@ -480,17 +480,20 @@ Module M31_SQL3
         Dim SQL4 As String
         Dim TimeFrom As String
         Dim J As Integer
+        Dim TmpNum As Double
         TimeFrom = GetHistDateTimeStr(DTM1)
         For J = 1 To 9
             If Values(J) = "" Then
                 Values(J) = "null"
+            ElseIf IsAppDbl(Values(J), TmpNum) Then
+                Values(J) = Str(TmpNum)
             End If
         Next J
         For J = 10 To UBound(Values)
             If Values(J) = "" Then
                 Values(J) = "null"
             ElseIf UCase(Trim(Values(J))) = "NULL" Then
-            ElseIf Left(Values(J), 1) <> "'" Then
+            ElseIf Not IsQuotedLiteral(Values(J)) Then
                 Values(J) = "'" & SqlStr(Values(J)) & "'"
             End If
         Next J
@@ -600,7 +603,7 @@ Module M31_SQL3
             If Values(J) = "" Then
                 Values(J) = "null"
             ElseIf UCase(Trim(Values(J))) = "NULL" Then
-            ElseIf Left(Values(J), 1) <> "'" Then
+            ElseIf Not IsQuotedLiteral(Values(J)) Then
                 Values(J) = "'" & SqlStr(Values(J)) & "'"
             End If
         Next J
@@ -620,7 +623,7 @@ Module M31_SQL3
         HDB.TaskIdx = 0
         HDB.TaskIdx = GetHistTaskCounter(WRK.JustName, "", "", False)
         SQLTask = GetWhatTask("", HDB.TaskIdx)
-        SQL = "SELECT TOP 1 COUNT FROM " & HTab("HIST") & " WHERE " & SQLTask & "QTP='" & SqlStr(QTP) & "' AND QID=" & QID & " AND CID=" & CID & " "
+        SQL = "SELECT TOP 1 [COUNT] FROM " & HTab("HIST") & " WHERE " & SQLTask & "QTP='" & SqlStr(QTP) & "' AND QID=" & QID & " AND CID=" & CID & " "
         Return SQL
     End Function
     Function GetHist2FromWhereSQL(QTP As String, ByVal QID As Integer, CID As Integer, ByVal DTM1 As Date) As String
@@ -817,6 +820,12 @@ Module M31_SQL3
     Private Function SqlStr(ByVal Value As String) As String
         If Value Is Nothing Then Return Value
         Return Value.Replace("'", "''")
+    End Function
+
+    Private Function IsQuotedLiteral(ByVal Value As String) As Boolean
+        If Value Is Nothing OrElse Value.Length < 2 Then Return False
+        If Not Value.StartsWith("'") OrElse Not Value.EndsWith("'") Then Return False
+        Return Value.Substring(1, Value.Length - 2).Replace("''", "").IndexOf("'"c) < 0
     End Function
 
 End Module

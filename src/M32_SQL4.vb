@@ -254,7 +254,7 @@ Module M32_SQL4
             Case Else
                 SQLCmd = "SELECT " & strVAL & " FROM " & strTAB & " WHERE " & strWhere &
                          src.TCOL(Idx) & "='" & strTag & "' AND " &
-                         src.DCOL(Idx) & "=#" & strDT1 & "# AND " & strVAL & " is not null "
+                         src.DCOL(Idx) & "=#" & strDT1 & "# AND " & GetSourceValCol(Idx, DTM2) & " is not null "
         End Select
 
         GetMdbChemplantMValSQL = SQLCmd
@@ -780,6 +780,7 @@ Module M32_SQL4
             VAL = GetAdjustedVal(IdxS, IdxT, TRG.VTAB(IdxT), src.VCOL(IdxS), VarVal)
             VAL = "'" & VAL & "' "
         End If
+        If IsValMissing(VarVal) Then If src.VTP(IdxS) = "N" Then VAL = "NULL" Else VAL = "''"
 
         If src.FMT(IdxS) = ETimeFlag.TYPE0 Then
             DTM1 = GetExportDtm(IdxS, DTM2)
@@ -875,6 +876,7 @@ Module M32_SQL4
             VAL = GetAdjustedVal(IdxS, IdxT, TRG.VTAB(IdxT), strCol, VarVal)
             VAL = "'" & VAL & "' "
         End If
+        If IsValMissing(VarVal) Then If src.VTP(IdxS) = "N" Then VAL = "NULL" Else VAL = "''"
 
         If src.FMT(IdxS) = ETimeFlag.TYPE0 Then
             DTM1 = GetExportDtm(IdxS, DTM2)

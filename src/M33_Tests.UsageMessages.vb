@@ -165,6 +165,9 @@ ErrHandler:
                 ' Steps back so the first usage row overwrites the header row just written.
                 i = i - 1
                 MaxUBound4 = UBound(Used2D, 2)
+                If i + MaxUBound4 + 1 + (Ubound0 + 1) * 2 > UBound(Arr, 1) Then
+                    RedimPreserveStr2(Arr, i + MaxUBound4 + 1 + (Ubound0 + 1) * 10, 4)
+                End If
                 For j = 0 To MaxUBound4
                     i = i + 1
                     Arr(i, 0) = myGrid2D(n, 0)

@@ -118,8 +118,9 @@ Partial Module M33_Tests
         If Vzor = "" Then Exit Sub
         TheWord = GetSubstring(Vzor, "[", "<", P1, P2)
         If TheWord <> "" Then
-            strVarTP = GetSubstring(Mid(Vzor, P2 - 1), "<", ">]", 0, 0)
-            Call LineDemount(strVarTP, strArr, ":", "")
+            strVarTP = TheWord
+            TheWord = GetSubstring(Mid(Vzor, P2 - 1), "<", ">]", 0, 0)
+            Call LineDemount(TheWord, strArr, ":", "")
             ' Pads the split result so that indices 1 and 2 always exist, even when the text has
             ' no colon.
             ReDim Preserve strArr(2)
@@ -132,7 +133,7 @@ Partial Module M33_Tests
                     Idx = strArr(1)
                     Idx2 = strArr(2)
                 Case Else
-                    Idx = strVarTP
+                    Idx = TheWord
             End Select
         End If
     End Sub

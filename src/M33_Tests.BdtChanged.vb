@@ -29,7 +29,7 @@ Partial Module M33_Tests
 
         ' Fields named here are left out of the structural difference list only. The section
         ' checks below do not use these lists.
-        Dim IgnoredFields As New List(Of String) From {"nViA", "nViX", ",HyS", "nEnS", "nStS", "BalTime1", "BalBas", "StockFact", "EColor", "NColor", "CColor", "SColor", "Vari", "Solved", "BasicSI", "DelRec"}
+        Dim IgnoredFields As New List(Of String) From {"nViA", "nViX", "nHyS", "nEnS", "nStS", "BalTime1", "BalBas", "StockFact", "EColor", "NColor", "CColor", "SColor", "Vari", "Solved", "BasicSI", "DelRec"}
         Dim IgnoredFieldsComps As New List(Of String) From {"C.n_Old", "C.DtbPos", "C.DtbTp", "C.MW", "C.MwOK", "C.FHeat", "C.FHeatOK", "C.OutV", "C.AbsErr", "C.MolV"}
         Dim IgnoredFieldsStreams As New List(Of String) From {"Strm.n_Old", "Strm.OutV", "Strm.AbsErr"}
         Dim IgnoredFieldsNodes As New List(Of String) From {"Node.n_Old", "Node.nHyN", "Node.NeN", "RNode.n_OLd", "RNode.RExt"}

@@ -247,7 +247,10 @@ FIN:    GetFreeName2 = Res
             Return True
         End If
 
-        If IsAppDbl(TheText, Value) Then
+        ' Text that is no number yet may hold only what a number is typed with, so "-." or "1E"
+        ' pass on the way to "-.5" or "1E5" while a word fails.
+        If Not IsAppDbl(TheText, Value) AndAlso TheText Like "*[!0-9.,E+ -]*" Then
+            Return False
         End If
         '
         n = 0
@@ -343,8 +346,8 @@ FIN:    GetFreeName2 = Res
         Dim X As Double
         '
         Len_Renamed = TheText.Length - 1
-        If Len_Renamed <= 0 Then
-            'Initialize with nul input string
+        If Len_Renamed < 0 OrElse TheText = "." Then
+            'Initialize with nul input string, or the point that starts ".5"
             Return True
         End If
 

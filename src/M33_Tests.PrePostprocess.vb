@@ -347,6 +347,7 @@ Partial Module M33_Tests
                             ' hodnota je ok
                         Else
                             ' hodnota je stringove, nebo nelze vyhodnotit
+                            Continue For
                         End If
                     End If
                     For k = 0 To UBound(Pmbx)

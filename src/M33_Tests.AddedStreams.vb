@@ -264,7 +264,7 @@ Partial Module M33_Tests
 
                     Else
                         If jx = 1 Then
-                            DefOpeningStream(2, jc, ju, vntMVal, kg, ToBeCalc, "", "", "", "")
+                            DefOpeningStream(2, ip, ju, vntMVal, kg, ToBeCalc, "", "", "", "")
                         Else
                             DefOpeningHNode(2, jc, BDT.SN1(jc), ju, vntMVal, kg, ToBeCalc, "", "", "")
                         End If

@@ -254,7 +254,7 @@ Partial Module M33_Tests
 
     ''' <summary>Define previous values to put as missing values in Opening File</summary>
     ''' <remarks>Defines a special temp. variable as the previous of the current one at 2 Time points legth</remarks>
-    Sub DefPrevTemp(ByVal Mode As Integer, ByVal VarPos As Integer, ByVal ValNeeded As Boolean, ByRef VarPosPZ As Integer, ByVal vntVal As String, ByVal ToConfirm As Boolean)
+    Sub DefPrevTemp(ByVal Mode As Integer, ByVal VarPos As Integer, ByVal ValNeeded As Boolean, ByRef VarPosPZ As Integer, ByVal vntVal As String, ByRef ToConfirm As Boolean)
         Dim iPos As Integer, iPosPZ As Integer, sSystem As String = "", Found As Boolean
         iPos = VarPos
         VarPosPZ = GetVarPos("T", BDT.T.ID(iPos) + "&PZ", "")
@@ -436,7 +436,7 @@ Partial Module M33_Tests
 
     ''' <summary>Define previous values to put as missing values in Opening File</summary>
     ''' <remarks>Defines a special auxiliary variable as the previous of the current one at 2 Time points legth</remarks>
-    Sub DefPrevAux(ByVal Mode As Integer, ByVal VarPos As Integer, ByVal ValNeeded As Boolean, ByRef VarPosPZ As Integer, ByVal vntVal As String, ByVal ToConfirm As Boolean)
+    Sub DefPrevAux(ByVal Mode As Integer, ByVal VarPos As Integer, ByVal ValNeeded As Boolean, ByRef VarPosPZ As Integer, ByVal vntVal As String, ByRef ToConfirm As Boolean)
         Dim iPos As Integer, iPosPZ As Integer
         Dim sSystem As String = "", Found As Boolean
         iPos = VarPos
@@ -548,7 +548,7 @@ Partial Module M33_Tests
             For c = 1 To StrmNum
                 k = FirstNonEnStrm(NodePos, m)
                 ' m positive to split and the others are the dividings (ratios)
-                l = Math.Sign(BDT.Node.InS(NodePos, c2))
+                l = Math.Sign(BDT.Node.InS(NodePos, k))
                 If m = 0 Then Exit For
                 For c2 = k + 1 To StrmNum
                     k = Math.Abs(BDT.Node.InS(NodePos, c2))

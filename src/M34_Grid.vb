@@ -364,8 +364,8 @@ Module M34_Grid
     Public Function IsVarTpOK(ByRef Grd As System.Windows.Forms.DataGridView, ByVal TP As String, ByRef Mess As String) As Boolean
         Mess = ""
         If TP <> ValTP.M AndAlso TP <> ValTP.n AndAlso TP <> ValTP.f AndAlso TP <> ValTP.z Then
-            Mess = Grd.Columns(1).HeaderText + " '" + TP + "':" + vbCrLf
-            Mess += Msg(3, -1) + Grd.Columns(1).HeaderText + "' !"
+            Mess = Grd.Columns(2).HeaderText + " '" + TP + "':" + vbCrLf
+            Mess += Msg(3, -1) + Grd.Columns(2).HeaderText + "' !"
             Mess += vbCrLf + vbCrLf + Msg(4, -1)
         End If
         Return Mess = ""
@@ -374,8 +374,8 @@ Module M34_Grid
     Public Function IsVarTpOK(ByRef Grd As ClsDataGridView, ByVal TP As String, ByRef Mess As String) As Boolean
         Mess = ""
         If TP <> ValTP.M AndAlso TP <> ValTP.n AndAlso TP <> ValTP.f AndAlso TP <> ValTP.z Then
-            Mess = Grd.Columns(1).HeaderText + " '" + TP + "':" + vbCrLf
-            Mess += Msg(3, -1) + Grd.Columns(1).HeaderText + "' !"
+            Mess = Grd.Columns(2).HeaderText + " '" + TP + "':" + vbCrLf
+            Mess += Msg(3, -1) + Grd.Columns(2).HeaderText + "' !"
             Mess += vbCrLf + vbCrLf + Msg(4, -1)
         End If
         Return Mess = ""
@@ -466,7 +466,7 @@ Module M34_Grid
     End Function
 
     ''' <summary>
-    ''' No CellTemplate is set here, unlike GetTextColumn. A DataGridView needs one before it can
+    ''' A DataGridViewTextBoxCell template is set here, as in GetTextColumn. A DataGridView needs one before it can
     ''' take the column.
     ''' </summary>
     Public Function GetDoubleColumn(ByVal ColID As String, ByVal ColHeader As String, ByVal ColTip As String) As DataGridViewColumn
@@ -475,6 +475,7 @@ Module M34_Grid
         ret.HeaderText = ColHeader
         ret.ToolTipText = ColTip
         ret.ValueType = GetType(Double)
+        ret.CellTemplate = New DataGridViewTextBoxCell()
         Return ret
     End Function
 

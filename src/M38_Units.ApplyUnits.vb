@@ -73,9 +73,15 @@ Partial Module M38_Units
             BDT.Exch.LMTD(i) = RecalcTD(BaseUnit("T"), BDT.U.Temp, BDT.Exch.LMTD(i))
             BDT.Exch.HTC(i) = RecalcHTC(BaseUnit("HTC"), BDT.U.HTC, BDT.Exch.HTC(i))
         End If
-        BDT.Exch.Q(i) *= BDT.StockFact
-        BDT.Exch.QC(i) *= BDT.StockFact
-        BDT.Exch.QH(i) *= BDT.StockFact
+        If ToBasicSI Then
+            BDT.Exch.Q(i) *= BDT.StockFact
+            BDT.Exch.QC(i) *= BDT.StockFact
+            BDT.Exch.QH(i) *= BDT.StockFact
+        Else
+            BDT.Exch.Q(i) /= BDT.StockFact
+            BDT.Exch.QC(i) /= BDT.StockFact
+            BDT.Exch.QH(i) /= BDT.StockFact
+        End If
     End Sub
 
     Public Sub ApplyUnits_RExtent(ByVal RNodePos As Integer, ByVal ToBasicSI As Boolean)

@@ -132,6 +132,7 @@ Partial Module M38_Units
     Public Function RecalcFromTaskUnits(Tp As String, NewUnit As String, oldVal As Double, Optional StrmPos As Integer = 0) As Double
         Dim Balb As Integer, TOldUnit As String
         RecalcFromTaskUnits = 0#
+        If IsValMissing(oldVal) Then Return oldVal
         Select Case Tp
             Case "S"
                 If BDT.EnS(StrmPos) = 1 Then

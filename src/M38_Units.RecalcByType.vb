@@ -320,7 +320,11 @@ Partial Module M38_Units
         Dim sV2 As String = ""
 
         sV1 = GetStreamUnit("MF", SFlowBas, False)
-        GetPumpUnit = " [" & BDT.U.Pres & "; " & sV1 & "] "
+        If AddBrackets Then
+            GetPumpUnit = " [" & BDT.U.Pres & "; " & sV1 & "] "
+        Else
+            GetPumpUnit = BDT.U.Pres & "; " & sV1
+        End If
     End Function
     Function GetStreamBasic(VarTP As String, SFlowBas As Integer, Optional AddBrackets As Boolean = True) As String
         Dim sV1 As String = ""

@@ -395,7 +395,7 @@ Function IsThisUnitType(TheUnit As String, TheType As String) As Boolean
       ' and gives False.
       If (ActUnit = "") Then Exit While
 
-      If (TheType = "V") Then
+      If (TheType = "VL") Then
          If InStr(TheUnit, "^") = 0 Then ActUnit = PrunedText(ActUnit, "^")
       End If
 

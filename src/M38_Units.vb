@@ -183,9 +183,9 @@ Partial Module M38_Units
         MultFact = 1
     End Select
 
-    ' GetAbsTemp compares TheUnit exactly, so only an exact "F" or "C" gets an offset. For
+    ' GetAbsTemp compares TheUnit exactly, so the unit is passed trimmed and upper-cased. For
     ' example, 32 F gives (459.67 + 32) * 5 / 9 = 273.15 K.
-    Return GetAbsTemp(TheUnit, TempVal, RefTemp) * MultFact
+    Return GetAbsTemp(UCase(Trim(TheUnit)), TempVal, RefTemp) * MultFact
   End Function
 
   Public Function GetTempDesc(TUnit As String) As String
@@ -276,7 +276,7 @@ Partial Module M38_Units
       Case "PSIG", "PSI" 'Pressure (lbf/in2 gauge)
         PresMult = 6.8947E+3 'Pressure difference (lbf/in2)
       Case "PSF" 'Pressure (lbf/ft2)
-        PresMult = 992836.7999999999
+        PresMult = 6.8947E+3 / 144
       Case "MBAR", "HPA" 'Pressure (10^2 * Pa)
         PresMult = 1.0E+2
       Case "MMHG", "TORR" 'Pressure (mmHg at 0°C)

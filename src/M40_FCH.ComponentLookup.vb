@@ -303,7 +303,7 @@ ExitMWComps:
                 ' Only missing (zero or negative) viscosities are estimated; given ones are used
                 ' as they are.
                 If IsLEZero(KV100) Then Err = CalcKViscPetro100(2, 2, MeABP, SpGr, KV100)
-                If IsLEZero(KV210) Then Err = CalcKViscPetro210(2, 2, MeABP, SpGr, KV210)
+                If Err = 0 AndAlso IsLEZero(KV210) Then Err = CalcKViscPetro210(2, 2, MeABP, SpGr, KV210)
                 If Err = 0 Then
                     Err = CalcMWeightHPetro(2, KV100, KV210, SpGr, 0.0, Api)
                     If Err Then Api = 0.0
@@ -655,6 +655,17 @@ Public Function GetCompType(ByVal strCCounter As String,
 
                 'recalculate MW in all cases.
                 NewMxMW = CetCustomMW2(CName, CTp, vaELM)
+
+                'update values
+                If IdxLoc > 0 Then
+                    BDT.C.MW(IdxLoc) = NewMxMW
+                    BDT.C.FHeat(IdxLoc) = 8.0E+29
+                End If
+                If icm > 0 Then
+                    'Update data base to avoid extra calls
+                    FCH.Comp(icm, 3) = Trim(Str(NewMxMW))
+                    FCH.Comp(icm, 4) = Str(8.0E+29)
+                End If
 
         End Select
 

@@ -680,7 +680,7 @@ RetPos:
             MaxCompPos = ChemPos
         Else
             GetMixTypeNum = 7
-            MaxCompPos = GetMaxInt(ChemPos, PetroPos, MixPos)
+            MaxCompPos = Math.Max(GetMaxInt(ChemPos, PetroPos, MixPos), EmpirPos)
         End If
 
     End Function

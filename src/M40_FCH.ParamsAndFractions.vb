@@ -545,8 +545,10 @@ Partial Module M40_FCH
 		' Called  by: GetCompMoles
 		' ****************************************************************
 		Dim i As Integer, WatPos As Integer, WFrac As Double, blnMoles As Boolean
+		Dim TC3 As TypeC
 
 		MakeConcVector(StrmPos, InputVals, xMole)
+		TC3 = CloneObj(BDT.C) ' keep a copy of the component data
 		' *** Get fraction of water
 		Call CalcFractH2O(StrmPos, InputVals, ToBasicSI, WFrac, WatPos, blnMoles, CError)
 		' *** For every non-water component, moles = moles*(1 - fractwater)
@@ -554,6 +556,8 @@ Partial Module M40_FCH
 		' *** For water component, moles = water fraction
 		xMole(WatPos) = WFrac
 		SetVarValue("C", BDT.MS(StrmPos), WatPos, WFrac, InputVals)
+		' *** Restore the stored dry-basis component data
+		BDT.C = CloneObj(TC3)
 	End Sub
 
 	Public Sub RecalcVolToMol(StrmPos%, InputVals As Boolean, ToBasicSI As Boolean, ByRef xMole#(), ByRef CError As Boolean)

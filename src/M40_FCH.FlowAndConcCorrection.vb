@@ -54,11 +54,11 @@ Partial Module M40_FCH
             ElseIf BB = 2 Then
                 RateVS = GetM3(UnitMAlias, rate1, 0.0#)
                 If IsGTZero(RateM) Then RateMS = RateVS * RateM
-                If IsGTZero(RateN) Then RateNS = RateMS / RateN
+                If IsGTZero(RateN) AndAlso Not IsValMissing(RateMS) Then RateNS = RateMS / RateN
             ElseIf BB = 1 Then
                 RateNS = rate1
                 If IsGTZero(RateN) Then RateMS = RateNS * RateN
-                If IsGTZero(RateM) Then RateVS = RateMS / RateM
+                If IsGTZero(RateM) AndAlso Not IsValMissing(RateMS) Then RateVS = RateMS / RateM
             Else
                 ErrBeep()
                 BDT.Solved = dSol
@@ -216,6 +216,7 @@ L0:
         Dim WID As Integer, WConc As Double
         WettingStream(StrmPos, InputVals, ToBasicSI, WID, WConc, CError, dConc)
         CalcStreamMW(dConc, WMW, CError)
+        If CError Then Exit Sub
 
         Select Case FB
             Case 0
@@ -334,7 +335,7 @@ L0:
                 rDens = GetCompDensMix(StrmPos, iDum, InputVals, ToBasicSI, dDum1, dDum2, dDum3,
                                        CError, 0.0#)
                 If CError Then Exit Sub
-                CDens = GetCompDensPure(StrmPos, ConcPos, iDum1, InputVals, dDum1, dDum2, dDum3, CError)
+                CDens = GetCompDensPure(StrmPos, ConcPos, iDum, InputVals, dDum1, dDum2, dDum3, CError)
                 If CError Then Exit Sub
                 ' Volume fraction to mass fraction uses the pure-component density over the
                 ' mixture density, both at the same T and P.

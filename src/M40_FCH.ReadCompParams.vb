@@ -27,7 +27,7 @@ Partial Module M40_FCH
         ' If every name is empty, exit with the cleared arrays and leave FCH_Arr untouched.
         Dim txID As String = JoinStrings(i0, "", DtbID) : If txID = "" Then Exit Sub
         ' Builds a quoted list for an IN clause, e.g. Water and CO2 give 'Water','CO2'.
-        txID = "'" & JoinStrings(i0, "','", DtbID) & "'"
+        txID = "'" & JoinStrings(i0, "','", Array.ConvertAll(Of String, String)(DtbID, Function(s) Replace(s, "'", "''") & "")) & "'"
         With FCH.Dbs
             Dim vaSQL As String
             Dim strErr As String = ""
@@ -101,6 +101,7 @@ Partial Module M40_FCH
                 ' After a failed query, the loops below still run on whatever was filled before
                 ' the exception, with unfilled entries left at zero.
                 strErr = ex.Message
+                ErrBeep()
             End Try
             ' This runs outside the Try, so type 2 components get their MW from GetTableMW even if
             ' the database reads failed, overriding the database MW.
@@ -173,7 +174,7 @@ Partial Module M40_FCH
         ReDim FHeats(imax)
         ReDim MWs(imax)
         Dim txID As String = JoinStrings(i0, "", DtbID) : If txID = "" Then Exit Sub
-        txID = "'" & JoinStrings(i0, "','", DtbID) & "'"
+        txID = "'" & JoinStrings(i0, "','", Array.ConvertAll(Of String, String)(DtbID, Function(s) Replace(s, "'", "''") & "")) & "'"
         With FCH.Dbs
             Dim vaSQL As String
             Dim strErr As String = ""
@@ -189,7 +190,7 @@ Partial Module M40_FCH
                         da.Dispose()
                         If IsNothing(ds.Tables(0)) = False Then
                             For i As Integer = i0 To imax
-                                str = "NAME='" & DtbID(i) & "'"
+                                str = "NAME='" & Replace(DtbID(i), "'", "''") & "'"
                                 sr = ds.Tables(0).Select(str)
                                 Nr = sr.Length
                                 If Nr > 0 Then
@@ -246,6 +247,7 @@ Partial Module M40_FCH
 
             Catch ex As Exception
                 strErr = ex.Message
+                ErrBeep()
             End Try
             For i As Integer = i0 To imax
                 If Types(i) = 2 Then
@@ -523,6 +525,7 @@ Partial Module M40_FCH
                 Dim message As String = Msg(50, -1) & " """ & NdID & """; "
                 If Nd > 0 Or intErrorPos > 0 Then message = Msg(2022, -1) & " """ & NdID & """; "
                 message &= Msg(1859, -1) & " """ & ELM.ID(ie) & """; "
+                message &= Elm2Err
                 Dim error2 As Boolean = False
                 If intErrorPos > 0 Then
                     message &= " ... " & Msg(2003, -1) & " !!"

@@ -131,15 +131,15 @@ ErrorHandler:
 					If BDT.Exch.BAL(i) <> 1 Then GoTo NextExch
 					CE.NodeID = BDT.Exch.ID(i)
 					If BDT.Exch.CS(i) = EP Then
-						Call ParamsHE(i, "HI", InputVals, FuncPos, T, P, X, H0, 0, 0)
-						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
-						Call ParamsHE(i, "HO", InputVals, FuncPos, T, P, X, H0, 0, 0)
-						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
-					End If
-					If BDT.Exch.HS(i) = EP Then
 						Call ParamsHE(i, "CI", InputVals, FuncPos, T, P, X, H0, 0, 0)
 						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
 						Call ParamsHE(i, "CO", InputVals, FuncPos, T, P, X, H0, 0, 0)
+						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
+					End If
+					If BDT.Exch.HS(i) = EP Then
+						Call ParamsHE(i, "HI", InputVals, FuncPos, T, P, X, H0, 0, 0)
+						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
+						Call ParamsHE(i, "HO", InputVals, FuncPos, T, P, X, H0, 0, 0)
 						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
 					End If
 NextExch: 
@@ -308,7 +308,6 @@ NextUnit:
 								vntErrArr(8, Ni) = sDelP & " " & BDT.U.Pres
 							End If
 							ErrID = ErrID & vstr
-							Call AppendError2(RF.LOG, ErrID)
 							Call AppendError2(RF.LOG, ErrID)
 						End If
 					End If
@@ -503,7 +502,7 @@ NextUnit:
 						End If
 						Deriv = "Enthalpy -> " & Deriv & CE.StrmID
 						vsMsg(3) = "Enthalpy"
-						vsMsg(4) = Deriv & CE.StrmID
+						vsMsg(4) = CE.StrmID
 					Case Else
 						Select Case CE.StrmID
 							Case IHF3.ID(8)

@@ -85,7 +85,7 @@ Partial Module M40_FCH
         Dim VP = M40_FCH.GetSP(0, -2, T90, CError, False, 0)
         If CError Then Exit Function
 
-        Dim Z = 24.4543 - 67.4509 * (100 / T48) - 4.8489 * Log(T48 / 100) - 0.000544
+        Dim Z = 24.4543 - 67.4509 * (100 / T48) - 4.8489 * Log(T48 / 100) - 0.000544 * SP
         Dim X = Exp(Z)
         ' Exp(Z) is in atmospheres; multiplying by 101325 gives Pa.
         X = X * 101325
@@ -412,7 +412,7 @@ Partial Module M40_FCH
 
         A(1) = -5800
         A(2) = 1.391
-        A(3) = -0.04846
+        A(3) = -0.04864
         A(4) = 0.00004176
         A(5) = -0.00000001445
         A(6) = 6.545

@@ -135,7 +135,7 @@ Partial Module M40_FCH
 		If Not IsMoleFractOK(StrmPos, InputVals, ToBasicSI, T, P, 0#, X, CError) Then Return 0#
 
 		Mix = GetMixTypeNum(StrmPos, X, pt)
-		If pt = 0 Then Return 0#
+		If pt = 0 Then CError = True : Return 0#
 
 		Select Case Mix
 			Case 1
@@ -151,10 +151,11 @@ Partial Module M40_FCH
 				DissolveMixtureCRT(StrmPos, utpCRT, False)
 				Status = CalcMEnthSRK(2, 2, OV, utpCRT.CName, utpCRT.xMole, utpCRT, T, P, DepEnthL, DepEnthV, EnthLM, EnthVM)
 			Case Else
+				CError = True
 				Return 0#
 		End Select
 
-		If Status Then Return 0#
+		If Status Then CError = True : Return 0#
 
 		'Overall result
 		EnthL = EnthLM / MW
@@ -363,9 +364,11 @@ Partial Module M40_FCH
 				' If the water model fails, the ideal-gas enthalpy of that component is used
 				' instead.
 				If CError Then
-					If Not IsEnthIGas(Pos, T, utpCRT, utpTHP, HMixL, 0.0#, 0.0#) Then
+					If Not IsEnthIGas(Pos, T, utpCRT, utpTHP, HWet, 0.0#, 0.0#) Then
 						CError = True
 						Status = 115		'Can't get enthalpy for material
+					Else
+						CError = False
 					End If
 				End If
 				If Not CError Then
@@ -491,6 +494,7 @@ Partial Module M40_FCH
 			CpMix = CpMix + X(i) * CpI(i) * MW(i) '(Wt# * Kj/Kg K) = KJ/Kmol-K
 		Next i
 		HMix = HMix / FMW			'J/Kmol to J/Kg
+		HVapor = HVapor / FMW		'J/Kmol to J/Kg
 		CpMix = CpMix / FMW
 		H = HMix
 		CP = CpMix

@@ -343,7 +343,7 @@ ErrHand:
                 Exit Function
         End Select
         ' A non-positive entropy counts as an error and is returned as 0.
-        CError = IsLEZero(Entro)
+        CError = CError Or IsLEZero(Entro)
         If CError Then Entro = 0
         GetEntroNonWater = Entro
     End Function
@@ -413,7 +413,8 @@ ErrHand:
             Next i
             If Not IsValMissing(Sum) Then
                 Const R As Double = 8314.5  ' Universal gas constant (J/kgmol-K)
-                MW = GetStrmMW(StrmPos, T, P, CError, InputVals, ToBasicSI)
+                Dim MWErr As Boolean = False
+                MW = GetStrmMW(StrmPos, T, P, MWErr, InputVals, ToBasicSI)
                 If IsNonZero(SumX) Then
                     ' Dividing by the sum of used fractions makes fractions 0.6 and 0.3 weigh 2/3
                     ' and 1/3. A SumX of zero leaves Sum unchanged.
@@ -423,7 +424,7 @@ ErrHand:
                 ' give 8314.5*0.6931/18.015 = 319.9 J/kg-K.
                 Dim dSP As Double = R * System.Math.Log(P / PRefPa) / MW
                 Dim S0 As Double = EntroRef
-                CEntro = S0 + Sum - dSP : CError = False
+                CError = MWErr : If Not CError Then CEntro = S0 + Sum - dSP
             End If
         Catch ex As Exception
             ErrBeep()

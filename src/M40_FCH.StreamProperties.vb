@@ -180,6 +180,7 @@ Partial Module M40_FCH
             If iError Then Exit For
             If IsNonZero(BDT.C.MW(c)) Then
                 CompDens = GetCompDensPure(StrmPos, c, ModelPos, InputVals, T, P, X, CError)
+                If CError AndAlso IsNonZero(Conc(c)) Then Return 0
                 Wt(c) = Conc(c) * CompDens / BDT.C.MW(c)
                 wm = wm + Wt(c)
                 DensMix = DensMix + Conc(c) * CompDens
@@ -351,6 +352,7 @@ Partial Module M40_FCH
         End If
         ' The stream is made a pure ConcPos stream on basis 1, so the ordinary stream model
         ' returns the density of that single component. ErrHandler undoes this.
+        CError = False
         BDT.ConcBas(BDT.MS(StrmPos)) = 1
         For c = 1 To BDT.C.n
             SetVarValue("C", BDT.MS(StrmPos), c, 0, InputVals)
@@ -454,7 +456,7 @@ ErrHandler:
     Public Function GetWStrmVisc(ByVal StrmPos As Integer, ByVal InputVals As Boolean, ByVal ToBasicSI As Boolean, ByRef Dens As Double, ByRef CError As Boolean) As Double
         Dim WVisc As Double, ConcBas As Integer, FlowBas As Integer, BalBas As Integer
         Dim ModelPos As Integer, T As Double, P As Double, x As Double
-        Dim Compound As TypeC, ELMm As TypeELM, AsIs As Boolean
+        Dim Compound As TypeC, ELMm As TypeELM, AsIs As Boolean, ConvError As Boolean
         Dens = 0
         ParamsS(StrmPos, ModelPos, T, P, x, InputVals, ToBasicSI)
         'UPGRADE_WARNING: Couldn't resolve default property of object BDT.SDens(StrmPos).Var. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
@@ -471,10 +473,11 @@ ErrHandler:
             BalBas = BDT.BalBas : FlowBas = BDT.FlowBas(StrmPos) : ConcBas = BDT.ConcBas(BDT.MS(StrmPos))
             BDT.BalBas = 1 : BDT.FlowBas(StrmPos) = 1
             RecalcStrmConcs(StrmPos, InputVals, ToBasicSI, CError)
+            ConvError = CError
             BDT.ConcBas(BDT.MS(StrmPos)) = 1
             AsIs = True
         End If
-325:    WVisc = GetStrmVisc(StrmPos, ModelPos, T, P, x, 0, Dens, CError, InputVals)
+325:    If Not ConvError Then WVisc = GetStrmVisc(StrmPos, ModelPos, T, P, x, 0, Dens, CError, InputVals)
         If AsIs Then
             BDT.FlowBas(StrmPos) = FlowBas : BDT.ConcBas(BDT.MS(StrmPos)) = ConcBas : BDT.BalBas = BalBas
             BDT.C = CloneObj(Compound) : ELM = CloneObj(ELMm)

@@ -98,6 +98,10 @@ Partial Module M40_FCH
         ' down, and the average uses what both steps leave.
         DissolveMixtures(StrmPos, InputVals, sxMole)
         WettingStream(StrmPos, InputVals, ToBasicSI, 0, 0.0#, CError, sxMole)
+        If CError Then
+            GetStrmMW = 0
+            Exit Function
+        End If
         CalcStreamMW(sxMole, MW, CError)
         GetStrmMW = MW
 
@@ -136,7 +140,7 @@ Partial Module M40_FCH
 
         ' The weighted sum is normalized, so fractions need not add up to one. Example: fractions
         ' 0.5 and 0.3 with MW 18 and 44 give 22.2 / 0.8 = 27.75.
-        MW = MW / SumMoleFract
+        If Not CError Then MW = MW / SumMoleFract
 
     End Sub
 #End Region
@@ -388,7 +392,7 @@ Partial Module M40_FCH
                         vi = GetInterpol(viSat, 1.0# / DensI, Tsp, PCE, P)
                     End If
                 End If
-                DensV = GetDensISteam(Tp, P, ErrNum)
+                DensV = GetDensISteam(Tp, PCE, ErrNum)
                 If ErrNum = 0 Then
                     If Not IsValMissing(DensV) Then
                         vv = GetInterpol(vvSat, 1.0# / DensV, Tsp, PCE, P)

@@ -135,7 +135,7 @@ Partial Module M40_FCH
                 If XE > 0.5 And CError = False Then
                     Call FindNearestEquiPoint(2, T, P, Quality) : CError = Quality > 0
                     If CError = False Then
-                        Quality = CalcSteam1X(P, Nothing, RhoP, Nothing, ViscP, Nothing, Nothing, Nothing, Nothing, Nothing)
+                        Quality = CalcSteam1X(P, Nothing, Nothing, RhoP, Nothing, ViscP, Nothing, Nothing, Nothing, Nothing)
                         CError = IsLEZero(ViscP) Or Quality > 0
                         If CError = False Then
                             Quality = CalcSteam2X(T, Nothing, Nothing, RhoT, Nothing, ViscT, Nothing, Nothing, Nothing, Nothing)

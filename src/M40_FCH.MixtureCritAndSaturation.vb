@@ -869,7 +869,7 @@ L0:
 
   ''' <summary>
   ''' Moves (t, P) into region intReg (1 or 2) when RegionASME97 puts it elsewhere. t and P change
-  ''' only when a candidate from the stepped search is accepted. ErrNum is 0 when the point is
+  ''' only when a candidate is accepted. ErrNum is 0 when the point is
   ''' already inside or a candidate is accepted, and the saturation call's code when that call
   ''' fails.
   ''' </summary>
@@ -927,7 +927,11 @@ L0:
 
     End If
 
-    If ErrNum = 0 Then Exit Sub
+    If ErrNum = 0 Then
+      t = tmp1
+      P = tmp2
+      Exit Sub
+    End If
 
     Count = 25
 

@@ -175,14 +175,20 @@ Partial Module M40_FCH
             Next
             Dim phSt As Boolean
             ' BDT.C.OutV is copied before DissolveMixtureC and restored at the end. Early returns
-            ' below leave it as DissolveMixtureC set it.
+            ' below restore it as well.
             DissolveMixtureC(StrmPos, False, phSt)
             If Not phSt Then CopyMatr(OutV, BDT.C.OutV)
             Dim ArrMix() As Double = {}
-            If Not IsMoleFractOK(StrmPos, InputVals, ToBasicSI, T, P, 0.0#, ArrMix, CError) Then Return 0#
+            If Not IsMoleFractOK(StrmPos, InputVals, ToBasicSI, T, P, 0.0#, ArrMix, CError) Then
+                CopyMatr(OutV, BDT.C.OutV)
+                Return 0#
+            End If
             CError = True
             DtbTpPos = GetMixTypeNum(StrmPos, ArrMix, DtbPos)
-            If DtbPos = 0 Then Return 0#
+            If DtbPos = 0 Then
+                CopyMatr(OutV, BDT.C.OutV)
+                Return 0#
+            End If
             Dim Res As Boolean = False
             Select Case DtbTpPos
 
@@ -198,10 +204,10 @@ Partial Module M40_FCH
                 Case Else
                     ErrBeep()
             End Select
-            ' A failed or unmatched branch only zeroes the result; CError is still cleared below.
+            ' A failed or unmatched branch zeroes the result; CError is then set below.
             If Not Res Then GetEnthIGas = 0#
             CopyMatr(OutV, BDT.C.OutV)
-            CError = False
+            CError = Not Res
         End If
 
     End Function

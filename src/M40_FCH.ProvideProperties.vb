@@ -628,7 +628,7 @@ Partial Module M40_FCH
                     ProvideCompCRT(MixComps(i - 1, 0), i, cnn, utpCRTmix(j))
                     utpCRTmix(j).CName(i) = MixComps(i - 1, 0)
                     utpCRTmix(j).xMole(i) = Val(PutDot(MixComps(i - 1, 1)))
-                    utpCRTmix(j).MW(i) = Val(MixComps(i - 1, 2))
+                    utpCRTmix(j).MW(i) = Val(PutDot(MixComps(i - 1, 2)))
                     'revision 24-12-2013
                     utpCRTmix(j).cPos(i) = LookForCompCounter(MixComps(i - 1, 0), utpCRTmix(j).CTp(i))
 

@@ -27,7 +27,7 @@ Partial Module M41_FCH2
 
         cr = GetVectorIdx(1, strCName, BDT.C.DtbID)
         BaseID = Trim(Str(BDT.C.DtbPos(cr)))
-        If BaseID = Str(0) Then Exit Sub
+        If BaseID = Trim(Str(0)) Then Exit Sub
         ' CTp is passed ByVal, so the type read here steers only this routine and does not reach
         ' the caller.
         CTp = BDT.C.DtbTp(cr)
@@ -316,7 +316,7 @@ Partial Module M41_FCH2
         If Val(FCH.Arr(0, 0)) = 0 Then
             Sql = GetCompNameSQL(CCounter)
             LoadFCH(Sql, CnmArr)
-            CTp = Val(CnmArr(0, 1))
+            If UBound(CnmArr, 2) > 0 Then CTp = Val(CnmArr(0, 1)) Else CTp = 0
             CName = Trim(CnmArr(0, 0))
         Else
             If Not IsCompInArray(CCounter, 0, 0, CName, CTp, 0, 0) Then ErrBeep()
@@ -338,7 +338,7 @@ Partial Module M41_FCH2
         If Val(FCH.Arr(0, 0)) = 0 Then
             x = GetCompTypeSQL(strCCounter)
             LoadFCH(x, CTypeData)
-            CName = Trim(CTypeData(0, 1))
+            If UBound(CTypeData, 2) > 0 Then CName = Trim(CTypeData(0, 1)) Else CName = ""
             GetCompType_old = Val(CTypeData(0, 0))
         Else
             If Not IsCompInArray(strCCounter, 0, 0, CName, GetCompType_old, 0, 0) Then
@@ -569,6 +569,7 @@ ErrorHandl:
             M98_ADONET.ReadArray(cnn, SqlTxt, rfch, True)
         Next n
         ViewElapsedTime(CName, startTime)
+        cnn.Dispose()
     End Sub
 
     Sub TestujRychlostCteni2(ByVal CName As String)
@@ -583,6 +584,7 @@ ErrorHandl:
             rfch = LookForCompElements(cnn, CName)
         Next n
         ViewElapsedTime(CName, startTime)
+        cnn.Dispose()
     End Sub
 
 End Module

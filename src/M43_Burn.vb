@@ -67,6 +67,7 @@ Module M43_Burn
                 End If
 
                 If IsLEZero(dblMW) Then Return False
+                ErrNum = 0
                 ' When iCT is 1 or more, the flue-gas vector is per 100 mass units, so /100*MW
                 ' converts it to per mole. Example: -500 per 100 at MW 16 gives -80.
                 If iCT >= 1 Then
@@ -435,8 +436,8 @@ L0:
         Dim iComp As Integer
         Dim iCount As Integer
 
-        ' The return value is not assigned anywhere else here. Exceptions are swallowed, and a
-        ' nonzero value at Finally resets the outputs.
+        ' Besides the handler below, the return value is not assigned here. Exceptions are
+        ' swallowed with a nonzero result, and a nonzero value at Finally resets the outputs.
         ProvideELM(ReadTaskFuelElems)
 
         Try
@@ -472,7 +473,7 @@ L0:
                 ReDim Preserve strElem(iCount), dblEFract(iCount), dblAW(iCount)
             End If
         Catch ex As Exception
-
+            ReadTaskFuelElems = 1
         Finally
             If ReadTaskFuelElems <> 0 Then
                 ReDim strElem(0), dblEFract(0), dblAW(0)

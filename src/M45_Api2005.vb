@@ -1104,6 +1104,7 @@ L0:
       CName = GetApiName(CNAMEin)
       Dim PC As Double = 0, VC As Double = 0, ZC As Double = 0, AF As Double = 0
       ErrNum = ReadTabCrit(2, CName, TCin, PC, VC, ZC, AF)
+      If ErrNum <> 0 Then Return ErrNum
     End If
 
     l = Len(CNAMEin)
@@ -1300,8 +1301,11 @@ L0:
     Dim ErrNum As Short = 0
 
     PROC2B3_1(IUin, MeABPin, SpGrIn, API, MW, ErrNum)
+    If ErrNum <> 0 Then GoTo L0
     PROC4D3_1(IUin, OUin, MeABPin, SpGrIn, PC, ErrNum)
+    If ErrNum <> 0 Then GoTo L0
     PROC4D4_1(IUin, OUin, MeABPin, SpGrIn, TC, ErrNum)
+    If ErrNum <> 0 Then GoTo L0
 
     PROC8D1_6(IUin, OUin, Tin, Pin, PC, TC, MW, IBP, DLout, DGout, ErrNum)
 L0:

@@ -604,7 +604,7 @@ Error_Handler:
 
 		   T_pre = T
 		   Call VectCopy(x0, x_pre, 1, BDT.C.n)
-		   Call VectCopy(x0, y_pre, 1, BDT.C.n)
+		   Call VectCopy(y0, y_pre, 1, BDT.C.n)
 		   ReDim k0_pre(BDT.C.n)
 		   Call kCalcul(MezNasyc, T_pre, P, k2, x_pre, y_pre, k0_pre, Sum1)
 
@@ -613,7 +613,7 @@ Error_Handler:
 		   T_nast = T_pre * 1.001
 		   ReDim k0_nast(BDT.C.n)
 		   Call VectCopy(x0, x0_nahr, 1, BDT.C.n)
-		   Call VectCopy(x0, y0_nahr, 1, BDT.C.n)
+		   Call VectCopy(y0, y0_nahr, 1, BDT.C.n)
 		   Call kCalcul(MezNasyc, T_nast, P, k2, x0_nahr, y0_nahr, k0_nast, Sum2)
 		   ' Secant step on the sum residual using a 0.1% temperature perturbation. At T_pre 350
 		   ' K, T_nast is 350.35 K; with Sum1 1.05 and Sum2 1.04 the step is +1.75 K.
@@ -673,6 +673,15 @@ Error_Handler:
 	          PodilPar = 1.0
 	          Pom_D = -0.1
 	          T = tRB
+	          ' Equal bubble and dew temperatures leave no interior temperature; the split then
+	          ' follows from the saturated enthalpies at that temperature.
+	          If tBV >= tRB Then
+	             PodilPar = (eNastPocTmp - eBV) / (eRB - eBV)
+	             NastKap = (1 - PodilPar) * NastCelk
+	             NastPar = NastCelk - NastKap
+	             Call hCalcul(RovnSyst, T, P, XC, xk, xp, y0, NastCelk, NastKap, NastPar, Dummy, eNast, eNastKap, eNastPar, InputVals, ToBasicSI)
+	             Exit Sub
+	          End If
 	          Do
 			     Do
 	                tNast = T + Pom_D
@@ -1752,6 +1761,7 @@ Error_Handler:
 	          End If
 		   End If
 		Next
+		Connection.Dispose()
 
 	End Sub
 

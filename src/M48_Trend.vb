@@ -357,7 +357,7 @@ Module M48_Trend
 
 		'cycle thgough the vectors
 		p = 0
-		For j = 1 To UBound(TR)
+		For j = 1 To UBound(TR) + 1
 			'skip "short" tags, as requested
 			If TR(j - 1).PointCount > lngMin Then
 				p = p + TR(j - 1).PointCount
@@ -409,7 +409,7 @@ Module M48_Trend
 			Select Case TU1
 				Case Is < InitDte
 					'keeping time and values on the left side
-					TU0 = TU1
+					TU0 = TU1 : Temp = Double.NaN : QMin = Double.NaN
 					If Not IsNothing(utpTR.Arr(1, i)) AndAlso IsAppDbl(utpTR.Arr(1, i).ToString, Dbl) Then Temp = Dbl
 					If Not IsNothing(utpTR.Arr(2, i)) AndAlso IsAppDbl(utpTR.Arr(2, i).ToString, Dbl) Then QMin = Dbl
 				' A point exactly on the edge is kept as it is, and clearing TU0 stops an
@@ -804,7 +804,9 @@ Module M48_Trend
 		Next
 
 		'some initial preparations
-		k = 0 : jlb = m + 1 : jub = -1 : j = 0 : Res2(j) = "0"
+		k = 0 : jlb = m + 1 : jub = -1
+		For j = 0 To m : Res2(j) = "0" : Next
+		j = 0
 		For e = 1 To UBound(TR) + 1
 			Dim ObjTreCpy As TypeTR
 			' CH is a module-level work variable; it is set back to TR_Init after the loop.

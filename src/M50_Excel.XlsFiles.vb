@@ -28,6 +28,9 @@ wbTemplate As Workbook, xlWbs As Workbooks, xlApp As Application)
         End Try
         Try
             xlWbs.Close()
+        Catch
+        End Try
+        Try
             RCO(xlWbs)
             xlWbs = Nothing
         Catch
@@ -49,7 +52,7 @@ wbTemplate As Workbook, xlWbs As Workbooks, xlApp As Application)
                 RCCnt = Marshal.ReleaseComObject(obj)
             Loop While (RCCnt > 0)
 
-            MsgBox("Final Released obj # " & RCCnt)
+            If Not TSK.AutoMode AndAlso Not TSK.DLLMode Then MsgBox("Final Released obj # " & RCCnt)
         Catch e As Exception
             MsgBox("Error releasing object" & e.ToString())
             obj = Nothing

@@ -35,9 +35,8 @@ Partial Module M50_Excel
 
         For R = 0 To Rows
             Arr(R, 0) = "R" & R
-            Arr(R, 1) = Matrix2D(R, 0)
-            For C = 2 To Cols
-                Arr(R, C) = Matrix2D(R, C - 2)
+            For C = 1 To Cols - 1
+                Arr(R, C) = Matrix2D(R, C - 1)
             Next
         Next
 

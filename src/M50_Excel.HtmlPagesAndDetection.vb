@@ -104,7 +104,7 @@ Partial Module M50_Excel
           ' text but are still right-aligned.
           If strFrm(ii + 1) Like "*0*" Then
             strVal = vntValArr(i, ii)
-            If IsAppDbl(strVal, VntVal) Then strVal = Str(Format(VntVal, strFrm(ii + 1)))
+            If IsAppDbl(strVal, VntVal) Then strVal = Format(VntVal, strFrm(ii + 1))
             vntValArr(i, ii) = "<td style='text-align: right'>" & strVal & "</td>"
           Else
             vntValArr(i, ii) = "<td style='text-align: right'>" & vntValArr(i, ii) & "</td>"

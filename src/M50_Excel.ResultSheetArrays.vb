@@ -370,6 +370,7 @@ Partial Module M50_Excel
                     For Phs = 1 To BDT.RNode.NR(RID)
                         ii = ii + 1
                         j = GetNReacPos(RID, SOS(Phs - 1, 0))
+                        i1 = BDT.RNode.Reac(RID, j)
 
                         'Vodjenje IDL i unit se sa ovog mesta
                         utpEX.NmC = BDT.Reac.ID(BDT.RNode.Reac(RID, j))       'Component sheet

@@ -25,6 +25,8 @@ L0:
             Call CreateExcel(G_Excel, "") 'QUESTION - could be any Excel error
             objWkb = G_Excel.Application.Workbooks.Add
         Case Else
+            G_Excel.Application.SheetsInNewWorkbook = iSheets
+            Err.Raise(Err.Number, Err.Source, Err.Description)
         End Select
     End Sub
 
@@ -136,7 +138,7 @@ L0:
             Dim ValSub(-1, -1) As Object
             CopyMatr(ValArr, ValSub, iFrom, iTo)
             With G_Wkb.Worksheets(strSheet)
-                With .Range(.Cells(iRowStart, iColStart), .Cells(iRowStart, iColStart).Offset(iTo, iCols))
+                With .Range(.Cells(iRowStart, iColStart), .Cells(iRowStart, iColStart).Offset(iTo - iFrom, iCols))
                     .Select()
                     G_Wkb.Application.Selection.Value = ValSub
                 End With

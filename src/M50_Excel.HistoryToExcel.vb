@@ -18,9 +18,10 @@ Partial Module M50_Excel
         ' plus one.
         Dim vGP() As Integer = {14, 13, 12, 11, 10, 9, 8, 7, 6, 5, 4, 3, 2, 1, 0}
 
-        ' Sheet capacity is 14 * 4 = 56 entries. The component and reaction loops add one sheet
+        ' Sheet capacity counts the fixed types plus the component and reaction sheets, times 4.
+        ' The component and reaction loops add one sheet
         ' per component or reaction and value kind, beyond the fixed types.
-        Dim nMaxSht As Integer = UBound(vGP) * 4
+        Dim nMaxSht As Integer = (UBound(vGP) + 2 * BDT.C.n + BDT.Reac.n) * 4
         Dim vTitle() As String = Nothing, vSheet() As String = Nothing
         Dim aaFrm()() As String = Nothing, aaCol()() As String = Nothing
         Dim aaArr2D()(,) As String = Nothing

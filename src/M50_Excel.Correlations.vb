@@ -189,11 +189,12 @@ Partial Module M50_Excel
     '---------------------------------------------
     For intV = 0 To UBound(strVar2, 1)
       ' Maps each row to the compacted position of the caller's variable, so rows follow strVarID
-      ' order. A miss only beeps.
+      ' order. A miss beeps and marks the row with -1.
       intV2 = GetVarVectorIdx(0, strVarID(intV), strVar2)
       If intV2 > -1 Then
         intIdxG(intV) = GetVarVectorIdx(0, strVarID(intV), strVar2)
       Else
+        intIdxG(intV) = -1
         Call ErrBeep()
       End If
     Next

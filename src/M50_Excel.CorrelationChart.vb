@@ -16,7 +16,7 @@ Partial Module M50_Excel
     Public Sub CorrelationsToExcel2(ByRef Frm As Form, strTitle As String, strSheet As String, strCol() As String, strFrm() As String, ByRef vntArr2D(,) As String, Optional ByVal HeadLines As Int32 = 7)
 
         'Excel General: Прорекционируване от EPPlus
-        Call CorrelationsToEPPlus(Frm, strTitle, strSheet, strCol, strFrm, vntArr2D, 7)
+        Call CorrelationsToEPPlus(Frm, strTitle, strSheet, strCol, strFrm, vntArr2D, HeadLines)
         Exit Sub
 
         On Error GoTo ErrorExit

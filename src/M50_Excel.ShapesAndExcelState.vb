@@ -64,7 +64,7 @@ Partial Module M50_Excel
         sngB = (sngH - sngR) / 2
 
         ' The formatting below acts on objExc.Selection, so this shape must be the one selected.
-        objExc.ActiveSheet.Shapes.AddShape(xlOval, sngX + sngA * 2, sngY + sngB * 2, sngR, sngR).Select
+        objExc.ActiveSheet.Shapes.AddShape(xlOval, sngX + sngA, sngY + sngB, sngR, sngR).Select
 
         With objExc.Selection.ShapeRange
             .Fill.Visible = True
@@ -113,7 +113,9 @@ Partial Module M50_Excel
         Try
             Dim rkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot
             rkey = rkey.OpenSubKey("Excel.Application")
-            Return (rkey IsNot Nothing)
+            If rkey Is Nothing Then Return False
+            rkey.Close()
+            Return True
         Catch ex As Exception
         End Try
 
@@ -355,7 +357,7 @@ ErrorHandling:
         objWB = Nothing
         objWB0 = Nothing
         CloseWBooks(objExc)
-        objExc.Quit()
+        If objExc IsNot Nothing Then objExc.Quit()
         CloseObject(objExc)
         Exit Sub
 

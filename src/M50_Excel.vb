@@ -265,9 +265,9 @@ Partial Module M50_Excel
 
         Dim strCSVnam As String
         ' ".XLSX" must be replaced before ".XLS": "A.XLSX" gives "A.CSV", the other order would
-        ' give "A.CSVX". Replace is case-sensitive, so only upper-case extensions are mapped.
-        strCSVnam = strCnnEXC.Replace(".XLSX", ".CSV")
-        strCSVnam = strCSVnam.Replace(".XLS", ".CSV")
+        ' give "A.CSVX". Replace compares as text, so extensions in any case are mapped.
+        strCSVnam = Replace(strCnnEXC, ".XLSX", ".CSV", 1, -1, CompareMethod.Text)
+        strCSVnam = Replace(strCSVnam, ".XLS", ".CSV", 1, -1, CompareMethod.Text)
         Call SaveTableToCSVFile(dstEXCEL.Tables(0), strCSVnam)
         'reload csv file in excel worksheet
         G_Wkb.Application.ActiveWorkbook.Sheets(strVTAB).Cells.Select()
@@ -276,7 +276,7 @@ Partial Module M50_Excel
         Call CSVFileToExcel(strCSVnam, G_Wkb.Application.ActiveWorkbook.Sheets(strVTAB), True)
 		
 		Try
-            ' A failed save is only kept in strMess; blnSuccess is still set to True below.
+            ' A failed save is kept in strMess, which leaves blnSuccess False below.
             G_Wkb.Application.ActiveWorkbook.SaveAs(strCnnEXC, Excel.XlFileFormat.xlOpenXMLWorkbook, _
                 System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, _
                 Excel.XlSaveAsAccessMode.xlNoChange, System.Reflection.Missing.Value, System.Reflection.Missing.Value, System.Reflection.Missing.Value, _
@@ -299,7 +299,7 @@ Partial Module M50_Excel
         Dtm.Finish = Now
         strOra_VAR = GetTimeSpan(Dtm.start, Dtm.Finish, 0)
 
-        blnSuccess = True
+        blnSuccess = (strMess Is Nothing)
 
     End Sub
 
@@ -604,7 +604,7 @@ L0:
 		Call KillFile(strPath & FileName & ".XLS")
 		
 		G_Wkb.Application.DisplayAlerts = False
-		Call SaveBookAs(G_Wkb, strPath & FileName & ".XLS", 51, "", "")
+		Call SaveBookAs(G_Wkb, strPath & FileName & ".XLS", Excel.XlFileFormat.xlExcel8, "", "")
 		G_Wkb.Application.DisplayAlerts = True
 
         Call MessBar(frmGUI, "", 4)

@@ -53,14 +53,16 @@ Module M51_SQLite
     '---------------------------------------------------------------------
     Public Sub CheckSQLiteVersion()
         ' There is no Try here, so a failure to open or query reaches the caller.
-        Dim sqlConnection1 As New SqliteConnection("Data Source=:memory:")
-        Dim Result As Object
+        Using sqlConnection1 As New SqliteConnection("Data Source=:memory:")
+            Dim Result As Object
 
-        sqlConnection1.Open()
-        Dim cmd As SqliteCommand = sqlConnection1.CreateCommand
-        cmd.CommandText = "SELECT sqlite_version(); "
-        Result = cmd.ExecuteScalar
-        MessageBox.Show(Result.ToString)
+            sqlConnection1.Open()
+            Using cmd As SqliteCommand = sqlConnection1.CreateCommand
+                cmd.CommandText = "SELECT sqlite_version(); "
+                Result = cmd.ExecuteScalar
+                MessageBox.Show(Result.ToString)
+            End Using
+        End Using
     End Sub
     '---------------------------------------------------------------------
     ' kontrola, zda nacteni listu nevraci chybu
@@ -82,6 +84,9 @@ Module M51_SQLite
                 Catch ex As Exception
                     msg = ex.Message
                 Finally
+                    If xlPackage IsNot Nothing Then
+                        xlPackage.Dispose()
+                    End If
                     If Not (cn Is Nothing) Then
                         cn.Close()
                         cn.Dispose()
@@ -500,7 +505,7 @@ Module M51_SQLite
             KillFile(File2Kill)
         End If
         ' No tags means no usable values, so blnSuccess becomes False.
-        If SourceTags.Length = 0 Then SourceVals = Nothing
+        If SourceTags Is Nothing OrElse SourceTags.Length = 0 Then SourceVals = Nothing
         blnSuccess = (SourceVals IsNot Nothing)
         If blnSuccess Then
             Dim Rows = SourceVals.GetUpperBound(0)

@@ -42,13 +42,13 @@ Module M52_ExcelXML
             Dim strSheetName As String = vSheet(i)
 
             Dim strTmpSheet As String = strXMLsheet
-            strTmpSheet = strTmpSheet.Replace("<#MYSHEETNAME>", strSheetName)
+            strTmpSheet = strTmpSheet.Replace("<#MYSHEETNAME>", System.Security.SecurityElement.Escape(strSheetName))
             strTmpSheet = strTmpSheet.Replace("<#MYSPAN>", strSpan)
             strTmpSheet = strTmpSheet.Replace("<#MYRECON>", strAppCapt)
             strTmpSheet = strTmpSheet.Replace("<#MYTIME>", strTimCapt)
             strTmpSheet = strTmpSheet.Replace("<#MYUSER>", strUsrCapt)
-            strTmpSheet = strTmpSheet.Replace("<#MYTASK>", strRecCapt)
-            strTmpSheet = strTmpSheet.Replace("<#MYTITLE>", strTitle)
+            strTmpSheet = strTmpSheet.Replace("<#MYTASK>", System.Security.SecurityElement.Escape(strRecCapt))
+            strTmpSheet = strTmpSheet.Replace("<#MYTITLE>", System.Security.SecurityElement.Escape(strTitle))
 
             Dim iRow1col As Integer = -1
             If Not IsNothing(aaArr2D(i)) Then iRow1col = aaArr2D(i).GetUpperBound(0)
@@ -97,8 +97,12 @@ Module M52_ExcelXML
                     ElseIf CStr(aaFrm(i)(k + 1)) Like "yyyy*" AndAlso strCellVal <> "" Then
                         ' Only the hour survives, since minutes and seconds are always written as
                         ' 00. For example, 14:37 becomes 14:00.
-                        strCellVal = CDate(strCellVal).ToString("yyyy-MM-ddTHH:00:00.000")
-                        strTmpCells += strXMLcellD2.Replace("<#MYVAL>", strCellVal)
+                        Try
+                            strCellVal = CDate(strCellVal).ToString("yyyy-MM-ddTHH:00:00.000")
+                            strTmpCells += strXMLcellD2.Replace("<#MYVAL>", strCellVal)
+                        Catch ex As Exception
+                            strTmpCells += strXMLcellT2.Replace("<#MYVAL>", strCellVal)
+                        End Try
                     ElseIf IsNumeric(strCellVal) OrElse _
                            IsNumeric(strCellVal.Replace(".", GetDelim())) Then
                         strTmpCells += strXMLcellN.Replace("<#MYVAL>", strCellVal.Replace(",", "."))
@@ -166,7 +170,7 @@ Module M52_ExcelXML
             ' History sheets always use this fixed title. Sheet titles are not passed in.
             Dim strTitle As String = Msg(1796)
             Dim strSpan As String = "1"
-            If Not IsNothing(aaArr2D(i)) Then strSpan = aaArr2D(i).GetUpperBound(0).ToString
+            If Not IsNothing(aaArr2D(i)) Then strSpan = aaArr2D(i).GetUpperBound(1).ToString
             Dim strSheetName As String = vSheet(i)
 
             Dim strTmpSheet As String = strXMLsheet
@@ -372,7 +376,7 @@ Module M52_ExcelXML
                         strTmpRow2 += strXMLcellT1.Replace("<#MYVAL>", strCellVal.Substring(aIdx(0) + 1))
                     Else
                         strTmpRow1 += GetXMLCellT3Template().Replace("<#MYVAL>", strCellVal.Substring(0, aIdx(0)))
-                        If IsNumeric(strCellVal) Then
+                        If IsNumeric(strCellVal.Substring(aIdx(0) + 1)) Then
                             strTmpRow2 += strXMLcellN.Replace("<#MYVAL>", strCellVal.Substring(aIdx(0) + 1))
                         Else
                             strTmpRow2 += strXMLcellT2.Replace("<#MYVAL>", strCellVal.Substring(aIdx(0) + 1))

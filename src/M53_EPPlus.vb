@@ -44,7 +44,7 @@ Module M53_EPPlus
             Dim worksheet As ExcelWorksheet
 
             ' Access first sheet
-            worksheet = package.Workbook.Worksheets(0)
+            worksheet = package.Workbook.Worksheets(1)
 
             ' Going through rows and columns
             Dim rowCount As Integer = worksheet.Dimension.Rows
@@ -145,7 +145,7 @@ Module M53_EPPlus
             ws.Cells("A3").Value = "B"
             ws.Cells("B3").Value = 20
             ws.Cells("A4").Value = "C"
-            ws.Cells("C4").Value = 30
+            ws.Cells("B4").Value = 30
 
             ' Filter
             ws.Cells("A1:B1").AutoFilter = True
@@ -298,7 +298,7 @@ Module M53_EPPlus
 
         ' Convert degrees to radians
         Dim angleRad As Double = angleDeg * Math.PI / 180.0
-        Dim sngLenght As Double = Math.Sqrt((sngT4 - sngT1) ^ 2 + (sngW4 - sngW1) ^ 2)
+        Dim sngLenght As Double = Math.Sqrt((sngT4 - sngT1) ^ 2 + (sngL4 - sngL1) ^ 2)
         Dim wp As Integer = CInt(sngLenght * Math.Cos(angleRad))
         Dim hp As Integer = CInt(sngLenght * Math.Sin(angleRad))
 
@@ -458,6 +458,13 @@ Module M53_EPPlus
         ' More data tables in one EXCEL file
         Using package As New ExcelPackage()
             Dim soubory As New Dictionary(Of String, DataTable)
+            ' Adding tables
+            Dim tab1 As DataTable = dt(0)
+            Dim tab2 As DataTable = dt(1)
+            Dim tab3 As DataTable = dt(2)
+            soubory.Add("Prodeje", tab1)
+            soubory.Add("Zakaznici", tab2)
+            soubory.Add("Produkty", tab3)
             If dt.Count > 2 Then
                 Dim listName As String = "Obsah"
                 Dim wsList As ExcelWorksheet = package.Workbook.Worksheets.Add(listName)
@@ -468,13 +475,6 @@ Module M53_EPPlus
                     i = i + 1
                 Next
             End If
-            ' Adding tables
-            Dim tab1 As DataTable = dt(0)
-            Dim tab2 As DataTable = dt(1)
-            Dim tab3 As DataTable = dt(2)
-            soubory.Add("Prodeje", tab1)
-            soubory.Add("Zakaznici", tab2)
-            soubory.Add("Produkty", tab3)
             '------------------------------------------------------------
             For Each kvp In soubory
                 ' Create new sheet with a data table
@@ -891,7 +891,7 @@ Module M53_EPPlus
             GC.WaitForPendingFinalizers()
             GC.Collect()
 
-            StartExcelViewer(G_Exc.FullNameXLSX, ".XLSX")
+            StartExcelViewer(FullNameXLSX, ".XLSX")
         End Using
     End Sub
 
@@ -1584,7 +1584,7 @@ Module M53_EPPlus
                 ' loading.
                 If k > -1 Then
                     For f = 0 To k
-                        vntFrm = Sheet.Cells(HeadLines + 1, 1).Offset(pr(1, f), pr(0, f))
+                        vntFrm = Sheet.Cells(HeadLines + 1, 1).Offset(pr(0, f) - 1, pr(1, f))
                         RangeName = String.Format("{0}:{1}", vntFrm, vntFrm)
                         Sheet.Cells(RangeName).Value = ""
                     Next
@@ -1802,16 +1802,16 @@ Module M53_EPPlus
         Select Case dblPerc
             Case Is >= 0.99
                 'Need full value for 100% lengths.
-                aVal = dblVal
+                aVal = dblPerc
             Case Is >= 0.9
                 'Need bars to be a length of 50% (90/180).  
-                aVal = dblVal * 2
+                aVal = dblPerc * 2
             Case Is >= 0.8
                 'Need bars to be a length of 33% (90/270).
-                aVal = dblVal * 3
+                aVal = dblPerc * 3
             Case Is >= 0.6
                 'Need bars to be a length of 25% (90/360).
-                aVal = dblVal * 4
+                aVal = dblPerc * 4
             Case Else
                 ' No Color for lower values.
                 ErrBeep()
@@ -2194,7 +2194,7 @@ Module M53_EPPlus
                 ReDim Preserve strArr(3)
                 Dim strRepo As String
                 With ws
-                    If .Cells("B3").Value Is "#D:BTS" Then
+                    If CStr(.Cells("B3").Value) = "#D:BTS" Then
                         .Cells("A1").Value = GetAppCapt(True)
                         .Cells("A2").Value = GetTaskCapt(True, False)
                         If Trim(BDT.BalTime2) <> "" Then .Cells("A3").Value = Msg(482, -1) & ": "
@@ -2386,6 +2386,7 @@ Module M53_EPPlus
                 HelpC = HelpA
                 If G_SelGroup(HelpC - 1) Then
                     G_SeriousErr = False
+                    ErrNum = 0
                     If G_CurForm IsNot Nothing Then
                         G_Books0.SetSelected(HelpC - 1, True)
                     End If
@@ -2440,11 +2441,12 @@ Module M53_EPPlus
                                     UnlockEPPlusSheet(ws, PassBDT)
                                     '
                                     Try
-                                        ' Any error is swallowed, so the sheet is always locked
-                                        ' again with the same password.
+                                        ' Any error is caught and counted in ErrNum, so the sheet
+                                        ' is always locked again with the same password.
                                         Call GenerateReport(ws, ErrNum)
                                     Catch ex As Exception
                                         Dim virt As String = ex.Message
+                                        ErrNum = ErrNum + 1
                                     End Try
 
                                     LockEPPlusSheet(ws, PassBDT)
@@ -2530,10 +2532,10 @@ Module M53_EPPlus
                         WVal(cellRFR, -1, -1, GetTaskCapt(True, False), 1.0)
                     End If
                     If BDT.BalTime2 <> "" Then
-                        ' Addr receives the interval text, or "N" when BDT.BalTime2 is empty.
-                        cellRFR.Addr = GetBalInterval2(BDT.BalTime2)
+                        ' The cell receives the interval text, or "N" when BDT.BalTime2 is empty.
+                        cellRFR.Addr.Value = GetBalInterval2(BDT.BalTime2)
                     Else
-                        cellRFR.Addr = "N"
+                        cellRFR.Addr.Value = "N"
                     End If
                 ' Days of the period across columns, oldest first. With the period ending on the
                 ' 10th and a length of 3: the 8th, 9th and 10th in columns 0 to 2.
@@ -3176,6 +3178,7 @@ Module M53_EPPlus
                     Catch ex As Exception       ' # error for 64b
                         RestoreCursor()
                         G_Failed = True
+                        NewInstance.Quit()
                         GetSheetVector = Nothing
                         Exit Function
                     End Try
@@ -3192,6 +3195,7 @@ Module M53_EPPlus
                     TheWrkBook.Saved = True
                     TheWrkBook.Close()
                     TheWrkBook = Nothing
+                    NewInstance.Quit()
                     NewInstance = Nothing
                 ElseIf ext = ".XML" Then
                     XMLSheetVector(TheFullName, SheetNames)

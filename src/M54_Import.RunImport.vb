@@ -84,7 +84,7 @@ Partial Module M54_Import
                                     Exit For
                                 End If
                             Next : If iCol < 0 Then Return True
-                        ElseIf nn > 2 Then
+                        ElseIf nn > 2 AndAlso iCol <= strData.GetUpperBound(0) Then
                             lngTm = GetTimestamp(strData(iCol), blnTm)
                             If blnTm Then EnhanceVectorU(strTime, IsoDateTimeStr(lngTm))
                         End If
@@ -172,11 +172,11 @@ Partial Module M54_Import
             Else : GUI_ProgressBar(Frm, Idx + 1, SrcID.GetUpperBound(0) + 1)
             End If
 
-            ' Tp(0) and MError(0) are passed for every item; in history case 2, RunImport1 writes
-            ' the read type and error into the first entry.
+            ' Tp(Idx) and MError(Idx) are passed for every item; in history case 2, RunImport1 writes
+            ' the read type and error into the item's own entry.
             RunImport1(FromIdx, ImpTime2, SrcID(Idx), TagNm(Idx), RatePos(Idx), ConcPos(Idx), VarTP(Idx),
                        Tp(Idx), MValue(Idx), MError(Idx), MUnit(Idx), MinVal(Idx),
-                       LastVal(Idx), blnStop, Changed, SrcError, TagError, Tp(0), MError(0))
+                       LastVal(Idx), blnStop, Changed, SrcError, TagError, Tp(Idx), MError(Idx))
 
             APP_DoEvents()
             If blnStop Then Exit Sub

@@ -119,7 +119,7 @@ Partial Module M54_Import
                 If SumArr(R, j) Is Nothing Then SumArr(R, j) = ""
             Next j
             VarTP = SumArr(R, 0).ToString : TagNm = SumArr(R, 1).ToString
-            VarTP1 = ""
+            VarTP1 = "" : VarIdx = 0
             ' ParentDupl is true only for a nonblank tag of one of the listed types. Other rows
             ' are not read further.
             ParentDupl = (TagNm <> "")
@@ -143,10 +143,10 @@ Partial Module M54_Import
                 TagNm = SumArr(R, 1).ToString()
                 ErrDev = SumArr(R, 2).ToString()
                 ErrType = SumArr(R, 3).ToString()
-                MValue = SumArr(R, 4)
+                MValue = If(SumArr(R, 4).ToString() = "", 0.0, SumArr(R, 4))
                 ImpUnits = SumArr(R, 5).ToString()
-                SuppliedVal = SumArr(R, 6)
-                ReplicNum = SumArr(R, 7)
+                SuppliedVal = If(SumArr(R, 6).ToString() = "", 0.0, SumArr(R, 6))
+                ReplicNum = If(SumArr(R, 7).ToString() = "", 0.0, SumArr(R, 7))
                 MVal = SumArr(R, 8).ToString()
                 If VarTP = "V" Then
                     ' V rows ignore the unit column. "[1]" reduces to the unit "1" after the

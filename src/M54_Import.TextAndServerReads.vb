@@ -58,7 +58,7 @@ Partial Module M54_Import
         ' instead of the end time.
         If src.STAMP(Idx) = 0 Then DTM4 = GetBegDtm(DTM2)
 
-        strDTM2 = Format$(DTM4, "hh:mm:00")
+        strDTM2 = Format$(DTM4, "HH:mm:00")
         ' A daily balance always reads the midnight column.
         If BDT.BalStep = 1440 Then strDTM2 = "00:00:00"
 
@@ -128,7 +128,10 @@ Partial Module M54_Import
                         End If
                         If CDate(strDTM2) > CDate(strDT2) Then Exit Do
                     Else
+                        ' Other stamps have no averaging rule; the exact-match value, if any, is
+                        ' kept, as with an incompatible step.
                         ErrBeep()
+                        Exit Sub
                     End If
                 Loop
         End Select
@@ -470,8 +473,9 @@ L0:
                 End If
                 ShowError(Mess, "")
                 If Not (Frm Is Nothing) Then Frm.Refresh()
+                RepTr = BDT.ExpTarget
                 BDT = CType(CloneObj(BDT_Prev), TypeBDT)
-                BDT.ExpTarget = tmpBDT.ExpTarget
+                BDT.ExpTarget = RepTr
             Else
                 TSK.TaskChanged = False
                 ' A snapshot is taken before calculating, so every failure path below can restore

@@ -97,8 +97,8 @@ Partial Module M54_Import
       ' lets every row start from the state left by UseManualValues.
       Dim XBDT As TypeBDT = CType(CloneObj(BDT), TypeBDT)  ' remember BDT content
       '...................................................................
-      Try
-         For i As Integer = 0 To UBound(Grid2D)
+      For i As Integer = 0 To UBound(Grid2D)
+         Try
             If UBound(Grid2D) = 0 And Trim(Grid2D(0, 0)) = vbNullString Then Exit For
             Dim Tp As String = Grid2D(i, 6)
             Dim Str As Integer = Val(Grid2D(i, 7))
@@ -139,14 +139,14 @@ Partial Module M54_Import
             '................................................
             Dim X As Object = CloneObj(XBDT)
             BDT = CType(X, TypeBDT)
-         Next i
-         '...................................................................
-      Catch ex As Exception
-         ' Any exception skips the remaining rows, restores BDT and is swallowed without a
-         ' message.
-         Dim X As Object = CloneObj(XBDT)
-         BDT = CType(X, TypeBDT)
-      End Try
+         Catch ex As Exception
+            ' A row that throws is skipped with a beep; BDT is restored and the next row follows.
+            ErrBeep()
+            Dim X As Object = CloneObj(XBDT)
+            BDT = CType(X, TypeBDT)
+         End Try
+      Next i
+      '...................................................................
    End Sub
 
    '==================================================================================================

@@ -203,29 +203,34 @@ Partial Module M54_Import
 
         FileNum = FreeFile()
         FileOpen(FileNum, FilePath, OpenMode.Input)
+        Try
 
-        Do Until EOF(FileNum)
-            txtRow = LineInput(FileNum)
-            n9 += 1
-            ' The row is uppercased and its double quotes removed before splitting, so the header
-            ' match ignores case and tags come back uppercase.
-            txtRow = ReplaceCode(UCase(txtRow), Chr(34), "")
-            LineDemount(txtRow, vntTxtRow, BuffStr, "")
-            If n9 = 1 Then
-                ' The tag column is found by name in the first line, and 0 means it is absent; the
-                ' file is then closed and the result stays one empty cell.
-                n1 = GetVectorIdx(1, strTagCol, vntTxtRow)
-                If n1 = 0 Then
-                    FileClose(FileNum)
-                    Exit Sub
+            Do Until EOF(FileNum)
+                txtRow = LineInput(FileNum)
+                n9 += 1
+                ' The row is uppercased and its double quotes removed before splitting, so the header
+                ' match ignores case and tags come back uppercase.
+                txtRow = ReplaceCode(UCase(txtRow), Chr(34), "")
+                LineDemount(txtRow, vntTxtRow, BuffStr, "")
+                If n9 = 1 Then
+                    ' The tag column is found by name in the first line, and 0 means it is absent; the
+                    ' file is then closed and the result stays one empty cell.
+                    n1 = GetVectorIdx(1, strTagCol, vntTxtRow)
+                    If n1 = 0 Then
+                        FileClose(FileNum)
+                        Exit Sub
+                    End If
+                Else
+                    ' Blank lines add no tag.
+                    If txtRow <> "" Then
+                        EnhanceVectorU(StrTagVect, vntTxtRow(n1))
+                    End If
                 End If
-            Else
-                ' Blank lines add no tag.
-                If txtRow <> "" Then
-                    EnhanceVectorU(StrTagVect, vntTxtRow(n1))
-                End If
-            End If
-        Loop
+            Loop
+        Catch
+            FileClose(FileNum)
+            Throw
+        End Try
 
 
         FileClose(FileNum)

@@ -23,6 +23,7 @@ Partial Module M54_Import
                 k = -1
                 For i = 0 To UBound(ArrR, 1)
                     ArrR(i, j) = s(0)
+                    k = -1
                     Pos = GetVarPos(QTP, ArrR(i, 0), "")
                     If BDT.EnS(Pos) = 1 Then
                         ' Rows are matched by position in the grid, so the lookup here ignores Pos
@@ -38,9 +39,8 @@ Partial Module M54_Import
                         k = GetVarVectorIdx(0, VarTP.MF, G_OutOfExp)
                         ArrR(i, j) = s(BDT.OutOfExp(k))
                     End If
-                    ' The mark depends on k as last set. A row whose stream ID contains "&PZ"
-                    ' keeps k from an earlier row, and such a row before any lookup has k = -1 and
-                    ' gets an empty mark.
+                    ' The mark depends on k as set for this row. A row whose stream ID contains "&PZ"
+                    ' does no lookup, so k stays -1 and the row gets an empty mark.
                     If k < 0 Then
                         ArrR(i, j) = s(0)
                     Else

@@ -60,14 +60,14 @@ Partial Module M54_Import
             Case "X" : GetVarAbsError = BDT.X.AbsErr(Idx)
             Case "EPS" : GetVarAbsError = BDT.Eps.AbsErr(Idx)
             Case "V" : GetVarAbsError = BDT.A.AbsErr(Idx)
-            Case "QMIN" : GetVarAbsError = M64_Solver2.GetMinQ()
+            Case "QMIN" : GetVarAbsError = 0
 
-            Case "E", "Q" : GetVarAbsError = BDT.Exch.Q(Idx)
-            Case "HTC" : GetVarAbsError = BDT.Exch.HTC(Idx)
+            Case "E", "Q" : GetVarAbsError = 0
+            Case "HTC" : GetVarAbsError = 0
 
-            Case "NR", "RE" : GetVarAbsError = BDT.RNode.RExt(Idx, Idx2)
+            Case "NR", "RE" : GetVarAbsError = 0
 
-            Case "UE", "UDE", "UF" : GetVarAbsError = BDT.UDE.Used(Idx)
+            Case "UE", "UDE", "UF" : GetVarAbsError = 0
 
             Case "SP" : GetVarAbsError = BDT.T.AbsErr(Idx)
             Case "ST" : GetVarAbsError = BDT.P.AbsErr(Idx)

@@ -74,7 +74,7 @@ Partial Module M54_Import
             Case "RE"
                 Dim RDesc = BDT.Reac.Desc(BDT.RNode.Reac(Idx, Idx2))
                 If Trim(RDesc) = "" Then RDesc = Msg(105, -1) & " " & BDT.Reac.ID(BDT.RNode.Reac(Idx, Idx2))
-                Dim SID = Msg(50, -1) & " " & BDT.Node.ID(Idx)
+                Dim SID = Msg(50, -1) & " " & BDT.Node.ID(BDT.RNode.Node(Idx))
                 GetVarDesc2 = RDesc & " [" & SID & "]"
             Case Else
                 GetVarDesc2 = GetVarDesc(VarTP, Idx, Idx2)

@@ -36,9 +36,9 @@ Partial Module M54_Import
 			Case "E"
 				strDesc = Msg(542, -1)
 			Case "HTC"
-				Call Msg(1104, -1) 'Temperature
+				strDesc = Msg(1104, -1) 'Heat transfer coefficient
 			Case "Q"
-				Call Msg(1787, -1) 'Heat Power
+				strDesc = Msg(1787, -1) 'Heat Power
 			Case "N"
 				strDesc = Msg(50, -1) 'NRE_Node Reaction Equil.
 			Case "RN"
@@ -142,7 +142,7 @@ Partial Module M54_Import
 						Call AnalOriginalPar("S", i, BDT.Strm.OrigSet(i), strTp, TValue, TError, sMUnit)
 						DefU = GetStreamUnit("MF", BDT.FlowBas(i), False)
 						If sMUnit <> UCase(DefU) Then
-							BDT.Strm.OrigSet(i) = GetOriginalPar(strTp, TValue, TError, BDT.U.Flow)
+							BDT.Strm.OrigSet(i) = GetOriginalPar(strTp, TValue, TError, DefU)
 						End If
 					End If
 				End If

@@ -100,7 +100,7 @@ Partial Module M54_Import
         Arr(5) = GetErrStr(BDT.A.Tp(i), BDT.A.MErr(i))
 
     End Select
-    If Arr(4) = Trim((8.0E+29).ToString) Then Arr(4) = ""
+    If Trim(Arr(4)) = Trim((8.0E+29).ToString) Then Arr(4) = ""
     ' Fields 6-8 keep the type and raw positions so that PruneVariables can re-resolve the
     ' variable from a stored record.
     Arr(6) = VTP

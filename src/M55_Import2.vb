@@ -175,6 +175,7 @@ Module M55_Import2
     '----------------------------- 
     lbn = strTag.GetLowerBound(0)
     ubn = strTag.GetUpperBound(0)
+    phdObject.RemoveAll()
 
     For i = lbn To ubn
       ' Any tag that cannot be added stops the whole read with code 10.
@@ -228,9 +229,8 @@ Module M55_Import2
               strMVal = CDbl(varData(ColID)).ToString().Trim
             Catch
             End Try
-            ' This flag is overwritten on every sample whose status is not negative, so at the end
-            ' it only shows whether the last such sample converted to a number.
-            blnTagData(RowID - lbn) = (strMVal <> "")
+            ' This flag is set once any sample whose status is not negative converts to a number.
+            If strMVal <> "" Then blnTagData(RowID - lbn) = True
           End If
           ' Every tag rewrites the shared time axis at the same positions, so after the loop it
           ' holds the times of the last tag.
@@ -414,7 +414,6 @@ Module M55_Import2
     If ReductionType = "" Then ReductionType = "average"
 
     Try
-      phdObject.RemoveAll()
       phdObject.Tags.Add(strTagName)
       ' Missing values come back as empty strings instead of a numeric placeholder.
       phdObject.Tags(strTagName).NullValue = ""
@@ -658,7 +657,7 @@ RET1:
     Catch ex As Exception
       strError = ex.Message
     End Try
-    If Not IsNothing(Values(3)) Then
+    If Values IsNot Nothing AndAlso Values.Length > 3 AndAlso Not IsNothing(Values(3)) Then
       Try
         strMUnit = CStr(Values(3).Item(1).DataValue) ' item did not work but ItemValue (1) worked
       Catch ex As Exception
@@ -666,7 +665,7 @@ RET1:
       End Try
     End If
 
-    If Not IsNothing(Values(2)) Then
+    If Values IsNot Nothing AndAlso Values.Length > 2 AndAlso Not IsNothing(Values(2)) Then
       strMStrVal = CStr(Values(2).Item(1).DataValue)
     End If
 

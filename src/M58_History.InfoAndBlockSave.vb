@@ -87,8 +87,8 @@ Err_Renamed:
         Dim myDate As DateTime = GetWinDateTime(sDatum2, True)
         Dim begDTM As DateTime = GetBegDtm(myDate)
 
-        If Not DoesTableExist(HDB.Ole, HTab(G_Hist4), True) Then Exit Sub
-        If Not DoesTableExist(HDB.Ole, HTab(G_Hist), True) Then Exit Sub
+        If Not DoesTableExist(HDB.Ole, HTab(G_Hist4), True) Then CloseHistory(True) : Exit Sub
+        If Not DoesTableExist(HDB.Ole, HTab(G_Hist), True) Then CloseHistory(True) : Exit Sub
 
         LoadHistInfo2(begDTM, tabImbal, NodePos, 0, Values)
         CloseHistory(True)
@@ -145,8 +145,8 @@ Err_Renamed:
         If Not IsHistPresent("") Then Exit Sub
         If Not IsHistOpen() Then ErrBeep() : Exit Sub
 
-        If Not DoesTableExist(HDB.Ole, HTab(G_Hist4), True) Then Exit Sub
-        If Not DoesTableExist(HDB.Ole, HTab(G_Hist), True) Then Exit Sub
+        If Not DoesTableExist(HDB.Ole, HTab(G_Hist4), True) Then CloseHistory(True) : Exit Sub
+        If Not DoesTableExist(HDB.Ole, HTab(G_Hist), True) Then CloseHistory(True) : Exit Sub
 
         Dim sDatum2 As String = Left(strDatum2, 16)
         Dim myDate As DateTime = GetWinDateTime(sDatum2, True)
@@ -339,6 +339,7 @@ Err_Renamed:
         ' This runs first so that every variable from ListHistVars has a HIST row. The COUNT of
         ' each row is used as IDX in HIST2, and a null COUNT gives IDX 0.
         SaveTableHIST(HDB.Ole, dtHist, False)
+        If dtHist Is Nothing Then HDB.Ole.Close() : Exit Sub
 
         s = "Reading HIST2"
         Dim mkt As String = Left(BDT.BalTime2, 16)
@@ -359,6 +360,8 @@ Err_Renamed:
         Catch ex As Exception
             CursorDefault2Current()
             MsgBox(ex.Message)
+            HDB.Ole.Close()
+            Exit Sub
         End Try
         Dim RCount2 As Integer = ds2.Tables(0).Rows.Count
 
@@ -552,7 +555,8 @@ Err_Renamed:
 
     ''' <summary>
     ''' Loads all of HIST, adds a row for each QTP, QID and CID from ListHistVars that has none,
-    ''' writes the additions back, then reads HIST again. dtHist is Nothing when cnnHist is Nothing.
+    ''' writes the additions back, then reads HIST again. dtHist is Nothing when cnnHist is Nothing
+    ''' or HIST cannot be read.
     ''' </summary>
     Public Sub SaveTableHIST(ByVal cnnHist As OleDbConnection, ByRef dtHist As DataTable, Optional ShowError As Boolean = False)
         dtHist = Nothing
@@ -569,6 +573,7 @@ Err_Renamed:
         Catch ex As Exception
             CursorDefault2Current()
             If ShowError Then MsgBox("Table HIST reading" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "SaveTableHIST")
+            Exit Sub
         End Try
 
         Dim dtHist1 As DataTable = ds.Tables(0)
@@ -620,6 +625,7 @@ Err_Renamed:
         Catch ex As Exception
             CursorDefault2Current()
             If ShowError Then MsgBox("Table HIST row numbers" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "SaveTableHIST")
+            Exit Sub
         End Try
 
         dtHist = ds1.Tables(0)

@@ -168,7 +168,7 @@ Partial Module M58_History
                     End If
                     ' Row kind 1 is the absolute flow imbalance and kind 2 the percentage, the
                     ' same codes as in ProvideImbals.
-                    SaveHistRec2(DTM1, tabImbal, n, BDT.Node.ID(n), 1, "", BDT.U.Flow, ValTP.M, "", QuantBal1, QuantBal2, "")
+                    SaveHistRec2(DTM1, tabImbal, n, BDT.Node.ID(n), 1, "", BDT.U.Flow, ValTP.M, "", QuantBal1, IIf(slvng, "", QuantBal2), "")
                     If Not slvng Then SaveHistRec2(DTM1, tabImbal, n, BDT.Node.ID(n), 2, "", "%", ValTP.M, "", QualBal1, QualBal2, "")
                 End If
             Next n
@@ -289,8 +289,8 @@ Err_Renamed:
         End If
 
         ' Enthalpy streams get no concentration records.
-        If BDT.EnS(j) = 1 Then 'Enthalpy stream
-        ElseIf BDT.StS(j) = 1 Then 'An outlet strm of splitter
+        If BDT.EnS(StrmPos) = 1 Then 'Enthalpy stream
+        ElseIf BDT.StS(StrmPos) = 1 Then 'An outlet strm of splitter
             If InStr(BDT.Strm.ID(StrmPos), "&PZ", vbBinaryCompare) < 1 Then
                 SaveHistRec2(DTM1, "C", StrmPos, BDT.Strm.ID(StrmPos), k, BDT.C.ID(k), BDT.U.Conc, VarTP, VarIFN, VarValImp, ValOut, VarValOld)
             Else

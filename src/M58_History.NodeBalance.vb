@@ -419,6 +419,7 @@ Partial Module M58_History
 ' Normal completion also falls through to here, so the restore below runs on every path, error or
 ' not.
 ErrorHandler:
+        Dim ErrNum = Err.Number, ErrSrc = Err.Source, ErrDesc = Err.Description
         CopyVect(BDT.C.DtbTp, tmpBDT.C.DtbTp)
         CopyVect(BDT.C.MW, tmpBDT.C.MW)
         tmpBDT.C.MwOK = BDT.C.MwOK
@@ -428,7 +429,8 @@ ErrorHandler:
         ' never outlive this call.
         BDT = CloneObj(tmpBDT)
         RF.LOG = Log0
-        If Err.Number <> 0 Then
+        If ErrNum <> 0 Then
+            Err.Raise(ErrNum, ErrSrc, ErrDesc)
         End If
     End Sub
 

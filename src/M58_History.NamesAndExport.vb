@@ -40,8 +40,8 @@ Partial Module M58_History
 
         'Add values from all input streams
         Maxcol = UBound(In2d, 1)
-        ' Columns 1..ncol of the totals row are meant to be zeroed before any stream row is added.
-        For i = 1 To ncol
+        ' All value columns of the totals row are zeroed before any stream row is added.
+        For i = 1 To UBound(In2d, 2)
             In2d(Maxcol, i) = "0"
         Next i
         For Pos = 0 To Maxcol - 1
@@ -364,11 +364,13 @@ Partial Module M58_History
         Dim SavSLV As TypeSLV = New TypeSLV
         Dim AutoModeBak As Boolean
         Dim GoodBefore As Integer
+        Dim SavAutoMode As Boolean
 
         ' BDT and SLV are restored at WrapUp. The preprocessing and solve below only serve to
         ' build G_MNodeList, and every other change to the model is undone.
         SavBDT = CType(CloneObj(BDT), TypeBDT)
         SavSLV = CType(CloneObj(SLV), TypeSLV)
+        SavAutoMode = TSK.AutoMode
 
         ReDim ID(0)
         ReDim SortedNameS(0)
@@ -431,7 +433,7 @@ Partial Module M58_History
         For k = 1 To UBound(G_MNodeList)
             If G_MNodeList(k) <> "" Then
                 n = n + 1
-                NameS(n) = G_MNodeList(n)
+                NameS(n) = G_MNodeList(k)
             End If
         Next k
 
@@ -447,6 +449,7 @@ Partial Module M58_History
         Next k
 WrapUp:
         CursorDefault2Current()
+        TSK.AutoMode = SavAutoMode
         BDT = CType(CloneObj(SavBDT), TypeBDT)
         SLV = CType(CloneObj(SavSLV), TypeSLV)
 
@@ -486,7 +489,7 @@ WrapUp:
             Case 13
                 GetMaxIdx = BDT.nStS
             Case 14
-                GetMaxIdx = BDT.Node.n
+                GetMaxIdx = BDT.RNode.n
             Case 15
                 GetMaxIdx = BDT.Node.n
             Case 16

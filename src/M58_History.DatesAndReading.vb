@@ -520,6 +520,7 @@ Err_Renamed:
                                 If Not LoginSQLServer(HDB.Server.USR(1), HDB.Server.Cnn(1), HDB.Server.PSW(1), HDB.Server.SRV(1), HDB.Server.Ole(1), "", "") Then
                                     ' A failed login clears the connection and returns False.
                                     HDB.Server.Ole(1) = Nothing
+                                    CloseSources()
                                     Exit Function
                                 Else
                                     IsHistStorageDefined = True

@@ -192,8 +192,8 @@ Module M59_Variant
         If Vari2D(0, 0) = "" Then Exit Sub 'no variants
 
         nBase = UBound(BaseArr, 1)
-        ' Sized to the task variable count plus the header row before matching, then trimmed to n
-        ' rows at the end.
+        ' Sized to the task variable count plus the header row before matching, grown when more rows
+        ' match, then trimmed to n rows at the end.
         ReDim Same2D(nBase + 1, UBound(Same2D, 2))
 
         n = 0
@@ -268,6 +268,7 @@ Nxt:
                                     If VariName = VariName2 Then
                                         If VariValType = VariValType2 Then
                                             n = n + 1
+                                            If n > UBound(Same2D, 1) Then RedimPreserveStr2(Same2D, n, UBound(Same2D, 2))
                                             Same2D(n, 0) = Vari2D(i, 0)
                                             Same2D(n, 1) = CompTyp
                                             Same2D(n, 2) = VariName
@@ -297,13 +298,14 @@ Nxt:
                         If nCID = BDT.UDE.Used(nQID) Then
 
                             n = n + 1
+                            If n > UBound(Same2D, 1) Then RedimPreserveStr2(Same2D, n, UBound(Same2D, 2))
 
                             Same2D(n, 0) = Vari2D(i, 0)
                             Same2D(n, 1) = VariUsed2D(k, 1)
                             Same2D(n, 2) = BDT.UDE.ID(nQID)
                             Same2D(n, 3) = BDT.UDE.Desc(nQID)
-                            Same2D(n, 4) = YesNoUDE(nCID)
-                            Same2D(n, 5) = YesNoUDE(BDT.UDE.Used(nQID))
+                            Same2D(n, 4) = YesNoUDE(nQID)
+                            Same2D(n, 5) = YesNoUDE(nQID)
 
                         End If
                     End If
@@ -935,7 +937,6 @@ ErrorHandler:
         BDT.Vari.Updated = False
 
         ApplyVariant(VID, bx)
-        ' Resetting Updated makes the next GetVari2Ds check the VARIANTS2 columns again.
         BDT.Vari.Updated = False
 
         RestoreCursor()
@@ -1108,6 +1109,7 @@ ErrorHandler:
         Dim frmx As New frmExp()
 
         btnRet = frmx.ShowDialog()
+        frmx.Dispose()
 
         If btnRet = DialogResult.OK Then
             ExportCFG_To(VID)
@@ -2030,9 +2032,9 @@ ErrorHandler:
             BDT.Vari.ID = NewVariantID + 1
             BDT.Vari.Desc = newVariantDesc
 
-            ' Copies the VARIANTS2 rows and the EXP file from variant NewVariantID into the new
+            ' Copies the VARIANTS2 rows and the EXP file from the current variant VID into the new
             ' ID; rows already stored under the new ID are deleted first.
-            CopyVari2(NewVariantID, BDT.Vari.ID)
+            CopyVari2(VID, BDT.Vari.ID)
 
             BDT.Solved = False 'once current variant changed, make add2cb (in plot) possible
             DrawSchema(False)
@@ -2160,12 +2162,15 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Order is VARIANTS2 rows first, then the VARIANTS row, then both history updates, then the
-    ''' EXP file. Success reflects only the last history update.
+    ''' Order is the EXP file first, then VARIANTS2 rows, then the VARIANTS row, then both history
+    ''' updates. Success reflects only the last history update.
     ''' </summary>
     Public Sub DeleteVariant(ByVal VID As Integer, ByRef Success As Boolean)
 
         Success = False
+
+        'delete export file of the variant
+        DeleteVariExt(VID, ".EXP")
 
         'delete records of this VID from VARIANTS2 and VARIANTS
         DeleteVari2(VID, Success)
@@ -2179,9 +2184,6 @@ ErrorHandler:
 
         sSql2 = GetUpdateHistVariants_SQL(VID, G_TabVar)
         Success = ExecuteDML(VDB.Dbs, sSql2, True)
-
-        'delete export file of the variant
-        DeleteVariExt(VID, ".EXP")
 
     End Sub
 
@@ -3193,14 +3195,13 @@ ErrorHandler:
         'a new array is dimensioned and contains for each variant/variant variable certain record
 
         Dim FldList As String = GetVari2Cols()
-        ' The VARIANTS2 column check runs only while BDT.Vari.Updated is False. Once the flag is
-        ' set here, later calls take the full list with VVAL without checking again;
-        ' IsVariantApplied resets the flag so the check runs again.
+        ' The VARIANTS2 column check runs on every call, so the column list always matches the
+        ' table; the flag is still set here and IsVariantApplied resets it.
+        'check whether all fields of VARIANTS2-tab are present in the database
+        If Not IsVari2Updated() Then
+            FldList = GetVari2ColsOld()
+        End If
         If Not BDT.Vari.Updated Then
-            'check whether all fields of VARIANTS2-tab are present in the database
-            If Not IsVari2Updated() Then
-                FldList = GetVari2ColsOld()
-            End If
             BDT.Vari.Updated = True
         End If
 
@@ -3251,12 +3252,15 @@ ErrorHandler:
         cmd.CommandType = CommandType.Text
         ' HDR=NO makes the first CSV line data, not a header; CharacterSet=437 sets the code page
         ' used to read the file.
-        cmd.CommandText = "INSERT INTO " & TabName & " SELECT * FROM [Text;FMT=Delimited;HDR=NO;IMEX=2;CharacterSet=437;ACCDB=NO;Database=" & FileCSV & ";"
+        cmd.CommandText = "INSERT INTO " & TabName & " SELECT * FROM [Text;FMT=Delimited;HDR=NO;IMEX=2;CharacterSet=437;ACCDB=NO;Database=" & System.IO.Path.GetDirectoryName(FileCSV) & "].[" & System.IO.Path.GetFileName(FileCSV).Replace(".", "#") & "]"
 
-        cmd.ExecuteNonQuery()
-
-        'Close the Connection
-        con.Close()
+        Try
+            cmd.ExecuteNonQuery()
+        Finally
+            'Close the Connection
+            con.Close()
+            cmd.Dispose()
+        End Try
 
     End Sub
 

@@ -100,11 +100,13 @@ Sub SortArray(ByVal intStart As Integer, ByVal strOrigArr(,) As String, ByRef in
     Dim intRow, intRec As Integer    'IntDimension - rozmìr pole                                  '/##spec/trida/funkce/premenne/39 Popis.
     Dim strCopyArr() As String                                                              '/##spec/trida/funkce/premenne/40 Popis.
     Dim strArrToSort() As String                                                            '/##spec/trida/funkce/premenne/41 Popis.
+    Dim blnUsed() As Boolean
     Dim intSortedArr As Integer                                                             '/##spec/trida/funkce/premenne/42 Popis.
 
     intSortedArr = UBound(strOrigArr)
     ReDim strCopyArr(intSortedArr)
     ReDim strArrToSort(intSortedArr)
+    ReDim blnUsed(intSortedArr)
     ' intSortPos is resized before the early exit, so the caller still gets a zero-filled array.
     ReDim intSortPos(intSortedArr)
 
@@ -121,13 +123,21 @@ Sub SortArray(ByVal intStart As Integer, ByVal strOrigArr(,) As String, ByRef in
 
     For intRow = intStart To UBound(strOrigArr)
         ' intSortPos(n) receives the original row index of the value that sorts into position n.
-        intSortPos(intRow) = GetVectorIdx(intStart, strArrToSort(intRow), strCopyArr)
-        ' The matched copy entry is blanked so that a later equal value cannot map back to the
+        intSortPos(intRow) = FindUnusedIdx(intStart, strArrToSort(intRow), strCopyArr, blnUsed)
+        ' The matched copy entry is marked as used so that a later equal value cannot map back to the
         ' same original row.
-        strCopyArr(intSortPos(intRow)) = ""
+        blnUsed(intSortPos(intRow)) = True
     Next
 
 End Sub
+
+Private Function FindUnusedIdx(ByVal intStart As Integer, ByVal strValue As String, ByVal strArr() As String, ByVal blnUsed() As Boolean) As Integer
+    Dim i As Integer
+    For i = intStart To UBound(strArr)
+        If Not blnUsed(i) AndAlso strArr(i) = strValue Then Return i
+    Next
+    Return intStart
+End Function
 '-------------------------------------------------------------------------------
 ' do (ByRef intSortPos ) se zaznamená index, kam ukazuje aktuální item ze setøíïeného pole
 Sub SortVector(ByVal intStart As Integer, ByVal strOrig() As String, ByRef intSortPos() As Integer)

@@ -168,6 +168,7 @@ Module M61_WIQ
         ' Returns Nothing when the file is missing or no connection can be made. A connection
         ' passed in is opened here if it is closed.
         If FilePresent(WiqMDB) = False Then Return Nothing
+        Dim blnOwnCnn As Boolean = cnn Is Nothing
         If cnn Is Nothing Then cnn = GetOleDbConnection("MDB", WiqMDB)
         If cnn Is Nothing Then Return Nothing
 
@@ -188,11 +189,13 @@ Module M61_WIQ
             da.Fill(DtSt)
         Catch ex2 As Exception
             MsgBox(ex2.Message, vbCritical, "GetWiqRst")
+            DtSt = Nothing
         Finally
             da.Dispose()
         End Try
 
         Try
+            If DtSt Is Nothing Then Exit Try
 
             Dim dt As New DataTable("dt")
             dt = DtSt.Tables(0)
@@ -219,9 +222,16 @@ Module M61_WIQ
                 End If
                 dt.Rows.Add(dr)
             Next
-            dt.Clear()
+            Using daW As New OleDbDataAdapter(cmd), cb As New OleDbCommandBuilder(daW)
+                cb.QuotePrefix = "[" : cb.QuoteSuffix = "]"
+                daW.Update(dt)
+            End Using
 
         Catch ex As Exception
+            DtSt = Nothing
+        Finally
+            cmd.Dispose()
+            If blnOwnCnn Then cnn.Dispose()
         End Try
 
         '...Read updated table
@@ -651,7 +661,7 @@ Module M61_WIQ
                 OutDate = DateAdd("s", -1, OutDate)
             Case 1 To 60                           '...round up (e.g. 11:28 -> 11:30:00)
                 OutDate = DateAdd("h", Hour(RawDate), OutDate)
-                OutDate = DateAdd("n", Math.Sign(Minute(RawDate)) * BDT.BalStep, OutDate)
+                OutDate = DateAdd("n", ((Minute(RawDate) + BDT.BalStep - 1) \ BDT.BalStep) * BDT.BalStep, OutDate)
 
             Case Else
                 ' Steps other than 1440 and 1 to 60 beep and return midnight of the same day.
@@ -786,11 +796,11 @@ Module M61_WIQ
     End Function
     Function DatatableChanged(tbl1 As DataTable, tbl2 As DataTable) As Boolean
 
-        Dim blnChanged As Boolean = True
+        Dim blnChanged As Boolean = False
 
         '...check number of rows and columns
         If tbl1.Rows.Count <> tbl2.Rows.Count OrElse tbl1.Columns.Count <> tbl2.Columns.Count Then
-            blnChanged = False
+            blnChanged = True
             Return blnChanged
         End If
 
@@ -798,7 +808,7 @@ Module M61_WIQ
         For r As Integer = 0 To tbl1.Rows.Count - 1
             For c As Integer = 0 To tbl1.Columns.Count - 1
                 If Not Object.Equals(tbl1.Rows(r)(c), tbl2.Rows(r)(c)) Then
-                    blnChanged = False
+                    blnChanged = True
                 End If
             Next
         Next

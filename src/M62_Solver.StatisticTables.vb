@@ -39,12 +39,12 @@ Partial Module M62_Solver
             Case Is = 25 : DiffX = 37.7
             Case Is = 26 : DiffX = 38.9
             Case Is = 27 : DiffX = 40.1
-            Case Is = 28 : DiffX = 41.2
+            Case Is = 28 : DiffX = 41.3
             Case Is = 29 : DiffX = 42.6
             Case Is = 30 : DiffX = 43.8
             Case Is = 31 : DiffX = 45.0
             Case Is = 32 : DiffX = 46.2
-            Case Is = 33 : DiffX = 47.1
+            Case Is = 33 : DiffX = 47.4
             Case Is = 34 : DiffX = 48.6
             Case Is = 35 : DiffX = 49.8
             Case Is = 36 : DiffX = 51.0
@@ -328,9 +328,9 @@ Partial Module M62_Solver
             Case 27 : GetStudent95_0 = 1.70328803505981
             Case 28 : GetStudent95_0 = 1.70113025887986
             Case 29 : GetStudent95_0 = 1.6991270967992
-            Case 30 : GetStudent95_0 = 1.69726035892381
-            Case 40 : GetStudent95_0 = 1.68385213328293
-            Case 60 : GetStudent95_0 = 1.67064854394994
+            Case 30 To 39 : GetStudent95_0 = 1.69726035892381
+            Case 40 To 59 : GetStudent95_0 = 1.68385213328293
+            Case 60 To 119 : GetStudent95_0 = 1.67064854394994
             Case Else : GetStudent95_0 = 1.65764959092485
         End Select
     End Function

@@ -172,7 +172,7 @@ ErrHdl:
                 s = BDT_Solv.MS(j)
                 If Not s > BDT.Strm.n Then
                     BDT.C.OutV(s, c) = BDT_Solv.A.OutV(i)
-                    BDT.ConcBas(j) = BDT.BalBas
+                    BDT.ConcBas(s) = BDT.BalBas
                     If ToTaskUnits Then
                         CommonUnit = BaseUnit("C")
                         BDT.C.OutV(s, c) = RecalcC(CommonUnit, BDT_Solv.U.Conc, BDT.C.OutV(s, c))

@@ -20,7 +20,7 @@ Partial Module M62_Solver
         vntFV = Nothing : vntRV = Nothing
 
         ' With no free measured variables, all four outputs are returned as Nothing.
-        If SLV.NX - SLV.nNOV - 1 <= 0 Then Exit Sub
+        If SLV.NX - SLV.nNOV <= 0 Then Exit Sub
 
         ReDim vntVar(0) : ReDim vntFX2(0, 0)
         ReDim vntFV(0, 0) : ReDim vntRV(0, 0)

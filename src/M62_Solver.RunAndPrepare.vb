@@ -34,9 +34,9 @@ Partial Module M62_Solver
             ElseIf TSK.AutoMode = True And TSK.AutoTime2 <> "" Then
                 BDT.BalTime2 = TSK.AutoTime2
             ElseIf IsEndTimeSet(BDT.BalTime2) = False Then
-                ' Konec bypasses KonecPrace, so no restore or cleanup runs and the function
-                ' returns 0.
-                GoTo Konec
+                ' Without an end time the run stops here; KonecPrace restores the balance and
+                ' the function returns a non-zero code.
+                Result = -1 : GoTo KonecPrace
             End If
             CisSeq = "3"
             Call ApplyMonteCarlo(BdtBckp)
@@ -178,8 +178,9 @@ KonecPrace:
             Dim vMsg As String = "RunBase " & CisSeq & ": " & ErrMsg & " """ & ex.Message & """"
             AppendToFile(RF.LOG, vMsg)
             BDT = CloneObj(BdtBckp) : BDT_Solv = CloneObj(BDT_Init) : BDT_Hist = CloneObj(BDT_Init)
+            CloseStraps() : CursorDefault2Current() : RunBase = -1
         End Try
-' RunBase is assigned only at KonecPrace. Paths that skip it return the default 0.
+' RunBase is assigned at KonecPrace or in the Catch block.
 Konec:  Return RunBase
     End Function
     ' Priprava pro vypocet - nastaveni hranicnich podminek pro vypocet

@@ -119,6 +119,7 @@ ERR_:
     Public Function BilEqp() As Integer
         Dim Dependencies As Boolean
         Dim nGX As Integer, nGY As Integer
+        Dim iEQ0 As Integer, KGX0 As Integer, KGY0 As Integer
         '-------------------------------------------------------------------------------
         On Error GoTo ERR_
 
@@ -170,17 +171,20 @@ ERR_:
         End If
 
         If SLV.BilSlo = 1 And BDT.C.n > 1 Then
+            iEQ0 = SLV.iEQ
+            KGX0 = SLV.KGX
+            KGY0 = SLV.KGY
             EqMulti(False, True, Dependencies, 0)
-            ' When dependent streams were found, the sparse counters and buffers are reset and the
-            ' multi-component equations are built again without creating pointers. ReDim without
-            ' Preserve keeps each size but zeroes the contents.
+            ' When dependent streams were found, the sparse counters and buffers are reset to where
+            ' they stood before the multi-component equations, which are built again without
+            ' creating pointers. Entries from that point on are zeroed; earlier ones are kept.
             If Dependencies Then
-                SLV.iEQ = 0
-                SLV.KGX = 1
-                SLV.KGY = 1
-                ReDim SLV.GX(UBound(SLV.GX))
-                ReDim SLV.GY(UBound(SLV.GY))
-                ReDim SLV.GC(UBound(SLV.GC))
+                SLV.iEQ = iEQ0
+                SLV.KGX = KGX0
+                SLV.KGY = KGY0
+                Array.Clear(SLV.GX, KGX0, SLV.GX.Length - KGX0)
+                Array.Clear(SLV.GY, KGY0, SLV.GY.Length - KGY0)
+                Array.Clear(SLV.GC, iEQ0 + 1, SLV.GC.Length - iEQ0 - 1)
                 EqMulti(False, False, Dependencies, 0)
             End If
             EqNorm(False, 0)
@@ -606,6 +610,11 @@ QQQ:        '3.krok + 4.krok
 
         Exit Sub
 ERR_:
+        If JustRHS Then
+            iEQ = SLV.iEQ
+            SLV.iEQ = ieq1
+        End If
+        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
     Public Sub EqMultiS(NodePos As Integer, JustRHS As Boolean, CreatePointers As Boolean)
@@ -737,9 +746,10 @@ ERR_:
             Next i
             '-------------------------------------------------------------------------------
         Catch ex As Exception
-            ' Errors are signalled by a beep only. The concentrations are still restored in
-            ' Finally.
+            ' Errors are signalled by a beep and passed on to the caller. The concentrations are
+            ' still restored in Finally.
             ErrBeep()
+            Throw
         Finally
             CopyMatr(ConcSave, BDT.C.OutV)
         End Try

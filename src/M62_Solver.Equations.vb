@@ -127,7 +127,7 @@ Partial Module M62_Solver
         With BDT
             For iHE = 1 To .Exch.n
                 ' Heat exchanger equations exist only when BilTep = 1.
-                If SLV.BilTep <> 1 Then Exit Sub 'bez teplot
+                If SLV.BilTep <> 1 Then Exit For 'bez teplot
                 If .Exch.BAL(iHE) = 1 Then
                     If Not JustRHS Then CE.NodeID = .Exch.ID(iHE)
                     SLV.iEQ += 1
@@ -366,11 +366,11 @@ Partial Module M62_Solver
                                 ' 0.8*10 = 18.
                                 HeatGen0 += Concen * HeatGen
                                 If [Const] Then CompLicate = True
-                            End If
-                            If Not JustRHS Then
-                                If Not [Const] Then
-                                    Call DerivHNIR_C(HNodePos, i_S, j_C, 1, 1, HeatGen, False)
-                                    Call DerivHNIR_V(HNodePos, i_S, j_C, HeatGen, Concen)
+                                If Not JustRHS Then
+                                    If Not [Const] Then
+                                        Call DerivHNIR_C(HNodePos, i_S, j_C, 1, 1, HeatGen, False)
+                                        Call DerivHNIR_V(HNodePos, i_S, j_C, HeatGen, Concen)
+                                    End If
                                 End If
                             End If
                         Next j_C
@@ -405,7 +405,7 @@ Partial Module M62_Solver
         If JustRHS Then SLV.iEQ = iEQ
         With BDT
             For [iS] = 1 To .Strm.n
-                If SLV.HydrVyp <> 1 Then Exit Sub 'bez hydrauliky
+                If SLV.HydrVyp <> 1 Then Exit For 'bez hydrauliky
                 ' Only streams with HyS = 1 and PRPipe = 0 get a flow equation.
                 If .HyS([iS]) = 1 And .PRPipe([iS]) = 0 Then
                     If .SN1([iS]) = 0 Or .SN2([iS]) = 0 Then GoTo NxtStrm 'stream is not related to nodes
@@ -684,7 +684,7 @@ Chyba:
                     Help = Mid(Help, 2)
                     ' Each element UDE raises nViA; EqUDE puts nViA back after the call.
                     BDT.nViA = BDT.nViA + 1
-                    Dim KorUDE As Integer = BDT.UDE.n + BDT.nViA
+                    Dim KorUDE As Integer = UBound(BDT.UDE.Body) + 1
                     If KorUDE > UBound(BDT.UDE.ID) Then
                         Call RedimPresUDE(KorUDE)
                     End If

@@ -116,7 +116,7 @@ Partial Module M62_Solver
                             VirtUDE3 = "[V<" + Trim(Str(AuxPos - CompPos + H2oPos)) + ">]"
                         End If
                     Else 'Has Total Water?
-                        VirtUDE3 = VirtUDE3 + "[X<" + Trim(Str(BDT.SWater(StrmPos))) + ">])"
+                        VirtUDE3 = "[X<" + Trim(Str(BDT.SWater(StrmPos))) + ">]"
                     End If 'Has Total Water?
                 Else
                     VirtUDE3 = "(1-[C<" + Trim(Str(BDT.MS(StrmPos))) + ":" + Trim(Str(H2oPos)) + ">])"

@@ -407,6 +407,7 @@ ErrorHandler:
                         Next jk
 
                         Swap(SLV.GC(ik), SLV.GC(SLV.iSP(ik)))
+                        Swap(SLV.jPY(ik), SLV.jPY(SLV.iSP(ik)))
                         SLV.iSP(ik) = ik
                     End If
                 Next ik

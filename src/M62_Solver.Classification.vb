@@ -177,7 +177,7 @@ DalsiK1:
         Next j
 
         'compute inverse with respect to biases
-        If Not InverseGRS(SLV.IterX) Then Exit Function
+        If Not InverseGRS(SLV.IterX) Then Reconc = -1 : Exit Function
 #Enable Warning BC42016 ' Conversion from 'Double' to 'Integer' may lose precision.
         ReDim SLV.GR(0 To SLV.IterX - 1, 0 To SLV.IterX - 1)
         ik = 1
@@ -217,9 +217,8 @@ NextLM2:
 GoDo_6:
         Av = ".Lagrange multiplicators 2"
         For i = 1 To SLV.IterX
-            ' GL is cleared only in the intSSDDO=0 branch. Otherwise the products below are added
-            ' to whatever GL already holds.
-            If intSSDDO = 0 Then SLV.GL(i) = 0
+            ' GL is cleared in both branches before the products below are added.
+            SLV.GL(i) = 0
             For j = 1 To SLV.IterX
                 If i < j Then
                     ' Only the lower triangle is stored, so (i,j) with i<j is read from its mirror

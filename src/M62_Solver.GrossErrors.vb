@@ -313,13 +313,20 @@ RXJ2:
             Exit Function
         End If
 
-        If TSK.AutoMode Then
-            ' Auto mode keeps at most five rows (indices 0 to 4).
-            If lr > 4 Then lr = 4
-        End If
         RedimPreserveStr2(Err2D, lr, Err2D.GetUpperBound(1))
         ' Column 9 holds the padded |ValAdj| key, so this orders rows by adjustability.
         SortAndOrderArray(0, Err2D, Err2D.GetUpperBound(1))
+        If TSK.AutoMode And lr > 4 Then
+            ' Auto mode keeps the five rows with the largest |ValAdj|, the last five of the sort,
+            ' moved to indices 0 to 4.
+            For k1 = 0 To 4
+                For k2 = 0 To Err2D.GetUpperBound(1)
+                    Err2D(k1, k2) = Err2D(lr - 4 + k1, k2)
+                Next
+            Next
+            lr = 4
+            RedimPreserveStr2(Err2D, lr, Err2D.GetUpperBound(1))
+        End If
 
         PrintLine(FileNum, " " & PutSpaces(M11_DESC2.Msg(1156, -1)))
         PrintLine(FileNum, " ")

@@ -276,7 +276,7 @@ Partial Module M64_Solver2
         Call ParamsHE(ExchPos, "HI", InputVals, vntTemp, T, P, H, X)
         ' A non-negative X selects the pressure and X route over the stream model.
         If IsGEZero(X) Then
-            HIn = HPSxN(P, X, False)
+            HIn = HPSxN(P, X, CError)
         Else
             HIn = GetStrmEnth(InStrmPos, vntTemp, T, P, H, CError, InputVals)
         End If
@@ -296,7 +296,7 @@ Partial Module M64_Solver2
 
         Call ParamsHE(ExchPos, "HO", InputVals, vntTemp, T, P, H, X)
         If IsGEZero(X) Then
-            HOut = HPSxN(P, X, False)
+            HOut = HPSxN(P, X, CError)
         Else
             HOut = GetStrmEnth(InStrmPos, vntTemp, T, P, H, CError, InputVals)
         End If
@@ -325,7 +325,7 @@ sbDone:
         InStrmPos = BDT.Exch.CS(ExchPos)
         Call ParamsHE(ExchPos, "CI", InputVals, vntTemp, T, P, H, X)
         If IsGEZero(X) Then
-            HIn = HPSxN(P, X, False)
+            HIn = HPSxN(P, X, CError)
         Else
             HIn = GetStrmEnth(InStrmPos, vntTemp, T, P, H, CError, InputVals)
         End If
@@ -342,7 +342,7 @@ sbDone:
 
         Call ParamsHE(ExchPos, "CO", InputVals, vntTemp, T, P, H, X)
         If IsGEZero(X) Then
-            HOut = HPSxN(P, X, False)
+            HOut = HPSxN(P, X, CError)
         Else
             HOut = GetStrmEnth(InStrmPos, vntTemp, T, P, H, CError, InputVals)
         End If
@@ -583,6 +583,7 @@ sbDone:
         H = GetEnthHNS(HNodePos, StrmPos, IStrmPos, False, CError)
         Call AppendError(RF.LOG, CError)
         If CError Then
+            BDT.T.OutV(BDT.HNode.Func(HNodePos, IStrmPos, 1)) = T0
             Exit Function
         End If
 
@@ -592,6 +593,7 @@ sbDone:
         HH = GetEnthHNS(HNodePos, StrmPos, IStrmPos, False, CError)
         Call AppendError(RF.LOG, CError)
         If CError Then
+            BDT.T.OutV(BDT.HNode.Func(HNodePos, IStrmPos, 1)) = T0
             Exit Function
         End If
 

@@ -208,7 +208,7 @@ Partial Module M64_Solver2
             If BI Then
                 EndDate2 = DateAdd("d", 1, DateMC)
             End If
-            TSK.AutoTime2 = GetAppDateTimeShort(GetEndDtm(DateMC), True)
+            TSK.AutoTime2 = GetAppDateTimeShort(EndDate2, True)
             BDT.BalTime2 = TSK.AutoTime2
             CreateGER(RF_Auto.GER)
             Dim nGER, nWRN As Long
@@ -300,6 +300,14 @@ Partial Module M64_Solver2
 EH:
         ' Runtime errors come back as the negated error number.
         ErrNum = -Err.Number
+        G_NoSaving = False
+        CloseStraps()
+        CloseSources()
+        CloseTargets()
+        CloseHistory(True)
+        CloseVariants()
+        CloseFCH()
+        QuitExcel()
     End Sub
 
     '------------------------------------------------------------------------
@@ -473,8 +481,10 @@ EH:
             Next
         Catch ex As ExternalException
             ShowErrorNET("TaskSimulations", ex, "")
+            Exit Sub
         Catch ex As Exception
             ShowErrorNET("TaskSimulations", ex, "")
+            Exit Sub
         Finally
             Vln = Nothing : Prd = Nothing
             ArrV = Nothing

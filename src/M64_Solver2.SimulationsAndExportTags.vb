@@ -147,7 +147,7 @@ Partial Module M64_Solver2
                     ssMatrix(i, j + 2) = ssMatrix3(i - UBound(ssMatrix2, 1), j)
                 Next
             Next
-            ssMatrix(ColMax, 0) = ""
+            ssMatrix(ColMax, 0) = Msg(2252, -1)
             SaveExcelSheets(Frm, {strTitle}, {SheetTitle}, {ClmArr}, {TagArr}, {ssMatrix}, 7)
 
         Else
@@ -254,12 +254,17 @@ Partial Module M64_Solver2
         Dim STag As String
         Dim UTag As String
 
-        ' Sizes the arrays for streams, one per stream-component pair, and the T, P, X, Eps and A
-        ' items. Example: 10 streams, 3 components and 5 others give 10 * 4 + 5 = 45, so the
-        ' arrays run 0..45.
+        ' Sizes the arrays for streams, one per stream-component pair, the T, P, X, Eps and A
+        ' items, the reaction extents, the exchanger HTC and Q items and QMIN. Example: 10
+        ' streams, 3 components, 5 others and no reactions or exchangers give 10 * 4 + 5 + 1 = 46,
+        ' so the arrays run 0..46.
         ExpItems = BDT.Strm.n * (1 + BDT.C.n)
         ExpItems += (BDT.T.n + BDT.P.n + BDT.X.n + BDT.Eps.n +
                      BDT.A.n)
+        For i = 1 To BDT.RNode.n
+            ExpItems += BDT.RNode.NR(i)
+        Next
+        ExpItems += 2 * BDT.Exch.n + 1
 
         ReDim TagNm(ExpItems), RatePos(ExpItems), ConcPos(ExpItems)
         ReDim Tp(ExpItems), VarTP(ExpItems), MValue(ExpItems),

@@ -26,7 +26,7 @@ Partial Module M64_Solver2
 
 		If tPipe = kPipe Then Return
 
-		PipTP = Left(BDT.T.Tp(tPipe), 1)
+		PipTP = Left(BDT.T.Tp(kPipe), 1)
 		If PipTP = ValTP.f Then Return
 
 		PresI = BDT.T.OutV(kPipe)
@@ -57,7 +57,7 @@ Partial Module M64_Solver2
 		BDT.T.OutV(kPipe) = PresI
 		If CError Then Exit Sub
 
-		DerivVar(PipTP, dY, SLV.iTep(tPipe))
+		DerivVar(PipTP, dY, SLV.iTep(kPipe))
 
 	End Sub
 
@@ -185,7 +185,7 @@ Partial Module M64_Solver2
 
 	End Sub
 
-	Sub DerivUDE_M(UDEPos As Integer, StrmPos As Integer, UDEVal As Double, ByVal CError As Boolean)
+	Sub DerivUDE_M(UDEPos As Integer, StrmPos As Integer, UDEVal As Double, ByRef CError As Boolean)
 
 		CError = False
 		If IsFixedVar("S", StrmPos, 0) Then Exit Sub
@@ -509,7 +509,7 @@ Partial Module M64_Solver2
 	''' </summary>
 	Sub SpanForT(X As Double, ByRef X1 As Double, ByRef X2 As Double)
 
-		Dim Step1 As Double = GetDerivStep("T", X)
+		Dim Step1 As Double = GetDerivStep("T", (X))
 		X2 = X + Step1
 		X1 = X - Step1
 

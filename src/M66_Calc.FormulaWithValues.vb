@@ -178,10 +178,9 @@ Partial Module M66_Calc
                 Case "EM"
                     'vzorec EM(node:division)
                     idxTP = idTok
-                    ' Only the part of strID2 before its next ':' is kept, so an EM id needs at
-                    ' least two colons.
+                    ' Only the part of strID2 before its next ':' is kept, when strID2 has one.
                     objPos = InStr(strID2, ":")
-                    strID2 = Left(strID2, objPos - 1) 'id argumentu
+                    If objPos > 0 Then strID2 = Left(strID2, objPos - 1) 'id argumentu
                     PutValues22 = "GETH(" & strTP1 & "," & strID2 & ")"
                     Exit Function
                 Case "F" '18.4.01

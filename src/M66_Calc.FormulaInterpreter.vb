@@ -66,7 +66,7 @@ Partial Module M66_Calc
                     PushOper("(", ErrNum)
                     If ErrNum <> 0 Then Exit Sub
                     InterpretFormula(strFormula, Identifikatory,
-                                     UkazatelFunkce, ErrNum, EndChar)
+                                     UkazatelFunkce, ErrNum, ")")
                     If ErrNum <> 0 Then Exit Sub
 
                 Case 2

@@ -222,6 +222,34 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' After an export to the Access target, a new task (which clears the model) is made, imported and solved: its
+    ''' export reaches the same target, emptied in between.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportToAccessTargetFromANewTask()
+        MakeSolvedTask()
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB"), Mess As String = ""
+        Dim Names() As String = {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"}
+        MakeNarrowDb(f, Names)
+        DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        BDT.ExpTarget = "TRG1"
+        RunExport(Nothing, False)
+        MakeTask("ACC1")
+        Assert.True(ImportTask(Mess), Mess & LogText())
+        For s As Integer = 1 To 3
+            BDT.Strm.ExpTag(s) = Tags(s - 1) & "[" & GetVarUnit("S", s) & "]"
+        Next s
+        Assert.Equal(0, RunBase(0))
+        MakeNarrowDb(f, Names)
+        BDT.ExpTarget = "TRG1"
+        RunExport(Nothing, False)
+        For s As Integer = 1 To 3
+            Assert.Equal(BDT.Strm.OutV(s), TargetValue(f, "R_" & Tags(s - 1), BalEnd), 4)
+        Next s
+    End Sub
+
+    ''' <summary>
     ''' Task > Import > values in the main window, as a user runs it: the balance time is confirmed in the picker, the
     ''' hour's values come in from the Access source, the imports are listed on a sheet, and a box says they were entered.
     ''' </summary>

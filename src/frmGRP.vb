@@ -1032,6 +1032,7 @@ L22:
         Else
             Dim FormTrend As New frmChart
             Dim Answ = FormTrend.ShowDialog()
+            FormTrend.Dispose()
         End If
 
 L0:

@@ -1473,6 +1473,7 @@ Error_Handler:
             Dim G_frmChart As New frmChart
 
             Dim rv As DialogResult = G_frmChart.ShowDialog()
+            G_frmChart.Dispose()
 
             ' GRP.Pos is read back after the chart closes, using the same rule that set it. The
             ' dialog then reselects the position GRP.Pos holds at that point.

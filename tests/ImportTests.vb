@@ -250,6 +250,45 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' System > Data > C, a copy of the task compared with it: both export to TRG1, and the sheet of their export tags
+    ''' pairs every tag of the export template, the first one too.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportTagsComparedWithAnotherModel()
+        MakeSolvedTask()
+        Dim f As String = Path.Combine(WorkDir, "RESULTS.ACCDB")
+        MakeNarrowDb(f, {"RESULTS", "D", "TAG", "V", "TAGS", "TAG", "UNIT"})
+        DefineSource("MDB", "TRG1", f, Boxes:=New Dictionary(Of Integer, String) From {{10, "RESULTS"}, {11, "TAG"}, {12, "D"}, {13, "V"}}).Close()
+        DefineTarget("TRG1", "RESULTS", "R")
+        BDT.ExpTarget = "TRG1"
+        Task_Save()
+        Dim Copy As String = Path.Combine(WorkDir, "IMPTASK2.BDT")
+        File.Copy(Path.Combine(WorkDir, "IMPTASK.BDT"), Copy, True)
+        Dim Answer As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler Answer.Tick, Sub()
+                                    For Each Frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray()
+                                        TaskFileTests.AnswerFileDialog(Frm, Copy)
+                                    Next
+                                End Sub
+        Try
+            Answer.Start()
+            Using New WiqDialogs()
+                MainWindow().mnuSystemData3.PerformClick()
+            End Using
+        Finally
+            Answer.Stop()
+        End Try
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))
+            Dim Sheet = p.Workbook.Worksheets(ReplaceCode(Msg(1643, 0), "&", ""))
+            Assert.NotNull(Sheet)
+            ' Every tag of the task's export template, column 0 (its first) among them.
+            Dim Template(,) As String = GetExportTags(5, 0)
+            Dim Expected As List(Of String) = Enumerable.Range(0, Template.GetLength(1)).Select(Function(k) Template(0, k)).OrderBy(Function(t) t).ToList
+            Assert.Equal(Expected, Sheet.Cells("A:A").Select(Function(c) c.Text).Where(Function(t) Expected.Contains(t)).OrderBy(Function(t) t).ToList)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Task > Import > values in the main window, as a user runs it: the balance time is confirmed in the picker, the
     ''' hour's values come in from the Access source, the imports are listed on a sheet, and a box says they were entered.
     ''' </summary>

@@ -391,6 +391,7 @@ L0:
             End If
         End If
 
+        If CError Then Exit Sub
         Select Case CB
             Case 0
                 ' Mass fraction to mole fraction: x = w·MWmix/MWi. E.g. MWmix 29 and MWi 18 give

@@ -215,6 +215,7 @@ L0:
         DissolveMixtures(StrmPos, InputVals, dConc)
         Dim WID As Integer, WConc As Double
         WettingStream(StrmPos, InputVals, ToBasicSI, WID, WConc, CError, dConc)
+        If CError Then Exit Sub
         CalcStreamMW(dConc, WMW, CError)
         If CError Then Exit Sub
 
@@ -381,6 +382,7 @@ L0:
         DissolveMixtures(StrmPos, InputVals, dConc)
         Dim WID As Integer, WConc As Double
         WettingStream(StrmPos, InputVals, ToBasicSI, WID, WConc, CError, dConc)
+        If CError Then Exit Sub
         CalcStreamMW(dConc, WMW, CError)
         If Not CB < 10 Then
             iDum1 = WID

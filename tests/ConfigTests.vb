@@ -115,6 +115,8 @@ Public Class ConfigTests
         InitReconVariables()
         BDT.U.Flow = "KG/S" : BDT.U.Pres = "KPA" : DefaultUnits() : BDT.AtmPres = 101.325
         BDT.Strm.n = 1 : UpdateArrays() : BDT.Strm.ID(1) = "S1" : BDT.Strm.Tp(1) = "M" : BDT.Strm.InV(1) = 2
+        ' An exchanger's heat flow, with the stock factor a run leaves for a task with stock streams and a 60-minute step.
+        BDT.Exch.n = 1 : UpdateArrays() : BDT.Exch.ID(1) = "E1" : BDT.Exch.Q(1) = 5 : BDT.StockFact = 3600
         ' Options > units: the task goes to basic units while the dialog is open, then to the new ones.
         BasicUnitFactors(BDT.U.Flow, BDT.U.Conc, BDT.U.Temp, BDT.U.Pres, BDT.U.Wetn, BDT.U.Heat, BDT.U.Leng, BDT.U.Dens, BDT.U.Visc, BDT.U.Volu, BDT.U.Spen)
         Assert.True(UnitsBDT(True, False))
@@ -131,6 +133,14 @@ Public Class ConfigTests
         BasicUnitFactors(BDT.U.Flow, BDT.U.Conc, BDT.U.Temp, BDT.U.Pres, BDT.U.Wetn, BDT.U.Heat, BDT.U.Leng, BDT.U.Dens, BDT.U.Visc, BDT.U.Volu, BDT.U.Spen)
         Assert.True(UnitsBDT(False, False))
         Assert.Equal(7200, BDT.Strm.InV(1), 6)
+        Assert.Equal(18000, BDT.Exch.Q(1), 6)
+        ' Pounds-force per square foot: 1 psf = 6894.7 Pa / 144, so 1.01325 bar is 2116.2 psf.
+        Units = New frmUnits
+        Units.Show()
+        Ctl(Of Windows.Forms.ComboBox)(Units, "cboPres").SelectedItem = "PSF"
+        Ctl(Of Windows.Forms.Button)(Units, "cmdOK").PerformClick()
+        Units.Dispose()
+        Assert.Equal(101325 / (6894.7 / 144), BDT.AtmPres, 3)
     End Sub
 
     <Fact>

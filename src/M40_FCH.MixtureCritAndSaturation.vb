@@ -71,10 +71,10 @@ Partial Module M40_FCH
         utpTHPmix(j).xMole(i) = Val(PutDot(Comp2D(i - 1, 1)))
 
       Else
-        ProvideCompTHP(Comp2D(i - 1, 0), i, cnn, Val(Comp2D(i - 1, 2)), utpTHPmix(j), j)
+        ProvideCompTHP(Comp2D(i - 1, 0), i, cnn, Val(PutDot(Comp2D(i - 1, 2))), utpTHPmix(j), j)
         utpTHPmix(j).CName(i) = Comp2D(i - 1, 0)
         utpTHPmix(j).xMole(i) = Val(PutDot(Comp2D(i - 1, 1)))
-        utpTHPmix(j).MW(i) = Val(Comp2D(i - 1, 2))
+        utpTHPmix(j).MW(i) = Val(PutDot(Comp2D(i - 1, 2)))
 
         utpTHPmix(j).cPos(i) = LookForCompCounter(Comp2D(i - 1, 0), utpTHPmix(j).CTp(i))
 

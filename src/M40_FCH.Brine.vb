@@ -25,7 +25,7 @@ Partial Module M40_FCH
                 ' = 1.5 and 0.6667, 0.3333.
                 ZDen = 0
                 For CP = 0 To CMax
-                    Fmole(CP) = Val(Comp2D(CP, 2))
+                    Fmole(CP) = Val(PutDot(Comp2D(CP, 2)))
                     FMass(CP) = Val(Comp2D(CP, 1))
                     If IsNonZero(Fmole(CP)) Then
                         ZDen = ZDen + FMass(CP) * Fmole(CP)

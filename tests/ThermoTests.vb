@@ -73,6 +73,10 @@ Public Class ThermoTests
         Assert.Equal(2777100, GetEnthWater(-1, 0, 1000000, 0, 0, CErr), 100.0)
         Dim XE As Double, Dens As Double
         Assert.Equal(0.00089, GetViscWater(-3, 298.15, 100000, 0, XE, Dens, CErr), 6)
+        ' Model -5 keeps to the vapour side: liquid at 25 °C, 0.1 MPa gives saturated vapour values near 348 K
+        ' (about 11 µPa s and 0.24 kg/m3).
+        Assert.InRange(GetViscWater(-5, 298.15, 100000, 0, XE, Dens, CErr), 0.00001, 0.000012)
+        Assert.InRange(Dens, 0.2, 0.3)
         ' Above the critical pressure there is no saturation line.
         GetST(0, -1, 25000000, CErr)
         Assert.True(CErr)

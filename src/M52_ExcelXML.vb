@@ -332,13 +332,13 @@ Module M52_ExcelXML
             Dim strSheetName As String = vSheet(i)
 
             Dim strTmpSheet As String = strXMLsheet
-            strTmpSheet = strTmpSheet.Replace("<#MYSHEETNAME>", strSheetName)
+            strTmpSheet = strTmpSheet.Replace("<#MYSHEETNAME>", System.Security.SecurityElement.Escape(strSheetName))
             strTmpSheet = strTmpSheet.Replace("<#MYSPAN>", strSpan)
             strTmpSheet = strTmpSheet.Replace("<#MYRECON>", strAppCapt)
             strTmpSheet = strTmpSheet.Replace("<#MYTIME>", strTimCapt)
             strTmpSheet = strTmpSheet.Replace("<#MYUSER>", strUsrCapt)
-            strTmpSheet = strTmpSheet.Replace("<#MYTASK>", strRecCapt)
-            strTmpSheet = strTmpSheet.Replace("<#MYTITLE>", strTitle)
+            strTmpSheet = strTmpSheet.Replace("<#MYTASK>", System.Security.SecurityElement.Escape(strRecCapt))
+            strTmpSheet = strTmpSheet.Replace("<#MYTITLE>", System.Security.SecurityElement.Escape(strTitle))
 
             'title row
             Dim strTmpRow1 As String = "" : Dim strTmpRow2 As String = ""

@@ -141,6 +141,8 @@ Public Class ExcelReportTests
             Using P As New ExcelPackage(New FileInfo(WRK.Path & WRK.JustName & ".XLSX"))
                 Dim Ws As ExcelWorksheet = P.Workbook.Worksheets("REPORT")
                 Assert.Equal(GetAppCapt(True), Ws.Cells("A1").Text)
+                ' The template's balance type reference in B3 gets the balance interval.
+                Assert.Equal(GetBalInterval2(BDT.BalTime2), Ws.Cells("B3").Text)
                 Assert.Equal(GetAppDate(CDate("2026-12-14")), Ws.Cells("A5").Text)
                 Assert.Equal(BDT.Strm.OutV(3), CDbl(Ws.Cells("A6").Value), 4)
             End Using

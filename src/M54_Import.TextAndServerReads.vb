@@ -347,6 +347,8 @@ Partial Module M54_Import
 
         STagFun = "Average"
 
+        ' Only this tag is read: the tags added before, or listed on connecting, are removed.
+        objPHD.RemoveAll()
         If PridejTag(objPHD, strTag, STagFun, Err_Desc) = False Then IsPHDValueRead = False : GoTo PROC_EXIT
 
         ' Start and end are equal, so a single reduced value at iDTM is requested.

@@ -817,7 +817,7 @@ Partial Module M54_Import
       SourceVals = ffEnBlock.tagImports
       ffEnBlock = Nothing
 
-      If SourceTags.Length = 0 Then SourceVals = Nothing
+      If SourceTags Is Nothing OrElse SourceTags.Length = 0 Then SourceVals = Nothing
       blnSuccess = SourceVals IsNot Nothing
 
       ' Column 10 of every row is set to DTMS. The array is resized to 11 columns, so any columns

@@ -136,6 +136,37 @@ Public Class GapsTests
         End Try
     End Sub
 
+    ' Variants > Save as (named "Copy") on variant 1, S1 raised to 104, while variant 2 (S2 changed)
+    ' is stored too: the new variant 3 gets the rows of variant 1, the current one, not those of
+    ' the highest ID.
+    <Fact>
+    Public Sub VariantSavedAsCopiesTheCurrentVariant()
+        Dim G As frmGUI = SolvedForVariants()
+        Try
+            Using D As WiqDialogs = VariantDialogs(Sub(F) If TypeOf F Is frmRenam Then DirectCast(F, frmRenam).txtNew.Text = "Copy" : DirectCast(F, frmRenam).cmdOK.PerformClick())
+                G.SetAllMenus()
+                G.mnuSolver19.PerformClick()
+                Assert.Equal(1, BDT.Vari.ID)
+                BDT.Strm.InV(1) = 104
+                Assert.True(IsVariOpen())
+                SaveVariant()
+                SaveTabVariant(2, "Less product", 0)
+                SaveVari2Row(2, "MF", 2, "S2", 0, "", "KG/S", ValTP.M, "50", "1.5", "")
+                Assert.Equal(2, GetMaxVariantID(False))
+                G.SetAllMenus() : G.SetMenuVariants()
+                G.mnuVariants2.PerformClick()
+                Assert.Equal(3, BDT.Vari.ID)
+                Dim Rows(-1, -1) As String
+                Variant2Array(3, Rows)
+                Assert.Equal("S1", Rows(0, 8)) : Assert.Equal("104", Rows(0, 10))
+                Assert.False(D.Texts.Any(Function(t) t.StartsWith("EXCEPTION") OrElse t.Contains("Error")), String.Join(vbLf, D.Texts))
+            End Using
+        Finally
+            TSK.AppVersion = 0
+            WorkMode.wMode = 0 : G_VariMode = False
+        End Try
+    End Sub
+
     ' Variants > Run > Warnings shows the variant's warnings (<task>@V.WRN, beside the
     ' variant's results), not the base task's <task>.WRN; both files are there after the base
     ' solve and the variant's (S1 raised to 104, the measured flows then 9 out of balance).

@@ -213,6 +213,32 @@ Public Class SolverTests
         End Try
     End Sub
 
+    ' The variables that stored variants share with the task, as Solver > Variants lists them first:
+    ' fifteen variants that each keep S1, S2 and S3 of the unsolved task give 45 rows, more rows
+    ' than the task has variables.
+    <Fact>
+    Public Sub VariantsAsBase_ListsEveryVariantsSharedVariables()
+        SolverTask.Build()
+        File.Delete(WRK.Path & WRK.JustName & "@V.ACCDB")
+        TSK.AppVersion = 3
+        Try
+            Assert.True(AreVariantsCreated(Nothing))
+            Assert.True(IsVariOpen())
+            For v As Integer = 1 To 15
+                SaveTabVariant(v, "V" & v, 0)
+                For s As Integer = 1 To 3
+                    SaveVari2Row(v, "MF", s, "S" & s, 0, "", "KG/S", ValTP.M, "", "", "")
+                Next s
+            Next v
+            Dim Sames(-1, -1) As String
+            VariantsAsBase(Nothing, Sames)
+            Assert.Equal(45, UBound(Sames, 1))
+            Assert.Equal({"15", "MF", "S3"}, {Sames(45, 0), Sames(45, 1), Sames(45, 2)})
+        Finally
+            TSK.AppVersion = 0
+        End Try
+    End Sub
+
     ' Simulations as the automatic run (/A=AS) starts them: simulation 1 sets S1 to 100 and 110
     ' and reads S2 and S3; each scenario is solved (S2 = 60 + 2.25 (S1 - 95) / 8.5) and the table
     ' goes to <task>@S1.XLSX.

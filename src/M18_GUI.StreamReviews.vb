@@ -196,7 +196,7 @@ Partial Module M18_GUI
             ' ProvideCompTHP below, so any petroleum MW set here is the one used there.
             BDT.C.MW(0) = GetCompTabMW(CStr(aMW(iCol)))
             PtyArray(3, 0 + iCol) = RoundAdv(BDT.C.MW(0), 3)
-            ' Types 0 to 3 map to the four Pone labels. Any other type raises an error and goes to
+            ' Types -1 to 2 map to the four Pone labels. Any other type raises an error and goes to
             ' Restore.
             PtyArray(4, 0 + iCol) = Pone(CInt(aTp(iCol)) + 1)
             ProvideCompFormula(CStr(aMW(iCol)), CStr(aTp(iCol)), Propty)

@@ -99,7 +99,7 @@ Partial Module GALSAREN_Pinch
                 Next
                 For m = 1 To aFrm.GetUpperBound(0)
                     cr1 = wsT.Cells(rSplit, m)
-                    cr2 = wsT.Cells(rSplit, m).Offset(aArr.GetUpperBound(0), 1)
+                    cr2 = wsT.Cells(rSplit, m).Offset(aArr.GetUpperBound(1) + 1, 0)
                     With wsT.Cells(String.Format("{0}:{1}", cr1, cr2))
                         .Style.Numberformat.Format = aFrm(m)
                     End With

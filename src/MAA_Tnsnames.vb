@@ -128,7 +128,7 @@ Module MAA_Tnsnames
 
         Dim content As String = File.ReadAllText(tnsFilePath)
         ' Regulární výraz hledá bloky začínající alias => ( DESCRIPTION ... )
-        Dim pattern As String = "(\w+)\s*=\s*\(DESCRIPTION(.+?)\)\s*\)"
+        Dim pattern As String = "([\w.\-]+)\s*=\s*\(DESCRIPTION(.+?)\)\s*\)"
         Dim matches As MatchCollection = Regex.Matches(content, pattern, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         For Each m As Match In matches
             Dim [alias] As String = m.Groups(1).Value

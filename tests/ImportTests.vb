@@ -52,6 +52,23 @@ Public Class ImportTests
         MakeNarrowWorkbook(f)
         CheckListImport(DefineSource("XLS", "XLS1", f, Boxes:=NarrowBoxes()), "XLS1")
     End Sub
+    ''' <summary>A tag cell written in two formats (one shared string of two text runs) counts as one string, its whole text.</summary>
+    <Fact>
+    Public Sub ExcelSourceWithFormattedTagCell()
+        Dim f As String = Path.Combine(WorkDir, "PLANT.XLSX")
+        MakeNarrowWorkbook(f)
+        Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(f))
+            Dim c = p.Workbook.Worksheets("VTAB").Cells(2, 2)
+            c.RichText.Clear()
+            c.RichText.Add("FI-").Bold = True
+            c.RichText.Add("S1")
+            p.Save()
+        End Using
+        ' a failed check asks whether to go on: answered, so that the test ends
+        Using Boxes As New WiqDialogs()
+            CheckListImport(DefineSource("XLS", "XLS1", f, Boxes:=NarrowBoxes()), "XLS1")
+        End Using
+    End Sub
     <Fact>
     Public Sub TextSource()
         MakeNarrowText(Path.Combine(WorkDir, "TXT", "PLANT.CSV"))

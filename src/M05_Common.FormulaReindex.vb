@@ -268,8 +268,8 @@ Partial Module M05_Common
                         Case "F"
                             VarPos2 = InStr(VarPosIni + 1, strValue0, ":")
                             VarPosLast = InStr(VarPos2 + 1, strValue0, ":")
-                            ' Everything after the second colon is the index. Example with VarPos
-                            ' 5: "1:2:9" becomes "1:2:8".
+                            ' Everything after the third colon, the fourth field (Wetn), is the index.
+                            ' Example with VarPos 5: "1:2:3:9" becomes "1:2:3:8".
                             dVarAux1 = Val(Mid(strValue0, VarPosLast + 1))
                             If VarPos < dVarAux1 Then _
                                 strTemp = Left(strValue0, VarPosLast) & CStr(dVarAux1 - 1).Trim

@@ -16,8 +16,9 @@ Partial Module M05_Common
 
     ''' <summary>
     ''' Lists the import types that can be chosen besides the current one, in column 0 with its
-    ''' message in column 1. The current type's own row is left out. Six rows (S, T, P, X, EPS, V)
-    ''' is the most it can hold.
+    ''' message in column 1. The current type's own row is left out, except S: GetAnyForImport gives
+    ''' S whenever the task has streams, and S is then listed. Six rows (S, T, P, X, EPS, V) is the
+    ''' most it can hold.
     ''' </summary>
     Public Sub IType_Array(ByRef Array2D As String(,))
         '**************************************************

@@ -74,14 +74,14 @@ Module M42_Friction
         Flow = GetStrmFlow(Comp, False)
         Flow /= BDT.StockFact
         Select Case BDT.BalBas
-            Case 0 '- flow volume basis
+            Case 0 '- flow mass basis
                 vm = Flow / Dens
             Case 1 '- flow molar basis
                 Concl = GetStrmMW(Comp, T1, P1, CError, False, True) 'Molecular weight
                 If CError = True Then Return 0.0
                 vm = Flow * Concl / Dens
                 Flow *= Concl
-            Case 2 '- flow mass basis
+            Case 2 '- flow volume basis
                 vm = Flow
             Case 4 '- flow standard volume basis
                 ' This basis returns before FF, Re and Accum are computed, so they remain zero.

@@ -627,7 +627,7 @@ L0:
 #End Region
 
     ''' <summary>
-    ''' Amount-weighted sum over rows 1 and up: column 0 holds the counter, column 1 the amount.
+    ''' Amount-weighted sum over rows 1 and up: column 0 holds the name, column 1 the amount.
     ''' Missing heats count as 0. The sum is not divided by the total, so it equals a mean only when
     ''' the amounts sum to 1. Example: 0.6 of -75 and 0.4 of -84 give -78.6.
     ''' </summary>

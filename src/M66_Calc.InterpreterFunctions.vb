@@ -5,7 +5,7 @@ Partial Module M66_Calc
     ''' The arguments are T, P and X, read left to right, each ending at ",". strKousek picks GETTEQ
     ''' or GETPEQ. Any other name leaves Hodnota 0 with no error.
     ''' </summary>
-    Public Sub InterpretEquiPoint(ByVal strFormula As String, ByVal strKousek As String, ByVal Identifikatory() As TypIdentifikator, ByVal UkazatelFunkce As Integer, ByRef TypKousku As Integer, ByRef Hodnota As Double, ByRef ErrNum As Integer)
+    Public Sub InterpretEquiPoint(ByVal strFormula As String, ByVal strKousek As String, ByVal Identifikatory() As TypIdentifikator, ByRef UkazatelFunkce As Integer, ByRef TypKousku As Integer, ByRef Hodnota As Double, ByRef ErrNum As Integer)
 
         Dim FoundArg1 As Boolean, FoundArg2 As Boolean, FoundArg3 As Boolean
         Dim Count As Integer
@@ -125,6 +125,7 @@ Partial Module M66_Calc
                                 With BDT
                                     CS = .C
                                     EL = ELM
+                                    .C.OutV = .C.OutV.Clone()
                                     For k = 1 To .C.n
                                         .C.OutV(.MS(kk), k) = .C.InV(.MS(kk), k)
                                         If L_ArgsToBasic Then .C.OutV(.MS(kk), k) = RecalcVAL(.C.OutV(.MS(kk), k), uFactC, 0, True)
@@ -230,6 +231,7 @@ Partial Module M66_Calc
                                 With BDT
                                     CS = .C
                                     EL = ELM
+                                    .C.OutV = .C.OutV.Clone()
                                     For k = 1 To .C.n
                                         .C.OutV(.MS(kk), k) = .C.InV(.MS(kk), k)
                                         If L_ArgsToBasic Then .C.OutV(.MS(kk), k) = RecalcVAL(.C.OutV(.MS(kk), k), uFactC, 0, True)
@@ -330,6 +332,7 @@ Partial Module M66_Calc
                                 With BDT
                                     CS = .C
                                     EL = ELM
+                                    .C.OutV = .C.OutV.Clone()
                                     For k = 1 To .C.n
                                         .C.OutV(.MS(kk), k) = .C.InV(.MS(kk), k)
                                         If L_ArgsToBasic Then .C.OutV(.MS(kk), k) = RecalcVAL(.C.OutV(.MS(kk), k), uFactC, 0, True)
@@ -458,7 +461,7 @@ Partial Module M66_Calc
 
     End Function
 
-    Private Sub PushNum(ByVal Hodnota As Double, ByVal ErrNum As Integer)
+    Private Sub PushNum(ByVal Hodnota As Double, ByRef ErrNum As Integer)
 
         STN += 1
         ' A value past UBound is not stored.
@@ -630,8 +633,8 @@ Chyba:
                 strIdent = UCase(Mid(strFormula, Ukazatel, 1))
                 If strIdent = "." Or strIdent Like "[0-9]" Then
                     ' Ukazatel already points past the sign, so Ukazatel - 2 is the character just
-                    ' before the sign.
-                    Select Case UCase(Mid(strFormula, Ukazatel - 2, 1))
+                    ' before the sign. A sign at the start of the formula reads itself and is not folded.
+                    Select Case UCase(Mid(strFormula, Math.Max(Ukazatel - 2, 1), 1))
                         Case "(", "^", "*", "/"
                             ' The sign moves to TypZn and Identif becomes the first digit. The
                             ' pointer then steps past that digit so that Cislo reads on from the

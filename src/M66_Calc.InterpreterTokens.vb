@@ -69,9 +69,9 @@ Partial Module M66_Calc
                             Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
                                 z = z & Znak
                             Case "+", "-"
-                                ' A second sign ends the exponent and is left for the caller, so
-                                ' "1E+2-3" reads as "1E+2".
-                                If ExistujePlusMinus = True Then
+                                ' A sign after the exponent's sign or digits ends the exponent and is
+                                ' left for the caller, so "1E+2-3" reads as "1E+2".
+                                If ExistujePlusMinus = True Or Right(z, 1) <> Znak2 Then
                                     UkazatelFunkce = UkazatelFunkce - 1
                                     EofNum = -1
                                     Exit Do

@@ -200,7 +200,7 @@ Partial Module M66_Calc
         Loop While strStr <> ""
         '        retorno
         '       o que sobrou nao sera avaliado
-        If strStr <> "" Then
+        If strStr <> "" Or strChecked = "" Then
             ' The placeholders are checked together with the part that was not scanned.
             strChecked = CheckStructure2(strStr2 & strStr)
         End If

@@ -8,7 +8,7 @@ Namespace Torlafen.Net
             ' empty slot counts as an empty list, so the first entry overwrites slot 0 instead of
             ' being added after it.
             Dim intUB As Integer = UBound(VarTP)
-            If intUB = 0 And VarTP(0) = "" Then intUB = -1
+            If intUB = 0 AndAlso VarTP(0) = "" Then intUB = -1
             'VarPos2 is index to second variable (for Si - y coord.)
             '-------------------------------------------------------------------------------------
             Dim strFullID As String = strID
@@ -455,9 +455,9 @@ Namespace Torlafen.Net
                     Mid$(strRelation, n0, 1) = "."
                     Mid$(strRelation, n1, 1) = "."
                 ElseIf strPartA = "" Then
-                    strRelation = Left$(strRelation, startA - 1) & strVal & Mid$(strRelation, n1 + endB + 1)
+                    strRelation = Left$(strRelation, n0 - 1) & "." & strPart & "." & partB & Mid$(strRelation, n1 + endB + 1)
                 ElseIf strPartB = "" Then
-                    strRelation = Left$(strRelation, startA - 1) & strVal & Mid$(strRelation, n1 + endB + 1)
+                    strRelation = Left$(strRelation, startA - 1) & partA & "." & strPart & "." & Mid$(strRelation, startB + n1)
                 Else
                     strVal = GetLogicVal(strPart, partA, partB, ErrNum, "")
                     ' Unlike the relational case, wrapping depends only on whether the value

@@ -161,6 +161,7 @@ Partial Module M66_Calc
 		Else
 			i2 = intLSemi - 1
 			i1 = GetInStrLast(Left(strRelation, intLSemi - 1), "(")
+			If i1 = 0 Then i1 = 1
 			strPartL = Mid(Left(strRelation, intLSemi - 1), i1)
 		End If
 		If ErrNum <> 0 Then Exit Sub
@@ -418,13 +419,13 @@ Partial Module M66_Calc
 				Case "+"
 					If Not IsNothing(subexp1) Then
 						If subexp1.Length > 0 Then
-							If prev_char <> "e" AndAlso prev_char <> "d" Then Return EvaluateExpression(subexp1) + EvaluateExpression(subexp2)
+							If Not subexp1.EndsWith("e") AndAlso Not subexp1.EndsWith("d") Then Return EvaluateExpression(subexp1) + EvaluateExpression(subexp2)
 						End If
 					End If
 				Case "-"
 					If Not IsNothing(subexp1) Then
 						If subexp1.Length > 0 Then
-							If prev_char <> "e" AndAlso prev_char <> "d" Then Return EvaluateExpression(subexp1) - EvaluateExpression(subexp2)
+							If Not subexp1.EndsWith("e") AndAlso Not subexp1.EndsWith("d") Then Return EvaluateExpression(subexp1) - EvaluateExpression(subexp2)
 						End If
 					End If
 			End Select
@@ -446,7 +447,7 @@ Partial Module M66_Calc
 
 		' look for functions, separating the name from the arguments
 		' (arguments may be literal strings or identifiers; but not expressions)
-		If (len_expression > 5 And l_Expression.EndsWith(")")) Then
+		If (len_expression >= 5 And l_Expression.EndsWith(")")) Then
 			' The first "(" ends the name; the argument is everything up to the final ")",
 			' evaluated recursively.
 			Dim iParen As Integer = l_Expression.IndexOf("(")

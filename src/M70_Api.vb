@@ -8,8 +8,9 @@ Module M70_Api
         'exception handling is the duty of the caller!
 
         Dim sysDir As String = System.Environment.SystemDirectory + "\\notepad.exe"
-        Dim objProcess As Process = System.Diagnostics.Process.Start(sysDir, strFileName)
-        objProcess.WaitForExit() 'wait until user has finished editing
+        Using objProcess As Process = System.Diagnostics.Process.Start(sysDir, strFileName)
+            objProcess.WaitForExit() 'wait until user has finished editing
+        End Using
 
     End Sub
 

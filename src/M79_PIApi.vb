@@ -127,7 +127,7 @@ Module M79_PIApi
 	
 	Public Const SWP_NOMOVE As Short = 2
 	Public Const SWP_NOSIZE As Short = 1
-	Public Const FLAGS As Boolean = SWP_NOMOVE Or SWP_NOSIZE
+	Public Const FLAGS As Short = SWP_NOMOVE Or SWP_NOSIZE
 	Public Const HWND_TOPMOST As Short = -1
 	Public Const HWND_NOTOPMOST As Short = -2
 	Public Const SWP_NOACTIVATE As Integer = &H10
@@ -568,6 +568,7 @@ Error_trapping:
         sts = pipt_wildcardsearch(tagmask, 0, pt, Tag, 90, numfound, ptnum)
         ListPIServerTags = CheckPIStatus(stcall, (sts))
         foundtag = Tag
+        If Tag.IndexOf(Chr(0)) > 0 Then foundtag = Tag.Substring(0, Tag.IndexOf(Chr(0)))
 		
 		' pipt_wildcardsearch's found flag lands in pt here, and ptnum takes the numfound slot. A
 		' zero flag means no tag matched, so the list keeps one element left as Nothing, which

@@ -750,10 +750,10 @@ err_hda_add_item_to_server:
 		'Fill ServerHandle and TimeStamp arrays
 		For Index = 1 To dwCount
 
-			' Here an unset stamp is the OADate zero date, not the Date default tested by
-			' InsertHDA. The first such stamp ends the call before anything is sent, and Errors
+			' Here an unset stamp is the Date default, as tested by InsertHDA, or the OADate zero
+			' date. The first such stamp ends the call before anything is sent, and Errors
 			' stays all zeros.
-			If TimeStamps(Index) = #12/30/1899# Then
+			If TimeStamps(Index) = Nothing OrElse TimeStamps(Index) = #12/30/1899# Then
 				Exit Sub
 			End If
 
@@ -1135,16 +1135,15 @@ err_enum_hda_aggregates:
 		If IsValMissing(VarVal) Then
 			'delete value
 			Call DeleteHDARaw(OPC.HDAServer, tmpBegDtm, tmpBegDtm, Errors)
-			blnSuccess = False
+			blnSuccess = (Errors(1) >= 0)
 
 		Else
 
 			'replace value
 			Call InsertReplaceHDA(OPC.HDAServer, TimeStamps, DataValues, Qualities, Errors)
+			blnSuccess = (Errors(1) >= 0)
 
 		End If
-
-		blnSuccess = True
 
 err_save_opcvals:
 
@@ -1298,7 +1297,7 @@ err_num_of_hda_servers:
 
 				StartExcelViewer(BookFullNameAct, ".XLSX")
 			Else
-				ViewWorkbook32(BookFullNameAct, "REPORT")
+				ViewWorkbook32(BookFullNameAct, SheetName)
 			End If
 		End If
 

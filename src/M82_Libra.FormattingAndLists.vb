@@ -110,13 +110,13 @@ Partial Module M82_Libra
         If TheList Is Nothing Then
             ItemSelected = False
         Else
-            ' In MultiSimple mode only SelectedIndex is read, so TheCount is at most 1; every
-            ' other mode counts SelectedIndices. TheFirst stays -1 and TheCount 0 when nothing is
-            ' selected or the list is Nothing.
+            ' In MultiSimple mode TheFirst comes from SelectedIndex and TheCount from
+            ' SelectedIndices; every other mode counts SelectedIndices. TheFirst stays -1 and
+            ' TheCount 0 when nothing is selected or the list is Nothing.
             If TheList.SelectionMode = SelectionMode.MultiSimple Then
                 If TheList.SelectedIndex > -1 Then
                     TheFirst = TheList.SelectedIndex
-                    TheCount = 1
+                    TheCount = TheList.SelectedIndices.Count
                 End If
             Else
                 TheCount = TheList.SelectedIndices.Count
@@ -204,10 +204,9 @@ Partial Module M82_Libra
         ' Fixed notation is used when |X| >= 10^(1-n2) or there are no decimals. With n2 = 2 the
         ' limit is 0.1, so 0.05 falls through to exponential form while 0.25 stays fixed.
         If (Math.Abs(CDbl(X)) >= 10 ^ (-n2 + 1)) OrElse (n2 < 1) Then
-            ' Right(Space(Len_s) & ..., Len_s) right-aligns to the width of the pattern and keeps
-            ' only the rightmost Len_s characters, so a longer result loses its leading
-            ' characters.
-            Return P & Microsoft.VisualBasic.Right(Space(Len_s) & Microsoft.VisualBasic.Format(X, s), Len_s)
+            ' PadLeft right-aligns to the width of the pattern; a longer result is kept whole and
+            ' overruns the width.
+            Return P & Microsoft.VisualBasic.Format(X, s).PadLeft(Len_s)
         End If
 
         '--- final formatting - s sirkou n1+n2+1
@@ -215,9 +214,8 @@ Partial Module M82_Libra
         n3 = n1 + n2 + 1
 
         ' Exponential text gets n2+2 mantissa decimals and one exponent digit. It is right-aligned
-        ' to n1+n2+1 and then cut to Len_s from the right; with n1 = 5 and n2 = 2 both widths are
-        ' 8.
-        Return P & Microsoft.VisualBasic.Right(Space(Len_s) & FmtTxt(FmtExp(CDbl(X), 1, n_w, 1), n3, False), Len_s)
+        ' to Len_s and kept whole when longer.
+        Return P & FmtExp(CDbl(X), 1, n_w, 1).PadLeft(Len_s)
 
     End Function
 
@@ -241,7 +239,7 @@ Partial Module M82_Libra
         s = ""
         If n1 > 0 Then s = New String("#"c, n1 - 1) & New String("0"c, 1)
         If n2 > 0 Then s = s & "." & New String("0"c, n2)
-        FmtNum2 = FmtNum2 & Microsoft.VisualBasic.Right(Space(Len(s)) & Microsoft.VisualBasic.Format(X, s), Len(s))
+        FmtNum2 = FmtNum2 & Microsoft.VisualBasic.Format(X, s).PadLeft(Len(s))
     End Function
 
     '------------------------------------------------------------------
@@ -346,7 +344,7 @@ Partial Module M82_Libra
         s = ""
         If n1 > 0 Then s = New String("#"c, n1 - 1) & New String("0"c, 1)
         If n2 > 0 Then s = s & "." & New String("0"c, n2)
-        FmtVal = P & Microsoft.VisualBasic.Right(Space(Len(s)) & Microsoft.VisualBasic.Format(X, s), Len(s))
+        FmtVal = P & Microsoft.VisualBasic.Format(X, s).PadLeft(Len(s))
     End Function
 
     Public Sub MatRowToVect(ByRef OrigMat As Double(,), ByVal Row As Integer, ByRef CopyVect As Double())
@@ -743,6 +741,7 @@ Partial Module M82_Libra
     End Sub
 
     Public Sub AddArrayItems2(ByRef Obj As ComboBox, ByRef Arr As String(,), ByVal Idx As Integer, ByVal Idx2 As Integer)
+        Obj.DataSource = Nothing
         Obj.Items.Clear()
         Dim arrlist As New ArrayList
         Dim UB, k As Integer
@@ -759,6 +758,7 @@ Partial Module M82_Libra
     ' prijme pole hodnot jako jeden prvek do ListBox
     '------------------------------------------------------------------
     Public Sub AddArrayItems2(ByRef Obj As ListBox, ByRef Arr As String(,), ByVal Idx As Integer, ByVal Idx2 As Integer)
+        Obj.DataSource = Nothing
         Obj.Items.Clear()
         Dim arrlist As New ArrayList
         Dim UB, k As Integer
@@ -773,6 +773,7 @@ Partial Module M82_Libra
 
 
     Public Sub AddArrayItems2(ByRef Obj As ComboBox, ByVal Text() As String, Value() As Integer)
+        Obj.DataSource = Nothing
         Obj.Items.Clear()
         Dim arrlist As New ArrayList
         Dim UB, k As Integer

@@ -595,7 +595,7 @@ Partial Module M82_Libra
 
         ' 1. POKUSÍME SE NALÉZT SHODU V ČASTO HLEDANÉM PRVNÍM SLOUPCI
         ' Toto je optimalizace, která prohledá jen jeden sloupec a je velmi rychlá.
-        Dim vyraziShody As DataRow() = prohledavanaTabulka.Select(String.Format("{0} LIKE '%{1}%'", hlavickaSloupce, hledanyTextFiltr.ToString()))
+        Dim vyraziShody As DataRow() = prohledavanaTabulka.Select(String.Format("{0} LIKE '%{1}%'", ZavorkujSloupec(hlavickaSloupce), hledanyTextFiltr.ToString()))
 
         ' Pokud se v prvním sloupci našlo alespoň jedno odpovídající řádek...
         If vyraziShody.Length > 0 Then
@@ -615,7 +615,7 @@ Partial Module M82_Libra
             ' the one already searched. The first matching row in table order wins.
             For Each sloupec As DataColumn In prohledavanaTabulka.Columns
                 ' Přidáme podmínku pro každý sloupec (i ten první, ze kterého se nic nenašlo)
-                vsechnyPodminky.Add(String.Format("{0} LIKE '%{1}%'", sloupec.ColumnName, hledanyTextFiltr.ToString()))
+                vsechnyPodminky.Add(String.Format("{0} LIKE '%{1}%'", ZavorkujSloupec(sloupec.ColumnName), hledanyTextFiltr.ToString()))
             Next
 
             ' Spojíme všechny podmínky logickým "OR"
@@ -653,7 +653,9 @@ Partial Module M82_Libra
             Console.WriteLine(String.Format("Úspěch! Nalezeno na řádku index: {0}, ve sloupci: '{1}'", indexRadku, nalezenySloupec))
 
             ' UKÁZKA PŘÍSTUPU K JINÝM SLOUPCŮM TOHOTO ŘÁDKU
-            Console.WriteLine(String.Format("Celý řádek: Ovoce = {0}, Popis = {1}", celyRadek("Ovoce"), celyRadek("Popis")))
+            If prohledavanaTabulka.Columns.Contains("Ovoce") AndAlso prohledavanaTabulka.Columns.Contains("Popis") Then
+                Console.WriteLine(String.Format("Celý řádek: Ovoce = {0}, Popis = {1}", celyRadek("Ovoce"), celyRadek("Popis")))
+            End If
 
             ' Zde můžete dělat další operace s 'celyRadek' nebo 'indexRadku'
         Else
@@ -665,6 +667,11 @@ Partial Module M82_Libra
         Console.ReadLine()
 
     End Sub
+
+    Private Function ZavorkujSloupec(ByVal nazev As String) As String
+        ' Název sloupce pro filtr DataTable.Select v hranatých závorkách
+        Return "[" & nazev.Replace("\", "\\").Replace("]", "\]") & "]"
+    End Function
 
     Public Function NactiExcelPomociOleDb(cestaKSouboru As String, nazevListu As String) As DataTable
 

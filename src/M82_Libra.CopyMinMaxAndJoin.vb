@@ -81,10 +81,10 @@ Optional ByRef Success As Boolean = True) As Date
     Public Function IsItDate(ByVal strVal As String, ByRef Datum As Date) As Boolean
         If strVal = "" Then Return False
         On Error GoTo L0
-        ' A "T" date-time separator or a "+" offset sign becomes a space so CDate can read
-        ' ISO-like stamps.
+        ' A "T" date-time separator becomes a space and a "+" offset sign gets a space before it,
+        ' so CDate can read ISO-like stamps.
         strVal = ReplaceCode(strVal, "T", " ")
-        strVal = ReplaceCode(strVal, "+", " ")
+        strVal = ReplaceCode(strVal, "+", " +")
         Datum = CDate(strVal)
 L0:
         ' Datum keeps its previous value when CDate fails. Err.Clear keeps the error from reaching
@@ -485,7 +485,7 @@ ByVal intDelimPos As Integer) As String
         GetMinDbl = Value(0)
         For i = 1 To Value.GetUpperBound(0)
             If Not Value(i).Equals(Double.MinValue) Then
-                If GetMinDbl > Value(i) Then GetMinDbl = Value(i)
+                If GetMinDbl > Value(i) OrElse GetMinDbl.Equals(Double.MinValue) Then GetMinDbl = Value(i)
             End If
         Next
     End Function
@@ -634,14 +634,17 @@ System.Globalization.CultureInfo.CurrentCulture, dbl)
 
         If strVal Is Nothing OrElse strVal.Trim = "" Then Return DBNull.Value
 
-        ' Invariant parsing is tried first with NumberStyles.Any, which allows "," as a thousands
-        ' separator. So "1,5" comes back as 15, and the current-culture attempt only sees text the
-        ' invariant culture cannot read at all.
-        If Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
+        ' Text without a comma is tried with the invariant culture first. Text with a comma is
+        ' tried with the current culture first, then with the invariant culture, where
+        ' NumberStyles.Any allows "," as a thousands separator.
+        If strVal.IndexOf(",") < 0 AndAlso Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
 System.Globalization.CultureInfo.InvariantCulture, dblVal) Then
             Return dblVal
         ElseIf Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
   System.Globalization.CultureInfo.CurrentCulture, dblVal) Then
+            Return dblVal
+        ElseIf Double.TryParse(strVal, System.Globalization.NumberStyles.Any,
+System.Globalization.CultureInfo.InvariantCulture, dblVal) Then
             Return dblVal
         End If
 
@@ -710,7 +713,7 @@ ByVal Idx As Integer)
         i0 = GetOptIdx(Opt)
         Do
             i1 = GetOptIdx(Opt)
-            If Opt(i1).Enabled Then Exit Do
+            If i1 < 0 OrElse Opt(i1).Enabled Then Exit Do
             i1 = i1 - 1
             If i1 < 0 Then i1 = Opt.GetUpperBound(0)
             ' Checking a button is expected to clear the others in its group, so the next

@@ -25,8 +25,8 @@ Partial Module M82_Libra
                 minY = -0.1
                 maxY = 0.1
             Else
-                minY *= 0.9
-                maxY *= 1.1
+                minY -= Math.Abs(minY) * 0.1
+                maxY += Math.Abs(maxY) * 0.1
             End If
         End If
 
@@ -94,6 +94,7 @@ Partial Module M82_Libra
         ' The step may have changed, so the bounds are snapped again to multiples of the final
         ' step.
         iLoop = 0
+        frakce = Int(minY / intR1) * intR1
         Do While (frakce > minY And iLoop < 20)
             iLoop += 1
             frakce = (Math.Floor(frakce / intR1) - celychiselnas) * intR1
@@ -113,8 +114,22 @@ Partial Module M82_Libra
         ' throwing.
         stepY = (maxY - minY) / iYTicky
     End Sub
+    Private ReadOnly _toolTips As New System.Collections.Generic.Dictionary(Of Control, ToolTip)
+    Private Sub OnTooltipControlDisposed(sender As Object, e As System.EventArgs)
+        Dim ctr As Control = DirectCast(sender, Control)
+        Dim toolTip1 As ToolTip = Nothing
+        If _toolTips.TryGetValue(ctr, toolTip1) Then
+            _toolTips.Remove(ctr)
+            toolTip1.Dispose()
+        End If
+    End Sub
     Public Sub SetTooltipText(Ctr As Control, MyToolTipText As String, Optional ShowAlways As Boolean = True)
-        Dim toolTip1 As New ToolTip()
+        Dim toolTip1 As ToolTip = Nothing
+        If Not _toolTips.TryGetValue(Ctr, toolTip1) Then
+            toolTip1 = New ToolTip()
+            _toolTips(Ctr) = toolTip1
+            AddHandler Ctr.Disposed, AddressOf OnTooltipControlDisposed
+        End If
         toolTip1.IsBalloon = True
         ' Force the ToolTip text to be displayed whether Or Not the form is active.
         toolTip1.ShowAlways = ShowAlways
@@ -125,7 +140,8 @@ Partial Module M82_Libra
         toolTip1.SetToolTip(Ctr, MyToolTipText)
     End Sub
     Public Function GetTooltipText(Ctr As Control) As String
-        Dim toolTip1 As New ToolTip()
+        Dim toolTip1 As ToolTip = Nothing
+        If Ctr Is Nothing OrElse Not _toolTips.TryGetValue(Ctr, toolTip1) Then Return ""
         Return toolTip1.GetToolTip(Ctr)
     End Function
 

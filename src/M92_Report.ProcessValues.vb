@@ -378,6 +378,7 @@ Partial Module M92_Report
                 If acFldName <> "" Then
                     ' Any Times other than 1 turns the isTimes flag on.
                     isTimes = Not (RFR(i).Times = 1)
+                    vntVal = ""
                     CalculateUDE("", "", acFldName, False, isTimes, vntVal, False, 0)
                     ' A result that does not parse as a number shows "*"; a blank FN shows "N".
                     If Not IsAppDbl(vntVal, aVal) Then

@@ -50,9 +50,14 @@ Partial Module M92_Report
                                 ' Day G_RepDay + I - 1 covers hourly indices from (day - 1) * 24
                                 ' to (day - 1) * 24 + 23. For example, day 2 covers 24 to 47.
                                 dumStr = Dat_Riis.TH(iRec, (G_RepDay + I - 2) * 24L - 1 + iBas)
+                                ' Hours 1 to 23 are listed here; the last hour is listed below.
+                                If iBas < 24 Then
+                                    If dumStr = "" Then dumStr = "NULL"
+                                    EnhanceList2(SortTemp, dumStr)
+                                End If
                             Next iBas
                         End If
-                        ' Blank values are listed as "NULL", so every day adds an entry.
+                        ' Blank values are listed as "NULL", so every day or hour adds an entry.
                         If dumStr = "" Then dumStr = "NULL"
                         EnhanceList2(SortTemp, dumStr)
                     Next I

@@ -93,7 +93,7 @@ Partial Module M92_Report
             ' Sheets whose name starts with "~" are never printed; the loop uses Excel's 1-based
             ' sheet index.
             If Left(TheBook.Sheets(TheSheet).Name, 1) <> "~" Then
-                TheBook.Sheets(TheSheet).PrintOut(ActivePrinter:=RetPrint)
+                TheBook.Sheets(TheSheet).PrintOut(ActivePrinter:=ThePrinter)
             End If
         Next TheSheet
 

@@ -329,7 +329,7 @@ Exit_Function:
     End Function
 
 
-    Public Sub EnhanceList2(vntList As Object, strAdd As String)
+    Public Sub EnhanceList2(ByRef vntList As Object, strAdd As String)
         ' Special list, consist of: String and Long back (changes)
 
         Dim i As Integer
@@ -360,7 +360,7 @@ Exit_Function:
         vntList(1, i) = 1
     End Sub
 
-    Public Sub EnhanceList3(vntList As Object, strAdd As String)
+    Public Sub EnhanceList3(ByRef vntList As Object, strAdd As String)
         ' Special list, consist of: String
 
         Dim i As Integer

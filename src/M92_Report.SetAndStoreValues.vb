@@ -6,7 +6,7 @@ Namespace Torlafen.Net
 Partial Module M92_Report
 
 #Region " Public Sub SortList2 "
-    Public Sub SortList2(vntList As Object, Optional Upwards As Object = False)
+    Public Sub SortList2(ByRef vntList As Object, Optional Upwards As Object = False)
         'vntList(0, ) - elements values
         'vntList(1, ) - elements counts (1..100)
         Dim lngCount1 As Integer, lngMaxCount As Integer, vntTmp As Object, lngTmp As Integer, strTmp As String
@@ -179,7 +179,7 @@ Partial Module M92_Report
 #End Region
 
 #Region " SetValue2 "
-    Sub SetValue2(PosCase As Boolean, Attrib As String, BaseVal As Double, AddVal As Double)
+    Sub SetValue2(PosCase As Boolean, ByRef Attrib As String, ByRef BaseVal As Double, AddVal As Double)
         'Compute the value "AddVal" and write it on "BaseVal"
         'Used for accumulation functions SUMD, COUNTD, ...
         Dim dblTmp As Double

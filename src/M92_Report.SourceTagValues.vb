@@ -26,6 +26,7 @@ ReDim saTags(-1, -1)
 ReDim saTags1(-1, -1)
 ReDim saTags2(-1, -1)
 ReDim Tags2Add(-1)
+GetSrcValuesForTag = Tags2Add
 
 
 If blnLastVal Then

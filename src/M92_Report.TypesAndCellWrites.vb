@@ -49,6 +49,8 @@ Partial Module M92_Report
         KillFile(TheFullName)
 
         SaveBookAs(oBook, TheFullName, XlFileFormat.xlOpenXMLWorkbook, "", "")
+        ' Without a saved file the book stays open, so its data is not discarded.
+        If Not System.IO.File.Exists(TheFullName) Then G_Failed = True : Exit Sub
 
         ' Marking the book saved lets Close run without a save prompt.
         oBook.Saved = True : oBook.Close() : oBook = Nothing
@@ -115,7 +117,7 @@ Partial Module M92_Report
     Sub WVal(ByRef cellRFR As TypeRFR, iOffset As Integer, jOffset As Integer, objVal As Object, Optional dblTimes As Double = 1)
         ' Any failing step is skipped, so that cell may keep its previous content.
         On Error Resume Next
-        Dim sngVal As Double
+        Dim sngVal As Double, blnVal As Boolean
         Select Case TypeName(objVal)
             ' A Nothing value writes the record's str text instead of "N".
             Case "Nothing" : cellRFR.Addr.Offset(iOffset, jOffset).Value = cellRFR.str
@@ -123,7 +125,7 @@ Partial Module M92_Report
             Case Else
                 ' The date test runs first, so a value that CDate accepts is written as date text
                 ' and never reaches the numeric branch.
-                If TypeName(CDate(objVal)) = "Date" Then
+                If IsDate(objVal) Then
                     ' If FN contains "24", the time is kept, e.g. "05.03.2021 14:30" instead of
                     ' "05.03.2021".
                     If InStr(cellRFR.FN, "24") = 0 Then
@@ -140,7 +142,7 @@ Partial Module M92_Report
                     Else
                         cellRFR.Addr.Offset(iOffset, jOffset).Value = CDbl(objVal) * dblTimes
                     End If
-                ElseIf TypeName(CBool(objVal)) = "Boolean" Then
+                ElseIf TypeOf objVal Is Boolean OrElse Boolean.TryParse(objVal.ToString, blnVal) Then
                     cellRFR.Addr.Offset(iOffset, jOffset).Value = CBool(objVal)
                 ElseIf IsDBNull(objVal) Then
                     cellRFR.Addr.Offset(iOffset, jOffset).Value = "N"

@@ -166,7 +166,8 @@ Partial Module M92_Report
       ReDim Preserve ArrValT(NCol)
       For i = 0 To NCol
         ' ReDim Preserve pads ArrValT with Nothing, and VB treats Nothing as equal to "", so a
-        ' column without a matching entry keeps its raw text and is not converted.
+        ' column without a matching entry keeps its raw text unconverted, or 8.0E+29 when that
+        ' text does not parse.
         If ArrValT(i) <> "" Then
           If IsAppDbl(ArrTmpT(i), Value) Then
             ArrTmpT(i) = GetKelvin(ArrValT(i), Value, 0, 1)
@@ -175,6 +176,8 @@ Partial Module M92_Report
             ' the row loop can still assign it to a Double.
             ArrTmpT(i) = 8.0E+29
           End If
+        ElseIf Not IsAppDbl(ArrTmpT(i), Value) Then
+          ArrTmpT(i) = 8.0E+29
         End If
       Next i
     End If
@@ -189,6 +192,8 @@ Partial Module M92_Report
           Else
             ArrTmpP(i) = 8.0E+29
           End If
+        ElseIf Not IsAppDbl(ArrTmpP(i), Value) Then
+          ArrTmpP(i) = 8.0E+29
         End If
       Next
     End If
@@ -203,6 +208,8 @@ Partial Module M92_Report
           Else
             ArrTmpX(i) = 8.0E+29
           End If
+        ElseIf Not IsAppDbl(ArrTmpX(i), Value) Then
+          ArrTmpX(i) = 8.0E+29
         End If
       Next
     End If
@@ -524,7 +531,7 @@ Partial Module M92_Report
         If ErrFlag Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, MultFact1)
       End If
     Else
-      StrmArr1 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValCol, VarTP, blnLastVal, blnDaySum, blnHourly, ErrFlag)
+      StrmArr1 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValColO, VarTP, blnLastVal, blnDaySum, blnHourly, ErrFlag)
     End If
     ' Returns Nothing unless the last fetch set ErrFlag True.
     If Not ErrFlag Then Exit Function

@@ -108,7 +108,7 @@ Partial Module M92_Report
                                 If Not FilePresent(ReconFileTx) Then
                                     Call AddMess("*** " & Msg(57, -1) & " '" & ReconFileTx & "'")
                                 Else
-                                    ReferTxt = ReferTxt.Replace(ReconFileCut, ReconFileTx)
+                                    If ReconFileCut <> "" Then ReferTxt = ReferTxt.Replace(ReconFileCut, ReconFileTx)
                                 End If
                             End If
                         End If
@@ -158,6 +158,7 @@ Partial Module M92_Report
                     ' U lines are split again without "[]" grouping, so Ins(2) is the user channel
                     ' and Ins(3) the numeric field.
                     Call LineDemount(ReferTxt, Ins, ":", "")
+                    ReDim Preserve Ins(7)
                     If Ins(2) = "" Then MessTxt = Msg(1937, -1) : Call AddMess("*** " & MessTxt) 'Нет канала пользователя
                     If Ins(3) <> "" Then If Not IsAppDbl(Ins(3), 0) Then Call AddMess("*** '" & Ins(3) & "' - " & Msg(1220, -1))
 

@@ -39,7 +39,13 @@ Partial Module M92_Report
 
 
         'выделяем ячейку диапазон  (при объединенных ячейках обрабатываем ошибку)
+        On Error Resume Next
         objWkb.Application.Range(RFR(iCell).From, RFR(iCell).Into).Select()
+        If Err.Number <> 0 Then
+            Call Excel_1004(Err.Number, Err.Description)
+            Exit Sub
+        End If
+        On Error GoTo Error_
 
         'копируем
         objWkb.Application.Selection.Copy()
@@ -71,7 +77,7 @@ Error_:
 
         Call Excel_1004(Err.Number, Err.Description)
 
-        ' Resume Next carries on with the statement after the failing one, so a failed select or
+        ' Resume Next carries on with the statement after the failing one, so a failed
         ' activate is reported and the remaining steps still run.
         Resume Next
     End Sub

@@ -67,15 +67,16 @@ Partial Module M92_Report
         Dim strMess As String = ""
         Dim strListName As String = ""
 
+        ' If the active sheet cannot be read, the sheet name stays "".
+        On Error Resume Next
+        strListName = G_Wkb.Parent.Activesheet.Name
+        On Error GoTo 0
+
         strMess = Msg(1917, -1) & " """ & gcErrName & """"
         strMess &= " / " & Msg(1916, -1) & " """ & strListName & """: "
 
         Select Case ErrNum
             Case 1004
-                ' If the active sheet cannot be read, the sheet name stays "".
-                On Error Resume Next
-                strListName = G_Wkb.Parent.Activesheet.Name
-                On Error GoTo 0
                 ' Error 1004 is reported once per workbook and sheet pair. A repeat on the same
                 ' sheet of the same book is neither logged nor shown.
                 If Not (gcErrName = gcErrNamePom And strListName = gcErrListPom) Then
@@ -170,7 +171,7 @@ err_:
                     NewRepName = BaseName(LongName)
                     NewRepName = MinusFirst(NewRepName, "~")
                     gstrListName = GetDecodedName(NewRepName, REPday)
-                    If IsNothing(REPday) Then
+                    If REPday = Nothing Then
                         NewRepName = GetCodedName(AppendDateCode, NewRepName, G_PeriodEnd)
                     End If
                     LongName = G_PathToXlsAct & NewRepName & ".XLS"

@@ -20,7 +20,7 @@ Partial Module M92_Report
                 Ref_ApplyCell(CellObj, mCount)
                 sW1 = CellObj.Address
                 Do
-                    CellObj = G_Wkb.Application.Cells.FindNext(CellObj)
+                    CellObj = ActSheet.Cells.FindNext(CellObj)
                     If CellObj Is Nothing Then Exit Do
                     ' Excel's FindNext wraps around to the first match, so returning to the first
                     ' address ends the search; without this check the loop never ends.
@@ -243,7 +243,7 @@ Partial Module M92_Report
         ' Content is left unchanged here, so the caller pads an empty array and the tag is dropped
         ' as an unknown type.
         If sR1 = "" Then Exit Sub
-        U1 = InStr(Left(ReferTxt, p3), ":")
+        U1 = InStrRev(Left(ReferTxt, p3), ":")
         ' Appending ":" gives InStr a terminator when no colon follows the bracket, so the span
         ' runs to the end of the text.
         L = InStr(Mid(ReferTxt & ":", p4 + 1), ":")

@@ -696,6 +696,7 @@ chyba:
                                 prou = VratProud(StrmPos)
                                 p4 = Suzly(p3).Uzel
                             End While
+                            p3 = p3 - 1
                         End If
                         '-----End part of routine stop when all branch is processed
                     End While
@@ -747,7 +748,7 @@ chyba:
                         p4 = Suzly(p3).Uzel
                         u1 = p4
                         '-----Begin part of routine stop when all branch is processed
-                        If (p4 = 0 Or uzly2(p4) = 2) Then
+                        If (p4 = 0 Or uzly2(p4) = 1) Then
                             If L_Save Then AppendToFile(File, " " & Msg(2216, -1) & ":")
                             StrmPos = Suzly(p3).Index2
                             prou = VratProud(StrmPos)
@@ -759,6 +760,7 @@ chyba:
                                 prou = VratProud(StrmPos)
                                 p4 = Suzly(p3).Uzel
                             End While
+                            p3 = p3 - 1
                         End If
                         '-----End part of routine stop when all branch is processed
                     End While

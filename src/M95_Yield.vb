@@ -150,6 +150,7 @@ Err_Renamed:
 
                 Catch ex As Exception
                     ErrBeep()
+                    If Not TSK.AutoMode AndAlso Not TSK.DLLMode Then ShowErrorNET("VytezkyHlavniDleSkupiny", ex, L_Interrupted & "when calculating yields of macronodes")
                 End Try
 
             Else
@@ -185,6 +186,7 @@ Err_Renamed:
                     Dim ApName = IO.Path.GetExtension(PlnJmeno)
 
                     If ApName = ".XLS" Then
+                        Success = False
                         If ZalozSouborXLS(PlnJmeno, PolePred) Then
                             Success = ZpracujSkupinu(PolePred)
                             If Success Then UlozSouborXLS()
@@ -197,6 +199,8 @@ Err_Renamed:
                         End If
 
                     End If
+
+                    If Not Success Then GoTo Err_Renamed
 
                     BookFullNameAct = PlnJmeno
                     Return True
@@ -591,7 +595,7 @@ Err_Renamed:
             Podil = 9.0E+29
         End Try
 
-        If Double.IsInfinity(Podil) Then Podil = 9.0E+29
+        If Double.IsInfinity(Podil) OrElse Double.IsNaN(Podil) Then Podil = 9.0E+29
 
     End Function
 
@@ -893,7 +897,7 @@ Err_Renamed:
         ' The recursive call stops after one level, because RSO, RSOV, RSC1 and RSC1V fall to Case
         ' Else above. If this second read has no value, the first value is returned unchanged.
         ReadFromHistory(StrmID, Func, vntPlusVal)
-        If vntPlusVal = "N" Or vntPlusVal = "*" Then Exit Sub
+        If vntPlusVal = "N" Or vntPlusVal = "*" Or vntPlusVal = CDbl(8.0E+29).ToString Then Exit Sub
 
         ' The result is RSC minus RSO, or RSC minus RSC1 for RD reads. For example, 120 and 20
         ' give "100".
@@ -1030,7 +1034,7 @@ Err_Renamed:
                     If CDbl(vntPrutoky(0, 5)) <> 0 Then
                         Vysledek = Nasobeni(Podil(vntPrutoky(I, 5), vntPrutoky(0, 5)), 100)
                         vntPrutoky(I, 6) = Vysledek.ToString
-                        If IsValMissing(Vysledek) = True Then vntPrutoky(I, 6) = "N"
+                        If IsValNonmeasured(Vysledek) = True Then vntPrutoky(I, 6) = "N"
                     End If
 
                 End If
@@ -1173,13 +1177,13 @@ Err_Renamed:
     End Sub
 
     ''' <summary>
-    ''' Joins Uzly(1..n), so A and B give "[ A, B ]". Uzly(1) must exist.
+    ''' Joins Uzly(1..n), so A and B give "[ A, B ]". With no nodes the brackets are empty.
     ''' </summary>
     Function GetYieldMacroNode(Uzly() As String) As String
         Dim Txt As String
         Dim ind, Cnt As Integer
 
-        Txt = Uzly(1)
+        If UBound(Uzly) >= 1 Then Txt = Uzly(1)
         Cnt = UBound(Uzly)
         For ind = 2 To Cnt
             Txt = Txt & ", " & Uzly(ind)

@@ -157,10 +157,13 @@ Module M96_CharSet
         ' Returns the first installed family whose default 10 pt font reports this charset, or ""
         ' when none does, so GetDefaultFont and GetUnpropFont can return "".
         For Each fontFam In System.Drawing.FontFamily.Families
+            If Not fontFam.IsStyleAvailable(FontStyle.Regular) Then Continue For
             oFont = New Font(fontFam.Name, 10)
             If oFont.GdiCharSet = intCharset Then
+                oFont.Dispose()
                 Return fontFam.Name
             End If
+            oFont.Dispose()
         Next
         Return ""
     End Function
@@ -174,6 +177,7 @@ Module M96_CharSet
         ' installed. Any error while building the font also returns False.
         If oFont.GdiCharSet = CLng(intCharset) Then
             If oFont.Name = strFName Then
+                oFont.Dispose()
                 oFont = Nothing
                 Return True
             End If
@@ -182,6 +186,7 @@ PError:
         If Err.Number <> 0 Then
 
         End If
+        If Not IsNothing(oFont) Then oFont.Dispose()
         Return False
     End Function
 
@@ -221,7 +226,7 @@ PError:
                 ' Only the family changes. Size, style, unit, charset and vertical flag come from
                 ' the control's current font.
                 bControl.Font = New Font(aFont.Name, bControl.Font.Size, bControl.Font.Style, bControl.Font.Unit, bControl.Font.GdiCharSet, bControl.Font.GdiVerticalFont)
-                If Err.Number <> 0 Then
+                If bControl.HasChildren Then
                     ChangeCFontName(bControl, aFont)
                 End If
             Next

@@ -925,8 +925,9 @@ Module M97_EPANET
     End Sub
 
     ''' <summary>
-    ''' Reads one pump record at StartPos into slot PumpIdx (1-based) and advances StartPos by 32
-    ''' bytes: one Int32 and seven Singles. The arrays must already be sized by RedimPumps.
+    ''' Reads one pump record at StartPos into slot PumpIdx (1-based) and advances StartPos by 28
+    ''' bytes: one Int32 and six Singles. The shared peak value after the last record is copied
+    ''' into every slot; OUT_Load moves past it. The arrays must already be sized by RedimPumps.
     ''' </summary>
     Public Sub ReadPumpSection(ByVal bytes() As Byte, ByRef StartPos As Integer, ByVal PumpIdx As Integer)
         Dim StepNo As Integer               'Step
@@ -974,7 +975,7 @@ Module M97_EPANET
                     '       7   Cost                       float   cost per day
                     Out.Common.PumpCostPerDay(i) = ByteSToSingle(bytes, CurPos) : CurPos = CurPos + 4
                     '       8       N6                  float   peak kw-hr (Total of N6 for all pumps see below)
-                    Out.Common.PumpPeakEnergy(i) = ByteSToSingle(bytes, CurPos) : CurPos = CurPos + 4
+                    Out.Common.PumpPeakEnergy(i) = ByteSToSingle(bytes, CurPos + 28 * (Out.Common.nPumps - i))
             End Select
             StepNo = StepNo + 1
         Loop Until StepNo > 32
@@ -1726,12 +1727,12 @@ Module M97_EPANET
                         '-----------                                    ID(1)       SN1(2)      SN2(3)      Length(4)   Diameter(5) Roughness(6) MinorLoss(7)  Status(8)
                         ReDim ElsArr(ColQty)
                         LenMtr = RecalcL(BDT.U.Leng, "FT", BDT.LPipe(SrcPos))
-                        Dia = RecalcL(BDT.U.Leng, "FT", BDT.DPipe(SrcPos))
+                        Dia = RecalcL(BDT.U.Leng, "FT", BDT.DPipe(SrcPos)) * 12
                         ' Roughness follows the same solved/unsolved switch as the flows.
                         If BDT.Solved Then
-                            EpsMtr = RecalcL(BDT.U.Leng, "FT", BDT.Eps.OutV(BDT.EpsPipe(SrcPos)))
+                            EpsMtr = RecalcL(BDT.U.Leng, "FT", BDT.Eps.OutV(BDT.EpsPipe(SrcPos))) * 1000
                         Else
-                            EpsMtr = RecalcL(BDT.U.Leng, "FT", BDT.Eps.InV(BDT.EpsPipe(SrcPos)))
+                            EpsMtr = RecalcL(BDT.U.Leng, "FT", BDT.Eps.InV(BDT.EpsPipe(SrcPos))) * 1000
                         End If
 
                         ElsArr(1) = BDT.Strm.ID(SrcPos)
@@ -2637,6 +2638,7 @@ Module M97_EPANET
                     For Idx = 1 To Out.Common.nPumps
                         Call ReadPumpSection(bytes, StartPos, Idx)
                     Next
+                    StartPos = StartPos + 4
                 Case 33
                     'loop Periods
                     For Idx = 1 To Out.Common.nPeriods

@@ -132,10 +132,10 @@ Module M98_ADONET
             adp.Fill(ds)
         Catch ex As Exception
             strErr = ex.ToString
+            Return Nothing
         Finally
-            ' Fill errors are swallowed, so a failed query returns an empty DataSet. Nothing is
-            ' returned only for empty SQL or no connection. Open is outside the Try, so an open
-            ' failure still throws.
+            ' A failed Fill returns Nothing, as do empty SQL and no connection. Open is outside
+            ' the Try, so an open failure still throws.
             If CloseNonExcel(cnn.ConnectionString) Then cnn.Close()
         End Try
         Return ds
@@ -492,7 +492,7 @@ Module M98_ADONET
             End If
             cmd = cnn.CreateCommand()
             cmd.CommandText = strSQL
-            myReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            myReader = cmd.ExecuteReader()
             If myReader.HasRows Then
                 Dim ColNum As New Integer
                 Dim VectOut(myReader.FieldCount - 1, 0) As String
@@ -522,6 +522,10 @@ Module M98_ADONET
         Catch ex As Exception
             ' Write your error message
             ErrMess = ex.Message
+        End Try
+        Try
+            If myReader IsNot Nothing Then myReader.Close()
+        Catch ex As Exception
         End Try
         Try
             ' With blnClose False the connection stays open for further calls; Excel connections

@@ -601,9 +601,10 @@ Exit_Sub:
         strSQL = strSQL & strWhere & strOrderBy
         dbs = GetDataset(ObjDtb, strSQL) : ReadOneCol(dbs, "timestmp", ArrZ)
         ' Element 0 of ArrZ is skipped and the first value is read from element 1; an empty
-        ' result, "null" or an empty string leaves the date as Nothing.
+        ' result, a failed query, "null" or an empty string leaves the date as Nothing.
         If IsArrayOK(ArrZ) Then If UBound(ArrZ) > 0 Then If ArrZ(1) <> "null" And ArrZ(1) & "" <> "" Then dtmV = ArrZ(1)
-        dbs.Dispose() : Return dtmV
+        If dbs IsNot Nothing Then dbs.Dispose()
+        Return dtmV
     End Function
     Function CleanConcUnits(ByVal OldUnit As String) As String
         Dim T As Integer, strUnit As String, ii As Integer, strHlp As String

@@ -52,6 +52,7 @@ Module M99_Dummies
                 ' The message is kept only locally; a beep is the only sign of failure.
                 Dim strMessage = ex.Message
                 Beep()
+                cnn.Close()
                 Exit Sub
             End Try
 
@@ -258,6 +259,7 @@ Module M99_Dummies
         oServiceManager = CreateObject("com.sun.star.ServiceManager")
         oDeskTop = oServiceManager.createInstance("com.sun.star.frame.Desktop")
         oNewDoc = oDeskTop.loadComponentFromURL("private:factory/swriter", "_blank", 0, aNewDoc)
+        oNewDoc.Close(True)
 
 
         strUrl = ConvertToUrl(strFile)
@@ -430,7 +432,7 @@ Module M99_Dummies
         ' "provider=Microsoft.ACE.OLEDB.16.0; Data Source='C:\t\a.xlsx';Extended Properties='Excel
         ' 12.0 Xml;HDR=YES;'".
         cnnString = String.Format("provider=" & strProvider & "; Data Source='{0}';Extended Properties='" & strExtProp & ";HDR=YES;'", strExcelFile)
-        Dim con As New OleDbConnection(cnnString)
+        Using con As New OleDbConnection(cnnString)
         con.Open()
         ' There are Tables.Count + 1 slots, and the last one stays Nothing.
         Dim sheets(ds.Tables.Count) As String
@@ -491,6 +493,7 @@ Module M99_Dummies
                 insert.Parameters.Clear()
             Next
         Next
+        End Using
     End Sub
 
     Public Sub TextFileLineByLine(ByVal FileToRead As String)
@@ -624,7 +627,7 @@ Module M99_Dummies
         fkConstraint.UpdateRule = Rule.Cascade
         ' AcceptChanges and RejectChanges on parent rows are not passed on to child rows.
         fkConstraint.AcceptRejectRule = AcceptRejectRule.None
-        thisDataSet.Tables(table1).Constraints.Add(fkConstraint)
+        thisDataSet.Tables(table2).Constraints.Add(fkConstraint)
         ' Turning enforcement on checks existing rows as well; a violating row throws
         ' ConstraintException.
         thisDataSet.EnforceConstraints = True
@@ -640,26 +643,26 @@ Module M99_Dummies
             If col.ColumnName.Contains("Qty") Then
                 ' Headers go in row 3, and formats start at row 4. When a name contains several
                 ' keywords, the last matching block sets the format.
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).NumberFormat = "General"
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).NumberFormat = "General"
                 ' Writing the values back onto themselves makes Excel re-read text cells under the
                 ' new number format.
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value = _
-                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value = _
+                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value
             End If
             If col.ColumnName.Contains("Value") Then
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).NumberFormat = "#,##0.00"
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value = _
-                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).NumberFormat = "#,##0.00"
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value = _
+                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value
             End If
             If col.ColumnName.Contains("Rate") Then
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).NumberFormat = "#,##0.0000"
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value = _
-                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).NumberFormat = "#,##0.0000"
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value = _
+                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value
             End If
             If col.ColumnName.Contains("Percentage") Then
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).NumberFormat = "#,##0.0000"
-                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value = _
-                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 1, count)).Value
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).NumberFormat = "#,##0.0000"
+                wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value = _
+                    wsActive.Range(wsActive.Cells(4, count), wsActive.Cells(QueryTable.Rows.Count + 3, count)).Value
             End If
             wsActive.Cells(3, count).Font.Bold = True
             ' RGB packs red in the low byte: 217 + 225*256 + 242*65536 = 15917529.
@@ -730,6 +733,7 @@ Module M99_Dummies
             dtmExport = GetExportDtm(IdxS, DTM2, Date.MinValue)
             strDtm = USDateTimeStr(dtmExport)
         Else
+            dtmExport = dtmBeg
             strDtm = USDateStr(dtmBeg)
         End If
         strSelect = "select * from [" & strTable & "] "
@@ -740,6 +744,8 @@ Module M99_Dummies
         Catch ex As Exception
             CursorDefault2Current()
             MsgBox(ex.Message)
+            src.Ole(IdxS).Close()
+            Exit Sub
         End Try
         dt = ds.Tables(0)
         CreatePrimaryKey(dt, src.DCOL(IdxS), src.TCOL(IdxS))
@@ -758,7 +764,7 @@ Module M99_Dummies
             objVal = CSng(VarVal(iVar))
             If src.VTP(IdxS) <> "N" Then
                 strAdjVal = GetAdjustedVal(IdxS, IdxT, TRG.VTAB(IdxT), strValCol, VarVal(iVar))
-                If IsAppDbl(strAdjVal, dblVal) Then objVal = CSng(VarVal(iVar))
+                If IsAppDbl(strAdjVal, dblVal) Then objVal = CSng(dblVal)
             End If
             strStep = "Reading (part of) data table"
             ' A missing value overrides any adjusted value and is written as DBNull.

@@ -123,7 +123,7 @@ L0:
   Dim DTM1 As Date = M05_Common.GetBegDtm(DTM2)
   ' A missing value removes whatever is stored at that timestamp instead of writing.
   If M54_Import.IsValMissing(VarVal) Then
-   blnSuccess = DeletePIVal(VarID, DTM1)
+   blnSuccess = DeletePIVal(strVarID, DTM1)
    Exit Sub
   End If
 
@@ -136,7 +136,7 @@ L0:
   Dim strVal As String = Str(CSng(VarVal))
   strVal = Trim(strVal)
 
-  blnSuccess = UpdatePIVal(VarID, strVal, DTM1)
+  blnSuccess = UpdatePIVal(strVarID, strVal, DTM1)
 
  End Sub
 
@@ -294,6 +294,7 @@ L0:
    End If
   End If
 
+  PisCFG.PIS = Nothing
   Return False
 
   On Error GoTo 0
@@ -356,7 +357,7 @@ L0:
         ReadPIServerPrevSnapSDK(strTag, DTM1, SnapDate(0), strSnapVal(0), blnOK)
         If blnOK = False Then
          M84_Libra2.ErrBeep()
-         strVal = "0"
+         strSnapVal(0) = "0"
         End If
         SnapDate(0) = CDate(DTM1)
         i = 1

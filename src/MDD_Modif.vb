@@ -315,8 +315,8 @@ L0:
                 USR.ID, VarUnits, VarVTP, vrVal, vrErr, Comm,
                 Nothing, "", (MxNum + 1))
 
-        If Not ExecuteDML(HDB.Ole, DSQL, False) Then ErrBeep()
-        blnChangesStored = True
+        blnChangesStored = ExecuteDML(HDB.Ole, DSQL, False)
+        If Not blnChangesStored Then ErrBeep()
     End Sub
 
     Public Function HasTaskTypeChanges(ByRef TpChanges(,) As String) As Boolean
@@ -539,15 +539,15 @@ L0:
 
         intX = GetHistVarCounter(QTP, QID, CID)
         CurrDTM = GetHistDateTimeStr(Now())
-        ' Picks the highest-numbered N record of the variable. A result of 0 or no rows means
-        ' there is nothing to reset.
+        ' Picks the highest-numbered N record of the variable. A result that is not positive, or
+        ' no rows, means there is nothing to reset.
         SQL1 = "select max(num) as MaxNum " &
                "from " & HTab("HIST5") & " " &
                "where Mtp = 'N' and Idx = " & intX & " "
         Dim bMissing As Boolean
         NumS = RetrieveStrValue(HDB.Ole, SQL1, False, bMissing)
         Vnr = Val(NumS)
-        If Vnr = 0 Then Exit Sub
+        If Vnr <= 0 Then Exit Sub
 
         ' Negating NUM marks the record as restored: it drops out of NUM > 0 queries but stays in
         ' the NUM <> 0 history. For example, NUM 4 becomes -4, with the restore time and user in
@@ -695,6 +695,7 @@ L0:
                 G_BrowLines(8) = S1
                 G_BrowLines(8) = Msg(1174, -1)
                 G_BrowLines(9) = Msg(422, -1)
+                iBrow = 9
                 Exit For
             End If
             If j = 0 Then
@@ -839,7 +840,7 @@ L0:
         Next I
         J = J2
         If J3 > -1 Then
-            J = J2 + J3
+            J = J2 + J3 + 1
             Dim bChanges As Boolean
             MergeMatrices(Arr2D_SanNUM_NExists, Arr2D_SanNUM_NOnlyByHistory, bChanges)
         End If

@@ -438,6 +438,7 @@ Module MEE_Strips
         ' the calling routine was given.
         gr.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         gr.DrawBezier(plyPen, pt0, pt1, pt2, pt3)
+        plyPen.Dispose()
     End Sub
     Private Sub DrawLine(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal Color As Integer, Optional ByVal DPW As Integer = 2, Optional ByVal DStyle As Drawing2D.DashStyle = Drawing2D.DashStyle.Solid)
         '
@@ -1605,7 +1606,7 @@ Module MEE_Strips
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))    'muzzle
         '----- shaft
         Call DrawLine(X1 + w * 0.5, Y1 + h * 0, X1 + w * 0.5, Y1 + h * 0.75, G_FColor)
-        Call DrawBox(X1 + w * 0.4, Y1 + h * 0.75, X1 + w * 0.6, Y1 + h * 0.7, G_FColor, False)
+        Call DrawBox(X1 + w * 0.4, Y1 + h * 0.7, X1 + w * 0.6, Y1 + h * 0.75, G_FColor, False)
     End Sub
     '_______________________________________________________________________________________
     '
@@ -2333,10 +2334,10 @@ Module MEE_Strips
         ' Starting one r4 left of Left makes the first centre Left + r4, so the first arc begins
         ' at the left edge.
         x3 = Left - r4
+        If (r4 <= 0) Then Exit Sub
         Do
             x3 = x3 + 2 * r4
-            ' Stops before any arc would pass Right. w must be above zero, because each pass moves
-            ' x3 by 2 r4 and r4 is 0 when w is 0.
+            ' Stops before any arc would pass Right.
             If (x3 + r4 > Right) Then Exit Sub
             ' The radius goes through CInt, so an r4 under 0.5 gives radius 0. Start 0 with sweep
             ' 180 is the lower half, and the next arc is the upper half, which makes the wave.

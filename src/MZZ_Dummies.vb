@@ -267,7 +267,7 @@ Module MZZ_Dummies
       For c = 0 To grdVar.ColumnCount - 1
         For k = 1 To grdVar.Columns.Count
           oSheet.Cells(1, k).Value = grdVar.Columns(k - 1).HeaderText
-          oSheet.Cells(r + 2, c + 1).Value = grdVar(c, r).Value.ToString
+          oSheet.Cells(r + 2, c + 1).Value = Convert.ToString(grdVar(c, r).Value)
         Next
       Next
     Next
@@ -304,7 +304,7 @@ Module MZZ_Dummies
       Next
       Return tempDs
     Catch ex As Exception
-      MessageBox.Show("Error Converting from DataGridView" + ex.InnerException.ToString, "Error Converting from DataGridView", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      MessageBox.Show("Error Converting from DataGridView" + If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, ex.Message), "Error Converting from DataGridView", MessageBoxButtons.OK, MessageBoxIcon.Error)
       Return Nothing
     End Try
 
@@ -404,6 +404,7 @@ Module MZZ_Dummies
     ReDim oLoadProperties(-1)
     Dim oDocument As Object = oDesktop.loadComponentFromURL("private:factory/swriter", "_blank", 0, oLoadProperties)
     Dim s As String = ConvertToUrl(strFile)
+    oDocument.Close(True)
     oDocument = oDesktop.loadComponentFromURL(s, "_blank", 0, oLoadProperties)
     oDocument.storeToURL("file:///c:/dev/ooo/test2.sxw", oLoadProperties)
     oDocument.Close(True)
@@ -548,6 +549,8 @@ Module MZZ_Dummies
         cmd.Parameters.Clear()
       Next
     Next
+    conn.Close()
+    conn.Dispose()
   End Sub
 
   ''' <summary>
@@ -623,6 +626,7 @@ Module MZZ_Dummies
       ' come from USDateTimeStr or USDateStr and not from a culture-dependent conversion.
       strREFDTM = USDateTimeStr(REFDTM)
     Else
+      REFDTM = BegDtm
       strREFDTM = USDateStr(BegDtm)
     End If
 
@@ -638,6 +642,8 @@ Module MZZ_Dummies
     Catch ex As Exception
       CursorDefault2Current()
       MsgBox(ex.Message)
+      src.Ole(IdxS).Close()
+      Exit Sub
     End Try
 
     Dim tblSource As DataTable = ds.Tables(0)
@@ -661,7 +667,7 @@ Module MZZ_Dummies
         strVal = GetAdjustedVal(IdxS, IdxT, TRG.VTAB(IdxT), SrcValCol, VarVal(i))
 
         If IsAppDbl(strVal, dblVal) Then
-          oPar = CSng(VarVal(i))
+          oPar = CSng(dblVal)
         End If
 
       End If
@@ -687,6 +693,7 @@ Module MZZ_Dummies
           dr(SrcValCol) = oPar
         Catch ex As Exception
           intAppended = intAppended
+          Continue For
         End Try
         ds.Tables(0).Rows.Add(dr)
         intAppended += 1

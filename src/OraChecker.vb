@@ -25,7 +25,7 @@ Module OraChecker
         oracleHome = Nothing
 
         ' 64bit registry
-        Dim regKey64 = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\ORACLE")
+        Using regKey64 = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\ORACLE")
         ' The 64-bit key wins when both views hold a value.
         If regKey64 IsNot Nothing Then
             Dim val64 = regKey64.GetValue("ORACLE_HOME")
@@ -34,9 +34,10 @@ Module OraChecker
                 Return True
             End If
         End If
+        End Using
 
         ' 32bit registry (WOW6432Node)
-        Dim regKey32 = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WOW6432Node\ORACLE")
+        Using regKey32 = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WOW6432Node\ORACLE")
         If regKey32 IsNot Nothing Then
             Dim val32 = regKey32.GetValue("ORACLE_HOME")
             If val32 IsNot Nothing Then
@@ -44,6 +45,7 @@ Module OraChecker
                 Return True
             End If
         End If
+        End Using
 
         Return False
     End Function
@@ -91,13 +93,13 @@ Module OraChecker
     ' ----------------------------
     Private Function ReadOracleRegistry(registryPath As String) As List(Of OracleInstallation)
         Dim list As New List(Of OracleInstallation)
-        Dim baseKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(registryPath)
+        Using baseKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(registryPath)
 
         If baseKey Is Nothing Then Return list
 
         ' Each subkey counts as one home; subkeys without a string ORACLE_HOME are skipped.
         For Each subKeyName In baseKey.GetSubKeyNames()
-            Dim subKey = baseKey.OpenSubKey(subKeyName)
+            Using subKey = baseKey.OpenSubKey(subKeyName)
             If subKey IsNot Nothing Then
                 ' TryCast gives Nothing for non-string values instead of throwing.
                 Dim homePath = TryCast(subKey.GetValue("ORACLE_HOME"), String)
@@ -119,7 +121,9 @@ Module OraChecker
                 })
                 End If
             End If
+            End Using
         Next
+        End Using
 
         Return list
     End Function

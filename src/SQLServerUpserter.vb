@@ -230,13 +230,13 @@ Public Class SQLServerUpserter
                                 Next
                             End If
 
-                            ' -- if we are not inserting the identity values from dt,
+                            ' -- whether or not we are inserting the identity values from dt,
                             '    remove any identity from the UPDATE list (identity cannot be updated)
-                            If Not identityInsertNeeded AndAlso identityCols.Count > 0 Then
+                            If identityCols.Count > 0 Then
                                 ' SQL Server rejects an UPDATE of an identity column. Walking
                                 ' backwards keeps the indexes valid while items are removed.
                                 For i As Integer = updateColsFinal.Count - 1 To 0 Step -1
-                                    If identityCols.Contains(updateColsFinal(i)) Then
+                                    If identityCols.Contains(updateColsFinal(i), StringComparer.OrdinalIgnoreCase) Then
                                         updateColsFinal.RemoveAt(i)
                                     End If
                                 Next
@@ -256,7 +256,7 @@ Public Class SQLServerUpserter
                                 Dim colNameUnquoted = s.Trim(New Char() {"["c, "]"c})
                                 ' Without IDENTITY_INSERT the identity columns are left out, so
                                 ' the server generates their values.
-                                If identityInsertNeeded OrElse Not identityCols.Contains(colNameUnquoted) Then
+                                If identityInsertNeeded OrElse Not identityCols.Contains(colNameUnquoted, StringComparer.OrdinalIgnoreCase) Then
                                     insertColsLocal.Add(s)
                                 End If
                             Next

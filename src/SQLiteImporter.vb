@@ -15,7 +15,7 @@ Public Class SQLiteImporter
     Property tagValues As Object()
     Property tagImports As String(,)
 
-    Public Sub ProcessTimestamp(tsFrom As Date, tsTo As Date, blnSuccess As Boolean, Optional blnJustOneTime As Boolean = False)
+    Public Sub ProcessTimestamp(tsFrom As Date, tsTo As Date, ByRef blnSuccess As Boolean, Optional blnJustOneTime As Boolean = False)
 
         ' The in-memory database exists only while this connection is open, so import and
         ' statistics must run in the same call.
@@ -41,6 +41,7 @@ Public Class SQLiteImporter
             Catch ex As Exception
 
                 Dim strError As String = ex.Message
+                blnSuccess = False
 
             Finally
 
@@ -54,7 +55,7 @@ Public Class SQLiteImporter
         End Using
     End Sub
 
-    Public Sub ProcessTimestampWide(tsFrom As Date, tsTo As Date, blnSuccess As Boolean, Optional blnJustOneTime As Boolean = False)
+    Public Sub ProcessTimestampWide(tsFrom As Date, tsTo As Date, ByRef blnSuccess As Boolean, Optional blnJustOneTime As Boolean = False)
 
         Using sqliteConn As New SqliteConnection("Data Source=:memory:")
 
@@ -82,6 +83,7 @@ Public Class SQLiteImporter
             Catch ex As Exception
 
                 Dim strError As String = ex.Message
+                blnSuccess = False
 
             Finally
 

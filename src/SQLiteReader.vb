@@ -168,7 +168,7 @@ Namespace Torlafen.Net
                 ' The date filter applies only when From is strictly earlier than To, compared as
                 ' strings. This matches time order only for the fixed "yyyy-MM-dd HH:mm:ss"
                 ' layout. Equal or reversed bounds import every row.
-                Dim hasDateFilter = (Not _tsFrom.Equals(System.DBNull.Value)) AndAlso (Not _tsTo.Equals(System.DBNull.Value)) AndAlso String.Compare(_tsFrom, _tsTo) < 0
+                Dim hasDateFilter = (_tsFrom IsNot Nothing) AndAlso (_tsTo IsNot Nothing) AndAlso String.Compare(_tsFrom, _tsTo) < 0
 
                 ' Jedeme přes všechny řádky ve worksheetu pomocí OpenXmlReader
                 Using oxr = OpenXmlReader.Create(wsPart)

@@ -34,8 +34,8 @@ Public Class SQLiteUpserter
 
             UpsertRow(ws, ts)
 
-            pkg.Save()
             pkg.Workbook.Calculate() ' Do not pkg.Calculate(), pkg is a package, not workbook object
+            pkg.Save()
         End Using
 
     End Sub
@@ -51,8 +51,8 @@ Public Class SQLiteUpserter
 
             UpsertRowWide(ws, ts)
 
-            pkg.Save()
             pkg.Workbook.Calculate() ' Do not pkg.Calculate(), pkg is a package, not workbook object
+            pkg.Save()
         End Using
         start.Stop()
         Console.WriteLine(start.Elapsed)
@@ -142,9 +142,9 @@ Public Class SQLiteUpserter
             Dim xVal As Double
             If IsAppDbl(exportVal.ToString, xVal) Then
                 ws.Cells(rowData, cValue).Value = xVal
-                If rowEmpty > 2 Then
-                    Dim sFormat = ws.Cells(rowEmpty - 1, cValue).Style.Numberformat.Format
-                    ws.Cells(rowEmpty, cValue).Style.Numberformat.Format = sFormat
+                If rowData > 2 Then
+                    Dim sFormat = ws.Cells(rowData - 1, cValue).Style.Numberformat.Format
+                    ws.Cells(rowData, cValue).Style.Numberformat.Format = sFormat
                 End If
             Else
                 ws.Cells(rowData, cValue).Value = exportVal

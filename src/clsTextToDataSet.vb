@@ -11,7 +11,7 @@ Public Class clsTextToDataSet
         Dim DS As New DataSet
 
         ' Open the text/csv file
-        Dim StreamReader1 As New StreamReader(File)
+        Using StreamReader1 As New StreamReader(File)
         ' Read the first record to obtain column names
         Dim columnNames As String() = StreamReader1.ReadLine().Split(delimiter.ToCharArray())
 
@@ -53,7 +53,7 @@ Public Class clsTextToDataSet
 
         ' Read the remaining records and add them to the DataSet
         Dim Text As String = StreamReader1.ReadToEnd()
-        Dim Rows As String() = Text.Split(ControlChars.CrLf)
+        Dim Rows As String() = Text.Split(New String() {ControlChars.CrLf}, StringSplitOptions.None)
 
         For Each Row As String In Rows
             ' Empty pieces, such as the one after a final line break, are skipped.
@@ -64,6 +64,7 @@ Public Class clsTextToDataSet
                 DS.Tables(TableName).Rows.Add(data)
             End If
         Next
+        End Using
 
         ' Return the populated DataSet
         Return DS

@@ -199,8 +199,8 @@ Partial Public Class frmBal
             Dim NrOut As Integer = UBound(Out2D) + 1
             Dim NrSum As Integer = UBound(Sum2D) + 1
             Dim nr, nri, nro As Integer
-            If In2d(0, 0) = "" Then nr -= 1
-            If Out2D(0, 0) = "" Then nr -= 1
+            If In2d(0, 0) = "" Then NrIn -= 1
+            If Out2D(0, 0) = "" Then NrOut -= 1
             grdIn.Top = fraBalance.Top + fraBalance.Height + 9
             grdSum.Height = GetGridHeight(grdSum, NrSum)
             ' Rows that fit below grdIn after the header row and the sum grid, less four rows kept
@@ -366,6 +366,7 @@ Partial Public Class frmBal
         PAR.VarIdx = PAR.VarIdx
         Dim form As New frmImp()
         Dim frmresult As DialogResult = form.ShowDialog()
+        form.Dispose()
         PAR = PAR_Old
         ' Import is offered only in the raw-data view (ShowRecData hides it), so refreshing the
         ' raw data matches what is shown.
@@ -385,6 +386,7 @@ Partial Public Class frmBal
         PAR.VarIdx = PAR.VarIdx
         Dim form As New frmExp()
         Dim frmresult As DialogResult = form.ShowDialog()
+        form.Dispose()
         PAR = PAR_Old
         If frmresult = Windows.Forms.DialogResult.OK Then
             ShowRawData()
@@ -795,7 +797,7 @@ Partial Public Class frmBal
                 X_In = GetFraction(BDT.U.Wetn, InBwetn, 1)
             End If
             If BDT.BalBas = 1 Then
-                StrmMW2 = GetStrmMW(EN, InBtot, InBpres, er, InputVals, True)
+                StrmMW2 = GetStrmMW(EN, T_In, P_In, er, InputVals, True)
                 If er Then StrmMW2 = 1
             ElseIf BDT.BalBas = 2 Then
                 StrmDens2 = StrmDens2
@@ -877,8 +879,8 @@ Partial Public Class frmBal
             End If
         End If
 
-        If IsValMissing(In1mflo) Then Exit Sub
-        If IsValMissing(In2mflo) Then Exit Sub
+        If IsValMissing(In1mflo) Then GoTo ErrPath2
+        If IsValMissing(In2mflo) Then GoTo ErrPath2
 
         Sum2D(0, 0) = Msg(439, -1)  'Balance
 

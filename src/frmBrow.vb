@@ -20,6 +20,7 @@ Public Class frmBrow
     ''' This is the longest line length. At 85 or more the user is asked about landscape.
     ''' </summary>
     Dim L_MaxLen As Integer
+    Dim L_Landscape As Boolean
     Dim FileMode As Boolean
     Dim cf As Integer
 
@@ -297,7 +298,7 @@ Error_000:
         Dim vBold As Boolean = lstFile.Font.Bold
         Dim ReadingFont As New Font(vFont, vSize, FontStyle.Regular)
 
-        Dim LeftMargin As Integer = 0
+        Dim LeftMargin As Single = e.MarginBounds.Top
         Dim PrintRow As Integer
         Dim LinesPerPage As Integer
 
@@ -305,9 +306,9 @@ Error_000:
         ' layout question.
         CursorWait2Current()
 
-        ' A margin height of 900 over a line height of 15.3 gives 58.8, which CInt rounds to 59.
+        ' A margin height of 900 over a line height of 15.3 gives 58.8, which is rounded down to 58.
         ' No more than 65 lines go on one page.
-        LinesPerPage = CInt(e.MarginBounds.Height / ReadingFont.GetHeight(e.Graphics))
+        LinesPerPage = CInt(Math.Floor(e.MarginBounds.Height / ReadingFont.GetHeight(e.Graphics)))
         If LinesPerPage > 65 Then LinesPerPage = 65
 
         ' cf keeps the next L_TextLines index between PrintPage calls. A value of 0 means a new
@@ -318,20 +319,22 @@ Error_000:
             PrintRow += 1
             e.Graphics.DrawString(L_TextLines(CountLine), ReadingFont, _
                                 Brushes.Black, e.MarginBounds.Left, LeftMargin)
-            If (PrintRow >= LinesPerPage) Then
+            If (PrintRow >= LinesPerPage) AndAlso CountLine < L_TextLines.Length - 1 Then
                 cf = CountLine + 1
                 e.HasMorePages = True
+                ReadingFont.Dispose()
                 Exit Sub
             Else
                 e.HasMorePages = False
             End If
-            ' LeftMargin is passed as the y coordinate. It moves down by the list box font height
-            ' for each line, not by the print font height.
-            LeftMargin = LeftMargin + lstFile.Font.Height
+            ' LeftMargin is passed as the y coordinate. It moves down by the print font height
+            ' for each line.
+            LeftMargin = LeftMargin + ReadingFont.GetHeight(e.Graphics)
         Next
         e.HasMorePages = False
         ' Resetting here lets the next job start again from the first line.
         cf = 0 : L_TextLines = Nothing
+        ReadingFont.Dispose()
         CursorDefault2Current()
     End Sub
 
@@ -352,10 +355,16 @@ Error_000:
         MsgTxt = Msg(1697, -1) & " " & Chr(34) & GetNonblank(Msg(2320, -1), "Landscape") & Chr(34) & " " 'Print in
         ' vbOKCancel Or vbAbortRetryIgnore equals 3, the Yes/No/Cancel buttons, so 6 is Yes and 2
         ' is Cancel. No leaves the orientation unchanged.
-        i = MsgBox(MsgTxt & "?", vbOKCancel Or vbAbortRetryIgnore Or vbQuestion, Caption & ":")
-        If i = 2 Then
-            CursorDefault2Current()
-        ElseIf i = 6 Then
+        If cf = 0 Then
+            i = MsgBox(MsgTxt & "?", vbOKCancel Or vbAbortRetryIgnore Or vbQuestion, Caption & ":")
+            If i = 2 Then
+                CursorDefault2Current()
+                e.Cancel = True
+                Exit Sub
+            End If
+            L_Landscape = (i = 6)
+        End If
+        If L_Landscape Then
             e.PageSettings.Landscape = True
         End If
 

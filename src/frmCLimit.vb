@@ -131,14 +131,14 @@ Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
 
     End Sub
 
-    Private Sub Limit_KeyDown(sender As Object, e As KeyEventArgs) Handles cboLimit0.KeyDown
+    Private Sub Limit_KeyDown(sender As Object, e As KeyEventArgs) Handles cboLimit0.KeyDown, cboLimit1.KeyDown
 
         Dim L_TXT As String
 
         ' This text is captured before the key takes effect and is handed to NumberWithDot in
         ' KeyPress, which fires after KeyDown.
-        L_KeyDownText = cboLimit(SEL.SelPos).Text
-        L_TXT = cboLimit(SEL.SelPos).Text
+        L_KeyDownText = DirectCast(sender, ComboBox).Text
+        L_TXT = DirectCast(sender, ComboBox).Text
         If (e.KeyCode = Keys.Enter) Then
             ' Enter goes through the OK button so typed values get the same checks.
             cmdOK.PerformClick()
@@ -165,7 +165,7 @@ Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
 
     End Sub
 
-    Private Sub Limit_KeyPress(sender As Object, e As KeyPressEventArgs) Handles cboLimit0.KeyPress
+    Private Sub Limit_KeyPress(sender As Object, e As KeyPressEventArgs) Handles cboLimit0.KeyPress, cboLimit1.KeyPress
 
         Dim L_Ascii As Integer = Asc(e.KeyChar)
 

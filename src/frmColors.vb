@@ -141,7 +141,6 @@ L0:
             End If
 
         Else
-            Call ErrBeep()
             DRW.SThick = Numeric10.Value
             DRW.FNode = Numeric11.Value
             DRW.FStrm = Numeric12.Value

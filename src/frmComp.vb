@@ -52,10 +52,10 @@ Public Class frmComp
             If BDT.C.n = 0 Then
                 BDT.C.n = 1
                 UpdateArrays()
-                BDT_Old = CloneObj(BDT)
                 FreeName("C", BDT.C.ID(1))
                 BDT.C.Desc(1) = ""
                 BDT.C.DtbID(1) = ""
+                BDT_Old = CloneObj(BDT)
             End If
             FillGrid()
             ' RefillGrid2 reads L_Comp(L_RowIdx, ...), so the index must point at a row before it
@@ -648,6 +648,7 @@ Public Class frmComp
         lblCHeatLow.Text = ""
         lblCHeatLowAux.Text = ""
         lblCHeatHigh.Text = ""
+        lblCHeatHighAux.Text = ""
         lblFHeat.Text = ""
 
         ReDim L_Comp2(0, 2)
@@ -1197,7 +1198,7 @@ L0:
                     ErrMsg = .Columns(0).HeaderText & " '" & CNm & "':" & vbCrLf
                     ErrMsg = ErrMsg & Msg(984, -1)
                     If ShowError = False Then
-                        BDT.C.ID(i0) = CNm
+                        BDT.C.DtbID(i0) = CNm
                     End If
                 Else
                     BDT.C.DtbID(i0) = CNm
@@ -1262,7 +1263,7 @@ L0:
         Dim strCNO As String
         Dim AuxCnt As Integer
         Dim blnCHLRes As Boolean
-        Dim Arr(UBound(Comp) * 20, 6) As String
+        Dim Arr((UBound(Comp) + 1) * 20, 6) As String
         Dim vbp() As String
         Dim CP As Integer
         Dim arr0(6) As String

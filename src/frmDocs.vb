@@ -61,6 +61,7 @@ Error_Renamed:
             Exit Sub
         End If
 Error_Renamed:
+        Call CursorDefault2Current()
         Call ErrBeep3()
         Exit Sub
         '
@@ -212,12 +213,12 @@ Error_Renamed:
     Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
         Select Case keyData
             Case Keys.Escape : Me.Command2.PerformClick()
-            Case Keys.Enter : Me.Command1.PerformClick()
+            Case Keys.Enter : Me.Command1.PerformClick() : Return True
             Case Keys.F1 : Me.cmdHelp.PerformClick()
             Case Else
         End Select
-        ' The base call still runs, so the keys keep their default dialog handling after the
-        ' buttons are clicked.
+        ' Enter is consumed here. For the other keys the base call still runs, so they keep their
+        ' default dialog handling after the buttons are clicked.
         Return MyBase.ProcessDialogKey(keyData)
     End Function
     '

@@ -106,7 +106,7 @@ Public Class frmEdit
         ResizeDBGrid()
     End Sub
 
-    Private Sub frmEdit_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmEdit_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         ' OK has already written L_Arr2D into BDT, so there is nothing to compare or restore.
         If Me.DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
@@ -162,6 +162,7 @@ Public Class frmEdit
 
             If answ <> vbYes Then
                 Me.DialogResult = Windows.Forms.DialogResult.None
+                e.Cancel = True
                 Exit Sub
             End If
 
@@ -194,7 +195,7 @@ Public Class frmEdit
             Dim ermes As String = ""
             If Not IsVarIdOK(grdEdit, VarIDs, VarIDs(i), ermes) Then
                 With grdEdit
-                    .Rows(i).Cells(0).Selected = False
+                    .CurrentCell = .Rows(i).Cells(0)
                     .FirstDisplayedCell = .CurrentCell
                 End With
                 ErrBeep()
@@ -500,7 +501,7 @@ Public Class frmEdit
 
     Protected Overrides Function ProcessDialogKey(keyData As System.Windows.Forms.Keys) As Boolean
 
-        ' Esc goes through the Cancel button, so FormClosed still asks before dropping changes.
+        ' Esc goes through the Cancel button, so FormClosing still asks before dropping changes.
         If keyData = Keys.Escape Then
             ' case esc - emulate click of Cancel Button
             Me.cmdCancel.PerformClick()

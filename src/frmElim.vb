@@ -375,7 +375,7 @@ ErrLbl:
                 ' Lowest status wins; the strict comparison keeps the first of equal values.
                 If (BesStat > Stat) Then
                     BesStat = Stat
-                    jBest = i
+                    jBest = lstResults.Items.Count - 1
                 End If
                 lblResults5.Text = PutDot(FmtExp(BesStat, 1, 3, 2))
             End If
@@ -423,6 +423,7 @@ ErrLbl:
         Dim Sel33 As Integer
         Dim APos = lstResults.SelectedIndex
         If APos < 0 Then ErrBeep() : Exit Sub
+        APos = SelecIdxOfResult(APos)
         If lstResults.SelectedIndex < 0 Then ErrBeep() : Exit Sub
         Dim sVar = lstResults.Items(lstResults.SelectedIndex).ToString
         ' L_DescLen (25, set in DescForm) covers the leading space and the 24-character name
@@ -504,6 +505,18 @@ ErrLbl:
         Exit Sub
 
     End Sub
+
+    Private Function SelecIdxOfResult(ByVal RPos As Integer) As Integer
+        ' Result rows exist only for successful runs, so row RPos belongs to the RPos-th
+        ' lstSelec entry whose status is not -1.
+        For k = 0 To UBound(L_Status)
+            If L_Status(k) <> -1 Then
+                If RPos = 0 Then Return k
+                RPos -= 1
+            End If
+        Next k
+        Return -1
+    End Function
 
     Private Sub cmdBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBack.Click
         '--------------------------------------------------------------------

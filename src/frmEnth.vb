@@ -92,6 +92,7 @@ Public Class frmEnth
     SEL.SelID = txtMF.Text
     Dim fSelec As frmSelec = New frmSelec()
     Dim DialogResult As System.Windows.Forms.DialogResult = fSelec.ShowDialog()
+    fSelec.Dispose()
     If DialogResult = System.Windows.Forms.DialogResult.OK Then
       txtMF.Text = SEL.SelID
     End If
@@ -137,6 +138,7 @@ Public Class frmEnth
     End Select
     Dim fSelec As frmSelec = New frmSelec()
     Dim DialogResult As System.Windows.Forms.DialogResult = fSelec.ShowDialog()
+    fSelec.Dispose()
     ' The field changes only on OK, so cancelling the selection keeps the previous value.
     If DialogResult = System.Windows.Forms.DialogResult.OK Then
       Select Case CmdIndex

@@ -172,6 +172,7 @@ Namespace Torlafen.Net
       End Select
       Dim SelectForm As New frmSelec
       Dim SelDlg = SelectForm.ShowDialog()
+      SelectForm.Dispose()
       ' On cancel, the text box keeps its old value.
       If SelDlg <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 

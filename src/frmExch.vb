@@ -28,7 +28,7 @@ Public Class frmExch
     Dim L_RowIdxC As Integer
     Dim L_ColIdxC As Integer
     ''' <summary>
-    ''' Snapshot of BDT taken in Load before any edit. FormClosed restores it, and IsBDTChanged
+    ''' Snapshot of BDT taken in Load before any edit. FormClosing restores it, and IsBDTChanged
     ''' compares against it.
     ''' </summary>
     Dim BDT_Old As TypeBDT = New TypeBDT
@@ -176,7 +176,7 @@ Public Class frmExch
     ''' except in mode 6, the form is accepted and compared first, and the user is asked before the
     ''' snapshot is restored.
     ''' </summary>
-    Private Sub frmExch_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmExch_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         Dim mbr As MsgBoxResult
 
         ' Close form and don't accept / cancel any data
@@ -192,10 +192,11 @@ Public Class frmExch
                 TSK.TaskChanged = IsBDTChanged(BDT_Old, "", Nothing)
                 If TSK.TaskChanged Then
                     mbr = MsgBox(Msg(894, -1) + vbCrLf + Msg(938, -1), vbQuestion + vbYesNo, L_Title + ": " + PAR.NameZ)
-                    ' Any answer but Yes returns before the restore below, so the edits accepted
-                    ' just above stay in BDT.
+                    ' Any answer but Yes keeps the form open before the restore below, so the edits
+                    ' accepted just above stay in BDT and the form.
                     If mbr <> vbYes Then
                         DialogResult = DialogResult.None
+                        e.Cancel = True
                         Exit Sub
                     End If
                 End If
@@ -229,6 +230,7 @@ Public Class frmExch
             BDT.Solved = False
             InitSolverVariables()
         End If
+        TSK.TaskChanged = TSK.TaskChanged Or TaskChangedOld
         DialogResult = DialogResult.OK
 
     End Sub

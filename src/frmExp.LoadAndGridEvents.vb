@@ -13,6 +13,7 @@ Partial Public Class frmExp
         TaskChangedOld = TSK.TaskChanged
         M02_Declar.FrmChanged = False
         L_Activated = False
+        L_FocusSet = False
         L_Checking = False
 
         chkExclVariable = New CheckBox() {chkExclVariable0, chkExclVariable1, chkExclVariable2}
@@ -76,7 +77,7 @@ Partial Public Class frmExp
                     If BDT.A.n > 0 And LC_Tag <> "V" Then .Add("V", "V")
                     If L_RNodeKeys(0, 0) <> "" And LC_Tag <> "RE" Then .Add("RE", "RE")
                     If BDT.Exch.n > 0 And LC_Tag <> "Q" Then .Add("Q", "Q")
-                    If BDT.Exch.n > 0 And LC_Tag <> "Q" Then .Add("HTC", "HTC")
+                    If BDT.Exch.n > 0 And LC_Tag <> "HTC" Then .Add("HTC", "HTC")
                     .Add("QMIN", "QMIN")
                 End With
             Case 1
@@ -159,7 +160,7 @@ Partial Public Class frmExp
         If tabImp.TabPages.Count = 0 Then
             ShowError(Msg(595, -1), "")
             DialogResult = Windows.Forms.DialogResult.Cancel
-            Exit Sub
+            GoTo Err_Renamed
         End If
 
         ' C.n counts only beyond its first entry. With C.n = 1 and every other count zero, the sum
@@ -167,7 +168,7 @@ Partial Public Class frmExp
         If (BDT.Strm.n + (BDT.C.n - 1) + BDT.T.n + BDT.P.n + BDT.X.n + BDT.Eps.n + BDT.A.n) < 1 Then
             ShowError(Msg(893, -1), "")
             DialogResult = Windows.Forms.DialogResult.Cancel
-            Exit Sub
+            GoTo Err_Renamed
         End If
 
         IgnoreClick = False
@@ -224,7 +225,8 @@ Err_Renamed:
     End Sub
 
     Private Sub frmExp_Activated(sender As Object, e As EventArgs) Handles Me.Activated
-        If L_Activated Then Exit Sub
+        If Not L_Activated OrElse L_FocusSet Then Exit Sub
+        L_FocusSet = True
         On Error Resume Next
         If grdImp.Visible Then
             If Not grdImp.Columns(0).ReadOnly Then
@@ -364,12 +366,13 @@ Err_Renamed:
     End Sub
 
     Private Sub grdImp_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles grdImp.CellClick
+        If e.RowIndex < 0 Then Exit Sub
 
         ' For RE and IMB, the concentration grid is refilled on every click, with L_RatePos_Old
         ' reset to force it. Other types refill only when the row changes.
         If PAR.VarTP = "RE" OrElse PAR.VarTP = "IMB" Then
             L_RatePos_Old = -1
-            FillConcs(L_RowIdx)
+            FillConcs(e.RowIndex)
         Else
             If L_RowIdx <> e.RowIndex Then
                 L_RowIdx = e.RowIndex

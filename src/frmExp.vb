@@ -39,6 +39,7 @@ Partial Public Class frmExp
     Private L_OutOfExp() As Integer
     Private L_OutOfExp2() As Integer
     Private L_Activated As Boolean
+    Private L_FocusSet As Boolean
     Private L_Checking As Boolean
 
     Private L_RowIdx As Integer

@@ -48,6 +48,9 @@ Partial Public Class frmExp
         L_EditBox = CType(e.Control, TextBox)
 
         If L_EditBox IsNot Nothing Then
+            RemoveHandler L_EditBox.KeyDown, AddressOf L_EditBox_KeyDown
+            RemoveHandler L_EditBox.KeyPress, AddressOf L_EditBox_KeyPress
+            RemoveHandler L_EditBox.KeyUp, AddressOf L_EditBox_KeyUp
             AddHandler L_EditBox.KeyDown, AddressOf L_EditBox_KeyDown
             AddHandler L_EditBox.KeyPress, AddressOf L_EditBox_KeyPress
             AddHandler L_EditBox.KeyUp, AddressOf L_EditBox_KeyUp
@@ -509,11 +512,12 @@ Partial Public Class frmExp
                     SelectTabPage(j)
                     'Value, error or symbol
                     grdImp.Rows(i).Cells(L_Pos).Selected = True
+                    grdImp.CurrentCell = grdImp.Rows(i).Cells(L_Pos)
                     grdImp.FirstDisplayedCell = grdImp.CurrentCell
                     L_Message = GetValErrMess(L_Pos, L_ValName)
                     ShowError(L_Message, "")
                     grdImp.Focus()
-                    Exit Sub
+                    GoTo L4
                 End If
 
                 'TagName
@@ -524,7 +528,7 @@ Partial Public Class frmExp
                     L_Message &= GetTagErrMess(L_Pos, L_ValName)
                     ShowError(L_Message, "")
                     grdImp.Focus()
-                    Exit Sub
+                    GoTo L4
                 End If
 
             Next
@@ -570,7 +574,7 @@ Partial Public Class frmExp
                         L_Message &= GetCValErrMess(L_Pos, L_ConcName)
                         ShowError(L_Message, "")
                         grdImpC.Focus()
-                        Exit Sub
+                        GoTo L4
                     End If
 
                     'Check tagname
@@ -588,7 +592,7 @@ Partial Public Class frmExp
                         L_Message &= GetCTagErrMess(L_Pos, L_ValName, L_ConcName)
                         ShowError(L_Message, "")
                         grdImpC.Focus()
-                        Exit Sub
+                        GoTo L4
                     End If
 
                 Next
@@ -686,7 +690,7 @@ L4:             'Errors to deal with during test
                 ExcludeVariablesC(1, Conc2D)
                 modname = VarTP.Re
             Case "IMB"
-                ExcludeVariablesC(2, Rate2D)
+                ExcludeVariablesC(2, Conc2D)
         End Select
 
         SetCBase(L_RatePos)

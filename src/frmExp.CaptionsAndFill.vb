@@ -146,6 +146,7 @@ Partial Public Class frmExp
         ' Keeps L_RowIdx within the first dimension. For example, with an upper bound of 4, a
         ' stored index of 7 becomes 4 and -1 becomes 0.
         If Not IsArrayOK(Rate2D) Then
+            Exit Sub
         ElseIf L_RowIdx < 0 Then
             L_RowIdx = 0
         ElseIf L_RowIdx > Rate2D.GetUpperBound(0) Then

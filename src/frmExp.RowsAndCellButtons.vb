@@ -320,6 +320,7 @@ Partial Public Class frmExp
         ShowError(S, "")
         ' The failing cell is only selected and scrolled into view when the grid is shown.
         If Grd.Visible Then
+            Grd.CurrentCell = Grd.Rows(I).Cells(J)
             Grd.Rows(I).Cells(J).Selected = True
             Grd.FirstDisplayedCell = Grd.CurrentCell
             Grd.Focus()

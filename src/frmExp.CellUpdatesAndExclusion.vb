@@ -384,6 +384,7 @@ Partial Public Class frmExp
                 VarPos = -1
                 For i = 0 To ArrR.GetUpperBound(0)
                     ArrR(i, ColCnt) = "0"
+                    VarPos = -1
                     RatePos = GetVarPos(QTP, ArrR(i, 0), "")
                     If BDT.EnS(RatePos) = 1 Then                                                        'Fixed streams
                         VarPos = GetVarVectorIdx(0, VarTP.HF, G_OutOfExp)

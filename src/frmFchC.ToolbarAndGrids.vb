@@ -428,7 +428,7 @@ Err_:
         Dim Tx As String
 
         With Grid
-            If .Rows.Count = 0 Then Exit Sub
+            If .Rows.Count = 0 OrElse L_RowIdx < 0 Then Exit Sub
             L_Counter = .Rows.Item(L_RowIdx).Cells(0).Value.ToString
             L_Name = .Rows.Item(L_RowIdx).Cells(1).Value.ToString
         End With
@@ -484,7 +484,7 @@ Err_:
 
             Case 1
 
-                If Grid2.Rows.Count = 0 Then Exit Sub
+                If Grid2.Rows.Count = 0 OrElse L_RowIdx2 < 0 Then Exit Sub
 
                 L_Counter2 = Grid2.Rows.Item(L_RowIdx2).Cells(0).Value.ToString
                 L_Name2 = Grid2.Rows.Item(L_RowIdx2).Cells(1).Value.ToString
@@ -755,6 +755,7 @@ Err_:
         SEL.SelID = Text1(7).Text
 
         Dim dr As DialogResult = f.ShowDialog()
+        f.Dispose()
         If dr <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 
         Dim n As Integer = GetElemCounter(SEL.SelID)

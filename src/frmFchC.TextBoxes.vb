@@ -148,7 +148,7 @@ Partial Public Class frmFchC
          Case Keys.Right
             Text1(7).Focus()
          Case Else
-            L_KeyDownText = Text15.Text
+            L_KeyDownText = Text25.Text
       End Select
    End Sub
 
@@ -508,7 +508,7 @@ Partial Public Class frmFchC
       If TextA51.SelectionStart = 0 Then
          Select Case e.KeyCode
             Case Keys.Left, Keys.Up
-               Text4(0).Focus()
+               Text51.Focus()
          End Select
       End If
       If TextA51.SelectionStart = TextA51.Text.Length Then
@@ -650,7 +650,7 @@ Partial Public Class frmFchC
       End If
    End Sub
 
-   Private Sub Text62_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Text42.KeyPress
+   Private Sub Text62_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Text62.KeyPress
       Dim KeyAscii As Integer = Asc(e.KeyChar)
       NumberWithDot(KeyAscii, L_KeyDownText)
       e.KeyChar = Chr(KeyAscii)

@@ -40,7 +40,7 @@ Partial Public Class frmFchC
             Text4(i).BackColor = L_PasiveColor
         Next
 
-        TextA51.BackColor = L_PasiveColor
+        Text51.BackColor = L_PasiveColor
         TextA51.BackColor = L_PasiveColor
         TextB51.BackColor = L_PasiveColor
 

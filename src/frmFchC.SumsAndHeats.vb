@@ -229,12 +229,14 @@ Partial Public Class frmFchC
             TextB51.Enabled = False
             TextB51.BackColor = L_PasiveColor
             CommandA52.Enabled = True
+            CommandB52.Enabled = False
         Else
             TextA51.Enabled = False
             TextA51.BackColor = L_PasiveColor
             TextB51.Enabled = True
             TextB51.BackColor = L_ActiveColor
             CommandB52.Enabled = True
+            CommandA52.Enabled = False
         End If
 
         Dim str_QTY As String = Text1(1).Text

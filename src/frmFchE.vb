@@ -633,6 +633,8 @@ errHandler:
             If isUpdate Then
                 strOld = GetFullString_Rst(Grid, L_RowIdx, 1, 5, Nothing, False)
             End If
+        Else
+            Return True
         End If
         ' The comparison ignores case. If both strings are blank, or they differ in any way, the
         ' function falls through to False, so the caller goes on to save.
@@ -659,10 +661,10 @@ errHandler:
         '
         Idx = GetArrayIdx(0, L_Name, L_Array, 1)
         If Idx >= 0 Then
-            ' A match counts as an update only when the grid row at the same index holds exactly
-            ' this name. Otherwise the name belongs to another record: an error is shown and False
+            ' A match counts as an update only when the grid row at the same index holds this
+            ' counter. Otherwise the name belongs to another record: an error is shown and False
             ' is returned.
-            If L_Name = Grid.Rows(Idx).Cells(1).Value.ToString Then
+            If L_Counter = Grid.Rows(Idx).Cells(0).Value.ToString Then
                 ' update record - Idx = number of record
                 blnUpdate = True
             Else

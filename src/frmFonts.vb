@@ -22,7 +22,7 @@ Public Class frmFonts
         ' The line thickness spinner is ranged 1 to 3 and starts at 2.
         SetVScroll2(0, 2, 3, 1)
         If (Not L_TaskOnly) Then
-            ErrBeep()
+            If Err.Number <> 0 Then ErrBeep()
             vsbFont0.Value = GetMaxInt(CFG.FStrm, vsbFont0.Minimum)
             vsbFont1.Value = GetMaxInt(CFG.FNode, vsbFont1.Minimum)
             vsbFont2.Value = GetMaxInt(CFG.FCom, vsbFont2.Minimum)

@@ -298,8 +298,8 @@ Public Class frmFunc
 
         Select Case e.ColumnIndex
             Case 2 'Column with type function
-                L_RowIdx = e.RowIndex
-                L_ColIdx = e.ColumnIndex
+                L_RowIdx2 = e.RowIndex
+                L_ColIdx2 = e.ColumnIndex
                 DefAuxName()
                 Exit Sub
         End Select
@@ -454,7 +454,7 @@ Public Class frmFunc
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
 
         If L_RowIdx < 0 Then Exit Sub
-        Dim ID As String = grdFunc.SelectedCells.Item(0).FormattedValue.ToString
+        Dim ID As String = grdFunc.SelectedCells.Item(0).OwningRow.Cells(0).FormattedValue.ToString
 
         ' Grid edits are pushed into BDT first. The row is then found again by ID, so the index
         ' used below matches L_Func and BDT.
@@ -696,7 +696,7 @@ Public Class frmFunc
 
         Cols(1) = grdFunc.Columns(0).HeaderText : Format(1) = "@"
         Cols(2) = grdFunc.Columns(1).HeaderText : Format(2) = "@"
-        Cols(3) = grdFunc.Columns(2).HeaderText : Format(2) = "@"
+        Cols(3) = grdFunc.Columns(2).HeaderText : Format(3) = "@"
         ' Odd columns 5, 7, 9 and 11 take the composition headers. For example, A = 7 gives
         ' FuncHead(1) & "-" plus the composition text.
         For A = 5 To UBound(Format) Step 2
@@ -1124,7 +1124,7 @@ L0:
         ' This assumes grid row order equals BDT order (row r is function r + 1). AcceptFunctions
         ' writes the rows in that order.
         L_FuncPos = L_RowIdx + 1
-        L_FName = L_Func(L_RowIdx, 2)
+        L_FName = L_Func(L_RowIdx, 0)
         FillGrid2(L_FuncPos, L_FName)
         ResizeDBGridCols2()
 

@@ -388,11 +388,13 @@ Partial Public Class frmGUI
 					GUIRefresh()        'possibly some irredeemable modifications
 					Exit Sub
 				End If
+				Dim Remembered As Boolean = False
 				Try
 					' Two copies of the task are kept before the variants change it.
 					BDT_Curr = DirectCast(CloneObj(BDT), TypeBDT)
 					BDT_Curr2 = DirectCast(CloneObj(BDT), TypeBDT)
 					RememberTask()
+					Remembered = True
 					WorkMode.wMode = 7 : WorkMode.OMode = 1800
 					Dim Sames(-1, -1) As String
 					' Order matters: Sames is filled here and exported, and the menu is built
@@ -405,6 +407,13 @@ Partial Public Class frmGUI
 					CloseVariants()                     're-calculate and close
 				Catch ex As Exception
 					ErrBeep()
+					If Remembered Then
+						RestoreTask()
+						WorkMode.OMode = 0
+						If WorkMode.wMode <> 6 Then WorkMode.wMode = 0
+						SetAllMenus()
+					End If
+					ShowError(ex.Message, GetTaskCapt(False, True))
 				Finally
 				End Try
 			Case 20 '(de)

@@ -38,6 +38,7 @@ Partial Public Class frmGUI
                     End If
                 Catch ex As Exception
                     Dim ErrText As String = ex.Message
+                    MsgBox(ErrText, vbExclamation)
                 Finally
                 End Try
             End If
@@ -220,6 +221,7 @@ Ex:
                 Dim frmV As New frmVari
 
                 Dim Result As DialogResult = frmV.ShowDialog
+                frmV.Dispose()
                 If Result = DialogResult.OK Then
                     ' The dialog's result is read back from BDT, so BDT_Vari follows the edited
                     ' variant only on OK.
@@ -409,6 +411,10 @@ Ex:
                         TSK.TaskChanged = SaveTaskChanged
                         BDT = CloneObj(BDT_Save)
                         BDT_Start = CloneObj(BDT_StartSave)
+                        WorkMode.wMode = WMode
+                        RF = CloneObj(RF_Save)
+                        GUIMessBar(Me, MessBar, 4)
+                        G_CurForm = Nothing
                         Exit Sub
                     Else
                         TSK.TaskChanged = SaveTaskChanged
@@ -631,7 +637,7 @@ Ex:
         If Not Found Then
             Res = True
         Else
-            TaskNamesEqual = PathName = WRK.Path And JustName = WRK.JustName
+            TaskNamesEqual = String.Equals(PathName, WRK.Path, StringComparison.OrdinalIgnoreCase) And String.Equals(JustName, WRK.JustName, StringComparison.OrdinalIgnoreCase)
             ' Saving over the same task needs confirmation. A different existing task has its
             ' files, report and server history deleted first.
             If TaskNamesEqual Then
@@ -834,6 +840,7 @@ Ex:
     Sub RunMonteCarlo()
         Dim Monte As frmMonte = New frmMonte
         Dim Result As DialogResult = Monte.ShowDialog
+        Monte.Dispose()
 
     End Sub
 

@@ -158,6 +158,7 @@ Partial Public Class frmGUI
         Dim fPinch = New frmPinch
         ' Modal; returns only when the pinch window closes.
         fPinch.ShowDialog()
+        fPinch.Dispose()
     End Sub
 
 #End Region

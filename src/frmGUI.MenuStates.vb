@@ -413,6 +413,9 @@ L0:
     End Sub
 
 
+    ' The strip built for the last right-click menu; the next right-click menu disposes it.
+    Private L_PopupLast As ContextMenuStrip
+
     Public Sub PopupDesc(Control As Form, e As MouseEventArgs)
         If e.Button <> MouseButtons.Right Then Exit Sub
         If Not mnuDesc.Enabled Then ErrBeep() : Exit Sub
@@ -459,6 +462,8 @@ L0:
         Next
         ' A new strip is built on every call and replaces the form's previous one.
         Control.ContextMenuStrip = con1
+        If L_PopupLast IsNot Nothing Then L_PopupLast.Dispose()
+        L_PopupLast = con1
         Control.ContextMenuStrip.Show(Control, New Point(e.X, e.Y))
         RMouse.X = e.X : RMouse.Y = e.Y
         If G_VariMode Then WorkMode.wMode = 7

@@ -342,6 +342,7 @@ Partial Public Class frmGUI
             SEL.DstTP = strVarTP
             frmE = New frmSelec()
             result = frmE.ShowDialog()
+            frmE.Dispose()
 
             'Toma los valores de retorno si el diálogo fué cerrado con OK
             If result <> DialogResult.OK Then
@@ -382,9 +383,11 @@ Partial Public Class frmGUI
         SEL.DstTP = strVarTP
         frmE = New frmSelec()
         result = frmE.ShowDialog()
+        frmE.Dispose()
 
         'Toma los valores de retorno se el diálogo es cerrado con OK
         If result <> DialogResult.OK Then
+            SEL = CloneObj(SEL_Old)
             Exit Sub
         End If
 
@@ -487,6 +490,8 @@ Partial Public Class frmGUI
                 End If
 
             Next
+            If L_PopupLast IsNot Nothing Then L_PopupLast.Dispose()
+            L_PopupLast = mnu
             Control.ContextMenuStrip = mnu
             Control.ContextMenuStrip.Show(Control, New Point(e.X, e.Y))
             ' RMouse keeps the right-click position for the menu actions.
@@ -585,6 +590,8 @@ Partial Public Class frmGUI
                 End If
 
             Next
+            If L_PopupLast IsNot Nothing Then L_PopupLast.Dispose()
+            L_PopupLast = mnu
             Control.ContextMenuStrip = mnu
             Control.ContextMenuStrip.Show(Control, New Point(e.X, e.Y))
             RMouse.X = e.X
@@ -671,6 +678,8 @@ Partial Public Class frmGUI
             End If
 
         Next
+        If L_PopupLast IsNot Nothing Then L_PopupLast.Dispose()
+        L_PopupLast = mnu
         Control.ContextMenuStrip = mnu
         Control.ContextMenuStrip.Show(Control, New Point(e.X, e.Y))
         RMouse.X = e.X

@@ -468,7 +468,7 @@ errHandler:
                 Call LabelPos_Strm([IS], 0)
                 Call DrawStrm([IS])
             Else
-                DrawStrm(I)
+                DrawStrm([IS])
             End If
         Next I
         ' The per-drag fraction buffer is released once the drag is finished.

@@ -189,9 +189,9 @@ Partial Public Class frmGUI
         MouseOld.X = MouseNow.X : MouseOld.Y = MouseNow.Y
 
 ErrExit:
-        ' Refresh runs only when the pointer has moved more than one pixel on both axes. ErrExit
+        ' Refresh runs only when the pointer has moved more than one pixel on either axis. ErrExit
         ' is also reached on the normal path, where Err.Number is 0 and no message is shown.
-        If Abs(nDx) > 1 AndAlso Abs(nDy) > 1 Then Refresh()
+        If Abs(nDx) > 1 OrElse Abs(nDy) > 1 Then Refresh()
         If Err.Number Then Call ShowErrorVBW("AreaMove", dID)
 
     End Sub
@@ -495,7 +495,7 @@ ErrExit:
             Case 1200
                 If IsExchHit(X, Y, L_SrcNode) Then
                     PAR.TabIdx = 3 : PAR.VarIdx = L_SrcNode
-                    Dim Dial = New frmBal() : Dial.ShowDialog()
+                    Dim Dial = New frmBal() : Dial.ShowDialog() : Dial.Dispose()
                 End If
                 ' The cursor is reset whether or not an exchanger was hit.
                 CursorDefault2Current()

@@ -178,10 +178,13 @@ Partial Public Class frmGUI
                 Dim hsbGuiVisib As Boolean = hsbGui.Visible
                 vsbGui.Visible = False
                 hsbGui.Visible = False
-                ' "%" is Alt in SendKeys, so this sends Alt+Print Screen, which copies the active
-                ' window to the clipboard. The scrollbars are hidden first and then restored to
+                ' The form is drawn to a bitmap, which is placed on the clipboard as an image of
+                ' the window. The scrollbars are hidden first and then restored to
                 ' their earlier visibility.
-                System.Windows.Forms.SendKeys.Send("%{PRTSC}") 'Print Screen
+                Using bmp As New System.Drawing.Bitmap(Me.Width, Me.Height)
+                    Me.DrawToBitmap(bmp, New System.Drawing.Rectangle(0, 0, Me.Width, Me.Height))
+                    System.Windows.Forms.Clipboard.SetImage(bmp) 'Print Screen
+                End Using
                 vsbGui.Visible = vsbGuiVisib
                 hsbGui.Visible = hsbGuiVisib
 
@@ -361,6 +364,7 @@ Partial Public Class frmGUI
                 PAR.VarIdx = 0 'Default variable to work with (12.8.0.8)
                 Dim f As New frmBal()
                 Dim Res As DialogResult = f.ShowDialog()
+                f.Dispose()
                 CursorDefault2Current()
             Case 8 'Imbalances
                 ImbalsToExcel(Me)

@@ -329,6 +329,7 @@ Public Class frmH2O
         trbT_Scroll(Nothing, Nothing)
         L_Temp = RecalcT("K", L_UnitT, 373.15)
         txtT.Text = Trim(Str(L_Temp))
+        StartCalculation()
     End Sub
 
     Private Sub trbT_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles trbT.Scroll
@@ -346,6 +347,7 @@ Public Class frmH2O
         trbP_Scroll(Nothing, Nothing)
         L_Pres = RecalcP("PA", L_UnitP, 101325#)
         txtP.Text = Trim(Str(L_Pres))
+        StartCalculation()
     End Sub
 
     Private Sub trbP_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles trbP.Scroll
@@ -858,6 +860,7 @@ ReturnPoint:
         End Select
 
         ' dblTemp is in kelvin, matching the limits used in SetPhaseAndColor.
+        If L_Func = 1 And Not Density Then dblTemp = RecalcT(L_UnitT, "K", Stau)
         SetPhaseAndColor(dblTemp, Xtemp, sEAV, PhaseColor)
         lblV(11).Text = sEAV.ToUpper
         lblV(11).ForeColor = PhaseColor

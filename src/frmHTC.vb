@@ -141,13 +141,13 @@ L0:
 
         End If
 
-        txtHRate.Text = CompleteHtcUnit(cboHeat.Text, cboTime.Text, cboLeng.Text, cboTemp.Text)
-
         ' A unit not found in its list falls back to the first entry.
         If cboHeat.Text = "" Then cboHeat.SelectedIndex = 0
         If cboTime.Text = "" Then cboTime.SelectedIndex = 0
         If cboLeng.Text = "" Then cboLeng.SelectedIndex = 0
         If cboTemp.Text = "" Then cboTemp.SelectedIndex = 0
+
+        txtHRate.Text = CompleteHtcUnit(cboHeat.Text, cboTime.Text, cboLeng.Text, cboTemp.Text)
 
         IgnoreClick = False
 

@@ -84,7 +84,7 @@ Err_Renamed:
         ' rest of the program keeps its balance time.
         Dim TempBalTime2 As String = BDT.BalTime2
         BDT.BalTime2 = GetBalTime2(lblAddDate2.Text)
-        If Not IsHistRecSaved(Me, False) Then ShowError(Msg(405, -1), "")
+        If Not IsHistRecSaved(Me, False) Then ShowError(Msg(405, -1), "") : BDT.BalTime2 = TempBalTime2 : Exit Sub
         BDT.BalTime2 = TempBalTime2
         DialogResult = Windows.Forms.DialogResult.OK
     End Sub

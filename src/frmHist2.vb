@@ -112,7 +112,7 @@ L0:
     Public Sub DescForm()
         Text = GetTaskCapt(True, True)
 
-        Me.cmdOK.ToolTipText = Msg(635, -1)
+        Me.cmdHelp.ToolTipText = Msg(962, -1)
         Me.cmdCancel.ToolTipText = Msg(577, -1)
 
         Me.lblTitle.Text = Msg(371, -1)
@@ -211,7 +211,7 @@ L0:
 
         Call GridResize()
 
-        If rSel > -1 Then
+        If rSel > -1 AndAlso grdDates.Rows.Count > 0 Then
             ' Clamp to the last remaining row. With 5 entries and the last one deleted, rSel is 4,
             ' the upper bound drops to 4, and rSel becomes 3.
             If rSel + 1 > DHCR.DT.GetUpperBound(0) Then

@@ -1056,8 +1056,8 @@ Error_Handler:
         ' reaction extent or mass imbalance is chosen. Otherwise lstQty3 takes the full height.
         If BDT.C.n > 1 Or _
            BDT.Group.n > 0 Or _
-           optType14.Checked Or _
-           optType15.Checked Then
+           optType13.Checked Or _
+           optType14.Checked Then
 
             'Visualize Components
             lblComp3.Visible = True
@@ -1423,6 +1423,7 @@ Error_Handler:
                 Case 14
                     'Reaction extent
                     GRP.Name = Msg(2019, -1) & "<" & lblQty3.Text & ">"
+                    GRP.TagCount = lstComp3.Items.Count
 
                 Case 15
                     'Mass imbalance

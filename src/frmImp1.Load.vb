@@ -161,6 +161,8 @@ Partial Public Class frmImp1
             If tabImp.TabPages.Count = 0 Then
                 ShowError(Msg(595, -1), "") ' Nessuna variabile calcolata ! 
                 DialogResult = Windows.Forms.DialogResult.Cancel
+                GUI_MessBar("", 4)
+                CursorDefault2Current()
                 Return
             End If
 
@@ -171,6 +173,8 @@ Partial Public Class frmImp1
             If CTot < 1 Then ' Nessuna variabile letta effettuare prima la lettura degli inputs di Sessante a Teorico
                 ShowError(Msg(893, -1), "")
                 DialogResult = Windows.Forms.DialogResult.Cancel
+                GUI_MessBar("", 4)
+                CursorDefault2Current()
                 Return
             End If
 

@@ -227,7 +227,7 @@ ExitSub:
 SetBtn:
         'vytipuje zdrojovy tag
         TagRow = ""
-        ' The row is read from grdImp at L_RowIdx for both grid types.
+        ' The row is read from grdImp at L_RowIdx, or from grdImpC at L_RowIdxC for concentrations.
         With grdImp.Rows(L_RowIdx)
 
             Select Case GridTP
@@ -240,12 +240,15 @@ SetBtn:
                     End If
 
                 Case "IMPC"
-                    If IsNothing(.Cells(0).Value) = False Then
-                        TagRow = .Cells(0).Value.ToString
-                    End If
-                    If IsNothing(.Cells(5).Value) = False Then
-                        Tag0 = .Cells(5).Value.ToString
-                    End If
+                    If L_RowIdxC < 0 Then Exit Select
+                    With grdImpC.Rows(L_RowIdxC)
+                        If IsNothing(.Cells(0).Value) = False Then
+                            TagRow = .Cells(0).Value.ToString
+                        End If
+                        If IsNothing(.Cells(5).Value) = False Then
+                            Tag0 = .Cells(5).Value.ToString
+                        End If
+                    End With
                 Case Else
 
             End Select
@@ -429,6 +432,7 @@ ExitSub:
         L_ColIdxR = e.ColumnIndex
         L_RowIdxR = e.RowIndex
 
+        If e.RowIndex < 0 Then GoTo ExitSub
         ' Concentrations are reloaded only when the rate row changes.
         If L_RowIdx <> e.RowIndex Then
             L_RowIdx = e.RowIndex
@@ -755,6 +759,7 @@ ExitSub:
 
     Private Sub grdImp_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdImp.CellDoubleClick
 
+        If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then GoTo ExitSub
         L_RowIdx = e.RowIndex
         L_ColIdx = e.ColumnIndex
         Dim S0 As String

@@ -148,6 +148,7 @@ Partial Public Class frmImp1
     End Sub
 
     Private Sub grdImpC_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles grdImpC.CellDoubleClick
+        If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub
         L_RowIdxC = e.RowIndex
         L_ColIdxC = e.ColumnIndex
 
@@ -443,7 +444,7 @@ Partial Public Class frmImp1
         End With
         Select Case _MatrIdx
             Case = 0
-                Update_Tag(iRow, L_RowIdx)
+                Update_Tag(L_RatePos, L_RowIdx)
             Case = 1
                 UpdateC_Tag(L_RatePos, L_RowIdxC)
         End Select

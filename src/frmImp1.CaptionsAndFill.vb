@@ -239,8 +239,8 @@ Partial Public Class frmImp1
                 SrcID = Me.cboCode.Text
                 TagID = VarID
                 UseSearchTag = True
-                On Error GoTo 0
             End If
+            On Error GoTo 0
         End If
 
         TestPos = "c"

@@ -84,6 +84,7 @@ Partial Public Class frmImp1
         Else
             '####### call ERROR if data checks failed
             ShowError(mesg, "")
+            Grd.CurrentCell = Grd.Rows(i).Cells(col)
             Grd.Rows(i).Cells(col).Selected = True
             Grd.FirstDisplayedCell = Grd.CurrentCell
             Grd.Focus()

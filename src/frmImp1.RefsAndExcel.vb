@@ -390,15 +390,15 @@ Partial Public Class frmImp1
         ' solution is captured now
 
         If L_ColIdxC > 1 Then
-            grdImpC.Item(L_ColIdxC - 1, L_RowIdx).Selected = True
+            grdImpC.Item(L_ColIdxC - 1, L_RowIdxC).Selected = True
         Else
-            grdImpC.Item(L_ColIdxC + 1, L_RowIdx).Selected = True
+            grdImpC.Item(L_ColIdxC + 1, L_RowIdxC).Selected = True
         End If
 
         ' that selects the item, solution is resaved but not captured
         ' but saving works fine even if solution is not captured !
 
-        grdImpC.Item(L_ColIdxC, L_RowIdx).Selected = True
+        grdImpC.Item(L_ColIdxC, L_RowIdxC).Selected = True
 
     End Sub ' AcceptLastChange
     ''' <summary>

@@ -43,7 +43,7 @@ Partial Public Class frmImp1
         If Not blnOK Then
             ' A failed check is logged and the value panel cleared; the cursor must be restored on
             ' every exit after CursorWait2Current.
-            SaveDebug(strErr & ": " & strSub) : ImpMessBar(" ", 3) : CursorDefault2Current() : Exit Sub
+            SaveDebug(strErr & ": " & strSub) : ImpMessBar(" ", 3) : src.Cnn(Idx) = prevCnn : CursorDefault2Current() : Exit Sub
         End If
 
         Dim strUnit As String = "" : Dim blnUnit = IsUnitRead(Idx, strTag, strUnit)
@@ -66,6 +66,7 @@ Partial Public Class frmImp1
         ' strError carries the text for the value panel, whether a value or an error, followed by
         ' the bracketed unit.
         ImpMessBar(strError & " " & strUnit & "", 3)
+        CursorDefault2Current()
     End Sub
 
     Public Sub TagsInList(ByRef Obj As ListBox, Vect(,) As String)
@@ -272,7 +273,7 @@ Partial Public Class frmImp1
             ' Each item is the ID padded to the longest ID plus one, then spaces, then the units
             ' in parentheses; GetSelSrc relies on this "(" layout.
             strArru(I) = (strArrID(I, 0) & Space(X_Width)).Substring(0, X_Width)
-            If U_Width < maxIDLen Then strArru(I) += Space(maxIDLen - U_Width - 2)
+            If U_Width + 1 < maxIDLen Then strArru(I) += Space(maxIDLen - U_Width - 2)
             strArru(I) += "(" & strArr(I) & ")"
         Next I
         AddVectorItems(cboCode, strArru)

@@ -65,7 +65,7 @@ Public Class frmImpMU
         End If
 
         ' FrmChanged is set only after a successful update.
-        FrmChanged = UpdateOK
+        If UpdateOK Then FrmChanged = True
 
         CursorDefault2Current()
 
@@ -94,6 +94,8 @@ Public Class frmImpMU
         ' On Cancel the text box and the buttons keep their current state.
         If Solw = Windows.Forms.DialogResult.Cancel Then Exit Sub       'Exit if nothing selected
 
+        Dim Prev As String = ""
+        If GetVarType(SEL.SelID, Prev) <> GetVarType(txtOldUnit.Text, Prev) Then txtNewUnit.Text = ""
         txtOldUnit.Text = SEL.SelID
         SetControls()
     End Sub

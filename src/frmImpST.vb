@@ -128,6 +128,7 @@ Public Class frmImpST
 
         Dim DSform As New frmSelec
         Risp = DSform.ShowDialog()
+        DSform.Dispose()
 
         ' On Cancel the text box keeps its previous value.
         If Risp = DialogResult.Cancel Then Exit Sub
@@ -147,6 +148,7 @@ Public Class frmImpST
 
         Dim DSform As New frmSelec
         Risp = DSform.ShowDialog()
+        DSform.Dispose()
 
         If Risp = DialogResult.Cancel Then Exit Sub
 

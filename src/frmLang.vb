@@ -154,14 +154,17 @@ Err_:
     '---------------------------------------------------------- cmdCharset_Click
     Private Sub cmdCharset_Click(sender As Object, e As EventArgs) Handles cmdCharset.Click
         Dim FCharsetObj As New frmFonts2
+        Dim lCharset% = CFG.Charset, sFont$ = CFG.FName
         Select Case FCharsetObj.ShowDialog()
             Case DialogResult.OK
                 CurrentCharsetAndFont()
             Case DialogResult.Cancel
-                ' Restores the whole snapshot, so language and code page changes made here are
-                ' discarded too.
-                CFG = CloneObj(CFG_Old)
+                ' Restores only the charset and font held before the dialog opened, so language
+                ' and code page changes made here are kept.
+                CFG.Charset = lCharset
+                CFG.FName = sFont
         End Select
+        FCharsetObj.Dispose()
     End Sub
     '------------------------------------------------------------ cmdCancel_Click
     Private Sub cmdCancel_Click(sender As Object, e As EventArgs) Handles cmdCancel.Click

@@ -467,7 +467,7 @@ PROC_ERR:
         If L_TaskOnly Then
             ReDim V(8)
             V(0) = "0" : V(1) = "1E-03" : V(2) = "1E-04" : V(3) = "1E-05" : V(4) = "1E-06"
-            V(5) = "1E-06" : V(6) = "1E-08" : V(7) = "1E-09" : V(8) = "1E-10"
+            V(5) = "1E-07" : V(6) = "1E-08" : V(7) = "1E-09" : V(8) = "1E-10"
             AddVectorItems(cboFLimit, V)
             ' Same matching for the zero-flow threshold. For example, "1E-03" becomes ".001" after
             ' Trim.

@@ -197,7 +197,7 @@ Public Class frmList
         ' never removes grid rows.
         L_Var2D(e.RowIndex, e.ColumnIndex) = KeyUpTxt
     End Sub
-    Private Sub grdVar_CellLeave(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub grdVar_CellLeave(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdVar.CellLeave
         L_RowIdx = e.RowIndex
         L_ColIdx = e.ColumnIndex
 
@@ -223,7 +223,7 @@ Public Class frmList
             cmdAdd.PerformClick()
         ElseIf e.Control Then
             'Nothing to do
-        ElseIf KeyText Like "[A-Z]" Then
+        ElseIf KeyText Like "[A-Z]" AndAlso grdVar.CurrentCell.ColumnIndex = 5 Then
             L_RowIdx = grdVar.CurrentCell.RowIndex
             L_ColIdx = grdVar.CurrentCell.ColumnIndex
             FunctionUDE()
@@ -455,7 +455,7 @@ Public Class frmList
         AcceptGridRows()
         SEL.DstTP = PAR.VarTP
 
-        Dim RowIdxPure As Integer = L_RowIdx + 1
+        Dim RowIdxPure As Integer = If(L_RowIdx > -1, L_FullPos(L_RowIdx), 0)
         ' L_RowIdx = -1 means no current row, so the first variable is preselected.
         If RowIdxPure > 0 Then
             SEL.SelID = GetVarID(SEL.DstTP, RowIdxPure, 0)
@@ -650,10 +650,9 @@ Public Class frmList
                     L_Var2D(n - 1, 0) = BDT.Strm.ID(n)
                     L_Var2D(n - 1, 1) = BDT.Strm.Desc(n)
                     L_Var2D(n - 1, 2) = BDT.Strm.Tp(n)
-                    ' The value passes through Single, so only about 7 significant digits reach
-                    ' the grid. Str always writes a period as decimal separator and puts a leading
+                    ' Str always writes a period as decimal separator and puts a leading
                     ' space before non-negative numbers.
-                    L_Var2D(n - 1, 3) = Str(CSng(BDT.Strm.InV(n)))
+                    L_Var2D(n - 1, 3) = Str(BDT.Strm.InV(n))
                     L_Var2D(n - 1, 4) = GetErrStr(BDT.Strm.Tp(n), BDT.Strm.MErr(n))
                     L_Var2D(n - 1, 5) = BDT.UDE.ID(BDT.PrepS(n).UDE)
                     L_Var2D(n - 1, 6) = n.ToString
@@ -664,7 +663,7 @@ Public Class frmList
                     L_Var2D(n - 1, 0) = BDT.T.ID(n)
                     L_Var2D(n - 1, 1) = BDT.T.Desc(n)
                     L_Var2D(n - 1, 2) = BDT.T.Tp(n)
-                    L_Var2D(n - 1, 3) = Str(CSng(BDT.T.InV(n)))
+                    L_Var2D(n - 1, 3) = Str(BDT.T.InV(n))
                     L_Var2D(n - 1, 4) = GetErrStr(BDT.T.Tp(n), BDT.T.MErr(n))
                     L_Var2D(n - 1, 5) = BDT.UDE.ID(BDT.PrepT(n).UDE)
                     L_Var2D(n - 1, 6) = n.ToString
@@ -675,7 +674,7 @@ Public Class frmList
                     L_Var2D(n - 1, 0) = BDT.P.ID(n)
                     L_Var2D(n - 1, 1) = BDT.P.Desc(n)
                     L_Var2D(n - 1, 2) = BDT.P.Tp(n)
-                    L_Var2D(n - 1, 3) = Str(CSng(BDT.P.InV(n)))
+                    L_Var2D(n - 1, 3) = Str(BDT.P.InV(n))
                     L_Var2D(n - 1, 4) = GetErrStr(BDT.P.Tp(n), BDT.P.MErr(n))
                     L_Var2D(n - 1, 5) = BDT.UDE.ID(BDT.PrepP(n).UDE)
                     L_Var2D(n - 1, 6) = n.ToString
@@ -686,7 +685,7 @@ Public Class frmList
                     L_Var2D(n - 1, 0) = BDT.X.ID(n)
                     L_Var2D(n - 1, 1) = BDT.X.Desc(n)
                     L_Var2D(n - 1, 2) = BDT.X.Tp(n)
-                    L_Var2D(n - 1, 3) = Str(CSng(BDT.X.InV(n)))
+                    L_Var2D(n - 1, 3) = Str(BDT.X.InV(n))
                     L_Var2D(n - 1, 4) = GetErrStr(BDT.X.Tp(n), BDT.X.MErr(n))
                     L_Var2D(n - 1, 5) = BDT.UDE.ID(BDT.PrepX(n).UDE)
                     L_Var2D(n - 1, 6) = n.ToString
@@ -697,7 +696,7 @@ Public Class frmList
                     L_Var2D(n - 1, 0) = BDT.Eps.ID(n)
                     L_Var2D(n - 1, 1) = BDT.Eps.Desc(n)
                     L_Var2D(n - 1, 2) = BDT.Eps.Tp(n)
-                    L_Var2D(n - 1, 3) = Str(CSng(BDT.Eps.InV(n)))
+                    L_Var2D(n - 1, 3) = Str(BDT.Eps.InV(n))
                     L_Var2D(n - 1, 4) = GetErrStr(BDT.Eps.Tp(n), BDT.Eps.MErr(n))
                     L_Var2D(n - 1, 5) = BDT.UDE.ID(BDT.PrepEps(n).UDE)
                     L_Var2D(n - 1, 6) = n.ToString
@@ -708,7 +707,7 @@ Public Class frmList
                     L_Var2D(n - 1, 0) = BDT.A.ID(n)
                     L_Var2D(n - 1, 1) = BDT.A.Desc(n)
                     L_Var2D(n - 1, 2) = BDT.A.Tp(n)
-                    L_Var2D(n - 1, 3) = Str(CSng(BDT.A.InV(n)))
+                    L_Var2D(n - 1, 3) = Str(BDT.A.InV(n))
                     L_Var2D(n - 1, 4) = GetErrStr(BDT.A.Tp(n), BDT.A.MErr(n))
                     L_Var2D(n - 1, 5) = BDT.UDE.ID(BDT.PrepAux(n).UDE)
                     L_Var2D(n - 1, 6) = n.ToString
@@ -1128,7 +1127,7 @@ Public Class frmList
 
         lblCount.Left = lblVar.Left + lblVar.Width + 35
         ' For example, 10 variables with 3 hidden show 7. Str puts a space before the number.
-        lblCount.Text = lblCount.Tag.ToString & ": " & Str(NNode - nHidden)
+        lblCount.Text = lblCount.Tag.ToString & Str(NNode - nHidden)
 
         Varstr(0) = ValTP.M 'measured
         Varstr(1) = ValTP.f 'fixed
@@ -1330,7 +1329,7 @@ Public Class frmList
             End If
         Next
 
-        cmdAdd.Enabled = IsAllHidden AndAlso PAR.VarTP <> "S"
+        cmdAdd.Enabled = IsAllHidden AndAlso PAR.VarTP <> "S" AndAlso cmdInfo.Enabled
 
         ' Delete needs Add enabled and at least one visible row, which is what HiddenCurr records.
         cmdDelete.Enabled = cmdAdd.Enabled AndAlso HiddenCurr

@@ -83,7 +83,7 @@ Partial Class frmLogin2
         Me.lblNewPass2.Location = New System.Drawing.Point(9, 71)
         Me.lblNewPass2.Name = "lblNewPass2"
         Me.lblNewPass2.Size = New System.Drawing.Size(87, 17)
-        Me.lblNewPass2.TabIndex = 6
+        Me.lblNewPass2.TabIndex = 5
         Me.lblNewPass2.Text = "&Confirmation"
         Me.lblNewPass2.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -94,7 +94,7 @@ Partial Class frmLogin2
         Me.txtNewPass2.Name = "txtNewPass2"
         Me.txtNewPass2.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
         Me.txtNewPass2.Size = New System.Drawing.Size(203, 23)
-        Me.txtNewPass2.TabIndex = 5
+        Me.txtNewPass2.TabIndex = 6
         '
         'txtNewPass1
         '

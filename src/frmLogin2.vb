@@ -74,7 +74,7 @@ Public Class frmLogin2
                 End If
 
                 '--------------------------------------------------------------------------------- password correlation
-                If Attempts >= 3 Then
+                If Attempts > 3 Then
                     MsgBox("Too many attempts !")
                     DialogResult = System.Windows.Forms.DialogResult.Cancel
                     Exit Sub
@@ -160,7 +160,10 @@ Public Class frmLogin2
     '--------------------------------------------------------------------------------------------------------------------------------
     Private Sub PasswordTextBox2_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtNewPass1.KeyDown
         If e.KeyValue <> Keys.Enter Then Exit Sub
-        If txtNewPass1.Text.Trim <> "" Then txtNewPass2.Focus()
+        If txtNewPass1.Text.Trim <> "" Then
+            txtNewPass2.Enabled = True
+            txtNewPass2.Focus()
+        End If
     End Sub
     '--------------------------------------------------------------------------------------------------------------------------------
     Private Sub PasswordTextBox3_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtNewPass2.KeyDown

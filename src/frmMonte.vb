@@ -130,6 +130,9 @@ Fin:
         End If
         '
     End Sub
+    Private Sub frmMonte_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        If L_Running Then e.Cancel = True
+    End Sub
     Private Sub frmMonte_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         ' Closing during a run clears the dialog result and leaves BDT, SLV and the other globals
         ' as the loop has them.
@@ -499,8 +502,8 @@ Fin:
         DelColsArray2D(tRow1(1), 4, 1)
         DelColsArray2D(tRow1(1), 2, 1)
 
-        row = UBound(ResArr)
-        col = UBound(ResArr, 2)
+        row = UBound(tRow1(1))
+        col = UBound(tRow1(1), 2)
         tName(1) = Label1.Text
         tHeaders(1) = "MC"
         ReDim h1(col)
@@ -851,7 +854,7 @@ Fin:
             qvar /= (GEcount - 1)
             strQminVar = GetValString(qvar, DIG, DEC)
         End If
-        TmpStr = Format(ResCount * 100 / GEcount, "0.00") & " %"
+        TmpStr = Format(If(GEcount > 0, ResCount * 100 / GEcount, 0.0), "0.00") & " %"
         strGE = "Gross Error detected"
         TmpDig = Msg(2039) & Str(ii2)
         ' SaveResArray2 redimensions the array itself; this only gives the ByRef argument a value.

@@ -545,7 +545,9 @@ Public Class frmNode
 
         If TabRes = DialogResult.OK Then
 
-            grdNStrm.Rows(L_RowIdxS).Cells(L_ColIdxS).Selected = False
+            If L_RowIdxS >= 0 AndAlso L_RowIdxS < grdNStrm.Rows.Count AndAlso L_ColIdxS >= 0 Then
+                grdNStrm.Rows(L_RowIdxS).Cells(L_ColIdxS).Selected = False
+            End If
 
             ' Position 0 means this node has no reaction entry yet. One is created and its
             ' position read back before the reaction is added.
@@ -631,6 +633,7 @@ Public Class frmNode
         Else
             If BDT.RNode.n = RNodeCount - 1 Then
                 G_XNodePos = 0
+                grdNReac.Rows.Clear()
                 NReacs_CurrArray(G_XNodePos, L_Reac2D)
                 SortAndOrderArray(0, L_Reac2D, 0)
                 FillNode_NReac()
@@ -1191,8 +1194,8 @@ Public Class frmNode
             End If
 
         ElseIf IsRight Then
-            With grdNStrm.CurrentCell
-                grdNStrm.Rows(.RowIndex).Cells(.ColumnIndex).Selected = False
+            With grdNReac.CurrentCell
+                grdNReac.Rows(.RowIndex).Cells(.ColumnIndex).Selected = False
             End With
             txtNodeID.Focus()
 
@@ -1629,7 +1632,10 @@ Public Class frmNode
                     MsgDetail = Msg(108, -1)
                     ShowError(ConcMsg + MsgDetail + MsgSol, MsgCapt)
 
-                    grdNReac.Rows(i).Cells(0).Selected = True
+                    Dim ReacRowIdx As Integer = GetArrayIdx(0, BDT.Reac.ID(BDT.RNode.Reac(i, j)), L_Reac2D, 0)
+                    If ReacRowIdx > -1 AndAlso ReacRowIdx < grdNReac.Rows.Count Then
+                        grdNReac.Rows(ReacRowIdx).Cells(0).Selected = True
+                    End If
 
                     Return False
                 End If

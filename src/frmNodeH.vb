@@ -96,7 +96,7 @@ L0:
         ResizeDBGridCols()
         ResizeDBGridCols2()
     End Sub
-    Private Sub frmNodeH_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmNodeH_FormClosed(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If Me.DialogResult = DialogResult.OK Then Exit Sub
 
         Dim strMsg As String
@@ -108,6 +108,7 @@ L0:
             strMsg = Msg(894, -1) + vbCrLf + Msg(938, -1)
             If MsgBox(strMsg, VB.MsgBoxStyle.Question + VB.MsgBoxStyle.YesNo, L_Title + ":") <> VB.MsgBoxResult.Yes Then
                 Me.DialogResult = DialogResult.None
+                e.Cancel = True
                 Exit Sub
             End If
         End If
@@ -119,6 +120,7 @@ L0:
     End Sub
     Private Sub Grid_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles Grid.CellClick
         ' Grid2 is rebuilt only when a different node row is clicked.
+        If e.RowIndex < 0 Then Exit Sub
         If Not L_RowIdx = e.RowIndex Then
             L_RowIdx = e.RowIndex
             RefillGrid2()

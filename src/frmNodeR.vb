@@ -225,7 +225,6 @@ L0:
         Dim RNodePos As Integer
         Dim NReacPos As Integer
 
-        frm = New frmSelec
         If L_RowIdx < 0 Then ErrBeep() : Exit Sub
         RNodePos = GetRNodePos(L_Grid(L_RowIdx, 0))
 
@@ -238,7 +237,9 @@ L0:
         SEL.SelPos = RNodePos
 
         '-----------------
+        frm = New frmSelec
         DlgRes = frm.ShowDialog
+        frm.Dispose()
         If DlgRes = System.Windows.Forms.DialogResult.OK Then
             NReacPos = GetVectorIdx(1, SEL.SelID, BDT.Reac.ID)
             AddRNodeReac(RNodePos, NReacPos)
@@ -884,6 +885,7 @@ PrintError:
         SEL.SelID = strVarID
         frm = New frmSelec
         DlgRes = frm.ShowDialog
+        frm.Dispose()
         If DlgRes = System.Windows.Forms.DialogResult.OK Then
             FindItem = SEL.SelID
         End If

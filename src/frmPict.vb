@@ -12,7 +12,7 @@ Public Class frmPict
         FillImag(lstImage)
         Dim Itms As Collections.ArrayList
         Itms = New Collections.ArrayList
-        If lstImage.Items.Count > 0 Then
+        If lstImage.Items.Count > 1 Then
             Dim TabIndex As Integer
             TabIndex = 1
             If PAR.TabIdx > 0 Then 'parameter value stores the tab index you want to select

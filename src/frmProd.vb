@@ -90,8 +90,8 @@ Public Class frmProd
 ' The success path reaches this label too, so the wait cursor is reset either way.
 EndSub:
         CursorDefault2Current()
-        On Error GoTo 0
         G_LoadErr = (Err.Number <> 0)
+        On Error GoTo 0
         If G_LoadErr = True Then
             ErrBeep()
             DialogResult = DialogResult.Cancel
@@ -125,6 +125,7 @@ EndSub:
         LabVal(1) = "@" : LabVal(2) = "@"
         ' This rereads the boxes so the export shows unsaved edits. Nothing is stored to history
         ' here.
+        If L_Index < 0 Then Exit Sub
         ReadForm(L_Index, L_Labels, L_Values)
         G_Exc.Arr = GetResultArray()
         PrepareExcelPath("PRINT")
@@ -738,9 +739,8 @@ EndSub:
         End If
 
         Select Case KeyAscii
-            ' In KeyPress these are character codes, so 37 to 40 let '%', '&', the single quote
-            ' and '(' past AllowedKeys along with Enter.
-            Case 13, 37 To 40
+            ' In KeyPress these are character codes, so only Enter skips AllowedKeys.
+            Case 13
             Case Else
                 AllowedKeys("V", KeyAscii)
         End Select

@@ -75,7 +75,7 @@ L0:
 
     Sub FormDesc()
         Me.Text = Msg(132) & " " & BDT.Strm.ID(PAR.VarIdx)
-        If BDT.Strm.Desc(PAR.VarIdx) <> "" Then Me.Text = Me.Text & " (" & BDT.Strm.ID(PAR.VarIdx) & ")"
+        If BDT.Strm.Desc(PAR.VarIdx) <> "" Then Me.Text = Me.Text & " (" & BDT.Strm.Desc(PAR.VarIdx) & ")"
         Me.Text = Me.Text & ": " & Msg(2193)
         Label10.Text = ""
         Label11.Text = Msg(2189)

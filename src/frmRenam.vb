@@ -52,6 +52,10 @@ Public Class frmRenam
         ' unique and are stored upper-cased.
         Select Case CRTF.VarTP
             Case "HD", "D", "VARI"
+                If Trim$(CRTF.NameZ) <> Trim$(txtNew.Text) Then
+                    TSK.TaskChanged = True
+                    FrmChanged = True
+                End If
                 CRTF.NameZ = Trim$(txtNew.Text)
             Case Else
                 If IsNameUnique(txtNew.Text, CRTF.VarTP, CRTF.VarIdx, True) Then

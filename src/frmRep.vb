@@ -310,6 +310,7 @@ Failed:
             lstDates0.ClearSelected()
             lblOpening20.Text = ""
             lblClosing20.Text = ""
+            SetRepButtons()
         Else
             SetRepDates(0)
             SetRepButtons()
@@ -513,6 +514,8 @@ Failed:
         ' The form closes only when GroupClosed returns True.
         If GroupClosed(G_Excel, Msg(1946)) Then
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Else
+            Exit Sub
         End If
 
         ' In mode 8, closing this window ends the whole application.
@@ -1399,6 +1402,7 @@ Failed:
             G_Failed = Not IsWBookOpen(BookFullNameAct, 0, G_Wkb)
             If G_Failed Then
                 G_Wkb = Nothing
+                CursorDefault2Current()
                 Exit Sub
             End If
 
@@ -1409,7 +1413,10 @@ Failed:
                 If Mess <> "" Then
                     SheetNameAct = Mess
                 Else
+                    G_Wkb.Saved = True
+                    G_Wkb.Close()
                     G_Wkb = Nothing
+                    CursorDefault2Current()
                     Exit Sub
                 End If
             End If

@@ -199,6 +199,7 @@ Public Class frmRep2
             lstDates0.ClearSelected()
             lblOpening20.Text = ""
             lblClosing20.Text = ""
+            Call SetRepButtons()
         Else
             Call SetRepDates(0)
             Call SetRepButtons()
@@ -1053,6 +1054,7 @@ Public Class frmRep2
                 For Each workSheet1 As ExcelWorksheet In p1.Workbook.Worksheets
                     UnlockEPPlusSheet(workSheet1, psw)
                 Next
+                p1.Save()
             End Using
         End If
 
@@ -1139,14 +1141,14 @@ Public Class frmRep2
         Dim Title As String
         Dim Style As MsgBoxStyle
 
-        Title = Msg(1917, -1) & " '" & TempName & "~TMPT.XLSX':"
+        Title = Msg(1917, -1) & " '" & TempName & ".XLSX':"
         Style = MsgBoxStyle.OkCancel Or MsgBoxStyle.Question
 
         If Not (MsgBox(Msg(611, -1), Style, Title) = MsgBoxResult.Ok) Then Exit Function
 
-        KillFile(G_PathToXltAct & TempName & "~TMPT.XLSX")
+        KillFile(G_PathToXltAct & TempName & ".XLSX")
 
-        Return Not FilePresent(G_PathToXltAct & TempName & "~TMPT.XLSX")
+        Return Not FilePresent(G_PathToXltAct & TempName & ".XLSX")
     End Function
     ''' <summary>
     ''' An empty code deletes the undated book file, while a yyMMdd code deletes one dated copy.
@@ -1180,7 +1182,7 @@ Public Class frmRep2
         Dim ErrCount As Integer
 
         If IgnoreClick Then Exit Sub
-        If Not ItemSelected(lstBooks2, BookIdx, 0) AndAlso ItemSelected(lstSheets2, SheetIdx, 0) Then Exit Sub
+        If Not (ItemSelected(lstBooks2, BookIdx, 0) AndAlso ItemSelected(lstSheets2, SheetIdx, 0)) Then Exit Sub
         CursorWait2Current()
         BookFullNameAct = G_PathToXltAct & lstBooks2.Items(BookIdx).ToString & ".XLSX"
         SheetNameAct = lstSheets2.Items(SheetIdx).ToString
@@ -1188,10 +1190,16 @@ Public Class frmRep2
         If BookName Is Nothing Then BookName = ""
         MessBar(Me, Msg(1951, -1) & " " & BookName & " ...", FormMessage.lblMess)
         G_Failed = Not IsEPPlusClosed(BookFullNameAct, False)
-        If G_Failed Then Exit Sub
+        If G_Failed Then
+            CursorDefault2Current()
+            Exit Sub
+        End If
         BookSheets = GetSheetVector(BookFullNameAct)
         SI = GetVectorIdx(0, SheetNameAct, BookSheets)
-        If SI < 0 Then Exit Sub
+        If SI < 0 Then
+            CursorDefault2Current()
+            Exit Sub
+        End If
         ReDim MessLine(0)
         ErrCount = 0
         MessBar(Me, Msg(1879, -1) & " " & lstBooks2.Items(BookIdx).ToString & "/" & SheetNameAct & " ...", FormMessage.lblMess)
@@ -1248,7 +1256,7 @@ Public Class frmRep2
             Else
                 '--- existing group with this name
                 For i = 1 To G_Books2.Items.Count
-                    If UCase(NewGroupName) = UCase(G_Books2.Items(i - 1).ToString) Then
+                    If UCase(NewGroupName & "~TMPT") = UCase(G_Books2.Items(i - 1).ToString) Then
                         Msg1 = Msg(1917, -1) & " '" & NewGroupName & "' " & Msg(426, -1) & vbCr
                         Msg1 = Msg1 & Msg(1921, -1)
                         MessInfo(Msg1, MB_ICONWARNING)

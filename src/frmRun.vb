@@ -27,7 +27,7 @@ Public Class frmRun
 
             ' The inner rounded shape is cut out of the outline window's region, so only a thin
             ' ring of the dark window remains visible around this form.
-            Dim r2 As Rectangle = New Rectangle(3, 3, Me.Width - 4, Me.Height - 4)
+            Dim r2 As Rectangle = New Rectangle(3, 3, Me.Width - 2, Me.Height - 2)
             .Region.Exclude(RoundedRectangle(r2, 48))
 
             ' Passing Me makes this form the owner of the outline window.

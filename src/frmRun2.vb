@@ -49,9 +49,11 @@ Public Class frmRun2
         MyDtm.Finish = Date.Now
         With MyDtm
             caption = GetTimeSpan(.start, .Finish, ts)
-            ' Zero hour and minute parts are removed, so short runs show mostly seconds.
+            ' Leading zero hour and minute parts are removed, so short runs show mostly seconds.
             caption = ReplaceCode(caption, "00:00:00.", "00.")
-            caption = ReplaceCode(caption, "00:", "")
+            Do While caption.StartsWith("00:")
+                caption = caption.Substring(3)
+            Loop
         End With
         Return caption
     End Function

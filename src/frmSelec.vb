@@ -626,9 +626,13 @@ Partial Public Class frmSelec
         Else
             Lvitem = Nothing
             If SEL.SelID IsNot Nothing Then
-                ' FindItemWithText matches by prefix and ignores case, so an earlier item starting
-                ' with SelID can be selected instead of an exact match.
-                Lvitem = lvwTag0.FindItemWithText(SEL.SelID)
+                ' Only an item whose tag equals SelID exactly is selected.
+                For Each LvCand As ListViewItem In lvwTag0.Items
+                    If String.Equals(LvCand.Text, SEL.SelID) Then
+                        Lvitem = LvCand
+                        Exit For
+                    End If
+                Next
             End If
             If Lvitem IsNot Nothing Then
                 lvwTag0.Items(Lvitem.Index).Selected = True

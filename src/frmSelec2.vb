@@ -250,7 +250,7 @@ Public Class frmSelec2
                         Case "TCH"
                             EnhanceVectorU(ValArr1, Arr2D(idx - 1, 0))
                         Case Else
-                            EnhanceVectorU(ValArr1, A1 & Arr2D(idx - 1, 0) & A2)
+                            EnhanceVectorU(ValArr1, A1 & Single1 & A2)
                     End Select
             End Select
         Next
@@ -260,6 +260,7 @@ Public Class frmSelec2
                 Generic = Generic & JoinStrings2(";", ValArr1)
                 Single2 = JoinStrings2(";", ValArr2)
                 SEL.SelDesc = Generic & "]:[" & Single2 & "]"
+                If ValArr1.Length = 0 Then SEL.SelDesc = ""
             Case "TCH"
                 Generic = JoinStrings2(";", ValArr1)
                 SEL.SelDesc = If(Generic, "")

@@ -24,6 +24,7 @@ Public Class frmSimul
     Dim L_RatePos_Old As Integer
     Dim L_ConcPos As Integer
     Dim L_ConcUsed As Boolean
+    Dim L_ConcTP As String
     Dim L_RowIdx As Integer
     Dim L_ColIdx As Integer
     Dim L_RowIdxC As Integer
@@ -78,7 +79,7 @@ Public Class frmSimul
             If BDT.Eps.n > 0 And ExportAnyRate <> "EPS" Then .Add("EPS", "EPS")
             If BDT.A.n > 0 And ExportAnyRate <> "V" Then .Add("V", "V")
             If DefNode(0, 0) <> "" And ExportAnyRate <> "RE" Then .Add("RE", "RE")
-            If BDT.Exch.n > 0 And ExportAnyRate <> "Q" Then .Add("HTC", "HTC")
+            If BDT.Exch.n > 0 And ExportAnyRate <> "HTC" Then .Add("HTC", "HTC")
             If BDT.Exch.n > 0 And ExportAnyRate <> "Q" Then .Add("Q", "Q")
             .Add("QMIN", "QMIN")
         End With
@@ -201,10 +202,10 @@ L20:
         Call DBGrid_Resize()
     End Sub
 
-    Private Sub frmSimul_FormClosed(
+    Private Sub frmSimul_FormClosing(
            sender As Object,
-           e As System.Windows.Forms.FormClosedEventArgs) _
-           Handles Me.FormClosed
+           e As System.Windows.Forms.FormClosingEventArgs) _
+           Handles Me.FormClosing
         'ukladat pouze, kdyz je vse ok = FINISH; zde je zpetny prevod
 
         If DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
@@ -216,6 +217,7 @@ L20:
             If MsgBox(MsgTxt, MsgBoxStyle.Question Or MsgBoxStyle.YesNo, Text) _
             <> MsgBoxResult.Yes Then
                 Me.DialogResult = Windows.Forms.DialogResult.None
+                e.Cancel = True
                 Exit Sub
             End If
         End If
@@ -810,20 +812,22 @@ L20:
             lblQtyC.ForeColor = GetConcLabelColor(L_RatePos)
             Call Load_Concs(L_RatePos, Conc2D)
             If L_ConcUsed Then
-                ' L_ConcPos is set only while it is still 0, so an earlier choice survives a
-                ' switch between tabs.
-                If L_ConcPos = 0 Then
+                ' L_ConcPos is set only while it is still 0 or belongs to another category, so
+                ' an earlier choice survives a switch between tabs.
+                If L_ConcPos = 0 Or L_ConcTP <> "S" Then
                     L_ConcPos = GetVarPos("C", "", Conc2D(0, 0))
                 End If
+                L_ConcTP = "S"
                 Call DBGrid_Prop(grdImpC, Conc2D)
             End If
         ElseIf PAR.VarTP = "RE" Then
             lblQtyC.Text = GetReacCaption(L_RatePos)
             Call Load_Reacs(L_RatePos, Conc2D)
             If L_ConcUsed Then
-                If L_ConcPos = 0 Then
+                If L_ConcPos = 0 Or L_ConcTP <> "RE" Then
                     L_ConcPos = GetVarPos("RE", BDT.Node.ID(L_RatePos), Conc2D(0, 0))
                 End If
+                L_ConcTP = "RE"
                 Call DBGrid_Prop(grdImpC, Conc2D)
             End If
         End If

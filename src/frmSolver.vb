@@ -164,13 +164,13 @@ Public Class frmSolver
             ' Reached only when the text parses, so unparsable text leaves QNH and the file
             ' untouched. An unchanged value is not written again.
             If (W_QNH <> SLV.QNH) Then
-                ' SLV.QNH is updated before the write, so a failed write leaves the new value in
-                ' memory while the dialog stays open.
-                SLV.QNH = W_QNH                                 ' setting variables
-                If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "QNH", Str(SLV.QNH))) Then
+                ' SLV.QNH is updated only after the write succeeds, so a failed write is tried
+                ' again on the next Run while the dialog stays open.
+                If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "QNH", Str(W_QNH))) Then
                     ShowError(Msg(790, -1), "")
                     Exit Sub
                 End If
+                SLV.QNH = W_QNH                                 ' setting variables
             End If
         End If
         ' quadratic programming
@@ -270,9 +270,9 @@ Public Class frmSolver
     Private Sub SetControls()
         cboResidue.Enabled = chkHydraulic.Checked               ' hydraulic residue
         lblResidue.Enabled = cboResidue.Enabled
-        ' After loading, the kinetic box follows the heat box, because the handlers ignore changes
-        ' only while IgnoreClick is set.
-        chkKinetic.Enabled = chkHeat.Checked                    ' kinetic energy
+        ' After loading, the kinetic box follows the heat box when diameters exist, because the
+        ' handlers ignore changes only while IgnoreClick is set.
+        chkKinetic.Enabled = chkHeat.Checked And GetDiamCount() > 0  ' kinetic energy
     End Sub
 
     ' ------------------------------------------------------------------------
@@ -291,8 +291,8 @@ Public Class frmSolver
         lblResidue.Text = Msg(922, -1)                          ' residue
         lblSQP.Text = Msg(2010, -1)                             ' SQP - number of steps
         fraIterations.Text = Msg(1600, -1)                      ' number of iterations
-        optDefault.Text = Msg(1601, -1) & " (" & SLV.IterMax & ")"  ' default
-        optTwice.Text = Msg(1602, -1) & " (" & (2 * SLV.IterMax) & ")"    ' twice the default
+        optDefault.Text = Msg(1601, -1) & " (" & CFG.IterMax & ")"  ' default
+        optTwice.Text = Msg(1602, -1) & " (" & (2 * CFG.IterMax) & ")"    ' twice the default
         optJustOne.Text = Msg(2351, -1)                         ' Just 1
         SetHelpID(Me, 22)                                       ' Vypocitat
         cmdOK.ToolTipText = PrunedText(Msg(571, -1), "&")       ' Run

@@ -84,8 +84,9 @@ Dim k As Integer
         CenterToParent()
         tabSource.DrawMode = TabDrawMode.OwnerDrawFixed
 
-' The normal path also reaches here with Err.Number at 0, so it only restores the cursor.
+' The normal path also reaches here with Err.Number at 0, so it only closes the connection and restores the cursor.
 Errl:
+        If Not B Is Nothing Then B.Close()
         If Err.Number <> 0 Then ErrBeep()
         CursorDefault2Current()
     End Sub

@@ -166,6 +166,8 @@ Partial Class frmSrc
 
     Private Sub dbgSource_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dbgSource.CellClick
 
+        ' A click on a column header (row -1) selects no source.
+        If e.RowIndex < 0 Then Exit Sub
         ' Clicking the current row again does nothing, so unsaved box edits are not overwritten.
         If L_RowIdx = e.RowIndex Then Exit Sub
         L_RowIdx = e.RowIndex
@@ -194,6 +196,7 @@ Partial Class frmSrc
             Case Else
                 Exit Sub
         End Select
+        If dbgSource.CurrentCell Is Nothing Then Exit Sub
         If L_RowIdx = dbgSource.CurrentCell.RowIndex Then Exit Sub
         L_RowIdx = dbgSource.CurrentCell.RowIndex
         PAR.VarIdx = L_RowIdx + 1

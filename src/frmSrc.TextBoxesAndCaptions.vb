@@ -93,7 +93,7 @@ Partial Public Class frmSrc
         Dim Litera As String = Grid2D(Idx, 0)
         Dim StrMsg As String = Msg(719, -1) & " '" & Litera & "' " & Msg(1968, -1) & vbCrLf
         StrMsg = StrMsg & Msg(1016, -1)
-        If MsgBox(StrMsg, vbOKCancel Or vbCritical Or vbQuestion) <> vbOK Then Exit Sub
+        If MsgBox(StrMsg, vbOKCancel Or vbQuestion) <> vbOK Then Exit Sub
 
         ' The target is deleted only when DeleteSource returns 0. Any other result leaves the grid
         ' and data untouched.

@@ -124,7 +124,7 @@ Partial Public Class frmSrc
                         If Not IsSrcParOK(strVarTP, SourceIdx, Capt) Then Exit Function
                     End If
                 Case 24 'Unique
-                    If (OraOK And lDate & Trim(txtSource25.Text) = "") Then 'otherwise IsSrcParNeeded
+                    If (OraOK And lDate And Trim(txtSource25.Text) = "") Then 'otherwise IsSrcParNeeded
                         If Not IsSrcParOK(strVarTP, SourceIdx, Capt) Then Exit Function
                     End If
                 Case 25 'DateVal
@@ -329,7 +329,7 @@ Partial Public Class frmSrc
         Dim OldConnection As Boolean = ViewDefaults(strVarTP)
 
         ' Exceptions while filling are caught so that IgnoreClick is restored below. The message
-        ' is kept only in TransferError.
+        ' is kept in TransferError and shown.
         Try
 
             If OldConnection Then 'strVarTP = "ORA" Or "MDB" Or "DBF" Or "TXT" Or "SQL" Or "MSQL"
@@ -354,6 +354,7 @@ Partial Public Class frmSrc
             End If
         Catch ex As Exception
             TransferError = ex.Message
+            ShowError(TransferError, "")
 
         End Try
         IgnoreClick = IgnoreClickOld

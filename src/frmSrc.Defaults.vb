@@ -568,6 +568,7 @@ Partial Public Class frmSrc
         ' An empty first ID means the grid has no rows, so there is nothing to select.
         If String.IsNullOrEmpty(Grid2D(0, 0)) Then Exit Sub
         If RowIdx < 0 Then Exit Sub
+        If RowIdx > Grid2D.GetUpperBound(0) Then Exit Sub
         If String.IsNullOrEmpty(Grid2D(RowIdx, 0)) Then Exit Sub
         ' A selection that fails is ignored; the grid is already filled at this point.
         Try

@@ -72,7 +72,7 @@ Public Class frmStod
             L_cboOutput(i).Items.Clear()
         Next i
 
-        For i = 0 To UBound(L_Strm, 1)
+        For i = 0 To UBound(X, 1)
             ' Only H2O rows are used. The first letter of the stream name marks inlet "i" or
             ' outlet "o", and Mid drops it for display.
             Select Case Mid(X(i, 1), 1, 3)
@@ -276,7 +276,7 @@ Public Class frmStod
         ElseIf TE.ID(0) = L_ID & "&" & TE.Ext(0) Or TE.ID(0) = L_ID Then
             If LinNewExt > 0 Then
                 Dim bModif As Boolean
-                bModif = (TE.Desc(0) <> L_Desc)
+                bModif = (txtDesc.Text <> L_Desc)
                 ' The stored body is converted back with ConvertReferences(..., False) so it can
                 ' be compared with the formula just built; any difference asks for confirmation.
                 Dim mExpr As String = ConvertReferences(BDT.UDE.Body(LinNewExt), False)

@@ -55,6 +55,7 @@ Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
             sz = GetColSize(adoSTRAPS, "SOURCES", FldName(idx))
             If sz > 0 Then Text1(idx).MaxLength = sz
         Next idx
+        adoSTRAPS.Close() : adoSTRAPS.Dispose()
         '---
 
         Font = GetFontObj(Font, CFG.Charset, CFG.FName, 0)
@@ -202,7 +203,7 @@ End Sub
 
 Private Sub Grid_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles Grid.CellClick
     L_Part = 0 : SetEnabled(L_Part)
-    If L_RowIdx <> e.RowIndex Then
+    If e.RowIndex >= 0 AndAlso L_RowIdx <> e.RowIndex Then
         L_RowIdx = e.RowIndex
 
         FillTexts(L_RowIdx) '--- Fills editing textboxes according to the row of the grid
@@ -230,7 +231,7 @@ End Sub
 Private Sub Grid_KeyUp(sender As Object, e As KeyEventArgs) Handles Grid.KeyUp
     L_Part = 0 : SetEnabled(L_Part)
     ' KeyUp is used so CurrentCell already reflects the arrow-key move.
-    If L_RowIdx <> Grid.CurrentCell.RowIndex Then
+    If Grid.CurrentCell IsNot Nothing AndAlso L_RowIdx <> Grid.CurrentCell.RowIndex Then
         L_RowIdx = Grid.CurrentCell.RowIndex
 
         ' -1 makes FillGrid2 select the first value row of the newly chosen table.
@@ -1456,7 +1457,7 @@ Function IsRecordOK(ByVal intPart As Integer) As Boolean
         Case 0
             frmCAPT = lblTitle.Text
             If Trim(Text1(0).Text) <> "" Then
-                frmCAPT = Msg(1849) & ":  '" & Text1(1).Text & "'"
+                frmCAPT = Msg(1849) & ":  '" & Text1(0).Text & "'"
             End If
 
             msgERR = GetMissing_Txt(Text1, {0, 2, 3}, blBAD)
@@ -1701,7 +1702,7 @@ err_SAVE:
     End If
 
     '--- Disconnects from table
-    adoSTRAPS = Nothing
+    adoSTRAPS.Close() : adoSTRAPS.Dispose() : adoSTRAPS = Nothing
     If cntR = 1 Then
         If intPart = 0 Then
             strERR = Label1(0).Text & " """ & strCCounter & """: " & vbNewLine &
@@ -1896,7 +1897,7 @@ Sub UpdateItem(ByVal strMCounter As String, ByVal strMName As String, ByVal NewV
         End If
     End If
 
-    If NewVals.Length > 0 Then
+    If NewVals IsNot Nothing AndAlso NewVals.Length > 0 Then
         If SaveOld(0, strMCounter, "", NewVals) Then Exit Sub
     End If
 

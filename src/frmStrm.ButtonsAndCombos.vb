@@ -8,7 +8,7 @@ Partial Public Class frmStrm
     ''' Runs on every close. An OK close keeps the committed data. Any other close may revert BDT to
     ''' the snapshot in BDT_Old, after asking the user if the data differ.
     ''' </summary>
-    Private Sub frmStrm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmStrm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If Me.DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
 
         '1. Form was closed with 'Cancel'
@@ -59,6 +59,7 @@ Partial Public Class frmStrm
                           MsgBoxStyle.Question + MsgBoxStyle.YesNo,
                           L_Title & ": " & M02_Declar.PAR.NameZ) = MsgBoxResult.Yes Then    'user has selected No, let him return to the form
                 DialogResult = Windows.Forms.DialogResult.None
+                e.Cancel = True
                 Exit Sub
             End If
         End If
@@ -503,11 +504,8 @@ Partial Public Class frmStrm
         GridInto_Conc(wVarIdx, Conc2D)
         FillStrm_Conc()
 
-        ' BDTVar.n is the component count before this mixture was applied.
-        Dim quantity As Integer = BDTVar.n
-        If quantity = 1 OrElse quantity = 2 Then
-            grdConc.Height = GetConcHeight(quantity + 1)
-        End If
+        ' The layout sizes the concentration grid for the component count after this mixture.
+        frmStrm_Resize(Nothing, Nothing)
 
         Dim InputSum As Double = GetInputConcSum()
         lblCSum2.Text = Round4(InputSum)

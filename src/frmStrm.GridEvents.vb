@@ -222,6 +222,7 @@ Partial Public Class frmStrm
 
     End Sub
     Private Sub grdRate_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles grdRate.CellClick
+        If e.RowIndex < 0 Then Exit Sub
         '   Select DB Item for a CellClick on
         '
         Select Case e.ColumnIndex
@@ -304,7 +305,7 @@ Partial Public Class frmStrm
             If Rtn = DialogResult.OK Then
                 grdRate.Rows(L_RowIdx).Cells(5).Selected = True
                 grdRate.Rows(L_RowIdx).Cells(5).Value = SEL.SelID
-                Rate2D(L_RowIdx, L_ColIdx) = SEL.SelID
+                Rate2D(L_RowIdx, 5) = SEL.SelID
 
             End If
 
@@ -404,9 +405,9 @@ Partial Public Class frmStrm
                 With DGV
                     ' The error column takes keys only when the type two columns to the left
                     ' (column 2) reads ValTP.M, compared in upper case. Any other type rejects the
-                    ' key with a beep. That type cell's Value must not be Nothing here, or
-                    ' ToString fails.
-                    If .Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex - 2).Value.ToString.ToUpper <> ValTP.M Then
+                    ' key with a beep. An empty type cell reads as an empty string and also
+                    ' rejects the key.
+                    If Convert.ToString(.Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex - 2).Value).ToUpper <> ValTP.M Then
                         ErrBeep()
                         Car = 0
                     End If
@@ -463,6 +464,7 @@ Partial Public Class frmStrm
 
     End Sub
     Private Sub grdConc_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles grdConc.CellClick
+        If e.RowIndex < 0 Then Exit Sub
         '   Select DB Item for a CellClick on
         '
         Select Case e.ColumnIndex
@@ -532,7 +534,7 @@ Partial Public Class frmStrm
             If Rtn = DialogResult.OK Then
                 grdConc.Rows(L_RowIdx).Cells(5).Selected = True
                 grdConc.Rows(L_RowIdx).Cells(5).Value = SEL.SelID
-                Conc2D(L_RowIdx, L_ColIdx) = SEL.SelID
+                Conc2D(L_RowIdx, 5) = SEL.SelID
 
             End If
         Else
@@ -631,8 +633,8 @@ Partial Public Class frmStrm
                 DGV = grdConc
                 With DGV
                     ' Same rule as grdRate: an error is accepted only for rows whose column 2 type
-                    ' is ValTP.M, and that cell must hold a value.
-                    If .Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex - 2).Value.ToString.ToUpper <> ValTP.M Then
+                    ' is ValTP.M; an empty type cell rejects the key.
+                    If Convert.ToString(.Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex - 2).Value).ToUpper <> ValTP.M Then
                         ErrBeep()
                         Car = 0
                     End If

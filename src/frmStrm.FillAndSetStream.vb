@@ -42,6 +42,9 @@ Partial Public Class frmStrm
         L_EditPump = DirectCast(e.Control, TextBox)
 
         If Not L_EditPump Is Nothing Then
+            RemoveHandler L_EditPump.KeyDown, New KeyEventHandler(AddressOf L_EditPump_KeyDown)
+            RemoveHandler L_EditPump.KeyPress, New KeyPressEventHandler(AddressOf L_EditPump_KeyPress)
+            RemoveHandler L_EditPump.KeyUp, New KeyEventHandler(AddressOf L_EditPump_KeyUp)
             AddHandler L_EditPump.KeyDown, New KeyEventHandler(AddressOf L_EditPump_KeyDown)
             AddHandler L_EditPump.KeyPress, New KeyPressEventHandler(AddressOf L_EditPump_KeyPress)
             AddHandler L_EditPump.KeyUp, New KeyEventHandler(AddressOf L_EditPump_KeyUp)

@@ -137,6 +137,7 @@ Partial Public Class frmStrm
 		Else
 			' A stream whose MS entry is its own index is independent.
 			If BDT.MS(PAR.VarIdx) = PAR.VarIdx Then
+				chkDepend.CheckState = CheckState.Unchecked
 				chkDepend.Visible = True
 				lblMaster.Visible = False
 				cmdMaster.Visible = False
@@ -275,8 +276,10 @@ Partial Public Class frmStrm
 		If StrmType = 2 Then
 			BDT.HyS(PAR.VarIdx) = 1
 			If Not IsAppDbl(Pipe2D(0, 0), BDT.LPipe(PAR.VarIdx)) Then
+				BDT.LPipe(PAR.VarIdx) = 0
 			End If
 			If Not IsAppDbl(Pipe2D(0, 1), BDT.DPipe(PAR.VarIdx)) Then
+				BDT.DPipe(PAR.VarIdx) = 0
 			End If
 			BDT.EpsPipe(PAR.VarIdx) = GetVectorIdx(1, Pipe2D(0, 2), BDT.Eps.ID)
 			BDT.T1Pipe(PAR.VarIdx) = GetVectorIdx(1, Pipe2D(0, 3), BDT.T.ID)
@@ -286,6 +289,7 @@ Partial Public Class frmStrm
 			' Pump grid column 0 is the pump count. Columns 1 to n map to PPump indices 0 to n-1.
 			For i = 1 To grdPump.Columns.Count - 1
 				If Not (IsAppDbl(Pump2D(0, i), BDT.PPump(PAR.VarIdx, i - 1))) Then
+					BDT.PPump(PAR.VarIdx, i - 1) = 0
 				End If
 			Next
 			BDT.PRPipe(PAR.VarIdx) = CInt(chkReduct.CheckState)
@@ -453,13 +457,13 @@ Cont3:
 		If txtModel0.Text <> "" Then
 			Select Case True
 				Case StrmType = 2
-				Case Not (txtModel0.Text Like "H2O(?,X)")
+				Case Not (Model Like "H2O(?,X)")
 					BDT.sTemp(PAR.VarIdx).Var = L_Temp
 					BDT.SPres(PAR.VarIdx).Var = L_SPres
 					If L_ConcBas >= 10 Then
 						BDT.SWetn(PAR.VarIdx).Var = L_SWetn
 					End If
-				Case txtModel0.Text Like "H2O(T,X)"
+				Case Model Like "H2O(T,X)"
 					BDT.sTemp(PAR.VarIdx).Var = L_Temp
 					BDT.SWetn(PAR.VarIdx).Var = L_SWetn
 				Case Else

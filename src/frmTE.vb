@@ -469,7 +469,7 @@ Public Class frmTE
       Msg2 &= Msg(892)
     ElseIf (TE.ID(0) = L_ID & "&" & TE.Ext(0)) Or (TE.ID(0) = L_ID) Then
       If FirstPos > 0 Then
-        Dim Changed As Boolean = (TE.Desc(0) <> L_Desc)
+        Dim Changed As Boolean = (txtDesc.Text <> L_Desc)
         ' The stored body is converted with False so it compares against UDE(0) before UDE(0) is
         ' converted with True below.
         Dim OldUDE As String = ConvertReferences(BDT.UDE.Body(FirstPos), False)
@@ -827,7 +827,7 @@ Public Class frmTE
             ErrBeep()
 
             Msg1 = fraCalcul.Text & vbCrLf & vbCrLf
-            Msg1 = Msg(223) & " """ & txtEffic.Text & """  -  " &
+            Msg1 = Msg1 & Msg(223) & " """ & txtEffic.Text & """  -  " &
                    Msg(1886) & " :" & vbCrLf & vbCrLf
             Msg1 = Msg1 & Msg(284) & " """ & BDT.UDE.ID(BDT.PrepAux(Pos).UDE) & """" & vbCrLf
             Msg1 = Msg1 & Msg(225) & " """ & txtName.Text & """" & " " & vbCrLf & vbCrLf

@@ -235,20 +235,23 @@ PROC_EXIT:
         cboDelim2.Width = txtCode10.Width
     End Sub
 
-    Private Sub frmTrg_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        ' After OK, UpdateTargets has already written TRG, so the snapshot is not put back.
+    Private Sub frmTrg_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
         If IsTrgChanged(TRG_Old) Then
             Dim strTitle As String = Msg(894) & vbCrLf & Msg(938)
             Dim iRET = MsgBox(strTitle, MsgBoxStyle.YesNo Or _
                                         MsgBoxStyle.Question, Text)
-            ' Answering No returns before TRG is restored and before CloseSources and CloseTargets
-            ' run, so the edits stay in TRG.
+            ' Answering No keeps the form open, so the edits stay in TRG.
             If iRET = vbNo Then
                 DialogResult = Windows.Forms.DialogResult.None
-                Exit Sub
+                e.Cancel = True
             End If
         End If
+    End Sub
+
+    Private Sub frmTrg_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        ' After OK, UpdateTargets has already written TRG, so the snapshot is not put back.
+        If DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
         ' Every other way of closing discards all edits by copying the snapshot back into the
         ' shared TRG.
         TRG = CloneObj(TRG_Old)

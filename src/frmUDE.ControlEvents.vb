@@ -127,7 +127,7 @@ Partial Public Class frmUDE
 
     End Sub
 
-    Private Sub frmUDE_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmUDE_FormClosed(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         Dim AskCancel As String
         Dim Answer As MsgBoxResult
 
@@ -142,9 +142,10 @@ Partial Public Class frmUDE
                     AskCancel = Msg(894, -1) + vbCrLf + Msg(938, -1)
                     Answer = MsgBox(AskCancel, MsgBoxStyle.Question Or MsgBoxStyle.YesNo, GetTaskCapt(False, True))
                     If Answer <> MsgBoxResult.Yes Then
-                        ' Declining the prompt returns at once, so BDT keeps the edits made in
-                        ' this session and the snapshot is not restored.
+                        ' Declining the prompt keeps the dialog open with the edits made in this
+                        ' session; the snapshot is not restored.
                         Me.DialogResult = Windows.Forms.DialogResult.None
+                        e.Cancel = True
                         Exit Sub
                     End If
                 End If

@@ -27,8 +27,10 @@ Public Class frmUsers
 
         FillGrid()
         FillEditArea()
-        DataGridView1.CurrentCell = DataGridView1.Rows(rowIndex).Cells(0)
-        DataGridView1.Rows(rowIndex).Cells(0).Selected = True
+        If rowIndex >= 0 Then
+            DataGridView1.CurrentCell = DataGridView1.Rows(rowIndex).Cells(0)
+            DataGridView1.Rows(rowIndex).Cells(0).Selected = True
+        End If
 
         Call DescForm()
     End Sub
@@ -122,7 +124,7 @@ Public Class frmUsers
             Dim strFullName As String = CStr(dr.Item("DSC"))
             Dim strLang As String = CStr(dr.Item("LNG"))
             Dim strRank As String = CStr(dr.Item("RNK"))
-            Dim strPass As String = CStr(dr.Item("PSW"))
+            Dim strPass As String = dr.Item("PSW").ToString
 
             Dim strDecrPass As String = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strPass, "D").Trim
             If strPass = "" OrElse strDecrPass = "" Then
@@ -156,7 +158,7 @@ Public Class frmUsers
         If DataGridView1.RowCount = 0 Then Exit Sub
         rowIndex = DataGridView1.CurrentRow.Index
         DataGridView1.Rows(rowIndex).Selected = True
-        Dim dr As DataRow = dsUsers.Tables(0).Rows(rowIndex)
+        Dim dr As DataRow = CType(DataGridView1.CurrentRow.DataBoundItem, DataRowView).Row
         TextBox1.Text = dr.Item(0).ToString
         TextBox2.Text = dr.Item(1).ToString
         Dim lngLng As Integer = Me.ComboBox3.FindString(dr.Item("LNG").ToString)
@@ -244,14 +246,14 @@ Public Class frmUsers
 
         'Take language part from combobox3.text
         'Example combo text = "0 (English)", the substring(0,1) is "0"
-        strLang = ComboBox3.Text.Trim.Substring(0, 1)
+        strLang = Microsoft.VisualBasic.Strings.Left(ComboBox3.Text.Trim, 1)
         If strLang = "" Then
             'Set default language
             strLang = USR.Lang.ToString
         End If
 
         'Take rights part from combobox4.text
-        strRank = ComboBox4.Text.Trim.Substring(0, 1)
+        strRank = Microsoft.VisualBasic.Strings.Left(ComboBox4.Text.Trim, 1)
         If strRank = "" Then
             'Set default rights
             strRank = "1"

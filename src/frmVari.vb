@@ -140,9 +140,11 @@ Error_Handler_Exit:
         List1.SelectedIndex = GetObjectIdx2(Str(BDT.Vari.ID), List1)
         Call DrawSchema(False)
         SetControls()
-        ' Only the ID is put back, so the working task keeps its own variant ID after the new one
-        ' is listed.
+        ' The ID, description and kind are put back, so the working task keeps its own variant
+        ' after the new one is listed.
         BDT.Vari.ID = BDT0.Vari.ID
+        BDT.Vari.Desc = BDT0.Vari.Desc
+        BDT.Vari.Param = BDT0.Vari.Param
     End Sub
     Private Sub cmdUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUpdate.Click
         Dim y, VID, lng_param As Integer
@@ -217,7 +219,7 @@ Error_Handler_Exit:
             cboParam.SelectedIndex = -1
             hco = List1.SelectedIndex
             FillVariantsList()
-            If hco > List1.SelectedIndex - 1 Then hco = hco - 1
+            If hco > List1.Items.Count - 1 Then hco = hco - 1
             List1.SelectedIndex = hco
             GUI_MessBar(GetTaskCapt(True, True), 9)
             '
@@ -474,7 +476,7 @@ Error_Handler_Exit:
                     Call VariSheetVals(mRow, Vari2D, VTP, QTP, QID, CID, MTP, MVal, MErr, MTP2, MVal2, MErr2, VVal2)
                     Call VariSheetHeaders(VID, VTP, NDesc)
                     ColFormats(j) = Heads1D
-                    ColHeads(j) = {NDesc(0), NDesc(1), NDesc(2), NDesc(3), NDesc(4), NDesc(5), NDesc(6), NDesc(7)}
+                    ColHeads(j) = {NDesc(0), NDesc(1), NDesc(2), NDesc(3), NDesc(4), NDesc(5), NDesc(6), NDesc(7), NDesc(8)}
                     ReDim Preserve Var2D(UBound(Var2D, 1), k)
                     Call VariSheetDiffs(k, VTP, QTP, QID, CID, MTP, MVal, MErr, MTP2, MVal2, MErr2, VVal2, Var2D)
                     ' A record is kept only if its type, value or error differs between base and
@@ -547,12 +549,12 @@ Error_Handler_Exit:
             ' The type is padded to four characters before the ID, so a one-letter type and ID 12
             ' give the letter, three spaces, then 12.
             lng_2 = Strings.Left(QTP & "    ", 4) & lng_2
-            If Trim(VVal2 & "") <> "" Then MTP = MTP & MTP & "+" & MTP2
+            If Trim(VVal2 & "") <> "" Then MTP = MTP & "+" & MTP2
             ' Measured kinds fill C5 to C7 and are counted by Noq, and non-measured kinds fill C1
             ' to C3 and are counted by No. The n-th entry of each group shares the row whose No is
             ' n, so the two appear side by side. Whichever group reaches n first creates the row.
             ' C4 is never written.
-            Select Case MTP
+            Select Case Vars2D(5, mRow)
                 Case ValTP.M, ValTP.MC, ValTP.MN, ValTP.f
                     Noq = Noq + 1
                     ' Noq <= No means row Noq was already created by the other group.
@@ -621,7 +623,7 @@ Error_Handler_Exit:
     Sub VariSheetHeaders(ByVal VID As Integer, _
                          ByVal VarTP As String, _
                          ByRef NDesc() As String)
-        ' NDesc(0) is not set here, and CompareVariant copies entries 0 to 7 into the sheet
+        ' NDesc(0) is not set here, and CompareVariant copies entries 0 to 8 into the sheet
         ' headers.
         NDesc(1) = Msg(781, -1)
         NDesc(2) = Msg(124, -1)
@@ -685,16 +687,21 @@ Error_Handler_Exit:
             Select Case udetp
                 Case -1, 0
                     Diff2D(2, jj) = IIf(udetp <> -1, Msg(1686, -1), Msg(1687, -1)).ToString
-                    Diff2D(5, jj) = IIf(udetp2 <> -1, Msg(1686, -1), Msg(1687, -1)).ToString
                     Diff2D(3, jj) = arde(0)
-                    Diff2D(6, jj) = arde(0)
                 Case 1, 2
                     Diff2D(2, jj) = IIf(udetp <> 2, Msg(1686, -1), Msg(1687, -1)).ToString
-                    Diff2D(5, jj) = IIf(udetp2 <> 2, Msg(1686, -1), Msg(1687, -1)).ToString
                     Diff2D(3, jj) = arde(1)
-                    Diff2D(6, jj) = arde(1)
                 Case 3
                     Diff2D(3, jj) = arde(2)
+            End Select
+            Select Case udetp2
+                Case -1, 0
+                    Diff2D(5, jj) = IIf(udetp2 <> -1, Msg(1686, -1), Msg(1687, -1)).ToString
+                    Diff2D(6, jj) = arde(0)
+                Case 1, 2
+                    Diff2D(5, jj) = IIf(udetp2 <> 2, Msg(1686, -1), Msg(1687, -1)).ToString
+                    Diff2D(6, jj) = arde(1)
+                Case 3
                     Diff2D(6, jj) = arde(2)
             End Select
         End If

@@ -207,6 +207,9 @@ Public Class frmWIQ
 
             End If
 
+            RemoveHandler ChildFrmWIQ3.ValueUpdated, AddressOf ChildFrmWIQ3_ValueUpdated
+            ChildFrmWIQ3.Dispose()
+
             ' Reasserts this form as the current form once the child dialog has closed.
             G_CurForm = Me '  set current here
 
@@ -333,7 +336,7 @@ Public Class frmWIQ
 
         SelOld = CloneObj(SEL)
         SEL.DstTP = "VARI0"
-        SEL.SelID = Trim(Str(VariID))
+        SEL.SelID = Trim(Me.VariID)
         ChildForm = New frmSelec
 
         Select Case ChildForm.ShowDialog()

@@ -156,8 +156,6 @@ Namespace Torlafen.Net
     Msg_="End"
     DescForm()
 
-    MaxLen(UBound(MaxLen))= 0
-
    Catch ex As Exception
     ErrBeep()
     MsgBox(Msg_, vbCritical, Text)
@@ -280,7 +278,7 @@ Namespace Torlafen.Net
    If Not IgnoreClick Then
     ' GetChanges returns Nothing when no row is added, modified or deleted. A pending change
     ' counts as an edit even if GridEdit is still False.
-    Dim changes As DataSet = ds2.GetChanges
+    Dim changes As DataSet = If(ds2 Is Nothing, Nothing, ds2.GetChanges)
     If changes IsNot Nothing Then GridEdit = True
     If GridEdit Then
      ans=MsgBox (Msg(894, -1) & VbCrLf & Msg(938, -1), vbQuestion+vbYesNo,Text)
@@ -517,9 +515,11 @@ Namespace Torlafen.Net
    '--------------------------------------------------
    row0=ds2.Tables(0).Rows.Count-1
    ' Only the first row matching Type and Name is deleted. A row still in the Added state leaves
-   ' Rows as soon as it is deleted, which would shift the indexes this loop walks.
+   ' Rows as soon as it is deleted, which would shift the indexes this loop walks. A row removed
+   ' before stays in Rows as Deleted until OK writes it, and its values can't be read.
    For pos=0 To row0
     wrow=ds2.Tables(0).Rows(pos)
+    If wrow.RowState = DataRowState.Deleted Then Continue For
     If (wrow(0).ToString()=Typ)And(wrow(1).ToString()=Key)Then
      wrow.Delete()
      '------------------------
@@ -527,7 +527,6 @@ Namespace Torlafen.Net
      'ms-help://MS.VSCC.v90/MS.MSDNQTR.v90.en/dv_vbcon/html/4b082e08-9368-4755-9c44-5ef8d17e09c6.htm
      'ms-help://MS.VSCC.v90/MS.MSDNQTR.v90.en/dv_vbcon/html/bd6f66ce-64d2-4662-992b-3e17639164a0.htm
      '------------------------------------------------------------------------------------------------
-     da2.Update(ds2)
      Try
       ' Exit For right after the change, because unchecking an item alters the CheckedIndices
       ' collection being enumerated.
@@ -671,6 +670,7 @@ Namespace Torlafen.Net
    Dim ary() As Object = {Msg(121, -1),Msg(184, -1),Msg(124, -1),Msg(1626, -1),Msg(205, -1)}
 
   strHelp = Space(2)
+  If MaxLen Is Nothing Then ReDim MaxLen(UBound(ary))
   For i = 0 To UBound(ary)
    '+++++++++++++++++++++++++++++++++++++++++++++++++++++++++
    strHelp = strHelp & (Strings.Left(CStr(ary(i)) & Space(MaxLen(i)), MaxLen(i) + 1))
@@ -726,7 +726,7 @@ Namespace Torlafen.Net
    'Reserve space for a check box and current longer strings in this column:
    ReDim Preserve Arr2D (imax, jmax+1)
 
-   ds3 = ds2.Copy
+   If ds2 IsNot Nothing Then ds3 = ds2.Copy
    ' Items are added in Arr2D row order, so list index i always equals Source2D row i; cmdAdd,
    ' cmdAddAll and cmdRemove index Source2D with list indexes and depend on this.
    lstCheck.Items.Clear()
@@ -774,7 +774,7 @@ Namespace Torlafen.Net
    Next i
 
    lstCheck.Visible = True
-   ds3.Dispose()
+   If ds3 IsNot Nothing Then ds3.Dispose()
   End Sub 'FillListbox
   '++++++++++++++++++++++++++++++++++++++++++++++++++++
 
@@ -866,8 +866,8 @@ Namespace Torlafen.Net
   '======================
   Sub CleanUpMess()
   '======================
-   ds2.Dispose()
-   cnn2.Close()
+   If ds2 IsNot Nothing Then ds2.Dispose()
+   If cnn2 IsNot Nothing Then cnn2.Close()
    cnn2=Nothing
 
    GridEdit = False
@@ -987,7 +987,7 @@ Namespace Torlafen.Net
    Try
     Sql = "UPDATE OUTPUTS SET type = @type,name = @name" _
     & ",descr = @descr,oldval = @oldval,unit = @unit,maxdif = @maxdif" _
-    & " WHERE type = @type AND name = @name "
+    & " WHERE type = @oldtype AND name = @oldname "
 
     da2.UpdateCommand = New OleDbCommand(Sql)
     da2.UpdateCommand.Connection = cnn2
@@ -997,6 +997,8 @@ Namespace Torlafen.Net
     da2.UpdateCommand.Parameters.Add("@oldval", OleDbType.Double, 8, "oldval")
     da2.UpdateCommand.Parameters.Add("@unit", OleDbType.VarChar, 16, "unit")
     da2.UpdateCommand.Parameters.Add("@maxdif", OleDbType.Double, 8, "maxdif")
+    da2.UpdateCommand.Parameters.Add("@oldtype", OleDbType.VarChar, 4, "type").SourceVersion = DataRowVersion.Original
+    da2.UpdateCommand.Parameters.Add("@oldname", OleDbType.VarChar, 16, "name").SourceVersion = DataRowVersion.Original
    Catch ex As Exception
     ErrBeep()
     MessageBox.Show(ex.Message)

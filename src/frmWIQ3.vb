@@ -120,11 +120,11 @@ Partial Public Class frmWIQ3
             ReDim colX2(cc) : MeasureLength(OrigOut2D, colX2, True)
             ParamsKnown2 = Not OrigOut2D(0, 0) = ""
         End If
-        ' Both length vectors are read at the same index, so the output table must have at least
-        ' as many columns as the input table.
+        ' Both length vectors are read at the same index; a column that the output table lacks
+        ' counts as length 0.
         ReDim MaxLen(UBound(colX1, 1))
         For ii = 0 To UBound(MaxLen, 1)
-            MaxLen(ii) = GetMax({colX1(ii), colX2(ii)})
+            MaxLen(ii) = GetMax({colX1(ii), If(ii <= UBound(colX2, 1), colX2(ii), 0)})
         Next ii
         ' Column 5 holds maxdif; it gets zero length here, and the Excel export leaves the same
         ' column out.
@@ -183,7 +183,7 @@ Partial Public Class frmWIQ3
 
         ErrText = "Missing table(s): " & Chr(13) & Chr(10)
         If Not ParamsKnown1 Then ErrText = ErrText & Chr(13) & Chr(10) & lblTitle1.Text & ":"
-        If Not ParamsKnown2 Then ErrText = ErrText & Chr(13) & Chr(10) & lblTitle1.Text & ":"
+        If Not ParamsKnown2 Then ErrText = ErrText & Chr(13) & Chr(10) & lblTitle2.Text & ":"
 
         If Not ParamsKnown1 Or Not ParamsKnown2 Then
             Me.Hide()
@@ -997,7 +997,7 @@ Err_Exit:
             '------------------------------------------------------------------- GoalSeek sheet
             Dim intRows As Integer, intCols As Integer, ArrW(,) As String, ArrQ(,) As String    '---Set array size:
             Dim myCaptX() As String, myCaptY() As String
-            intRows = 34 : intCols = 6
+            intRows = Math.Min(34, UBound(L_VariArr, 1)) : intCols = 6
             ReDim ArrQ(intRows, intCols)
             '---Assign array values:
             For ii = 0 To intRows
@@ -1093,7 +1093,7 @@ Err_Exit:
             End If
         Next RR
         Call FillRows(grd, ds)
-        If nUnknown > 0 Then ErrMess = "Unknown tags: " & CStr(nUnknown) & " of " & CStr(nn) & Chr(13) & Chr(10) & TagMess
+        If nUnknown > 0 Then ErrMess = "Unknown tags: " & CStr(nUnknown) & " of " & CStr(nn + 1) & Chr(13) & Chr(10) & TagMess
     End Sub
     Sub UpdateVariArr(ByVal rs As DataSet, ByVal BaseArr(,) As Object, ByRef VariArr(,) As Object)
         Dim ii As Integer, RR As Integer, jj As Integer, rBase As String, cBase As String, nn As Integer

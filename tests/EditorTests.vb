@@ -316,6 +316,22 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub UserEquationWithTheLogarithmOfADigitChecked()
+        Dim Result As String = ""
+        Using Boxes As New WiqDialogs
+            OnDialog(Of frmUDE)(Sub(F)
+                                    F.cmdAdd.PerformClick()
+                                    F.txtCode.Text = "[S<S1>]*LN(2)"
+                                    F.cmdCheck.PerformClick()
+                                    Result = F.lblRHS2.Text
+                                    F.cmdCancel.PerformClick()
+                                End Sub)
+            MainWindow().AccessoriesUE_Click(1)
+        End Using
+        Assert.Equal(BDT.Strm.InV(1) * Math.Log(2), Val(Mid(Result, 3)), 9)
+    End Sub
+
+    <Fact>
     Public Sub UserEquationWithUnknownVariableOrTakenNameRefusedAndAllDroppedAfterCancel()
         Dim Refused(1) As Boolean
         OnDialog(Of frmUDE)(Sub(F)

@@ -135,6 +135,7 @@ Public Class ExcelReportTests
             Using P As New ExcelPackage(New FileInfo(Tmpt))
                 P.Workbook.Worksheets("REPORT").Cells("A5").Value = "#D:DPC#"
                 P.Workbook.Worksheets("REPORT").Cells("A6").Value = "#U:[MF<S3>]#"
+                P.Workbook.Worksheets("REPORT").Cells("A7").Value = "#D:DPL#"
                 P.Save()
             End Using
             TestApp.MainWindow().SolverReport_Click(4)
@@ -145,6 +146,8 @@ Public Class ExcelReportTests
                 Assert.Equal(GetBalInterval2(BDT.BalTime2), Ws.Cells("B3").Text)
                 Assert.Equal(GetAppDate(CDate("2026-12-14")), Ws.Cells("A5").Text)
                 Assert.Equal(BDT.Strm.OutV(3), CDbl(Ws.Cells("A6").Value), 4)
+                ' The period's length in days is written as a number.
+                Assert.Equal(1.0, Ws.Cells("A7").Value)
             End Using
         Finally
             Reset()

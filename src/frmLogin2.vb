@@ -122,7 +122,7 @@ Public Class frmLogin2
                         txtNewPass2.Focus()
                         Attempts += 1
                     Else
-                        If Attempts >= 3 Then
+                        If Attempts > 3 Then
                             MsgBox("Too many attempts !")
                             Me.cmdCancel.PerformClick()
                             Exit Sub

@@ -1047,9 +1047,8 @@ Public Class frmNode
 
         Dim KCod As Integer = Asc(e.KeyChar)
         Select Case KCod
-            ' Codes 13, 39 and 37 pass unfiltered. All others go through AllowedKeys("V").
-            Case 13, 39
-            Case 37
+            ' In KeyPress these are character codes, so only Enter skips AllowedKeys("V").
+            Case 13
             Case Else
 
                 AllowedKeys("V", KCod)

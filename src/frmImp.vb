@@ -1864,6 +1864,7 @@ LBL_ERROR:
         ShowError(StrTmp)
         ' On failure the offending cell is selected and scrolled into view, and Success stays
         ' False.
+        Grd.CurrentCell = Grd.Rows(ii).Cells(ColIdx)
         Grd.Rows(ii).Cells(ColIdx).Selected = True
         Grd.FirstDisplayedCell = Grd.CurrentCell
         Grd.Focus()

@@ -2619,11 +2619,11 @@ LBL_ERROR:
         grdImp.Rows(L_RowIdx).Cells(L_ColIdx).Selected = True
 
         If L_ColIdxC > 1 Then
-            grdImpC.Rows(L_RowIdx).Cells(L_ColIdxC - 1).Selected = True
+            grdImpC.Rows(L_RowIdxC).Cells(L_ColIdxC - 1).Selected = True
         Else
-            grdImpC.Rows(L_RowIdx).Cells(L_ColIdxC + 1).Selected = True
+            grdImpC.Rows(L_RowIdxC).Cells(L_ColIdxC + 1).Selected = True
         End If
-        grdImpC.Rows(L_RowIdx).Cells(L_ColIdxC).Selected = True
+        grdImpC.Rows(L_RowIdxC).Cells(L_ColIdxC).Selected = True
 
     End Sub
 

@@ -198,8 +198,8 @@ Public Class frmImp
             Call ErrBeep()
             DialogResult = Windows.Forms.DialogResult.Cancel
         Finally
+            Call CursorDefault2Current()
         End Try
-        Call CursorDefault2Current()
 
     End Sub
 

@@ -343,6 +343,7 @@ Public Class frmImp
 
     Private Sub grdImp_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdImp.CellClick
 
+        If e.RowIndex < 0 Then Exit Sub
         ' Only a change of row reloads the concentration grid.
         If L_RowIdx <> e.RowIndex Then FillConcs()
         L_RowIdx = e.RowIndex
@@ -667,6 +668,7 @@ Public Class frmImp
     End Sub
 
     Private Sub grdImpC_CellClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdImpC.CellClick
+        If e.RowIndex < 0 Then Exit Sub
         L_RowIdxC = e.RowIndex
         L_ColIdxC = e.ColumnIndex
         ' The component position comes from its ID in BDT.C.ID, and the message bar is updated to

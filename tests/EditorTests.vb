@@ -103,6 +103,15 @@ Public Class EditorTests
         Assert.Equal("T1", BDT.T.ID(1))
         Assert.Equal(ValTP.f, BDT.T.Tp(1))
         Assert.Equal(80.0, BDT.T.InV(1))
+        ' A value with more than seven significant digits keeps them when the list is opened again and confirmed.
+        OnDialog(Of frmList)(Sub(F)
+                                 TypeInto(F.grdVar, 0, 3, "80.1234567")
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefAuxiliaries("T"))
+        OnDialog(Of frmList)(Sub(F) F.cmdOK.PerformClick())
+        Assert.True(DefAuxiliaries("T"))
+        Assert.Equal(80.1234567, BDT.T.InV(1))
     End Sub
 
     ' ------------------------------------------------------------------ nodes, streams, exchangers

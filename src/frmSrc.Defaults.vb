@@ -50,7 +50,9 @@ Partial Public Class frmSrc
     End Function
 
     ''' <summary>
-    ''' Fills in defaults for the selected tab's source type and returns whether any were applied.
+    ''' Fills in defaults for the selected tab's source type. True tells FillBoxes to keep them
+    ''' instead of loading the stored column boxes; OPC, IP21, LIMS and OPH take Success by value,
+    ''' so they return False and their stored definition is loaded over the defaults.
     ''' The basis choice is cached per tab in L_BasisCPT, where -1 means nothing has been chosen yet
     ''' for that tab.
     ''' </summary>

@@ -91,7 +91,9 @@ Public Class frmRun
         MyDtm.Finish = Now
         Res = GetTimeSpan(MyDtm.start, MyDtm.Finish, IterTime)
         Res = ReplaceCode(Res, "00:00:00.", "00.")
-        Res = ReplaceCode(Res, "00:", "")
+        Do While Res.StartsWith("00:")
+            Res = Res.Substring(3)
+        Loop
         Return Res
     End Function
 

@@ -145,6 +145,7 @@ Public Class frmSolver
         ' --- PRIVATE VARIABLES ---
         Dim W_Iter As Integer                                   ' number of iterations
         Dim W_QNH As Double                                     ' residue
+        Dim W_SQP As Integer                                    ' SQP - number of steps
         Dim W_Variant As String = ""                            ' variant
 
         G_MonteCarlo = False
@@ -175,22 +176,23 @@ Public Class frmSolver
         End If
         ' quadratic programming
         If (SLV.SQPD <> Math.Abs(CInt(chkQuadratic.Checked))) Then
-            SLV.SQPD = Math.Abs(CInt(chkQuadratic.Checked))     ' setting variables
-            If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "SQPD", Str(SLV.SQPD))) Then
+            If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "SQPD", Str(Math.Abs(CInt(chkQuadratic.Checked))))) Then
                 ShowError(Msg(790, -1), "")
                 Exit Sub
             End If
+            SLV.SQPD = Math.Abs(CInt(chkQuadratic.Checked))     ' setting variables
         End If
         ' SQP - number of steps
         If (SLV.SQP <> Val(cboSQP.Text)) Then
             ' Val returns 0 for non-numeric text. For example, "abc" gives 0, which the next line
             ' raises to 1.
-            SLV.SQP = CInt(Val(cboSQP.Text))
-            If SLV.SQP < 1 Then SLV.SQP = 1                     ' setting variables
-            If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "SQP", Str(SLV.SQP))) Then
+            W_SQP = CInt(Val(cboSQP.Text))
+            If W_SQP < 1 Then W_SQP = 1
+            If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "SQP", Str(W_SQP))) Then
                 ShowError(Msg(790, -1), "")
                 Exit Sub
             End If
+            SLV.SQP = W_SQP                                     ' setting variables
         End If
         ' number of iterations
         If (optDefault.Checked = True) Then
@@ -205,12 +207,12 @@ Public Class frmSolver
         End If
         ' W_Iter -1 skips the save, so ITERTWICE in the file keeps its previous value.
         If (W_Iter = -1) Then
-        ElseIf (SLV.IterTwice <> W_Iter) Then                   ' setting variables
-            SLV.IterTwice = W_Iter
-            If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "ITERTWICE", Str(SLV.IterTwice))) Then
+        ElseIf (SLV.IterTwice <> W_Iter) Then
+            If Not (CFG_To(WRK.Path + WRK.JustName + ".CFG", "SOLVER", "ITERTWICE", Str(W_Iter))) Then
                 ShowError(Msg(790, -1), "")
                 Exit Sub
             End If
+            SLV.IterTwice = W_Iter                              ' setting variables
         End If
         ' variant
         BDT.Vari.ID = CInt(Val(cboVariant.SelectedValue))       ' setting variables

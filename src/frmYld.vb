@@ -1224,6 +1224,7 @@ ErrorHandler:
                 For Each wso As ExcelWorksheet In package.Workbook.Worksheets
                     UnlockEPPlusSheet(wso, psw)
                 Next
+                package.Save()
             End Using
         End If
 

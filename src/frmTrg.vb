@@ -314,7 +314,7 @@ PROC_EXIT:
             i = GetVectorIdx(1, strTmp, TRG_Old.ID)
             If i > 0 Then
                 strTitle = Msg(979) & " '" & strTmp & "' " & Msg(1081) & vbCrLf & Msg(1016)
-                If MsgBox(strTitle, vbOKCancel + vbCritical + vbQuestion, Nothing) _
+                If MsgBox(strTitle, vbOKCancel + vbQuestion, Nothing) _
                                     <> vbOK Then Exit Sub
             End If
             Call DelDataTarget(L_IdxT)

@@ -750,7 +750,7 @@ Path_004:
         TheTitle = GetTaskCapt(True, False)
         strErr2 = Msg(2024) & " (M):"
         strErr2 = strErr2 & vbCrLf & Msg(2026)
-        If MsgBox(strErr2, MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, TheTitle) <> MsgBoxResult.Yes Then
+        If MsgBox(strErr2, MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, TheTitle) <> MsgBoxResult.Yes Then
             ' On either refusal, Improper2D comes back as an empty (-1, -1) array.
             Improper2D = UXX
             Exit Sub

@@ -332,6 +332,7 @@ ErrorHandler:
         If e.KeyCode = Keys.Escape Then
             lstDates0.ClearSelected()
             lblOpening20.Text = "" : lblClosing20.Text = ""
+            SetRepButtons()
         Else
             SetRepDates(0)
             SetRepButtons()

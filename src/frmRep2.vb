@@ -357,8 +357,9 @@ Public Class frmRep2
             End If
         End If
 
-        ' DialogResult is set to Cancel only when GroupClosed succeeds.
-        If GroupClosed(G_Excel, Msg(1946, -1)) Then Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        ' The dialog closes only when GroupClosed succeeds; otherwise it stays open.
+        If Not GroupClosed(G_Excel, Msg(1946, -1)) Then Exit Sub
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
         ' In browsing mode, closing this dialog also stops and ends the application.
         If PAR.wMode = WMode.Browsing Then
             Call App_Stop()

@@ -269,6 +269,7 @@ Err_:
         Handles Grid.KeyUp
         L_Part = 0
         SetEnabled(L_Part)
+        If Grid.CurrentCell Is Nothing Then Exit Sub
         If L_RowIdx = Grid.CurrentCell.RowIndex Then Exit Sub
         L_RowIdx = Grid.CurrentCell.RowIndex
         ' The detail selection is reset because Grid2 is refilled for another component.

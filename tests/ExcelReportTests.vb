@@ -475,6 +475,7 @@ Public Class ExcelReportTests
     ''' Behind the edition check: a template group made on tab 2 (its name and its sheet's typed),
     ''' its references written into the sheet, then the group produced on tab 0 for a day: the
     ''' report goes to the report folder under the group's name with the closing date's code.
+    ''' Deleted on tab 2, the group's template file is removed.
     ''' </summary>
     <Fact>
     Public Sub ReportManager_MakesAndProducesAGroup()
@@ -517,6 +518,19 @@ Public Class ExcelReportTests
                 Assert.Equal(GetAppDate(CDate("2026-12-14")), Ws.Cells("A1").Text)
                 Assert.Equal(BDT_Hist.Strm.OutV(1), CDbl(Ws.Cells("A2").Value), 4)
             End Using
+            ' Back on tab 2 the group is clicked and deleted (OK to the question): its template goes.
+            F.Close()
+            PAR.TabIdx = 2
+            F = New frmRep2()
+            F.Show()
+            Application.DoEvents()
+            F.lstBooks2.SetSelected(0, True)
+            GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.lstBooks2, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+            Using Boxes As New WiqDialogs() With {.Answer = "OK"}
+                F.cmdDelete.PerformClick()
+            End Using
+            Assert.False(File.Exists(Tmpt))
+            Assert.Equal(0, F.lstBooks2.Items.Count)
         Finally
             If F IsNot Nothing Then F.Close()
             Reset()

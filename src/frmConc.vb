@@ -166,7 +166,7 @@ Public Class frmConc
             Msg2 = Msg(233, -1) & vbCrLf '...equation exists
             Msg2 = Msg2 & Msg(892, -1) '...continues the same?
         ElseIf TE.ID(1) = L_ID Then
-            Dim ModifDef As Boolean = (TE.Desc(1) <> L_Desc Or TE.UDE(1) <> L_Code)
+            Dim ModifDef As Boolean = (txtDesc.Text <> L_Desc Or TE.UDE(1) <> L_Code)
             If ModifDef = True Then
                 Msg2 = Msg(811, -1) '..changes to UDE
             End If

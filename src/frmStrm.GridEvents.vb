@@ -591,6 +591,9 @@ Partial Public Class frmStrm
 
         L_EditConc = CType(e.Control, TextBox)
         If Not L_EditConc Is Nothing Then
+            RemoveHandler L_EditConc.KeyDown, AddressOf L_EditConc_KeyDown
+            RemoveHandler L_EditConc.KeyPress, AddressOf L_EditConc_KeyPress
+            RemoveHandler L_EditConc.KeyUp, AddressOf L_EditConc_KeyUp
             AddHandler L_EditConc.KeyDown, AddressOf L_EditConc_KeyDown
             AddHandler L_EditConc.KeyPress, AddressOf L_EditConc_KeyPress
             AddHandler L_EditConc.KeyUp, AddressOf L_EditConc_KeyUp
@@ -832,6 +835,9 @@ Partial Public Class frmStrm
         L_EditPipe = CType(e.Control, TextBox)
 
         If Not L_EditPipe Is Nothing Then
+            RemoveHandler L_EditPipe.KeyDown, AddressOf L_EditPipe_KeyDown
+            RemoveHandler L_EditPipe.KeyPress, AddressOf L_EditPipe_KeyPress
+            RemoveHandler L_EditPipe.KeyUp, AddressOf L_EditPipe_KeyUp
             AddHandler L_EditPipe.KeyDown, AddressOf L_EditPipe_KeyDown
             AddHandler L_EditPipe.KeyPress, AddressOf L_EditPipe_KeyPress
             AddHandler L_EditPipe.KeyUp, AddressOf L_EditPipe_KeyUp

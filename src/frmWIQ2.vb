@@ -602,7 +602,6 @@ Namespace Torlafen.Net
      'ms-help://MS.VSCC.v90/MS.MSDNQTR.v90.en/dv_vbcon/html/4b082e08-9368-4755-9c44-5ef8d17e09c6.htm
      'ms-help://MS.VSCC.v90/MS.MSDNQTR.v90.en/dv_vbcon/html/bd6f66ce-64d2-4662-992b-3e17639164a0.htm
      '------------------------------------------------------------------------------------------------
-     da2.Update(ds2)
     Else
      ErrBeep()
     End If

@@ -195,6 +195,9 @@ Bye:
         Call grdEdit1_CellEndEdit(Nothing, Nothing)
         ' Convert column "5" - maxdif - into double in order not to write it into db as string
         Dim dtblIn As System.Data.DataTable = ds1.Tables(0)
+        ' Deletions are sent first, so a type/name pair that was removed and added again is
+        ' deleted before it is inserted, and no deleted row (whose values can't be read) is left.
+        da1.Update(dtblIn.Select(Nothing, Nothing, DataViewRowState.Deleted))
         ' Clone copies the schema without rows, and a column's DataType can be changed only while
         ' the table holds no data, so the type is switched before any row is imported.
         Dim dtblOut As System.Data.DataTable = dtblIn.Clone()
@@ -215,10 +218,7 @@ Bye:
         ds1.Tables.RemoveAt(0)
         ds1.Tables.Add(dtblOut)
         Dim table As DataTable = ds1.Tables(0)
-        ' Deletions are sent before modifications and additions, so a type/name pair that was
-        ' removed and added again is deleted before it is inserted; both the update and delete
-        ' commands find rows by type and name.
-        da1.Update(table.Select(Nothing, Nothing, DataViewRowState.Deleted))
+        ' Both the update and delete commands find rows by type and name.
         da1.Update(table.Select(Nothing, Nothing, DataViewRowState.ModifiedCurrent))
         da1.Update(table.Select(Nothing, Nothing, DataViewRowState.Added))
         IgnoreClick = True
@@ -310,12 +310,11 @@ Bye:
         Dim dr0 As DataRow
         For i = 0 To m
             dr0 = ds1.Tables(0).Rows(i)
+            ' A row removed before stays in Rows as Deleted until OK writes it, and its values
+            ' can't be read.
+            If dr0.RowState = DataRowState.Deleted Then Continue For
             If dr0(0).ToString = stdType And dr0(1).ToString = stdName Then
                 dr0.Delete()
-                ' Update on the whole DataSet writes every pending change at once, so a removal
-                ' reaches the database immediately, together with any additions or MaxDif edits
-                ' not yet saved.
-                da1.Update(ds1)
                 For Each k As Integer In lstCheck.CheckedIndices
                     If stdType = Source2D(k, 0) Then
                         If stdName = Source2D(k, 1) Then
@@ -354,7 +353,6 @@ Bye:
             dr0 = ds1.Tables(0).Select("Type = '" & Replace(stdType, "'", "''") & "' And Name = '" & Replace(stdName, "'", "''") & "'")
             If dr0.Length > 0 Then
                 dr0(0).Delete()
-                da1.Update(ds1)   '#2 update remaining from grid to table
             Else
                 ' A grid row with no matching type/name in the table only beeps.
                 ErrBeep()

@@ -447,6 +447,25 @@ Public Class EditorTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub StrappingTablesEditorTakesAKeyWhileItsListIsEmpty()
+        ' The strapping tables start empty: a key released in the list of tables, which then has
+        ' no current cell, leaves the editor working.
+        Dim Failure As Exception = Nothing
+        USR.ID = "ADMIN"
+        MainWindow().SetMenuProgram()
+        OnDialog(Of frmStrap)(Sub(S)
+                                  Try
+                                      GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(S.Grid, {New KeyEventArgs(Keys.Down)})
+                                  Catch ex As Exception
+                                      Failure = ex
+                                  End Try
+                                  S.cmdClose.PerformClick()
+                              End Sub)
+        MainWindow().mnuProgramAdmin11.PerformClick()
+        Assert.Null(Failure)
+    End Sub
+
     ' ------------------------------------------------------------------ chemical database
 
     <Fact>

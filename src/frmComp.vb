@@ -77,7 +77,7 @@ Public Class frmComp
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
         Finally
             DescForm()
-            ' OK is enabled only when TSK.AppVersion is 0 or a user ID is set. FormClosed uses
+            ' OK is enabled only when TSK.AppVersion is 0 or a user ID is set. FormClosing uses
             ' this to decide whether edits may be kept.
             Me.cmdOK.Enabled = TSK.AppVersion = 0 OrElse USR.ID <> ""
             Me.lblOK.Enabled = Me.cmdOK.Enabled
@@ -137,7 +137,7 @@ Public Class frmComp
         ResizeDBGridCols2()
     End Sub
 
-    Private Sub frmComp_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmComp_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Closing with OK keeps BDT as cmdOK left it. Other close paths restore BDT from BDT_Old,
         ' except when the change prompt is not answered Yes.
         If Me.DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
@@ -159,6 +159,7 @@ Public Class frmComp
                 'TskChg#. The task has been changed. Save the changes ?
                 If MsgBox(s, vbQuestion + vbYesNo, L_Title & ":") <> vbYes Then
                     Me.DialogResult = Windows.Forms.DialogResult.None     'no save requested
+                    e.Cancel = True
                     Exit Sub
                 End If
             End If

@@ -29,7 +29,7 @@ Partial Public Class frmExp
 
         L_Activated = False
 
-        ' Snapshot taken after sources and targets are read but before any edit. FormClosed
+        ' Snapshot taken after sources and targets are read but before any edit. FormClosing
         ' compares against it and restores it unless the dialog ended with OK.
         BDT_Old = CType(CloneObj(BDT), TypeBDT)
 
@@ -303,7 +303,7 @@ Err_Renamed:
 
     End Sub
 
-    Private Sub frmExp_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmExp_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If DialogResult = DialogResult.OK Then Exit Sub
 
         'Restore original Data set
@@ -316,9 +316,10 @@ Err_Renamed:
         TSK.TaskChanged = IsBDTChanged(BDT_Old, L_BDTErr, L_BDTDiffs)
         If TSK.TaskChanged Then
             Dim msg1 As String = Msg(894, -1) & vbCrLf & Msg(938, -1)
-            ' Any answer other than Yes leaves DialogResult as None and skips the restore below.
+            ' Any answer other than Yes keeps the form open and skips the restore below.
             If MsgBox(msg1, vbQuestion Or vbYesNo, GetTaskCapt(False, True)) <> vbYes Then
                 DialogResult = DialogResult.None
+                e.Cancel = True
                 Exit Sub
             End If
         End If

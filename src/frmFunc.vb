@@ -142,7 +142,7 @@ Public Class frmFunc
         ResizeDBGridCols2() 'Resize grid
     End Sub
 
-    Private Sub frmFunc_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub frmFunc_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         'remove data from oX
         If DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
 
@@ -157,6 +157,7 @@ Public Class frmFunc
             Dim str As String = Msg(894) & vbNewLine & Msg(938)
             If MsgBox(str, MsgBoxStyle.Question + MsgBoxStyle.YesNo, L_Title & ":") <> MsgBoxResult.Yes Then
                 DialogResult = Windows.Forms.DialogResult.None
+                e.Cancel = True
                 Exit Sub
             End If
         End If

@@ -268,7 +268,7 @@ Public Class frmImp
 
     End Sub
 
-    Private Sub frmImp_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmImp_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Dim StrTmp As String
         Dim ii As Integer
 
@@ -284,6 +284,7 @@ Public Class frmImp
             ii = MsgBox(StrTmp, MsgBoxStyle.YesNo + MsgBoxStyle.Question, Text)
             If ii <> MsgBoxResult.Yes Then
                 DialogResult = Windows.Forms.DialogResult.None
+                eventArgs.Cancel = True
                 Exit Sub
             End If
         End If

@@ -96,7 +96,7 @@ ExitSub:
 
     End Sub
 
-    Private Sub frmImp1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmImp1_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         Dim MsgTxt As String
         Dim Reply As MsgBoxResult
@@ -114,6 +114,7 @@ ExitSub:
             If Reply = MsgBoxResult.Yes Then
             Else
                 Me.DialogResult = DialogResult.None
+                e.Cancel = True
                 GoTo ExitSub
             End If
         End If

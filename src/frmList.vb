@@ -136,7 +136,7 @@ Public Class frmList
         cmdDelete.Enabled = cmdAdd.Enabled AndAlso grdVar.FirstDisplayedScrollingRowIndex > -1
 
     End Sub
-    Private Sub frmList_FormClosed(ByVal sender As System.Object, ByVal e As Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub frmList_FormClosing(ByVal sender As System.Object, ByVal e As Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         'Uses: AcceptGridRows
         If Me.DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
 
@@ -155,6 +155,7 @@ Public Class frmList
                     ' Without Yes the routine leaves before restoring, so BDT keeps the values
                     ' taken from the grid.
                     Me.DialogResult = Windows.Forms.DialogResult.None
+                    e.Cancel = True
                     Exit Sub
                 End If
             End If

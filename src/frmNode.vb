@@ -236,8 +236,8 @@ Public Class frmNode
     ''' snapshot. A Yes answer restores the snapshot, and any other answer leaves the accepted edits
     ''' in BDT.
     ''' </summary>
-    Private Sub frmNode_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) _
-        Handles MyBase.FormClosed
+    Private Sub frmNode_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) _
+        Handles MyBase.FormClosing
 
 
         If DialogResult = DialogResult.OK Then Exit Sub
@@ -258,6 +258,7 @@ Public Class frmNode
                                 L_Title + ": " + PAR.NameZ) = MsgBoxResult.Yes Then
                     Else
                         DialogResult = DialogResult.None
+                        e.Cancel = True
                         Exit Sub
                     End If
                 End If

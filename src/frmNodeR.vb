@@ -103,8 +103,8 @@ L0:
         MakeCellDisplayed(Grid2, L_RowIdx2)
     End Sub
 
-    Private Sub frmNodeR_FormClosed(sender As Object, e As FormClosedEventArgs) _
-    Handles MyBase.FormClosed
+    Private Sub frmNodeR_FormClosing(sender As Object, e As FormClosingEventArgs) _
+    Handles MyBase.FormClosing
         Dim strMsg As String
 
         ' Only an OK result keeps the edits. Any other close asks before discarding them.
@@ -116,7 +116,7 @@ L0:
             strMsg = Msg(894) & vbCrLf & Msg(938)
             ' Any answer but Yes returns here, so BDT is not restored from the copy.
             If MsgBox(strMsg, vbQuestion + vbYesNo, L_Title & ":") <> vbYes Then _
-            DialogResult = System.Windows.Forms.DialogResult.None : Exit Sub
+            DialogResult = System.Windows.Forms.DialogResult.None : e.Cancel = True : Exit Sub
 
         End If
         ' Rollback: BDT comes back from the load snapshot and the changed flag from

@@ -178,7 +178,7 @@ Public Class frmReac
 #End Region
 
 #Region "By closing the form..."
-    Private Sub frmReac_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmReac_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Dim s As String, MsgPart1 As String, MsgPart2 As String
 
         ' Accepted edits stay in BDT; every other close restores the snapshot.
@@ -199,6 +199,7 @@ Public Class frmReac
 
                 If MsgBox(s, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, L_Title & ":") <> MsgBoxResult.Yes Then
                     Me.DialogResult = System.Windows.Forms.DialogResult.None
+                    eventArgs.Cancel = True
                     Exit Sub
                 End If
             End If

@@ -23,7 +23,7 @@ Partial Public Class frmYld
 
         L_Activated = False
 
-        ' The snapshot taken here is what FormClosed compares against and restores when the form
+        ' The snapshot taken here is what FormClosing compares against and restores when the form
         ' is not closed with OK.
         BDT_Old = CloneObj(BDT)
         PAR.VarTP = "N"
@@ -128,7 +128,7 @@ ErrorHandler:
         If lvwTag0.Columns.Count < 2 Then Exit Sub
         lvwTag0.Columns(1).Width = lvwTag0.Width - lvwTag0.Columns(0).Width - 22
     End Sub
-    Private Sub frmYld_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub frmYld_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         If Me.DialogResult = Windows.Forms.DialogResult.OK Then
             QuitExcel()
         Else
@@ -140,6 +140,7 @@ ErrorHandler:
                 Dim coMsg As String = Msg(894, -1) & vbCrLf & Msg(938, -1)
                 If MsgBox(coMsg, MsgBoxStyle.YesNo + MsgBoxStyle.Question, Me.Text) <> vbYes Then
                     Me.DialogResult = System.Windows.Forms.DialogResult.None
+                    e.Cancel = True
                     Exit Sub
                 End If
             End If

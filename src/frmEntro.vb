@@ -277,10 +277,10 @@ Namespace Torlafen.Net
       EntroCode = "[" + EntroCode + "<"
 
       Select Case L_FuncPos2
-        Case 1                                                                                       'F1:X,T
+        Case 1                                                                                       'F1:P,X
           SF_T = ""
           EntroCode = EntroCode + SF_P + ":" + SF_X
-        Case 2                                                                                       'F2:X,P
+        Case 2                                                                                       'F2:T,X
           SF_P = ""
           EntroCode = EntroCode + SF_T + ":" + SF_X
         Case 3                                                                                       'F3:P,T,[x]

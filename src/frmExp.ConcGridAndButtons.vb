@@ -524,6 +524,7 @@ Partial Public Class frmExp
                 If Not Check_TagName(PAR.VarTP, L_RatePos, L_Pos, L_Message) Then
                     SelectTabPage(j)
                     grdImp.Rows(i).Cells(L_Pos).Selected = True
+                    grdImp.CurrentCell = grdImp.Rows(i).Cells(L_Pos)
                     grdImp.FirstDisplayedCell = grdImp.CurrentCell
                     L_Message &= GetTagErrMess(L_Pos, L_ValName)
                     ShowError(L_Message, "")
@@ -564,9 +565,11 @@ Partial Public Class frmExp
                         SelectTabPage(j)
                         'Rate, always error
                         grdImp.Rows(i).Cells(L_Pos).Selected = True
+                        grdImp.CurrentCell = grdImp.Rows(i).Cells(L_Pos)
                         grdImp.FirstDisplayedCell = grdImp.CurrentCell
                         'Concentration
                         grdImpC.Rows(k).Cells(L_Pos).Selected = True
+                        grdImpC.CurrentCell = grdImpC.Rows(k).Cells(L_Pos)
                         grdImpC.FirstDisplayedCell = grdImpC.CurrentCell
                         ' The concentration message starts with "<rate header> '<rate name>':" and
                         ' a line break.
@@ -583,9 +586,11 @@ Partial Public Class frmExp
                         SelectTabPage(j)
                         'Rate, always error
                         grdImp.Rows(i).Cells(L_Pos).Selected = True
+                        grdImp.CurrentCell = grdImp.Rows(i).Cells(L_Pos)
                         grdImp.FirstDisplayedCell = grdImp.CurrentCell
                         'Concentration
                         grdImpC.Rows(k).Cells(L_Pos).Selected = True
+                        grdImpC.CurrentCell = grdImpC.Rows(k).Cells(L_Pos)
                         grdImpC.FirstDisplayedCell = grdImpC.CurrentCell
                         ' L_Message already holds the text set by CheckC_TagName, and the tag
                         ' message is appended to it.

@@ -224,7 +224,7 @@ Partial Public Class frmExp
 
     End Sub
 
-    Private Sub grdImpC_CellLeave(sender As Object, e As DataGridViewCellEventArgs)
+    Private Sub grdImpC_CellLeave(sender As Object, e As DataGridViewCellEventArgs) Handles grdImpC.CellLeave
         If L_EditBoxC IsNot Nothing Then
             RemoveHandler L_EditBoxC.KeyDown, AddressOf L_EditBoxC_KeyDown
             RemoveHandler L_EditBoxC.KeyPress, AddressOf L_EditBoxC_KeyPress

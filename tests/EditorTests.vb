@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -56,6 +57,27 @@ Public Class EditorTests
         Assert.False(DefCompounds())
         Assert.True(StillOpen)
         Assert.Equal(2, BDT.C.n)
+    End Sub
+
+    ' Composition to Excel with one component, linked to the database as methane: the sheet
+    ' lists its elements, carbon and hydrogen.
+    <Fact>
+    Public Sub CompositionOfTheOnlyComponentWrittenToExcel()
+        Dim Book As String = Path.Combine(If(PathTo.UserPrint = "", PathTo.User, PathTo.UserPrint), "PRINT.XLSX")
+        If File.Exists(Book) Then File.Delete(Book)
+        OnDialog(Of frmComp)(Sub(F)
+                                 ClickCell(F.grdComp, 1, 0)
+                                 F.cmdDelete.PerformClick()
+                                 PickInSelec("Methane") : ClickCell(F.grdComp, 0, 2)
+                                 F.cmdExcel2.PerformClick()
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        Assert.True(DefCompounds())
+        Using P As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+            Dim Ws = P.Workbook.Worksheets(1)
+            Dim Cells = Ws.Cells(Ws.Dimension.Address).Select(Function(C) C.Text).ToList()
+            Assert.Contains("C", Cells) : Assert.Contains("H", Cells)
+        End Using
     End Sub
 
     <Fact>

@@ -276,6 +276,23 @@ Public Class EditorTests
         Assert.Equal("Mixer edited", BDT.Node.Desc(1))
     End Sub
 
+    ' The window closed after an edit, and No to "Discard the changes?": the table stays open, and
+    ' OK then keeps the edit.
+    <Fact>
+    Public Sub NodeDescriptionKeptWhenItsDiscardIsDeclined()
+        Dim StillOpen As Boolean
+        OnDialog(Of frmEdit)(Sub(F)
+                                 TypeInto(F.grdEdit, 0, 1, "Mixer edited")
+                                 AnswerMessage(DialogResult.No)
+                                 F.Close()
+                                 StillOpen = F.Visible
+                                 F.cmdOK.PerformClick()
+                             End Sub)
+        MainWindow().Nodes_Click(16)
+        Assert.True(StillOpen)
+        Assert.Equal("Mixer edited", BDT.Node.Desc(1))
+    End Sub
+
     <Fact>
     Public Sub HeatNodeGetsAModelAndTemperatureForEachStream()
         BDT.T.n = 1 : UpdateArrays()

@@ -782,9 +782,10 @@ Module M99_Dummies
                     newRow(src.TCOL(IdxS)) = VarNm(iVar)
                     newRow(strValCol) = objVal
                 Catch ex As Exception
-                    ' The counters rise even when an assignment throws, so they count attempts,
-                    ' not stored values.
+                    ' A row whose assignment throws is not added; the update counter below still
+                    ' rises when its assignment throws.
                     nAdded = nAdded
+                    Continue For
                 End Try
                 ds.Tables(0).Rows.Add(newRow)
                 nAdded += 1

@@ -88,10 +88,10 @@ Module MAA_Tnsnames
         Dim content As String = File.ReadAllText(tnsFilePath)
         ' Regulární výraz hledá blok, který začíná zadaným aliasem následovaným "=" a obsahuje vše až do
         ' uzavírací závorky odpovídající příslušnému bloku.
-        Dim pattern As String = $"(?i)\b{Regex.Escape(aliasName)}\b\s*=\s*\(DESCRIPTION(.+?)\)\s*\)"
+        Dim pattern As String = $"(?i)\b{Regex.Escape(aliasName)}\b\s*=\s*\(DESCRIPTION(.+?)\)\s*\)(?=\s*(?:[\w.\-]+\s*=\s*\(|#|\z))"
         ' Word boundaries stop a search for "DB" from matching inside "MYDB". The lazy .+? ends at
-        ' the first two closing parentheses separated only by whitespace, and the text before them
-        ' is group 1.
+        ' the first two closing parentheses separated only by whitespace that are followed by the
+        ' next alias, a comment or the end of the file, and the text before them is group 1.
         Dim Match As Match = Regex.Match(content, pattern, RegexOptions.Singleline)
         If Match.Success Then
             Dim TnsBlock As String = Match.Groups(1).Value
@@ -128,7 +128,7 @@ Module MAA_Tnsnames
 
         Dim content As String = File.ReadAllText(tnsFilePath)
         ' Regulární výraz hledá bloky začínající alias => ( DESCRIPTION ... )
-        Dim pattern As String = "([\w.\-]+)\s*=\s*\(DESCRIPTION(.+?)\)\s*\)"
+        Dim pattern As String = "([\w.\-]+)\s*=\s*\(DESCRIPTION(.+?)\)\s*\)(?=\s*(?:[\w.\-]+\s*=\s*\(|#|\z))"
         Dim matches As MatchCollection = Regex.Matches(content, pattern, RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         For Each m As Match In matches
             Dim [alias] As String = m.Groups(1).Value

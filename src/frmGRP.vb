@@ -15,7 +15,7 @@ Public Class frmGrp
     ''' </summary>
     Dim Rate2D(,) As String
     ''' <summary>
-    ''' Snapshot of BDT taken on load. FormClosed restores it unless the dialog ends with OK.
+    ''' Snapshot of BDT taken on load. FormClosing restores it unless the dialog ends with OK.
     ''' </summary>
     Dim BDT_Old As TypeBDT = Nothing
     ''' <summary>
@@ -64,7 +64,7 @@ Public Class frmGrp
             If (BDT.Eps.n > 0) And (Any <> "EPS") Then .Add("EPS", "EPS")
             If (BDT.A.n > 0) And (Any <> "V") Then .Add("V", "V")
             If (RNodeList(0, 0) <> "") And (Any <> "RE") Then .Add("RE", "RE")
-            If (BDT.Exch.n > 0) And (Any <> "Q") Then .Add("HTC", "HTC")
+            If (BDT.Exch.n > 0) And (Any <> "HTC") Then .Add("HTC", "HTC")
             If (BDT.Exch.n > 0) And (Any <> "Q") Then .Add("Q", "Q")
             If (BDT.Node.n > 0) And (Any <> "IMB") Then .Add("IMB", "IMB")
 
@@ -210,7 +210,7 @@ L22:
 
     End Sub
 
-    Private Sub frmGrp_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub frmGrp_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' OK keeps the edits in BDT.
         If DialogResult = System.Windows.Forms.DialogResult.OK Then Exit Sub
 
@@ -219,6 +219,7 @@ L22:
         If TSK.TaskChanged Then
             If MsgBox(Msg(894, -1) & vbCrLf & Msg(938, -1), vbQuestion + vbYesNo, Me.Text) <> MsgBoxResult.Yes Then
                 DialogResult = System.Windows.Forms.DialogResult.None
+                e.Cancel = True
                 Exit Sub
             End If
         End If
@@ -231,7 +232,7 @@ L22:
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        ' Cleared before OK so FormClosed does not ask about or roll back the changes.
+        ' Cleared before OK so FormClosing does not ask about or roll back the changes.
         TSK.TaskChanged = False
         DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
@@ -403,12 +404,12 @@ L22:
     End Sub
 
     Private Sub grdImp_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdImp.CellDoubleClick
-        ' Imbalance rows are added only from the lower grid.
-        If PAR.VarTP = "IMB" Then ErrBeep() : Exit Sub
+        ' Imbalance and reaction node rows are added only from the lower grid.
+        If PAR.VarTP = "IMB" Or PAR.VarTP = "RE" Then ErrBeep() : Exit Sub
         cmdAdd_Click(Nothing, Nothing)
     End Sub
 
-    Private Sub grdImpC_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdImpC.CellContentClick
+    Private Sub grdImpC_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdImpC.CellClick
         If Not Grid_RowIsSet(grdImpC, L_RowIdxC, L_ColIdxC) Then Exit Sub
 
         GridTP = "IMPC"
@@ -916,8 +917,8 @@ L22:
 
             Load_Concs(L_RatePos, Conc2D)
             If L_ConcUsed Then
-                ' A non-zero position is kept from earlier; only 0 takes the first sub-row.
-                If L_ConcPos = 0 Then L_ConcPos = GetVarPos("C", "", Conc2D(0, 0))
+                ' The position is set to the first sub-row of the newly loaded list.
+                L_ConcPos = GetVarPos("C", "", Conc2D(0, 0))
 
                 DBGrid_Prop(grdImpC, Conc2D)
             End If
@@ -927,7 +928,7 @@ L22:
 
             Load_Reacs(L_RatePos, Conc2D)
             If L_ConcUsed Then
-                If L_ConcPos = 0 Then L_ConcPos = GetVarPos("RE", BDT.Node.ID(L_RatePos), Conc2D(0, 0))
+                L_ConcPos = GetVarPos("RE", BDT.Node.ID(L_RatePos), Conc2D(0, 0))
                 DBGrid_Prop(grdImpC, Conc2D)
             End If
 
@@ -936,7 +937,7 @@ L22:
 
             Load_Imbals(L_RatePos, Conc2D)
             If L_ConcUsed Then
-                If L_ConcPos = 0 Then L_ConcPos = 1
+                L_ConcPos = 1
 
                 DBGrid_Prop(grdImpC, Conc2D)
             End If
@@ -1007,8 +1008,10 @@ L22:
         GRP.LastDate = DateMaxBDT.Date
 
         Dim DateLast As Date = Nothing
+        Dim HistRead As Boolean = False
 
         If IsHistOpen() Then
+            HistRead = True
             HDB.Sql = GetHistHighestDateSQL()
             HDB.Dst = GetHistSnap(HDB.Sql, I)
             If I > 0 Then
@@ -1022,6 +1025,7 @@ L22:
             ' History is closed once the highest date has been read, whether or not a row came
             ' back.
             CloseHistory(True)
+            HistRead = False
         End If
 
         Call Trend_FillG(GRP.Pos, GRP.TagCount)
@@ -1039,6 +1043,7 @@ L0:
         GRP = CloneObj(GRP_Init)
         Exit Sub
 L1:
+        If HistRead Then CloseHistory(True)
         CursorDefault2Current()
         ShowErrorVBW("Trend_StartG", "")
         MessBar(Me, "", 3)

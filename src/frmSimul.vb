@@ -338,7 +338,7 @@ L20:
     Private Sub grdImpC_CellContentClick(
             sender As Object,
             e As System.Windows.Forms.DataGridViewCellEventArgs) _
-            Handles grdImpC.CellContentClick
+            Handles grdImpC.CellClick
         Dim IsSet = Grid_RowIsSet(grdImpC, L_RowIdxC, L_ColIdxC)
         If IsSet = False Then Exit Sub
 

@@ -278,7 +278,7 @@ Error_Handler:
     '
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
         Dim keyString, titleString As String : Dim intPart As Integer
-        If Grid.Rows.Count = 0 Then Exit Sub
+        If Grid.Rows.Count = 0 OrElse L_RowIdx < 0 Then Exit Sub
         L_Counter = Grid.Rows(L_RowIdx).Cells(0).Value.ToString
         L_Name = Grid.Rows(L_RowIdx).Cells(1).Value.ToString
         intPart = L_Part

@@ -540,7 +540,7 @@ Partial Public Class frmFchC
       If TextB51.SelectionStart = 0 Then
          Select Case e.KeyCode
             Case Keys.Left, Keys.Up
-               Text4(0).Focus()
+               Text51.Focus()
          End Select
       End If
       If TextB51.SelectionStart = TextB51.Text.Length Then

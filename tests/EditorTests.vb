@@ -342,6 +342,26 @@ Public Class EditorTests
         Assert.Equal(4.18, BDT.F.Coef(1, 1))
     End Sub
 
+    <Fact>
+    Public Sub HeatFunctionDeletedFromItsDescriptionCell()
+        ' Delete takes the function of the selected cell's row, whichever column the cell is in.
+        Dim Left As New List(Of String)
+        Using D As New WiqDialogs
+            OnDialog(Of frmFunc)(Sub(F)
+                                     F.cmdAdd.PerformClick()
+                                     F.cmdAdd.PerformClick()
+                                     TypeInto(F.grdFunc, 1, 1, "Water")
+                                     F.cmdDelete.PerformClick()
+                                     For Each R As DataGridViewRow In F.grdFunc.Rows
+                                         Left.Add(CStr(R.Cells(0).Value))
+                                     Next
+                                     F.cmdCancel.PerformClick()
+                                 End Sub)
+            DefFunctions()
+        End Using
+        Assert.Equal({"F1"}, Left)
+    End Sub
+
     ' ------------------------------------------------------------------ user equations, tables
 
     <Fact>

@@ -63,15 +63,16 @@ Partial Public Class frmYld
             Dim ErrText As String = ""
             If Not IsExcelObjOK(ErrText) Then
                 ErrBeep()
-                Exit Sub
+                Me.DialogResult = Windows.Forms.DialogResult.Cancel
+                GoTo ErrorHandler
             End If
         End If
 
-        If Not IsHistOpen() Then Exit Sub
+        If Not IsHistOpen() Then Me.DialogResult = Windows.Forms.DialogResult.Cancel : GoTo ErrorHandler
 
         Dim OpenOk As Boolean
         ProvideSources(Nothing, OpenOk)
-        If Not OpenOk Then Exit Sub
+        If Not OpenOk Then Me.DialogResult = Windows.Forms.DialogResult.Cancel : GoTo ErrorHandler
 
         G_PathToXlsAct = PathTo.UserYield
 

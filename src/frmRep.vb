@@ -64,18 +64,19 @@ Public Class frmRep
         ConvertReportGroups(PathTo.SharedReport)
         ConvertReportGroups(PathTo.UserReport)
 
-        ' Returns before the tab is selected when Excel cannot be used or sources are not
-        ' provided, so the lists stay empty.
+        ' When Excel cannot be used or sources are not provided, the window closes (Cancel).
         QuitExcel()
         Dim Mess As String = ""
         If Not IsExcelObjOK(Mess) Then
-            Exit Sub
+            DialogResult = Windows.Forms.DialogResult.Cancel
+            GoTo Failed
         End If
 
         Dim ProvideDone As Boolean
         ProvideSources(Nothing, ProvideDone)
         If Not ProvideDone Then
-            Exit Sub
+            DialogResult = Windows.Forms.DialogResult.Cancel
+            GoTo Failed
         End If
 
         ' Mode 8 skips the history check. Otherwise, when history is not open, the public options

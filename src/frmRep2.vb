@@ -48,7 +48,7 @@ Public Class frmRep2
             ReDim L_PrivAttrOrig(0)
             ReDim L_PublAttrOrig(0)
             ProvideSources(Nothing, iret)
-            If Not iret Then Exit Sub
+            If Not iret Then Me.DialogResult = Windows.Forms.DialogResult.Cancel : Exit Sub
             If Not PAR.wMode = WMode.Browsing Then
                 If Not IsHistOpen() Then Call ErrBeep()
             End If

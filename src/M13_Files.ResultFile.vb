@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.IO 'StreamWriter
 Imports System.Text.Encoding 'GetEncoding
-Imports FileDlgExtenders
+Imports FileDialogExtenders
 Namespace Torlafen.Net
 Partial Module M13_Files
     ''' <summary>

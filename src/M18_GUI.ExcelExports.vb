@@ -8,7 +8,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Runtime.InteropServices
 Imports System.Math
 Imports System.Windows.Forms.DataVisualization.Charting
-Imports FileDlgExtenders
+Imports FileDialogExtenders
 Imports System.Drawing.Drawing2D
 Imports Microsoft.VisualBasic.Devices
 

@@ -1,7 +1,7 @@
 #Region "Imports"
 Imports System.Math
 Imports System.Data.OleDb
-Imports FileDlgExtenders
+Imports FileDialogExtenders
 
 Imports Torlafen.Net.FileIO
 Imports Torlafen.Net.Prompts

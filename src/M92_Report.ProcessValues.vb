@@ -1,4 +1,4 @@
-Imports FileDlgExtenders
+Imports FileDialogExtenders
 Imports Torlafen.Constants.Report.ReportType
 Imports Torlafen.Constants.SourceF
 Imports Torlafen.Constants.SourceD

@@ -214,8 +214,7 @@ Namespace System.Data.OleDb
             Return DirectCast(BeginDbTransaction(IsolationLevel.Unspecified), OleDbTransaction)
         End Function
         Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As DbTransaction
-            Dim t = Inner.BeginTransaction()
-            Tx = New OleDbTransaction(Me, t)
+            Tx = New OleDbTransaction(Me, Inner.BeginTransaction())
             Return Tx
         End Function
 

@@ -7,10 +7,10 @@ Imports System.Windows.Forms
 ''' button of an editor that gets no help topic; readings that are not numbers; a variant run
 ''' and closed through the Variants menu.
 ''' </summary>
-Public Class GapsTests
+Public Class MiscellaneousTests
 
     ''' <summary>A folder of this test process, removed by the test that makes it.</summary>
-    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "gapstests-" & Process.GetCurrentProcess().Id)
+    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "misctests-" & Process.GetCurrentProcess().Id)
 
     Public Sub New()
         TestApp.Start()

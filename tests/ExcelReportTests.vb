@@ -9,8 +9,8 @@ Imports OfficeOpenXml
 <Collection("Program state")>
 Public Class ExcelReportTests
 
-    ' A folder of its own for each test's task, history and user folders (other worktrees run
-    ' these tests at the same time), removed by Reset.
+    ' A folder of its own for each test's task, history and user folders (other runs of
+    ' these tests may go on at the same time), removed by Reset.
     Private Shared TaskDir As String
 
     ''' <summary>

@@ -5,7 +5,7 @@ Imports Microsoft.Data.Sqlite
 ''' <summary>
 ''' Data the import tests make: a small task with measured streams and a temperature, readings of its tags in each
 ''' kind of source for one balance hour, and the source definitions entered in the source screen (frmSrc) as a user
-''' enters them. The Professional edition is set here: the data jobs lie behind the edition check.
+''' enters them. The Professional edition is set here: imports and exports lie behind the edition check.
 ''' </summary>
 Public Module ImportData
 
@@ -25,7 +25,7 @@ Public Module ImportData
     End Function
 
     ''' <summary>
-    ''' A folder of this test process alone (suites of several work trees may run at once); folders left by ended
+    ''' A folder of this test process alone (several runs of the suite may go on at once); folders left by ended
     ''' processes are removed the first time.
     ''' </summary>
     Public ReadOnly Property WorkDir As String

@@ -145,7 +145,7 @@ Public Module EditorTask
     ''' window it opens closed. Returns the texts of the message boxes shown.
     ''' </summary>
     Public Function SolveFromMenu(ByVal Heat As Boolean) As String
-        Using D As New WiqDialogs
+        Using D As New DialogAnswerer
             D.OnForm = Sub(F As Form)
                            If TypeOf F Is frmSolver Then
                                DirectCast(F, frmSolver).chkHeat.Checked = Heat

@@ -227,7 +227,7 @@ Public Class EditorTests
     <Fact>
     Public Sub TaskCheckRightAfterTheStartReportsNoErrors()
         ' System > Task check before any solve has given the log its file.
-        Using D As New WiqDialogs
+        Using D As New DialogAnswerer
             MainWindow().SetAllMenus()
             MainWindow().mnuSystem7.PerformClick()
             Assert.Equal({GetTaskCapt(False, True) & ": " & Msg(774, -1)}, D.Texts)
@@ -346,7 +346,7 @@ Public Class EditorTests
     Public Sub HeatFunctionDeletedFromItsDescriptionCell()
         ' Delete takes the function of the selected cell's row, whichever column the cell is in.
         Dim Left As New List(Of String)
-        Using D As New WiqDialogs
+        Using D As New DialogAnswerer
             OnDialog(Of frmFunc)(Sub(F)
                                      F.cmdAdd.PerformClick()
                                      F.cmdAdd.PerformClick()
@@ -386,7 +386,7 @@ Public Class EditorTests
     <Fact>
     Public Sub UserEquationWithTheLogarithmOfADigitChecked()
         Dim Result As String = ""
-        Using Boxes As New WiqDialogs
+        Using Boxes As New DialogAnswerer
             OnDialog(Of frmUDE)(Sub(F)
                                     F.cmdAdd.PerformClick()
                                     F.txtCode.Text = "[S<S1>]*LN(2)"

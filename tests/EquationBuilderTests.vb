@@ -15,8 +15,8 @@ Public Class EquationBuilderTests
     ''' selection list is noted and takes the next pick (an empty pick closes it), a turbine or
     ''' Stodola builder's stream lists are noted and it is cancelled, and the equations window runs Act.
     ''' </summary>
-    Private Function Dialogs(ByVal Picks As String(), ByVal Act As Action(Of frmUDE)) As WiqDialogs
-        Dim Queue As New Queue(Of String)(Picks), D As New WiqDialogs
+    Private Function Dialogs(ByVal Picks As String(), ByVal Act As Action(Of frmUDE)) As DialogAnswerer
+        Dim Queue As New Queue(Of String)(Picks), D As New DialogAnswerer
         D.OnForm = Sub(F As Form)
                        If TypeOf F Is frmSolver Then
                            DirectCast(F, frmSolver).chkHeat.Checked = False
@@ -67,7 +67,7 @@ Public Class EquationBuilderTests
         File.WriteAllText(TaskFile, File.ReadAllText(TaskFile).Replace("[FUNCTIONS]" & vbLf & "0", "[FUNCTIONS]" & vbLf & "1" & vbLf & """F1"",""""" & vbLf & "0,4.18,0,0,0,0,0,0,0,0") _
                           .Replace("[HEATNODES]" & vbLf & "0", String.Join(vbLf, {"[HEATNODES]", "1", "1,3", "-3,0,0,0", "1,0,0,0", "-3,0,0,0"})))
         Assert.True(Task_Load())
-        Using Boxes As WiqDialogs = Dialogs({"N1", "N1"}, Sub(U)
+        Using Boxes As DialogAnswerer = Dialogs({"N1", "N1"}, Sub(U)
                                                               U.cmdTE.PerformClick()
                                                               U.cmdStod.PerformClick()
                                                               U.cmdCancel.PerformClick()
@@ -85,7 +85,7 @@ Public Class EquationBuilderTests
     <Fact>
     Public Sub ParametricSensitivityOfAConcentration()
         EditorTask.LoadExample() : TSK.AppVersion = 3
-        Using Boxes As WiqDialogs = Dialogs({"C   H2O<S3>", "C   H2O<S1>"}, Written(Sub(U) U.cmdPS.PerformClick()))
+        Using Boxes As DialogAnswerer = Dialogs({"C   H2O<S3>", "C   H2O<S1>"}, Written(Sub(U) U.cmdPS.PerformClick()))
             MainWindow().SetAllMenus()
             MainWindow().mnuSolver0.PerformClick()
             Assert.True(BDT_Solv.Solved, String.Join(vbLf, Boxes.Texts))
@@ -106,7 +106,7 @@ Public Class EquationBuilderTests
         File.WriteAllText(TaskFile, File.ReadAllText(TaskFile).Replace("""Mixed feed"",""M""", """Mixed feed"",""N"""))
         Assert.True(Task_Load())
         Dim Typed As String = ""
-        Using Boxes As WiqDialogs = Dialogs({"MF  S3", "MF  S1"}, Written(Sub(U)
+        Using Boxes As DialogAnswerer = Dialogs({"MF  S3", "MF  S1"}, Written(Sub(U)
                                                                            U.txtCode.Text = "[PSEN<S:S3::MF:S1:>]" : U.cmdCheck.PerformClick() : Typed = U.lblRHS2.Text
                                                                            U.txtCode.Text = "" : U.cmdPS.PerformClick()
                                                                        End Sub))
@@ -133,7 +133,7 @@ Public Class EquationBuilderTests
             MakeTask("ACC1")
             Dim Mess As String = ""
             Assert.True(ImportTask(Mess), Mess)
-            Using Boxes As WiqDialogs = Dialogs({"ACC1", Tags(0), Tags(1), "", "MF"}, Written(Sub(U) U.cmdBest2.PerformClick()))
+            Using Boxes As DialogAnswerer = Dialogs({"ACC1", Tags(0), Tags(1), "", "MF"}, Written(Sub(U) U.cmdBest2.PerformClick()))
                 MainWindow().AccessoriesUE_Click(1)
             End Using
             Assert.Equal(String.Join(",", Tags), Listed.ElementAtOrDefault(1))

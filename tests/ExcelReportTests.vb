@@ -526,7 +526,7 @@ Public Class ExcelReportTests
             Application.DoEvents()
             F.lstBooks2.SetSelected(0, True)
             GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.lstBooks2, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
-            Using Boxes As New WiqDialogs() With {.Answer = "OK"}
+            Using Boxes As New DialogAnswerer() With {.Answer = "OK"}
                 F.cmdDelete.PerformClick()
             End Using
             Assert.False(File.Exists(Tmpt))

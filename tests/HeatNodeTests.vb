@@ -46,7 +46,7 @@ Public Class HeatNodeTests
     <Fact>
     Public Sub HeatNodeCheckShowsItsMessageWithThePressureCellCurrent()
         Dim StillOpen As Boolean
-        Using D As New WiqDialogs
+        Using D As New DialogAnswerer
             EditHeatNode(1, Sub(F)
                                 Try
                                     F.cmdOK.PerformClick()

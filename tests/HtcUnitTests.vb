@@ -19,7 +19,7 @@ Public Class HtcUnitTests
         SolveFromMenu(True)
         Dim Basic As Double = BDT.Exch.HTC(1)
         SolveAgainInKJ()
-        Using D As New WiqDialogs
+        Using D As New DialogAnswerer
             D.OnForm = Sub(Frm As Form) Frm.Close()
             MainWindow().mnuSolverReport0.PerformClick()
         End Using

@@ -33,7 +33,7 @@ Public Class ImportTests
         MakeTask(ID)
         Dim Mess As String = ""
         ' An Excel import shows the time it took in a message box.
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             Assert.True(ImportTask(Mess), BDT.Strm.ImpRef(1) & " " & BDT.T.ImpRef(1) & " " & Mess & LogText())
         End Using
         AssertImported()
@@ -65,7 +65,7 @@ Public Class ImportTests
             p.Save()
         End Using
         ' a failed check asks whether to go on: answered, so that the test ends
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             CheckListImport(DefineSource("XLS", "XLS1", f, Boxes:=NarrowBoxes()), "XLS1")
         End Using
     End Sub
@@ -123,7 +123,7 @@ Public Class ImportTests
         End If
         MakeTask("SRC1")
         Dim Mess As String = ""
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             For Each h In {0, 1, 0}
                 Assert.True(ImportTask(Mess, h + Shift), Mess & LogText())
                 Assert.Equal(If(h = 0, First, Second), BDT.Strm.InV(1), 6)
@@ -168,7 +168,7 @@ Public Class ImportTests
     <Fact>
     Public Sub SourceCheckFailsWithoutItsServer()
         Dim Log0 As Integer = LogText().Length
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             ' Saving asks whether to keep a source that does not answer: yes.
             Dim frm = DefineSource("SQL", "SQL9", "PLANT", "reader", "NOSRV", "secret", NarrowBoxes())
             frm.cmdCheck.PerformClick()
@@ -289,7 +289,7 @@ Public Class ImportTests
                                 End Sub
         Try
             Answer.Start()
-            Using New WiqDialogs()
+            Using New DialogAnswerer()
                 MainWindow().mnuSystemData3.PerformClick()
             End Using
         Finally
@@ -380,7 +380,7 @@ Public Class ImportTests
         USR.ID = "TESTER"
         G.SetAllMenus()
         For Each Cancel In {False, True}
-            Using Answers As New WiqDialogs With {.Answer = "No", .OnForm = Sub(Frm)
+            Using Answers As New DialogAnswerer With {.Answer = "No", .OnForm = Sub(Frm)
                                                                                 Dim D = TryCast(Frm, frmDate)
                                                                                 If D Is Nothing Then Return
                                                                                 If Cancel Then D.cmdCancel.PerformClick() : Return
@@ -396,7 +396,7 @@ Public Class ImportTests
         ' The hour is entered (its imports not listed), a later one answered No: Show imported values lists the rows
         ' of the hour entered, not those of the import given up.
         For Each Later In {False, True}
-            Using Answers As New WiqDialogs With {.Answer = "No", .OnForm = Sub(Frm)
+            Using Answers As New DialogAnswerer With {.Answer = "No", .OnForm = Sub(Frm)
                                                                                 Dim D = TryCast(Frm, frmDate)
                                                                                 If D Is Nothing Then Return
                                                                                 If Later Then D.cmdRight.PerformClick()
@@ -406,7 +406,7 @@ Public Class ImportTests
             End Using
         Next
         AssertImported()
-        Using Answers As New WiqDialogs
+        Using Answers As New DialogAnswerer
             G.mnuTaskImport6.PerformClick()
             Assert.Contains(Answers.Texts, Function(t) t.Contains(PrunedText(Msg(1090, -1), "&")))
         End Using
@@ -434,7 +434,7 @@ Public Class ImportTests
         USR.ID = "TESTER"
         G.SetAllMenus()
         Dim Shown As String = ""
-        Using Answers As New WiqDialogs With {.OnForm = Sub(Frm)
+        Using Answers As New DialogAnswerer With {.OnForm = Sub(Frm)
                                                             If TypeOf Frm Is frmBrow Then Shown = String.Join(vbLf, DirectCast(Frm, frmBrow).lstFile.Items.Cast(Of Object))
                                                             Frm.Close()
                                                         End Sub}
@@ -444,7 +444,7 @@ Public Class ImportTests
         Assert.Contains(UCase(Msg(712, -1)), Shown)
         Assert.Contains(Msg(1157, -1) & " ACC1", Shown)
         MakeNarrowDb(db)
-        Using Answers As New WiqDialogs
+        Using Answers As New DialogAnswerer
             G.mnuTaskImport7.PerformClick()
             Assert.Equal(1, Answers.Texts.Count)
             Assert.Contains(Msg(774, -1), Answers.Texts(0))
@@ -678,7 +678,7 @@ Public Class ImportTests
     Public Sub ExamplePassesImportSettings()
         Dim G As frmGUI = OpenExample()
         Dim Result As Windows.Forms.DialogResult
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             Boxes.OnForm = Sub(Frm)
                                Dim F = TryCast(Frm, frmImp)
                                If F Is Nothing Then Exit Sub
@@ -703,7 +703,7 @@ Public Class ImportTests
         DefineSource("MDB", "ACC1", db, Boxes:=NarrowBoxes()).Close()
         Dim G As frmGUI = OpenExample()
         Dim Picks As New Queue(Of String)({"ACC1", Tags(3)})
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             Boxes.OnForm = Sub(Frm)
                                If TypeOf Frm Is frmSelec Then
                                    Dim Pick As String = Picks.Dequeue()
@@ -732,7 +732,7 @@ Public Class ImportTests
     Public Sub ExchangerImportTagsListEachStream()
         Dim G As frmGUI = OpenExample()
         Dim Rows As List(Of String) = Nothing
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             Boxes.OnForm = Sub(Frm)
                                Dim F = TryCast(Frm, frmImp)
                                If F Is Nothing Then Exit Sub
@@ -749,7 +749,7 @@ Public Class ImportTests
     Public Sub StreamImportAndExportTagsListTheStream()
         Dim G As frmGUI = OpenExample()
         Dim Rows As New List(Of String)
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             Boxes.OnForm = Sub(Frm)
                                If TypeOf Frm Is frmImp Then
                                    Rows.AddRange(GridNames(DirectCast(Frm, frmImp).grdImp))
@@ -788,7 +788,7 @@ Public Class ImportTests
     Public Sub ExportToTheTargetChosenAfterSolving()
         Dim G As frmGUI = ChooseTargetAfterSolving()
         Assert.True(G.mnuSolverExport1.Enabled)
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             G.mnuSolverExport1.PerformClick()
         End Using
         For s As Integer = 1 To 3
@@ -810,7 +810,7 @@ Public Class ImportTests
         DefineTarget("TRG1", "RESULTS", "R")
         PickInSelec("TRG1")
         G.mnuTask9.PerformClick()
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             Boxes.OnForm = Sub(Frm)
                                Dim F = TryCast(Frm, frmExp)
                                If F Is Nothing Then Exit Sub
@@ -824,7 +824,7 @@ Public Class ImportTests
         End Using
         ' The balance hour, as an import's date picker sets it.
         BDT.BalTime2 = GetAppDateTimeShort(BalEnd)
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             Boxes.OnForm = Sub(Frm)
                                Dim F = TryCast(Frm, frmSolver)
                                If F Is Nothing Then Frm.Close() : Exit Sub
@@ -833,7 +833,7 @@ Public Class ImportTests
                            End Sub
             G.mnuSolver0.PerformClick()
         End Using
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             ' A failed export shows its log (RECON.ERR), closed here.
             Boxes.OnForm = Sub(Frm) Frm.Close()
             G.mnuSolverExport1.PerformClick()
@@ -846,7 +846,7 @@ Public Class ImportTests
     <Fact>
     Public Sub ExportPreviewHeadsItsColumns()
         Dim G As frmGUI = ChooseTargetAfterSolving()
-        Using Boxes As New WiqDialogs()
+        Using Boxes As New DialogAnswerer()
             G.mnuSolverExport0.PerformClick()
         End Using
         Using p As New OfficeOpenXml.ExcelPackage(New FileInfo(G_Exc.PathXLS & G_Exc.NameXLS))

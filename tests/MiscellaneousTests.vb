@@ -88,8 +88,8 @@ Public Class MiscellaneousTests
 
     ' The variant editor makes the variant "More feed" and opens it, the solver dialog runs, and any
     ' other form is handed to Other, then closed.
-    Private Shared Function VariantDialogs(Optional ByVal Other As Action(Of Form) = Nothing) As WiqDialogs
-        Dim D As New WiqDialogs
+    Private Shared Function VariantDialogs(Optional ByVal Other As Action(Of Form) = Nothing) As DialogAnswerer
+        Dim D As New DialogAnswerer
         D.OnForm = Sub(F As Form)
                        If TypeOf F Is frmVari Then
                            Dim V = DirectCast(F, frmVari)
@@ -115,7 +115,7 @@ Public Class MiscellaneousTests
     Public Sub VariantRunFromItsMenuAndClosed()
         Dim G As frmGUI = SolvedForVariants()
         Try
-            Using D As WiqDialogs = VariantDialogs()
+            Using D As DialogAnswerer = VariantDialogs()
                 G.SetAllMenus()
                 G.mnuSolver19.PerformClick()
                 Assert.True(G_VariMode)
@@ -143,7 +143,7 @@ Public Class MiscellaneousTests
     Public Sub VariantSavedAsCopiesTheCurrentVariant()
         Dim G As frmGUI = SolvedForVariants()
         Try
-            Using D As WiqDialogs = VariantDialogs(Sub(F) If TypeOf F Is frmRenam Then DirectCast(F, frmRenam).txtNew.Text = "Copy" : DirectCast(F, frmRenam).cmdOK.PerformClick())
+            Using D As DialogAnswerer = VariantDialogs(Sub(F) If TypeOf F Is frmRenam Then DirectCast(F, frmRenam).txtNew.Text = "Copy" : DirectCast(F, frmRenam).cmdOK.PerformClick())
                 G.SetAllMenus()
                 G.mnuSolver19.PerformClick()
                 Assert.Equal(1, BDT.Vari.ID)
@@ -176,7 +176,7 @@ Public Class MiscellaneousTests
         Assert.True(File.Exists(WRK.Path & WRK.JustName & ".WRN"))
         Dim Shown As String = ""
         Try
-            Using D As WiqDialogs = VariantDialogs(Sub(F) If TypeOf F Is frmBrow Then Shown = G_BrowFile)
+            Using D As DialogAnswerer = VariantDialogs(Sub(F) If TypeOf F Is frmBrow Then Shown = G_BrowFile)
                 G.SetAllMenus()
                 G.mnuSolver19.PerformClick()
                 BDT.Strm.InV(1) = 104

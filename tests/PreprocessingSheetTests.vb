@@ -28,7 +28,7 @@ Public Class PreprocessingSheetTests
                                  F.cmdOK.PerformClick()
                              End Sub)
         Assert.True(DefAuxiliaries("T"))
-        Using New WiqDialogs()
+        Using New DialogAnswerer()
             MainWindow().mnuSystemData5.PerformClick()
         End Using
         Using P As New OfficeOpenXml.ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, G_Exc.JustNameXLS & ".XLSX")))
@@ -46,7 +46,7 @@ Public Class PreprocessingSheetTests
             SEL.SelID = "S" & S : WorkMode.wMode = 3
             MainWindow().ItemParams("S", S)
         Next
-        Using New WiqDialogs()
+        Using New DialogAnswerer()
             MainWindow().mnuSystemData5.PerformClick()
         End Using
         Using P As New OfficeOpenXml.ExcelPackage(New FileInfo(Path.Combine(G_Exc.PathXLS, G_Exc.JustNameXLS & ".XLSX")))

@@ -190,7 +190,7 @@ Public Class SchemaEditingTests
         Assert.True(Task_Load())
         Assert.Equal(1, GetWaterPos())
         Dim Listed As New List(Of String), Picked As String = ""
-        Using Boxes As New WiqDialogs
+        Using Boxes As New DialogAnswerer
             OnDialog(Of frmUDE)(Sub(U)
                                     OnDialog(Of frmConc)(Sub(C)
                                                              OnDialog(Of frmSelec)(Sub(S)
@@ -223,7 +223,7 @@ Public Class SchemaEditingTests
         Dim PutBack As Action = KeepDataFile("STRAPS.ACCDB")
         Try
             Dim Rows(1) As Integer
-            Using Boxes As New WiqDialogs
+            Using Boxes As New DialogAnswerer
                 OnDialog(Of frmUDE)(Sub(U)
                                         OnDialog(Of frmStrap)(Sub(S)
                                                                   S.Text10.Text = "TKR" : S.Text11.Text = "Limited tank"

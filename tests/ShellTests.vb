@@ -209,7 +209,7 @@ Public Class ShellTests
             USR.ID = "TESTER"
             G.SetAllMenus()
             Assert.True(G.mnuTaskImport9.Enabled)
-            Using Answers As New WiqDialogs With {.OnForm = Sub(Frm) If TypeOf Frm Is frmDate Then DirectCast(Frm, frmDate).cmdOK.PerformClick()}
+            Using Answers As New DialogAnswerer With {.OnForm = Sub(Frm) If TypeOf Frm Is frmDate Then DirectCast(Frm, frmDate).cmdOK.PerformClick()}
                 G.mnuTaskImport9.PerformClick()
             End Using
             AssertImported()

@@ -3,12 +3,12 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' The what-if tool and ErrMan, behind the licence checks: each test starts as ImportData does (Professional edition,
-''' a source list of its own in ImportData.WorkDir) and drives the program's dialogs through WiqDialogs.
+''' a source list of its own in ImportData.WorkDir) and drives the program's dialogs through DialogAnswerer.
 ''' </summary>
 Public Class WiqTests
     Implements IDisposable
 
-    Private ReadOnly Dialogs As New WiqDialogs
+    Private ReadOnly Dialogs As New DialogAnswerer
 
     ''' <summary>A click on a control that has no PerformClick (a picture used as a button).</summary>
     Private Shared Sub Click(ByVal C As Control)
@@ -286,7 +286,7 @@ End Class
 ''' Answers the program's dialogs while a test drives it: a message box gets its Yes (else its first) button and its
 ''' text is kept; the topmost other modal form is handed once to OnForm through the message loop.
 ''' </summary>
-Public Class WiqDialogs
+Public Class DialogAnswerer
     Implements IDisposable
     Private ReadOnly Tick As New Timer With {.Interval = 100}
     Private ReadOnly Handled As New HashSet(Of Form)

@@ -594,10 +594,10 @@ Partial Module GALSAREN_Pinch
         ' holds each crossing exchange's across-pinch duty, never reaches the caller and is
         ' dropped again at the end.
         For iExch = 0 To UBound(Cross2D, 1)                                              'Check for the Pinch presence
-            xsup = CDbl(Val(Cross2D(iExch, 1)))
-            ysup = CDbl(Val(Cross2D(iExch, 2)))
-            zsup = CDbl(Val(Cross2D(iExch, 3)))
-            xcros = CDbl(Val(Cross2D(iExch, 4)))
+            xsup = Val(Cross2D(iExch, 1))
+            ysup = Val(Cross2D(iExch, 2))
+            zsup = Val(Cross2D(iExch, 3))
+            xcros = Val(Cross2D(iExch, 4))
 
             If IsEQZero(xsup) Then
                 Cross2D(iExch, 5) = Str(zsup)
@@ -641,12 +641,12 @@ Partial Module GALSAREN_Pinch
                     If nGridExch > -1 Then
                         ' EntBal12 accumulates over all streams in this column, so the Q row ends
                         ' up holding the column total. For example, 120 and 80 give 200.
-                        EntBal12 += CDbl(Val(ForGrid2D(nGridExch, 7)))
+                        EntBal12 += Val(ForGrid2D(nGridExch, 7))
                         GridHS(2, jEnth) = Str(EntBal12)
 
                         nGridUnder = GetRowIdx(0, GridHS(iExch, jEnth), Cross2D, 0)
                         If nGridUnder > -1 Then
-                            nExchUnd += CDbl(Val(Cross2D(nGridUnder, 5)))           'sommatoria entalpie backward nei vari iExch per ottenere un unico record delle entalpie cumulate backward
+                            nExchUnd += Val(Cross2D(nGridUnder, 5))           'sommatoria entalpie backward nei vari iExch per ottenere un unico record delle entalpie cumulate backward
                             GridHS(3, jEnth) = Str(nExchUnd)                        'entalpie backward
                         End If
                     End If
@@ -676,12 +676,12 @@ Partial Module GALSAREN_Pinch
                     End If
 
                     If nGridExch > -1 Then
-                        EntBal12 += CDbl(Val(ForGrid2D(nGridExch, 7)))
+                        EntBal12 += Val(ForGrid2D(nGridExch, 7))
                         GridCS(nCols - 2, jEnth) = Str(EntBal12)
 
                         nGridUnder = GetRowIdx(0, GridCS(iExch, jEnth), Cross2D, 0)
                         If nGridUnder > -1 Then
-                            nExchUnd += CDbl(Val(Cross2D(nGridUnder, 5)))           ' total cumulative backward balances in various exchanges to obtain enthalpies
+                            nExchUnd += Val(Cross2D(nGridUnder, 5))           ' total cumulative backward balances in various exchanges to obtain enthalpies
                             GridCS(nCols - 1, jEnth) = Str(nExchUnd)                ' entalpie backward
                         End If
                     End If

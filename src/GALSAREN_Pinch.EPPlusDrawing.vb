@@ -268,7 +268,7 @@ Partial Module GALSAREN_Pinch
         ' overlap. For example, 95250 with a shift of 0.2 gives 114300.
         Dim shx As Integer = shape1.To.RowOff
         shx += CInt(shx * L_yShift)
-        shape1.To.RowOff = CInt(shx)
+        shape1.To.RowOff = shx
         ' Step 2: Add shape B' (Horizontal line at Row2, from Col1 to Col2)
         Dim shape2 As ExcelShape = ws.Drawings.AddShape(Guid.NewGuid().ToString, eShapeStyle.Line)
         shape2.Border.Width = CInt(width)

@@ -43,8 +43,7 @@ Public Class ClsOraTnsHelper
 
         If String.IsNullOrEmpty(tnsAdmin) Then Return Nothing
 
-        Dim tnsPath = Path.Combine(tnsAdmin, "tnsnames.ora")
-        Return tnsPath
+        Return Path.Combine(tnsAdmin, "tnsnames.ora")
     End Function
 
     ''' <summary>

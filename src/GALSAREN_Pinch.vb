@@ -459,8 +459,8 @@ Partial Module GALSAREN_Pinch
                             ycros = CSng(Val(Cross2D(jCol, 3)))
                             ' Crossing exchanges are split by which of columns 3 and 4 is zero.
                             ' Column 4 nonzero with column 3 zero counts as above the pinch, both
-                            ' nonzero as across it (466), and column 4 zero with column 3 nonzero
-                            ' as below it (495).
+                            ' nonzero as across it, and column 4 zero with column 3 nonzero as below
+                            ' it.
                             If Not (zcros <> 0 And ycros = 0) Then jCol = -1
                         End If
                     End If
@@ -567,7 +567,7 @@ Partial Module GALSAREN_Pinch
         Next
 
         ' GridHS keeps nRowHS + 3 rows before four are inserted at 1, so its stream rows become 5
-        ' to nRowHS + 4, as read at 567. GridCS keeps nRowCs + 4 so the three summary rows Q, Q
+        ' to nRowHS + 4, as read below. GridCS keeps nRowCs + 4 so the three summary rows Q, Q
         ' Across and EXCH fit after the streams.
         RedimPreserveStr2(GridHS, nRowHS + 3, UBound(GridHS, 2))
         RedimPreserveStr2(GridCS, nRowCs + 4, UBound(GridCS, 2))
@@ -632,7 +632,7 @@ Partial Module GALSAREN_Pinch
                     nGridExch = GetRowIdx(0, GridHS(iExch, jEnth), ForGrid2D, 0)
 
                     ' Environment exchanges are stored as label>ENVIRON on the hot side and
-                    ' ENVIRON>label on the cold side (607), so a bare label that is not found is
+                    ' ENVIRON>label on the cold side, so a bare label that is not found is
                     ' retried in that form.
                     If nGridExch < 0 Then                                                 'Exchange in the form of Environ + HS :2024
                         nGridExch = GetRowIdx(0, GridHS(iExch, jEnth) & ">ENVIRON", ForGrid2D, 0)

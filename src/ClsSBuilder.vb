@@ -113,7 +113,6 @@ Public Class ClsSBuilder
     ''' Appends one value with no separator and no line break. The caller adds them.
     ''' </summary>
     Public Sub Write(FileNum As Integer, Value As Object)
-        Dim StrValue1 As String = ""
         Dim StrValue As String = ""
         If Not IsDBNull(Value) Then StrValue = Value.ToString
         Select Case Value.GetType.FullName
@@ -127,8 +126,7 @@ Public Class ClsSBuilder
             Case Else
                 StrValue = StrValue
         End Select
-        StrValue1 = StrValue
-        sb.Append(StrValue1)
+        sb.Append(StrValue)
     End Sub
     ''' <summary>
     ''' Appends to FileName if it exists and creates it otherwise. On first use the settings are

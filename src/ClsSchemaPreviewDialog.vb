@@ -200,8 +200,7 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
         End If
 
         'Restores ZoomFactors for Monitor
-        Dim zm1 As TypeZM = CloneObj(zmCopy1)
-        ZM = zm1
+        ZM = CloneObj(zmCopy1)
         gr = gr_save
     End Sub
 

@@ -50,7 +50,7 @@ Partial Module M92_Report
     ''' search is kept, so Cells.FindNext walks the further matches.
     ''' </summary>
     Public Function SetCellObj(ByVal TheSheet As Object, ByVal TheMask As String) As Excel.Range
-        Return TheSheet.Cells.Find(What:=TheMask, LookAt:=2, MatchCase:=False)
+        Return TheSheet.Cells.Find(What:=TheMask, LookAt:=xlPart, MatchCase:=False)
     End Function
 
     Public Sub UnprotectSheets(ByVal TheBook As Excel.Workbook, ByVal ThePass As String, ByRef Ok As Boolean)

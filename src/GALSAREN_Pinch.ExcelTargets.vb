@@ -202,8 +202,7 @@ Partial Module GALSAREN_Pinch
 
                     objExc.Sheets(vntShe(j)).Columns("A:" & strCol).Select()
                     With objExc.Selection
-                        ' -4108 is Excel's xlCenter.
-                        .VerticalAlignment = -4108
+                        .VerticalAlignment = xlCenter
                     End With
 
                     ' The title block is written after AutoFit, so these long captions do not

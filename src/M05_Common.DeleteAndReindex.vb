@@ -376,7 +376,7 @@ Partial Module M05_Common
 
         sVTP = ""
         For i = 1 To UBound(fTP)
-            LineDemount(s, arrAll, CStr(fTP(i)), "")
+            LineDemount(s, arrAll, fTP(i), "")
             sVTP = arrAll(1)                'leftmost variable symbol
             For j = 2 To UBound(arrAll)
                 ' Left with d - 1 raises an error when ")]" is missing, which is why brackets must

@@ -37,7 +37,7 @@ Namespace Torlafen.Net
 
             ' default check
             If vntLangVers < 0 Then
-                vntLangVers = CInt(USR.Lang)
+                vntLangVers = USR.Lang
             ElseIf vntLangVers > 4 Then
                 vntLangVers = 4
             End If
@@ -71,7 +71,7 @@ Namespace Torlafen.Net
 
             If TSK.MsgRead And i <= UBound(MsgText, 2) Then
                 ' it is DataOK
-                Msg = CStr(MsgText(vntLangVers, i))
+                Msg = MsgText(vntLangVers, i)
             Else
                 ' not yet read
                 If Not TSK.MsgRead Then

@@ -433,7 +433,7 @@ Partial Module M13_Files
         Debug.Print(strMess)
 
         ' While VersionNum is 0, the debug flag is read again from the config file on every call.
-        If CFG.VersionNum = 0 Then CFG.Debug = CInt(GetDebugVal())
+        If CFG.VersionNum = 0 Then CFG.Debug = GetDebugVal()
 
         If CFG.Debug = 0 Then Exit Sub
         file_ = PathTo.LogBook & "DEBUG_PRINT.LOG"
@@ -449,7 +449,7 @@ Partial Module M13_Files
 
         'Save debug info into LOGBOOK DEBUG file
 
-        If CFG.VersionNum = 0 Then CFG.Debug = CInt(GetDebugVal())
+        If CFG.VersionNum = 0 Then CFG.Debug = GetDebugVal()
 
         If CFG.Debug = 0 Then Exit Sub
 

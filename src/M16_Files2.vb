@@ -1135,7 +1135,7 @@ Path_004:
                     If upbo > UBound(SimData, 2) Then ReDim Preserve SimData(k, upbo)
                     prevK += 1
                     For j = 0 To upbo
-                        SimData(prevK, j) = CStr(words(j))
+                        SimData(prevK, j) = words(j)
                     Next j
                 End If
             Next i

@@ -176,7 +176,7 @@ Partial Module M18_GUI
 									' D is the reconciled value minus the specified value. Val
 									' reads the leading number and ignores any trailing unit.
 									' Example: "12.5" and "12.0" give 0.5.
-									StrmInfo(r + 2, 1) = " " & Round4(CDbl(Val(StrmInfo2(c, 3))) - CDbl(Val(StrmInfo2(c, 2)))) & "  " & StrmInfo2(c, 5)
+									StrmInfo(r + 2, 1) = " " & Round4(Val(StrmInfo2(c, 3)) - Val(StrmInfo2(c, 2))) & "  " & StrmInfo2(c, 5)
 									' Rows 0 to 3 are now used: header, value, R and D. Setting r
 									' sets the final row count.
 									r = 3

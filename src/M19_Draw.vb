@@ -61,7 +61,7 @@ Module M19_Draw
                 ' Each screen draw gets a fresh bitmap and Graphics. GetGraphicsObject may return
                 ' Nothing.
                 If Not gr Is Nothing Then gr.Dispose() : gr = Nothing
-                If gr Is Nothing Then gr = GetGraphicsObject(CType(frmGUI, Form))
+                If gr Is Nothing Then gr = GetGraphicsObject(frmGUI)
             End If
 
             If gr Is Nothing Then
@@ -174,7 +174,7 @@ Module M19_Draw
         'get graphics object for current form
         If Not gr Is Nothing Then gr.Dispose() : gr = Nothing
         ' Like DrawSchema, this replaces the form's background bitmap with a new blank one.
-        If gr Is Nothing Then gr = GetGraphicsObject(CType(frmGUI, Form))
+        If gr Is Nothing Then gr = GetGraphicsObject(frmGUI)
 
         With frmGUI
 
@@ -696,7 +696,7 @@ eh:
         pn.StartCap = LineCap.Round
         pn.EndCap = LineCap.Round
         pn.DashStyle = DS
-        gr.DrawLine(pn, CSng(X1), CSng(Y1 + G_MenuH), CSng(X2), CSng(Y2 + G_MenuH))
+        gr.DrawLine(pn, X1, CSng(Y1 + G_MenuH), X2, CSng(Y2 + G_MenuH))
         pn.Dispose()
     End Sub
 
@@ -720,7 +720,7 @@ eh:
         Dim srfILine As System.Drawing.Graphics = frmGUI.CreateGraphics
 
         With frmGUI
-            srfILine.DrawLine(pnLine, CSng(X1), CSng(Y1 + G_MenuH), CSng(X2), CSng(Y2 + G_MenuH))
+            srfILine.DrawLine(pnLine, X1, CSng(Y1 + G_MenuH), X2, CSng(Y2 + G_MenuH))
         End With
 
         srfILine.Dispose()

@@ -421,8 +421,7 @@ Partial Module M05_Common
     ''' GetRandomFileName only builds a random name, and no file is created.
     ''' </summary>
     Function GetRandomNameExt() As String
-        Dim RetVal As String = Path.GetRandomFileName
-        Return RetVal
+        Return Path.GetRandomFileName
     End Function
 
     Sub Task_Save()

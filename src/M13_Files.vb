@@ -197,8 +197,7 @@ Partial Module M13_Files
         iub = tabVers.GetUpperBound(0)
         tabVers(iub - 1) = tabVers(iub)
         ReDim Preserve tabVers(iub - 1)
-        Dim strVersion As String = String.Join(".", tabVers)
-        Return strVersion
+        Return String.Join(".", tabVers)
     End Function
     Public Function GetVersionNum(ByVal strVersion As String) As Short
         strVersion = Trim(strVersion)

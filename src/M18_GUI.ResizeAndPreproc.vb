@@ -139,8 +139,7 @@ Partial Module M18_GUI
     ''' 72 points per inch: 12 pt at 96 dpi is 16 pixels.
     ''' </summary>
     Private Function GetPixelsFromPoints(points As Single, dpi As Single) As Single
-        Dim pixelsPerPoint As Single = dpi * points / 72.0F
-        Return pixelsPerPoint
+        Return dpi * points / 72.0F
     End Function
 
     ''' <summary>

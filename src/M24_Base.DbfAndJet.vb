@@ -172,8 +172,7 @@ ErrHand:
         ' Excel sources (SRC 4) in narrow layout with no value column are switched to the wide
         ' layout.
         Dim SqlCmd As String = "UPDATE SOURCES SET FMT=1 WHERE SRC = 4 AND FMT = 0 AND TRIM(VCOL) = '' "
-        Dim blnWasDone As Boolean = ExecuteDML(Dtb, SqlCmd, False)
-        IsExcelSourceUpdated = blnWasDone
+        IsExcelSourceUpdated = ExecuteDML(Dtb, SqlCmd, False)
     End Function
 
     Sub FileToArray(ThePath As String, FileNm As String, strSQL As String, ByRef Array2D(,) As String)

@@ -969,8 +969,7 @@ LIMSrr: ErrDesc = Err.Description
                                Cnn As OleDbConnection,
                      Optional ByRef Cols() As String = Nothing,
                      Optional ByRef Types() As String = Nothing) As String
-        Dim sCols As String = GetSQLTableColumns("", TabName, Cnn, Cols, Types)
-        Return sCols
+        Return GetSQLTableColumns("", TabName, Cnn, Cols, Types)
     End Function
     Public Function GetExcelTableColumns(SheetName As String,
                                Cnn As OleDbConnection,
@@ -1008,8 +1007,7 @@ LIMSrr: ErrDesc = Err.Description
                      Optional ByRef Cols() As String = Nothing,
                      Optional ByRef Types() As String = Nothing) As String
         ' Ten jeden soubor je "table"
-        Dim sCols As String = GetSQLTableColumns("", TabName, Cnn, Cols, Types)
-        Return sCols
+        Return GetSQLTableColumns("", TabName, Cnn, Cols, Types)
     End Function
     Public Function GetTxtFileColumns(VTAB As String,
                                    VPath As String,
@@ -1058,8 +1056,7 @@ LIMSrr: ErrDesc = Err.Description
         Else
             SrcAccessible = True
             ReadHeaderLine(strFile, Cols, Types)
-            Dim sCols As String = If(Cols IsNot Nothing, String.Join(",", Cols), "")
-            Return sCols
+            Return If(Cols IsNot Nothing, String.Join(",", Cols), "")
         End If
 
     End Function

@@ -1352,15 +1352,13 @@ Module M32_SQL4
     Public Function GetOPHServerTagunitSQL(ByVal Idx As Integer, ByVal strTag As String) As String
 
         strTag = "'" & strTag & "'"
-        Dim strCmd = "select p.engineering_units from cfg_pt_name cfg inner join pt_attrib p on cfg.id=p.id where cfg.name = " & strTag
-        Return strCmd
+        Return "select p.engineering_units from cfg_pt_name cfg inner join pt_attrib p on cfg.id=p.id where cfg.name = " & strTag
 
     End Function
 
     Public Function GetOPHServerTaglistSQL() As String
 
-        Dim strCmd = "select cfg.name from cfg_pt_name cfg order by cfg.name "
-        Return strCmd
+        Return "select cfg.name from cfg_pt_name cfg order by cfg.name "
 
     End Function
 

@@ -72,13 +72,11 @@ Module M12_Forms
                     CRTF.Capt(1) = Msg(887)
                     CRTF.Capt(2) = VratMaxZnaky(CRTF.MaxLen)
                     TheValue = ""
-            '#17  SP
                 Case "VARI"
                     CRTF.Capt(0) = GetTaskCapt(False, True) & " [" & Msg(2048) & "]"
                     CRTF.Capt(1) = Msg(887)
                     CRTF.Capt(2) = VratMaxZnaky(CRTF.MaxLen)
                     TheValue = ""
-            '#17  EP
                 Case Else
                     ' Unknown types beep and return False without opening the dialog. CRTF.MaxLen
                     ' has already been set by then.
@@ -180,9 +178,9 @@ Module M12_Forms
             If TSK.AppVersion > 0 Then
                 Select Case True
                     Case Trim(USR.ID) = ""
-                        intWMode = 6    '#15 SP
+                        intWMode = 6
                     Case RGT.UserRank = 1
-                        intWMode = 6    'administrator      '#15 SP
+                        intWMode = 6    'administrator
                     Case RGT.UserRank = 3
                         ' Rank 3 gets mode 2 only when working in its own user directory (either
                         ' separator), where a stream being drawn or rerouted stays in mode 3. Anywhere
@@ -194,22 +192,20 @@ Module M12_Forms
                         End If
                     Case RGT.UserRank > 3
                         ' A stream being drawn (OMode 1xx) or rerouted (3xx, 4xx) stays in mode 3.
-                        If intWMode <> 3 OrElse Array.IndexOf({1, 3, 4}, WorkMode.OMode \ 100) < 0 Then intWMode = 1      '#15 SP
+                        If intWMode <> 3 OrElse Array.IndexOf({1, 3, 4}, WorkMode.OMode \ 100) < 0 Then intWMode = 1
                 End Select
             End If
             ' These two overrides run last and in this order. A positive ZM.TrackComp (6) wins
             ' over G_VariMode (7), and both win over the user-rank result above.
-            If G_VariMode Then intWMode = 7 'not enabled  '#17
-            If ZM.TrackComp > 0 Then intWMode = 6      '#17  #19
+            If G_VariMode Then intWMode = 7 'not enabled
+            If ZM.TrackComp > 0 Then intWMode = 6
             Return intWMode
         End Function
     Public Function IsFileSelected(ByVal Title As String, ByVal Filter As String, ByVal Name As String, ByVal Path As String, ByVal Patt As String) As Boolean
         Dim CurrDir As String
         Dim SelectedFile As String
         CurrDir = Path
-        '#22  SP
         If CurrDir = "" Then CurrDir = WRK.Path
-        '#22  EP
         If CurrDir = "" Then CurrDir = PathTo.Task
         If Not System.IO.Directory.Exists(CurrDir) Then CurrDir = App_StartupPath()
         ' The empty default must come first, because Substring(0, 1) throws on an empty string.
@@ -228,9 +224,7 @@ Module M12_Forms
             ' becomes "abc.*".
             If Not String.IsNullOrEmpty(Name) Then .FileName = Name & TheExts
             .Multiselect = False
-            '#15  SP
             .AutoUpgradeEnabled = False
-            '#15  EP
 
         End With
         If OpenFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return False
@@ -252,11 +246,9 @@ Module M12_Forms
         If Patt = "" Then Patt = "*.*"
         If Patt.Substring(0, 1) = "." Then Patt = "*" & Patt
         SelectedFile = ""
-        WRK.PressedOK = False  '#17
+        WRK.PressedOK = False
 
-        '#17  SP
         Using control = New MyOpenFileDialogControl
-            '#17  EP
             Dim OpenFileDialog1 As New System.Windows.Forms.OpenFileDialog
             With OpenFileDialog1
                 .InitialDirectory = Path
@@ -270,7 +262,6 @@ Module M12_Forms
 
                 If Not String.IsNullOrEmpty(Name) Then .FileName = Name & TheExt
 
-                '#17  SP
                 .AutoUpgradeEnabled = False
 
                 ' Without a user ID the default checkbox is hidden and only the task folder is
@@ -283,14 +274,12 @@ Module M12_Forms
                     If Not G_PrivTasks Then FileDialogPlaces.SetPlaces(OpenFileDialog1, PathTo.Task, PathTo.UserDir) Else FileDialogPlaces.SetPlaces(OpenFileDialog1, PathTo.UserDir)
                     control.chkDefault.Visible = True
                     control.chkDefault.Checked = False
-                    control.chkDefault.Text = Msg(1605)     '#22
+                    control.chkDefault.Text = Msg(1605)
                 End If
 
                 control.FileDlgCaption = Title
 
-                '#22  SP
                 control.FileDlgOkCaption = Msg(626)
-                '#22  EP
 
                 If Not String.IsNullOrEmpty(Name) Then
                     ' Path is concatenated as is, so it must end with a separator for this check
@@ -311,27 +300,23 @@ Module M12_Forms
                     WRK.JustName = System.IO.Path.GetFileNameWithoutExtension(SelectedFile)
                     WRK.Ext = System.IO.Path.GetExtension(SelectedFile)
 
-                    '#17  SP
                     WRK.Checked = (control.chkDefault.Checked)
-                    '#17  EP
-                    If InStr(WRK.JustName, "@") > 0 Then       '#18
+                    If InStr(WRK.JustName, "@") > 0 Then
                         MsgBox(Msg(2051) & " " & WRK.JustName & WRK.Ext & ":" & vbCrLf & Msg(1507), MsgBoxStyle.Exclamation)
                         WRK.PressedOK = False
                         Return False
                     End If
-                    WRK.PressedOK = System.IO.File.Exists(SelectedFile)     '#18
+                    WRK.PressedOK = System.IO.File.Exists(SelectedFile)
 
                     Return System.IO.File.Exists(SelectedFile)
                 End If
             End If
-            '#17  SP
         End Using
 
         System.GC.Collect()
         System.GC.WaitForPendingFinalizers()
-        '#17  EP
 
-        Return WRK.PressedOK    '#17
+        Return WRK.PressedOK
     End Function
     Public Function IsNewFileDefinedExt(ByVal Title As String, ByVal Filter As String, ByVal Name As String, ByVal Path As String, ByVal Patt As String, Optional ByRef FileToCreate As String = "") As Boolean
         Dim TheExt As String
@@ -339,7 +324,7 @@ Module M12_Forms
         ' On cancel FileToCreate is Nothing, not an empty string. It can also be filled while the
         ' result is False, when the name is taken or invalid, so test the return value.
         FileToCreate = Nothing
-        WRK.PressedOK = False  '#17
+        WRK.PressedOK = False
 
         If String.IsNullOrEmpty(Path) Then Path = WRK.Path
         If String.IsNullOrEmpty(Path) Then Path = PathTo.Task
@@ -348,18 +333,14 @@ Module M12_Forms
         If Patt.StartsWith(".") Then Patt = "*" & Patt
         TheExt = System.IO.Path.GetExtension(Patt)
 
-        '#17  SP
         Using aControl = New MyOpenFileDialogControl
         Dim aDialog = New OpenFileDialog
         With aDialog
-            '#17  EP
             .InitialDirectory = Path
             .AddExtension = True
             .Filter = Filter & " (" & Patt & ") |" & Patt
             .FilterIndex = 0
-            '#17  SP
             .CheckFileExists = False
-            ' '#17  EP
             .CheckPathExists = True
             .DefaultExt = TheExt
             .Multiselect = False
@@ -367,7 +348,6 @@ Module M12_Forms
             ' Je-li jméno prázdné, použije se název výchozího souboru
             If Not String.IsNullOrEmpty(Name) Then .FileName = Name & TheExt
 
-            '#17  SP
             ' Není dovoleno použít dialog v novém Windows 8 stylu
             .AutoUpgradeEnabled = False
 
@@ -381,7 +361,7 @@ Module M12_Forms
             aControl.chkDefault.Visible = False
             ' Defaultní Titulek je 'Otevřít', uživatel může nastavit vlastní titulek
             aControl.FileDlgCaption = Title
-            aControl.FileDlgOkCaption = Msg(655)     '#01
+            aControl.FileDlgOkCaption = Msg(655)
             aControl.FileDlgEnableOkBtn = True
 
             ' Předáme vlastníka okna jako rodičovské okno
@@ -406,34 +386,28 @@ Module M12_Forms
                         ' dialog.
                         WRK.Ext = TheExt
 
-                        '#17  SP
                         WRK.Checked = False
-                        '#17  EP
 
-                        WRK.PressedOK = True    '#17
+                        WRK.PressedOK = True
                     End If
                 End If
             End If
         End With
-        '#17  SP
         End Using
 
         System.GC.Collect()
         System.GC.WaitForPendingFinalizers()
-        '#17  EP
 
-        Return WRK.PressedOK    '#17
+        Return WRK.PressedOK
 
     End Function
 
     Public Function IsFileSavedAsExt(ByVal Title As String, ByVal Filter As String, ByVal Name As String, ByVal Path As String, ByVal Patt As String, ByVal TaskInfo As String, Optional ByRef FileToSave As String = "") As Boolean
         FileToSave = Nothing
-        WRK.PressedOK = False  '#17
+        WRK.PressedOK = False
 
-        '#17  SP TheName, TheExt, SelectedFile, SaveText
         Dim TheExt As String
         TheExt = System.IO.Path.GetExtension(Patt)
-        '#17  SP
         Using SaveFileDialog1 As New System.Windows.Forms.SaveFileDialog
             ' Path.Combine adds a separator when one is needed, so Path need not end with one
             ' here.
@@ -441,19 +415,17 @@ Module M12_Forms
             Dim control = New MySaveDialogControl(TheName, TaskInfo, My.Forms.frmGUI)
             control.FileDlgInitialDirectory = Path
             control.FileDlgCaption = Title
-            control.FileDlgOkCaption = Msg(642)     '#01
+            control.FileDlgOkCaption = Msg(642)
 
             With SaveFileDialog1
                 .InitialDirectory = Path
                 .AddExtension = True
                 .Filter = Filter & " (" & Patt & ") |" & Patt
                 .FilterIndex = 0
-                .CheckFileExists = False    '#02  írání do existujícího souboru je povoleno
+                .CheckFileExists = False    'írání do existujícího souboru je povoleno
                 .CheckPathExists = True
                 .DefaultExt = TheExt
-                '#01  SP
                 If Not String.IsNullOrEmpty(Name) Then .FileName = Name & TheExt
-                '#01  EP
                 .AutoUpgradeEnabled = False
                 control.chkDefault.Checked = False
                 If USR.ID = "" Then
@@ -461,37 +433,35 @@ Module M12_Forms
                     control.chkDefault.Visible = False
                 Else
                     FileDialogPlaces.SetPlaces(SaveFileDialog1, PathTo.Task, PathTo.UserDir)
-                    control.chkDefault.Text = Msg(1604)     '#22
+                    control.chkDefault.Text = Msg(1604)
                 End If
 
                 If .ShowDialog(control, My.Forms.frmGUI) = Windows.Forms.DialogResult.OK Then
                     FileToSave = .FileName
                     ' The checkbox state reaches WRK.Checked only on OK. On cancel the previous
                     ' value stays.
-                    WRK.Checked = (control.chkDefault.Checked)    '#17
+                    WRK.Checked = (control.chkDefault.Checked)
                     ' Success only needs a non-empty file name. The file need not exist, and
                     ' WRK.Path and WRK.JustName are left unchanged.
-                    WRK.PressedOK = Not String.IsNullOrEmpty(FileToSave)    '#17
+                    WRK.PressedOK = Not String.IsNullOrEmpty(FileToSave)
                 End If
 
             End With
         End Using
-        '#17  EP
 
         System.GC.Collect()
         System.GC.WaitForPendingFinalizers()
 
-        Return WRK.PressedOK    '#17
+        Return WRK.PressedOK
 
     End Function
     Public Function IsFileDeletedExt(ByVal Title As String, ByVal Filter As String, ByVal Name As String, ByVal Path As String, ByVal Patt As String, Optional ByRef FileToDelete As String = "") As Boolean
         FileToDelete = Nothing
-        WRK.PressedOK = False  '#17
+        WRK.PressedOK = False
         Dim TheExt As String
 
         TheExt = System.IO.Path.GetExtension(Patt)
 
-        '#17  SP
         If Patt = "" Then Patt = "*.*"
         If Patt.Substring(0, 1) = "." Then Patt = "*" & Patt
 
@@ -499,24 +469,17 @@ Module M12_Forms
 
             Dim dialog = New OpenFileDialog
             With dialog
-                '#17  EP
                 .InitialDirectory = Path
 
                 .AddExtension = True
                 .Filter = Filter & " (" & Patt & ") |" & Patt
                 .FilterIndex = 0
-                '#01  SP
-                '#17  SP
                 .CheckPathExists = True
                 .CheckFileExists = True        'dovoleno mazat pouze existující soubor
-                '#17  EP
-                '#01  EP
                 .DefaultExt = TheExt
                 .Multiselect = False
-                '#01  SP
                 ' Je-li jméno prázdné, použije se název výchozího souboru
                 If Not String.IsNullOrEmpty(Name) Then .FileName = Name & TheExt
-                '#01  EP
                 ' Není dovoleno použít dialog v novém Windows 8 stylu
                 .AutoUpgradeEnabled = False
                 If USR.ID = "" Then
@@ -526,15 +489,13 @@ Module M12_Forms
                 End If
 
                 aControl.FileDlgCaption = Title
-                '#17  SP
-                aControl.FileDlgOkCaption = Msg(621)     '#01
+                aControl.FileDlgOkCaption = Msg(621)
                 aControl.chkDefault.Visible = False
                 If Not String.IsNullOrEmpty(Name) Then
                     ' This is plain concatenation, so Path needs a trailing separator for the
                     ' default file to be found.
                     If FilePresent(Path & Name & TheExt) Then
                         aControl.FileDlgEnableOkBtn = True
-                        '#17  EP
                     End If
                 End If
 
@@ -551,26 +512,23 @@ Module M12_Forms
                             WRK.Path = System.IO.Path.GetDirectoryName(FileToDelete)
                             If Not WRK.Path.EndsWith("\") Then WRK.Path &= "\"
                             WRK.Ext = System.IO.Path.GetExtension(FileToDelete)
-                        End If    '#17
+                        End If
                     End If
                 End If
             End With
         End Using
-        '#17  EP
 
         System.GC.Collect()
         System.GC.WaitForPendingFinalizers()
 
-        Return WRK.PressedOK    '#17
+        Return WRK.PressedOK
     End Function
     Public Function IsNewFileDefined(ByVal Title As String, ByVal Filter As String, ByVal Name As String, ByVal Path As String, ByVal Patt As String) As Boolean
             Dim CurrDir As String
             Dim SelectedFile As String
             Dim TheExt As String
             CurrDir = Path
-            '#22  SP
             If CurrDir = "" Then CurrDir = WRK.Path
-            '#22  EP
             If CurrDir = "" Then CurrDir = PathTo.Task
             If Not System.IO.Directory.Exists(CurrDir) Then CurrDir = App_StartupPath()
             If Patt = "" Then Patt = "*.*"
@@ -583,9 +541,7 @@ Module M12_Forms
             .InitialDirectory = CurrDir
             If Not String.IsNullOrEmpty(Name) Then .FileName = Name & TheExt
             .Multiselect = False
-            '#22  SP
             .CheckFileExists = False
-            ' '#22  EP
             .CheckPathExists = True
         End With
             If OpenFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return False
@@ -596,7 +552,7 @@ Module M12_Forms
             MsgBox(Msg(93), MsgBoxStyle.Exclamation, Title) : Return False
         End If
         ' The "@" test runs on the full path, so a "@" in a folder name also rejects the file.
-        If InStr(OpenFileDialog1.FileName, "@") > 0 Then       '#18
+        If InStr(OpenFileDialog1.FileName, "@") > 0 Then
             MsgBox(Msg(2051) & " " & OpenFileDialog1.FileName & ".BDT:" & vbCrLf & Msg(1507), MsgBoxStyle.Exclamation)
             Return False
         End If
@@ -655,9 +611,7 @@ Module M12_Forms
             Dim CurrDir As String
             Dim SelectedFolder As String
             CurrDir = Path
-            '#22  SP
             If CurrDir = "" Then CurrDir = WRK.Path
-            '#22  EP
             If CurrDir = "" Then CurrDir = PathTo.Task
             If Not System.IO.Directory.Exists(CurrDir) Then CurrDir = App_StartupPath()
             ' The original Path, not the fallback folder, is shown in the description, and only
@@ -683,7 +637,6 @@ Module M12_Forms
             Return System.IO.Directory.Exists(CurrDir)
         End Function
     Public Function HistOpenOK(ByVal TabIdx As Integer) As Boolean
-        '#27 - changes described with "Private Function HistOpenOK()" on diskette
         Dim formHIST As Form = Nothing
         Dim DialogResult As System.Windows.Forms.DialogResult
         Dim strTaskState As String = GetHistoryName()
@@ -697,7 +650,7 @@ Module M12_Forms
                 strMessage &= String.Format("{0} ""{1}""", Msg(1564), HTab("HIST")) & vbCrLf & vbCrLf
                 strMessage &= Msg(2018)
                 MsgBox(strMessage, MsgBoxStyle.Exclamation, GetTaskCapt(False, True))
-                MessBar(frmGUI, "", 4)  '#15
+                MessBar(frmGUI, "", 4)
                 Return False
             End If
         End If
@@ -711,14 +664,12 @@ Module M12_Forms
             Case 0
                 formHIST = New frmHist
             Case 1
-                formHIST = New frmHist2    '#13
-        '#15  SP
+                formHIST = New frmHist2
             Case 2
                 formHIST = New frmHist3
             Case 3
                 formHIST = New frmHist4
 
-        '#15  EP
         End Select
 
         ' HST.TabIdx must be 0 to 3. Any other value leaves formHIST as Nothing, and this call
@@ -853,7 +804,6 @@ Module M12_Forms
                 CRTF.Capt(0) = UCase(Msg(155))
                 CRTF.NameZ = ""
 
-            '#17  SP
             Case "VARI"
                 CRTF.Capt(0) = UCase(Msg(2048))
             Case Else
@@ -871,16 +821,16 @@ Module M12_Forms
         ' Makeup mode 2 converts missing values first, so the check below sees the array after
         ' that change.
         If intMakeup = 2 Then SetMissingToNonmeas(G_Miss2D)
-        '#23 If any Zero or Missing Error Code is still present ...
+        ' If any Zero or Missing Error Code is still present ...
         If Trim(G_Miss2D(0, 0)) <> "" OrElse Trim(G_Zero2D(0, 0)) <> "" Then
             VerifyImpValues2(blnEntered)
             Exit Sub
-        End If    '#23
+        End If
         If Not blnImported Then
             ' A failed import is only logged. blnEntered and Mess keep their values.
             SaveDebug("Import " & GetBalInterval2(BDT.BalTime2) & " failed")
         Else
-            Mess = Msg(1159) & vbCrLf & Msg(676)    '#13
+            Mess = Msg(1159) & vbCrLf & Msg(676)
             TSK.TaskChanged = True
             blnEntered = True
         End If
@@ -894,7 +844,6 @@ Module M12_Forms
             Dim strManual As String
             blnEntered = False
         TaskCapt = GetTaskCapt(False, True)
-        '#23 SP
         strQuestion = ""
         If Trim(G_Miss2D(0, 0)) <> "" And Trim(G_Zero2D(0, 0)) <> "" Then
             strQuestion = Msg(2334) & vbCrLf    'There are some zero and missing error codes still present ...
@@ -909,7 +858,7 @@ Module M12_Forms
         strQuestion = strQuestion & vbCrLf & vbCrLf & "( " & strManual & " )"
 
         ' Answering No leaves blnEntered False.
-        If MsgBox(strQuestion, MsgBoxStyle.YesNo + MsgBoxStyle.Question, TaskCapt) <> MsgBoxResult.Yes Then Exit Sub   '#23 EP   '#24
+        If MsgBox(strQuestion, MsgBoxStyle.YesNo + MsgBoxStyle.Question, TaskCapt) <> MsgBoxResult.Yes Then Exit Sub
         Dim formMAN As New frmMan
         DialogResult = formMAN.ShowDialog
         If DialogResult <> System.Windows.Forms.DialogResult.OK Then Exit Sub
@@ -945,18 +894,18 @@ Module M12_Forms
 
                     ' Names containing "@" get a different warning text. Other names get the
                     ' Msg(614) line added to the caption.
-                    If InStr(strBaseName, "@") = 0 Then    '#18
+                    If InStr(strBaseName, "@") = 0 Then
                         TaskCapt &= vbCrLf & Msg(614)
                     Else
                         TaskCapt = Msg(2051) & " " & TheName & ":" & vbCrLf & Msg(611)
                     End If
                     If AnswerIsOK(TaskID, TaskCapt) Then
-                        WRK.PressedOK = True    '#18
+                        WRK.PressedOK = True
                         ' The history database is closed first when it is this task's own .ACCDB
                         ' file.
                         If HDB.Open And UCase(HDB.FullName) = UCase(PathName & strBaseName & ".ACCDB") Then CloseHistory(True)
                         Task_Kill(PathName, strBaseName)
-                        DeleteReport(PathName)      '#07
+                        DeleteReport(PathName)
                         If SQL.HServer <> "" Then DeleteTaskHistory(strBaseName, True)
                         ' Deleting the open task resets the model, the GUI state and both previous
                         ' copies to fresh clones of their initial values.
@@ -972,7 +921,7 @@ Module M12_Forms
                         End If
                         ' The recent-tasks menu is reloaded after every confirmed deletion, not
                         ' only when the open task was deleted.
-                        PrevRuns_Fill(PathTo.Conf & "RECON.TSK")    '#19 (#27 - SP due to changes in EP)
+                        PrevRuns_Fill(PathTo.Conf & "RECON.TSK")
                         Deleted = True
                     End If
             Case 3
@@ -987,7 +936,7 @@ Module M12_Forms
         Dim formSELECT As New frmSelec
         Dim DialogResult As System.Windows.Forms.DialogResult
         Dim TheType As String
-        SEL.DstTP = "TIV"        '#12
+        SEL.DstTP = "TIV"
         SEL.SelID = AuxType
 
         DialogResult = formSELECT.ShowDialog
@@ -995,7 +944,7 @@ Module M12_Forms
         ' changed here.
         If DialogResult = System.Windows.Forms.DialogResult.Cancel Then Exit Function
             TheType = SEL.SelID
-            DefAuxUt = TheType                      '#01
+            DefAuxUt = TheType
 
         IsVarTypeSelected = True
 
@@ -1004,7 +953,7 @@ Module M12_Forms
             Dim formSELECT As frmSelec
             Dim DialogResult As System.Windows.Forms.DialogResult
             Dim TheUnit As String
-        SEL.DstTP = "VTP"        '#12
+        SEL.DstTP = "VTP"
         SEL.SelID = AuxType
         formSELECT = New frmSelec
             DialogResult = formSELECT.ShowDialog
@@ -1012,7 +961,7 @@ Module M12_Forms
             ' Here AuxType is replaced by the selection, and DefAuxUt gets that type's task unit.
             AuxType = SEL.SelID
             TheUnit = GetAuxTaskUnit(AuxType)
-            DefAuxUt = TheUnit                      '#01
+            DefAuxUt = TheUnit
 
             IsAuxTypeSelected = True
 
@@ -1074,9 +1023,9 @@ Module M12_Forms
             End If
 
             TM.BegTime = BegTime
-            TM.BalStep = BDT.BalStep    '#20
-            TM.DayHour = 0              '#20
-            If BDT.BalStep > 60 Then TM.DayHour = CInt(Val(BDT.DayHour1)) '#20
+            TM.BalStep = BDT.BalStep
+            TM.DayHour = 0
+            If BDT.BalStep > 60 Then TM.DayHour = CInt(Val(BDT.DayHour1))
             TM.Title = strTitle
             ' Years from 2000 to the current year.
             TM.YearCount = Date.Today.Year - 2000
@@ -1129,7 +1078,7 @@ Module M12_Forms
 
             If SQL.HServer = "" Then
                 Dim TheFile As String
-                Dim Patt As String = "*.MDB;*.ACCDB"      '#18
+                Dim Patt As String = "*.MDB;*.ACCDB"
                 Dim CurrDir As String
                 CurrDir = WRK.Path
                 If WRK.Path = "" Then CurrDir = PathTo.Task
@@ -1173,9 +1122,9 @@ Module M12_Forms
         SEL.SelID = Unit
             ' GetVarType returns the unit's type and fills TheType through ByRef. TheType is only
             ' used when the type is "V".
-            UnitType = GetVarType(Unit, TheType)     '#22   GetAuxTaskUnit -> GetVarType(Unit)
+            UnitType = GetVarType(Unit, TheType)
             NewUnit = BaseUnit(UnitType)
-            If UnitType = "V" Then NewUnit = BaseUnit(TheType)                      '#01, #12
+            If UnitType = "V" Then NewUnit = BaseUnit(TheType)
             SEL.DstTP = UnitType & "U*"
 
             Select Case UnitType
@@ -1183,7 +1132,7 @@ Module M12_Forms
                     SEL.DstTP = "MFU+MLFU*"
             Case "HF"
                     SEL.DstTP = UnitType & "U~"
-            Case "H", "T", "P", "X"  '#14
+            Case "H", "T", "P", "X"
                     SEL.DstTP = UnitType & "U*"
                 Case "V"
                     TheUnit = TheType
@@ -1249,18 +1198,18 @@ Module M12_Forms
                 If TheUnit Like "<*>" Then GetAuxUnit = TheUnit : Exit Function
                 TheUnit = PrevTheUnit
                     If SEL.SelID Like "<*>" Then GetAuxUnit = SEL.SelID : Exit Function
-                    If NewUnit = "" Then NewUnit = BaseUnit(SEL.SelID)               '#12
+                    If NewUnit = "" Then NewUnit = BaseUnit(SEL.SelID)
 
-                    SEL.DstTP = SEL.SelID & "U" '#01, #12 (NewUnit -> SEL.SelID)
-                    SEL.SelID = NewUnit '#01
+                    SEL.DstTP = SEL.SelID & "U"
+                    SEL.SelID = NewUnit
                 Else
-                    If SEL.SelID = "U" Then          '#12
-                        SEL.DstTP = "AU*"        '#12
+                    If SEL.SelID = "U" Then
+                        SEL.DstTP = "AU*"
                     Else
-                        NewType = SEL.SelID                             '#12
-                        Exit Do                                         '#12
-                    End If                                          '#12
-                End If                                          '#12
+                        NewType = SEL.SelID
+                        Exit Do
+                    End If
+                End If
 
             Loop
             GetAuxUnit = NewType
@@ -1292,11 +1241,11 @@ Module M12_Forms
         With frmGUI
             ' All five entries are hidden first, because PrevRuns_Update only hides the ones past
             ' PrevTasks.Pocet.
-            .mnuTask18.Visible = False      '#05
+            .mnuTask18.Visible = False
             .mnuTask19.Visible = False
             .mnuTask20.Visible = False
             .mnuTask21.Visible = False
-            .mnuTask22.Visible = False    '#04
+            .mnuTask22.Visible = False
 
             PrevRuns_Load(TheFile)
             PrevRuns_Update()
@@ -1319,20 +1268,20 @@ Module M12_Forms
                         Case 1
                             ' "&1" to "&5" make the digits access keys. The path is passed through
                             ' LimitFileName with a limit of 30.
-                            .mnuTask18.Text = "&" & i & " " & LimitFileName(SFileName, 30)      '#21
-                            .mnuTask18.Visible = True   '#05
+                            .mnuTask18.Text = "&" & i & " " & LimitFileName(SFileName, 30)
+                            .mnuTask18.Visible = True
                         Case 2
-                            .mnuTask19.Text = "&" & i & " " & LimitFileName(SFileName, 30)      '#21
-                            .mnuTask19.Visible = True   '#05
+                            .mnuTask19.Text = "&" & i & " " & LimitFileName(SFileName, 30)
+                            .mnuTask19.Visible = True
                         Case 3
-                            .mnuTask20.Text = "&" & i & " " & LimitFileName(SFileName, 30)      '#21
-                            .mnuTask20.Visible = True   '#05
+                            .mnuTask20.Text = "&" & i & " " & LimitFileName(SFileName, 30)
+                            .mnuTask20.Visible = True
                         Case 4
-                            .mnuTask21.Text = "&" & i & " " & LimitFileName(SFileName, 30)      '#21
-                            .mnuTask21.Visible = True   '#05
+                            .mnuTask21.Text = "&" & i & " " & LimitFileName(SFileName, 30)
+                            .mnuTask21.Visible = True
                         Case 5
-                            .mnuTask22.Text = "&" & i & " " & LimitFileName(SFileName, 30)      '#21
-                            .mnuTask22.Visible = True    '#04
+                            .mnuTask22.Text = "&" & i & " " & LimitFileName(SFileName, 30)
+                            .mnuTask22.Visible = True
                     End Select
                 Next
 
@@ -1349,7 +1298,7 @@ Module M12_Forms
                         Case 4
                             .mnuTask21.Visible = False
                         Case 5
-                            .mnuTask22.Visible = False  '#04
+                            .mnuTask22.Visible = False
                     End Select
                 Next
             End With
@@ -1367,7 +1316,7 @@ Module M12_Forms
         If BDT.RNode.n <> 0 Then strTaskInfo &= Msg(101) & ": " & BDT.RNode.n.ToString & vbLf
         If BDT.Exch.n <> 0 Then strTaskInfo &= Msg(153) & ": " & BDT.Exch.n.ToString & vbLf
         If BDT.T.n <> 0 Then strTaskInfo &= Msg(243) & ": " & BDT.T.n.ToString & vbLf
-        If BDT.P.n <> 0 Then strTaskInfo &= Msg(1579) & ": " & BDT.P.n.ToString & vbLf     '#19
+        If BDT.P.n <> 0 Then strTaskInfo &= Msg(1579) & ": " & BDT.P.n.ToString & vbLf
         If BDT.X.n <> 0 Then strTaskInfo &= Msg(872) & ": " & BDT.X.n.ToString & vbLf
         If BDT.Eps.n <> 0 Then strTaskInfo &= Msg(868) & ": " & BDT.Eps.n.ToString & vbLf
         If BDT.A.n <> 0 Then strTaskInfo &= Msg(261) & ": " & BDT.A.n.ToString & vbLf
@@ -1375,7 +1324,7 @@ Module M12_Forms
         If BDT.UDE.n <> 0 Then strTaskInfo &= Msg(1876) & ": " & BDT.UDE.n.ToString & vbLf
         If BDT.Group.n <> 0 Then strTaskInfo &= Msg(534) & ": " & BDT.Group.n.ToString & vbLf    'seskupení
         ' The "&" access-key marker is removed from this menu text.
-        If BDT.Yield.n <> 0 Then strTaskInfo &= Msg(2232).Replace("&", "") & ": " & BDT.Yield.n.ToString & vbLf       '#19
+        If BDT.Yield.n <> 0 Then strTaskInfo &= Msg(2232).Replace("&", "") & ": " & BDT.Yield.n.ToString & vbLf
         If BDT.Com.n <> 0 Then strTaskInfo &= Msg(692) & ": " & BDT.Com.n.ToString & vbLf
         Return strTaskInfo
     End Function

@@ -81,7 +81,6 @@ Partial Module M05_Common
     Function GetRecErr(ByVal VarTP As String, ByVal VarPos As Integer, Optional ByVal ConcPos As Integer = 0) As Double
         'calculate error of calculated result
         Dim Jcon As Integer
-        Dim RelErr As Double
         Dim Sy1 As Double
         Dim Pos As Integer
 
@@ -131,8 +130,7 @@ Partial Module M05_Common
         If Sy1 <= 0 Then
             Exit Function
         Else
-            RelErr = Math.Sqrt(Sy1)
-            GetRecErr = RelErr
+            GetRecErr = Math.Sqrt(Sy1)
         End If
 
     End Function
@@ -145,7 +143,6 @@ Partial Module M05_Common
         'vrací směrodatnou odchylku výsledné proměnné
         Dim I As Integer
         Dim Pos, Jcon As Integer
-        Dim AbsErr As Double
         Dim Sy1 As Double
 
         Pos = VarPos
@@ -214,8 +211,7 @@ Partial Module M05_Common
         If Sy1 <= 0 Then
             Exit Function
         Else
-            AbsErr = Math.Sqrt(Sy1)
-            GetAbsErr = AbsErr
+            GetAbsErr = Math.Sqrt(Sy1)
         End If
 
     End Function

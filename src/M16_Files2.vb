@@ -869,7 +869,6 @@ Path_004:
     Public Function IsValueObservable(VarTP As String, i As Integer, j As Integer, ByRef Tp As String, ByRef TpS As String) As Boolean
         ' True when the variable has a type in the task and, if the task was solved, its solved
         ' type is not ValTP.NN. Tp and TpS return both types.
-        Dim OK As Boolean
 
         Tp = ""
         TpS = ""
@@ -902,8 +901,7 @@ Path_004:
             ' caller.
             Return False
         End Try
-        OK = Tp <> "" AndAlso TpS <> ValTP.NN
-        Return OK
+        Return Tp <> "" AndAlso TpS <> ValTP.NN
     End Function
 
     '©F===============================================================================

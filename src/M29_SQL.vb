@@ -82,9 +82,7 @@ Module M29_SQL
     '============ M29_SQL.GetDeleteVariCompSQL =================================  7.4.4  15-01-2019 
     Function GetDeleteVariCompSQL(QTP As String, CID As Integer) As String
         '----------------------------------------------------- vrsi 12.9.0 + 2.1.0
-        Dim strSQL As String
-        strSQL = "DELETE FROM VARIANTS2 WHERE QTP='" & EscapeSqlText(QTP) & "' AND CID=" & CID & " "
-        GetDeleteVariCompSQL = strSQL
+        GetDeleteVariCompSQL = "DELETE FROM VARIANTS2 WHERE QTP='" & EscapeSqlText(QTP) & "' AND CID=" & CID & " "
     End Function
 
     '============ M29_SQL.GetDeleteVariVarSQL =================================  7.4.4  15-01-2019 
@@ -117,9 +115,7 @@ Module M29_SQL
     '============ M29_SQL.GetUpdateVariCompSQL =================================  7.4.4  18-01-2019 
     Function GetUpdateVariCompSQL(QTP As String, CID As Integer) As String
         '----------------------------------------------------- vrsi 7.5.4 + 10.4.2
-        Dim strSQL As String
-        strSQL = "UPDATE VARIANTS2 SET CID=CID-1 WHERE QTP='" & EscapeSqlText(QTP) & "' AND CID>" & CID & " "
-        GetUpdateVariCompSQL = strSQL
+        GetUpdateVariCompSQL = "UPDATE VARIANTS2 SET CID=CID-1 WHERE QTP='" & EscapeSqlText(QTP) & "' AND CID>" & CID & " "
     End Function
 
     '============ M29_SQL.GetUpdateVariVarSQL =================================  7.4.4  18-01-2019 
@@ -140,21 +136,17 @@ Module M29_SQL
     '============ M29_SQL.GetUpdateHistVariants_SQL =================================  7.4.4  18-01-2019 
     Function GetUpdateHistVariants_SQL(VID As Integer, strTab As String) As String
         '----------------------------------------------------- vrsi 7.4.4
-        Dim strSQL As String
-        strSQL = "UPDATE " & strTab & " SET VID=VID-1 WHERE VID>" & VID & " "
-        GetUpdateHistVariants_SQL = strSQL
+        GetUpdateHistVariants_SQL = "UPDATE " & strTab & " SET VID=VID-1 WHERE VID>" & VID & " "
     End Function
 
     '============ M29_SQL.GetInsertVari_SQL =================================  7.4.4  18-01-2019 
     Function GetInsertVari_SQL(VID As Integer, VDesc As String, VParam As Integer) As String
         '----------------------------------------------------- vrsi 7.4.4
-        Dim strSQL As String
         Dim strVCols As String
         Dim strVVals As String
         strVCols = GetVariCols()
         strVVals = VID & ",'" & EscapeSqlText(VDesc) & "'," & VParam & ""
-        strSQL = "INSERT INTO VARIANTS (" & strVCols & ") VALUES(" & strVVals & ")"
-        GetInsertVari_SQL = strSQL
+        GetInsertVari_SQL = "INSERT INTO VARIANTS (" & strVCols & ") VALUES(" & strVVals & ")"
     End Function
 
     '============ M29_SQL.GetUpdateVari_SQL =================================  7.4.4  18-01-2019 
@@ -254,20 +246,17 @@ Module M29_SQL
     '============ M29_SQL.GetInsertSourceSQL ================================= 7.4.4  23-01-2017 
     Function GetInsertSourceSQL(ItemIdx As Integer) As String
         '----------------------------------------------------- vrsi 2.7.8
-        Dim strSQL As String
         Dim IDX As Integer
         Dim strSCols As String, strSVals As String
         IDX = ItemIdx
         strSCols = GetAllSourceCols()
         strSVals = "'" & EscapeSqlText(src.ID(IDX)) & "','" & EscapeSqlText(src.Cnn(IDX)) & "','" & EscapeSqlText(src.USR(IDX)) & "','" & EscapeSqlText(src.SRV(IDX)) & "','" & EscapeSqlText(GetCodedBF("http://www.vendor.example", src.PSW(IDX), "E")) & "','" & EscapeSqlText(src.VTAB(IDX)) & "','" & EscapeSqlText(src.TCOL(IDX)) & "','" & EscapeSqlText(src.DCOL(IDX)) & "','" & EscapeSqlText(src.VCOL(IDX)) & "','" & EscapeSqlText(src.UKCOL(IDX)) & "','" & EscapeSqlText(src.QCOL(IDX)) & "','" & EscapeSqlText(src.QVAL(IDX)) & "','" & EscapeSqlText(src.TTAB(IDX)) & "','" & EscapeSqlText(src.TCOLT(IDX)) & "','" & EscapeSqlText(src.UKCOLT(IDX)) & "','" & EscapeSqlText(src.UCOLT(IDX)) & "','" & EscapeSqlText(src.UTAB(IDX)) & "','" & EscapeSqlText(src.UKCOLU(IDX)) & "','" & EscapeSqlText(src.UCOLU(IDX)) & "','" & EscapeSqlText(src.TTP(IDX)) & "','" & EscapeSqlText(src.DTP(IDX)) & "','" & EscapeSqlText(src.VTP(IDX)) & "','" & EscapeSqlText(src.QTP(IDX)) & "'," & Trim(src.src(IDX).ToString) & "," & Trim(src.FMT(IDX).ToString) & "," & Trim(src.BASIS(IDX).ToString) & "," & Trim(src.STAMP(IDX).ToString) & " "
-        strSQL = "INSERT INTO SOURCES (" & strSCols & ") VALUES(" & strSVals & ")"
-        GetInsertSourceSQL = strSQL
+        GetInsertSourceSQL = "INSERT INTO SOURCES (" & strSCols & ") VALUES(" & strSVals & ")"
     End Function
 
     '============ M29_SQL.GetUpdateSourceSQL ================================= 7.4.4  23-01-2017 
     Function GetUpdateSourceSQL(ItemIdx As Integer, strID As String) As String
         '----------------------------------------------------- vrsi 7.4.4
-        Dim strSQL As String
         Dim IDX As Integer
         Dim strUpd As String, strSet As String, strWhere As String
         IDX = ItemIdx
@@ -277,40 +266,34 @@ Module M29_SQL
         strSet = "SET ID='" & EscapeSqlText(src.ID(IDX)) & "',CNN='" & EscapeSqlText(src.Cnn(IDX)) & "',USR='" & EscapeSqlText(src.USR(IDX)) & "',SRV='" & EscapeSqlText(src.SRV(IDX)) & "',PSW='" & EscapeSqlText(GetCodedBF("http://www.vendor.example", src.PSW(IDX), "E")) & "',VTAB='" & EscapeSqlText(src.VTAB(IDX)) & "',TCOL='" & EscapeSqlText(src.TCOL(IDX)) & "',DCOL='" & EscapeSqlText(src.DCOL(IDX)) & "',VCOL='" & EscapeSqlText(src.VCOL(IDX)) & "',UKCOL='" & EscapeSqlText(src.UKCOL(IDX)) & "',QCOL='" & EscapeSqlText(src.QCOL(IDX)) & "',QVAL='" & EscapeSqlText(src.QVAL(IDX)) & "',TTAB='" & EscapeSqlText(src.TTAB(IDX)) & "',TCOLT='" & EscapeSqlText(src.TCOLT(IDX)) & "',UKCOLT='" & EscapeSqlText(src.UKCOLT(IDX)) & "',UCOLT='" & EscapeSqlText(src.UCOLT(IDX)) & "',UTAB='" & EscapeSqlText(src.UTAB(IDX)) & "',UKCOLU='" & EscapeSqlText(src.UKCOLU(IDX)) & "',UCOLU='" & EscapeSqlText(src.UCOLU(IDX)) & "',TTP='" & EscapeSqlText(src.TTP(IDX)) & "',DTP='" & EscapeSqlText(src.DTP(IDX)) & "',VTP='" & EscapeSqlText(src.VTP(IDX)) & "',QTP='" & EscapeSqlText(src.QTP(IDX)) & "',SRC=" & Trim(src.src(IDX).ToString) & ",FMT=" & Trim(src.FMT(IDX).ToString) & ",BASIS=" & Trim(src.BASIS(IDX).ToString) & ",STAMP=" & Trim(src.STAMP(IDX).ToString) & " "
         strWhere = "WHERE ID='" & EscapeSqlText(strID) & "' "
         '-----------------------------------------------
-        strSQL = strUpd & strSet & strWhere
-        GetUpdateSourceSQL = strSQL
+        GetUpdateSourceSQL = strUpd & strSet & strWhere
     End Function
 
     '============ M29_SQL.GetInsertTargetSQL ================================= 7.4.4  23-01-2017 
     Function GetInsertTargetSQL(ItemIdx As Integer) As String
         '----------------------------------------------------- vrsi 7.4.4
-        Dim strSQL As String
         Dim IDX As Integer
         Dim strTCols As String, strTVals As String
         IDX = ItemIdx
         strTCols = GetAllTargetCols()
         strTVals = "'" & EscapeSqlText(TRG.ID(IDX)) & "','" & EscapeSqlText(TRG.VTAB(IDX)) & "','" & EscapeSqlText(TRG.MF(IDX)) & "','" & EscapeSqlText(TRG.C(IDX)) & "','" & EscapeSqlText(TRG.HF(IDX)) & "','" & EscapeSqlText(TRG.M(IDX)) & "','" & EscapeSqlText(TRG.T(IDX)) & "','" & EscapeSqlText(TRG.P(IDX)) & "','" & EscapeSqlText(TRG.X(IDX)) & "','" & EscapeSqlText(TRG.Eps(IDX)) & "','" & EscapeSqlText(TRG.A(IDX)) & "','" & EscapeSqlText(TRG.HTC(IDX)) & "','" & EscapeSqlText(TRG.Q(IDX)) & "','" & EscapeSqlText(TRG.Re(IDX)) & "','" & EscapeSqlText(TRG.QMIN(IDX)) & "','" & EscapeSqlText(TRG.Delim(IDX)) & "'," & TRG.PREF(IDX) & ",'" & EscapeSqlText(TRG.Msrd(IDX)) & "','" & EscapeSqlText(TRG.CALC(IDX)) & "','" & EscapeSqlText(TRG.AbsErr(IDX)) & "','" & EscapeSqlText(TRG.DELIM2(IDX)) & "'," & TRG.PREF2(IDX) & ",'" & EscapeSqlText(TRG.CSV(IDX)) & "' "
-        strSQL = "INSERT INTO TARGETS (" & strTCols & ") VALUES(" & strTVals & ")"
-        GetInsertTargetSQL = strSQL
+        GetInsertTargetSQL = "INSERT INTO TARGETS (" & strTCols & ") VALUES(" & strTVals & ")"
     End Function
 
     '============ M29_SQL.GetRenameTargetSQL ================================= 9.1.7  10-07-2025 
     Function GetRenameTargetSQL(strOldID As String, strNewID As String) As String
         '-------------------------------------------------------------------------- vrsi 9.1.7
-        Dim strSQL As String
         Dim strUpd As String, strSet As String, strWhere As String
         '---------------------------------------------------------------------- vrsi 7.4.4
         strUpd = "UPDATE TARGETS "
         strSet = "SET ID='" & EscapeSqlText(strNewID) & "' "
         strWhere = "WHERE ID='" & EscapeSqlText(strOldID) & "' "
-        strSQL = strUpd & strSet & strWhere
-        GetRenameTargetSQL = strSQL
+        GetRenameTargetSQL = strUpd & strSet & strWhere
     End Function
 
     '============ M29_SQL.GetUpdateTargetSQL ================================= 7.4.4  15-01-2019 
     Function GetUpdateTargetSQL(ItemIdx As Integer, strID As String) As String
         '----------------------------------------------------- vrsi 7.4.4
-        Dim strSQL As String
         Dim IDX As Integer
         Dim strUpd As String, strSet As String, strWhere As String
         IDX = ItemIdx
@@ -319,8 +302,7 @@ Module M29_SQL
         strUpd = "UPDATE TARGETS "
         strSet = "SET ID='" & EscapeSqlText(TRG.ID(IDX)) & "',VTAB='" & EscapeSqlText(TRG.VTAB(IDX)) & "',MF='" & EscapeSqlText(TRG.MF(IDX)) & "',C='" & EscapeSqlText(TRG.C(IDX)) & "',HF='" & EscapeSqlText(TRG.HF(IDX)) & "',M='" & EscapeSqlText(TRG.M(IDX)) & "',T='" & EscapeSqlText(TRG.T(IDX)) & "',P='" & EscapeSqlText(TRG.P(IDX)) & "',X='" & EscapeSqlText(TRG.X(IDX)) & "',EPS='" & EscapeSqlText(TRG.Eps(IDX)) & "',A='" & EscapeSqlText(TRG.A(IDX)) & "',HTC='" & EscapeSqlText(TRG.HTC(IDX)) & "',Q='" & EscapeSqlText(TRG.Q(IDX)) & "',RE='" & EscapeSqlText(TRG.Re(IDX)) & "',QMIN='" & EscapeSqlText(TRG.QMIN(IDX)) & "',DELIM='" & EscapeSqlText(TRG.Delim(IDX)) & "',PREF=" & TRG.PREF(IDX) & ",MSRD='" & EscapeSqlText(TRG.Msrd(IDX)) & "',CALC='" & EscapeSqlText(TRG.CALC(IDX)) & "',ERR='" & EscapeSqlText(TRG.AbsErr(IDX)) & "',DELIM2='" & EscapeSqlText(TRG.DELIM2(IDX)) & "',PREF2=" & TRG.PREF2(IDX) & ", CSV='" & EscapeSqlText(TRG.CSV(IDX)) & "' "
         strWhere = "WHERE ID='" & EscapeSqlText(strID) & "' "        '---------------------------------------------------------------------- vrsi 7.4.4
-        strSQL = strUpd & strSet & strWhere
-        GetUpdateTargetSQL = strSQL
+        GetUpdateTargetSQL = strUpd & strSet & strWhere
     End Function
 
     '------------  M29_SQL.GetStrapUnits_SQL --------------------------  ver. 11.3.6  09-06-2021  ----------------------
@@ -518,13 +500,11 @@ Module M29_SQL
     '============ M29_SQL.GetCompSumXSQL ===================================== 9.9.2  15-02-2019 
     Function GetCompSumXSQL(strCCounter As String) As String
         '-------------------------------------------------------------------- vrsi 9.9.2
-        Dim strSQL As String
         Dim strElem As String, strMix As String
         If strCCounter = "" Then strCCounter = "NULL"
         strElem = "SELECT SUM(E.ATOMS) AS SUMA FROM CHEMCOMP CC,ELEM E WHERE CC.COUNT=E.IDX AND CC.TYPE>=0 AND CC.COUNT=" & strCCounter & " HAVING NOT SUM(E.ATOMS) IS NULL "
         strMix = "SELECT SUM(M.FRACT) AS SUMA FROM CHEMCOMP CC,MIX M WHERE CC.COUNT=M.IDX AND CC.TYPE <0 AND M.IDX=" & strCCounter & " HAVING NOT SUM(M.FRACT) IS NULL "
-        strSQL = strElem & "UNION " & strMix
-        GetCompSumXSQL = strSQL
+        GetCompSumXSQL = strElem & "UNION " & strMix
     End Function
 
     '============ M29_SQL.GetAllCompMWsSQL =================================== 9.2.2  21-01-2020 
@@ -545,23 +525,19 @@ Module M29_SQL
     '============ M29_SQL.GetCompMwSQL ======================================= 2.7.8  11-04-2020 
     Function GetCompMwSQL(strCCounter As String) As String
         '-------------------------------------------------------------------- vrsi 2.7.8 + 9.8.6
-        Dim strSQL As String
         Dim strElem As String, strMix As String, strOil As String
         If strCCounter = "" Then strCCounter = "NULL"
         strMix = "SELECT SUM(M.FRACT*E.ATOMS*CE.AW) AS MW FROM CHEMCOMP CC,ELEM E, CHEMELEM CE, MIX M WHERE E.IDX2=CE.COUNT AND M.IDX2=E.IDX AND CC.COUNT=M.IDX AND CC.TYPE <0 AND CC.COUNT=" & strCCounter & " HAVING NOT SUM(M.FRACT*E.ATOMS*CE.AW) IS NULL "
         strElem = "SELECT SUM(E.ATOMS*CE.AW) AS MW FROM CHEMCOMP CC,ELEM E, CHEMELEM CE WHERE E.IDX2=CE.COUNT AND CC.COUNT=E.IDX AND CC.TYPE=0 AND CC.COUNT=" & strCCounter & " HAVING NOT SUM(E.ATOMS*CE.AW) IS NULL "
         strOil = "SELECT 100 AS MW FROM CHEMCOMP CC,ELEM E, CHEMELEM CE WHERE E.IDX2=CE.COUNT AND CC.COUNT=E.IDX AND CC.TYPE>0 AND CC.COUNT=" & strCCounter & " HAVING NOT SUM(E.ATOMS/CE.AW) IS NULL "
-        strSQL = strMix & "UNION ALL " & strElem & "UNION ALL " & strOil
-        GetCompMwSQL = strSQL
+        GetCompMwSQL = strMix & "UNION ALL " & strElem & "UNION ALL " & strOil
     End Function
 
     '============ M29_SQL.GetCurrentMwSQL ==================================== 9.8.7  06-04-2021 
     Function GetCurrentMwSQL(strCCounter As String) As String
         '-------------------------------------------------------------------- vrsi 9.8.7
-        Dim strSQL As String
         If strCCounter = "" Then strCCounter = "NULL"
-        strSQL = "SELECT CC.MW FROM CHEMCOMP CC WHERE CC.COUNT=" & strCCounter & " "
-        GetCurrentMwSQL = strSQL
+        GetCurrentMwSQL = "SELECT CC.MW FROM CHEMCOMP CC WHERE CC.COUNT=" & strCCounter & " "
     End Function
 
     '============ M29_SQL.GetAllCompFHeatsSQL ================================ 9.2.2  21-01-2020 
@@ -687,9 +663,7 @@ Module M29_SQL
     '============ M29_SQL.GetVariantList_SQL ================================= 7.4.4  23-01-2017 
     Function GetVariantList_SQL() As String
         '----------------------------------------------------- vrsi 2.7.8
-        Dim strSQL As String
-        strSQL = "SELECT DISTINCT VID,VDESC,VPARAM FROM VARIANTS ORDER BY VID "
-        GetVariantList_SQL = strSQL
+        GetVariantList_SQL = "SELECT DISTINCT VID,VDESC,VPARAM FROM VARIANTS ORDER BY VID "
     End Function
 
     '============ M29_SQL.GetVari2Contents_SQL =============================== 7.4.4  23-01-2017 

@@ -1,7 +1,6 @@
 Namespace Torlafen.Net
 Module M31_SQL3
     Function GetHist2TrendSQL(DTM1 As Date, DTM2 As Date, QTP As String, QID As Integer, CID As Integer, Optional QLimit As Double = 0) As String
-        Dim SQL As String
         Dim SQL1 As String
         Dim SQL21 As String
         Dim SQL22 As String
@@ -22,8 +21,7 @@ Module M31_SQL3
         End If
         'order by selected
         SQL3 = "ORDER BY H2.DTM,H.QID,H.CID "
-        SQL = SQL1 & SQL23 & SQL3
-        Return SQL
+        Return SQL1 & SQL23 & SQL3
     End Function
     Function GetHist2FromWhereTrendSQL(QTP As String, QID As Integer, CID As Integer, DTM1 As Date, DTM2 As Date) As String
         Dim SQL As String
@@ -39,7 +37,6 @@ Module M31_SQL3
         Return SQL & SQL2
     End Function
     Function GetHist2ExcelSQL(DTM1 As Date, DTM2 As Date, QTP As String, QID As Integer, CID As Integer, Optional QLimit As Double = 0) As String
-        Dim SQL As String
         Dim SQL1 As String
         Dim SQL21 As String
         Dim SQL22 As String
@@ -62,8 +59,7 @@ Module M31_SQL3
         End If
         'order by selected
         SQL3 = "ORDER BY H2.DTM,H.QID,H.CID "
-        SQL = SQL1 & SQL23 & SQL3
-        Return SQL
+        Return SQL1 & SQL23 & SQL3
     End Function
     Function GetHist2FromWhereExcelSQL(QTP As String, QID As Integer, CID As Integer, DTM1 As Date, DTM2 As Date) As String
         Dim SQL As String
@@ -81,14 +77,12 @@ Module M31_SQL3
         Return SQL & SQL2
     End Function
     Function GetHistTabArraySQL(ByVal TaskIdx As Integer, Optional ByVal Cols As String = "") As String
-        Dim SQL As String
         Dim SQL2 As String
         SQL2 = GetWhereTask("", TaskIdx)
         If Cols = "" Then
             Cols = "[COUNT],QTP,QID,QNM,CID,CNM,TID"
         End If
-        SQL = "SELECT " & Cols & " FROM " & HTab("HIST") & " " & SQL2
-        Return SQL
+        Return "SELECT " & Cols & " FROM " & HTab("HIST") & " " & SQL2
     End Function
     Function GetHistNTabArraySQL(TaskIdx As Integer, HistTabN As String, Cols As String) As String
         Dim SQL As String, SQL2 As String, SQL3 As String
@@ -98,27 +92,19 @@ Module M31_SQL3
         Return SQL
     End Function
     Function GetHist1TasksSQL(Optional ByVal Cols As String = "") As String
-        Dim SQL As String
         If Cols = "" Then
             Cols = "TASKNM,TASKDSC,TASKPRFX"
         End If
-        SQL = "SELECT " & Cols & " FROM " & HTab("HIST1") & " "
-        Return SQL
+        Return "SELECT " & Cols & " FROM " & HTab("HIST1") & " "
     End Function
     Function GetHist1TaskCounterSQL(TaskName As String) As String
-        Dim SQL As String
-        SQL = "SELECT [COUNT] FROM " & HTab("HIST1") & " WHERE TASKNM='" & SqlStr(TaskName) & "' "
-        Return SQL
+        Return "SELECT [COUNT] FROM " & HTab("HIST1") & " WHERE TASKNM='" & SqlStr(TaskName) & "' "
     End Function
     Function GetDeleteHistTaskSQL(ByVal TaskIdx As Integer) As String
-        Dim SQL As String
-        SQL = "DELETE FROM " & HTab("HIST") & " WHERE TID=" & TaskIdx & " "
-        Return SQL
+        Return "DELETE FROM " & HTab("HIST") & " WHERE TID=" & TaskIdx & " "
     End Function
     Function GetDeleteHist1TaskSQL(ByVal TaskName As String) As String
-        Dim SQL As String
-        SQL = "DELETE FROM " & HTab("HIST1") & " WHERE TASKNM='" & SqlStr(TaskName) & "' "
-        Return SQL
+        Return "DELETE FROM " & HTab("HIST1") & " WHERE TASKNM='" & SqlStr(TaskName) & "' "
     End Function
     Function GetDeleteHistNTaskSQL(TaskIdx As Integer, HistTabN As String) As String
         Dim SQL As String
@@ -420,7 +406,6 @@ Module M31_SQL3
         Return SQL
     End Function
     Function GetUpdateHist2SQL(ByVal Idx As Integer, DTM1 As Date, QUT As String, ByVal MTp As String, MTag As String, MVal As Object, rval As Object, AErr As Object) As String
-        Dim SQL As String
         Dim SQL2 As String
         Dim SQL3 As String
         Dim SQL4 As String
@@ -448,8 +433,7 @@ Module M31_SQL3
         SQL2 = "UPDATE " & HTab("HIST2") & " "
         SQL3 = "SET QUT='" & SqlStr(QUT) & "',MTP='" & SqlStr(MTp) & "',MTAG='" & SqlStr(MTag) & "',MVAL=" & SQL4 & ",RVAL=" & SQL5 & ",MERR=" & SQL6 & " "
         SQL4 = "WHERE DTM=" + TimeFrom & " AND CD=" & BDT.BalStep & " AND IDX=" & Idx & " "
-        SQL = SQL2 & SQL3 & SQL4
-        Return SQL
+        Return SQL2 & SQL3 & SQL4
     End Function
 
     Function GetUpdateHist2VariSQL(ByVal VID As Integer) As String
@@ -461,7 +445,6 @@ Module M31_SQL3
         Return SQL
     End Function
     Function GetUpdateHist3SQL(ByVal Idx As Integer, ByVal DTM1 As Date, ByVal SComm As String) As String
-        Dim SQL As String
         Dim SQL2 As String
         Dim SQL3 As String
         Dim SQL4 As String
@@ -470,11 +453,9 @@ Module M31_SQL3
         SQL2 = "UPDATE " & HTab("HIST3") & " "
         SQL4 = "SET COMM='" & SqlStr(SComm) & "' "
         SQL3 = "WHERE DTM=" + TimeFrom & " AND CD=" & BDT.BalStep & " AND IDX=" & Idx & " "
-        SQL = SQL2 & SQL4 & SQL3
-        Return SQL
+        Return SQL2 & SQL4 & SQL3
     End Function
     Function GetUpdateHist4SQL(ByVal Idx As Integer, DTM1 As Date, ByRef Values() As String) As String
-        Dim SQL As String
         Dim SQL2 As String
         Dim SQL3 As String
         Dim SQL4 As String
@@ -509,8 +490,7 @@ Module M31_SQL3
             "TXT4=" & Values(13) & "," & _
             "TXT5=" & Values(14) & " "
         SQL4 = "WHERE DTM=" + TimeFrom & " AND CD=" & BDT.BalStep & " AND IDX=" & Idx & " "
-        SQL = SQL2 & SQL3 & SQL4
-        Return SQL
+        Return SQL2 & SQL3 & SQL4
     End Function
     Function GetInsertHistSQL(ByVal QTP As String, ByVal QID As Integer, QNM As String, ByVal CID As Integer, CNM As String) As String
         Dim SQL As String
@@ -526,7 +506,6 @@ Module M31_SQL3
         Return SQL
     End Function
     Function GetInsertHist1SQL(ByVal TaskName As String, TaskDesc As String, ByVal TaskPref As String) As String
-        Dim SQL As String
         Dim SQL2 As String
         Dim SQL4 As String
         Dim UsrName As String
@@ -537,8 +516,7 @@ Module M31_SQL3
         Dim BDT2 As String = SlashRemoving(WRK.Path)
         SQL2 = "TASKNM,TASKDSC,TASKPRFX,USR,DTM,BDT"
         SQL4 = "'" & SqlStr(TaskName) & "','" & SqlStr(TaskDesc) & "','" & SqlStr(TaskPref) & "','" & SqlStr(UsrName) & "'," + TimeFrom + ",'" & SqlStr(BDT2) & "'"
-        SQL = "INSERT INTO " & HTab("HIST1") & " (" & SQL2 & ") VALUES(" & SQL4 & ")"
-        Return SQL
+        Return "INSERT INTO " & HTab("HIST1") & " (" & SQL2 & ") VALUES(" & SQL4 & ")"
     End Function
     Function GetInsertHist2SQL(ByVal Idx As Integer, ByVal DTM1 As Date, ByVal QUT As String, ByVal MTp As String, ByVal MTag As String,
                                ByVal MVal As Object, ByVal rval As Object, ByVal AErr As Object) As String
@@ -573,18 +551,15 @@ Module M31_SQL3
         Return SQL
     End Function
     Function GetInsertHist3SQL(ByVal Idx As Integer, ByVal DTM1 As Date, ByVal SComm As String) As String
-        Dim SQL As String
         Dim SQL2 As String
         Dim SQL3 As String
         Dim TimeFrom As String
         TimeFrom = GetHistDateTimeStr(DTM1)
         SQL2 = GetHist3Cols()
         SQL3 = Idx & "," & TimeFrom & "," & BDT.BalStep & ",'" & SqlStr(SComm) & "'"
-        SQL = "INSERT INTO " & HTab("HIST3") & " (" & SQL2 & ") VALUES(" & SQL3 & ")"
-        Return SQL
+        Return "INSERT INTO " & HTab("HIST3") & " (" & SQL2 & ") VALUES(" & SQL3 & ")"
     End Function
     Function GetInsertHist4SQL(ByVal Idx As Integer, ByVal DTM1 As Date, ByRef Values() As String) As String
-        Dim SQL As String
         Dim SQL2 As String
         Dim SQL4 As String
         Dim J As Integer
@@ -614,17 +589,14 @@ Module M31_SQL3
             Values(8) & "," & Values(9) & "," &
             Values(10) & "," & Values(11) & "," &
             Values(12) & "," & Values(13) & "," & Values(14) & " "
-        SQL = "INSERT INTO " & HTab("HIST4") & " (" & SQL4 & ") VALUES(" & SQL2 & ")"
-        Return SQL
+        Return "INSERT INTO " & HTab("HIST4") & " (" & SQL4 & ") VALUES(" & SQL2 & ")"
     End Function
     Function GetHistVarCounterSQL(QTP As String, ByVal QID As Integer, ByVal CID As Integer) As String
-        Dim SQL As String
         Dim SQLTask As String
         HDB.TaskIdx = 0
         HDB.TaskIdx = GetHistTaskCounter(WRK.JustName, "", "", False)
         SQLTask = GetWhatTask("", HDB.TaskIdx)
-        SQL = "SELECT TOP 1 [COUNT] FROM " & HTab("HIST") & " WHERE " & SQLTask & "QTP='" & SqlStr(QTP) & "' AND QID=" & QID & " AND CID=" & CID & " "
-        Return SQL
+        Return "SELECT TOP 1 [COUNT] FROM " & HTab("HIST") & " WHERE " & SQLTask & "QTP='" & SqlStr(QTP) & "' AND QID=" & QID & " AND CID=" & CID & " "
     End Function
     Function GetHist2FromWhereSQL(QTP As String, ByVal QID As Integer, CID As Integer, ByVal DTM1 As Date) As String
         Dim SQL As String
@@ -790,19 +762,13 @@ Module M31_SQL3
     End Function
 
     Function GetHistCols() As String
-        Dim Str As String
-        Str = "QTP,QID,QNM,CID,CNM"
-        Return Str
+        Return "QTP,QID,QNM,CID,CNM"
     End Function
     Function GetHist2Cols() As String
-        Dim Str As String
-        Str = "IDX,DTM,CD,QUT,MTP,MTAG,MVAL,RVAL,MERR"
-        Return Str
+        Return "IDX,DTM,CD,QUT,MTP,MTAG,MVAL,RVAL,MERR"
     End Function
     Function GetHist3Cols() As String
-        Dim Str As String
-        Str = "IDX,DTM,CD,COMM"
-        Return Str
+        Return "IDX,DTM,CD,COMM"
     End Function
     Function GetHist4Cols() As String
         Dim Str As String
@@ -812,9 +778,7 @@ Module M31_SQL3
     End Function
 
     Function GetHist5Cols() As String
-        Dim Str As String
-        Str = "IDX,DTM,USR,QUT,MTP,MVAL,MERR,COMM,DTM2,USR2,NUM "
-        Return Str
+        Return "IDX,DTM,USR,QUT,MTP,MVAL,MERR,COMM,DTM2,USR2,NUM "
     End Function
 
     Private Function SqlStr(ByVal Value As String) As String

@@ -90,9 +90,7 @@ Partial Module M38_Units
     ''' Wetness shares the concentration list, so both index the same codes.
     ''' </summary>
     Public Function WetnUnits(ByVal i As Integer) As String
-        Dim Sm As String
-        Sm = ConcUnits(i)
-        Return Sm
+        Return ConcUnits(i)
     End Function
 
     Public Function TempUnits(ByVal i As Integer) As String
@@ -201,15 +199,11 @@ Partial Module M38_Units
     ''' Energy shares the heat unit list and index numbers.
     ''' </summary>
     Public Function EnerUnits(ByVal i As Integer) As String
-        Dim Sm As String
-        Sm = HeatUnits(i)
-        Return Sm
+        Return HeatUnits(i)
     End Function
 
     Public Function GetEnerDesc(ByVal TheUnit As String) As String
-        Dim desc As String
-        desc = GetHeatDesc(TheUnit)
-        Return desc
+        Return GetHeatDesc(TheUnit)
     End Function
 
     Public Function SpenUnits(ByVal i As Integer) As String
@@ -261,9 +255,7 @@ Partial Module M38_Units
     ''' Roughness shares the length unit list and index numbers.
     ''' </summary>
     Public Function RoughUnits(ByVal i As Integer) As String
-        Dim Sm As String
-        Sm = LengUnits(i)
-        Return Sm
+        Return LengUnits(i)
     End Function
 
     Public Function DensUnits(ByVal i As Integer) As String

@@ -94,7 +94,7 @@ Module M52_ExcelXML
 
                     If aaFrm(i)(k + 1) = "@" OrElse strCellVal = "" Then
                         strTmpCells += strXMLcellT2.Replace("<#MYVAL>", strCellVal)
-                    ElseIf CStr(aaFrm(i)(k + 1)) Like "yyyy*" AndAlso strCellVal <> "" Then
+                    ElseIf aaFrm(i)(k + 1) Like "yyyy*" AndAlso strCellVal <> "" Then
                         ' Only the hour survives, since minutes and seconds are always written as
                         ' 00. For example, 14:37 becomes 14:00.
                         Try
@@ -253,7 +253,7 @@ Module M52_ExcelXML
 
                     If aaFrm(i)(k) = "@" OrElse strCellVal = "" Then
                         strTmpRow1 += strXMLcellT2.Replace("<#MYVAL>", strCellVal)
-                    ElseIf CStr(aaFrm(i)(k)) Like "yyyy*" AndAlso strCellVal <> "" Then
+                    ElseIf aaFrm(i)(k) Like "yyyy*" AndAlso strCellVal <> "" Then
                         ' An unparseable date in a date-formatted column falls back to a plain
                         ' text cell instead of stopping the export.
                         Try
@@ -817,7 +817,7 @@ Module M52_ExcelXML
         Dim strReturn As String
         If strFrm = "@" OrElse strVal = "" Then
             strReturn = GetXMLCellT1Template.Replace("<#MYVAL>", strVal)
-        ElseIf CStr(strFrm) Like "yyyy*" AndAlso strVal <> "" Then
+        ElseIf strFrm Like "yyyy*" AndAlso strVal <> "" Then
             Try
                 strVal = CDate(strVal).ToString("yyyy-MM-ddTHH:00:00.000")
                 strReturn = GetXMLCellD2Template.Replace("<#MYVAL>", strVal)
@@ -843,7 +843,7 @@ Module M52_ExcelXML
         Dim strReturn As String
         If strFrm = "@" OrElse strVal = "" Then
             strReturn = GetXMLCellT2Template.Replace("<#MYVAL>", strVal)
-        ElseIf CStr(strFrm) Like "yyyy*" AndAlso strVal <> "" Then
+        ElseIf strFrm Like "yyyy*" AndAlso strVal <> "" Then
             Try
                 strVal = CDate(strVal).ToString("yyyy-MM-ddTHH:00:00.000")
                 strReturn = GetXMLCellD2Template.Replace("<#MYVAL>", strVal)

@@ -93,7 +93,7 @@ Partial Module M50_Excel
     Call objWkb.Application.Workbooks.Open(FullName, intLinks)
 
     ' True only when Open raised no error, since Err is read right after the call.
-    IsWBookOpen = CBool(Err.Number = 0)
+    IsWBookOpen = (Err.Number = 0)
 
     On Error Resume Next
 
@@ -105,7 +105,7 @@ Partial Module M50_Excel
     ' Opens read-only. On failure the assignment is skipped and objNew keeps its prior value.
     objNew = objWkb.Application.Workbooks.Open(FullName, intLinks, True)
 
-    IsWBookOpen2 = CBool(Err.Number = 0)
+    IsWBookOpen2 = (Err.Number = 0)
 
     On Error Resume Next
 
@@ -117,7 +117,7 @@ Partial Module M50_Excel
     ' Same as IsWBookOpen2, but the workbook is not opened read-only.
     objNew = objWkb.Application.Workbooks.Open(FullName, intLinks, False)
 
-    IsWBookOpen3 = CBool(Err.Number = 0)
+    IsWBookOpen3 = (Err.Number = 0)
 
     On Error Resume Next
 

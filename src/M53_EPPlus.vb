@@ -514,7 +514,7 @@ Module M53_EPPlus
         Dim posledniRadek As Integer = ws.Dimension.End.Row
 
         For radek As Integer = 2 To posledniRadek   ' zacatek od 2, pokud 1 je hlavicka 
-            Dim bunka = TryCast(ws.Cells(radek, 1).Value, Object)   ' Value nemusi byt cislo
+            Dim bunka = ws.Cells(radek, 1).Value   ' Value nemusi byt cislo
 
             If bunka Is Nothing Then
                 Console.WriteLine($"Řádek {radek}: NULL")

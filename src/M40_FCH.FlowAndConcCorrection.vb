@@ -457,7 +457,7 @@ L0:
             End If
         Else
             'get MW of mixture
-            NPos = CInt(UBound(Comp2D)) + 1 '1 more for total value
+            NPos = UBound(Comp2D) + 1 '1 more for total value
             ReDim IsNotDef(NPos), WConc2(NPos), WMW(NPos)
             For i = 1 To NPos
                 CodeC_S = Comp2D(i - 1, 0)

@@ -106,7 +106,7 @@ Partial Module M58_History
             For i = 1 To BDT.Node.n
                 ' Only nodes for which FirstNonEnStrm returns a positive position get imbalance
                 ' rows, two each (CID 1 and 2).
-                Dim stPos As Integer = FirstNonEnStrm(CInt(i), 0)
+                Dim stPos As Integer = FirstNonEnStrm(i, 0)
                 If stPos > 0 Then
                     EnhanceH2(tabImbal, i, BDT.Node.ID(i), 1, "", k, HistArr)
                     EnhanceH2(tabImbal, i, BDT.Node.ID(i), 2, "", k, HistArr)

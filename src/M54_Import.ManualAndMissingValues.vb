@@ -137,13 +137,11 @@ Partial Module M54_Import
                   SaveHistVRec(False, BegDtm, Str)
             End Select
             '................................................
-            Dim X As Object = CloneObj(XBDT)
-            BDT = CType(X, TypeBDT)
+            BDT = CType(CloneObj(XBDT), TypeBDT)
          Catch ex As Exception
             ' A row that throws is skipped with a beep; BDT is restored and the next row follows.
             ErrBeep()
-            Dim X As Object = CloneObj(XBDT)
-            BDT = CType(X, TypeBDT)
+            BDT = CType(CloneObj(XBDT), TypeBDT)
          End Try
       Next i
       '...................................................................

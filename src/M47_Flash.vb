@@ -1805,8 +1805,7 @@ Error_Handler:
 	' CompPos - Pozice slozky
 	' VMolT - Molovy objem pri teplote T
 	'OUTPUT GetVOmega - Vomega
-		Dim l As Double = VMolT / (5.7 + 3 * T / CRT.TC(CompPos))
-		GetVOmega = l
+		GetVOmega = VMolT / (5.7 + 3 * T / CRT.TC(CompPos))
 	End Function
 	'===========================================================================
 	Public Function GetVMol(CompPos As Integer, VOmega As Double, T As Double) As Double
@@ -1815,8 +1814,7 @@ Error_Handler:
 	' VOmega - Vomega
 	'OUTPUT
 	' GetVMol - Molovy objem
-		Dim l As Double = VOmega * (5.7 + 3 * T / CRT.TC(CompPos))
-		GetVMol = l
+		GetVMol = VOmega * (5.7 + 3 * T / CRT.TC(CompPos))
 	End Function
 	'===========================================================================
 	Public Function GetDeltaCS(CompPos As Integer, Vomega As Double, ByRef Hvapor25 As Double) As Double

@@ -2074,7 +2074,7 @@ ErrorHandler:
             Exit Sub
         End If
 
-        Dim LogMsg As String = Msg(273, -1) & ": VID=" & VID.ToString.Trim & " " 'Warning, Unsaved record!
+        Dim LogMsg As String = Msg(MsgNum.NoAdd, -1) & ": VID=" & VID.ToString.Trim & " " 'Warning, Unsaved record!
         AppendToFile(RF.LOG, LogMsg) 'log file
         Exit Sub
 
@@ -2111,7 +2111,7 @@ ErrorHandler:
 
         End If
 
-        Dim LogMsg As String = Msg(273, -1) & ": VID=" & VID.ToString & ",QTP=" & QTP & ",QID=" & QID.ToString & ",CID=" & CID.ToString & " " 'Warning, Unsaved record!
+        Dim LogMsg As String = Msg(MsgNum.NoAdd, -1) & ": VID=" & VID.ToString & ",QTP=" & QTP & ",QID=" & QID.ToString & ",CID=" & CID.ToString & " " 'Warning, Unsaved record!
         AppendToFile(RF.LOG, LogMsg) 'log file
         Exit Sub
 

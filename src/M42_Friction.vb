@@ -25,7 +25,7 @@ Module M42_Friction
 
         ' The elevation change between the end nodes is removed from the friction drop using g =
         ' 9.80665. For example, with H1 = 10, H2 = 0 and Dens = 1000, the result is 98066.5 lower.
-        Return PDrop - (H1 - H2) * Dens * 9.80665
+        Return PDrop - (H1 - H2) * Dens * G
 
     End Function
 
@@ -404,7 +404,7 @@ Module M42_Friction
         Om = FricFac1 * Rho1 * w1 * Math.Abs(w1) / D / 2
         ' bb is zero for a level pipe (H1 = H2) or zero velocity. Either case takes the closed
         ' form in the Else branch.
-        bb = CDbl(Math.Sign(w1)) * (Rho1 + Rho2) * 9.80665 * (H2 - H1) / (l) / 2
+        bb = CDbl(Math.Sign(w1)) * (Rho1 + Rho2) * G * (H2 - H1) / (l) / 2
         c1 = 1 - P2 / P1
         ' watch out c1 can not be zero
         dble_2 = (z2 / z1 - 1) 'pipe volumetric expansion

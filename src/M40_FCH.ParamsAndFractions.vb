@@ -735,7 +735,7 @@ L0:
 			' VC = R·TC·ZC/PC with R = 8314.5 J/(kmol·K). For example, TC 500 K, ZC 0.25 and PC
 			' 5e6 Pa give 0.208 m3/kmol. VC is left untouched unless all three values are
 			' positive, and it plays no part in Flagged.
-			If IsGTZero(TC) And IsGTZero(PC) And IsGTZero(ZC) Then VC = 8314.5 * TC * ZC / PC
+			If IsGTZero(TC) And IsGTZero(PC) And IsGTZero(ZC) Then VC = G_R * TC * ZC / PC
 			' At this point VC is given in m3/kmol
 
 			If IsAppDbl(Vect(3), AF) = False Then Flagged = True

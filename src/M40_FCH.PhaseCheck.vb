@@ -88,13 +88,13 @@ ErrorHandler:
 		' Clausius-Clapeyron with R = 8314.5 J/(kmol K), so Hvap is per kmol and P must be
 		' positive. For example, NBP = 373.15 K, Hvap = 4.07E7 and P = 2*P0 give 1/(0.0026799 -
 		' 0.0001416), about 394 K. A zero Hvap returns 0.
-		If IsNonZero(Hvap) Then RecalcBoilingPoint = 1 / (1 / Val - 8314.5 * Math.Log(P / P0) / Hvap)
+		If IsNonZero(Hvap) Then RecalcBoilingPoint = 1 / (1 / Val - G_R * Math.Log(P / P0) / Hvap)
 	End Function
 	' Function is used only for basic SI units.
 	Function RecalcBoilingPressure(ByVal T0 As Double, ByVal P0 As Double, ByVal Hvap0 As Double, ByVal T As Double) As Double
 		' This is the inverse of RecalcBoilingPoint. T0 = 373.15 K, P0 = 101325 Pa, Hvap0 = 4.07E7
 		' and T = 394 K give about 202650 Pa. A zero Hvap0 returns 0.
-		If IsNonZero(Hvap0) Then RecalcBoilingPressure = P0 * Math.Exp(-Hvap0 / 8314.5 * (1 / T - 1 / T0))
+		If IsNonZero(Hvap0) Then RecalcBoilingPressure = P0 * Math.Exp(-Hvap0 / G_R * (1 / T - 1 / T0))
 	End Function
 	Sub CheckStreamPhase(Optional ByVal InputVals As Boolean = False, Optional ByRef vntErrArr As String(,) = Nothing)
 		' Check all streams, which are connected to heat exchangers and nodes,

@@ -1103,7 +1103,7 @@ Error_Handler:
 			Dim AlfaT(BDT.C.n) As Double
 			ReDim V0Omega(BDT.C.n), DeltaV0Omega(BDT.C.n)
 
-			Q = 8314.5
+			Q = G_R
 			RT = Q * T
 	        ALFA = L_Oa
 	        bet00 = L_Ob
@@ -1841,7 +1841,7 @@ Error_Handler:
 			If IsEQZero(pomV_Om) Then GoTo Error_GetDeltaCS
 			' Uses the same 8314.5 factor as Q in kValues. A zero volume or a negative result
 			' returns 0.
-			pomDHvap_Er = (Hvapor25 - 8314.5 * Tpom) / pomV_Om
+			pomDHvap_Er = (Hvapor25 - G_R * Tpom) / pomV_Om
 			If IsLTZero(pomDHvap_Er) Then GoTo Error_GetDeltaCS
 			pomDHvap_Er = pomDHvap_Er / 1000000.0                                             'J/m^3 --> MJ/m^3
 			pomDHvap_Er = RecalcH("J", "CAL", pomDHvap_Er)
@@ -1868,7 +1868,7 @@ Error_GetDeltaCS:
 	    VapH = DeltaCS ^ 2
 		VapH = RecalcH("CAL", "J", VapH) * 1000000.0
 		Vmol = GetVMol(CompPos, Vomega, Temperature) / 1000
-        GetVaporH25 = VapH * Vmol + 8314.5 * Temperature
+        GetVaporH25 = VapH * Vmol + G_R * Temperature
 	End Function
 	'===========================================================================
 	Public Function GetOneCompBoilPoint(StrmPos As Integer, Pin As Double, ByRef ErrNum As Integer) As Double

@@ -150,13 +150,13 @@ Partial Module M50_Excel
       ' Two exact values are markers and never appear as numbers. 8e29 shows a blank and 9e29
       ' shows "N".
       Select Case vntVal
-        Case 8.0E+29
+        Case G_MissValMark
           ' The text format is set before the value, so the marker is stored as text.
           Bunka.NumberFormat = "@"
           Bunka.Value = " "
           Bunka.font.Bold = blnBold
           Bunka.HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignRight 'xlRight
-        Case 9.0E+29
+        Case G_NonmeasMark
           Bunka.NumberFormat = "@"
           Bunka.Value = "N"
           Bunka.font.Bold = blnBold

@@ -1062,12 +1062,12 @@ Module M53_EPPlus
             '  jinak se jedná o hodnotu
             dblCount = CDbl(vntVstup)
             Select Case dblCount
-                Case 8.0E+29
+                Case G_MissValMark
                     .Style.Numberformat.Format = "@"
                     .Value = " "
                     .Style.Font.Bold = blnBold
                     .Style.HorizontalAlignment = ExcelHorizontalAlignment.Right
-                Case 9.0E+29
+                Case G_NonmeasMark
                     .Style.Numberformat.Format = "@"
                     .Value = "N"
                     .Style.Font.Bold = blnBold

@@ -241,7 +241,7 @@ Partial Module M40_FCH
         End If
         ' P/101325 converts Pa to atm, and 0.082053 is R in L·atm/(mol·K), so the result is mol/L.
         ' For example, 101325 Pa at 273.15 K gives about 0.0446.
-        GetIGasDens = P / 101325.0 / 0.082053 / T
+        GetIGasDens = P / 101325.0 / G_GasConst / T
     End Function
     Public Sub RedimAPI(ByVal n As Integer, ByRef utpAPI As TypeAPI)
         ' Resets the count to 0 and clears every array. Each array spans 0..n, with components at

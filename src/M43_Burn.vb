@@ -486,7 +486,7 @@ L0:
     ''' </summary>
     Public Function IsFuelCompositOK(ByRef strElems() As String) As Boolean
 
-        Dim strKey As Integer
+        Dim intKey As Integer
         Dim blnMissing As Boolean
 
         If Not (IsArrayOK(G_FuelElems)) Then Return False
@@ -494,8 +494,8 @@ L0:
         If strElems(0) = "" Then Return False
 
         For I As Integer = 0 To UBound(strElems)
-            strKey = GetVarVectorIdx(0, strElems(I), G_FuelElems)
-            If strKey < 0 Then
+            intKey = GetVarVectorIdx(0, strElems(I), G_FuelElems)
+            If intKey < 0 Then
                 blnMissing = True
                 Exit For
             End If
@@ -515,7 +515,7 @@ L0:
                                 dblAW() As Double,
                                 ByRef dblFG() As Double)
 
-        Dim strKey As Integer
+        Dim intKey As Integer
 
         Dim TableComp As Boolean
         Dim strCName As String
@@ -531,12 +531,12 @@ L0:
         TableComp = (iCT > 0)
 
         For I As Integer = 0 To UBound(strElems)
-            strKey = GetVarVectorIdx(0, strElems(I), G_FuelElems)
+            intKey = GetVarVectorIdx(0, strElems(I), G_FuelElems)
 
 
             If Not TableComp Then
 
-                Select Case strKey
+                Select Case intKey
                     Case 0  ' O
                         ' Each O atom cuts the O2 demand by half a molecule. Example: C2H6O needs
                         ' 2 + 1.5 - 0.5 = 3.
@@ -567,7 +567,7 @@ L0:
                 End Select
 
             Else
-                Select Case strKey
+                Select Case intKey
                     Case 0  ' O
                         dblFG(0) = dblFG(0) - 0.5 * dblFract(I) / dblAW(I)
                     Case 1  ' C -> CO2
@@ -593,7 +593,7 @@ L0:
                         dblFG(9) = 0.0 * dblFract(I) / dblAW(I)
                     Case 10
                         dblFG(10) = 0.0 * dblFract(I) / dblAW(I)
-                End Select 'strKey
+                End Select 'intKey
             End If
 
         Next I

@@ -685,7 +685,7 @@ Rif:
 
                 ' Unlike the String overload, DBNull values are stored unchanged.
                 AnyValue = DatRw
-                Arr2D(r, c) = CObj(AnyValue)
+                Arr2D(r, c) = AnyValue
 
             Next
 

@@ -657,7 +657,6 @@ Rif:
         Dim DtV As DataView
         Dim DatRwV As DataRowView
         Dim DatRw As Object
-        Dim AnyValue As Object
 
 
         On Error GoTo Rif
@@ -684,8 +683,7 @@ Rif:
                 DatRw = DatRwV.Row(c)
 
                 ' Unlike the String overload, DBNull values are stored unchanged.
-                AnyValue = DatRw
-                Arr2D(r, c) = AnyValue
+                Arr2D(r, c) = DatRw
 
             Next
 

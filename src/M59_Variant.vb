@@ -3009,8 +3009,7 @@ ErrorHandler:
 
         Catch ex As Exception
             ' An exception ends the loop; variables after the failing one are not stored.
-            Dim mm As String = ex.Message
-            MessageBox.Show(mm, "SaveVariRates: " & VarTP)
+            MessageBox.Show(ex.Message, "SaveVariRates: " & VarTP)
         End Try
 
     End Sub
@@ -3091,8 +3090,7 @@ ErrorHandler:
 
 
         Catch ex As Exception
-            Dim mm As String = ex.Message
-            MessageBox.Show(mm, "SaveVariConc: C")
+            MessageBox.Show(ex.Message, "SaveVariConc: C")
         End Try
 
     End Sub

@@ -37,7 +37,7 @@ Partial Module M50_Excel
 
         If IsNothing(vntArr2D) Then GoTo ErrorExit
 
-        Call MessBar(Frm, Msg(1519, -1), 4) : If Not IsReportKilled(Frm, ".XLS") Then GoTo ErrorExit
+        Call MessBar(Frm, Msg(1519, -1), MessBarType.Regular) : If Not IsReportKilled(Frm, ".XLS") Then GoTo ErrorExit
         If Not IsExcelCreated(appExcel, "EmptySheet") Then
             Call CloseObject(appExcel)
             GoTo ErrorExit
@@ -267,7 +267,7 @@ ErrorExit:
         Call CursorDefault2Current()
 
         If Err.Number <> 0 Then Call ShowErrorVBW("CorrelationsToExcel2", "")
-        Call MessBar(Frm, "", 4)
+        Call MessBar(Frm, "", MessBarType.Regular)
 
         If IsNothing(appExcel) Then Exit Sub
         Exit Sub

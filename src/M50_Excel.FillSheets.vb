@@ -203,7 +203,7 @@ L0:
         HST.LastDate = DateAdd("d", 1, HST.LastDate)
         HST.LastDate = GetBegDtm(HST.LastDate)
 
-        MessBar(frmHist3, Msg(161, -1), 4)
+        MessBar(frmHist3, Msg(161, -1), MessBarType.Regular)
         If HST.GrpIdx = 0 Then
             HistToExcel2(TM, HST.LastDate, arr, arr2)
         Else

@@ -358,7 +358,7 @@ On Error GoTo Err1
             xSheet(ii) = vSheet(ii)                         '1.vysl.tab
         End If
     Next
-    MessBar(Frm, "Writing to HTML file", 4)
+    MessBar(Frm, "Writing to HTML file", MessBarType.Regular)
 
     ' A failed removal only beeps. Writing still goes ahead.
     If Not IsReportKilled(Frm, ".HTML") Then ErrBeep()
@@ -422,7 +422,7 @@ On Error GoTo Err1
 ' Normal completion also falls through this label, so the cleanup always runs.
 Err1:
     CursorDefault2Current()
-    MessBar(Frm, "", 4)
+    MessBar(Frm, "", MessBarType.Regular)
 
     If Err.Number <> 0 Then ShowErrorVBW("SaveHTMLPages", "")    'show error in MsgBox
 
@@ -590,7 +590,7 @@ Function HasExcelViewer(Optional ByVal ExcExtension As String = ".XLSX") As Bool
         Dim strExt As String = Path.GetExtension(G_Exc.NameXLS)     'only name xls(m)
         ' If the old report cannot be removed, nothing is exported.
         If Not IsReportKilled(Frm, strExt) Then Exit Sub
-        MessBar(Frm, Msg(1519, -1), 4)
+        MessBar(Frm, Msg(1519, -1), MessBarType.Regular)
 
 
         Select Case strExt     '.XLS .XLSX .XML .HTML
@@ -607,7 +607,7 @@ Function HasExcelViewer(Optional ByVal ExcExtension As String = ".XLSX") As Bool
                 ErrBeep()
         End Select
 
-        MessBar(Frm, "", 4)
+        MessBar(Frm, "", MessBarType.Regular)
     End Sub
 
 End Module

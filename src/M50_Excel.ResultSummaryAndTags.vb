@@ -379,7 +379,7 @@ Partial Module M50_Excel
             ' A True result means the error has already been shown and the message bar updated.
             Dim MsgTxt As String = Msg(802, -1)
             ShowError(MsgTxt, GetTaskCapt(False, True))
-            MessBar(Frm, "", 4)
+            MessBar(Frm, "", MessBarType.Regular)
             IsExcelNothing = True
         Else
             IsExcelNothing = False

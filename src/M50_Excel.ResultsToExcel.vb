@@ -153,7 +153,7 @@ Dim ARf() As Integer
 
    Call CursorWait2Current()              ' The next code lines cause delay
 
-   Call MessBar(Frm, Msg(161, -1), 4)
+   Call MessBar(Frm, Msg(161, -1), MessBarType.Regular)
    ReDim SumArr(-1, -1)
 
    ' With blnSaveSheet True, ResultsToExcel2 writes the workbook itself in its Finally block.

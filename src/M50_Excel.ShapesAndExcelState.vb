@@ -258,7 +258,7 @@ ErrorHandling:
         G_Exc.JustNameXLS = Fajl0
         ErrBeep()
         CursorDefault2Current()
-        MessBar(Frm, "", 4)
+        MessBar(Frm, "", MessBarType.Regular)
         Return False
 
     End Function

@@ -607,7 +607,7 @@ L0:
 		Call SaveBookAs(G_Wkb, strPath & FileName & ".XLS", Excel.XlFileFormat.xlExcel8, "", "")
 		G_Wkb.Application.DisplayAlerts = True
 
-        Call MessBar(frmGUI, "", 4)
+        Call MessBar(frmGUI, "", MessBarType.Regular)
 
         Call CursorDefault2Current()
 		

@@ -851,7 +851,7 @@ Module M53_EPPlus
                 Sheet.Column(1).Width = CInt(Sheet.Column(2).Width / 4)
                 '
                 strMsg = "Calculating yields for " & ObsahMakrouzlu
-                Call MessBar(G_CurForm, strMsg, 4)
+                Call MessBar(G_CurForm, strMsg, MessBarType.Regular)
                 Dim arrNod() As String = New String() {}
                 ' Only nodes whose list can be built get a table; the other sheets stay empty.
                 If (VytvorSeznamUzlu(ObsahMakrouzlu, arrNod)) Then
@@ -1283,7 +1283,7 @@ Module M53_EPPlus
                 ' Missing sheet names or missing data leave an empty workbook, and that workbook
                 ' is still saved.
                 If vSheet Is Nothing OrElse Not IsArrayOK(vaArr2D) Then Exit Try
-                Call MessBar(Frm, Msg(1519, -1), 4)
+                Call MessBar(Frm, Msg(1519, -1), MessBarType.Regular)
                 LastSheet = vSheet.GetUpperBound(0)
                 ReDim Preserve vTitle(LastSheet)
                 ReDim Preserve vaArr2D(LastSheet)
@@ -1457,7 +1457,7 @@ Module M53_EPPlus
                     End If
                 Next
                 '
-                Call MessBar(Frm, "", 4)
+                Call MessBar(Frm, "", MessBarType.Regular)
                 CursorDefault2Current()
                 ' The viewer opens only on this path. After an error the package is disposed and
                 ' the file is not opened.
@@ -1466,7 +1466,7 @@ Module M53_EPPlus
 
                 Call StartExcelViewer(G_Exc.FullNameXLSX, ".XLSX")
             Catch ex As Exception
-                Call MessBar(Frm, "", 4)
+                Call MessBar(Frm, "", MessBarType.Regular)
                 ShowErrorNET("SaveSheetsEPPlus", ex, "")
                 package.Dispose()
             Finally
@@ -1541,7 +1541,7 @@ Module M53_EPPlus
             ClearExcelPackage(package)  ' Empty all sheets
             Dim Sheet As ExcelWorksheet = package.Workbook.Worksheets.Add(strSheet)
             Try
-                Call MessBar(Frm, Msg(1519, -1), 4)
+                Call MessBar(Frm, Msg(1519, -1), MessBarType.Regular)
                 Dim R2w As Integer = 15     ' Row height
                 Dim arr2Dt(,) As String = vntArr2D
                 Dim inColC As Integer = UBound(arr2Dt) + 2
@@ -1752,7 +1752,7 @@ Module M53_EPPlus
             Catch ex As Exception
                 ShowErrorNET("CorrelationsToEPPlus", ex, "")
             Finally
-                Call MessBar(Frm, "", 4)
+                Call MessBar(Frm, "", MessBarType.Regular)
                 CursorDefault2Current()
                 If Not IsEPPlusClosed(G_Exc.FullNameXLSX, True) Then
                 End If
@@ -2335,7 +2335,7 @@ Module M53_EPPlus
 
         Call ProcessTempEPPlus(TheCount)
         ' Clean the APP after processing
-        Call MessBar(G_CurForm, "", 4)
+        Call MessBar(G_CurForm, "", MessBarType.Regular)
         Call RefreshForm(G_CurForm)
         ErrGroupSave()     ' If there was an error, then save it
 
@@ -2401,7 +2401,7 @@ Module M53_EPPlus
 
                     strTemplate = G_GroupName(HelpC) & ".XLSX"
                     G_Template = G_GroupName(HelpC)
-                    Call MessBar(G_CurForm, Msg(1927, -1) & " " & strTemplate & " ...", 4)
+                    Call MessBar(G_CurForm, Msg(1927, -1) & " " & strTemplate & " ...", MessBarType.Regular)
                     NewRepName = Path.GetFileNameWithoutExtension(G_GroupName(HelpC))  ' New report name
                     ReportFN = G_PathToXltAct & strTemplate.ToUpper
                     Dim BlnIsRealXls As Boolean = IsRealXls(ReportFN)
@@ -2462,7 +2462,7 @@ Module M53_EPPlus
                     GC.Collect() : GC.WaitForPendingFinalizers() : GC.Collect()
                 End If
             Next HelpA
-            Call MessBar(G_CurForm, "", 4)
+            Call MessBar(G_CurForm, "", MessBarType.Regular)
             CursorDefault2Current()
             ' recover G_Books0 and G_Sheets0
             If G_CurForm IsNot Nothing Then
@@ -2497,7 +2497,7 @@ Module M53_EPPlus
         '
         If cellRFR.Type = "D" Then
             Call CursorWait2Current()
-            Call MessBar(G_CurForm, Msg(1013, -1), 4)
+            Call MessBar(G_CurForm, Msg(1013, -1), MessBarType.Regular)
             Dim HourCur As Integer = Hour(G_PeriodStart24)
             Select Case HourCur
             End Select
@@ -2638,7 +2638,7 @@ Module M53_EPPlus
                     Next G_RepDay
             End Select
             On Error GoTo 0
-            Call MessBar(G_CurForm, "", 4)
+            Call MessBar(G_CurForm, "", MessBarType.Regular)
             Call CursorDefault2Current()
             Exit Sub
         End If
@@ -2744,7 +2744,7 @@ Module M53_EPPlus
         If Count_E < 1 Then Exit Sub  ' if there are no data references, then we finished
         GetDataEPPlus()                 ' Get data for all data and source references E
         Call CursorWait2Current()
-        Call MessBar(G_CurForm, Msg(1013, -1), 4)
+        Call MessBar(G_CurForm, Msg(1013, -1), MessBarType.Regular)
         ' ARow0 runs from G_PeriodLen - 1 down to -1.
         For G_RepDay = 1 To G_PeriodLen + 1
             Dim ARow0 As Integer = G_PeriodLen - G_RepDay   ' Actual row inside array, # of record in DT
@@ -2767,7 +2767,7 @@ Module M53_EPPlus
                 End If
             Next
         Next G_RepDay
-        Call MessBar(G_CurForm, "", 4)
+        Call MessBar(G_CurForm, "", MessBarType.Regular)
         Call CursorDefault2Current()
     End Sub
 
@@ -2907,7 +2907,7 @@ Module M53_EPPlus
                     Dim ThePath As String = (InUse.E(1, TheSheet).ThePath & "").Trim.ToUpper
                     RecD = (arrFilf(r0, TheFrom) & "").Trim.ToUpper
                     If RecD <> "" And Tisk Then
-                        Call MessBar(G_CurForm, Msg(1920, -1) & " " & UCase(RecD) & ".XLSX ...", 4)
+                        Call MessBar(G_CurForm, Msg(1920, -1) & " " & UCase(RecD) & ".XLSX ...", MessBarType.Regular)
                         Msg1 = "Opening - " & RecD
                         Dim FiInp As New FileInfo(ThePath & RecD)
                         Using package As New ExcelPackage(FiInp)
@@ -2997,7 +2997,7 @@ Module M53_EPPlus
             ' Runs after success and after failure alike. The missing file names are reported
             ' once, then the list is emptied so the next call starts from nothing.
             Msg1 = "Leaving"
-            Call MessBar(G_CurForm, "", 4)
+            Call MessBar(G_CurForm, "", MessBarType.Regular)
             ' Miss.Names() = file names, this is a report at the end of sources read by E
             Call MissingInfo(Dat_E.Miss(1).Names, Msg(1953, -1) & ":")
             ReDim Dat_E.Miss(0)     ' Empty

@@ -140,7 +140,7 @@ Compute_Error:
       End If
     End If
 
-    MessBar(Frm, "", 4)
+    MessBar(Frm, "", MessBarType.Regular)
 
     ' Mess is filled only by a failed login, so True means an existing object or a login that
     ' succeeded.

@@ -282,11 +282,11 @@ Err_Renamed:
         ' frmImp2 shows the interval in its own field and gets an empty G_Text instead of message
         ' bar text.
         If Not IsNothing(Frm) AndAlso Frm.Name = "frmImp2" Then
-            MessBar(Frm, "", 4)
+            MessBar(Frm, "", MessBarType.Regular)
             frmImp2.test.Variable = " " & Str7
             G_Text = ""
         Else
-            MessBar(Frm, G_Text & " " & Str7, 4)
+            MessBar(Frm, G_Text & " " & Str7, MessBarType.Regular)
         End If
 
         If IsHistCreated() Then
@@ -300,7 +300,7 @@ Err_Renamed:
         End If
 
         G_Text = StrS
-        MessBar(Frm, "", 4)
+        MessBar(Frm, "", MessBarType.Regular)
         CursorDefault2Current()
     End Function
 

@@ -914,7 +914,7 @@ ErrorHandler:
         StoreCursor()
         CursorWait2Current()
 
-        MessBar(Frm, Msg(613, -1) & " " & VID & "...", 4) ' reading task data...
+        MessBar(Frm, Msg(613, -1) & " " & VID & "...", MessBarType.Regular) ' reading task data...
 
         Dim VDESC As String = "", VParamS As String = "", VPARAM As Integer
 
@@ -956,7 +956,7 @@ ErrorHandler:
 
         ' The message bar is left alone in automatic and DLL mode.
         If Not TSK.AutoMode AndAlso Not TSK.DLLMode Then
-            MessBar(Frm, "", 4)
+            MessBar(Frm, "", MessBarType.Regular)
         End If
 
         RestoreCursor()
@@ -1906,7 +1906,7 @@ ErrorHandler:
 
         CursorWait2Current()
 
-        MessBar(Frm, Msg(613, -1) & " " & BDT.Vari.ID & "...", 4) ' reading task data...
+        MessBar(Frm, Msg(613, -1) & " " & BDT.Vari.ID & "...", MessBarType.Regular) ' reading task data...
 
         'check whether tables VARIABLES and VARIANTS exist in vari-db
         If AreVariantsCreated(VDB.Dbs, True) Then
@@ -1927,7 +1927,7 @@ ErrorHandler:
         End If
 
         If Not TSK.AutoMode Then
-            MessBar(Frm, "", 4)
+            MessBar(Frm, "", MessBarType.Regular)
         End If
 
         CursorDefault2Current()
@@ -2139,7 +2139,7 @@ ErrorHandler:
         If Not IsVariOpen() Then Exit Function
 
         CursorWait2Current()
-        MessBar(Frm, Msg(597, -1) & " " & WRK.JustName & "@V.ACCDB...", 4)  ' opening task db ...
+        MessBar(Frm, Msg(597, -1) & " " & WRK.JustName & "@V.ACCDB...", MessBarType.Regular)  ' opening task db ...
 
         DeleteVariant(VID, bR)
 
@@ -2156,7 +2156,7 @@ ErrorHandler:
             End If
         End If
 
-        MessBar(Frm, "", 4)
+        MessBar(Frm, "", MessBarType.Regular)
         CursorDefault2Current()
 
     End Function

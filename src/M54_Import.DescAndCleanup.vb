@@ -171,7 +171,7 @@ Partial Module M54_Import
     Public Sub CloseOneSrcCaches(ByVal SrcIdx As Integer)
         If src.src Is Nothing OrElse src.src.Length = 0 Then Return
         ' Only sources of type 4 are cleared here.
-        If src.src(SrcIdx) <> 4 Then Return
+        If src.src(SrcIdx) <> SourceTP.Excel Then Return
 
         Dim fileKey As String = src.Cnn(SrcIdx)
 

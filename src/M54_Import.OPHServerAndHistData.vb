@@ -287,9 +287,9 @@ Compute_Error:
 
     Select Case SRC.src(Idx)
 
-      Case 5
+      Case SourceTP.DBF
 
-      Case 6
+      Case SourceTP.Text
 
         If SRC.FMT(Idx) = 1 Then
 

@@ -306,7 +306,7 @@ Partial Module M54_Import
                         TargStp = GetEndDtm(TargStp)
                     Case 2
                         TargStp = SrcStpDtm
-                        If src.src(SrcIdx) = 6 And src.FMT(SrcIdx) = 1 Then
+                        If src.src(SrcIdx) = SourceTP.Text And src.FMT(SrcIdx) = 1 Then
                             TargStp = GetEndDtm(SrcStpDtm)
                         End If
                 End Select
@@ -401,12 +401,12 @@ Partial Module M54_Import
 
             Loop
         Next
-        If src.src(SrcIdx) = 6 Then _
+        If src.src(SrcIdx) = SourceTP.Text Then _
             AddPumpingError(FileERR, "File saving started: " & GetAppDateTime(Date.Now, True))
         ' Saving runs once after all tags and steps rather than per value. Source kind 6 gets
         ' timing lines around it.
         SaveAfterExport(SrcIdx)
-        If src.src(SrcIdx) = 6 Then _
+        If src.src(SrcIdx) = SourceTP.Text Then _
             AddPumpingError(FileERR, "File saving ended: " & GetAppDateTime(Date.Now, True))
         AddPumpingError(FileERR, "Export ended: " & GetAppDateTime(Date.Now, True))
         AddPumpingError(FileERR, "")

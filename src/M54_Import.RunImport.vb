@@ -17,7 +17,7 @@ Partial Module M54_Import
         IsSourceCompatible = False
         ' For FMT 1 sources of type 2 or 14, BASIS codes 0 to 5 each require one BalStep (1440,
         ' 60, 30, 10, 6, 5); any other BASIS value passes unchecked.
-        If src.FMT(Idx) = 1 And (src.src(Idx) = 2 Or src.src(Idx) = 14) Then
+        If src.FMT(Idx) = 1 And (src.src(Idx) = SourceTP.SQLServer Or src.src(Idx) = SourceTP.MySQLServer) Then
             Select Case src.BASIS(Idx)
                 Case 0 : If Not BDT.BalStep = 1440 Then Exit Function
                 Case 1 : If Not BDT.BalStep = 60 Then Exit Function
@@ -29,7 +29,7 @@ Partial Module M54_Import
         End If
         ' A narrow source stamps each row, and Excel and text sources are checked by their own
         ' readers, so any balance step fits them.
-        If src.FMT(Idx) = 0 Or src.src(Idx) = 4 Or src.src(Idx) = 6 Then Return True
+        If src.FMT(Idx) = 0 Or src.src(Idx) = SourceTP.Excel Or src.src(Idx) = SourceTP.Text Then Return True
         ' Left then Trim, so a padded code such as "TD  " matches "TD"; an unlisted code makes the
         ' source incompatible.
         Dim strStep As String : strStep = Trim(Left(src.VTAB(Idx), 4))

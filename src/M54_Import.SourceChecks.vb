@@ -195,7 +195,7 @@ Partial Module M54_Import
         Try
             ' A source type without a Case passes unless it was flagged incompatible above.
             Select Case src.src(Idx)
-                Case 1
+                Case SourceTP.Oracle
                     IsSourceOK_Values = True
                     ' G_OraClient decides which connection slot is used: src.Ole when set, src.Ora
                     ' otherwise. A missing connection for the active client is opened through
@@ -234,7 +234,7 @@ Partial Module M54_Import
                         IsSourceOK_Values = False
                         Exit Function
                     End If
-                Case 2
+                Case SourceTP.SQLServer
                     objTAB = src.VTAB(Idx)
                     ' With a connection already held, neither the server nor the table is checked
                     ' again, and the source counts as available.
@@ -249,7 +249,7 @@ Partial Module M54_Import
                             End If
                         End If
                     End If
-                Case 3
+                Case SourceTP.Access
                     objTAB = src.VTAB(Idx)
                     If Not FilePresent(src.Cnn(Idx)) Then
                         Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(978) & " '" & src.Cnn(Idx) & "' " & Msg(488)
@@ -268,7 +268,7 @@ Partial Module M54_Import
                         End If
                     End If
 
-                Case 4
+                Case SourceTP.Excel
                     If Not FilePresent(src.Cnn(Idx)) Then
                         Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(1283) & " '" & src.Cnn(Idx) & "' " & Msg(488)
                         ErrMsg = True
@@ -320,7 +320,7 @@ Partial Module M54_Import
                         End If
 
                     End If
-                Case 5
+                Case SourceTP.DBF
                     If src.FMT(Idx) = 0 Then
                         ' Cnn is joined directly to the file name here, so it must end with a path
                         ' separator. The tag query uses Path.Combine instead.
@@ -338,7 +338,7 @@ Partial Module M54_Import
                         Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(978) & " '" & MDBX & "' " & Msg(488)
                         ErrMsg = True
                     End If
-                Case 6
+                Case SourceTP.Text
                     'Addedd Rev.12.2 
                     If Not TxtFilePresent(Idx, src.VTAB(Idx), DTM1, MDBX) Then
                         ' The message is appended after a line break to any incompatibility
@@ -360,7 +360,7 @@ Partial Module M54_Import
                     End If
                     Mess = ""
 
-                Case 7
+                Case SourceTP.INServer
                     objTAB = src.VTAB(Idx)
                     If src.Ole(Idx) Is Nothing Then
                         If Not IsValidINServer(Nothing, Idx, Mess, "") Then
@@ -373,7 +373,7 @@ Partial Module M54_Import
                         End If
                     End If
 
-                Case 8
+                Case SourceTP.PIServer
                     ' CFG.PISDK 0 selects the plain server check; any other value selects the SDK
                     ' check.
                     If CFG.PISDK = 0 Then
@@ -385,28 +385,28 @@ Partial Module M54_Import
                             ErrMsg = True
                         End If
                     End If
-                Case 9
+                Case SourceTP.PHDServer
                     If Not IsValidPHDServer(Nothing, Idx, Mess) Then
                         ErrMsg = True
                     End If
-                Case 10
+                Case SourceTP.OPCServer
                     If Not IsValidOPCServer(Nothing, Idx, Mess) Then
                         ErrMsg = True
                     End If
-                Case 11
+                Case SourceTP.IP21Server
                     If Not IsValidIP21Server(Nothing, Idx, Mess) Then
                         ErrMsg = True
                     End If
-                Case 12
+                Case SourceTP.LIMSServer
                     If Not IsValidLIMSServer(Nothing, Idx, Mess) Then
                         ErrMsg = True
                     End If
-                Case 13
+                Case SourceTP.OPHServer
                     If Not IsValidOPHServer(Nothing, Idx, Mess) Then
                         ErrMsg = True
                     End If
 
-                Case 14
+                Case SourceTP.MySQLServer
                     objTAB = src.VTAB(Idx)
                     If src.Ole(Idx) Is Nothing Then
                         If Not IsValidMySQLServer(Nothing, Idx, Mess) Then
@@ -452,7 +452,7 @@ Partial Module M54_Import
 
         Try
             Select Case src.src(Idx)
-                Case 1
+                Case SourceTP.Oracle
                     ' Ora -> row=value,time
                     IsSourceOK_Tags = True
                     If G_OraClient Then
@@ -500,7 +500,7 @@ Partial Module M54_Import
                         Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(960) & objTAB & "'."
                         Return False
                     End If
-                Case 2
+                Case SourceTP.SQLServer
                     If src.Ole(Idx) Is Nothing Then
                         If Not IsValidSQLServer(Nothing, Idx, "", Mess) Then
                             src.Ole(Idx) = Nothing
@@ -521,7 +521,7 @@ Partial Module M54_Import
                         Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(1428) & objTAB & "'"
                         Exit Function
                     End If
-                Case 3
+                Case SourceTP.Access
                     If Not FilePresent(src.Cnn(Idx)) Then
                         Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(978) & " '" & src.Cnn(Idx) & "' " & Msg(488)
                         ' Returning Nothing from a Boolean function yields False.
@@ -553,7 +553,7 @@ Partial Module M54_Import
                             Exit Function
                         End If
                     End If
-                Case 4
+                Case SourceTP.Excel
                     If Not FilePresent(src.Cnn(Idx)) Then
                         Mess = Msg(719) & " " & src.ID(Idx) & ": " & vbCrLf &
                         Msg(487) & " '" & src.Cnn(Idx) & "' " & Msg(488)
@@ -595,7 +595,7 @@ Partial Module M54_Import
                         ' For dated workbooks only the first row is fetched.
                         strSQL = "SELECT TOP 1 * FROM [" & objTAB & "] "
                     End If
-                Case 5
+                Case SourceTP.DBF
                     ' strPath returns the folder that holds the .DBF files. For dated files it is
                     ' replaced by the dated folder below.
                     strPath = src.Cnn(Idx)
@@ -621,7 +621,7 @@ Partial Module M54_Import
                         Exit Function
                     End If
 
-                Case 6
+                Case SourceTP.Text
                     Dim apath As String = ""
                     If Not TxtFilePresent(Idx, src.VTAB(Idx), DTM1, MDBX) Then
                         If src.FMT(Idx) = 0 Then
@@ -644,7 +644,7 @@ Partial Module M54_Import
                     strSQL = "SELECT DISTINCT [" & src.TCOL(Idx) & "] FROM [" & src.VTAB(Idx) _
                             & ".TXT] ORDER BY [" & src.TCOL(Idx) & "] "
 
-                Case 7
+                Case SourceTP.INServer
                     If src.Ole(Idx) Is Nothing Then
                         If Not IsValidINServer(Nothing, Idx, "", Mess) Then
                             ' Here src.Obj is cleared, not src.Ole.
@@ -668,7 +668,7 @@ Partial Module M54_Import
 
                 ' Server types 8 to 13 are only validated. Apart from type 11, they return with
                 ' strSQL empty.
-                Case 8
+                Case SourceTP.PIServer
                     'rev.12.1 31/07/2025
                     If CFG.PISDK = 0 Then
                         If Not IsValidPIServer(Nothing, Idx, Mess, "RCN7") Then
@@ -679,30 +679,30 @@ Partial Module M54_Import
                             Exit Function
                         End If
                     End If
-                Case 9
+                Case SourceTP.PHDServer
                     If Not IsValidPHDServer(Nothing, Idx, Mess) Then
                         Exit Function
                     End If
-                Case 10
+                Case SourceTP.OPCServer
                     If Not IsValidOPCServer(Nothing, Idx, Mess) Then
                         Exit Function
                     End If
-                Case 11
+                Case SourceTP.IP21Server
                     If Not IsValidIP21Server(Nothing, Idx, Mess) Then
                         Exit Function
                     End If
                     strSQL = "SELECT name FROM All_Tags ORDER BY name; "
-                Case 12
+                Case SourceTP.LIMSServer
                     If Not IsValidLIMSServer(Nothing, Idx, Mess) Then
                         Exit Function
                     End If
-                Case 13
+                Case SourceTP.OPHServer
                     ' The server message is discarded, so a failure returns with Mess empty.
                     If Not IsValidOPHServer(Nothing, Idx, "") Then
                         Exit Function
                     End If
 
-                Case 14
+                Case SourceTP.MySQLServer
                     If src.Ole(Idx) Is Nothing Then
                         If Not IsValidMySQLServer(Nothing, Idx, Mess) Then
                             Exit Function

@@ -91,17 +91,17 @@ Partial Module M54_Import
         ' list, so a partial tag list is never kept.
         On Error Resume Next
         Select Case src.src(Idx)
-            Case 1
+            Case SourceTP.Oracle
                 If G_OraClient Then
                     ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
                 Else
                     ReadArray(src.Ora(Idx), strSQL, ImpTag(Idx).XTAG, True)
                 End If
-            Case 2
+            Case SourceTP.SQLServer
                 ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
-            Case 3
+            Case SourceTP.Access
                 ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
-            Case 4
+            Case SourceTP.Excel
                 If strSQL <> "" Then
 
                     If src.FMT(Idx) = 0 Then
@@ -128,7 +128,7 @@ Partial Module M54_Import
                 End If
 
 
-            Case 5 'DBF
+            Case SourceTP.DBF 'DBF
                 Dim SourceType As String = "DBF"
                 Dim DBFCnn As String = src.Cnn(Idx)
                 Dim OLEDBPrv As String = ""
@@ -139,28 +139,28 @@ Partial Module M54_Import
                 Dim conx As OleDbConnection = GetOleDbConnection(SourceType, DBFCnn, OLEDBPrv, OLEDBPas, ExcelVers, ErrMsg)
 
                 ReadArray(conx, strSQL, ImpTag(Idx).XTAG, True)
-            Case 6
+            Case SourceTP.Text
                 If src.FMT(Idx) = 0 Then
                     TextTagArray(Idx, ImpTag(Idx).XTAG)
                 Else
                     TextTagArrayCPT(Idx, ImpTag(Idx).XTAG)
                 End If
-            Case 7
+            Case SourceTP.INServer
                 ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
-            Case 8
+            Case SourceTP.PIServer
                 PIServerTagArray(ImpTag(Idx).XTAG)  'ok
                 PIServerTagArraySDK(Idx, ImpTag(Idx).XTAG)
-            Case 9
+            Case SourceTP.PHDServer
                 PHDServerTagArray(Idx, ImpTag(Idx).XTAG)
-            Case 10
+            Case SourceTP.OPCServer
                 OPCServerTagArray(Idx, ImpTag(Idx).XTAG)
-            Case 11
+            Case SourceTP.IP21Server
                 ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
-            Case 12
+            Case SourceTP.LIMSServer
                 LIMSServerTagArray(Idx, ImpTag(Idx).XTAG)
-            Case 13
+            Case SourceTP.OPHServer
                 OPHServerTagArray(Idx, ImpTag(Idx).XTAG) '#0012
-            Case 14
+            Case SourceTP.MySQLServer
                 ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
         End Select
 

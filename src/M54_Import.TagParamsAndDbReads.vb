@@ -390,17 +390,17 @@ ErrHandler:
 
         Try
             Select Case src.src(Idx)
-                Case 1
+                Case SourceTP.Oracle
                     ReadOracleVal(Idx, TheTag, DTM2, blnLastVal, blnWholeRow, AgrFun, strMVal, vntMVal, blnSuccess)
-                Case 2
+                Case SourceTP.SQLServer
                     ReadSQLServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess, True)
-                Case 3
+                Case SourceTP.Access
                     ReadAccessVal(Idx, TheTag, DTM2, blnLastVal, blnWholeRow, AgrFun, strMVal, vntMVal, blnSuccess)
-                Case 4
+                Case SourceTP.Excel
                     ReadExcelVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 5
+                Case SourceTP.DBF
                     ReadDBFVal(Idx, TheTag, DTM2, blnLastVal, blnWholeRow, AgrFun, strMVal, vntMVal, blnSuccess)
-                Case 6 'Sources of text type can be work in both files for deep archiving and files 
+                Case SourceTP.Text 'Sources of text type can be work in both files for deep archiving and files 
                     'created on demand by data acquisition systems. In the former case each file is a set of records
                     'in the latter file content is histrory of current values for all tags.
                     If src.FMT(Idx) = 0 Then
@@ -408,22 +408,22 @@ ErrHandler:
                     Else
                         ReadTXTValCpt(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
                     End If
-                Case 7
+                Case SourceTP.INServer
                     ReadINServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 8
+                Case SourceTP.PIServer
                     ReadPIServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
                     ReadPIServerValSDK(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 9
+                Case SourceTP.PHDServer
                     ReadPHDServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 10
+                Case SourceTP.OPCServer
                     ReadOPCServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 11
+                Case SourceTP.IP21Server
                     ReadIP21ServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 12
+                Case SourceTP.LIMSServer
                     ReadLIMSServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 13
+                Case SourceTP.OPHServer
                     ReadOPHServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
-                Case 14
+                Case SourceTP.MySQLServer
                     ReadMySQLServerVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
             End Select
         Catch ex As Exception

@@ -48,7 +48,7 @@ Partial Module M50_Excel
 			.timestamp = SRC.DCOL(IdxS)
 			
 			Try
-                If SRC.FMT(IdxS) = 0 Then
+                If SRC.FMT(IdxS) = SF_NARROW Then
                     .tag = SRC.TCOL(IdxS)
                     .value = SRC.VCOL(IdxS)
                     .ExportToExcelNarrow(stpTmp)
@@ -157,7 +157,7 @@ Partial Module M50_Excel
         Dim TAGCOL As String
         Dim VALCOL As String
 
-        If SRC.FMT(IdxS) = 0 Then
+        If SRC.FMT(IdxS) = SF_NARROW Then
             TAGCOL = SRC.TCOL(IdxS)
             VALCOL = SRC.VCOL(IdxS)
         Else

@@ -193,7 +193,7 @@ Module M51_SQLite
             With {.ExcelFile = strSource, .SheetName = src.VTAB(Idx), .TimeColumn = src.DCOL(Idx)}
         ' FMT 0 is the narrow layout, which has separate time, tag and value columns. The wide
         ' layout uses the fixed names TAG and VALUE.
-        If src.FMT(Idx) = 0 Then ' narrow
+        If src.FMT(Idx) = SF_NARROW Then ' narrow
             xls.TagColumn = src.TCOL(Idx)
             xls.ValColumn = src.VCOL(Idx)
             ' nacteni vsech tagu
@@ -244,7 +244,7 @@ Module M51_SQLite
         End If
         ' Units are read only for the narrow format. Wide sources leave NameArr Nothing and
         ' blnSuccess False.
-        If src.FMT(Idx) <> 0 Then
+        If src.FMT(Idx) <> SF_NARROW Then
             ' posila vyjimku u WS
             ErrBeep()
             Exit Sub
@@ -318,7 +318,7 @@ Module M51_SQLite
         ' vytvoreni pomoci class
         Dim xls = New ExcelImporter() _
             With {.ExcelFile = strSource, .SheetName = src.VTAB(Idx), .TimeColumn = src.DCOL(Idx)}
-        If src.FMT(Idx) = 0 Then ' narrow
+        If src.FMT(Idx) = SF_NARROW Then ' narrow
             xls.TagColumn = src.TCOL(Idx)
             xls.ValColumn = src.VCOL(Idx)
             ' nacteni vsech tagu
@@ -483,7 +483,7 @@ Module M51_SQLite
         Dim xls = New ExcelImporter() _
             With {.ExcelFile = strSource, .SheetName = src.VTAB(Idx), .TimeColumn = src.DCOL(Idx)}
 
-        If src.FMT(Idx) = 0 Then ' narrow
+        If src.FMT(Idx) = SF_NARROW Then ' narrow
             xls.TagColumn = src.TCOL(Idx)
             xls.ValColumn = src.VCOL(Idx)
             ' nacteni vsech tagu

@@ -9,7 +9,7 @@ Partial Module M54_Import
     strMVal = ""
     blnSuccess = False
 
-    If SRC.FMT(Idx) = 0 Then
+    If SRC.FMT(Idx) = SF_NARROW Then
       If Not blnLastVal Then
         If Not IsOPHValueRead(Idx, strTag, DTM2, AgrFun, strMVal, blnSuccess) Then Exit Sub
       Else
@@ -39,7 +39,7 @@ Compute_Error:
     blnSuccess = False
     If Not IsMySQLServerOpen(Idx) Then Exit Sub
 
-    If SRC.FMT(Idx) = 0 Then
+    If SRC.FMT(Idx) = SF_NARROW Then
       strQ = GetMySQLServerCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
     Else
       ErrBeep()
@@ -62,7 +62,7 @@ Compute_Error:
     If strTag = "" Then Exit Function
     If Not IsOPHServerOpen(IdxS) Then Exit Function
 
-    If SRC.FMT(IdxS) = 0 Then
+    If SRC.FMT(IdxS) = SF_NARROW Then
       ' An empty aggregate is treated like "LAST", so the latest value is asked for.
       blnLastVal = (AgrFun = "" OrElse AgrFun = "LAST")
       strQ = GetOPHServerCommonMValSQL(IdxS, strTag, DTM2, blnLastVal, AgrFun)

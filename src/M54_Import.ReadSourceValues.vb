@@ -153,7 +153,7 @@ Partial Module M54_Import
     strMVal = ""
     blnSuccess = False
 
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       strSQL = GetXlsCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
     Else
       strSQL = GetXlsSpecificMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
@@ -211,7 +211,7 @@ Partial Module M54_Import
     If blnLastVal Then
       Dim dtv As DataView
       dtv = t2.DefaultView
-      If src.FMT(Idx) = 0 Then
+      If src.FMT(Idx) = SF_NARROW Then
         dtv.Sort = "[" & src.DCOL(Idx) & "] ASC"
         valVal = dtv.Item(RowCnt - 1)(src.VCOL(Idx))
       Else
@@ -219,7 +219,7 @@ Partial Module M54_Import
         valVal = dtv.Item(RowCnt - 1)(strTag)
       End If
     Else
-      If src.FMT(Idx) = 0 Then
+      If src.FMT(Idx) = SF_NARROW Then
         ' Compute accepts aggregates such as Sum, Avg, Min, Max and Count, so AgrFun must be one
         ' of these. With no non-null values it returns DBNull, whose text is empty, so blnSuccess
         ' stays False.
@@ -364,13 +364,13 @@ Partial Module M54_Import
     ' a row at 10:00 counts for the last value but not for an average. With FMT other than 0 each
     ' tag is its own column, so only the date is filtered.
     If blnLastVal Then
-      If src.FMT(Idx) = 0 Then
+      If src.FMT(Idx) = SF_NARROW Then
         strFilter = "[" & src.TCOL(Idx) & "]='" & strTagEsc & "' AND [" & src.DCOL(Idx) & "]>#" & BegDtm & "# AND [" & src.DCOL(Idx) & "]<=#" & EndDtm & "# "
       Else
         strFilter = "[" & src.DCOL(Idx) & "]>#" & BegDtm & "# AND [" & src.DCOL(Idx) & "]<=#" & EndDtm & "# "
       End If
     Else
-      If src.FMT(Idx) = 0 Then
+      If src.FMT(Idx) = SF_NARROW Then
         strFilter = "[" & src.TCOL(Idx) & "]='" & strTagEsc & "' AND [" & src.DCOL(Idx) & "]>=#" & BegDtm & "# AND [" & src.DCOL(Idx) & "]<#" & EndDtm & "# "
       Else
         strFilter = "[" & src.DCOL(Idx) & "]>=#" & BegDtm & "# AND [" & src.DCOL(Idx) & "]<#" & EndDtm & "# "
@@ -415,7 +415,7 @@ Partial Module M54_Import
 
     DTM1 = GetBegDtm(DTM2)
 
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       cnString = src.Cnn(Idx)
     Else
       ' The second character of VTAB selects the file table, and the DBF path also depends on the
@@ -425,7 +425,7 @@ Partial Module M54_Import
     End If
     If Not IsDbfOpen(Idx, cnString) Then Exit Sub
 
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       strSQL = GetDbfCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
     Else
       strSQL = GetDbfChemplantMValSQL(Idx, strTag, DTM2, blnWholeRow)
@@ -460,7 +460,7 @@ Partial Module M54_Import
     blnSuccess = False
 
     If Not IsTextOpen(Idx) Then Exit Sub
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       strSQL = GetTxtCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
     Else
       ErrBeep()
@@ -483,7 +483,7 @@ Partial Module M54_Import
     blnSuccess = False
 
     If Not IsSQLServerOpen(Idx, "", "") Then Exit Sub
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       strSQL = GetINServerCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
     Else
       ErrBeep() : ErrBeep() : ErrBeep()
@@ -515,7 +515,7 @@ Partial Module M54_Import
     strMVal = ""
     blnSuccess = False
 
-    If src.FMT(Idx) <> 0 Then
+    If src.FMT(Idx) <> SF_NARROW Then
       ErrBeep()
       Exit Sub
     End If
@@ -578,7 +578,7 @@ L0:
     strMVal = ""
     blnSuccess = False
 
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       If Not blnLastVal Then
         If Not IsPHDValueRead(Idx, strTag, DTM2, AgrFun, strMVal) Then Exit Sub
       Else

@@ -29,7 +29,7 @@ Partial Module M54_Import
         End If
         ' A narrow source stamps each row, and Excel and text sources are checked by their own
         ' readers, so any balance step fits them.
-        If src.FMT(Idx) = 0 Or src.src(Idx) = SourceTP.Excel Or src.src(Idx) = SourceTP.Text Then Return True
+        If src.FMT(Idx) = SF_NARROW Or src.src(Idx) = SourceTP.Excel Or src.src(Idx) = SourceTP.Text Then Return True
         ' Left then Trim, so a padded code such as "TD  " matches "TD"; an unlisted code makes the
         ' source incompatible.
         Dim strStep As String : strStep = Trim(Left(src.VTAB(Idx), 4))

@@ -217,7 +217,7 @@ Partial Module M54_Import
                         IsSourceOK_Values = False
                         Exit Function
                     End If
-                    If src.FMT(Idx) = 0 Then
+                    If src.FMT(Idx) = SF_NARROW Then
                         objTAB = src.VTAB(Idx)
                     Else
                         objTAB = src.VTAB(Idx) & "_" & VB.Format(DTM1, "yyyy")
@@ -321,7 +321,7 @@ Partial Module M54_Import
 
                     End If
                 Case SourceTP.DBF
-                    If src.FMT(Idx) = 0 Then
+                    If src.FMT(Idx) = SF_NARROW Then
                         ' Cnn is joined directly to the file name here, so it must end with a path
                         ' separator. The tag query uses Path.Combine instead.
                         MDBX = src.Cnn(Idx) & src.VTAB(Idx) & ".DBF"
@@ -482,7 +482,7 @@ Partial Module M54_Import
                                 & src.SRV(Idx) & "." & src.TTAB(Idx) _
                                 & " ORDER BY " & src.TCOLT(Idx) & " "
                     Else
-                        If src.FMT(Idx) = 0 Then
+                        If src.FMT(Idx) = SF_NARROW Then
                             objTAB = src.VTAB(Idx)
                         Else
                             objTAB = src.VTAB(Idx) & "_" & VB.Format(DTM1, "yyyy")
@@ -580,7 +580,7 @@ Partial Module M54_Import
                     End If
                     If Not src.Ole(Idx) Is Nothing Then
                     End If
-                    If src.FMT(Idx) = 0 Then
+                    If src.FMT(Idx) = SF_NARROW Then
                         If Trim(src.TTAB(Idx)) <> "" Then
                             objTAB = PlusChar(src.TTAB(Idx), "$")
                             strSQL = "SELECT [" & src.TCOLT(Idx) & "] FROM [" & objTAB _
@@ -606,7 +606,7 @@ Partial Module M54_Import
                     Else
                         strSQL = "SELECT DISTINCT " & src.TCOL(Idx) & " FROM [" & src.VTAB(Idx) _
                                 & "] ORDER BY [" & src.TCOL(Idx) & "] "
-                        If src.FMT(Idx) = 0 Then
+                        If src.FMT(Idx) = SF_NARROW Then
                             MDBX = Path.Combine(src.Cnn(Idx), src.VTAB(Idx) & ".DBF")
                         Else
                             TT = Mid(src.VTAB(Idx), 2, 1)
@@ -624,7 +624,7 @@ Partial Module M54_Import
                 Case SourceTP.Text
                     Dim apath As String = ""
                     If Not TxtFilePresent(Idx, src.VTAB(Idx), DTM1, MDBX) Then
-                        If src.FMT(Idx) = 0 Then
+                        If src.FMT(Idx) = SF_NARROW Then
                             Mess = Msg(1157) & " " & src.ID(Idx) & "; " & Msg(946) & " '" & MDBX & "' " & Msg(488)
                             Exit Function
                         End If

@@ -104,7 +104,7 @@ Partial Module M54_Import
             Case SourceTP.Excel
                 If strSQL <> "" Then
 
-                    If src.FMT(Idx) = 0 Then
+                    If src.FMT(Idx) = SF_NARROW Then
                         ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
                         ' R is still 0 at this point, so this only drops a blank first row.
                         If ImpTag(Idx).XTAG(0, 0) = "" Then DelRowsArray2D(ImpTag(Idx).XTAG, R, 1)
@@ -140,7 +140,7 @@ Partial Module M54_Import
 
                 ReadArray(conx, strSQL, ImpTag(Idx).XTAG, True)
             Case SourceTP.Text
-                If src.FMT(Idx) = 0 Then
+                If src.FMT(Idx) = SF_NARROW Then
                     TextTagArray(Idx, ImpTag(Idx).XTAG)
                 Else
                     TextTagArrayCPT(Idx, ImpTag(Idx).XTAG)

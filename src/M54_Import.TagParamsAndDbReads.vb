@@ -403,7 +403,7 @@ ErrHandler:
                 Case SourceTP.Text 'Sources of text type can be work in both files for deep archiving and files 
                     'created on demand by data acquisition systems. In the former case each file is a set of records
                     'in the latter file content is histrory of current values for all tags.
-                    If src.FMT(Idx) = 0 Then
+                    If src.FMT(Idx) = SF_NARROW Then
                         ReadTXTVal(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
                     Else
                         ReadTXTValCpt(Idx, TheTag, DTM2, blnLastVal, AgrFun, strMVal, blnSuccess)
@@ -443,7 +443,7 @@ ErrHandler:
         strMVal = "" : vntMVal = Nothing : blnSuccess = vbFalse
         If Not IsOracleOpen(Idx, UsrNm, Lst) Then Exit Sub
 
-        If src.FMT(Idx) = 0 Then
+        If src.FMT(Idx) = SF_NARROW Then
             strSQL = GetOraCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
         Else
             strSQL = GetOraChemplantMValSQL(Idx, strTag, DTM2, blnWholeRow)
@@ -523,7 +523,7 @@ ErrHandler:
         End If
 
         If Not IsSQLServerOpen(Idx, "", "") Then Exit Sub
-        If src.FMT(Idx) = 0 Then 'Data from SQLServer are stored in a common table
+        If src.FMT(Idx) = SF_NARROW Then 'Data from SQLServer are stored in a common table
             Dim StrDTm As String
 
             ReDim strAgrFuns(-1)
@@ -622,7 +622,7 @@ ErrHandler:
         strMVal = "" : vntMVal = Nothing : blnSuccess = vbFalse
         If Not IsAccessOpen(Idx) Then Exit Sub
 
-        If src.FMT(Idx) = 0 Then 'Entering data for all tags at once
+        If src.FMT(Idx) = SF_NARROW Then 'Entering data for all tags at once
             strSQL = GetMdbCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
         Else 'Entering data only for given tag
             strSQL = GetMdbChemplantMValSQL(Idx, strTag, DTM2, blnWholeRow)

@@ -519,7 +519,7 @@ RET1:
     strMVal = "" : blnSuccess = False
 
     ' Only format 0 is read. Other formats beep and return with blnSuccess False.
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       If Not blnLastVal Then
         If Not IsOPCValueRead(Idx, strTag, DTM2, AgrFun, strMVal) Then Exit Sub
       Else
@@ -734,7 +734,7 @@ RET1:
     ' with an empty value.
     If Not IsValidIP21Server(Nothing, Idx, strError) Then Exit Sub
 
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       strExcel = GetIP21ServerCommonMValSQL(Idx, strTag, DTM2, blnLastVal, AgrFun)
       ' The command text is built for this tag and time, then run on the OLE connection stored for
       ' the index.
@@ -769,7 +769,7 @@ RET1:
     strMVal = "" : blnSuccess = False
 
     ' Only format 0 is read. Other formats beep and return with blnSuccess False.
-    If src.FMT(Idx) = 0 Then
+    If src.FMT(Idx) = SF_NARROW Then
       If Not blnLastVal Then
         If Not IsLIMSValueRead(Idx, strTag, DTM2, AgrFun, strMVal) Then Exit Sub
       Else

@@ -216,7 +216,7 @@ Partial Module M58_History
 
         ' Reached only when no variable id was found or created, or when both the insert and the
         ' update failed. The run goes on and only this log line records it.
-        LogMsg = Msg(273, -1) & ": " & "DTM=" & DTM1 & "," & "QTP=" & QTP & "," & "QID=" & Trim(QID.ToString) & "," & "CID=" & Trim(CID.ToString) & " "
+        LogMsg = Msg(MsgNum.NoAdd, -1) & ": " & "DTM=" & DTM1 & "," & "QTP=" & QTP & "," & "QID=" & Trim(QID.ToString) & "," & "CID=" & Trim(CID.ToString) & " "
         AppendToFile(RF.LOG, LogMsg)
 
 Exit_:

@@ -475,7 +475,7 @@ Sub SaveTableToCSVFile(dt As DataTable, FullNameCSV As String)
         For Each information As DataColumn In dt.Columns
             ' Names and values are written unquoted, so neither may contain ';' or a line break
             ' without shifting columns.
-            sbNames.AppendFormat("{0};", information.ColumnName.ToString())
+            sbNames.AppendFormat("{0};", information.ColumnName)
         Next
 
         Dim header As String = sbNames.ToString().Trim()

@@ -114,7 +114,7 @@ Module M61_WIQ
                 BDT.Solved = True
                 'Recreate guesses from the 1-st (prev. "curr") to the 2-nd ("prev") guess
                 '-----------------------------------------------------------------------------------------
-                UpdateGuesses(G_PrevGuess2D, CBool(BDT.Vari.Param = 2))         '...Update guesses
+                UpdateGuesses(G_PrevGuess2D, BDT.Vari.Param = 2)         '...Update guesses
                 BDT.Solved = False
             End If
         End If
@@ -296,13 +296,13 @@ Module M61_WIQ
                         ' is accepted. An unknown unit rejects the row.
                         Select Case S
                             Case "%/100"             '...s.f. = 100 %
-                                Aceptable = CBool((Conc > 0) And (Conc < 1))
+                                Aceptable = (Conc > 0) And (Conc < 1)
                             Case "%"                '...s.f. in % (0 - 100)
-                                Aceptable = CBool((Conc > 0) And (Conc < 100))
+                                Aceptable = (Conc > 0) And (Conc < 100)
                             Case "PPT"             '...s.f. in ‰ (0 - 1000)
-                                Aceptable = CBool((Conc > 0) And (Conc < 1000))
+                                Aceptable = (Conc > 0) And (Conc < 1000)
                             Case "PPM"             '...s.f. in ppm (0 - 1000000)
-                                Aceptable = CBool((Conc > 0) And (Conc < 1000000))
+                                Aceptable = (Conc > 0) And (Conc < 1000000)
                             Case Else
                                 Aceptable = False
                         End Select
@@ -645,7 +645,7 @@ Module M61_WIQ
         If DateTime.Compare(RawDate, Nothing) = 0 Then Return RawDate
         ' A time at exactly midnight is already a period end and is returned unchanged. One second
         ' earlier it lies on the previous day.
-        If CDate(RawDate).Day <> CDate(DateAdd("s", -1, RawDate)).Day Then Return RawDate
+        If RawDate.Day <> DateAdd("s", -1, RawDate).Day Then Return RawDate
 
         '...Second (minute, hour, day, month, year)
         RawDate = DateAdd("s", -Second(RawDate), RawDate)
@@ -934,7 +934,7 @@ Module M61_WIQ
             ErrBeep()
             MsgBox(STR, vbCritical, "When updating base task:")
         End If
-        blnAccept = CBool(J = 0) And STR = ""   '...code & msg
+        blnAccept = (J = 0) And STR = ""   '...code & msg
 
         If Not blnAccept Then
             If IsNothing(VariArr) Then
@@ -968,14 +968,14 @@ Module M61_WIQ
                         CursorDefault2Current()
                         If J Then STR = "Reading array from task failed" & vbCrLf
                     End If
-                    blnAccept = CBool(J = 0)
+                    blnAccept = (J = 0)
 
                     BDT_Curr2 = CloneObj(BDT)
                     PrepareVariValues(VID, ValArr)
 
                     '...Pass EXPORT values to task
                     J = PassTaskParams(ValArr)
-                    VariUpdated = CBool(CurForm IsNot Nothing)
+                    VariUpdated = CurForm IsNot Nothing
 
                     '...Solution of calibration or validation procedure of direct solver
                     I = SLV.SQPD           '...no print in DD [Fix status]

@@ -84,12 +84,12 @@ Partial Module MBB_PISDK
   ' SNAP and last-value reads use a one-second window ending at DTM2. Other reads start at the
   ' interval beginning given by GetBegDtm.
   If AgrFun = "SNAP" Then
-   DTM1 = CDate(DateAdd("S", -1, DTM2))
+   DTM1 = DateAdd("S", -1, DTM2)
   Else
    If Not blnLastVal Then
     DTM1 = M05_Common.GetBegDtm(DTM2)
    Else
-    DTM1 = CDate(DateAdd("S", -1, DTM2))
+    DTM1 = DateAdd("S", -1, DTM2)
    End If
   End If
 
@@ -352,14 +352,14 @@ L0:
 
        ' Example: DTM1 10:00 and first value at 10:05 gives slot 0 stamped 10:00 from the earlier
        ' archive value, and slot 1 holds the 10:05 value.
-       Pos = DateDiff("s", DTM1, CDate(DTM))
+       Pos = DateDiff("s", DTM1, DTM)
        If Pos > 0 Then
         ReadPIServerPrevSnapSDK(strTag, DTM1, SnapDate(0), strSnapVal(0), blnOK)
         If blnOK = False Then
          M84_Libra2.ErrBeep()
          strSnapVal(0) = "0"
         End If
-        SnapDate(0) = CDate(DTM1)
+        SnapDate(0) = DTM1
         i = 1
        End If
 
@@ -368,7 +368,7 @@ L0:
       ReDim Preserve strSnapVal(i)
       ReDim Preserve SnapDate(i)
       strSnapVal(i) = strVal
-      SnapDate(i) = CDate(DTM)
+      SnapDate(i) = DTM
       i = i + 1
 
       strValTmp = currentValue.Value.ToString.Trim
@@ -431,7 +431,7 @@ L0:
   strSnapVal = "No data"
   i = 0
 
-  DTMW = CDate(DateAdd("S", 1, DTM))
+  DTMW = DateAdd("S", 1, DTM)
   Dim evt As PISDKCommon.PIAsynchStatus = New PISDKCommon.PIAsynchStatus
   Dim Values As PISDK.PIValues
   Dim currentValue As PISDK.PIValue

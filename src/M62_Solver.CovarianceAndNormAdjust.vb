@@ -270,7 +270,7 @@ Partial Module M62_Solver
         End If
 
         '=========================================================================### ABS VALUES NORMALIZATION
-        dCount = CDbl(1.0E+12) : dMax = -dCount
+        dCount = 1.0E+12 : dMax = -dCount
         For i = 0 To n ' sets minimum and the maximum default 
             dAdjust = Math.Abs(CDbl(Err2D(i, 1)))
             If dCount > dAdjust Then dCount = dAdjust

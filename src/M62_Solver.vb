@@ -184,14 +184,14 @@ Partial Module M62_Solver
                     BDT.C.DtbPos(i) = Val(FCH.Comp(k, 0))
                     BDT.C.DtbTp(i) = Val(FCH.Comp(k, 2))
                     BDT.C.MW(i) = Val(FCH.Comp(k, 3))
-                    BDT.C.FHeat(i) = CDbl(Val(FCH.Comp(k, 4)))
+                    BDT.C.FHeat(i) = Val(FCH.Comp(k, 4))
                     ' Steam takes the FHeat of the Water row when Water is present. Without a
                     ' Water row it keeps the reset value 8.0 * 10 ^ 29.
                     If BDT.C.DtbID(i) = "Steam" Then
                         BDT.C.FHeat(i) = 8.0 * 10 ^ 29
                         j = M82_Libra.GetMatrixRowIdx(1, "Water", FCH.Comp, 1)
                         If j > 0 Then
-                            BDT.C.FHeat(i) = CDbl(Val(FCH.Comp(j, 4)))
+                            BDT.C.FHeat(i) = Val(FCH.Comp(j, 4))
                         End If
                     End If
                     If Not BDT.C.DtbTp(i) = 0 Then

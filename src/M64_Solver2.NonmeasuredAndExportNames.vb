@@ -136,7 +136,7 @@ Partial Module M64_Solver2
                 Case "T"
                     ' Temperature is compared in kelvin, and anything below 1 K counts as zero, so
                     ' a 0 °C entry is not reset.
-                    VarVal = GetKelvin(BDT.U.Temp, CDbl(VarVal), 0, 1)
+                    VarVal = GetKelvin(BDT.U.Temp, VarVal, 0, 1)
                     If VarVal < 1 Then
                         k = k + 1
                         SetVarInpValue(strTP, VarPos, 0, 1)
@@ -147,7 +147,7 @@ Partial Module M64_Solver2
                     End If
                 Case "P"
                     ' Pressure is compared in pascal, and anything below 1 Pa counts as zero.
-                    VarVal = GetPascal(BDT.U.Pres, CDbl(VarVal), 0, 1)
+                    VarVal = GetPascal(BDT.U.Pres, VarVal, 0, 1)
                     If VarVal < 1 Then
                         k = k + 1
                         SetVarInpValue(strTP, VarPos, 0, 1)

@@ -718,7 +718,7 @@ Module MEE_Strips
         Call DrawLine(x, y, x, y - h / 2, G_FColor)
         Call DrawLine(x, y - h / 2, x - w / 3, y - 3 * h / 4, G_FColor)
         Call DrawLine(x - w / 3, y - 3 * h / 4, x - w / 3, y - h, G_FColor)
-        Call DrawLine(cx, y, cx, CSng(y - h / 7), G_FColor)
+        Call DrawLine(cx, y, cx, y - h / 7, G_FColor)
         ' The flame ellipse runs from y - h/5 to y - h/7. With h 70 it is 4 pixels tall and sits
         ' on top of the burner line.
         Call DrawEllipse(cx - w / 12, y - h / 5, cx + w / 12, y - h / 7, G_FColor, False)
@@ -993,8 +993,8 @@ Module MEE_Strips
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))    'upper
         Call DrawLine(CSng(X1 + w * 0.05), CSng(Y1 + h * 0.5), CSng(X1 + w * 0.05), CSng(Y1 + h * 0.1), G_FColor)
         Call DrawLine(CSng(X1 + w * 0.95), CSng(Y1 + h * 0.1), CSng(X1 + w * 0.95), CSng(Y1 + h * 0.5), G_FColor)
-        Call DrawLine(CSng(X1 + w * 1), CSng(Y1 + h * 0.35), CSng(X1 + w * 1), y, G_FColor)
-        Call DrawLine(CSng(X1 + w * 1), y, X1, y, G_FColor)
+        Call DrawLine(X1 + w * 1, CSng(Y1 + h * 0.35), X1 + w * 1, y, G_FColor)
+        Call DrawLine(X1 + w * 1, y, X1, y, G_FColor)
         Call DrawLine(X1, y, X1, CSng(Y1 + h * 0.35), G_FColor)
     End Sub
     '_______________________________________________________________________________________
@@ -1064,24 +1064,24 @@ Module MEE_Strips
         Call DrawLine(X1 + w * 2 / 7, Y1 + h * 0, X1 + w * 2 / 7, Y1 + h, G_FColor)
         Call DrawLine(X1 + w * 5 / 7, Y1 + h * 0, X1 + w * 5 / 7, Y1 + h, G_FColor)
         '... Left face: inlet
-        m_Pts(0).X = CSng(X1 + w * 1 / 7)
-        m_Pts(0).Y = CSng(Y1 + h * 0)
+        m_Pts(0).X = X1 + w * 1 / 7
+        m_Pts(0).Y = Y1 + h * 0
         m_Pts(1).X = X1
         m_Pts(1).Y = CSng(Y1 + h * 0.25)
         m_Pts(2).X = X1
         m_Pts(2).Y = CSng(Y1 + h * 0.75)
-        m_Pts(3).X = CSng(X1 + w * 1 / 7)
-        m_Pts(3).Y = CSng(Y1 + h)
+        m_Pts(3).X = X1 + w * 1 / 7
+        m_Pts(3).Y = Y1 + h
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '... Right face: outlet
-        m_Pts(0).X = CSng(X1 + w * 6 / 7)
+        m_Pts(0).X = X1 + w * 6 / 7
         m_Pts(0).Y = Y1
-        m_Pts(1).X = CSng(X1 + w * 1)
+        m_Pts(1).X = X1 + w * 1
         m_Pts(1).Y = CSng(Y1 + h * 0.25)
-        m_Pts(2).X = CSng(X1 + w * 1)
+        m_Pts(2).X = X1 + w * 1
         m_Pts(2).Y = CSng(Y1 + h * 0.75)
-        m_Pts(3).X = CSng(X1 + w * 6 / 7)
-        m_Pts(3).Y = CSng(Y1 + h * 1)
+        m_Pts(3).X = X1 + w * 6 / 7
+        m_Pts(3).Y = Y1 + h * 1
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
     End Sub
     '_______________________________________________________________________________________
@@ -1096,24 +1096,24 @@ Module MEE_Strips
         Call DrawLine(X1 + w * 1 / 7, Y1 + h * 1, X1 + w * 6 / 7, Y1 + h, G_FColor)    'lower side face
         Call DrawLine(X1 + w * 5 / 7, Y1 + h * 0, X1 + w * 5 / 7, Y1 + h, G_FColor)    'inner face
         '-----fix tube left end face
-        m_Pts(0).X = CSng(X1 + w * 1 / 7)
-        m_Pts(0).Y = CSng(Y1 + h * 0)
+        m_Pts(0).X = X1 + w * 1 / 7
+        m_Pts(0).Y = Y1 + h * 0
         m_Pts(1).X = X1
         m_Pts(1).Y = CSng(Y1 + h * 0.25)
         m_Pts(2).X = X1
         m_Pts(2).Y = CSng(Y1 + h * 0.75)
-        m_Pts(3).X = CSng(X1 + w * 1 / 7)
-        m_Pts(3).Y = CSng(Y1 + h)
+        m_Pts(3).X = X1 + w * 1 / 7
+        m_Pts(3).Y = Y1 + h
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
-        m_Pts(0).X = CSng(X1 + w * 6 / 7)
+        m_Pts(0).X = X1 + w * 6 / 7
         m_Pts(0).Y = Y1
-        m_Pts(1).X = CSng(X1 + w * 1)
+        m_Pts(1).X = X1 + w * 1
         m_Pts(1).Y = CSng(Y1 + h * 0.2)
-        m_Pts(2).X = CSng(X1 + w * 1)
+        m_Pts(2).X = X1 + w * 1
         m_Pts(2).Y = CSng(Y1 + h * 0.8)
-        m_Pts(3).X = CSng(X1 + w * 6 / 7)
-        m_Pts(3).Y = CSng(Y1 + h * 1)
+        m_Pts(3).X = X1 + w * 6 / 7
+        m_Pts(3).Y = Y1 + h * 1
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         Call DrawLine(X1 + w * 5 / 7, Y1 + h * 0.5, X1 + w * 0.97, Y1 + h * 0.5, G_FColor)
     End Sub
@@ -1144,24 +1144,24 @@ Module MEE_Strips
         Call DrawLine(X1 + w * 1 / 7, Y1 + h * 1 / 2, X1 + w * 2 / 7, Y1 + h * 1 / 2, G_FColor)   'left small line
         Call DrawLine(X1 + w * 0.03, Y1 + h * 3 / 4, X1 + w * 2 / 7, Y1 + h * 3 / 4, G_FColor)   'left small line
         '-----fix tube left end face
-        m_Pts(0).X = CSng(X1 + w * 1 / 7)
-        m_Pts(0).Y = CSng(Y1 + h * 1 / 2)
+        m_Pts(0).X = X1 + w * 1 / 7
+        m_Pts(0).Y = Y1 + h * 1 / 2
         m_Pts(1).X = X1
         m_Pts(1).Y = CSng(Y1 + h * 0.62)
         m_Pts(2).X = X1
         m_Pts(2).Y = CSng(Y1 + h * 0.87)
-        m_Pts(3).X = CSng(X1 + w * 1 / 7)
-        m_Pts(3).Y = CSng(Y1 + h)
+        m_Pts(3).X = X1 + w * 1 / 7
+        m_Pts(3).Y = Y1 + h
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
-        m_Pts(0).X = CSng(X1 + w * 6 / 7)
-        m_Pts(0).Y = CSng(Y1 + h * 0)
-        m_Pts(1).X = CSng(X1 + w)
+        m_Pts(0).X = X1 + w * 6 / 7
+        m_Pts(0).Y = Y1 + h * 0
+        m_Pts(1).X = X1 + w
         m_Pts(1).Y = CSng(Y1 + h * 0.2)
-        m_Pts(2).X = CSng(X1 + w)
+        m_Pts(2).X = X1 + w
         m_Pts(2).Y = CSng(Y1 + h * 0.8)
-        m_Pts(3).X = CSng(X1 + w * 6 / 7)
-        m_Pts(3).Y = CSng(Y1 + h * 1)
+        m_Pts(3).X = X1 + w * 6 / 7
+        m_Pts(3).Y = Y1 + h * 1
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
     End Sub
     '_______________________________________________________________________________________
@@ -1176,23 +1176,23 @@ Module MEE_Strips
         Call DrawLine(X1 + w, Y1 + h * 1 / 7, X1 + w, Y1 + h * 6 / 7, G_FColor)   'right side
         '----- left end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(0).Y = Y1 + h * 1 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
         m_Pts(1).Y = Y1
         m_Pts(2).X = CSng(X1 + w * 0.75)
         m_Pts(2).Y = Y1
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 1 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(0).Y = Y1 + h * 6 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
-        m_Pts(1).Y = CSng(Y1 + h)
+        m_Pts(1).Y = Y1 + h
         m_Pts(2).X = CSng(X1 + w * 0.75)
-        m_Pts(2).Y = CSng(Y1 + h)
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(2).Y = Y1 + h
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 6 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
     End Sub
     '_______________________________________________________________________________________
@@ -1205,8 +1205,8 @@ Module MEE_Strips
         ' the reduced width. Example: a box 100 wide gives a shell 80 wide and flanges at 88 and
         ' 92.
         w = w * 0.8
-        Call DrawLine(X1, CSng(Y1 + h * 1 / 7), X1, CSng(Y1 + h * 6 / 7), G_FColor)   'left side
-        Call DrawLine(X1 + w, CSng(Y1 + h * 1 / 7), CSng(X1 + w), Y1 + h * 6 / 7, G_FColor)   'right side
+        Call DrawLine(X1, Y1 + h * 1 / 7, X1, Y1 + h * 6 / 7, G_FColor)   'left side
+        Call DrawLine(X1 + w, Y1 + h * 1 / 7, X1 + w, Y1 + h * 6 / 7, G_FColor)   'right side
         Call DrawLine(X1 + w, CSng(Y1 + h * 0.48), CSng(X1 + w * 1.1), CSng(Y1 + h * 0.48), G_FColor)
         Call DrawLine(X1 + w, CSng(Y1 + h * 0.55), CSng(X1 + w * 1.1), CSng(Y1 + h * 0.55), G_FColor)
         Call DrawLine(CSng(X1 + w * 1.1), CSng(Y1 + h * 0.4), CSng(X1 + w * 1.1), CSng(Y1 + h * 0.6), G_FColor)
@@ -1225,23 +1225,23 @@ Module MEE_Strips
         Call DrawLine(CSng(X1 + w * 0.75), CSng(Y1 + h * 0.3), CSng(X1 + w * 1.0), CSng(Y1 + h * 0.2), G_FColor, 1)
         '----- left end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(0).Y = Y1 + h * 1 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
         m_Pts(1).Y = Y1
         m_Pts(2).X = CSng(X1 + w * 0.75)
         m_Pts(2).Y = Y1
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 1 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(0).Y = Y1 + h * 6 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
-        m_Pts(1).Y = CSng(Y1 + h)
+        m_Pts(1).Y = Y1 + h
         m_Pts(2).X = CSng(X1 + w * 0.75)
-        m_Pts(2).Y = CSng(Y1 + h)
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(2).Y = Y1 + h
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 6 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
     End Sub
     '_______________________________________________________________________________________
@@ -1250,35 +1250,35 @@ Module MEE_Strips
         '
         Dim cx, cy, R2, w, h As Single
         Call PreparePictParams(X1, Y1, x, y, cx, cy, R2, w, h)
-        Call DrawLine(X1, CSng(Y1 + h * 1 / 7), X1, CSng(Y1 + h * 6 / 7), G_FColor)   'left side
-        Call DrawLine(CSng(X1 + w), CSng(Y1 + h * 1 / 7), CSng(X1 + w), CSng(Y1 + h * 6 / 7), G_FColor)   'right side
+        Call DrawLine(X1, Y1 + h * 1 / 7, X1, Y1 + h * 6 / 7, G_FColor)   'left side
+        Call DrawLine(X1 + w, Y1 + h * 1 / 7, X1 + w, Y1 + h * 6 / 7, G_FColor)   'right side
         '----- left end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(0).Y = Y1 + h * 1 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
         m_Pts(1).Y = Y1
         m_Pts(2).X = CSng(X1 + w * 0.75)
         m_Pts(2).Y = Y1
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 1 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(0).Y = Y1 + h * 6 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
-        m_Pts(1).Y = CSng(Y1 + h)
+        m_Pts(1).Y = Y1 + h
         m_Pts(2).X = CSng(X1 + w * 0.75)
-        m_Pts(2).Y = CSng(Y1 + h)
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(2).Y = Y1 + h
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 6 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- interior
-        Call DrawLine(X1, CSng(Y1 + h * 2 / 9), CSng(X1 + w), CSng(Y1 + h * 2 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
-        Call DrawLine(X1, CSng(Y1 + h * 2.3 / 9), CSng(X1 + w), CSng(Y1 + h * 2.3 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
-        Call DrawLine(X1, CSng(Y1 + h * 2.6 / 9), CSng(X1 + w), CSng(Y1 + h * 2.6 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
-        Call DrawLine(X1, CSng(Y1 + h * 7 / 10), CSng(X1 + w), CSng(Y1 + h * 7 / 10), G_FColor, 1, Drawing2D.DashStyle.Dash)
-        Call DrawLine(X1, CSng(Y1 + h * 6.6 / 9), CSng(X1 + w), CSng(Y1 + h * 6.6 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
-        Call DrawLine(X1, CSng(Y1 + h * 7 / 9), CSng(X1 + w), CSng(Y1 + h * 7 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
+        Call DrawLine(X1, Y1 + h * 2 / 9, X1 + w, Y1 + h * 2 / 9, G_FColor, 1, Drawing2D.DashStyle.Dash)
+        Call DrawLine(X1, CSng(Y1 + h * 2.3 / 9), X1 + w, CSng(Y1 + h * 2.3 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
+        Call DrawLine(X1, CSng(Y1 + h * 2.6 / 9), X1 + w, CSng(Y1 + h * 2.6 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
+        Call DrawLine(X1, Y1 + h * 7 / 10, X1 + w, Y1 + h * 7 / 10, G_FColor, 1, Drawing2D.DashStyle.Dash)
+        Call DrawLine(X1, CSng(Y1 + h * 6.6 / 9), X1 + w, CSng(Y1 + h * 6.6 / 9), G_FColor, 1, Drawing2D.DashStyle.Dash)
+        Call DrawLine(X1, Y1 + h * 7 / 9, X1 + w, Y1 + h * 7 / 9, G_FColor, 1, Drawing2D.DashStyle.Dash)
     End Sub
     '_______________________________________________________________________________________
     '
@@ -1498,23 +1498,23 @@ Module MEE_Strips
         Call DrawLine(X1 + w * 1, Y1 + h * 1 / 7, X1 + w * 1, Y1 + h * 6 / 7, G_FColor)   'right side
         '----- left end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(0).Y = Y1 + h * 1 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
         m_Pts(1).Y = Y1
         m_Pts(2).X = CSng(X1 + w * 0.75)
         m_Pts(2).Y = Y1
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 1 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(0).Y = Y1 + h * 6 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
-        m_Pts(1).Y = CSng(Y1 + h)
+        m_Pts(1).Y = Y1 + h
         m_Pts(2).X = CSng(X1 + w * 0.75)
-        m_Pts(2).Y = CSng(Y1 + h)
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(2).Y = Y1 + h
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 6 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- interior
         Call DrawLine(X1, Y1 + h * 1 / 4, X1 + w * 1.0, Y1 + h * 1 / 4, G_FColor, 1, Drawing2D.DashStyle.Solid)
@@ -1532,23 +1532,23 @@ Module MEE_Strips
         Call DrawLine(X1 + w * 1, Y1 + h * 1 / 7, X1 + w * 1, Y1 + h * 6 / 7, G_FColor)   'right side
         '----- left end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(0).Y = Y1 + h * 1 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
         m_Pts(1).Y = Y1
         m_Pts(2).X = CSng(X1 + w * 0.75)
         m_Pts(2).Y = Y1
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 1 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(0).Y = Y1 + h * 6 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
-        m_Pts(1).Y = CSng(Y1 + h)
+        m_Pts(1).Y = Y1 + h
         m_Pts(2).X = CSng(X1 + w * 0.75)
-        m_Pts(2).Y = CSng(Y1 + h)
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(2).Y = Y1 + h
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 6 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- interior
         Call DrawLine(X1, Y1 + h * 1 / 4, X1 + w * 1.0, Y1 + h * 1 / 4, G_FColor, 1, Drawing2D.DashStyle.Solid)
@@ -1598,10 +1598,10 @@ Module MEE_Strips
         m_Pts(0).X = X1
         m_Pts(1).X = CSng(X1 + w * 0.25)
         m_Pts(2).X = CSng(X1 + w * 0.75)
-        m_Pts(3).X = CSng(X1 + w * 1)
+        m_Pts(3).X = X1 + w * 1
         m_Pts(0).Y = CSng(Y1 + h * 0.85)
-        m_Pts(1).Y = CSng(Y1 + h * 1)
-        m_Pts(2).Y = CSng(Y1 + h * 1)
+        m_Pts(1).Y = Y1 + h * 1
+        m_Pts(2).Y = Y1 + h * 1
         m_Pts(3).Y = CSng(Y1 + h * 0.85)
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))    'muzzle
         '----- shaft
@@ -1666,23 +1666,23 @@ Module MEE_Strips
         Call DrawLine(X1 + w * 1.15, Y1 + h * 0.2, X1 + w * 1.15, Y1 + h * 0.4, G_FColor)
         '----- left end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(0).Y = Y1 + h * 1 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
         m_Pts(1).Y = Y1
         m_Pts(2).X = CSng(X1 + w * 0.75)
         m_Pts(2).Y = Y1
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 1 / 7)
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 1 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- right end face
         m_Pts(0).X = X1
-        m_Pts(0).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(0).Y = Y1 + h * 6 / 7
         m_Pts(1).X = CSng(X1 + w * 0.25)
-        m_Pts(1).Y = CSng(Y1 + h)
+        m_Pts(1).Y = Y1 + h
         m_Pts(2).X = CSng(X1 + w * 0.75)
-        m_Pts(2).Y = CSng(Y1 + h)
-        m_Pts(3).X = CSng(X1 + w)
-        m_Pts(3).Y = CSng(Y1 + h * 6 / 7)
+        m_Pts(2).Y = Y1 + h
+        m_Pts(3).X = X1 + w
+        m_Pts(3).Y = Y1 + h * 6 / 7
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         '----- interior
         Call DrawLine(X1, Y1 + h * 0.25, X1 + w * 1.0, Y1 + h * 0.25, G_FColor, 1, Drawing2D.DashStyle.Dash)
@@ -1770,7 +1770,7 @@ Module MEE_Strips
         m_Pts(1).Y = CSng(Y1 + h * 0.35)
         m_Pts(2).X = CSng(X1 + w * 0.77)
         m_Pts(2).Y = CSng(Y1 + h * 0.55)
-        m_Pts(3).X = CSng(X1 + w * 1)
+        m_Pts(3).X = X1 + w * 1
         m_Pts(3).Y = CSng(Y1 + h * 1.0)
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))    'upper
         ' The spray is drawn with pen 1 in a band from 80% to 90% of the height across the left
@@ -1900,7 +1900,7 @@ Module MEE_Strips
         Call DrawLine(cx - R2 * 1, cy + R2 * 1, cx + R2 * 1, cy - R2 * 0.33, G_FColor)
         ' The two diagonals cross on the centre line at cy + 0.335 R2, and the dot is placed
         ' there.
-        Call DrawCircle(CSng(cx + R2 * 0), CSng(cy + R2 * 0.33), CSng(R2 * 0.1), G_FColor, True) 'small filled circle
+        Call DrawCircle(cx + R2 * 0, CSng(cy + R2 * 0.33), CSng(R2 * 0.1), G_FColor, True) 'small filled circle
     End Sub
     '_______________________________________________________________________________________
     '
@@ -1970,15 +1970,15 @@ Module MEE_Strips
         R4 = h
         ' The first line runs out to the right edge cx + w, and the last line runs out to the left
         ' edge cx - w.
-        Call DrawLine(cx - CSng(w * 0.78), cy - CSng(h * 1), cx + CSng(w * 1), CSng(cy - h * 1), G_FColor, DPW)
+        Call DrawLine(cx - CSng(w * 0.78), cy - h * 1, cx + w * 1, cy - h * 1, G_FColor, DPW)
         Call DrawArc(CSng(cx - w * 0.78), cy - CSng(h * 0.765), CSng(R4 * 0.25), G_FColor, 90, 180, DPW)
         Call DrawLine(cx - CSng(w * 0.78), cy - CSng(h * 0.5), cx + CSng(w * 0.78), cy - CSng(h * 0.5), G_FColor, DPW)
         Call DrawArc(cx + CSng(w * 0.78), cy - CSng(h * 0.265), CSng(R4 * 0.25), G_FColor, 270, 180, DPW)
-        Call DrawLine(cx - CSng(w * 0.78), cy - CSng(h * 0), cx + CSng(w * 0.78), cy - CSng(h * 0), G_FColor, DPW)
+        Call DrawLine(cx - CSng(w * 0.78), cy - h * 0, cx + CSng(w * 0.78), cy - h * 0, G_FColor, DPW)
         Call DrawArc(cx - CSng(w * 0.78), cy + CSng(h * 0.235), CSng(R4 * 0.25), G_FColor, 90, 180, DPW)
         Call DrawLine(cx - CSng(w * 0.78), cy + CSng(h * 0.5), cx + CSng(w * 0.78), cy + CSng(h * 0.5), G_FColor, DPW)
         Call DrawArc(cx + CSng(w * 0.78), cy + CSng(h * 0.765), CSng(R4 * 0.25), G_FColor, 270, 180, DPW)
-        Call DrawLine(cx - CSng(w * 1), cy + CSng(h * 1), cx + CSng(w * 0.78), cy + CSng(h * 1), G_FColor, DPW)
+        Call DrawLine(cx - w * 1, cy + h * 1, cx + CSng(w * 0.78), cy + h * 1, G_FColor, DPW)
     End Sub
     '_______________________________________________________________________________________
     '
@@ -1995,15 +1995,15 @@ Module MEE_Strips
         ' With half sizes, the vertical lines sit at cx - w, cx - w/2, cx, cx + w/2 and cx + w.
         ' Arcs of radius w/4 join them alternately at the bottom (start 360, the same as 0, sweep
         ' 180) and at the top (start 0, sweep -180).
-        Call DrawLine(cx - CSng(w * 1), cy - CSng(h * 1), cx - CSng(w * 1), CSng(cy + h * 0.79), G_FColor, DPW)
+        Call DrawLine(cx - w * 1, cy - h * 1, cx - w * 1, CSng(cy + h * 0.79), G_FColor, DPW)
         Call DrawArc(CSng(cx - w * 0.75), cy + CSng(h * 0.75), CSng(R4 * 0.25), G_FColor, 360, 180, DPW)
         Call DrawLine(cx - CSng(w * 0.5), cy - CSng(h * 0.79), cx - CSng(w * 0.5), cy + CSng(h * 0.79), G_FColor, DPW)
         Call DrawArc(cx - CSng(w * 0.26), cy - CSng(h * 0.75), CSng(R4 * 0.25), G_FColor, 0, -180, DPW)
-        Call DrawLine(cx - CSng(w * 0), cy - CSng(h * 0.79), cx + CSng(w * 0), cy + CSng(h * 0.79), G_FColor, DPW)
+        Call DrawLine(cx - w * 0, cy - CSng(h * 0.79), cx + w * 0, cy + CSng(h * 0.79), G_FColor, DPW)
         Call DrawArc(CSng(cx + w * 0.25), cy + CSng(h * 0.75), CSng(R4 * 0.25), G_FColor, 360, 180, DPW)
         Call DrawLine(cx + CSng(w * 0.5), cy - CSng(h * 0.79), cx + CSng(w * 0.5), cy + CSng(h * 0.79), G_FColor, DPW)
         Call DrawArc(cx + CSng(w * 0.75), cy - CSng(h * 0.75), CSng(R4 * 0.25), G_FColor, 0, -180, DPW)
-        Call DrawLine(cx + CSng(w * 1), cy - CSng(h * 0.79), cx + CSng(w * 1), cy + CSng(h * 1), G_FColor, DPW)
+        Call DrawLine(cx + w * 1, cy - CSng(h * 0.79), cx + w * 1, cy + h * 1, G_FColor, DPW)
     End Sub
     '_______________________________________________________________________________________
     '
@@ -2035,8 +2035,8 @@ Module MEE_Strips
         Call DrawLine(X1 + r4, cy - CSng(h * 0.75), x2 - r4, cy - CSng(h * 0.75), G_FColor, DPW)
         Call DrawLine(X1 + r4, cy + CSng(h * 0.75), x2 - r4, cy + CSng(h * 0.75), G_FColor, DPW)
         '...... Arcs
-        Call DrawArc(X1 + r4, cy + CSng(h * 0), CSng(r4 * 1), G_FColor, 90, 180, DPW)
-        Call DrawArc(x2 - CSng(r4 * 1.01), cy + CSng(h * 0), CSng(r4 * 1), G_FColor, 270, 180, DPW)
+        Call DrawArc(X1 + r4, cy + h * 0, r4 * 1, G_FColor, 90, 180, DPW)
+        Call DrawArc(x2 - CSng(r4 * 1.01), cy + h * 0, r4 * 1, G_FColor, 270, 180, DPW)
         '...... Small vertical lines
         Call DrawLine(X1 + CSng(r4 * 1.5), cy - CSng(h * 0.75), X1 + CSng(r4 * 1.5), cy + CSng(h * 0.75), G_FColor, 1)
         Call DrawLine(x2 - r4 * 1.5, cy - CSng(h * 0.75), x2 - r4 * 1.5, cy + CSng(h * 0.75), G_FColor, 1)
@@ -2121,15 +2121,15 @@ Module MEE_Strips
         SweepAngle = -180
         ' Start 0 with sweep -180 gives upper half circles: three heaps above the body box, the
         ' middle one tilted by 18 degrees.
-        Call DrawArc(CSng(cx - R2 * 6 / 9), CSng(cy - R2 * 5 / 9), CSng(r5 * 0.92), G_FColor, StartAngle, SweepAngle, 1)
-        Call DrawArc(CSng(cx - R2 * 0 / 9), CSng(cy - R2 * 6 / 9), CSng(r5 * 1), G_FColor, StartAngle - 18, SweepAngle, 1)
-        Call DrawArc(CSng(cx + R2 * 5 / 9), CSng(cy - R2 * 5 / 9), CSng(r5 * 0.9), G_FColor, StartAngle, SweepAngle, 1)
-        Call DrawBox(cx - R2 * 1, CSng(cy - R2 * 5 / 9), cx + R2 * 1, CSng(cy - R2 * 3 / 9), G_FColor, False)
-        Call DrawCircle(CSng(cx - R2 * 0.75), CSng(cy + R2 * 0.75), CSng(R6 * 1), G_FColor, False)
+        Call DrawArc(cx - R2 * 6 / 9, cy - R2 * 5 / 9, CSng(r5 * 0.92), G_FColor, StartAngle, SweepAngle, 1)
+        Call DrawArc(cx - R2 * 0 / 9, cy - R2 * 6 / 9, r5 * 1, G_FColor, StartAngle - 18, SweepAngle, 1)
+        Call DrawArc(cx + R2 * 5 / 9, cy - R2 * 5 / 9, CSng(r5 * 0.9), G_FColor, StartAngle, SweepAngle, 1)
+        Call DrawBox(cx - R2 * 1, cy - R2 * 5 / 9, cx + R2 * 1, cy - R2 * 3 / 9, G_FColor, False)
+        Call DrawCircle(CSng(cx - R2 * 0.75), CSng(cy + R2 * 0.75), R6 * 1, G_FColor, False)
         ' The filled axle dot is drawn after the wheel outline so it lies on top.
-        Call DrawCircle(CSng(cx - R2 * 0.75), CSng(cy + R2 * 0.75), CSng(R7 * 1), G_FColor, True)
-        Call DrawCircle(CSng(cx + R2 * 0.75), CSng(cy + R2 * 0.75), CSng(R6 * 1), G_FColor, False)
-        Call DrawCircle(CSng(cx + R2 * 0.75), CSng(cy + R2 * 0.75), CSng(R7 * 1), G_FColor, True)
+        Call DrawCircle(CSng(cx - R2 * 0.75), CSng(cy + R2 * 0.75), R7 * 1, G_FColor, True)
+        Call DrawCircle(CSng(cx + R2 * 0.75), CSng(cy + R2 * 0.75), R6 * 1, G_FColor, False)
+        Call DrawCircle(CSng(cx + R2 * 0.75), CSng(cy + R2 * 0.75), R7 * 1, G_FColor, True)
         Call DrawLine(cx - R2 * 1, cy - R2 * 3 / 9, CSng(cx - R2 * 0.775), CSng(cy + R2 * 0.5), G_FColor)
         Call DrawLine(cx + R2 * 1, cy - R2 * 3 / 9, CSng(cx + R2 * 0.775), CSng(cy + R2 * 0.5), G_FColor)
         Call DrawLine(CSng(cx - R2 * 0.5), CSng(cy + R2 * 0.75), CSng(cx + R2 * 0.5), CSng(cy + R2 * 0.75), G_FColor)
@@ -2175,7 +2175,7 @@ Module MEE_Strips
         Dim r5, R6, R7 As Single
         r5 = R2 / 12
         R6 = r5 * 1.5
-        Call DrawCircle(CSng(cx - R2 * 0 / 9), CSng(cy - R2 * 2.5 / 9), CSng(R6 * 1), G_FColor, False)
+        Call DrawCircle(cx - R2 * 0 / 9, CSng(cy - R2 * 2.5 / 9), R6 * 1, G_FColor, False)
         m_Pts(0).X = cx
         m_Pts(0).Y = cy - R2 * 9 / 9
         m_Pts(1).X = CSng(cx + R2 * 2.5 / 9)
@@ -2183,7 +2183,7 @@ Module MEE_Strips
         m_Pts(2).X = CSng(cx + R2 * 0.9 / 9)
         m_Pts(2).Y = CSng(cy - R2 * 5.8 / 9)
         m_Pts(3).X = cx
-        m_Pts(3).Y = CSng(cy - R2 * 4 / 9)
+        m_Pts(3).Y = cy - R2 * 4 / 9
         Call DrawBezier(m_Pts(0), m_Pts(1), m_Pts(2), m_Pts(3))
         Call DrawLine(cx, cy - R2 * 9 / 9, cx, cy - R2 * 4 / 9, G_FColor)
         '.................... next blade
@@ -2191,7 +2191,7 @@ Module MEE_Strips
         m_Pts(0).Y = CSng(cy - R2 * 2.1 / 9)
         m_Pts(1).X = CSng(cx + R2 * 2.4 / 9)
         m_Pts(1).Y = CSng(cy - R2 * 1.2 / 9)
-        m_Pts(2).X = CSng(cx + R2 * 1 / 9)
+        m_Pts(2).X = cx + R2 * 1 / 9
         m_Pts(2).Y = CSng(cy + R2 * 1.2 / 9)
         m_Pts(3).X = CSng(cx + R2 * 5.7 / 9)
         m_Pts(3).Y = CSng(cy + R2 * 1.1 / 9)
@@ -2261,14 +2261,14 @@ Module MEE_Strips
         Call DrawLine(cx - 1.5 * R3 - 1.9 * r4, cy - 1.9 * r4, cx - 1.5 * R3 + 1.9 * r4, cy - 1.9 * r4, G_FColor) '1st upper
         Call DrawLine(cx - 1.5 * R3 - 1.9 * r4, cy - 1.9 * r4, cx - 1.5 * R3 - 1.9 * r4, cy + 1.2 * r4, G_FColor) '1st side left
         Call DrawLine(cx - 1.5 * R3 + 1.9 * r4, cy - 1.9 * r4, cx - 1.5 * R3 + 1.9 * r4, cy + 1.2 * r4, G_FColor) '1st side right
-        Call DrawArc(CSng(cx - 1.5 * R3), CSng(cy - 0 * R2), CSng(r4), G_FColor, 0, -180, DPW)  '1st bottom arch
+        Call DrawArc(CSng(cx - 1.5 * R3), cy - 0 * R2, r4, G_FColor, 0, -180, DPW)  '1st bottom arch
         Call DrawLine(cx - 1.5 * R3 - r4, cy - 0 * R2, cx - 1.5 * R3 - 1.4 * r4, Down - R3, G_FColor) '1st slope left
         Call DrawLine(cx - 1.5 * R3 + r4, cy - 0 * R2, cx - 1.5 * R3 + 1.4 * r4, Down - R3, G_FColor) '1st slope left
         '...............................
         Call DrawLine(cx + 1.5 * R3 - 1.9 * r4, cy - 1.9 * r4, cx + 1.5 * R3 + 1.9 * r4, cy - 1.9 * r4, G_FColor) '2st   upper
         Call DrawLine(cx + 1.5 * R3 - 1.9 * r4, cy - 1.9 * r4, cx + 1.5 * R3 - 1.9 * r4, cy + 1.2 * r4, G_FColor) '2nd side left
         Call DrawLine(cx + 1.5 * R3 + 1.9 * r4, cy - 1.9 * r4, cx + 1.5 * R3 + 1.9 * r4, cy + 1.2 * r4, G_FColor) '2nd side right
-        Call DrawArc(CSng(cx + 1.5 * R3), CSng(cy - 0 * R2), CSng(r4), G_FColor, 0, -180, DPW)   '2st  bottom arch
+        Call DrawArc(CSng(cx + 1.5 * R3), cy - 0 * R2, r4, G_FColor, 0, -180, DPW)   '2st  bottom arch
         Call DrawLine(cx + 1.5 * R3 - r4, cy - 0 * R2, cx + 1.5 * R3 - 1.4 * r4, Down - R3, G_FColor) '2st  slope left
         Call DrawLine(cx + 1.5 * R3 + r4, cy - 0 * R2, cx + 1.5 * R3 + 1.4 * r4, Down - R3, G_FColor) '2st slope left
         '.....WAVES
@@ -2341,10 +2341,10 @@ Module MEE_Strips
             If (x3 + r4 > Right) Then Exit Sub
             ' The radius goes through CInt, so an r4 under 0.5 gives radius 0. Start 0 with sweep
             ' 180 is the lower half, and the next arc is the upper half, which makes the wave.
-            Call DrawArc(CSng(x3), CSng(cy - 0 * R3), CInt(r4), G_FColor, 0, 180, DPW)
+            Call DrawArc(x3, cy - 0 * R3, CInt(r4), G_FColor, 0, 180, DPW)
             x3 = x3 + 2 * r4
             If (x3 + r4 > Right) Then Exit Sub
-            Call DrawArc(CSng(x3), CSng(cy - 0 * R3), CInt(r4), G_FColor, 0, -180, DPW)
+            Call DrawArc(x3, cy - 0 * R3, CInt(r4), G_FColor, 0, -180, DPW)
         Loop
     End Sub
 End Module

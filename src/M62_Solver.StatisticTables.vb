@@ -124,8 +124,7 @@ Partial Module M62_Solver
 
     Function GetChiSquared2(ByVal IterX As Integer) As Double
         'for solver confidence intervals, valid for iter >= 5
-        Dim xx = 7.0143 + (1.2463 - 0.0007 * IterX) * IterX
-        Return xx
+        Return 7.0143 + (1.2463 - 0.0007 * IterX) * IterX
     End Function
 
     Function GetGrubbs_01(ByVal PointNum As Integer) As Double

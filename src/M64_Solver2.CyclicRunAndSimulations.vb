@@ -66,8 +66,7 @@ Partial Module M64_Solver2
     '----------------------------------------------------------------------------
     Public Function GetAMTD(dT1 As Double, dT2 As Double) As Double
         '----------------------------------------------------------------------------
-        Dim AMTD As Double = (dT1 + dT2) / 2
-        GetAMTD = AMTD
+        GetAMTD = (dT1 + dT2) / 2
     End Function
 
     '----------------------------------------------------------------------------

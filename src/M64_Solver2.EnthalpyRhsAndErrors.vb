@@ -602,8 +602,7 @@ sbDone:
 
         ' Result is flow * FlowCor * (enthalpy at 273.15 K - enthalpy at T) * vntModelPos * mPh.
         mFlow = GetStrmFlow(StrmPos)
-        Dim vntTemp As Double = mFlow * FlowCor * (HH - H) * vntModelPos * mPh
-        GetRhsHN2 = vntTemp
+        GetRhsHN2 = mFlow * FlowCor * (HH - H) * vntModelPos * mPh
 
     End Function
 

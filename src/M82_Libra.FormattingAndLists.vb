@@ -73,8 +73,7 @@ Partial Module M82_Libra
     Public Function IsReadOnly(ByVal Folder As String) As Boolean
         Dim Directory As DirectoryInfo = New DirectoryInfo(Folder)
 
-        Dim ReadOnlyFlag As Boolean = (Directory.Attributes And FileAttributes.ReadOnly) > 0
-        IsReadOnly = ReadOnlyFlag
+        IsReadOnly = (Directory.Attributes And FileAttributes.ReadOnly) > 0
     End Function
 
     ' rozloz textovy soubor 

@@ -116,8 +116,7 @@ Module M98_ADONET
     Public Function GetOracleConnectionString(strUserID As String, strPassword As String, strSourceID As String, strServiceID As String) As String
         ' Port 1521 is fixed. For example, source "dbhost" and service "ORCL" give Data
         ' Source=dbhost:1521/ORCL.
-        Dim ConnectString As String = "User ID=" & strUserID & ";Password=" & strPassword & ";Data Source=" & strSourceID & ":1521/" & strServiceID & ";"
-        Return ConnectString
+        Return "User ID=" & strUserID & ";Password=" & strPassword & ";Data Source=" & strSourceID & ":1521/" & strServiceID & ";"
     End Function
     Public Function GetDataset(ByRef cnn As OleDbConnection, strSQL As String) As DataSet
         Dim strErr As String

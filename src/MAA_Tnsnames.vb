@@ -69,8 +69,7 @@ Module MAA_Tnsnames
         End If
 
         ' Only the path is built here. Callers check that the file exists.
-        Dim tnsnamesPath As String = Path.Combine(TnsAdmin, "tnsnames.ora")
-        Return tnsnamesPath
+        Return Path.Combine(TnsAdmin, "tnsnames.ora")
     End Function
 
     ''' <summary>

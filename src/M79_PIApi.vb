@@ -555,7 +555,7 @@ Error_trapping:
         On Error GoTo Error_trapping
 
 		Dim LastElement As Integer
-        Dim pt, numfound, ptnum As Integer
+        Dim found, pt, numfound As Integer
         Dim foundtag, tagmask, Tag As String
 
 		LastElement = -1
@@ -565,15 +565,14 @@ Error_trapping:
 
         tagmask = "*"
         Tag = "".PadRight(90, Chr(0))
-        sts = pipt_wildcardsearch(tagmask, 0, pt, Tag, 90, numfound, ptnum)
+        sts = pipt_wildcardsearch(tagmask, 0, found, Tag, 90, pt, numfound)
         ListPIServerTags = CheckPIStatus(stcall, (sts))
         foundtag = Tag
         If Tag.IndexOf(Chr(0)) > 0 Then foundtag = Tag.Substring(0, Tag.IndexOf(Chr(0)))
 		
-		' pipt_wildcardsearch's found flag lands in pt here, and ptnum takes the numfound slot. A
-		' zero flag means no tag matched, so the list keeps one element left as Nothing, which
-		' PIServerTagArray's Trim test treats as empty.
-		If pt = False Then
+		' A zero found flag means no tag matched, so the list keeps one element left as Nothing,
+		' which PIServerTagArray's Trim test treats as empty.
+		If found = False Then
 			Exit Function
 		End If
 		
@@ -591,10 +590,10 @@ Error_trapping:
 			' to give the DLL a full buffer again.
 			Tag = Tag.PadRight(90, Chr(0))
 			
-            sts = pipt_wildcardsearch(tagmask, 1, pt, Tag, 90, numfound, ptnum)
+            sts = pipt_wildcardsearch(tagmask, 1, found, Tag, 90, pt, numfound)
             ListPIServerTags = CheckPIStatus(stcall, (sts))
 			
-			If pt = False Then
+			If found = False Then
 				Exit Function
 			End If
 			

@@ -565,7 +565,7 @@ Error_trapping:
 
         tagmask = "*"
         Tag = "".PadRight(90, Chr(0))
-        sts = pipt_wildcardsearch(tagmask, 0, found, Tag, 90, pt, numfound)
+        sts = pipt_wildcardsearch(tagmask, GETFIRST, found, Tag, 90, pt, numfound)
         ListPIServerTags = CheckPIStatus(stcall, (sts))
         foundtag = Tag
         If Tag.IndexOf(Chr(0)) > 0 Then foundtag = Tag.Substring(0, Tag.IndexOf(Chr(0)))
@@ -582,7 +582,7 @@ Error_trapping:
 		
 		PITagList(0) = foundtag
 		
-		' Direction 1 continues the search begun with direction 0. The loop ends only when the
+		' GETNEXT continues the search begun with GETFIRST. The loop ends only when the
 		' found flag comes back 0 or an error jumps to the trap, and the return value is the
 		' status of the last call.
 		Do 
@@ -590,7 +590,7 @@ Error_trapping:
 			' to give the DLL a full buffer again.
 			Tag = Tag.PadRight(90, Chr(0))
 			
-            sts = pipt_wildcardsearch(tagmask, 1, found, Tag, 90, pt, numfound)
+            sts = pipt_wildcardsearch(tagmask, GETNEXT, found, Tag, 90, pt, numfound)
             ListPIServerTags = CheckPIStatus(stcall, (sts))
 			
 			If found = False Then

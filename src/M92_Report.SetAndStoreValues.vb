@@ -32,7 +32,7 @@ Partial Module M92_Report
             vntTmp(0, lngTmp) = vntList(0, lngCount1)
             ' Slots are indexed by count, so values sharing a count fall into one slot and only
             ' the last of them is kept.
-            vntTmp(1, lngTmp) = lngTmp   'SDA-173
+            vntTmp(1, lngTmp) = lngTmp
             ' Despite its name, this adds up all counts; the percentages below are shares of this
             ' total.
             lngMaxCount = lngMaxCount + lngTmp
@@ -50,7 +50,7 @@ Partial Module M92_Report
                 vntList(0, lngTmp) = strTmp
                 'Extract the percent
                 vntList(1, lngTmp) = Format(
-                 100 * CInt(vntTmp(1, lngCount1)) / lngMaxCount, "##0") & "%"  'SDA-173
+                 100 * CInt(vntTmp(1, lngCount1)) / lngMaxCount, "##0") & "%"
             End If
         Next lngCount1
 

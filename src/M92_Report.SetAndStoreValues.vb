@@ -9,7 +9,7 @@ Partial Module M92_Report
     Public Sub SortList2(ByRef vntList As Object, Optional Upwards As Object = False)
         'vntList(0, ) - elements values
         'vntList(1, ) - elements counts (1..100)
-        Dim lngCount1 As Integer, lngMaxCount As Integer, vntTmp As Object, lngTmp As Integer, strTmp As String
+        Dim lngCount1 As Integer, lngTotalCount As Integer, vntTmp As Object, lngTmp As Integer, strTmp As String
 
         ' A single non-array value is turned into a one-element list with count 1; an empty string
         ' leaves the argument as it is.
@@ -21,7 +21,7 @@ Partial Module M92_Report
             End If
             Exit Sub
         End If
-        lngMaxCount = 0 : strTmp = ""
+        lngTotalCount = 0 : strTmp = ""
         ReDim vntTmp(1, 0)
         For lngCount1 = LBound(vntList, 2) To UBound(vntList, 2)
             lngTmp = vntList(1, lngCount1)
@@ -33,13 +33,12 @@ Partial Module M92_Report
             ' Slots are indexed by count, so values sharing a count fall into one slot and only
             ' the last of them is kept.
             vntTmp(1, lngTmp) = lngTmp
-            ' Despite its name, this adds up all counts; the percentages below are shares of this
-            ' total.
-            lngMaxCount = lngMaxCount + lngTmp
+            ' This adds up all counts; the percentages below are shares of this total.
+            lngTotalCount = lngTotalCount + lngTmp
         Next lngCount1
 
         ' With all counts zero there is nothing to share out, and the list is left unsorted.
-        If lngMaxCount = 0 Then Exit Sub
+        If lngTotalCount = 0 Then Exit Sub
         lngTmp = -1
         'Sort list in descending order
         For lngCount1 = UBound(vntTmp, 2) To LBound(vntTmp, 2) Step -1
@@ -50,7 +49,7 @@ Partial Module M92_Report
                 vntList(0, lngTmp) = strTmp
                 'Extract the percent
                 vntList(1, lngTmp) = Format(
-                 100 * CInt(vntTmp(1, lngCount1)) / lngMaxCount, "##0") & "%"
+                 100 * CInt(vntTmp(1, lngCount1)) / lngTotalCount, "##0") & "%"
             End If
         Next lngCount1
 

@@ -312,7 +312,7 @@ Exit_Function:
     Public Function GetValueDbf(ByVal iCell As Integer, ByVal AddStr As String) As Double
         Dim Values As Double
 
-        If Not IsAppDbl(CStr(AddStr), Values) Then
+        If Not IsAppDbl(AddStr, Values) Then
             AddStr = ""
             ' 8.0E+29 marks an unparseable input. Parseable input is returned scaled by the cell's
             ' Times factor.

@@ -64,8 +64,7 @@ Partial Module M92_Report
         ' INFO: Se il file è cambiato imposta il testo e lo mostra
         If FilledBook <> FilledBookOld Then
             Dim ThatIndice As Integer = GetVectorIdx(1, FilledBook, G_GroupName)
-            Dim Temp As String = G_GroupName(ThatIndice)
-            MessBar(G_CurForm, Mess & Chr(32) & Temp & ".XLSX ...", 4)
+            MessBar(G_CurForm, Mess & Chr(32) & G_GroupName(ThatIndice) & ".XLSX ...", 4)
             FilledBookOld = FilledBook
         End If
     End Sub

@@ -7,8 +7,8 @@ Module M70_Api
     Public Sub OpenAndCheckNotepad(ByVal strFileName As String)
         'exception handling is the duty of the caller!
 
-        Dim sysDir As String = System.Environment.SystemDirectory + "\\notepad.exe"
-        Using objProcess As Process = System.Diagnostics.Process.Start(sysDir, strFileName)
+        Dim notepadPath As String = System.Environment.SystemDirectory + "\\notepad.exe"
+        Using objProcess As Process = System.Diagnostics.Process.Start(notepadPath, strFileName)
             objProcess.WaitForExit() 'wait until user has finished editing
         End Using
 

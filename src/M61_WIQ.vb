@@ -778,20 +778,16 @@ Module M61_WIQ
 
         '01. Feb. 2020
         '-------------
-        Dim SQL1 As String
         ' The column order must match the Arr2D columns written by GetWiqDst, which copies Arr2D
         ' column J into field J. FilterParams builds those from ValArr columns 0, 1, 2, 4 and 8.
-        SQL1 = "Select type,name,descr,oldval,unit,maxdif " & "from " & WiqTable & " "
-        Return SQL1
+        Return "Select type,name,descr,oldval,unit,maxdif " & "from " & WiqTable & " "
 
     End Function
     Function GetWiq3SQL(WiqTable As String) As String
 
         '04. Dec. 2019
         '-------------
-        Dim SQL1 As String
-        SQL1 = "Select type,name,descr,oldval,unit,maxdif,newval,dif " & "from " & WiqTable & " "
-        Return SQL1
+        Return "Select type,name,descr,oldval,unit,maxdif,newval,dif " & "from " & WiqTable & " "
 
     End Function
     Function DatatableChanged(tbl1 As DataTable, tbl2 As DataTable) As Boolean

@@ -914,7 +914,7 @@ Module M99_Dummies
                             Dim elAttrs As IEnumerable(Of XAttribute) = el.Attributes()
                             For Each attr As XAttribute In elAttrs
                                 ' A new line inside a cell renders as a space in HTML.
-                                strName = strName & Environment.NewLine & attr.Name.ToString() & "=" & attr.Value.ToString()
+                                strName = strName & Environment.NewLine & attr.Name.ToString() & "=" & attr.Value
                             Next
                         End If
                         sb.Append("<td>" & strName & "</td>")
@@ -927,7 +927,7 @@ Module M99_Dummies
                         If el.HasAttributes Then
                             Dim elAttrs As IEnumerable(Of XAttribute) = el.Attributes()
                             For Each attr As XAttribute In elAttrs
-                                strName = strName & Environment.NewLine & attr.Name.ToString() & "=" & attr.Value.ToString()
+                                strName = strName & Environment.NewLine & attr.Name.ToString() & "=" & attr.Value
                             Next
                         End If
                         sb.Append("<td>" & strName & "</td>")

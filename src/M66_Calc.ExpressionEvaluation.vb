@@ -227,30 +227,30 @@ Partial Module M66_Calc
 	' check whether code has logical signs
 	Public Function IsLogicPresent(ByVal strCode As String, Optional ByVal strDelim As String = ".") As Boolean
 
-		Dim strReturnFlag As Boolean = True
+		Dim blnReturnFlag As Boolean = True
 
-		If InStr(strCode, strDelim & "AND" & strDelim) > 0 Then Return strReturnFlag
-		If InStr(strCode, strDelim & "OR" & strDelim) > 0 Then Return strReturnFlag
-		strReturnFlag = False
+		If InStr(strCode, strDelim & "AND" & strDelim) > 0 Then Return blnReturnFlag
+		If InStr(strCode, strDelim & "OR" & strDelim) > 0 Then Return blnReturnFlag
+		blnReturnFlag = False
 
-		Return strReturnFlag
+		Return blnReturnFlag
 	End Function
 
 	' check whether code has relation signs
 	Public Function IsRelatPresent(ByVal strCode As String, Optional ByVal strDelim As String = ".") As Boolean
 
-		Dim strReturnFlag As Boolean = True
+		Dim blnReturnFlag As Boolean = True
 
-		If InStr(strCode, strDelim & "GT" & strDelim) > 0 Then Return strReturnFlag
-		If InStr(strCode, strDelim & "LT" & strDelim) > 0 Then Return strReturnFlag
-		If InStr(strCode, strDelim & "GE" & strDelim) > 0 Then Return strReturnFlag
-		If InStr(strCode, strDelim & "LE" & strDelim) > 0 Then Return strReturnFlag
-		If InStr(strCode, strDelim & "EQ" & strDelim) > 0 Then Return strReturnFlag
-		If InStr(strCode, strDelim & "NE" & strDelim) > 0 Then Return strReturnFlag
+		If InStr(strCode, strDelim & "GT" & strDelim) > 0 Then Return blnReturnFlag
+		If InStr(strCode, strDelim & "LT" & strDelim) > 0 Then Return blnReturnFlag
+		If InStr(strCode, strDelim & "GE" & strDelim) > 0 Then Return blnReturnFlag
+		If InStr(strCode, strDelim & "LE" & strDelim) > 0 Then Return blnReturnFlag
+		If InStr(strCode, strDelim & "EQ" & strDelim) > 0 Then Return blnReturnFlag
+		If InStr(strCode, strDelim & "NE" & strDelim) > 0 Then Return blnReturnFlag
 
-		strReturnFlag = False
+		blnReturnFlag = False
 
-		Return strReturnFlag
+		Return blnReturnFlag
 	End Function
 
 	' change standard operator notations with new delimiters

@@ -731,14 +731,14 @@ ByVal Idx As Integer)
         ' a pořadové č. dne na předávaném datu
 
         Dim intActYear As Integer
-        Dim dblActDate As Date
+        Dim dtmJan1 As Date
 
         intActYear = Year(ActDate)
-        dblActDate = DateSerial(intActYear, 1, 1)
+        dtmJan1 = DateSerial(intActYear, 1, 1)
         ' Day of year counted from 1: the first day of the second month gives 32.
-        intDayPos = CInt(DateDiff(DateInterval.Day, dblActDate,
+        intDayPos = CInt(DateDiff(DateInterval.Day, dtmJan1,
      ActDate) + 1)
-        Jan1st = dblActDate
+        Jan1st = dtmJan1
     End Function
 
     Public Function GetInterpol(ByVal vntY1 As Double, ByVal vntY2 As Double,

@@ -358,11 +358,8 @@ L0:
         ' Changes whose type no longer matches are reset here under the user "reconuser" before
         ' the list is returned.
         ClearTypeChanges("reconuser", TpChanges)
-        Dim AboutTpChanges As Boolean
-        AboutTpChanges = TpChanges.Length > 0 AndAlso
+        HasTaskTypeChanges = TpChanges.Length > 0 AndAlso
                 TpChanges(0, 0) <> ""
-
-        HasTaskTypeChanges = AboutTpChanges
     End Function
 
     ''' <summary>

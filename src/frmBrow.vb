@@ -298,7 +298,7 @@ Error_000:
         Dim vBold As Boolean = lstFile.Font.Bold
         Dim ReadingFont As New Font(vFont, vSize, FontStyle.Regular)
 
-        Dim LeftMargin As Single = e.MarginBounds.Top
+        Dim LineTop As Single = e.MarginBounds.Top
         Dim PrintRow As Integer
         Dim LinesPerPage As Integer
 
@@ -318,7 +318,7 @@ Error_000:
         For CountLine As Integer = cf To L_TextLines.Length - 1
             PrintRow += 1
             e.Graphics.DrawString(L_TextLines(CountLine), ReadingFont, _
-                                Brushes.Black, e.MarginBounds.Left, LeftMargin)
+                                Brushes.Black, e.MarginBounds.Left, LineTop)
             If (PrintRow >= LinesPerPage) AndAlso CountLine < L_TextLines.Length - 1 Then
                 cf = CountLine + 1
                 e.HasMorePages = True
@@ -327,9 +327,9 @@ Error_000:
             Else
                 e.HasMorePages = False
             End If
-            ' LeftMargin is passed as the y coordinate. It moves down by the print font height
+            ' LineTop is passed as the y coordinate. It moves down by the print font height
             ' for each line.
-            LeftMargin = LeftMargin + ReadingFont.GetHeight(e.Graphics)
+            LineTop = LineTop + ReadingFont.GetHeight(e.Graphics)
         Next
         e.HasMorePages = False
         ' Resetting here lets the next job start again from the first line.

@@ -499,14 +499,14 @@ Partial Public Class frmExp
     ''' is looked at.
     ''' </summary>
     Public Sub AcceptLastChange()
-        Dim anvertIdx As Integer = -1, concIdx As Integer = -1
+        Dim rateIdx As Integer = -1, concIdx As Integer = -1
         With grdImp
             If .Rows.Count = 0 Then Exit Sub
             If Not IsNothing(.CurrentCell.EditedFormattedValue) Then
-                anvertIdx = .CurrentCell.RowIndex
+                rateIdx = .CurrentCell.RowIndex
                 .CurrentCell.Value = .CurrentCell.EditedFormattedValue
-                Rate2D(anvertIdx, (.CurrentCell.ColumnIndex)) = .CurrentCell.Value.ToString()
-                AcceptExp(PAR.VarTP, anvertIdx, .CurrentCell.ColumnIndex)
+                Rate2D(rateIdx, (.CurrentCell.ColumnIndex)) = .CurrentCell.Value.ToString()
+                AcceptExp(PAR.VarTP, rateIdx, .CurrentCell.ColumnIndex)
             End If
         End With
         With grdImpC
@@ -515,9 +515,9 @@ Partial Public Class frmExp
                     concIdx = .CurrentCell.RowIndex
                     .CurrentCell.Value = .CurrentCell.EditedFormattedValue
                     Conc2D(concIdx, (.CurrentCell.ColumnIndex)) = .CurrentCell.Value.ToString()
-                    ' anvertIdx is the rate grid's current row. It is still -1 when that grid's
+                    ' rateIdx is the rate grid's current row. It is still -1 when that grid's
                     ' cell had no edited value.
-                    AcceptExpC(PAR.VarTP, anvertIdx, concIdx, .CurrentCell.ColumnIndex)
+                    AcceptExpC(PAR.VarTP, rateIdx, concIdx, .CurrentCell.ColumnIndex)
                 End If
             End If
         End With

@@ -834,7 +834,7 @@ L0:
         With Me.grdComp
             .Columns.Add(GetTextColumn("ID", Msg(781, -1), "Must be unique"))  '.ID
             .Columns.Add(GetTextColumn("Desc", Msg(124, -1), "Any description text"))  '.Component name
-            .Columns.Add(DirectCast(GetButtonColumn("DtbID", Msg(879, -1), Msg(1740, -1)), DataGridViewColumn))  '.Chemical component
+            .Columns.Add(GetButtonColumn("DtbID", Msg(879, -1), Msg(1740, -1)))  '.Chemical component
             .EnterPressed = False
             .MultiSelect = False
             .BackgroundColor = Me.BackColor
@@ -865,7 +865,7 @@ L0:
             ' The variable column is a button column only for types other than "" and "0".
             ' Otherwise it is an empty text column that ResizeDBGridCols2 hides.
             If L_CType <> "0" And L_CType <> "" Then
-                .Columns.Add(DirectCast(GetButtonColumn("V", Msg(833, -1), Msg(1740, -1)), DataGridViewColumn))  '.Auxiliary para.
+                .Columns.Add(GetButtonColumn("V", Msg(833, -1), Msg(1740, -1)))  '.Auxiliary para.
             Else
                 .Columns.Add(GetTextColumn("V", "", ""))  '.Auxiliary para.
             End If

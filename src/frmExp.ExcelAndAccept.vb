@@ -305,7 +305,7 @@ Partial Public Class frmExp
             ' Subtracting 0.5 before the rounding assignment to Integer counts the whole rows that
             ' fit. With height 200, header 23 and rows 22 high with no divider: 177 / 22 = 8.05,
             ' minus 0.5 is 7.55, which rounds to 8, so the new height is 23 + 8 * 22 = 199.
-            intNumRows = ((intHeight - dgv.ColumnHeadersHeight) / (dgv.Rows(0).Height + dgv.Rows(0).DividerHeight)) - CDbl(0.5)
+            intNumRows = ((intHeight - dgv.ColumnHeadersHeight) / (dgv.Rows(0).Height + dgv.Rows(0).DividerHeight)) - 0.5
             ' An intMaxRows of 0 or 1 means no cap.
             If (intMaxRows > 1 AndAlso intNumRows > intMaxRows) Then intNumRows = intMaxRows
             intHeight = dgv.ColumnHeadersHeight + (intNumRows * (dgv.Rows(0).Height + dgv.Rows(0).DividerHeight))

@@ -636,7 +636,7 @@ Partial Public Class frmGUI
             End If
         Next
         If Not ToBackup Then ReadMainConfig() : PrevRuns_Fill(PathTo.Conf & "RECON.TSK")
-        ShowInfo(CType(If(ToBackup, mnuProgramAdmin9, mnuProgramAdmin10), ToolStripMenuItem).Text.Replace("&", ""), GetAppCapt(False))
+        ShowInfo(If(ToBackup, mnuProgramAdmin9, mnuProgramAdmin10).Text.Replace("&", ""), GetAppCapt(False))
     End Sub
 
     Private Sub mnuProgramHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuProgramHelp0.Click, mnuProgramHelp1.Click, mnuProgramHelp2.Click

@@ -856,7 +856,7 @@ ReturnPoint:
             Case Else
                 Xtemp = RecalcX(L_UnitX, "%/100", L_Wetn)
                 ' An empty quality field marks the phase value as missing.
-                If CStr(txtX.Text) = "" Then Xtemp = 8.0E+29
+                If txtX.Text = "" Then Xtemp = 8.0E+29
         End Select
 
         ' dblTemp is in kelvin, matching the limits used in SetPhaseAndColor.

@@ -398,8 +398,7 @@ Partial Public Class frmGUI
 			ZM.ZoomXtoY = 3 / 4
 			' ZM_Init is taken right after the defaults are set and before the area and screen
 			' parameter calls change ZM.
-			Dim ZMpc As TypeZM = CloneObj(ZM)
-			ZM_Init = CType(ZMpc, TypeZM)
+			ZM_Init = CType(CloneObj(ZM), TypeZM)
 			Dim LimX1 As Double = 0
 			Dim LimY1 As Double = 0
 			FullAreaParams(LimX1, LimY1)

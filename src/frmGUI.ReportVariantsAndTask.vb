@@ -37,8 +37,7 @@ Partial Public Class frmGUI
                         ResultsToHTML(Me)
                     End If
                 Catch ex As Exception
-                    Dim ErrText As String = ex.Message
-                    MsgBox(ErrText, vbExclamation)
+                    MsgBox(ex.Message, vbExclamation)
                 Finally
                 End Try
             End If

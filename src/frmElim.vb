@@ -687,13 +687,13 @@ ErrLbl:
         Me.Text = GetTaskCapt(False, True) & ": " & Msg(607, -1)
         ' Both sides are cast to Single so a ratio stored with float rounding still matches; only
         ' these four ratios add a suffix.
-        If CSng(SLV.SRatio) = CSng(Val("0.001")) Then
+        If CSng(SLV.SRatio) = CSng(Val(G_SRatioStrict)) Then
             Me.Text += " (" & Msg(1726, -1) & ")"
-        ElseIf CSng(SLV.SRatio) = CSng(Val("0.01")) Then
+        ElseIf CSng(SLV.SRatio) = CSng(Val(G_SRatioDetailed)) Then
             Me.Text += " (" & Msg(1727, -1) & ")"
-        ElseIf CSng(SLV.SRatio) = CSng(Val("0.05")) Then
+        ElseIf CSng(SLV.SRatio) = CSng(Val(G_SRatioDef)) Then
             Me.Text += " (" & Msg(2295, -1) & ")"
-        ElseIf CSng(SLV.SRatio) = CSng(Val("0.1")) Then
+        ElseIf CSng(SLV.SRatio) = CSng(Val(G_SRatioBene)) Then
             Me.Text += " (" & Msg(1728, -1) & ")"
         End If
         If Not (ParAC.BegDate = "") Or Not BDT.BalTime2 = "" Then 'specialni vyrovnani

@@ -764,7 +764,7 @@ ReturnPoint:
                 'Saturation Enthalpy [J/kg] 2017.01.23
                 hlqs = GetEnthWater3(dblTemp, dblPres, xEnth, ErrCode, 0) * 1000
                 bErr = IsValMissing(hlqs) Or ErrCode <> 0
-                If bErr Then xEnth = 8.0E+29
+                If bErr Then xEnth = G_MissValMark
             Case Else
                 Xtemp = RecalcX(L_UnitX, "%/100", L_Wetn)
                 ' Modes 1 and 2 pass the negated mode and the quality as a fraction.
@@ -784,7 +784,7 @@ ReturnPoint:
                 ' Here a failure is signalled by svap equal to -1 after scaling, or by a positive
                 ' ErrCode.
                 bErr = IsEQZero(svap + 1) Or ErrCode > 0
-                If bErr Then xEntro = 8.0E+29
+                If bErr Then xEntro = G_MissValMark
 
             Case Else
                 Xtemp = RecalcX(L_UnitX, "%/100", L_Wetn)
@@ -803,7 +803,7 @@ ReturnPoint:
                 'Saturation Densities [kg/m3] 2017.01.23
                 Dense = GetDensWater3(dblTemp, dblPres, xDens, ErrCode)
                 bErr = IsValMissing(Dense) Or ErrCode <> 0
-                If bErr Then xDens = 8.0E+29
+                If bErr Then xDens = G_MissValMark
             Case Else
                 Xtemp = RecalcX(L_UnitX, "%/100", L_Wetn)
                 Dense = GetDensWater(-L_Func, dblTemp, dblPres, Xtemp, 0, bErr)
@@ -827,7 +827,7 @@ ReturnPoint:
                 'Saturation Heat Capacities [J/kg/K]
                 Cpl = GetHCapacWater3(dblTemp, dblPres, xHCap, ErrCode) * 1000
                 bErr = IsValMissing(Cpl) Or ErrCode <> 0
-                If bErr Then xHCap = 8.0E+29
+                If bErr Then xHCap = G_MissValMark
             Case Else
                 Xtemp = RecalcX(L_UnitX, "%/100", L_Wetn)
                 Cpl = GetHCapacWater(-L_Func, dblTemp, dblPres, Xtemp, bErr)
@@ -843,7 +843,7 @@ ReturnPoint:
                 ' order enthalpy, density, entropy, heat capacity. If none is available it is
                 ' marked missing.
                 If (IsValMissing(xEnth) And IsValMissing(xEntro) And IsValMissing(xDens) And IsValMissing(xHCap)) Then
-                    Xtemp = 8.0E+29
+                    Xtemp = G_MissValMark
                 ElseIf Not IsValMissing(xEnth) Then
                     Xtemp = xEnth
                 ElseIf Not IsValMissing(xDens) Then
@@ -856,7 +856,7 @@ ReturnPoint:
             Case Else
                 Xtemp = RecalcX(L_UnitX, "%/100", L_Wetn)
                 ' An empty quality field marks the phase value as missing.
-                If txtX.Text = "" Then Xtemp = 8.0E+29
+                If txtX.Text = "" Then Xtemp = G_MissValMark
         End Select
 
         ' dblTemp is in kelvin, matching the limits used in SetPhaseAndColor.

@@ -247,7 +247,7 @@ Partial Public Class frmGUI
             If IsAppDbl(SEL.SelID, SLV.SRatio) = False Then ErrBeep() : Return 0
         Else
             ' Automatic and DLL modes use a fixed 0.05 ratio with no dialog.
-            SLV.SRatio = CDbl(Val("0.05"))
+            SLV.SRatio = Val("0.05")
         End If
 
         ' Grid editing is switched off during the analysis. The earlier setting is put back at the

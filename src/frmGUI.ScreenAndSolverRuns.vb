@@ -239,7 +239,7 @@ Partial Public Class frmGUI
             SEL.DstTP = "GE"
             ' A zero ratio is offered as 0.05, and a stored value has its decimal comma turned
             ' into a dot before it is shown for editing.
-            SEL.SelID = IIf(SLV.SRatio = 0, "0.05", ReplaceCode(SLV.SRatio, ",", "."))
+            SEL.SelID = IIf(SLV.SRatio = 0, G_SRatioDef, ReplaceCode(SLV.SRatio, ",", "."))
             ff = New frmSelec
             rReturn = ff.ShowDialog()
             If rReturn <> DialogResult.OK Then Return 0
@@ -247,7 +247,7 @@ Partial Public Class frmGUI
             If IsAppDbl(SEL.SelID, SLV.SRatio) = False Then ErrBeep() : Return 0
         Else
             ' Automatic and DLL modes use a fixed 0.05 ratio with no dialog.
-            SLV.SRatio = Val("0.05")
+            SLV.SRatio = Val(G_SRatioDef)
         End If
 
         ' Grid editing is switched off during the analysis. The earlier setting is put back at the

@@ -944,7 +944,7 @@ Public Class frmHistTp
         BDT = CType(CloneObj(BDT_Anal), TypeBDT)
         ' Val always reads "." as the decimal separator whatever the locale, so this is always
         ' 0.1.
-        SLV.SRatio = Val("0.1")
+        SLV.SRatio = Val(G_SRatioBene)
         ConfSAR = AnalGErr(RF.GER, Grid2D)
 
         BDT = CType(CloneObj(BDT1), TypeBDT)

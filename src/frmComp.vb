@@ -203,7 +203,7 @@ Public Class frmComp
         Dim Pism As String
         ' Enter (key code 13) in the last cell of the last row adds a new component instead of
         ' moving down.
-        EnterKey = L_RowIdx = grdComp.Rows.Count - 1 AndAlso L_ColIdx = grdComp.ColumnCount - 1 AndAlso e.KeyCode = 13
+        EnterKey = L_RowIdx = grdComp.Rows.Count - 1 AndAlso L_ColIdx = grdComp.ColumnCount - 1 AndAlso e.KeyCode = Keys.Return
         Pism = ChrW(e.KeyCode)
 
         If EnterKey Then

@@ -129,8 +129,7 @@ L0:
     End Sub
 
     Private Sub cmdMinusBig1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdMinusBig1.Click
-        ' This step must match BigChangeYears, which is the value the tooltip shows.
-        Dim ResDate As DateTime = DateAdd(DateInterval.Year, -5, Calendar1.SelectionStart)
+        Dim ResDate As DateTime = DateAdd(DateInterval.Year, -BigChangeYears, Calendar1.SelectionStart)
         If ResDate < Calendar1.MinDate Then ResDate = Calendar1.MinDate : ErrBeep()
         Calendar1.SetDate(ResDate)
         ResetDateTime(0, 0)
@@ -152,26 +151,26 @@ L0:
     End Sub
 
     Private Sub cmdPlusBig1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPlusBig1.Click
-        Dim ResDate As DateTime = DateAdd(DateInterval.Year, +5, Calendar1.SelectionStart)
+        Dim ResDate As DateTime = DateAdd(DateInterval.Year, +BigChangeYears, Calendar1.SelectionStart)
         If ResDate > Calendar1.MaxDate Then ResDate = Calendar1.MaxDate : ErrBeep()
         Calendar1.SetDate(ResDate)
         ResetDateTime(0, 0)
     End Sub
 
     Private Sub cmdLeftBig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLeftBig.Click
-        ResetDateTime(-6, 0)
+        ResetDateTime(-BigChangeHours, 0)
     End Sub
 
     Private Sub cmdLeft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLeft.Click
-        ResetDateTime(-1, 0)
+        ResetDateTime(-ChangeHours, 0)
     End Sub
 
     Private Sub cmdRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRight.Click
-        ResetDateTime(+1, 0)
+        ResetDateTime(+ChangeHours, 0)
     End Sub
 
     Private Sub cmdRightBig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRightBig.Click
-        ResetDateTime(+6, 0)
+        ResetDateTime(+BigChangeHours, 0)
     End Sub
 
     Private Sub cmdLeftBigM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLeftBigM.Click

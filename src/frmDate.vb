@@ -49,8 +49,7 @@ Public Class frmDate
         ' In minute mode or for a start time, 24:00 is not kept. Date and hour are both re-read
         ' from the converted value.
         If (TM.Minutes Or TM.BegTime) And MyHour = "24:00" Then
-            Dim tmpStr2 As String = MyDate + " " + MyHour
-            Dim tmpStr As String = GetAppDateTime(GetWinDateTime(tmpStr2, False), False)
+            Dim tmpStr As String = GetAppDateTime(GetWinDateTime(MyDate + " " + MyHour, False), False)
             MyDate = tmpStr.Substring(0, 10)
             MyHour = Mid(tmpStr, 12, 5)
         End If

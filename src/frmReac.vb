@@ -414,7 +414,7 @@ Public Class frmReac
                 ' "-2.5" gives -2.5 and empty text gives 0. This runs on every key release, so BDT
                 ' follows the cell while typing.
                 L_Reac2(L_RowIdx2, 1) = L_KeyUpTxt
-                M02_Declar.BDT.Reac.SC(L_ReacPos, L_RowIdx2 + 1) = CDbl(Val(L_Reac2(L_RowIdx2, 1)))
+                M02_Declar.BDT.Reac.SC(L_ReacPos, L_RowIdx2 + 1) = Val(L_Reac2(L_RowIdx2, 1))
             Case 2
         End Select
 
@@ -449,7 +449,7 @@ Public Class frmReac
         If e.KeyValue = 0 Then L_KeyUpTxt = L_KeyDownTxt    'PATCH.
 
         ' Heat is stored on every key release; Val turns empty text into 0.
-        M02_Declar.BDT.Reac.Heat(L_ReacPos) = CDbl(Val(L_KeyUpTxt))
+        M02_Declar.BDT.Reac.Heat(L_ReacPos) = Val(L_KeyUpTxt)
 
         Exit Sub
     End Sub

@@ -632,7 +632,7 @@ Catch_Conc:
             ' that unit changes. On error, Tag keeps the old unit, so the next change converts
             ' from it.
             If lblMVal1.Tag.ToString <> CurSymbol Then
-                Dim MFlow As Double = CDbl(Val(Rate2D(0, 3)))
+                Dim MFlow As Double = Val(Rate2D(0, 3))
                 Dim vbError As Boolean
                 Dim Massflowresult As Double
                 RecalcStreamFlow(M02_Declar.PAR.VarIdx, lblMVal1.Tag.ToString, CurSymbol, MFlow, Massflowresult, vbError)

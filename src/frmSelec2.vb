@@ -156,7 +156,7 @@ Public Class frmSelec2
         With lstCheck
             Index = .SelectedIndex
             If Index < 0 Then Exit Sub
-            VariableName = CStr(Arr2D(Index, 0)).Trim
+            VariableName = Arr2D(Index, 0).Trim
 
             State = .GetItemCheckState(Index)
             ' An item not reported as Checked shows its units and latest value. A Checked item
@@ -178,7 +178,7 @@ Public Class frmSelec2
                 End If
 
                 ' Units are cached in column 1, so the lookup runs once per row.
-                If String.IsNullOrEmpty(CStr(Arr2D(Index, 1))) Then
+                If String.IsNullOrEmpty(Arr2D(Index, 1)) Then
                     Units = ""
                     If IsUnitRead(L_SrcIdx, VariableName, Units) Then
                         Units = GetStandardUnit(Units)
@@ -188,8 +188,8 @@ Public Class frmSelec2
 
                 ' The name is padded or cut to L_MaxLen so columns line up in the monospaced list
                 ' font.
-                VariableName = CStr(Arr2D(Index, 0)).PadRight(L_MaxLen, CChar(" ")).Substring(0, L_MaxLen)
-                .Items(Index) = VariableName & "  " & CStr(Arr2D(Index, 1)) & " " & CStr(Value)
+                VariableName = Arr2D(Index, 0).PadRight(L_MaxLen, CChar(" ")).Substring(0, L_MaxLen)
+                .Items(Index) = VariableName & "  " & Arr2D(Index, 1) & " " & Value
             Else
                 .Items(Index) = VariableName
             End If

@@ -642,7 +642,7 @@ Exit_Sub:
         If ii0 < 0 Then Exit Sub
         jj = I2
 
-        Dim strValue2 As String : strValue2 = CStr(grdEdit1.CurrentCell.EditedFormattedValue.ToString)
+        Dim strValue2 As String : strValue2 = grdEdit1.CurrentCell.EditedFormattedValue.ToString
 
         If strValue2 = "" Then ErrBeep() : Exit Sub
         Dim dblBase As Double, dblValue2 As Double, dblError As Double : Dim dblMax As Double, dblMin As Double

@@ -102,8 +102,7 @@ Public Class frmImpST
 
             ShowError(Msg(1163, -1) + vbCrLf + Msg(422, -1), GetTaskCapt(False, True))  '   Updating has been cancelled ...
             ' On failure, BDT is set back from the value saved before the update.
-            Dim p As Object = CloneObj(SavedBDT)
-            BDT = DirectCast(p, TypeBDT)
+            BDT = DirectCast(CloneObj(SavedBDT), TypeBDT)
 
         End If
 

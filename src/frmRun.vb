@@ -21,8 +21,7 @@ Public Class frmRun
             .Opacity = 0.25
             ' Inflating by 2 on each side makes the outline 4 px larger than this form; for
             ' example, 336x92 becomes 340x96.
-            Dim r As Rectangle = Rectangle.Inflate(Bounds, 2, 2)
-            .Bounds = r
+            .Bounds = Rectangle.Inflate(Bounds, 2, 2)
             .Region = New Region(RoundedRectangle(.ClientRectangle, 50))
 
             ' The inner rounded shape is cut out of the outline window's region, so only a thin

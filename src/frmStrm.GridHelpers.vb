@@ -86,8 +86,7 @@ Partial Public Class frmStrm
         ResizeGrid_Conc()
         ' The sum covers the raw values in column 3. Empty cells are skipped, and text that Val
         ' cannot read counts as 0.
-        Dim dS As Double = GetInputConcSum()
-        Me.lblCSum2.Text = M05_Common.Round4(dS)
+        Me.lblCSum2.Text = M05_Common.Round4(GetInputConcSum())
     End Sub
 
     Sub FillStrm_Pipe()

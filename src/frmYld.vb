@@ -46,8 +46,7 @@ Partial Public Class frmYld
         Else
 
             ShowError(Msg(595))
-            Dim NF As Form = Me
-            UnloadForm(NF)
+            UnloadForm(Me)
             Exit Sub
         End If
 

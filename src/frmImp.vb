@@ -1352,13 +1352,13 @@ ExitFunc:
 
 
     Public Sub FillRates()
-        Dim Callback_Retrieve_Data As Boolean
+        Dim ConcUsed As Boolean
         Dim TmpArr(,) As String
 
-        Callback_Retrieve_Data = False
+        ConcUsed = False
         ReDim TmpArr(-1, -1)
         ' Fills Rate2D for the current tab and object. The grid rows are rebuilt from it.
-        RetrieveRates(True, PAR.VarTP, PAR.VarIdx, Rate2D, TmpArr, Callback_Retrieve_Data)
+        RetrieveRates(True, PAR.VarTP, PAR.VarIdx, Rate2D, TmpArr, ConcUsed)
 
         '===== wypełnienie wierszami
         FillRows(grdImp, Rate2D)

@@ -87,13 +87,13 @@ Partial Public Class frmImp1
     End Sub
 
     Public Sub FillRates()
-        Dim EstablishingStrm As Boolean = Nothing
+        Dim ConcUsed As Boolean = Nothing
         Dim StoredRowIdx As String
-        Dim Loaded_Version_23(-1, -1) As String
+        Dim ExportRate2D(-1, -1) As String
 
         StoreCursor()
         CursorWait2Current()
-        RetrieveRates(True, PAR.VarTP, PAR.VarIdx, Rate2D, Loaded_Version_23, EstablishingStrm)
+        RetrieveRates(True, PAR.VarTP, PAR.VarIdx, Rate2D, ExportRate2D, ConcUsed)
 
         ' The ID in column 0 is read at the old row index but from the newly retrieved Rate2D, so
         ' L_RowIdx must still be in range. The row is then found again by this ID, so the

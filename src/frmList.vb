@@ -1277,31 +1277,31 @@ Public Class frmList
             CurrTpVar = L_Var2D(L_RowIdx, 2)
         End If
 
-        Dim IsAllHidden As Boolean
+        Dim NoneHidden As Boolean
         If k = -1 Then
-            IsAllHidden = True
+            NoneHidden = True
         Else
             For n = UBound(L_Var2D, 1) To 0 Step -1
                 VarTYHide = L_Var2D(n, 2)
                 ' A checked box hides its type: chkHide(0) hides M, chkHide(1) hides F, chkHide(2)
                 ' hides N. The counter i ends as the number of hidden rows and is passed to
                 ' FillGridCount.
-                Dim ErrorAllow As Boolean = chkHide(0).Checked And VarTYHide = ValTP.M
-                ErrorAllow = ErrorAllow Or (chkHide(1).Checked And VarTYHide = ValTP.f)
-                ErrorAllow = ErrorAllow Or (chkHide(2).Checked And VarTYHide = ValTP.n)
+                Dim TypeHidden As Boolean = chkHide(0).Checked And VarTYHide = ValTP.M
+                TypeHidden = TypeHidden Or (chkHide(1).Checked And VarTYHide = ValTP.f)
+                TypeHidden = TypeHidden Or (chkHide(2).Checked And VarTYHide = ValTP.n)
 
-                If ErrorAllow = True Then
-                    IsAllHidden = False
+                If TypeHidden = True Then
+                    NoneHidden = False
                     i = i + 1
                 End If
             Next
-            ' IsAllHidden is True when no row is hidden by type, including the case where no box
+            ' NoneHidden is True when no row is hidden by type, including the case where no box
             ' is checked.
-            IsAllHidden = i = 0
+            NoneHidden = i = 0
 
         End If
 
-        Dim HiddenCurr As Boolean = False, HiddenPrev As Boolean = False
+        Dim AnyVisible As Boolean = False, PrevVisible As Boolean = False
         Dim FirstFoundVarID As String = ""
         Dim FoundVarID As String = ""
         For Each myRow As DataGridViewRow In grdVar.Rows
@@ -1311,34 +1311,34 @@ Public Class frmList
                 FoundVarID = grdVar.Rows(myRow.Index).Cells(0).Value.ToString
                 VarTYHide = grdVar.Rows(myRow.Index).Cells(2).Value.ToString
 
-                Dim ErrorAllow As Boolean = chkHide(0).Checked And VarTYHide = ValTP.M
-                ErrorAllow = ErrorAllow Or (chkHide(1).Checked And VarTYHide = ValTP.f)
-                ErrorAllow = ErrorAllow Or (chkHide(2).Checked And VarTYHide = ValTP.n)
+                Dim TypeHidden As Boolean = chkHide(0).Checked And VarTYHide = ValTP.M
+                TypeHidden = TypeHidden Or (chkHide(1).Checked And VarTYHide = ValTP.f)
+                TypeHidden = TypeHidden Or (chkHide(2).Checked And VarTYHide = ValTP.n)
 
                 ' FirstFoundVarID is the ID of the first row that stays visible.
-                If FirstFoundVarID = "" Then If ErrorAllow = False Then FirstFoundVarID = FoundVarID
+                If FirstFoundVarID = "" Then If TypeHidden = False Then FirstFoundVarID = FoundVarID
 
 
-                If ErrorAllow = False Then
-                    HiddenCurr = True
-                    ' HiddenPrev is set when the previously current variable stays visible. That
+                If TypeHidden = False Then
+                    AnyVisible = True
+                    ' PrevVisible is set when the previously current variable stays visible. That
                     ' row is then reselected; otherwise the first visible row becomes current.
-                    If FoundVarID = CurrIDVar Then HiddenPrev = True
+                    If FoundVarID = CurrIDVar Then PrevVisible = True
                 End If
 
-                grdVar.Rows(myRow.Index).Visible = Not ErrorAllow
+                grdVar.Rows(myRow.Index).Visible = Not TypeHidden
             End If
         Next
 
-        cmdAdd.Enabled = IsAllHidden AndAlso PAR.VarTP <> "S" AndAlso cmdInfo.Enabled
+        cmdAdd.Enabled = NoneHidden AndAlso PAR.VarTP <> "S" AndAlso cmdInfo.Enabled
 
-        ' Delete needs Add enabled and at least one visible row, which is what HiddenCurr records.
-        cmdDelete.Enabled = cmdAdd.Enabled AndAlso HiddenCurr
+        ' Delete needs Add enabled and at least one visible row, which is what AnyVisible records.
+        cmdDelete.Enabled = cmdAdd.Enabled AndAlso AnyVisible
 
         ' The type column is editable only while no row is hidden by type.
-        grdVar.Columns(2).ReadOnly = Not IsAllHidden
+        grdVar.Columns(2).ReadOnly = Not NoneHidden
 
-        If HiddenPrev = True Then
+        If PrevVisible = True Then
             SetDgvRow(PAR.VarTP, CurrIDVar)
         ElseIf FirstFoundVarID <> "" Then    'Needs to upgrade current row to visible one
             SetDgvRow(PAR.VarTP, FirstFoundVarID)

@@ -215,7 +215,7 @@ Public Class frmList
         Dim KeyText As String
 
         ' Enter on the last cell of the last row adds a variable.
-        KeyLast = L_RowIdx = grdVar.Rows.Count - 1 AndAlso L_ColIdx = grdVar.ColumnCount - 1 AndAlso e.KeyCode = 13
+        KeyLast = L_RowIdx = grdVar.Rows.Count - 1 AndAlso L_ColIdx = grdVar.ColumnCount - 1 AndAlso e.KeyCode = Keys.Enter
         KeyText = ChrW(CInt(e.KeyCode))
 
 

@@ -15,7 +15,7 @@ Public Class frmRun
 
         With borderForm
             .ShowInTaskbar = False
-            .FormBorderStyle = 0
+            .FormBorderStyle = FormBorderStyle.None
             .StartPosition = FormStartPosition.Manual
             .BackColor = Color.Black
             .Opacity = 0.25

@@ -21,7 +21,7 @@ Partial Public Class frmStrm
         '2. Form was closed otherwise
         'now check if there have been changes in the data by the user
         'if yes, show message box and ask if these changes are to be discarded
-        If M02_Declar.PAR.wMode = 6 Then Exit Sub
+        If M02_Declar.PAR.wMode = EnuWMode.Transfer Then Exit Sub
 
         Dim IsAccept As Boolean
         ' The grids are accepted into BDT before comparing, so edits that were not yet committed

@@ -88,7 +88,7 @@ Partial Public Class frmStrm
         chkComment.Visible = True
         txtComment.Visible = False
 
-        If PAR.wMode = 3 Then
+        If PAR.wMode = EnuWMode.RDt Then
             ' In mode 3 the diameter, model, density and viscosity inputs are disabled when BalBas
             ' is 4.
             chkDiam.Enabled = (BDT.BalBas <> 4)

@@ -41,8 +41,8 @@ Partial Public Class frmStrm
 		End If
 
 		' Pipe and pump grids are editable only when the third list entry is selected.
-		grdPipe.Enabled = (cboStrmType.SelectedIndex = 2)
-		grdPump.Enabled = (cboStrmType.SelectedIndex = 2)
+		grdPipe.Enabled = (cboStrmType.SelectedIndex = StrmTp.Hyd)
+		grdPump.Enabled = (cboStrmType.SelectedIndex = StrmTp.Hyd)
 
 		MoveCombosAndUnits()
 
@@ -88,7 +88,7 @@ Partial Public Class frmStrm
 		Dim L_ConcBas As Integer
 		' Energy streams (type 1) get no water or steam options.
 		Select Case CInt(CType(cboStrmType.SelectedItem, clsItemMembers).Value)
-			Case 1
+			Case StrmTp.Enc
 				bWaterSteam = False
 				bAnyWater = False
 			Case Else
@@ -210,15 +210,15 @@ Partial Public Class frmStrm
 
 		' Unchecking options the type does not use keeps the later steps from storing them.
 		Select Case StrmType
-			Case 0
+			Case StrmTp.Mat
 				chkVisc.CheckState = CheckState.Unchecked
-			Case 1  'Energy
+			Case StrmTp.Enc  'Energy
 				chkDiam.CheckState = CheckState.Unchecked
 				chkDens.CheckState = CheckState.Unchecked
 				chkVisc.CheckState = CheckState.Unchecked
-			Case 2  'Hydraulic
+			Case StrmTp.Hyd  'Hydraulic
 				chkDiam.CheckState = CheckState.Unchecked
-			Case 3  'Stock
+			Case StrmTp.Sto  'Stock
 				chkDiam.CheckState = CheckState.Unchecked
 				chkDens.CheckState = CheckState.Unchecked
 				chkVisc.CheckState = CheckState.Unchecked

@@ -29,10 +29,10 @@ Partial Public Class frmStrm
         ' own master and have more than one component. The pipe and pump grids are accepted only
         ' for type 2.
         IsAccept = IsGridAccepted(grdRate, "S")
-        If Not CInt(CType(cboStrmType.SelectedItem, clsItemMembers).Value) = 1 Then
+        If Not CInt(CType(cboStrmType.SelectedItem, clsItemMembers).Value) = StrmTp.Enc Then
             If M02_Declar.BDT.MS(M02_Declar.PAR.VarIdx) = M02_Declar.PAR.VarIdx And M02_Declar.BDT.C.n > 1 Then IsAccept = IsGridAccepted(grdConc, "C")
         End If
-        If CInt(CType(cboStrmType.SelectedItem, clsItemMembers).Value) = 2 Then
+        If CInt(CType(cboStrmType.SelectedItem, clsItemMembers).Value) = StrmTp.Hyd Then
             IsAccept = IsGridAccepted(grdPipe, "PIPE")
             IsAccept = IsGridAccepted(grdPump, "PUMP")
         End If
@@ -246,12 +246,12 @@ Partial Public Class frmStrm
         ' with the old type.
         Select Case CInt(CType(cboStrmType.SelectedItem, clsItemMembers).Value)
             '-------------------------------------------------------------------------------------------------
-            Case 0                                                  'material stream
+            Case StrmTp.Mat                                         'material stream
                 ResizeStrapAndDiam(1)
                 MoveComment()
                 SetStreamMat()
                 '-----------------------------------------------------------------------------------------
-            Case 1                                                  'energy stream
+            Case StrmTp.Enc                                         'energy stream
                 If M02_Declar.IgnoreClick Then Exit Sub                     'suppress double-click processing
                 ' A stream with NDS greater than 0 cannot become an energy stream.
                 If M02_Declar.BDT.NDS(wVarIdx) > 0 Then
@@ -269,7 +269,7 @@ Partial Public Class frmStrm
                 MoveComment()
                 SetStreamEn()
                 '-----------------------------------------------------------------------------------------
-            Case 2                                                  'pipe stream
+            Case StrmTp.Hyd                                         'pipe stream
                 If M02_Declar.IgnoreClick Then Exit Sub                     'suppress double-click processing
                 ' A pipe stream needs both end nodes.
                 If M02_Declar.BDT.SN1(wVarIdx) = 0 Or
@@ -304,7 +304,7 @@ Partial Public Class frmStrm
                 SetStreamHy()
                 SetTooltipText(chkDens, M11_DESC2.Msg(1222))
                 '-----------------------------------------------------------------------------------------
-            Case 3                                                  'stock stream
+            Case StrmTp.Sto                                         'stock stream
                 If M02_Declar.IgnoreClick Then Exit Sub                     'suppress double-click processing
                 Dim ProperStock As Integer = 0
                 ' A stock stream must be attached at exactly one end: SN1 only with direction 1
@@ -607,13 +607,13 @@ Catch_Conc:
         ' Types 0 to 3 override this symbol. Any other type keeps the one from GetStrmSymbol2.
         Dim SP As String = GetStrmSymbol2(StrmType)
         Select Case StrmType
-            Case 0
+            Case StrmTp.Mat
                 SP = "MF"
-            Case 1
+            Case StrmTp.Enc
                 SP = "HF"
-            Case 2
+            Case StrmTp.Hyd
                 SP = "MF"
-            Case 3
+            Case StrmTp.Sto
                 SP = "M"
         End Select
 

@@ -11,8 +11,8 @@ Partial Public Class frmStrm
 		lblCVal.Visible = True
 		lblCVal1.Visible = True
 		' Bases are hidden when BalBas is 4.
-		cboCBase.Visible = (BDT.BalBas <> 4)
-		cboMBase.Visible = (BDT.BalBas <> 4)
+		cboCBase.Visible = (BDT.BalBas <> EnuBalBas.Prs)
+		cboMBase.Visible = (BDT.BalBas <> EnuBalBas.Prs)
 		lblMaster.Visible = (chkDepend.CheckState = CheckState.Checked)
 		cmdMaster.Visible = (chkDepend.CheckState = CheckState.Checked)
 

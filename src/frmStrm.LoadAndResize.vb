@@ -91,11 +91,11 @@ Partial Public Class frmStrm
         If PAR.wMode = EnuWMode.RDt Then
             ' In mode 3 the diameter, model, density and viscosity inputs are disabled when BalBas
             ' is 4.
-            chkDiam.Enabled = (BDT.BalBas <> 4)
+            chkDiam.Enabled = (BDT.BalBas <> EnuBalBas.Prs)
             txtDiam.Enabled = chkDiam.Enabled
-            fraModel.Enabled = (BDT.BalBas <> 4)
+            fraModel.Enabled = (BDT.BalBas <> EnuBalBas.Prs)
             chkModel.Enabled = fraModel.Enabled
-            fraDens.Enabled = (BDT.BalBas <> 4)
+            fraDens.Enabled = (BDT.BalBas <> EnuBalBas.Prs)
             chkDens.Enabled = fraDens.Enabled
             fraVisc.Enabled = fraDens.Enabled
             chkVisc.Enabled = fraVisc.Enabled

@@ -277,7 +277,7 @@ Partial Public Class frmStrm
         fraModel.Top = lblPipe.Top - lblPipe.Height
         ' For stream type index 2, the model frame ends after the first model row, hiding the
         ' rest.
-        If cboStrmType.SelectedIndex = 2 Then
+        If cboStrmType.SelectedIndex = StrmTp.Hyd Then
             fraModel.Height = lblModel0.Top + lblModel0.Height + 7
         Else
             fraModel.Height = lblModel3.Top + lblModel3.Height + 7

@@ -230,7 +230,7 @@ Partial Public Class frmStrm
 		BDT.HyS(PAR.VarIdx) = 0
 		BDT.StS(PAR.VarIdx) = 0
 
-		If StrmType = 1 Then	'Energy stream
+		If StrmType = StrmTp.Enc Then	'Energy stream
 			BDT.EnS(PAR.VarIdx) = 1
 			' An energy stream can never depend on a master, so any existing dependence is
 			' released and its master's count is decremented.
@@ -273,7 +273,7 @@ Partial Public Class frmStrm
 				BDT.C.Comm(PAR.VarIdx, i) = ""
 			Next
 		End If
-		If StrmType = 2 Then
+		If StrmType = StrmTp.Hyd Then
 			BDT.HyS(PAR.VarIdx) = 1
 			If Not IsAppDbl(Pipe2D(0, 0), BDT.LPipe(PAR.VarIdx)) Then
 				BDT.LPipe(PAR.VarIdx) = 0
@@ -306,7 +306,7 @@ Partial Public Class frmStrm
 			BDT.PPump(PAR.VarIdx, 3) = 0
 			BDT.PRPipe(PAR.VarIdx) = 0
 		End If
-		If StrmType = 3 Then
+		If StrmType = StrmTp.Sto Then
 			BDT.StS(PAR.VarIdx) = 1
 		End If
 
@@ -384,7 +384,7 @@ Partial Public Class frmStrm
 				Case 10, 11, 12		'Water, steam or wetness fraction is set as basis
 					Select Case True
 						Case L_MixTop = 0 'No model is set
-							If StrmType = 2 Then
+							If StrmType = StrmTp.Hyd Then
 								'Only for liquid streams -
 								'- Temperature, - pressure and - vapour fraction can be constant
 							ElseIf Val(txtDiam.Text) > 0 Then
@@ -456,7 +456,7 @@ Cont3:
 		' pressure, plus wetness only on a water basis.
 		If txtModel0.Text <> "" Then
 			Select Case True
-				Case StrmType = 2
+				Case StrmType = StrmTp.Hyd
 				Case Not (Model Like "H2O(?,X)")
 					BDT.sTemp(PAR.VarIdx).Var = L_Temp
 					BDT.SPres(PAR.VarIdx).Var = L_SPres

@@ -46,11 +46,11 @@ Module M19_Draw
 
         With frmGUI
             'dimensions of title (Windows Title and Menu), Menu and Help bar
-            Dim dblTheTit As Integer
+            Dim intBorder As Integer
             ' Half the width difference is taken as one border. Example: Width 816 with client 800
             ' gives 8, and Height 639 with client 600 gives a title height of 39 - 16 = 23.
-            dblTheTit = CInt((.Width - .ClientSize.Width) / 2)
-            G_TitlH = .Height - .ClientSize.Height - 2 * dblTheTit
+            intBorder = CInt((.Width - .ClientSize.Width) / 2)
+            G_TitlH = .Height - .ClientSize.Height - 2 * intBorder
             G_MenuH = .HorizMenu.Bottom
             ' This is kept negative. MaximumClientSize subtracts it, which adds the status bar
             ' height back.
@@ -342,7 +342,7 @@ Module M19_Draw
 
         Dim str(-1) As String
 
-        Dim dblRelereBarr As Double
+        Dim dblSRatioSaved As Double
 
         Dim TheVarPos As Integer
         Dim i, j As Integer
@@ -368,9 +368,9 @@ Module M19_Draw
         On Error GoTo errHandle
 
         'no limits
-        dblRelereBarr = SLV.SRatio
+        dblSRatioSaved = SLV.SRatio
         ' Val always reads '.' as the decimal point, whatever the locale. The previous SRatio is
-        ' kept in dblRelereBarr and written back at errHandle, which every exit below passes
+        ' kept in dblSRatioSaved and written back at errHandle, which every exit below passes
         ' through.
         SLV.SRatio = Val("0.05")
 
@@ -444,7 +444,7 @@ Module M19_Draw
         Next i
 
 errHandle:
-        SLV.SRatio = dblRelereBarr
+        SLV.SRatio = dblSRatioSaved
         Exit Function
     End Function
 

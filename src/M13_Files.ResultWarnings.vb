@@ -384,8 +384,8 @@ Partial Module M13_Files
                                     If IsLTZero(x) Or IsGTZero(x - 1) Then 'Netstream fraction out of interval 0.0-1.0 (0-100 %)
                                         w = BDT.ConcBas(BDT.MS(L))
                                         Dim iw As Boolean
-                                        Dim ifromk As Integer
-                                        ifromk = GetWaterPosForRes(L, w)
+                                        Dim WaterPos As Integer
+                                        WaterPos = GetWaterPosForRes(L, w)
                                         ConcUnit = GetTaskUnit("C")
                                         ' When the stream's concentration basis differs from the
                                         ' balance basis, SwapVirtValues is called before and after
@@ -403,7 +403,7 @@ Partial Module M13_Files
                                         ' With matching bases, the component at the position
                                         ' GetWaterPosForRes returns is printed as 0.
                                         If iw = False Then
-                                            If k = ifromk Then
+                                            If k = WaterPos Then
                                                 ID = FmtNum(0.0#, 9, 3, , 0)
                                             End If
                                         End If

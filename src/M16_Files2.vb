@@ -515,7 +515,7 @@ Path_004:
         ' is unsolved, in optimisation mode, below application version 3, with no accessible
         ' history, or with several components while BilSlo is 0.
         Dim Mess As String, Sit As MsgBoxStyle, MinQ As Double, StatusOk As String
-        Dim Prof As Double
+        Dim Ans As Double
 
         Mess = ""
         If BDT.Solved = False Then Exit Sub
@@ -553,8 +553,8 @@ Path_004:
         Mess = Mess & Msg(1796) & ": " & GetHistoryName() & vbCrLf
         Mess = Mess & Msg(606)
 
-        Prof = MsgBox(Mess, Sit, GetTaskCapt(False, True))
-        If Prof = MsgBoxResult.Yes Then
+        Ans = MsgBox(Mess, Sit, GetTaskCapt(False, True))
+        If Ans = MsgBoxResult.Yes Then
             If BDT.BalTime2 <> "" Then
                 ' StatusMax is forced to 0 for the save and restored afterwards. StatusOk, a
                 ' String, briefly holds its value.

@@ -50,9 +50,9 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
         Dim ToolStripLabel1 As ToolStripItem = ts.Items("pageToolStripLabel")
         ToolStripLabel1.Text = "&Page"
         'Replace the print button with one that shows the printer dialog
-        Dim ButtonDown As ToolStripItem = ts.Items.Add(ToolStripButton1.Text, ToolStripButton1.Image, New EventHandler(AddressOf MyPrintItemClicked))
-        ButtonDown.DisplayStyle = ToolStripItemDisplayStyle.Image
-        ts.Items.Insert(0, ButtonDown)
+        Dim PrintButton As ToolStripItem = ts.Items.Add(ToolStripButton1.Text, ToolStripButton1.Image, New EventHandler(AddressOf MyPrintItemClicked))
+        PrintButton.DisplayStyle = ToolStripItemDisplayStyle.Image
+        ts.Items.Insert(0, PrintButton)
         ts.Items.Remove(ToolStripButton1)
         ts.Items.Remove(ToolStripButton6)
         ts.Items.Remove(ToolStripButton4)

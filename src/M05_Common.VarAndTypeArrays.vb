@@ -52,7 +52,7 @@ Partial Module M05_Common
         Dim t1 As Integer, t2 As Integer
         Dim t1Val As Integer, t2Val As Integer
         Dim t1Val2 As Integer
-        Dim Sign As Integer
+        Dim ColonPos As Integer
         Dim strTag As String
         Dim strRet As String
 
@@ -64,7 +64,7 @@ Partial Module M05_Common
             If VarID = "" Then Exit Do
             DataID = GetSubstring(strCode, "<", ">", t1Val, t2Val)
             If DataID = "" Then Exit Do
-            Sign = InStr(DataID, ":")
+            ColonPos = InStr(DataID, ":")
             strTag = DataID
             Select Case VarTP
                 Case "V"
@@ -74,7 +74,7 @@ Partial Module M05_Common
                         t1Val2 = CInt(Val(DataID))
                         If VarPos < t1Val2 Then
                             strTag = CStr(t1Val2 - 1).Trim
-                            If Sign > 0 Then strTag = strTag & Mid(DataID, Sign)
+                            If ColonPos > 0 Then strTag = strTag & Mid(DataID, ColonPos)
                         End If
                     End If
             End Select

@@ -15,8 +15,8 @@ Partial Module M13_Files
         Dim FileNum As Integer
         Dim MsgInfo As String = ""
         Dim VecOrder() As Integer
-        Dim OnlyF As Boolean
-        Dim DiamCount As Integer
+        Dim AnyReac As Boolean
+        Dim nHead As Integer
         Dim OK As Boolean
         Dim Ch As Double
         Dim Ch2 As Double
@@ -153,19 +153,19 @@ Partial Module M13_Files
                 'Reactions key values
                 If SLV.BilSlo = 1 AndAlso BDT.Reac.n > 0 Then
                     ' The reaction header is printed only if some reaction node has at least one
-                    ' reaction. DiamCount records that, so the closing blank line comes only with
+                    ' reaction. nHead records that, so the closing blank line comes only with
                     ' the header.
-                    OnlyF = False
+                    AnyReac = False
                     For i = 1 To BDT.RNode.n
-                        If BDT.RNode.NR(i) > 0 Then OnlyF = True : Exit For
+                        If BDT.RNode.NR(i) > 0 Then AnyReac = True : Exit For
                     Next
-                    DiamCount = 0
-                    If OnlyF Then 'neni singl
+                    nHead = 0
+                    If AnyReac Then 'neni singl
                         G_SB.PrintLine(FileNum, " ")
                         G_SB.PrintLine(FileNum, " " & PutSpaces(Msg(1093))) 'reaction rate destruction on nodes
                         G_SB.PrintLine(FileNum, " ")
                         G_SB.PrintUnderlined(FileNum, GetHeadLine("N", Msg(50), Msg(1094)), "-") 'reaction r. d. on nodes
-                        DiamCount = 1
+                        nHead = 1
                     End If
                     sMeas = "RE"
                     iMs = 0
@@ -202,7 +202,7 @@ Partial Module M13_Files
                             End If
                         Next
                     Next
-                    If DiamCount > 0 Then G_SB.PrintLine(FileNum, " ")
+                    If nHead > 0 Then G_SB.PrintLine(FileNum, " ")
                 End If
                 If BDT.A.n > 0 Then
                     ' This runs before the result sections are written; a failure only beeps and

@@ -57,7 +57,7 @@ Public Class ClsOraTnsHelper
         If String.IsNullOrEmpty(tnsPath) OrElse Not File.Exists(tnsPath) Then Return results
 
         Dim allLines = File.ReadAllLines(tnsPath)
-        Dim ignoredLines As New List(Of String)
+        Dim keptLines As New List(Of String)
 
         For Each line In allLines
             Dim trimmed = line.Trim()
@@ -66,11 +66,11 @@ Public Class ClsOraTnsHelper
             If trimmed.StartsWith("#") OrElse trimmed.StartsWith("!") Then
                 Continue For
             End If
-            ignoredLines.Add(line)
+            keptLines.Add(line)
         Next
 
         ' Spojit vyčištěný obsah zpět do textu
-        Dim cleanedContent = String.Join(Environment.NewLine, ignoredLines)
+        Dim cleanedContent = String.Join(Environment.NewLine, keptLines)
 
         ' Najdeme bloky typu ALIAS = (DESCRIPTION...)
         ' Tyto bloky mají balanced závorky, ale nebudeme je počítat - to bychom museli rozebírat detailně. Místo toho najdeme blok po bloku.

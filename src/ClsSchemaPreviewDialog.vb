@@ -3,11 +3,11 @@ Imports System.Drawing.Printing
 Imports System.Drawing.Drawing2D
 Namespace Torlafen.Net
 ''' <summary>
-''' Preview dialog that prints the schema on one page or as four 2x2 tiles. bu is the zero-based
+''' Preview dialog that prints the schema on one page or as four 2x2 tiles. tileIdx is the zero-based
 ''' index of the next tile and carries over between PrintPage calls.
 ''' </summary>
 Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
-    Private bu As Int32
+    Private tileIdx As Int32
 
     Public Sub New()
         MyBase.New()
@@ -136,14 +136,14 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
 
         ' The one-page case offsets the current view. The tiles set absolute origins: page 2 is
         ' one frame width to the right, page 3 one frame height down, page 4 both.
-        Dim pageNum As Int32 = bu + 1
+        Dim pageNum As Int32 = tileIdx + 1
         Select Case pageNum
             Case 1
                 If numtotMultiPage = 1 Then
                     ZM.X1 -= rectFrom.X / ZM.FactX
                     ZM.Y1 += (G_MenuH - rectFrom.Y) / ZM.FactY
                     e.HasMorePages = False
-                    bu = 0
+                    tileIdx = 0
                 Else
                     ZM.X1 = (-rectFrom.X) / ZM.FactX
                     ZM.Y1 = (G_MenuH - rectFrom.Y) / ZM.FactY
@@ -159,7 +159,7 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
                 ZM.Y1 = (G_MenuH + rectFrom.Height - rectFrom.Y) / ZM.FactY
                 ' The reset lets the next print or preview start again from the first tile.
                 e.HasMorePages = False
-                bu = 0
+                tileIdx = 0
         End Select
         DrawSchema(True)
         'Draw rectangle around schema
@@ -193,9 +193,9 @@ Public Class ClsSchemaPreviewDialog : Inherits PrintPreviewDialog
         End Select
         e.HasMorePages = False
 
-        ' While tiles remain, bu advances and the print system calls this handler again.
+        ' While tiles remain, tileIdx advances and the print system calls this handler again.
         If pageNum < numtotMultiPage Then
-            bu += 1 'I'm going to print again
+            tileIdx += 1 'I'm going to print again
             e.HasMorePages = True
         End If
 

@@ -116,7 +116,7 @@ Partial Module GALSAREN_Pinch
         Dim xRng As ExcelRange = Nothing
         Dim Address As String(,) = New String(-1, -1) {}
         Dim NumOfStreams As Integer = Nothing
-        Dim i As Integer, NumOfRows As Integer, col0 As Integer
+        Dim i As Integer, LastCol As Integer, col0 As Integer
         Dim xLet1, xLetName, xLetName2 As String, Address1 As String, strPINCH As String
         Dim xLetTemp, xLetNumb, xLetTemp2 As String
         Dim xLetPinchEnds As String
@@ -125,13 +125,13 @@ Partial Module GALSAREN_Pinch
         ' The first dimension of NetGrid counts streams (grid rows) and the second counts grid
         ' columns.
         NumOfStreams = UBound(NetGrid, 1)
-        NumOfRows = UBound(NetGrid, 2)
+        LastCol = UBound(NetGrid, 2)
         col0 = GetColIdx(5, G_PINCH, NetGrid, 0)
         xLetName = ConvertColNumberToLetter(col0 + 1)      '       Vytažení str. a názvu proudu na začátek
         xLetNumb = ConvertColNumberToLetter(col0 + 2)
         xLet1 = ConvertColNumberToLetter(5)
-        xLetTemp = ConvertColNumberToLetter(NumOfRows + 1)
-        xLetTemp2 = ConvertColNumberToLetter(NumOfRows)
+        xLetTemp = ConvertColNumberToLetter(LastCol + 1)
+        xLetTemp2 = ConvertColNumberToLetter(LastCol)
 
         Address1 = "E" & HeadRow & ":" & xLetTemp & HeadRow
 
@@ -214,8 +214,8 @@ Partial Module GALSAREN_Pinch
         xRng.Value = GetTaskUnit("T")
         xRng.Style.HorizontalAlignment = ExcelHorizontalAlignment.Left
 
-        ' The Q header spans two columns: NumOfRows+1 and NumOfRows+2.
-        Address1 = xLetTemp & HeadRow & ":" & ConvertColNumberToLetter(NumOfRows + 2) & HeadRow
+        ' The Q header spans two columns: LastCol+1 and LastCol+2.
+        Address1 = xLetTemp & HeadRow & ":" & ConvertColNumberToLetter(LastCol + 2) & HeadRow
         ws.Cells(Address1).Merge = True
 
         Address1 = xLetTemp & HeadRow

@@ -344,8 +344,8 @@ Partial Module GALSAREN_Pinch
                               strSheet As String, _
                               ByVal vntData(,) As String)
         Dim InfoLine As Integer = 7
-        ' Despite the name, this is the last data row: rows 8 to FirstRow hold UBound + 1 rows.
-        Dim FirstRow As Integer = InfoLine + vntData.GetUpperBound(0) + 1
+        ' The last data row: rows 8 to LastRow hold UBound + 1 rows.
+        Dim LastRow As Integer = InfoLine + vntData.GetUpperBound(0) + 1
         Dim RefLine As Integer = 1
 
         Dim wsB As ExcelWorksheet = ExcPack.Workbook.Worksheets(strSheet)
@@ -364,7 +364,7 @@ Partial Module GALSAREN_Pinch
         ' used only while both its columns exist.
         For i = 1 To 5 Step 2
             If Not (i < colCount) Then Exit For
-            Dim rngFull As ExcelRange = wsB.Cells(String.Format("{0}:{1}", "A" & InfoLine.ToString, ColLetterNumber & (FirstRow).ToString))
+            Dim rngFull As ExcelRange = wsB.Cells(String.Format("{0}:{1}", "A" & InfoLine.ToString, ColLetterNumber & (LastRow).ToString))
             rngFull.Style.HorizontalAlignment = OfficeOpenXml.Style.ExcelHorizontalAlignment.Right
             rngFull.Style.Numberformat.Format = "#,##0.000"
             ' Cells are converted to numbers before GetChartRanges scans them, so each series

@@ -39,27 +39,25 @@ Partial Module GALSAREN_Pinch
     Public Sub DrawHeatDuty(ws As ExcelWorksheet, Pocatek As String, konec As String, HeatDuty As Double, DStyle As Integer, busRow As Integer, RGBcolor As Integer, Optional LineType As String = "")
         Dim objcolor As Color = ColorTranslator.FromOle(RGBcolor)
         Dim xRng As ExcelRange = ws.Cells(Pocatek)
-        ' Names are swapped here: col1 holds the start row and row1 the start column. This matches
-        ' DrawGridLine, which takes the row first.
-        Dim col1 As Integer = xRng.Start.Row '       jinak je to normálně 0
-        Dim row1 As Integer = xRng.Start.Column '    jinak je to normálně 0
+        Dim row1 As Integer = xRng.Start.Row '       jinak je to normálně 0
+        Dim col1 As Integer = xRng.Start.Column '    jinak je to normálně 0
         Dim xRng2 As ExcelRange = ws.Cells(konec)
-        Dim col2 As Integer = xRng2.Start.Row   '    jinak je to normálně 0
-        Dim row2 As Integer = xRng2.Start.Column '   jinak je to normálně 0
+        Dim row2 As Integer = xRng2.Start.Row   '    jinak je to normálně 0
+        Dim col2 As Integer = xRng2.Start.Column '   jinak je to normálně 0
         Dim HD As Single = HeatDuty
         ' A zero duty whose start row lies below its end row draws nothing.
-        If (col1 > col2) AndAlso (HD = 0) Then
+        If (row1 > row2) AndAlso (HD = 0) Then
             Exit Sub
         End If
         ' A negative duty reverses the endpoints, so the arrowhead lands on the other cell.
         If (HD < 0) Then
-            Swap(col1, col2)
             Swap(row1, row2)
+            Swap(col1, col2)
         End If
         Dim drawArrow As Boolean = False
         ' The eighth positional argument is arrow, which is always True. drawArrow fills the
         ' centered slot, so heat duty lines use the off-center row ends.
-        DrawGridLine(ws, col1, row1, col2, row2, objcolor, 1, eLineStyle.Solid, True, busRow,, drawArrow)
+        DrawGridLine(ws, row1, col1, row2, col2, objcolor, 1, eLineStyle.Solid, True, busRow,, drawArrow)
     End Sub
 
     Public Sub FillMissingNames(ws As ExcelWorksheet, FirstRow As Integer, LastRow As Integer, i As Integer, ByRef Address As String(,))

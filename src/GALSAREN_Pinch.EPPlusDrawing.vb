@@ -11,14 +11,14 @@ Partial Module GALSAREN_Pinch
 
     Public Sub DrawGridStream(ws As ExcelWorksheet, Pocatek As String, konec As String, busRow As Integer, Optional RGBcolor As Integer = 0, Optional LineType As String = "")
         Dim objcolor As Color = ColorTranslator.FromOle(RGBcolor)
-        Dim col1, row1 As Integer
-        CellPosition(ws, Pocatek, col1, row1)
-        Dim col2, row2 As Integer
-        CellPosition(ws, konec, col2, row2)
+        Dim row1, col1 As Integer
+        CellPosition(ws, Pocatek, row1, col1)
+        Dim row2, col2 As Integer
+        CellPosition(ws, konec, row2, col2)
         ' An arrowhead is drawn only when no LineType is given.
         Dim drawArrow As Boolean = (LineType = "")
         Dim isDouble As Boolean = (LineType.ToUpper = "DOUBLE")
-        DrawGridLine(ws, col1, row1, col2, row2, objcolor, 1, eLineStyle.Solid, drawArrow, busRow, isDouble)
+        DrawGridLine(ws, row1, col1, row2, col2, objcolor, 1, eLineStyle.Solid, drawArrow, busRow, isDouble)
     End Sub
 
     Public Sub DrawPinchLine(ws As ExcelWorksheet, Pocatek As String, konec As String, RGBcolor As Integer)

@@ -23,16 +23,16 @@ Partial Module GALSAREN_Pinch
 
     Public Sub DrawPinchLine(ws As ExcelWorksheet, Pocatek As String, konec As String, RGBcolor As Integer)
         Dim objcolor As Color = ColorTranslator.FromOle(RGBcolor)
-        Dim col1, row1 As Integer
-        CellPosition(ws, Pocatek, col1, row1)
-        Dim col2, row2 As Integer
-        CellPosition(ws, konec, col2, row2)
+        Dim row1, col1 As Integer
+        CellPosition(ws, Pocatek, row1, col1)
+        Dim row2, col2 As Integer
+        CellPosition(ws, konec, row2, col2)
 
         Dim arrow = False
         Dim doubled As Boolean = True
         ' doubled draws a 6-wide colored line and then a 3-wide white line over it, which reads as
         ' a hollow double line.
-        DrawGridLine(ws, col1, row1, col2, row2, objcolor, 2, eLineStyle.Solid, arrow,, doubled)
+        DrawGridLine(ws, row1, col1, row2, col2, objcolor, 2, eLineStyle.Solid, arrow,, doubled)
     End Sub
 
 

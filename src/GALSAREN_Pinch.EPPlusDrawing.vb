@@ -506,10 +506,9 @@ Partial Module GALSAREN_Pinch
 
     Public Sub CreateExchShape(ws As ExcelWorksheet, ShapeType As Integer, sAddress As String, sTitle As String)
         Dim xRng As ExcelRange = ws.Cells(sAddress)
-        ' As in DrawHeatDuty, col holds the row and row holds the column.
-        Dim col As Integer = xRng.Start.Row
-        Dim row As Integer = xRng.Start.Column
-        Dim CNT As (Double, Double) = GetCellCenter(ws, col, row)
+        Dim row As Integer = xRng.Start.Row
+        Dim col As Integer = xRng.Start.Column
+        Dim CNT As (Double, Double) = GetCellCenter(ws, row, col)
         ' The circle's diameter is twice the center's vertical offset, which fills the cell
         ' height.
         Dim cx As Double = CNT.Item1 * 2
@@ -523,8 +522,8 @@ Partial Module GALSAREN_Pinch
         ' Shifts the column offset back by half the diameter so the circle is centered
         ' horizontally on the cell center.
         Dim cyt = CNT.Item1 - cy / 2
-        shape1.SetPosition(col - 1, 0,
-        row - 1, CInt(cyt))
+        shape1.SetPosition(row - 1, 0,
+        col - 1, CInt(cyt))
         shape1.SetSize(CInt(cy), CInt(cy))
         shape1.Fill.Style = eFillStyle.SolidFill
         shape1.Fill.Color = Color.White

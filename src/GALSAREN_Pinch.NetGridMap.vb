@@ -355,24 +355,23 @@ Namespace Torlafen.Net
         Public Sub FillMissingNames(ByVal objBook As Object, ByVal FirstRow As Integer, ByVal LastRow As Integer, ByVal i As Integer, ByRef Address As String(,))
 
             Dim CellHS As String
-            Dim ExchRow, ExchCol As Integer
+            Dim StartCol, EndCol As Integer
             Dim PreviousRow As String, FollowingRow As String
             Dim objExc As Object
 
-            ExchRow = CInt(Val(Address(i, 6)))
-            ExchCol = CInt(Val(Address(i, 8)))
-            ' Despite the names, these are the grid columns of the two ends. Only an exchanger
-            ' with both ends in one column is handled.
-            If ExchRow <> ExchCol Then Exit Sub
+            StartCol = CInt(Val(Address(i, 6)))
+            EndCol = CInt(Val(Address(i, 8)))
+            ' Only an exchanger with both ends in one column is handled.
+            If StartCol <> EndCol Then Exit Sub
 
             objExc = objBook.Application
             ' FirstRow - 5 stays on the sheet when FirstRow is MapNetGrid's FirstRowHS, which is
             ' at least 7. The column offset lands on sheet column index plus one.
-            objExc.ActiveSheet.Cells(FirstRow, 1).Offset(-5, ExchRow).Select()
+            objExc.ActiveSheet.Cells(FirstRow, 1).Offset(-5, StartCol).Select()
 
             PreviousRow = CStr(objExc.Selection.Text)
 
-            objExc.ActiveSheet.Cells(LastRow, 1).Offset(4, ExchCol).Select()
+            objExc.ActiveSheet.Cells(LastRow, 1).Offset(4, EndCol).Select()
 
             FollowingRow = CStr(objExc.Selection.Text)
             objExc = Nothing
@@ -385,10 +384,10 @@ Namespace Torlafen.Net
             Dim objExcelApp As Object = objBook.Application
             '   For the sake of graphichs, we'll do the Oper on top, if we can.
             If PreviousRow = "" Then
-                objExcelApp.ActiveSheet.Cells(FirstRow, 1).Offset(-5, ExchRow).Select()
+                objExcelApp.ActiveSheet.Cells(FirstRow, 1).Offset(-5, StartCol).Select()
                 objExcelApp.Selection.Value = FollowingRow
             ElseIf FollowingRow = "" Then
-                objExcelApp.ActiveSheet.Cells(LastRow, 1).Offset(4, ExchCol).Select()
+                objExcelApp.ActiveSheet.Cells(LastRow, 1).Offset(4, EndCol).Select()
                 objExcelApp.Selection.Value = PreviousRow
             End If
             objExcelApp = Nothing

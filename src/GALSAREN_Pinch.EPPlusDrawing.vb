@@ -62,21 +62,21 @@ Partial Module GALSAREN_Pinch
 
     Public Sub FillMissingNames(ws As ExcelWorksheet, FirstRow As Integer, LastRow As Integer, i As Integer, ByRef Address As String(,))
         ' Address columns 6 and 8 hold column offsets as text. Val gives 0 for non-numeric text.
-        Dim StartRow As Integer = Val(Address(i, 6))
-        Dim EndRow As Integer = Val(Address(i, 8))
+        Dim StartCol As Integer = Val(Address(i, 6))
+        Dim EndCol As Integer = Val(Address(i, 8))
         ' Names are synced only when the stream starts and ends in the same column. The name cells
         ' sit 5 rows above FirstRow and 4 rows below LastRow.
-        If StartRow = EndRow Then
-            Dim Val1 As String = ws.Cells(FirstRow, 1).Offset(-5, StartRow).Value       'Note for myself that .Text is often none ("")
-            Dim Val2 As String = ws.Cells(LastRow, 1).Offset(+4, EndRow).Value
+        If StartCol = EndCol Then
+            Dim Val1 As String = ws.Cells(FirstRow, 1).Offset(-5, StartCol).Value       'Note for myself that .Text is often none ("")
+            Dim Val2 As String = ws.Cells(LastRow, 1).Offset(+4, EndCol).Value
             If Val1 = "" AndAlso Val2 = "" Then
                 Exit Sub
             End If
             ' The filled name is copied into the empty one. Two filled names are left as they are.
             If Val1 = "" Then
-                ws.Cells(FirstRow, 1).Offset(-5, StartRow).Value = Val2
+                ws.Cells(FirstRow, 1).Offset(-5, StartCol).Value = Val2
             ElseIf Val2 = "" Then
-                ws.Cells(LastRow, 1).Offset(+4, EndRow).Value = Val1
+                ws.Cells(LastRow, 1).Offset(+4, EndCol).Value = Val1
             Else
             End If
             Val1 = Address(i, 12)

@@ -246,15 +246,14 @@ Partial Module GALSAREN_Pinch
 
                 ' ScaleHeight and ScaleWidth take a ratio of the current size, so the target size
                 ' is divided by the current one. For example, 300 pt wanted over 200 pt now gives
-                ' 1.485 after the 0.99 margin. Note that x holds the height factor and y the width
-                ' factor.
-                x = 0.99 * GetCellVert(objExc.ActiveWorkbook, intGR1, intSerie) / .Height
+                ' 1.485 after the 0.99 margin.
+                y = 0.99 * GetCellVert(objExc.ActiveWorkbook, intGR1, intSerie) / .Height
                 'Columns = 8
-                y = 0.99 * GetCellHorz(objExc.ActiveWorkbook, intPos, intX) / .Width
+                x = 0.99 * GetCellHorz(objExc.ActiveWorkbook, intPos, intX) / .Width
                 ' The arguments 0, 0 scale relative to the current size and keep the top-left
                 ' corner fixed.
-                .ScaleHeight(x, 0, 0)
-                .ScaleWidth(y, 0, 0)
+                .ScaleHeight(y, 0, 0)
+                .ScaleWidth(x, 0, 0)
 
             End With
 

@@ -406,7 +406,7 @@ Partial Module GALSAREN_Pinch
         End If
 
         'Arrays for checking the exchangers to be removed from fGrid if Cp=0
-        Dim Zero5 As Single = 0.001, StrmID2 As String
+        Dim Zero3 As Single = 0.001, StrmID2 As String
         indC01 = -1 : indC02 = -1 : indC03 = -1
 
         For i = 0 To UBound(ForGrid2D)
@@ -418,11 +418,10 @@ Partial Module GALSAREN_Pinch
             CC = CSng(Val(ForGrid2D(i, 9)))
             Cthr = CSng(Val(ForGrid2D(i, 10)))
             Hthr = CSng(Val(ForGrid2D(i, 11)))
-            ' Zero5 here is the local 0.001 declared above, not the module constant 0.00001. This
-            ' test must come first: an exchanger whose four shares are all near zero is zeroed and
+            ' This test must come first: an exchanger whose four shares are all near zero is zeroed and
             ' kept out of all three tables, rather than caught by the exact-zero test for the
             ' above case.
-            If Math.Abs(CC) + Math.Abs(HC) + Math.Abs(Hthr) + Math.Abs(Cthr) < Zero5 Then
+            If Math.Abs(CC) + Math.Abs(HC) + Math.Abs(Hthr) + Math.Abs(Cthr) < Zero3 Then
                 ForGrid2D(i, 8) = "0" : ForGrid2D(i, 9) = "0" : ForGrid2D(i, 10) = "0" : ForGrid2D(i, 11) = "0"
 
                 'Seeking this exchanger in the Exch2D and removign its heat

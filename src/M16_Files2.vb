@@ -576,10 +576,10 @@ Path_004:
     '©F===============================================================================
     Public Sub UpdateGuesses(ByRef PrevInV(,) As String, Optional TypesMNF As Boolean = False, Optional ByRef Improper2D(,) As String = Nothing)
         ' Copies reconciled outputs into the inputs of non-measured values, or of every type when
-        ' TypesMNF is set. Each accepted value is appended to XXX before InV is overwritten.
+        ' TypesMNF is set. Each accepted value is appended to Prev2D before InV is overwritten.
         ' Values failing IsProperValue go to Improper2D and keep their input.
         Dim IdxS As Integer, IdxC As Integer, VarTP As String, TpS As String, strErr2 As String
-        Dim Success As Boolean, XXX(-1, -1) As String, UXX(-1, -1) As String, IdxX As Integer, IdxY As Integer, ArrUX(,) As String
+        Dim Success As Boolean, Prev2D(-1, -1) As String, UXX(-1, -1) As String, IdxX As Integer, IdxY As Integer, ArrUX(,) As String
         Dim isProper As Boolean
 
         strErr2 = "" : VarTP = "" : TpS = ""
@@ -591,7 +591,7 @@ Path_004:
                 ' Streams use another test: the output is taken unless the type starts with
                 ' ValTP.N and the output is zero. Such flows are only reported.
                 If Left(BDT.Strm.Tp(IdxS), 1) <> ValTP.N Or IsNonZero(BDT.Strm.OutV(IdxS)) Then
-                    AppendNonmeasInputValue("S", IdxS, 0, XXX, TypesMNF)
+                    AppendNonmeasInputValue("S", IdxS, 0, Prev2D, TypesMNF)
                     BDT.Strm.InV(IdxS) = BDT.Strm.OutV(IdxS)
                 Else 'STREAM flow
                     AppendNonmeasInputValue("S", IdxS, 0, Improper2D, TypesMNF)
@@ -606,7 +606,7 @@ Path_004:
                     If VarTP = ValTP.N Or TypesMNF = True Then
                         isProper = IsProperValue("C", BDT.C.Tp(IdxS, IdxC), BDT.U.Conc, BDT.C.OutV(IdxS, IdxC))
                         If isProper Then
-                            AppendNonmeasInputValue("C", IdxS, IdxC, XXX, TypesMNF)
+                            AppendNonmeasInputValue("C", IdxS, IdxC, Prev2D, TypesMNF)
                             BDT.C.InV(IdxS, IdxC) = BDT.C.OutV(IdxS, IdxC)
                         Else
                             AppendNonmeasInputValue("C", IdxS, IdxC, Improper2D, TypesMNF)
@@ -622,7 +622,7 @@ Path_004:
             If VarTP = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("T", BDT.T.Tp(IdxS), BDT.U.Temp, BDT.T.OutV(IdxS))
                 If isProper Then
-                    AppendNonmeasInputValue("T", IdxS, 0, XXX, TypesMNF)
+                    AppendNonmeasInputValue("T", IdxS, 0, Prev2D, TypesMNF)
                     BDT.T.InV(IdxS) = BDT.T.OutV(IdxS)
                 Else
                     AppendNonmeasInputValue("T", IdxS, 0, Improper2D, TypesMNF)
@@ -636,7 +636,7 @@ Path_004:
             If VarTP = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("P", BDT.P.Tp(IdxS), BDT.U.Pres, BDT.P.OutV(IdxS))
                 If isProper Then
-                    AppendNonmeasInputValue("P", IdxS, 0, XXX, TypesMNF)
+                    AppendNonmeasInputValue("P", IdxS, 0, Prev2D, TypesMNF)
                     BDT.P.InV(IdxS) = BDT.P.OutV(IdxS)
                 Else
                     AppendNonmeasInputValue("P", IdxS, 0, Improper2D, TypesMNF)
@@ -650,7 +650,7 @@ Path_004:
             If VarTP = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("X", BDT.X.Tp(IdxS), BDT.U.Wetn, BDT.X.OutV(IdxS))
                 If isProper Then
-                    AppendNonmeasInputValue("X", IdxS, 0, XXX, TypesMNF)
+                    AppendNonmeasInputValue("X", IdxS, 0, Prev2D, TypesMNF)
                     BDT.X.InV(IdxS) = BDT.X.OutV(IdxS)
                 Else
                     AppendNonmeasInputValue("X", IdxS, 0, Improper2D, TypesMNF)
@@ -664,7 +664,7 @@ Path_004:
             If VarTP = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("EPS", BDT.Eps.Tp(IdxS), BDT.U.Leng, BDT.Eps.OutV(IdxS))
                 If isProper Then
-                    AppendNonmeasInputValue("EPS", IdxS, 0, XXX, TypesMNF)
+                    AppendNonmeasInputValue("EPS", IdxS, 0, Prev2D, TypesMNF)
                     BDT.Eps.InV(IdxS) = BDT.Eps.OutV(IdxS)
                 Else
                     AppendNonmeasInputValue("EPS", IdxS, 0, Improper2D, TypesMNF)
@@ -678,7 +678,7 @@ Path_004:
             If VarTP = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("V", BDT.A.Tp(IdxS), "1", BDT.A.OutV(IdxS))
                 If isProper Then
-                    AppendNonmeasInputValue("V", IdxS, 0, XXX, TypesMNF)
+                    AppendNonmeasInputValue("V", IdxS, 0, Prev2D, TypesMNF)
                     BDT.A.InV(IdxS) = BDT.A.OutV(IdxS)
                 Else
                     AppendNonmeasInputValue("V", IdxS, 0, Improper2D, TypesMNF)
@@ -688,8 +688,8 @@ Path_004:
 
         ' Collected rows are handed back transposed. PrevInV is left as passed when nothing was
         ' collected.
-        If IsArrayOK(XXX) Then
-            UXX = GetTranspArray(XXX)
+        If IsArrayOK(Prev2D) Then
+            UXX = GetTranspArray(Prev2D)
             ReDim PrevInV(UBound(UXX, 1), UBound(UXX, 2))
             For IdxX = 0 To UBound(UXX, 1)
                 For IdxY = 0 To UBound(UXX, 2)

@@ -525,7 +525,7 @@ Ex10:
         '
         If SLV.BilTep = 0 Then Exit Sub
         '
-        Dim i, j, AO, k, AbsErr, n1 As Integer
+        Dim i, j, AO, k, ColWid, n1 As Integer
         Dim sUnitHF, sUnitT, sUnitHTC, linX As String
         '
         Dim IDX() As Integer
@@ -537,13 +537,12 @@ Ex10:
         G_SB.PrintLine(FileNum, " " & linX)
         G_SB.PrintLine(FileNum, " ")
         '
-        AbsErr = GetMaxInt(10, GetActMaxLength(BDT.Exch.ID))
-        ' AbsErr above is an Integer column width of at least 10, not an error value.
+        ColWid = GetMaxInt(10, GetActMaxLength(BDT.Exch.ID))
         linX = Msg(1082, -1)
         ' n1 is the length of the header's first word; with no space InStr gives 0 and n1 is -1.
         ' Example: width 10 and a 6-character first word give 11 + 7 spaces before the header.
         n1 = InStr(linX, " ") - 1
-        linX = Space(AbsErr + 1) & Space(10 - n1 + 3) & linX
+        linX = Space(ColWid + 1) & Space(10 - n1 + 3) & linX
         ' The first column title overwrites the leading spaces, and Mid$ keeps the line length.
         Mid$(linX, 1) = Msg(1870, -1)
         G_SB.PrintLine(FileNum, " " & linX)
@@ -554,7 +553,7 @@ Ex10:
         sUnitT = GetTaskUnit("T", True)
         sUnitHTC = GetShortUnitJ(GetTaskUnit("HTC", True))
         ' Three HF unit columns (14, 14, 15 wide), then the T and HTC units (11 each).
-        linX = FmtTxt(" ", AbsErr + 0, True, "", 0) & FmtTxt(sUnitHF, 14, False, "", 0) & FmtTxt(sUnitHF, 14, False, "", 0) & FmtTxt(sUnitHF, 15, False, "", 0) & FmtTxt(sUnitT, 11, False, "", 0) & FmtTxt(sUnitHTC, 11, False, "", 0)
+        linX = FmtTxt(" ", ColWid + 0, True, "", 0) & FmtTxt(sUnitHF, 14, False, "", 0) & FmtTxt(sUnitHF, 14, False, "", 0) & FmtTxt(sUnitHF, 15, False, "", 0) & FmtTxt(sUnitT, 11, False, "", 0) & FmtTxt(sUnitHTC, 11, False, "", 0)
         G_SB.PrintLine(FileNum, " " & linX)
         '        
         G_SB.PrintLine(FileNum, " " & New String("-"c, n1))

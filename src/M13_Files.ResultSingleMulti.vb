@@ -642,7 +642,7 @@ Ex10:
 
         If BDT.Strm.n - BDT.nEnS - BDT.nStS = 0 Then Exit Sub
         '
-        Dim i, j, sno, AbsErr As Integer
+        Dim i, j, sno, ColWid As Integer
         Dim radek As String
         Dim ParamsExist As Boolean = False
 
@@ -670,15 +670,15 @@ Ex10:
         radek = GetHeadLine("S", Msg(132, -1), Msg(85, -1))
         G_SB.PrintUnderlined(FileNum, radek, "-")
         Dim len_List = VB.Len(radek)
-        ' AbsErr is the stream ID column width here, at least 10.
-        AbsErr = GetMaxInt(10, GetMaxLength("S"))
+        ' ColWid is the stream ID column width, at least 10.
+        ColWid = GetMaxInt(10, GetMaxLength("S"))
 
         For i = 1 To BDT.Strm.n
             sno = SPOS(i)
             If BDT.EnS(sno) = 0 And BDT.StS(sno) = 0 Then
                 radek = GetStrmParams(RHC(sno))
                 ' Streams with empty parameter text get no row.
-                If radek <> "" Then G_SB.PrintLine(FileNum, " " & FmtTxt(BDT.Strm.ID(sno), AbsErr + 1, True, "", 0) & radek)
+                If radek <> "" Then G_SB.PrintLine(FileNum, " " & FmtTxt(BDT.Strm.ID(sno), ColWid + 1, True, "", 0) & radek)
             End If
         Next
         G_SB.PrintLine(FileNum, " ")

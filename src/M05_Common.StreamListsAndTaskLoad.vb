@@ -310,7 +310,7 @@ Partial Module M05_Common
   End Sub
   Function GetNReacPos(ByVal RNodePos As Integer, ByVal strNReac As String) As Integer
     strNReac = strNReac.ToUpper
-    Dim SumPos As Integer = 0
+    Dim NReacPos As Integer = 0
     Dim LOOpos As Integer
     Dim ReacPos As Integer
     Dim strID As String
@@ -320,11 +320,11 @@ Partial Module M05_Common
       ReacPos = BDT.RNode.Reac(RNodePos, LOOpos)
       strID = BDT.Reac.ID(ReacPos).ToUpper
       If strNReac = strID Then
-        SumPos = LOOpos
+        NReacPos = LOOpos
         Exit For
       End If
     Next LOOpos
-    Return SumPos
+    Return NReacPos
   End Function
   Function Task_Load() As Boolean
     Dim intTypeFile As Integer

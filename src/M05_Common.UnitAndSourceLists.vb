@@ -614,7 +614,7 @@ Partial Module M05_Common
 
     Public Sub History_Array(ByRef Arr2D As String(,))
         Dim RetCnt As Integer
-        Dim TskIndeCnt As String
+        Dim strSQL As String
         ReDim Arr2D(0, 1)
         Arr2D(0, 0) = ""
         ' With no history server in either configuration, the result is one row with an empty ID.
@@ -623,9 +623,9 @@ Partial Module M05_Common
         ' HDB.TaskIdx and HDB.Dst are global and are set by this call, even when no rows come
         ' back.
         HDB.TaskIdx = GetHistTaskCounter(WRK.JustName, BDT.Desc, "", False)
-        TskIndeCnt = GetHist1TasksSQL("TASKNM,TASKDSC")
+        strSQL = GetHist1TasksSQL("TASKNM,TASKDSC")
 
-        HDB.Dst = GetHistSnap(TskIndeCnt, RetCnt)
+        HDB.Dst = GetHistSnap(strSQL, RetCnt)
 
         If RetCnt = 0 Then Exit Sub
         ReadAllCols(HDB.Dst, Arr2D)

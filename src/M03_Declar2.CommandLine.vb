@@ -36,9 +36,9 @@ Partial Module M03_Declar2
 
         Dim FnConf1 As Boolean
         Dim SubPath As String
-        Dim AppEna As String
-        Dim AppRel As String
-        Dim AppExt As Integer
+        Dim TaskPath As String
+        Dim JustName As String
+        Dim VID As Integer
 
         Dim BufLen As Integer ' 220210
         Dim IsDate As Boolean
@@ -161,11 +161,11 @@ Partial Module M03_Declar2
 
             If SubPath <> "" Then
 
-                AnalyzeTaskName(SubPath, AppEna, AppRel, AppExt)
-                SubPath = AppEna & AppRel & ".BDT"
+                AnalyzeTaskName(SubPath, TaskPath, JustName, VID)
+                SubPath = TaskPath & JustName & ".BDT"
                 If FilePresent(SubPath) Then
-                    If AppExt > 0 Then
-                        AppRel = AppRel & "@V" & Trim(Str(AppExt))
+                    If VID > 0 Then
+                        JustName = JustName & "@V" & Trim(Str(VID))
                     End If
 
                     FnConf1 = True
@@ -174,7 +174,7 @@ Partial Module M03_Declar2
                     k = UBound(ParVct) + 1 ' 220705
                     ReDim Preserve ParVct(k)
                     ParVct(k - 1) = "/A=AC"
-                    ParVct(k - 0) = "/tN=" & Trim(AppEna & AppRel & ".BDT")
+                    ParVct(k - 0) = "/tN=" & Trim(TaskPath & JustName & ".BDT")
                 End If
 
                 ' This runs whether or not the .BDT file exists, so a quoted or bracketed name is
@@ -196,18 +196,18 @@ Partial Module M03_Declar2
 
                     If WrdVal <> "" Then
 
-                        AnalyzeTaskName(WrdVal, AppEna, AppRel, AppExt)       ' 210830
-                        SubPath = AppEna & AppRel & ".BDT"
+                        AnalyzeTaskName(WrdVal, TaskPath, JustName, VID)       ' 210830
+                        SubPath = TaskPath & JustName & ".BDT"
                         If FilePresent(SubPath) Then
-                            If AppExt > 0 Then
-                                AppRel = AppRel & "@V" & Trim(Str(AppExt))
+                            If VID > 0 Then
+                                JustName = JustName & "@V" & Trim(Str(VID))
                             End If
 
                             FnConf1 = True
                             k = UBound(ParVct) + 1 ' 220705
                             ReDim Preserve ParVct(k)
                             ParVct(k - 1) = "/A=AC"
-                            ParVct(k - 0) = "/tN=" & Trim(AppEna & AppRel & ".BDT")
+                            ParVct(k - 0) = "/tN=" & Trim(TaskPath & JustName & ".BDT")
                             ' A cleared word counts as consumed. The scans run in this order (task
                             ' name, dates, interval, -NOE, -NOH), so a word taken by an earlier
                             ' scan is never seen by a later one.

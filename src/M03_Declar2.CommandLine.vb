@@ -24,7 +24,7 @@ Partial Module M03_Declar2
 
         Dim FstChr As String
 
-        Dim hour As Integer
+        Dim Intv As Integer
 
         Dim BufDate As Date
         Dim WorkDay As Integer
@@ -96,12 +96,12 @@ Partial Module M03_Declar2
                 IdxPos1 = InStr(WrdVal, ":")
 
                 If WrdVal = "A" Then
-                    hour = 4
+                    Intv = 4
                     BufDate = Now()
                     ' Passing 4 as the interval selects DateInterval.Day, so this is one day
                     ' before today's midnight, and WorkDay is yesterday's day of month. Run on 1
                     ' March, it gives 28 or 29.
-                    BufDate = DateAdd(CType(hour, DateInterval), -1, BufDate.Date)
+                    BufDate = DateAdd(CType(Intv, DateInterval), -1, BufDate.Date)
                     WorkDay = BufDate.Day
 
                     k = UBound(ParVct) + 1
@@ -122,9 +122,9 @@ Partial Module M03_Declar2
                     Exit For
 
                 ElseIf InStr(WrdVal, "A:") = 1 Then
-                    hour = 4
+                    Intv = 4
                     BufDate = Now()
-                    BufDate = DateAdd(CType(hour, DateInterval), -1, BufDate.Date)
+                    BufDate = DateAdd(CType(Intv, DateInterval), -1, BufDate.Date)
                     WorkDay = BufDate.Day
 
                     ' Two slots are added here, so /nD goes before /t.

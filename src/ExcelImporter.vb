@@ -2648,7 +2648,7 @@ Public Class ExcelImporter
             cmd.CommandText = Me.StatisticsSQL()
 
             Using reader As SqliteDataReader = cmd.ExecuteReader()
-                Dim tagNames As String() = {
+                Dim colNames As String() = {
                     "TagName", "SampleCount", "AvgVal", "MinVal", "MaxVal", "LastVal", "TimeWeightedAvg",
                     "TotalDurationSeconds", "MaxGapSeconds", "MinGapSeconds"
                 }
@@ -2657,7 +2657,7 @@ Public Class ExcelImporter
                 Dim ordinals As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
                 ' A missing result column gets -1 and then yields "" in every row instead of
                 ' failing.
-                For Each nm In tagNames
+                For Each nm In colNames
                     Try
                         ordinals(nm) = reader.GetOrdinal(nm)
                     Catch ex As IndexOutOfRangeException
@@ -2685,9 +2685,9 @@ Public Class ExcelImporter
                     If sc <= 0 Then Continue While
 
                     ' Záznam jako pole stringů
-                    Dim record(tagNames.Length - 1) As String
-                    For j = 0 To tagNames.Length - 1
-                        Dim colIdx As Integer = ordinals(tagNames(j))
+                    Dim record(colNames.Length - 1) As String
+                    For j = 0 To colNames.Length - 1
+                        Dim colIdx As Integer = ordinals(colNames(j))
                         If colIdx >= 0 AndAlso Not reader.IsDBNull(colIdx) Then
                             record(j) = Convert.ToString(reader.GetValue(colIdx))
                         Else
@@ -2699,7 +2699,7 @@ Public Class ExcelImporter
                 End While
 
                 Dim pocetTagU As Integer = rows.Count
-                Dim pocetNazvuSloupcuCastecne As Integer = tagNames.Length - 1
+                Dim pocetNazvuSloupcuCastecne As Integer = colNames.Length - 1
 
                 If pocetTagU > 0 Then
                     ReDim tagImports(pocetTagU - 1, pocetNazvuSloupcuCastecne)

@@ -123,12 +123,12 @@ Public Class ExcelUpserter
         ' array gives an upper bound of -1, so nothing is written.
         Dim last As Integer = tagExports.GetUpperBound(0)
         For i = 0 To last
-            Dim colName As String = tagExports(i, 0)  ' název tagu
-            Dim colvalue As String = tagExports(i, 1)
+            Dim tagName As String = tagExports(i, 0)  ' název tagu
+            Dim tagVal As String = tagExports(i, 1)
 
             ' Only a null tag is skipped here. An empty tag name still gets a row.
-            If colName Is Nothing Then Continue For
-            Dim tagStr As String = colName.ToString()
+            If tagName Is Nothing Then Continue For
+            Dim tagStr As String = tagName.ToString()
 
             Dim k = Tuple.Create(keyTicks, tagStr)
             Dim rowToUse As Integer
@@ -152,7 +152,7 @@ Public Class ExcelUpserter
             End If
 
             ' zapiš hodnotu dle datového typu
-            Dim s As String = colvalue
+            Dim s As String = tagVal
             ' A null value clears the cell but keeps the row.
             If s Is Nothing Then
                 ws.Cells(rowToUse, valueCol).Value = Nothing

@@ -595,9 +595,9 @@ Partial Module M18_GUI
                 If IsDBNull(.Item(0)) Then
                 Else
                     EndDate = DateValue(.Item(0).ToString)
-                    Dim tBB As Date = TimeValue(.Item(0).ToString)
+                    Dim tEE As Date = TimeValue(.Item(0).ToString)
                     ' Only hours and minutes are kept; seconds are dropped.
-                    EndDate = EndDate.AddHours(tBB.Hour).AddMinutes(tBB.Minute)
+                    EndDate = EndDate.AddHours(tEE.Hour).AddMinutes(tEE.Minute)
 
                     'find initdate
                     HDB.Sql = GetHistLowestDateSQL()
@@ -607,8 +607,8 @@ Partial Module M18_GUI
                             If IsDBNull(.Item(0)) Then
                             Else
                                 BegDate = DateValue(.Item(0).ToString)
-                                Dim tEE As Date = TimeValue(.Item(0).ToString)
-                                BegDate = BegDate.AddHours(tEE.Hour).AddMinutes(tEE.Minute)
+                                Dim tBB As Date = TimeValue(.Item(0).ToString)
+                                BegDate = BegDate.AddHours(tBB.Hour).AddMinutes(tBB.Minute)
                             End If
                         End With
                     Else

@@ -956,9 +956,9 @@ PEH:
             NodeInfoV(ii, 0) = "      " & NodeInfoH(i, 1)
         Next i
 
-        Dim X As Single, Y As Single, W As Single, H As Single
+        Dim X As Single, Y As Single, X2 As Single, Y2 As Single
         Dim LeftX As Single, TopY As Single, Angle As Single, FSize As Single
-        NodeFramePosition(NodePos, 0, X, Y, W, H)
+        NodeFramePosition(NodePos, 0, X, Y, X2, Y2)
 
         Dim InfoV = 1 + UBound(NodeInfoV, 1)
         '1st column width
@@ -997,8 +997,7 @@ PEH:
 
         Dim px1 As Single = X
         Dim py1 As Single = Y
-        ' W and H hold the right and bottom edges here, so W - X and H - Y are the size.
-        WholeInfoOnForm(W - X, H - Y, X, Y, W, H)
+        WholeInfoOnForm(X2 - X, Y2 - Y, X, Y, X2, Y2)
 
 
         'moving about initial position
@@ -1010,14 +1009,14 @@ PEH:
             BDT.Node.ID(NodePos) = NodeInfoV(i, j)
             GUI.Y1N(NodePos) = y10 + (i + 0) * NodeH
             GUI.Y2N(NodePos) = y10 + (i + 1) * NodeH
-            NodeFramePosition(NodePos, 0, X, Y, W, H)
+            NodeFramePosition(NodePos, 0, X, Y, X2, Y2)
             X = X + dX
-            W = W + dX
+            X2 = X2 + dX
             Y = Y + dY
-            H = H + dY
+            Y2 = Y2 + dY
 
 
-            StringPosition(BDT.Node.ID(NodePos), FSize, Angle, X, Y, W, H, LeftX, TopY)
+            StringPosition(BDT.Node.ID(NodePos), FSize, Angle, X, Y, X2, Y2, LeftX, TopY)
             LeftX = X + Strip0
 
             PrintLabel(BDT.Node.ID(NodePos), LeftX, TopY, Angle, FSize, FColor)

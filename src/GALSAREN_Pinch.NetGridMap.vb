@@ -14,7 +14,7 @@ Namespace Torlafen.Net
             Dim LastCol As Integer, iPinch As Integer
             Dim LineColor, LineStyle As Integer
             Dim ExchID As String
-            Dim OneCol As String, PinchColLetter As String, LastColLetter As String
+            Dim OneCol As String, FirstColLetter As String, PinchColLetter As String
             Dim HotSides(), ColdSides() As String
 
             ' This is an upper bound on entries, and the array is trimmed to ii rows at the end.
@@ -26,10 +26,10 @@ Namespace Torlafen.Net
             ii = -1 : FirstRowHS = 0 : LastRowCS = 0
             nRow = UBound(NetGrid, 1) : LastCol = UBound(NetGrid, 2)
             ' This is the grid column index of the PINCH header, searched from column 5 of row 0.
-            ' Sheet columns are index plus one, so LastColLetter is the pinch column on the sheet.
+            ' Sheet columns are index plus one, so PinchColLetter is the pinch column on the sheet.
             iPinch = GetColIdx(5, G_PINCH, NetGrid, 0)
-            PinchColLetter = ConvertColNumberToLetter(5)
-            LastColLetter = ConvertColNumberToLetter(iPinch + 1)
+            FirstColLetter = ConvertColNumberToLetter(5)
+            PinchColLetter = ConvertColNumberToLetter(iPinch + 1)
             ' This is one column past the last grid column, where full-length streams start or
             ' end.
             OneCol = ConvertColNumberToLetter(LastCol + 2)
@@ -59,7 +59,7 @@ Namespace Torlafen.Net
                         HotSides(nHot) = NetGrid(i, 1)
                         nHot += 1 : ii += 1
                         Address(ii, 0) = NetGrid(i, 0)
-                        Address(ii, 1) = PinchColLetter & CStr(FirstRow + i)
+                        Address(ii, 1) = FirstColLetter & CStr(FirstRow + i)
                         Address(ii, 2) = OneCol & CStr(FirstRow + i)
                         LineColor = RGB(255, 0, 0)
                         Address(ii, 3) = CStr(LineColor)
@@ -69,9 +69,9 @@ Namespace Torlafen.Net
                         ' left of the pinch, so it ends at the pinch column. One whose column-2
                         ' temperature is at or below tpHot starts there.
                         If IsGEZero(Tcold - tpHot) Then
-                            Address(ii, 2) = LastColLetter & CStr(FirstRow + i)
+                            Address(ii, 2) = PinchColLetter & CStr(FirstRow + i)
                         ElseIf IsLEZero(Thot - tpHot) Then
-                            Address(ii, 1) = LastColLetter & CStr(FirstRow + i)
+                            Address(ii, 1) = PinchColLetter & CStr(FirstRow + i)
                         End If
                         TheHotEnd = FirstRowHS + nHot - 1
                     ElseIf NetGrid(i, 0) = "CS" Then
@@ -81,7 +81,7 @@ Namespace Torlafen.Net
                         If TheColdStart = 0 Then TheColdStart = FirstRow + i
                         Address(ii, 0) = NetGrid(i, 0)
                         Address(ii, 1) = OneCol & CStr(FirstRow + i)
-                        Address(ii, 2) = PinchColLetter & CStr(FirstRow + i)
+                        Address(ii, 2) = FirstColLetter & CStr(FirstRow + i)
                         LineColor = RGB(0, 0, 255)
                         Address(ii, 3) = CStr(LineColor)
                         LineStyle = 1
@@ -90,16 +90,16 @@ Namespace Torlafen.Net
                         ' run right to left, so Address(ii, 1) is the right-hand end.
                         Swap(Thot, Tcold)
                         If IsGEZero(Tcold - tpCold) Then
-                            Address(ii, 1) = LastColLetter & CStr(FirstRow + i)
+                            Address(ii, 1) = PinchColLetter & CStr(FirstRow + i)
                         ElseIf IsLEZero(Thot - tpCold) Then
-                            Address(ii, 2) = LastColLetter & CStr(FirstRow + i)
+                            Address(ii, 2) = PinchColLetter & CStr(FirstRow + i)
                         End If
                         LastRowCS = FirstRow + i
                     End If
                 End If
             Next i
             '   Write the Boundary Line
-            ii += 1 : Address(ii, 0) = G_PINCH : Address(ii, 1) = LastColLetter & CStr(FirstRowHS - 1) : Address(ii, 2) = LastColLetter & CStr(LastRowCS + 1)
+            ii += 1 : Address(ii, 0) = G_PINCH : Address(ii, 1) = PinchColLetter & CStr(FirstRowHS - 1) : Address(ii, 2) = PinchColLetter & CStr(LastRowCS + 1)
             '   set up the Boundary Line Color
             LineColor = RGB(34, 139, 34)          'Green
             Address(ii, 3) = CStr(LineColor)

@@ -25,7 +25,7 @@ Partial Module GALSAREN_Pinch
                                ByRef ExcPack As OfficeOpenXml.ExcelPackage)
         Dim i, j, m, Cell, ctF, ctC As Integer
         Dim leftPos As Single
-        Dim HeadRow, NumCol, LastRow, LastCol As Integer
+        Dim HeadRow, NumCol, LastCol, LastRow As Integer
         Dim Range, s, strM, Cmt, sFrm As String
         Dim cr1, cr2 As Object
         Dim aCol, aFrm As String()
@@ -65,18 +65,18 @@ Partial Module GALSAREN_Pinch
                 If Not IsArray(aArr) Then Continue For
 
                 '---------------------------------------------------------------------------------
-                LastRow = UBound(aArr, 1) + 1
-                ' LastRow counts aArr's first dimension, which maps to sheet columns. It is kept
+                LastCol = UBound(aArr, 1) + 1
+                ' LastCol counts aArr's first dimension, which maps to sheet columns. It is kept
                 ' at no less than 3.
-                If LastRow <= 2 Then LastRow = 3
-                LastCol = UBound(aArr, 2) + 1
-                HeadRow = LastCol + rSplit
+                If LastCol <= 2 Then LastCol = 3
+                LastRow = UBound(aArr, 2) + 1
+                HeadRow = LastRow + rSplit
                 aCol = vvCol(i)
                 aFrm = vvFrm(i)
-                aBook = GetExcelWholeArr(rSplit, HeadRow, LastRow, aCol, aFrm, aArr)
+                aBook = GetExcelWholeArr(rSplit, HeadRow, LastCol, aCol, aFrm, aArr)
                 HeadRow = UBound(aBook, 1)
                 '---------------------------------------------------------------------------------
-                ctF = GetMin(New Integer() {LastRow, UBound(aFrm)})
+                ctF = GetMin(New Integer() {LastCol, UBound(aFrm)})
                 For m = 1 To ctF
                     cr1 = wsT.Cells(rSplit + 1, m)
                     cr2 = wsT.Cells(rSplit + 1, m).Offset(aArr.GetUpperBound(0), 0)
@@ -107,7 +107,7 @@ Partial Module GALSAREN_Pinch
                 ' aBook is written from A1 first. The numeric load further down must come after
                 ' it, or these strings would replace the doubles.
                 cr1 = wsT.Cells(1, 1)
-                cr2 = wsT.Cells(1, 1).Offset(HeadRow - 1, LastRow - 1)
+                cr2 = wsT.Cells(1, 1).Offset(HeadRow - 1, LastCol - 1)
                 With wsT.Cells(String.Format("{0}:{1}", cr1, cr2))
                     .Value = aBook
                 End With
@@ -158,7 +158,7 @@ Partial Module GALSAREN_Pinch
                 '==============================================================================
 
                 cr1 = wsT.Cells(rSplit, 1)
-                cr2 = wsT.Cells(rSplit, 1).Offset(0, LastRow - 1)
+                cr2 = wsT.Cells(rSplit, 1).Offset(0, LastCol - 1)
                 Range = String.Format("{0}:{1}", cr1, cr2)
                 With wsT.Cells(Range)
                     .Style.Font.Bold = True
@@ -168,7 +168,7 @@ Partial Module GALSAREN_Pinch
                 ' affect fitted widths.
                 cr1 = wsT.Cells(rSplit, 1)
                 ctC = UBound(aArr, 2) + 2
-                j = LastRow - 1
+                j = LastCol - 1
                 cr2 = wsT.Cells(rSplit, 1).Offset(ctC, j)
                 Range = String.Format("{0}:{1}", cr1, cr2)
                 With wsT.Cells(Range)

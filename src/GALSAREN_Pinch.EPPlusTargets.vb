@@ -25,7 +25,7 @@ Partial Module GALSAREN_Pinch
                                ByRef ExcPack As OfficeOpenXml.ExcelPackage)
         Dim i, j, m, Cell, ctF, ctC As Integer
         Dim leftPos As Single
-        Dim HeadRow, NumCol, LastCol, LastRow As Integer
+        Dim HeadRow, LastSheet, LastCol, LastRow As Integer
         Dim Range, s, strM, Cmt, sFrm As String
         Dim cr1, cr2 As Object
         Dim aCol, aFrm As String()
@@ -35,7 +35,7 @@ Partial Module GALSAREN_Pinch
 
         CursorWait2Current()
         Try
-            NumCol = -1
+            LastSheet = -1
             ' Exit Sub inside Try still runs Finally, so the wait cursor is reset on these early
             ' exits.
             If vSheet Is Nothing Then Exit Sub
@@ -46,15 +46,15 @@ Partial Module GALSAREN_Pinch
             If Not IsReportKilled(Frm, ".XLS") Then Exit Sub
             '============================== RESUME REPORT
 
-            NumCol = vSheet.GetUpperBound(0)
+            LastSheet = vSheet.GetUpperBound(0)
             ' ReDim Preserve on these ByVal parameters resizes local arrays only. vvCol and vvFrm
-            ' are not resized, so they must cover every index up to NumCol.
-            ReDim Preserve vTitle(NumCol)
-            ReDim Preserve vaArr2D(NumCol)
-            ReDim aCol(NumCol)
-            ReDim aFrm(NumCol)
+            ' are not resized, so they must cover every index up to LastSheet.
+            ReDim Preserve vTitle(LastSheet)
+            ReDim Preserve vaArr2D(LastSheet)
+            ReDim aCol(LastSheet)
+            ReDim aFrm(LastSheet)
 
-            For i = 0 To NumCol
+            For i = 0 To LastSheet
                 If vSheet(i) = AKZ0 Then Continue For
 
                 ' The sheet is added before the data check, so an entry with no array still

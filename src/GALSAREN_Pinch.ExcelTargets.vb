@@ -19,7 +19,7 @@ Partial Module GALSAREN_Pinch
     Public Sub TargetsToExcel(ByVal Frm As System.Windows.Forms.Form, ByVal vntTitle() As String, ByVal vntSheet() As String, ByVal vntCol()() As String,
                               ByVal vntFrm()() As String, ByVal vntArr2D()(,) As String, ByRef objExc As Excel.Application)
 
-        Dim i, j, lUpp, lRow1, lCol1, lRow2, lCol2, lHght As Integer
+        Dim i, j, lUpp, lCol1, lRow1, lCol2, lRow2, lHght As Integer
         Dim x, y As Integer
         Dim str As String
         Dim vntTit() As String
@@ -95,15 +95,15 @@ Partial Module GALSAREN_Pinch
                 arrComm = vntArr2D(j)
                 If IsArray(arrComm) Then
                     ' The first dimension of arrComm runs across sheet columns and the second down
-                    ' sheet rows. Example: arrComm(4, 9) gives lRow2 = 5 columns, lCol2 = 10 rows
+                    ' sheet rows. Example: arrComm(4, 9) gives lCol2 = 5 columns, lRow2 = 10 rows
                     ' and lHght = 17 with the 7 header rows. Fewer than 3 columns are widened to
                     ' 3.
-                    lRow2 = UBound(arrComm) + 1 : If lRow2 <= 2 Then lRow2 = 3
-                    lCol2 = UBound(arrComm, 2) + 1
-                    lHght = lCol2 + x1
+                    lCol2 = UBound(arrComm) + 1 : If lCol2 <= 2 Then lCol2 = 3
+                    lRow2 = UBound(arrComm, 2) + 1
+                    lHght = lRow2 + x1
                     ReDim strCapt2(UBound(vntCol(j))), strForm(UBound(vntFrm(j)))
                     strCapt2 = vntCol(j) : strForm = vntFrm(j)
-                    arrExcel = GetExcelWholeArr(x1, lHght, lRow2, strCapt2, strForm, arrComm)
+                    arrExcel = GetExcelWholeArr(x1, lHght, lCol2, strCapt2, strForm, arrComm)
                     ' The lone placeholder sheet is reused for the first table. Every later table
                     ' gets a new sheet, which becomes the active one.
                     If objExc.Application.Sheets.Count = 1 And objExc.Application.Sheets(1).Name = "EmptySheet" Then
@@ -126,7 +126,7 @@ Partial Module GALSAREN_Pinch
                     End If
                     objExc.Application.Sheets(vntShe(j)).Range(objExc.Application.Sheets(vntShe(j)).Cells(1, 1), objExc.Application.Sheets(vntShe(j)).Cells(1, 1)).Select()
                     lHght = UBound(arrExcel, 1)
-                    lUpp = GetMin({lRow2, UBound(strCapt2)})
+                    lUpp = GetMin({lCol2, UBound(strCapt2)})
                     For i = 1 To lUpp
                         vntCell1 = objExc.Sheets(vntShe(j)).Cells(x1 + 1, i)
                         vntCell2 = objExc.Sheets(vntShe(j)).Cells(x1 + 1, i).Offset(lHght - 1, 0)
@@ -150,22 +150,22 @@ Partial Module GALSAREN_Pinch
                         objExc.Selection.NumberFormat = strForm(i)
                     Next
                     vntCell1 = objExc.Sheets(vntShe(j)).Cells(1, 1)
-                    vntCell2 = objExc.Sheets(vntShe(j)).Cells(1, 1).Offset(lHght - 1, lRow2 - 1)
+                    vntCell2 = objExc.Sheets(vntShe(j)).Cells(1, 1).Offset(lHght - 1, lCol2 - 1)
                     objExc.Sheets(vntShe(j)).Range(vntCell1, vntCell2).Select()
                     ' The whole block, header rows included, is written with one Range.Value call
                     ' starting at A1.
                     objExc.Application.Selection.Value = arrExcel
                     If bolValue Then
-                        lRow1 = arrComm.GetUpperBound(0)
-                        lCol1 = arrComm.GetUpperBound(1)
+                        lCol1 = arrComm.GetUpperBound(0)
+                        lRow1 = arrComm.GetUpperBound(1)
                         ' ReDim Preserve can only grow the last dimension, so each non-numeric
                         ' cell is stored as a (column, row) pair along dimension 2.
                         ReDim arrCol(1, 0)
                         ' arrValue is transposed so that its rows match sheet rows.
-                        ReDim arrValue(lCol1, lRow1)
+                        ReDim arrValue(lRow1, lCol1)
                         lngCol = -1
-                        For x = 0 To lRow1
-                            For y = 0 To lCol1
+                        For x = 0 To lCol1
+                            For y = 0 To lRow1
                                 If IsAppDbl(arrComm(x, y), dblTmp) Then
                                     arrValue(y, x) = dblTmp
                                 Else
@@ -175,7 +175,7 @@ Partial Module GALSAREN_Pinch
                             Next y
                         Next x
                         vntCell1 = objExc.Sheets(vntShe(j)).Cells(x1 + 1, 1)
-                        vntCell2 = objExc.Sheets(vntShe(j)).Cells(x1 + 1, 1).Offset(lCol1, lRow1)
+                        vntCell2 = objExc.Sheets(vntShe(j)).Cells(x1 + 1, 1).Offset(lRow1, lCol1)
                         objExc.Sheets(vntShe(j)).Range(vntCell1, vntCell2).Select()
                         objExc.Application.Selection.Value = arrValue
                         ' A Double array holds 0 where a cell was not numeric. Those cells are
@@ -190,7 +190,7 @@ Partial Module GALSAREN_Pinch
                         End If
                     End If
                     vntCell1 = objExc.Sheets(vntShe(j)).Cells(x1, 1)
-                    vntCell2 = objExc.Sheets(vntShe(j)).Cells(x1, 1).Offset(0, lRow2 - 1)
+                    vntCell2 = objExc.Sheets(vntShe(j)).Cells(x1, 1).Offset(0, lCol2 - 1)
                     objExc.Sheets(vntShe(j)).Range(vntCell1, vntCell2).Select()
                     objExc.Selection.Font.Bold = True
                     objExc.Sheets(vntShe(j)).Cells.EntireColumn.AutoFit()
@@ -198,7 +198,7 @@ Partial Module GALSAREN_Pinch
                     objExc.Sheets(vntShe(j)).Rows.AutoFit()
 
                     ' This is the letter of the last table column. For example, 5 gives "E".
-                    strCol = ConvertColNumberToLetter(lRow2)
+                    strCol = ConvertColNumberToLetter(lCol2)
 
                     objExc.Sheets(vntShe(j)).Columns("A:" & strCol).Select()
                     With objExc.Selection

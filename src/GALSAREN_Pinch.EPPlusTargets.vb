@@ -121,20 +121,20 @@ Partial Module GALSAREN_Pinch
                     ' 3), written to A8:D17 as 10 rows by 4 columns.
                     Dim dlb(V, U) As Double
                     Dim dVal As Double
-                    For r As Integer = 0 To U
-                        For c As Integer = 0 To V
+                    For c As Integer = 0 To U
+                        For r As Integer = 0 To V
                             ' Cells that do not parse stay 0.0 in dlb. Their positions are
                             ' recorded so the loop below can blank them again after the numeric
                             ' load.
-                            If IsAppDbl(aArr(r, c), dVal) Then
-                                dlb(c, r) = dVal
+                            If IsAppDbl(aArr(c, r), dVal) Then
+                                dlb(r, c) = dVal
                             Else
                                 Ctr += 1
                                 ' ReDim Preserve can change only the last dimension, so Idx keeps
                                 ' row/column in the first index and grows along the second.
                                 ReDim Preserve Idx(1, Ctr)
-                                Idx(0, Ctr) = r
-                                Idx(1, Ctr) = c
+                                Idx(0, Ctr) = c
+                                Idx(1, Ctr) = r
                             End If
                         Next
                     Next

@@ -288,32 +288,32 @@ Partial Module GALSAREN_Pinch
                                   ByVal ForGrid2D(,) As String, _
                                   ByVal NetGrid(,) As String)
         Dim ReorderRq As Boolean
-        Dim iiHS, iiCS, iPinch As Integer
-        Dim HotCol, ColCnt, rowPinch As Integer
-        Dim aPinch(,) As String = {}
+        Dim iiHS, iiCS, FirstRowHS As Integer
+        Dim HeadRow, ColCnt, LastRowCS As Integer
+        Dim Address(,) As String = {}
         CursorWait2Current()
         ' The sheet must already exist in the package.
         Dim wsB As ExcelWorksheet = ExcPack.Workbook.Worksheets(strSheet)
-        ' HotCol is passed to FormatNetGridNumbers as its header row, and the same 7 appears in
+        ' HeadRow is passed to FormatNetGridNumbers as its header row, and the same 7 appears in
         ' the pinch row sum below, so change both together.
-        HotCol = 7
+        HeadRow = 7
         ' Each reorder changes the grid, so GridToExcel2 is run again to refresh iiHS, iiCS,
-        ' iPinch, rowPinch and aPinch before they are used.
-        GridToExcel2(HotCol, tpHot, tpCold, iiHS, iiCS, ForGrid2D, NetGrid, _
-                     iPinch, rowPinch, aPinch)
+        ' FirstRowHS, LastRowCS and Address before they are used.
+        GridToExcel2(HeadRow, tpHot, tpCold, iiHS, iiCS, ForGrid2D, NetGrid, _
+                     FirstRowHS, LastRowCS, Address)
         ReorderExchHS(ForGrid2D, NetGrid, ReorderRq)
         If ReorderRq Then
-            GridToExcel2(HotCol, tpHot, tpCold, iiHS, iiCS, ForGrid2D, NetGrid, _
-                         iPinch, rowPinch, aPinch)
+            GridToExcel2(HeadRow, tpHot, tpCold, iiHS, iiCS, ForGrid2D, NetGrid, _
+                         FirstRowHS, LastRowCS, Address)
         End If
         ReorderExchCS(ForGrid2D, NetGrid, ReorderRq)
         If ReorderRq Then
-            GridToExcel2(HotCol, tpHot, tpCold, iiHS, iiCS, ForGrid2D, NetGrid, _
-                         iPinch, rowPinch, aPinch)
+            GridToExcel2(HeadRow, tpHot, tpCold, iiHS, iiCS, ForGrid2D, NetGrid, _
+                         FirstRowHS, LastRowCS, Address)
         End If
-        SumNetGridDuty(iiHS, iiCS, aPinch, NetGrid)
+        SumNetGridDuty(iiHS, iiCS, Address, NetGrid)
         ExchNodesNames(ForGrid2D, NetGrid)
-        FormatNetGridNumbers(wsB, HotCol, NetGrid)
+        FormatNetGridNumbers(wsB, HeadRow, NetGrid)
         ColCnt = UBound(NetGrid, 2) + 1
         '=========================================================================== PINCH
         Dim i As Integer
@@ -333,8 +333,8 @@ Partial Module GALSAREN_Pinch
         ' also row 22.
         Dim RowPinch1 As Integer = 7 + CInt((ip + ih) / 2) + 1
         '=========================================================================== PINCH
-        DrawNetGrid(wsB, iPinch, rowPinch, ColCnt - 1, RowPinch1, aPinch)
-        FinishNetGrid(wsB, HotCol, tpHot, tpCold, NetGrid)
+        DrawNetGrid(wsB, FirstRowHS, LastRowCS, ColCnt - 1, RowPinch1, Address)
+        FinishNetGrid(wsB, HeadRow, tpHot, tpCold, NetGrid)
         SheetPageSetup(wsB)
         CursorDefault2Current()
     End Sub

@@ -89,7 +89,7 @@ Partial Module M05_Common
     Public Sub UpdateIndicesImpRef(ByVal strVarTP As String, ByVal VarPos As Integer, Optional ByVal RNodePos As Integer = 0)
         Dim i As Integer, Idx2 As Integer
         Dim strCode As String, strCode2 As String
-        Dim TagID() As String, SrcID() As String, Pos() As Integer, RNodeP() As Integer
+        Dim SrcID() As String, TagID() As String, Pos() As Integer, RNodeP() As Integer
         Dim VarID() As String, ValC() As String
         Dim ValMin() As Double, ValMax() As Double, ValDflt() As Double
         Dim Unit() As String, VarLabel() As String, Desc() As String
@@ -98,8 +98,8 @@ Partial Module M05_Common
 
         strCode = ""
         strCode2 = ""
-        ReDim TagID(-1)
         ReDim SrcID(-1)
+        ReDim TagID(-1)
         ReDim Pos(-1)
         ReDim RNodeP(-1)
         ReDim VarID(-1)
@@ -111,7 +111,7 @@ Partial Module M05_Common
         ReDim VarLabel(-1)
         ReDim Desc(-1)
         ReDim strError(-1)
-        Idx2 = RetrieveITagParams(TagID, SrcID, Pos, RNodeP, VarID, ValC, ValMin, ValMax, ValDflt, Unit, False, VarLabel, Desc, strError)
+        Idx2 = RetrieveITagParams(SrcID, TagID, Pos, RNodeP, VarID, ValC, ValMin, ValMax, ValDflt, Unit, False, VarLabel, Desc, strError)
         ' The loop relies on all arrays from RetrieveITagParams being parallel to strError.
         j = UBound(strError)
         For i = 0 To j
@@ -123,7 +123,7 @@ Partial Module M05_Common
             If strCode <> "" Then
                 strCode = UpdateIndexesUDE(strCode, strVarTP, VarPos, 0)
                 strCode = ConvertReferences(strCode, False)
-                strCode2 = IMP_Pack(TagID(i), SrcID(i), Unit(i), VarLabel(i) & "", Desc(i) & "", strCode)
+                strCode2 = IMP_Pack(SrcID(i), TagID(i), Unit(i), VarLabel(i) & "", Desc(i) & "", strCode)
                 SetVarImpRef(VarID(i), Pos(i), RNodeP(i), strCode2)
             End If
         Next i

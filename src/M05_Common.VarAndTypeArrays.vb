@@ -130,7 +130,7 @@ Partial Module M05_Common
     End Sub
 
     Public Sub MasterVarArray(ByRef Array2D(,) As String)
-        Dim TagID() As String, SrcID() As String, Pos() As Integer, RNodeP() As Integer
+        Dim SrcID() As String, TagID() As String, Pos() As Integer, RNodeP() As Integer
         Dim VarID() As String, ValC() As String
         Dim ValMin() As Double, ValMax() As Double, ValDflt() As Double
         Dim Unit() As String, VarLabel() As String, Desc() As String
@@ -142,7 +142,7 @@ Partial Module M05_Common
         Dim strCode As String, strCode2 As String
 
         ReDim Array2D(1, 1)
-        ReDim TagID(-1)
+        ReDim SrcID(-1)
         ReDim Pos(-1)
         ReDim RNodeP(-1)
         ReDim VarID(-1)
@@ -152,7 +152,7 @@ Partial Module M05_Common
         ReDim ValDflt(-1)
         ReDim Unit(-1)
         ReDim Desc(-1)
-        Idx2 = RetrieveITagParams(TagID, SrcID, Pos, RNodeP, VarID, ValC, ValMin, ValMax, ValDflt, Unit, False, VarLabel, Desc, strError)
+        Idx2 = RetrieveITagParams(SrcID, TagID, Pos, RNodeP, VarID, ValC, ValMin, ValMax, ValDflt, Unit, False, VarLabel, Desc, strError)
         j = UBound(strError)
         CurrIdx = -1
 
@@ -166,8 +166,8 @@ Partial Module M05_Common
             strCode = UpdateStrmSymbol(strCode, True)
             strCode2 = ConvertReferences(strCode, True)
             strLb = Trim$(VarLabel(Idx2) & "")
-            strID = SrcID(Idx2)
-            ' A row is added only when the formula is empty, the label is set and the source is
+            strID = TagID(Idx2)
+            ' A row is added only when the formula is empty, the label is set and the tag is
             ' set.
             If strCode = "" Then
                 If strLb <> "" Then

@@ -147,7 +147,7 @@ Partial Module M13_Files
     ''' </summary>
     Public Sub SaveResSingle_StockStream(ByVal FileNum As Integer, ByVal blnRealSingle As Boolean)
         If BDT.nStS = 0 Then Exit Sub
-        Dim s As Integer, SeqPos As Integer, StrmPos As Integer, PosStockVar As Integer, LenVar As Integer
+        Dim s As Integer, SeqPos As Integer, StrmPos As Integer, PosStockVar As Integer, PZPos As Integer
         Dim blnStockStream As Boolean, uFact As Double, InV As Double, OutV As Double, AbsErr As Double
         Dim Str As String, LenHead As Integer, pos0 As Integer, pos1 As Integer, i As Integer, BasF As Integer
         Dim tmpOut As Double, tmpOutS As String
@@ -164,11 +164,11 @@ Partial Module M13_Files
             StrmPos = SPOS(i)
             If BDT.EnS(StrmPos) = 0 And BDT.StS(StrmPos) = 1 Then 'stream active
                 BasF = BDT.FlowBas(StrmPos)
-                LenVar = InStr(BDT.Strm.ID(StrmPos), "&PZ")
+                PZPos = InStr(BDT.Strm.ID(StrmPos), "&PZ")
                 PosStockVar = 0
                 ' A stream whose own ID contains "&PZ" is a stock variable itself, so PosStockVar
                 ' stays 0 and it is skipped.
-                If LenVar = 0 Then PosStockVar = GetVarPos("M", BDT.Strm.ID(StrmPos) & "&PZ") 'sunt intrarile de stoc ca iesiri din unitati
+                If PZPos = 0 Then PosStockVar = GetVarPos("M", BDT.Strm.ID(StrmPos) & "&PZ") 'sunt intrarile de stoc ca iesiri din unitati
                 If PosStockVar > 0 Then 'exista stoc
                     blnStockStream = False 'incep cu stream intrare M
                     Do 'ciclu stream stoc

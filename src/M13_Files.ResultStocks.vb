@@ -440,7 +440,7 @@ NextPos0:
         Dim PosStockVar As Integer, PrevConc As Integer, SeqPos As Integer
         Dim WaterPos As Integer, StrmPos As Integer, BasF As Integer, BasC As Integer
         Dim Name As TextBox, Prev As TextBox, Res As TextBox, Err As TextBox
-        Dim NumCFix As Integer, NumCFree As Integer, LenVar As Integer
+        Dim NumCFix As Integer, NumCFree As Integer, PZPos As Integer
         Dim uFact As Double, InV As Double, OutV As Double, AbsErr As Double
         Dim Str As String, SS As String, StrConcUnits As String, strMF As String, LenHead As Integer
         Dim blnStockStream As Boolean
@@ -451,9 +451,9 @@ NextPos0:
                 BasF = BDT.FlowBas(StrmPos)
                 BasC = BDT.ConcBas(BDT.MS(StrmPos))
                 strMF = ""
-                LenVar = InStr(BDT.Strm.ID(StrmPos), "&PZ")
+                PZPos = InStr(BDT.Strm.ID(StrmPos), "&PZ")
                 PosStockVar = 0
-                If LenVar = 0 Then
+                If PZPos = 0 Then
                     strMF = Msg(1076) & "  " & BDT.Strm.ID(StrmPos)
                     PosStockVar = GetVarPos("M", BDT.Strm.ID(StrmPos) & "&PZ") 'sunt intrarile de stoc ca iesiri din unitati
                 End If

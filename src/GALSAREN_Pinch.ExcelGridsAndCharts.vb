@@ -112,7 +112,7 @@ Partial Module GALSAREN_Pinch
                           ByVal intGR1 As Integer, _
                           ByVal intGRows As Integer)
 
-        Dim intPos As Integer, intAns As Integer
+        Dim intPos As Integer, intLastRow As Integer
         Dim I As Integer, intX As Integer, intSerie As Integer
         Dim y As Single, x As Single
         Dim sRang As String
@@ -128,9 +128,9 @@ Partial Module GALSAREN_Pinch
 
         intPos = intPosV
         intPos = intPos + 1
-        ' Data rows run from one row below the header to intAns. For example, vntData rows 0..20
+        ' Data rows run from one row below the header to intLastRow. For example, vntData rows 0..20
         ' fill sheet rows 8..28.
-        intAns = intPos + UBound(vntData, 1)
+        intLastRow = intPos + UBound(vntData, 1)
 
         With objExc.Application
 
@@ -152,8 +152,8 @@ Partial Module GALSAREN_Pinch
                     ReDim Preserve vntSerieX(I)
                     ReDim Preserve vntSerieY(I)
                     vntSerie(I) = "R" & intPosV & "C" & intPosH + intSerie - 0
-                    vntSerieX(I) = GetValRange(intPos, intPosH + intSerie - 1, intAns, intPosH + intSerie - 1)
-                    vntSerieY(I) = GetValRange(intPos, intPosH + intSerie - 0, intAns, intPosH + intSerie - 0)
+                    vntSerieX(I) = GetValRange(intPos, intPosH + intSerie - 1, intLastRow, intPosH + intSerie - 1)
+                    vntSerieY(I) = GetValRange(intPos, intPosH + intSerie - 0, intLastRow, intPosH + intSerie - 0)
                     ' After the swap the right-hand column of each pair becomes the X values and
                     ' the left-hand column the Y values.
                     Swap(vntSerieX(I), vntSerieY(I))
@@ -161,7 +161,7 @@ Partial Module GALSAREN_Pinch
             Next
 
             intMaxCol = ConvertColNumberToLetter(UBound(vntData, 2) + 1)
-            sRang = "A" & intPos & ":" & intMaxCol & intAns & ""
+            sRang = "A" & intPos & ":" & intMaxCol & intLastRow & ""
 
             .Charts.Add()
             chtActive = .ActiveChart

@@ -6,7 +6,7 @@ Partial Module GALSAREN_Pinch
         Dim nLeft, nTop As Single
         Dim nWidth, nHeight As Single
         Dim backColor As Integer = RGB(255, 255, 255)
-        Dim textColor As Integer = RGB(255, 255, 255)
+        Dim lineBackColor As Integer = RGB(255, 255, 255)
 
         With objExc
             With .ActiveSheet.Range(sAddress)
@@ -34,7 +34,7 @@ Partial Module GALSAREN_Pinch
                     .Line.Transparency = 0.5
                     .Line.Visible = True
                     .Line.ForeColor.RGB = RGB(0, 0, 255)
-                    .Line.BackColor.RGB = textColor
+                    .Line.BackColor.RGB = lineBackColor
                 End With
             End With
 

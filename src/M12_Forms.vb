@@ -869,8 +869,8 @@ Module M12_Forms
             Dim PathName As String
             Dim strBaseName As String
             Dim blnActiveTask As Boolean
-            Dim TaskID As String
-            Dim TaskCapt As String
+            Dim Capt As String
+            Dim Prompt As String
             Deleted = False
             ' An empty name does nothing and Deleted stays False. DeleteMode 1 does nothing
             ' either.
@@ -885,21 +885,21 @@ Module M12_Forms
                     ' This is the open task when path plus base name match WRK, compared without
                     ' regard to case.
                     blnActiveTask = (((PathName & strBaseName).ToUpper) = ((WRK.Path & WRK.JustName).ToUpper))
-                    TaskID = "RECON"
-                    TaskCapt = Msg(12) & " " & strBaseName & ":"
+                    Capt = "RECON"
+                    Prompt = Msg(12) & " " & strBaseName & ":"
                     If blnActiveTask Then
-                        TaskID = GetTaskCapt(False, True)
-                        TaskCapt = Msg(950)
+                        Capt = GetTaskCapt(False, True)
+                        Prompt = Msg(950)
                     End If
 
                     ' Names containing "@" get a different warning text. Other names get the
                     ' Msg(614) line added to the caption.
                     If InStr(strBaseName, "@") = 0 Then
-                        TaskCapt &= vbCrLf & Msg(614)
+                        Prompt &= vbCrLf & Msg(614)
                     Else
-                        TaskCapt = Msg(2051) & " " & TheName & ":" & vbCrLf & Msg(611)
+                        Prompt = Msg(2051) & " " & TheName & ":" & vbCrLf & Msg(611)
                     End If
-                    If AnswerIsOK(TaskID, TaskCapt) Then
+                    If AnswerIsOK(Capt, Prompt) Then
                         WRK.PressedOK = True
                         ' The history database is closed first when it is this task's own .ACCDB
                         ' file.

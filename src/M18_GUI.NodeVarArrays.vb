@@ -26,7 +26,7 @@ Partial Module M18_GUI
 
         Dim vntOrd() As Integer = {}
         Dim data As String(,) = {}
-        Dim heat As Boolean
+        Dim CError As Boolean
         Dim c As Integer
         Dim E As Double
         Dim Q As Double
@@ -128,11 +128,11 @@ Partial Module M18_GUI
                     'energia ed errore
                     If BDT.Solved And SLV.BilTep = 1 And SLV.BilKin = 1 Then
                         'calcola (in lavoro) portata corretta
-                        CalcFlowCor(ix, Q, heat, False, False)
-                        E = GetKineticHNS(c, ix, ic, Q, Tlg, heat, True)
+                        CalcFlowCor(ix, Q, CError, False, False)
+                        E = GetKineticHNS(c, ix, ic, Q, Tlg, CError, True)
                         ' Columns 24 and 25 are written only when the result is not flagged as
-                        ' heat and Tlg is positive.
-                        If Not heat And IsGTZero(Tlg) Then
+                        ' an error and Tlg is positive.
+                        If Not CError And IsGTZero(Tlg) Then
                             ' faccio 1 per rimettere il dt su tutt'altra base (tempo!)
                             dMW = 1
                             ' With BalBas = 1 the energy is multiplied by the stream's molecular
@@ -144,7 +144,7 @@ Partial Module M18_GUI
                                 'ipotesi che MW non varii apprezzabilmente con T e P
                                 Tave = RecalcT(BDT.U.Temp, "K", Tave)
                                 Pave = RecalcP(BDT.U.Pres, "PA", Pave)
-                                dMW = GetStrmMW(ix, Tave, Pave, heat, False, True)
+                                dMW = GetStrmMW(ix, Tave, Pave, CError, False, True)
                                 ' A zero molecular weight falls back to 1 so the energy value is
                                 ' not wiped out.
                                 If IsEQZero(dMW) Then dMW = 1

@@ -30,7 +30,7 @@ Partial Module M18_GUI
         Dim c As Integer
         Dim E As Double
         Dim Q As Double
-        Dim Tlg As Double
+        Dim Dens As Double
         Dim dMW As Double
         Dim Tave As Double
         Dim Pave As Double
@@ -129,10 +129,10 @@ Partial Module M18_GUI
                     If BDT.Solved And SLV.BilTep = 1 And SLV.BilKin = 1 Then
                         'calcola (in lavoro) portata corretta
                         CalcFlowCor(ix, Q, CError, False, False)
-                        E = GetKineticHNS(c, ix, ic, Q, Tlg, CError, True)
+                        E = GetKineticHNS(c, ix, ic, Q, Dens, CError, True)
                         ' Columns 24 and 25 are written only when the result is not flagged as
-                        ' an error and Tlg is positive.
-                        If Not CError And IsGTZero(Tlg) Then
+                        ' an error and Dens is positive.
+                        If Not CError And IsGTZero(Dens) Then
                             ' faccio 1 per rimettere il dt su tutt'altra base (tempo!)
                             dMW = 1
                             ' With BalBas = 1 the energy is multiplied by the stream's molecular
@@ -149,7 +149,7 @@ Partial Module M18_GUI
                                 ' not wiped out.
                                 If IsEQZero(dMW) Then dMW = 1
                             End If
-                            vntArr(24, iTotRows) = Tlg / uFactD
+                            vntArr(24, iTotRows) = Dens / uFactD
                             un = BDT.U.Spen
                             ' E * dMW is converted from the base "SE" unit into the user's
                             ' BDT.U.Spen unit.

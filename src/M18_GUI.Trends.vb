@@ -252,8 +252,8 @@ SUB_EXIT:
             ' Pass 1 reads the inlet entry (HI or CI) and pass 2 reads the outlet entry (HO or
             ' CO). The second index 1, 2 or 3 selects T, P or X.
             For HCPos = 1 To 2
-                Dim Switch = (HCPos = 1)
-                If Switch Then
+                Dim IsInlet = (HCPos = 1)
+                If IsInlet Then
                     If InS = BDT.Exch.HS(ExchPos) Then
                         ChStrip = {BDT.Exch.HI(ExchPos, 1)}
                     Else
@@ -280,8 +280,8 @@ SUB_EXIT:
         For ICPos = 0 To UBound(StCh)
             InS = StCh(ICPos)
             For HCPos = 1 To 2
-                Dim Switch = (HCPos = 1)
-                If Switch Then
+                Dim IsInlet = (HCPos = 1)
+                If IsInlet Then
                     If InS = BDT.Exch.HS(ExchPos) Then
                         ChStrip = {BDT.Exch.HI(ExchPos, 2)}
                     Else
@@ -307,8 +307,8 @@ SUB_EXIT:
         For ICPos = 0 To UBound(StCh)
             InS = StCh(ICPos)
             For HCPos = 1 To 2
-                Dim Switch = (HCPos = 1)
-                If Switch Then
+                Dim IsInlet = (HCPos = 1)
+                If IsInlet Then
                     If InS = BDT.Exch.HS(ExchPos) Then
                         ChStrip = {BDT.Exch.HI(ExchPos, 3)}
                     Else

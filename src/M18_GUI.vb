@@ -395,12 +395,12 @@ Partial Module M18_GUI
     ''' set to 102. The three functions below use the same rule.
     ''' </summary>
     Public Function StraightStrm_LimitX1(ByVal X1 As Single, ByVal NodePos As Integer, ByVal Small As Integer, ByRef Affected As Boolean) As Single
-        Dim RightStrm As Single = GUI.X2N(NodePos) + (MouseNow.X - MouseBeg.X) / ZM.FactX
+        Dim RightEdge As Single = GUI.X2N(NodePos) + (MouseNow.X - MouseBeg.X) / ZM.FactX
         If CInt(X1) < GUI.X1N(NodePos) + Small Then
             X1 = GUI.X1N(NodePos) + Small
             Affected = True
-        ElseIf CInt(X1) > CInt(RightStrm) - Small Then
-            X1 = RightStrm - Small
+        ElseIf CInt(X1) > CInt(RightEdge) - Small Then
+            X1 = RightEdge - Small
             Affected = True
         End If
 
@@ -408,12 +408,12 @@ Partial Module M18_GUI
     End Function
 
     Public Function StraightStrm_LimitX2(ByVal X2 As Single, ByVal NodePos As Integer, ByVal Small As Integer, ByRef Affected As Boolean) As Single
-        Dim RightStrm As Single = GUI.X2N(NodePos) + (MouseNow.X - MouseBeg.X) / ZM.FactX
+        Dim RightEdge As Single = GUI.X2N(NodePos) + (MouseNow.X - MouseBeg.X) / ZM.FactX
         If CInt(X2) < GUI.X1N(NodePos) + Small Then
             X2 = GUI.X1N(NodePos) + Small
             Affected = True
-        ElseIf CInt(X2) > CInt(RightStrm) - Small Then
-            X2 = RightStrm - Small
+        ElseIf CInt(X2) > CInt(RightEdge) - Small Then
+            X2 = RightEdge - Small
             Affected = True
         End If
 

@@ -421,12 +421,12 @@ Partial Module M18_GUI
     End Function
 
     Public Function StraightStrm_LimitY1(ByVal Y1 As Single, ByVal NodePos As Integer, ByVal Small As Integer, ByRef Affected As Boolean) As Single
-        Dim LowerStrm As Single = GUI.Y2N(NodePos) + (MouseNow.Y - MouseBeg.Y) / ZM.FactY
+        Dim LowerEdge As Single = GUI.Y2N(NodePos) + (MouseNow.Y - MouseBeg.Y) / ZM.FactY
         If CInt(Y1) < GUI.Y1N(NodePos) + Small Then
             Y1 = GUI.Y1N(NodePos) + Small
             Affected = True
-        ElseIf CInt(Y1) > CInt(LowerStrm) - Small Then
-            Y1 = LowerStrm - Small
+        ElseIf CInt(Y1) > CInt(LowerEdge) - Small Then
+            Y1 = LowerEdge - Small
             Affected = True
         End If
 
@@ -434,12 +434,12 @@ Partial Module M18_GUI
     End Function
 
     Public Function StraightStrm_LimitY2(ByVal Y2 As Single, ByVal NodePos As Integer, ByVal Small As Integer, ByRef Affected As Boolean) As Single
-        Dim LowerStrm As Single = GUI.Y2N(NodePos) + (MouseNow.Y - MouseBeg.Y) / ZM.FactY
+        Dim LowerEdge As Single = GUI.Y2N(NodePos) + (MouseNow.Y - MouseBeg.Y) / ZM.FactY
         If CInt(Y2) < GUI.Y1N(NodePos) + Small Then
             Y2 = GUI.Y1N(NodePos) + Small
             Affected = True
-        ElseIf CInt(Y2) > CInt(LowerStrm) - Small Then
-            Y2 = LowerStrm - Small
+        ElseIf CInt(Y2) > CInt(LowerEdge) - Small Then
+            Y2 = LowerEdge - Small
             Affected = True
         End If
 

@@ -440,10 +440,10 @@ Module M34_Grid
         Mess = ""
         If TP = ValTP.M Then 'the error must be a positive DP
             Dim dblErr As Double
-            ' IsLEZero also runs after a failed parse, but Not KO already makes the condition
+            ' IsLEZero also runs after a failed parse, but Not ParsedOK already makes the condition
             ' true, so the result is unchanged.
-            Dim KO As Boolean = IsAppDbl(MinusChar(strErr, "%"), dblErr)
-            If Not KO Or IsLEZero(dblErr) Then
+            Dim ParsedOK As Boolean = IsAppDbl(MinusChar(strErr, "%"), dblErr)
+            If Not ParsedOK Or IsLEZero(dblErr) Then
                 Mess = Grd.Columns(4).HeaderText + " '" + strErr + "':" + vbCrLf
                 Mess += Msg(3, -1) + Grd.Columns(4).HeaderText + "' !"
                 Mess += vbCrLf + vbCrLf + Msg(7, -1) + " " + Msg(6, -1) + "."

@@ -146,7 +146,7 @@ Partial Module M38_Units
                                    Optional InputVals As Boolean = False, Optional ToBasicSI As Boolean = False) As Double
         'In this function, OldUnit is an abbreviated flow unit "M" or "MF" like KG, M3 etc
         'No need for conversion if Unit is the same as the standard basic unit, but we need to take mputations out of the factor
-        Dim rkhydr As Boolean = False
+        Dim CError As Boolean = False
         Dim OldBas As Integer
         Dim Xres_Basic As String
         Dim Xas As Double = 0
@@ -161,7 +161,7 @@ Partial Module M38_Units
         ' basis.
         BDT.BalBas = GetBalanceBasis(OldUnit)
         '
-        CalcFlowCor(StrmPos, FlowCorFact, rkhydr, InputVals, ToBasicSI)
+        CalcFlowCor(StrmPos, FlowCorFact, CError, InputVals, ToBasicSI)
         ' A zero correction factor is treated as 1, so the divisions by FlowCorFact below never
         ' divide by zero.
         If IsEQZero(FlowCorFact) Then FlowCorFact = 1

@@ -370,7 +370,7 @@ Partial Module M40_FCH
         Dim TCE As Double = GetWaterMinT()
         Dim TCE1 As Double = TCE + 1.0#
         Dim PCE As Double = GetWaterMinP()
-        Dim Tsp As Double = GetSP(0, -2, TCE1, False, False)
+        Dim Psp As Double = GetSP(0, -2, TCE1, False, False)
         CError = False
         ' A runtime error jumps to L0 and leaves the 8E+29 values set at entry.
         On Error GoTo L0
@@ -379,23 +379,23 @@ Partial Module M40_FCH
         ' steam tables are used directly. Between PCE and that pressure, specific volumes are
         ' interpolated between the table value and the ice or ice-vapor value at PCE. At or below
         ' PCE, ice and ice-vapor correlations are used.
-        If P >= Tsp Then
+        If P >= Psp Then
             ErrNum = CalcSteam1(P, Tp, uic, uiv, vi, vv, sic, siv)
             CError = (IsLEZero(vi) Or IsLEZero(vv) Or (ErrNum > 0))
         ElseIf P > PCE Then
-            ErrNum = CalcSteam1(Tsp, uic, uiv, siv, viSat, vvSat, sic, Vret)
+            ErrNum = CalcSteam1(Psp, uic, uiv, siv, viSat, vvSat, sic, Vret)
             If ErrNum = 0 Then
                 Tp = GetST(0, -1, PCE, CError)
                 DensI = GetDensIce(Tp, ErrNum)
                 If ErrNum = 0 Then
                     If Not IsValMissing(DensI) Then
-                        vi = GetInterpol(viSat, 1.0# / DensI, Tsp, PCE, P)
+                        vi = GetInterpol(viSat, 1.0# / DensI, Psp, PCE, P)
                     End If
                 End If
                 DensV = GetDensISteam(Tp, PCE, ErrNum)
                 If ErrNum = 0 Then
                     If Not IsValMissing(DensV) Then
-                        vv = GetInterpol(vvSat, 1.0# / DensV, Tsp, PCE, P)
+                        vv = GetInterpol(vvSat, 1.0# / DensV, Psp, PCE, P)
                     End If
                 End If
             End If

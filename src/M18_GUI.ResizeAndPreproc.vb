@@ -651,25 +651,25 @@ Partial Module M18_GUI
     ''' </summary>
     Public Sub DrawExchHandles(ExchPos As Integer)
         Dim Strip As Integer = NodeStrip * 2
-        Dim X1 As Single
+        Dim CX As Single
         Dim cY As Single
         Dim r As Single
         'determina extremi in pixel
         With GUI
-            X1 = (.xCTR(ExchPos) - ZM.X1) * ZM.FactX
+            CX = (.xCTR(ExchPos) - ZM.X1) * ZM.FactX
             cY = (.yCTR(ExchPos) - ZM.Y1) * ZM.FactY
             r = .rCirc(ExchPos) * (ZM.FactX + ZM.FactY) / 2
         End With
 
         'esegue i disegni dei quadratini
-        DrawBox(X1 - r - Strip / 2, cY - Strip / 2, X1 - r + Strip / 2, cY + Strip / 2, RGB(0, 255, 0), True)
-        DrawBox(X1 + r - Strip / 2, cY - Strip / 2, X1 + r + Strip / 2, cY + Strip / 2, RGB(0, 255, 0), True)
-        DrawBox(X1 - Strip / 2, cY - r - Strip / 2, X1 + Strip / 2, cY - r + Strip / 2, RGB(0, 255, 0), True)
-        DrawBox(X1 - Strip / 2, cY + r - Strip / 2, X1 + Strip / 2, cY + r + Strip / 2, RGB(0, 255, 0), True)
-        DrawBox(X1 - r - Strip / 2, cY - Strip / 2, X1 - r + Strip / 2, cY + Strip / 2, G_FColor, False)
-        DrawBox(X1 + r - Strip / 2, cY - Strip / 2, X1 + r + Strip / 2, cY + Strip / 2, G_FColor, False)
-        DrawBox(X1 - Strip / 2, cY - r - Strip / 2, X1 + Strip / 2, cY - r + Strip / 2, G_FColor, False)
-        DrawBox(X1 - Strip / 2, cY + r - Strip / 2, X1 + Strip / 2, cY + r + Strip / 2, G_FColor, False)
+        DrawBox(CX - r - Strip / 2, cY - Strip / 2, CX - r + Strip / 2, cY + Strip / 2, RGB(0, 255, 0), True)
+        DrawBox(CX + r - Strip / 2, cY - Strip / 2, CX + r + Strip / 2, cY + Strip / 2, RGB(0, 255, 0), True)
+        DrawBox(CX - Strip / 2, cY - r - Strip / 2, CX + Strip / 2, cY - r + Strip / 2, RGB(0, 255, 0), True)
+        DrawBox(CX - Strip / 2, cY + r - Strip / 2, CX + Strip / 2, cY + r + Strip / 2, RGB(0, 255, 0), True)
+        DrawBox(CX - r - Strip / 2, cY - Strip / 2, CX - r + Strip / 2, cY + Strip / 2, G_FColor, False)
+        DrawBox(CX + r - Strip / 2, cY - Strip / 2, CX + r + Strip / 2, cY + Strip / 2, G_FColor, False)
+        DrawBox(CX - Strip / 2, cY - r - Strip / 2, CX + Strip / 2, cY - r + Strip / 2, G_FColor, False)
+        DrawBox(CX - Strip / 2, cY + r - Strip / 2, CX + Strip / 2, cY + r + Strip / 2, G_FColor, False)
 
     End Sub
 

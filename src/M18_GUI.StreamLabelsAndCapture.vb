@@ -252,7 +252,7 @@ Partial Module M18_GUI
         Dim iH2 As Integer          'Position of the Node 2
         Dim iP1 As Integer          'Position of the pressure node
         Dim iT1 As Integer          'Position of the temperature node
-        Dim iV1 As Integer          'Position of the vapor phase node
+        Dim iF1 As Integer          'Position of the enthalpy function
         Dim iX1 As Integer          'Position of the liquid phase node
         Dim H1 As Integer           'Node 1 (n=0) is an enthalpy node (=1)
         Dim H2 As Integer           'Node 2 (n=0) is an enthalpy node (=1)
@@ -301,12 +301,12 @@ Partial Module M18_GUI
 
         'Copy variable information in vntInfo()
         If blnSuspect And H1 = 0 And H2 = 0 Then vntInfo(0, 6) = RGB(255, 0, 0)     'To detect hub problem in run-time phase
-        ' Node 1 takes precedence. Node 2 supplies the T, P, X and V positions only when node 1 is
+        ' Node 1 takes precedence. Node 2 supplies the F, T, P and X positions only when node 1 is
         ' not an enthalpy node.
         If H1 > 0 Then
-            TakeNodeParams(StrmPos, iH1, iV1, iT1, iP1, iX1)     'Extract variable positions and info
+            TakeNodeParams(StrmPos, iH1, iF1, iT1, iP1, iX1)     'Extract variable positions and info
         ElseIf H2 > 0 Then
-            TakeNodeParams(StrmPos, iH2, iV1, iT1, iP1, iX1)
+            TakeNodeParams(StrmPos, iH2, iF1, iT1, iP1, iX1)
         End If
 
         ' Indexed like the rows of vntInfo. Index 0 is not used.
@@ -334,9 +334,9 @@ Partial Module M18_GUI
         End If
 
 		' Any nonzero position counts here, because the Integer converts to True.
-		If iV1 Then           'Store enthalpy values
+		If iF1 Then           'Store enthalpy values
 			vntInfo(5, 0) = "H"
-			EnthalpyInfo(StrmPos, iV1, iT1, iP1, iX1, sV(5), sC(5), sE(5), sN(5), sL(5))
+			EnthalpyInfo(StrmPos, iF1, iT1, iP1, iX1, sV(5), sC(5), sE(5), sN(5), sL(5))
 		End If
 
 		'Transfer 2D data to the output array    

@@ -258,7 +258,7 @@ Partial Module M18_GUI
         Dim H2 As Integer           'Node 2 (n=0) is an enthalpy node (=1)
 
         ' Rows: 0 ID, 1 flow, 2 T, 3 P, 4 X, 5 H. Column 6 holds the colour. Row 1's column 5 unit
-        ' is overwritten by sL(1) in the transfer loop below.
+        ' is overwritten by sUnit(1) in the transfer loop below.
         ReDim vntInfo(5, 6)                 'Resize info array (but column=0 that is void)
         If Not ZM.StrmValues Then Exit Sub  'Gatekeeper
         If Not BDT.Solved Then Exit Sub     'Gatekeeper
@@ -310,42 +310,42 @@ Partial Module M18_GUI
         End If
 
         ' Indexed like the rows of vntInfo. Index 0 is not used.
-        Dim sV(l) As String         'Variable Values
-        Dim sC(l) As String         'Comment value
-        Dim sE(l) As String         'Extension value
-        Dim sN(l) As String         'Name value
-        Dim sL(l) As String         'Stream property limit values
+        Dim sTp(l) As String        'Variable type
+        Dim sInp(l) As String       'Input value
+        Dim sOut(l) As String       'Output value
+        Dim sAbs(l) As String       'Absolute error
+        Dim sUnit(l) As String      'Unit
 
-        VariableInfo(BDT.Strm, BDT_Solv.Strm, StrmPos, Ty, sU, sV(1), sC(1), sE(1), sN(1), sL(1))
+        VariableInfo(BDT.Strm, BDT_Solv.Strm, StrmPos, Ty, sU, sTp(1), sInp(1), sOut(1), sAbs(1), sUnit(1))
 
         If iT1 > 0 Then     'Position of the temperature node 
             vntInfo(2, 0) = "T"
-            VariableInfo(BDT.T, BDT_Solv.T, iT1, "T", BDT.U.Temp, sV(2), sC(2), sE(2), sN(2), sL(2))
+            VariableInfo(BDT.T, BDT_Solv.T, iT1, "T", BDT.U.Temp, sTp(2), sInp(2), sOut(2), sAbs(2), sUnit(2))
         End If
 
         If iP1 > 0 Then     'Position of the pressure node 
             vntInfo(3, 0) = "P"
-            VariableInfo(BDT.P, BDT_Solv.P, iP1, "P", BDT.U.Pres, sV(3), sC(3), sE(3), sN(3), sL(3))
+            VariableInfo(BDT.P, BDT_Solv.P, iP1, "P", BDT.U.Pres, sTp(3), sInp(3), sOut(3), sAbs(3), sUnit(3))
         End If
 
         If iX1 > 0 Then     'Position of the vapor phase node
             vntInfo(4, 0) = "X"
-            VariableInfo(BDT.X, BDT_Solv.X, iX1, "X", BDT.U.Wetn, sV(4), sC(4), sE(4), sN(4), sL(4))
+            VariableInfo(BDT.X, BDT_Solv.X, iX1, "X", BDT.U.Wetn, sTp(4), sInp(4), sOut(4), sAbs(4), sUnit(4))
         End If
 
 		' Any nonzero position counts here, because the Integer converts to True.
 		If iF1 Then           'Store enthalpy values
 			vntInfo(5, 0) = "H"
-			EnthalpyInfo(StrmPos, iF1, iT1, iP1, iX1, sV(5), sC(5), sE(5), sN(5), sL(5))
+			EnthalpyInfo(StrmPos, iF1, iT1, iP1, iX1, sTp(5), sInp(5), sOut(5), sAbs(5), sUnit(5))
 		End If
 
 		'Transfer 2D data to the output array    
 		For r = 1 To l
-            vntInfo(r, 1) = sV(r)
-            vntInfo(r, 2) = sC(r)
-            vntInfo(r, 3) = sE(r)
-            vntInfo(r, 4) = sN(r)
-            vntInfo(r, 5) = sL(r)
+            vntInfo(r, 1) = sTp(r)
+            vntInfo(r, 2) = sInp(r)
+            vntInfo(r, 3) = sOut(r)
+            vntInfo(r, 4) = sAbs(r)
+            vntInfo(r, 5) = sUnit(r)
         Next r
 
         ' The stream counts as informative only if some row has a column 2 value. Otherwise the ID

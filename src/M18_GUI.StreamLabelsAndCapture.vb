@@ -14,10 +14,10 @@ Partial Module M18_GUI
 
 	Private Const SRCCOPY As Integer = &HCC0020  'BitBlt source copy
 	''' <summary>
-	''' Capture rectangle corners, filled by CapturedRectanglePosition: cn=X1, co=X2, cp=Y1, cq=Y2.
+	''' Capture rectangle corners, filled by CapturedRectanglePosition.
 	''' All are zero until the first store.
 	''' </summary>
-	Private cn, co, cp, cq As Single    'Coord of capture rectangle is memorized so to avoid copy in two different points
+	Private CapX1, CapX2, CapY1, CapY2 As Single    'Coord of capture rectangle is memorized so to avoid copy in two different points
 
     '----------------------------------------------------------------------------------------------------------------------------
     'Copies to the clipboard information of the material stream with the specified position
@@ -536,9 +536,9 @@ Escape:
 		' ByRef parameters: reading writes the stored corners back into the caller's variables, so
 		' one saved rectangle serves both macros.
 		If ToStore Then
-			cn = X1 : co = X2 : cp = Y1 : cq = Y2         'Coord of capture rectangle is memorized
+			CapX1 = X1 : CapX2 = X2 : CapY1 = Y1 : CapY2 = Y2         'Coord of capture rectangle is memorized
 		Else					'So to avoid copy in two different points
-			X1 = cn : X2 = co : Y1 = cp : Y2 = cq         'Coord of capture rectangle is memorized
+			X1 = CapX1 : X2 = CapX2 : Y1 = CapY1 : Y2 = CapY2         'Coord of capture rectangle is memorized
 		End If
 	End Sub
 	'

@@ -64,7 +64,7 @@ Partial Module M18_GUI
         Dim iCC As Integer, eSt As Integer, iC As Integer, nC As Integer
         Dim ID As Integer
         Dim aPca As String()
-        Dim aMW As Integer()
+        Dim aCounter As Integer()
         Dim aTp As Long()
         Dim RECONStr As String
         Dim APIStr As String
@@ -95,7 +95,7 @@ Partial Module M18_GUI
         ReDim PtyArray(41, 0)
         iCC = 0
         ReDim aPca(iCC)
-        ReDim aMW(iCC)
+        ReDim aCounter(iCC)
         ReDim aTp(iCC)
         For iC = 1 To BDT.C.n
             If BDT.C.DtbID(iC) <> "" Then
@@ -110,10 +110,10 @@ Partial Module M18_GUI
                 If BDT.C.DtbTp(iC) >= 0 Then
                     iCC = iCC + 1
                     ReDim Preserve aPca(iCC)
-                    ReDim Preserve aMW(iCC)
+                    ReDim Preserve aCounter(iCC)
                     ReDim Preserve aTp(iCC)
                     aPca(iCC) = BDT.C.DtbID(iC)
-                    aMW(iCC) = BDT.C.DtbPos(iC)
+                    aCounter(iCC) = BDT.C.DtbPos(iC)
                     aTp(iCC) = BDT.C.DtbTp(iC)
                 End If
             End If
@@ -132,11 +132,11 @@ Partial Module M18_GUI
                     If ID = 0 Then
                         iCC = iCC + 1
                         ReDim Preserve aPca(iCC)
-                        ReDim Preserve aMW(iCC)
+                        ReDim Preserve aCounter(iCC)
                         ReDim Preserve aTp(iCC)
                         aPca(iCC) = ColStrArray(iCol - 1, 0)
-                        aMW(iCC) = GetCompCounter(aPca(iCC), 0)
-                        aTp(iCC) = GetCompType(CStr(aMW(iCC)), "")
+                        aCounter(iCC) = GetCompCounter(aPca(iCC), 0)
+                        aTp(iCC) = GetCompType(CStr(aCounter(iCC)), "")
                     End If
                 Next iCol
             End If
@@ -191,15 +191,15 @@ Partial Module M18_GUI
         For iCol = 1 To nCol
             ColDesc(1 + iCol) = M11_DESC2.Msg(445) & Str(iCol)
             PtyArray(0, 0 + iCol) = aPca(iCol)
-            PtyArray(2, 0 + iCol) = GetCompCAS(CStr(aMW(iCol)))
+            PtyArray(2, 0 + iCol) = GetCompCAS(CStr(aCounter(iCol)))
             ' BDT.C slot 0 is scratch for the current component. Its MW is passed to
             ' ProvideCompTHP below, so any petroleum MW set here is the one used there.
-            BDT.C.MW(0) = GetCompTabMW(CStr(aMW(iCol)))
+            BDT.C.MW(0) = GetCompTabMW(CStr(aCounter(iCol)))
             PtyArray(3, 0 + iCol) = RoundAdv(BDT.C.MW(0), 3)
             ' Types -1 to 2 map to the four Pone labels. Any other type raises an error and goes to
             ' Restore.
             PtyArray(4, 0 + iCol) = Pone(CInt(aTp(iCol)) + 1)
-            ProvideCompFormula(CStr(aMW(iCol)), CStr(aTp(iCol)), Propty)
+            ProvideCompFormula(CStr(aCounter(iCol)), CStr(aTp(iCol)), Propty)
             PtyArray(5, 0 + iCol) = Propty
             ProvideCompApi(aPca(iCol), 0, FCH.Dbs, Api)
             If Api.SpGr(0) > 0 Then PtyArray(10, 0 + iCol) = Api.SpGr(0)
@@ -222,7 +222,7 @@ Partial Module M18_GUI
             End If
             BDT.C.FHeat(0) = 8.0E+29
             BDT.C.DtbID(0) = aPca(iCol)
-            BDT.C.DtbPos(0) = aMW(iCol)
+            BDT.C.DtbPos(0) = aCounter(iCol)
             ' Reset per component so the previous component's status does not suppress rows 30 to
             ' 32.
             eSt = 0
@@ -237,7 +237,7 @@ Partial Module M18_GUI
             End If
             ' Steam takes its heat of formation from the Water entry.
             If aPca(iCol) <> "Steam" Then
-                ID = aMW(iCol)
+                ID = aCounter(iCol)
             Else
                 ID = GetCompCounter("Water", 0)
             End If
@@ -245,7 +245,7 @@ Partial Module M18_GUI
             If eSt <> 2 Then
                 ' Shown divided by 1000 and rounded to a whole number, so -241818 shows as -242.
                 PtyArray(30, 0 + iCol) = Round(BDT.C.FHeat(0) / 1000.0#)
-                If IsTableCHeatCalc(CStr(aMW(iCol)), 0, FHeatvap, FHeatliq, eSt) Then
+                If IsTableCHeatCalc(CStr(aCounter(iCol)), 0, FHeatvap, FHeatliq, eSt) Then
                     If eSt = 0 Or eSt > 3 Then
                         PtyArray(31, 0 + iCol) = RoundAdv(FHeatvap / 1000.0#, 1)
                         PtyArray(32, 0 + iCol) = RoundAdv(FHeatliq / 1000.0#, 1)

@@ -105,24 +105,24 @@ ComErr:
     ''' </summary>
     Function IsSplitterOld(NodePos As Integer) As Boolean
 
-        Dim IStrm_k As Integer, StrmPos_k As Integer, k As Integer
-        Dim StrmPos_Prev As Integer
+        Dim StrmPos_Prev As Integer, StrmPos_k As Integer, k As Integer
+        Dim IStrm_Prev As Integer
 
         If BDT.Node.BaN(NodePos) = 0 Then Exit Function
 
         '   Ověří, který je první nezpracovaný vstupní proud
-        StrmPos_Prev = FirstNonEnStrm(NodePos, IStrm_k)
-        If StrmPos_Prev = 0 Then Exit Function
+        IStrm_Prev = FirstNonEnStrm(NodePos, StrmPos_Prev)
+        If IStrm_Prev = 0 Then Exit Function
 
         '   Vyhledá proudy, které nemají stejné složení jako
-        '   proud IStrm_k
+        '   proud StrmPos_Prev
         With BDT.Node
-            For k = StrmPos_Prev + 1 To .nInS(NodePos)
+            For k = IStrm_Prev + 1 To .nInS(NodePos)
                 StrmPos_k = Math.Abs(.InS(NodePos, k))
                 If BDT.EnS(StrmPos_k) = 0 Then
                     '   Nezpracovaný vstupní proud, kontrola
                     '   podle skupen
-                    If BDT.MS(IStrm_k) <> BDT.MS(StrmPos_k) Then
+                    If BDT.MS(StrmPos_Prev) <> BDT.MS(StrmPos_k) Then
                         Return False
                     End If
                 End If

@@ -647,7 +647,7 @@ EndFunct:
         Dim Sem As Integer, Se As Double, Se_1 As Double, Cs As Double
         Dim Ce As Double, PropL As Integer, FrictFact As Double, FrictFact_1 As Double
         Dim ShortNode As Boolean, ShortNode_1 As Boolean, PhFlow As Double, FlowErr As Boolean
-        Dim NodePos As Integer, IStrmPos As Integer, Kin As Double
+        Dim HNodePos As Integer, IStrmPos As Integer, Kin As Double
         Dim VisS_1 As Double, VisS As Double, VisC As Double, Cc As Double
         Dim VisC_1 As Double, Cc_1 As Double, L As Double, L_1 As Double
         Dim VisErr As Boolean, VisErr_1 As Boolean
@@ -707,26 +707,26 @@ EndFunct:
                     ShortNode_1 = False
                     CalcFlowCor(StrmPos, PhFlow, FlowErr, False, False)
 
-                    If IsHeatNode(.SN1(StrmPos_i), NodePos) Then
+                    If IsHeatNode(.SN1(StrmPos_i), HNodePos) Then
                         '****************
                         '   Vstupní uzel
                         '****************
                         IStrmPos = GetIStrmPos(.Strm.ID(StrmPos_i), .SN1(StrmPos_i))
-                        Kin = GetKineticHNS(NodePos, StrmPos_i, IStrmPos, PhFlow, Cs, ShortNode, False)
-                        ParamsHN(NodePos, IStrmPos, False, Fi, 0, 0, 0, 0, 0, 0)
+                        Kin = GetKineticHNS(HNodePos, StrmPos_i, IStrmPos, PhFlow, Cs, ShortNode, False)
+                        ParamsHN(HNodePos, IStrmPos, False, Fi, 0, 0, 0, 0, 0, 0)
                         ParamsS(StrmPos_i, Sim, 0, 0, 0, False, False)
                         ' A stream without its own model takes GetFakeModel of the node parameter
                         ' Fi.
                         If Sim = 0 Then Sim = GetFakeModel(Fi)
                     End If
 
-                    If IsHeatNode(.SN2(StrmPos_i), NodePos) Then
+                    If IsHeatNode(.SN2(StrmPos_i), HNodePos) Then
                         '****************
                         '   Výstupní uzel
                         '****************
                         IStrmPos = GetIStrmPos(.Strm.ID(StrmPos_i), .SN2(StrmPos_i))
-                        Kin = GetKineticHNS(NodePos, StrmPos_i, IStrmPos, PhFlow, Ce, ShortNode_1, False)
-                        ParamsHN(NodePos, IStrmPos, False, Fi, 0, 0, 0, 0, 0, 0)
+                        Kin = GetKineticHNS(HNodePos, StrmPos_i, IStrmPos, PhFlow, Ce, ShortNode_1, False)
+                        ParamsHN(HNodePos, IStrmPos, False, Fi, 0, 0, 0, 0, 0, 0)
                         ParamsS(StrmPos_i, Sem, 0, 0, 0, False, False)
                         If Sem = 0 Then Sem = GetFakeModel(Fi)
                     End If

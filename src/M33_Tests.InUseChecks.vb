@@ -413,19 +413,19 @@ Partial Module M33_Tests
     '===========================================================
     '***** check if a reac node is not involved in reactions ***
     Function IsRNodeFree(NodePos As Integer, Optional ToShowMess As Boolean = True) As Boolean
-        Dim i, NodeContainerCompIdx As Integer
+        Dim i, RNodePos As Integer
         '
         IsRNodeFree = True 'initially true
         '
-        If IsReacNode(NodePos, NodeContainerCompIdx) Then 'this is a reactive node
+        If IsReacNode(NodePos, RNodePos) Then 'this is a reactive node
             '
             'On the UDE(s)
             '
             With BDT.UDE
                 For i = 1 To .n
-                    ' Rate expressions refer to the node through its container component index
+                    ' Rate expressions refer to the node through its reaction node position
                     ' with type N, not through NodePos.
-                    If IsInUDE(.Body(i), "N", NodeContainerCompIdx, 0) Then
+                    If IsInUDE(.Body(i), "N", RNodePos, 0) Then
                         If ToShowMess Then
                             'error message : " has a rate expression attached !"
                             ShowError(Msg(1237, -1) & " '" & BDT.UDE.ID(i) & "' !" & vbCrLf & Msg(422, -1), BDT.Node.ID(NodePos) & ":")

@@ -1400,7 +1400,7 @@ eh:
 
         'Modified: Miskolc, 12.3.2012
 
-        Dim intFrColor, intBacColor, intFillColor As Integer
+        Dim intFrColor, intBacColor, intLineColor As Integer
         Dim SDir As Integer
 
         SDir = Math.Sign(NodePos)
@@ -1408,10 +1408,10 @@ eh:
 
         'macro
         intBacColor = BDT.NColor
-        intFillColor = G_FColor
+        intLineColor = G_FColor
         intFrColor = G_FColor
         If SDir <= 0 Then
-            intFillColor = GetEditingColor(Math.Abs(NodePos))
+            intLineColor = GetEditingColor(Math.Abs(NodePos))
             intFrColor = CFG.BColor
         End If
 
@@ -1419,7 +1419,7 @@ eh:
         Call NodeFramePosition(NodePos, 0, x1, y1, x2, y2)
 
         Call DrawBox(x1, y1, x2, y2, intBacColor, True)
-        Call DrawBox(x1, y1, x2, y2, intFillColor, False)
+        Call DrawBox(x1, y1, x2, y2, intLineColor, False)
 
         ' The inner frame is inset by one strip when that is wider than 2 pixels, and by 1.5
         ' strips rounded otherwise. A strip of 2 at zoom 0.5 gives an inset of 3.
@@ -1476,17 +1476,17 @@ eh:
         'respects zoom and pan
         'version for drawing the next node columns
 
-        Dim intFrColor, intFillColor As Integer
+        Dim intFrColor, intLineColor As Integer
         Dim SDir As Integer
 
         SDir = Math.Sign(NodePos)
         NodePos = Math.Abs(NodePos)
 
         intFrColor = BDT.NColor
-        intFillColor = G_FColor
+        intLineColor = G_FColor
 
         If SDir <= 0 Then
-            intFillColor = CFG.BColor
+            intLineColor = CFG.BColor
         End If
 
         'macro
@@ -1495,7 +1495,7 @@ eh:
         Call WholeInfoOnForm(x2 - x1, y2 - y1, x1, y1, x2, y2)
 
         Call DrawBox(x1, y1, x2, y2, intFrColor, True)
-        Call DrawBox(x1, y1, x2, y2, intFillColor, False)
+        Call DrawBox(x1, y1, x2, y2, intLineColor, False)
 
         'information separator
         If RowCount < 1 Then RowCount = 1
@@ -1507,7 +1507,7 @@ eh:
         yStep = (y2 - y1) / RowCount
 
         'info separators
-        Call DrawLine(x1, y1 + yStep, x2, y1 + yStep, DashStyle.Solid, 1, intFillColor)
+        Call DrawLine(x1, y1 + yStep, x2, y1 + yStep, DashStyle.Solid, 1, intLineColor)
 
         ' The captured area is one pixel wider on the left and top, and two on the right and
         ' bottom, so it includes the outline.

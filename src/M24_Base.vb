@@ -179,12 +179,12 @@ ErrBack:
                 Return False
             End Try
         End If
-        Dim oleDbTrans As OracleTransaction
-        oleDbTrans = cnnOra.BeginTransaction
-        Using oleDbCmd As OracleCommand = cnnOra.CreateCommand
-            With oleDbCmd
+        Dim oraTrans As OracleTransaction
+        oraTrans = cnnOra.BeginTransaction
+        Using oraCmd As OracleCommand = cnnOra.CreateCommand
+            With oraCmd
                 .Connection = cnnOra
-                .Transaction = oleDbTrans
+                .Transaction = oraTrans
                 For Each strSql As String In sql
                     If Not String.IsNullOrEmpty(strSql) Then
                         .CommandText = strSql
@@ -207,7 +207,7 @@ ErrBack:
                     End If
                 Next
             End With
-            oleDbTrans.Commit()
+            oraTrans.Commit()
         End Using
         Return iRows > 0
     End Function

@@ -244,8 +244,8 @@ ErrBack:
     End Function
 
     Public Function IsVariPresent() As Boolean
-        Dim strHMDB As String = WRK.Path & WRK.JustName & "@V.ACCDB"
-        IsVariPresent = FilePresent(strHMDB)
+        Dim strVMDB As String = WRK.Path & WRK.JustName & "@V.ACCDB"
+        IsVariPresent = FilePresent(strVMDB)
     End Function
 
     Public Function IsVariOpen() As Boolean

@@ -250,15 +250,15 @@ ErrBack:
 
     Public Function IsVariOpen() As Boolean
         IsVariOpen = True
-        Dim strHMDB2 As String = WRK.Path & WRK.JustName & "@V.MDB"
-        Dim strHMDB As String = WRK.Path & WRK.JustName & "@V.ACCDB"
+        Dim strVMDB2 As String = WRK.Path & WRK.JustName & "@V.MDB"
+        Dim strVMDB As String = WRK.Path & WRK.JustName & "@V.ACCDB"
 
-        Dim bDBS As Boolean = FilePresent(strHMDB)
-        Dim bDBS2 As Boolean = FilePresent(strHMDB2)
+        Dim bDBS As Boolean = FilePresent(strVMDB)
+        Dim bDBS2 As Boolean = FilePresent(strVMDB2)
 
         ' When only the older .MDB exists, it is converted to .ACCDB before opening.
         If Not bDBS And bDBS2 Then
-            bDBS = IsVariConverted(strHMDB2, strHMDB)
+            bDBS = IsVariConverted(strVMDB2, strVMDB)
         End If
         ' IsVariOpen is True here, so this leaves when the .ACCDB is still absent.
         If Not bDBS = IsVariOpen Then
@@ -270,7 +270,7 @@ ErrBack:
             VDB.Present = True
             ' An existing connection with a connection string is reused, not reopened.
             If IsNothing(VDB.Dbs) OrElse VDB.Dbs.ConnectionString = "" Then
-                VDB.Dbs = GetOleDbConnection("MDB", strHMDB, "", "", "", Nothing)
+                VDB.Dbs = GetOleDbConnection("MDB", strVMDB, "", "", "", Nothing)
                 If VDB.Dbs.ConnectionString = "" Then
                     IsVariOpen = False
                     Exit Function

@@ -290,17 +290,17 @@ ErrBack:
 
         Dim strFCHMDB As String
 
-        Dim strConnectionName As String = ""
-        If FCH.Dbs IsNot Nothing Then strConnectionName = FCH.Dbs.ConnectionString
+        Dim strConnectionString As String = ""
+        If FCH.Dbs IsNot Nothing Then strConnectionString = FCH.Dbs.ConnectionString
         ' A new connection is made only when none exists or its connection string is empty; on
         ' that path the result is returned before FCH.Open is set.
-        If FCH.Dbs Is Nothing OrElse strConnectionName = "" Then
+        If FCH.Dbs Is Nothing OrElse strConnectionString = "" Then
             strFCHMDB = PathTo.Data & "RFCH.ACCDB"
             If Not FilePresent(strFCHMDB) Then Return False
             FCH.Dbs = GetOleDbConnection("MDB", strFCHMDB, "", "", "", Nothing)
             If FCH.Dbs IsNot Nothing Then
-                strConnectionName = FCH.Dbs.ConnectionString
-                Return strConnectionName <> ""
+                strConnectionString = FCH.Dbs.ConnectionString
+                Return strConnectionString <> ""
             End If
         End If
         FCH.Open = True

@@ -316,9 +316,9 @@ ErrBack:
         Dim idefColSize As Integer
         Dim strMess As String = ""
 
-        Dim strScope As String = PathTo.Conf & "DSOURCES.ACCDB"
-        If FilePresent(strScope) Then
-            cnn = GetOleDbConnection("MDB", strScope, "", "", "", Nothing)
+        Dim strFile As String = PathTo.Conf & "DSOURCES.ACCDB"
+        If FilePresent(strFile) Then
+            cnn = GetOleDbConnection("MDB", strFile, "", "", "", Nothing)
             ' Quick path: when UCOLU exists and UCOLU and VTAB are at least their default widths,
             ' return without the table and column checks below.
             If DoesColumnExist(cnn, "SOURCES", "UCOLU") Then

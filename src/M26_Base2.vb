@@ -6,7 +6,7 @@ Module M26_Base2
       'cteni textu z resource TEThh.ACCDB
       '----------------------------------------------------------
       Dim cnnStr As String, cnnOLE As OleDb.OleDbConnection
-      Dim strSQL As String, strCol As String
+      Dim strSQL As String, strIdx1 As String
       Dim cmd As OleDb.OleDbCommand
       Dim adp As OleDb.OleDbDataAdapter
       Dim dst As DataSet
@@ -24,8 +24,8 @@ Module M26_Base2
       If Idx1 > 0 Then
          ' IDX1 is matched as text in four-digit zero-padded form, e.g. 7 -> "0007" and 123 ->
          ' "0123"; above 9999 only the last four digits stay, so 12345 -> "2345".
-         strCol = Strings.Right("0000" & Idx1, 4)
-         strSQL = "Select LANG0,LANG1,LANG2,LANG3,LANG4, IDX1 From TEXTS WHERE IDX1='" & strCol & "' "
+         strIdx1 = Strings.Right("0000" & Idx1, 4)
+         strSQL = "Select LANG0,LANG1,LANG2,LANG3,LANG4, IDX1 From TEXTS WHERE IDX1='" & strIdx1 & "' "
       End If
       adp = New OleDb.OleDbDataAdapter
       adp.SelectCommand = New OleDb.OleDbCommand(strSQL)

@@ -115,7 +115,7 @@ Partial Module M38_Units
         Dim k As Integer
 
         Dim dblVFactP As Double
-        Dim dblVFactEntha As Double
+        Dim dblVFactFlow As Double
 
         Dim sVType As String
         If Not BDT.Solved Then Return True
@@ -140,9 +140,9 @@ Partial Module M38_Units
                 If sVType = ValTP.M Then
                     For j = 1 To SLV.NX - SLV.nNOV
                         If SLV.iHmot(i) = SLV.iPX(j) Then
-                            dblVFactEntha = uFactM
-                            SLV.s(SLV.iHmot(i)) = RecalcVAL(SLV.s(SLV.iHmot(i)), dblVFactEntha ^ 2, 0.0, ToBasicSI)
-                            SLV.SV(SLV.iHmot(i)) = RecalcVAL(SLV.SV(SLV.iHmot(i)), dblVFactEntha ^ 2, 0.0, ToBasicSI)
+                            dblVFactFlow = uFactM
+                            SLV.s(SLV.iHmot(i)) = RecalcVAL(SLV.s(SLV.iHmot(i)), dblVFactFlow ^ 2, 0.0, ToBasicSI)
+                            SLV.SV(SLV.iHmot(i)) = RecalcVAL(SLV.SV(SLV.iHmot(i)), dblVFactFlow ^ 2, 0.0, ToBasicSI)
                         End If
                     Next j
                 End If
@@ -150,9 +150,9 @@ Partial Module M38_Units
                 If sVType = ValTP.M Then
                     For j = 1 To SLV.NX - SLV.nNOV
                         If SLV.iHmot(i) = SLV.iPX(j) Then
-                            dblVFactEntha = uFactMF
-                            SLV.s(SLV.iHmot(i)) = RecalcVAL(SLV.s(SLV.iHmot(i)), dblVFactEntha ^ 2, 0.0, ToBasicSI)
-                            SLV.SV(SLV.iHmot(i)) = RecalcVAL(SLV.SV(SLV.iHmot(i)), dblVFactEntha ^ 2, 0.0, ToBasicSI)
+                            dblVFactFlow = uFactMF
+                            SLV.s(SLV.iHmot(i)) = RecalcVAL(SLV.s(SLV.iHmot(i)), dblVFactFlow ^ 2, 0.0, ToBasicSI)
+                            SLV.SV(SLV.iHmot(i)) = RecalcVAL(SLV.SV(SLV.iHmot(i)), dblVFactFlow ^ 2, 0.0, ToBasicSI)
                         End If
                     Next j
                 End If

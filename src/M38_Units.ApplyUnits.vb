@@ -114,7 +114,7 @@ Partial Module M38_Units
         Dim j As Integer
         Dim k As Integer
 
-        Dim dblVFactP As Double
+        Dim dblVFactAux As Double
         Dim dblVFactFlow As Double
 
         Dim sVType As String
@@ -232,11 +232,11 @@ Partial Module M38_Units
             sVType = VB.Left(BDT.A.Tp(i), 1)
             If sVType = ValTP.M Then
                 ' Aux values have no unit factor, so this loop leaves their variances as they are.
-                dblVFactP = 1.0
+                dblVFactAux = 1.0
                 For j = 1 To SLV.NX - SLV.nNOV
                     If SLV.iRuz(i) = SLV.iPX(j) Then
-                        SLV.s(SLV.iRuz(i)) = RecalcVAL(SLV.s(SLV.iRuz(i)), dblVFactP ^ 2, 0.0, ToBasicSI)
-                        SLV.SV(SLV.iRuz(i)) = RecalcVAL(SLV.SV(SLV.iRuz(i)), dblVFactP ^ 2, 0.0, ToBasicSI)
+                        SLV.s(SLV.iRuz(i)) = RecalcVAL(SLV.s(SLV.iRuz(i)), dblVFactAux ^ 2, 0.0, ToBasicSI)
+                        SLV.SV(SLV.iRuz(i)) = RecalcVAL(SLV.SV(SLV.iRuz(i)), dblVFactAux ^ 2, 0.0, ToBasicSI)
                     End If
                 Next j
             End If

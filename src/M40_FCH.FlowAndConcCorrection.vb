@@ -34,10 +34,10 @@ Partial Module M40_FCH
             ParamsS(StrmPos, TP, T, P, X, InputVals, Not BDT.BasicSI)
 
             Dim sDens As Boolean, sMW As Boolean
-            ' RateM is used as density (mass over volume) and RateN as molar weight (mass over
+            ' StrmDens is used as density (mass over volume) and StrmMW as molar weight (mass over
             ' moles). A zero value leaves the rates derived from it at the missing marker.
-            Dim RateM As Double = GetStrmDens(StrmPos, TP, T, P, X, 0.0#, sDens, InputVals)
-            Dim RateN As Double = GetStrmMW(StrmPos, T, P, sMW, InputVals, Not BDT.BasicSI)
+            Dim StrmDens As Double = GetStrmDens(StrmPos, TP, T, P, X, 0.0#, sDens, InputVals)
+            Dim StrmMW As Double = GetStrmMW(StrmPos, T, P, sMW, InputVals, Not BDT.BasicSI)
             Dim UnitM As String = ""
             Dim UnitMAlias As String = GetMassUnit(OldUnit, UnitM)
             ' 8.0E+29 marks a rate that could not be derived; IsValMissing turns it into CError
@@ -49,16 +49,16 @@ Partial Module M40_FCH
                 RateMS = RecalcMF(OldUnit, "KG/" & UnitM, rate1)
                 ' E.g. 1000 kg/h at density 800 gives 1.25 m3/h, and at molar weight 18 gives
                 ' 55.56 kmol/h.
-                If IsGTZero(RateM) Then RateVS = RateMS / RateM
-                If IsGTZero(RateN) Then RateNS = RateMS / RateN
+                If IsGTZero(StrmDens) Then RateVS = RateMS / StrmDens
+                If IsGTZero(StrmMW) Then RateNS = RateMS / StrmMW
             ElseIf BB = 2 Then
                 RateVS = GetM3(UnitMAlias, rate1, 0.0#)
-                If IsGTZero(RateM) Then RateMS = RateVS * RateM
-                If IsGTZero(RateN) AndAlso Not IsValMissing(RateMS) Then RateNS = RateMS / RateN
+                If IsGTZero(StrmDens) Then RateMS = RateVS * StrmDens
+                If IsGTZero(StrmMW) AndAlso Not IsValMissing(RateMS) Then RateNS = RateMS / StrmMW
             ElseIf BB = 1 Then
                 RateNS = rate1
-                If IsGTZero(RateN) Then RateMS = RateNS * RateN
-                If IsGTZero(RateM) AndAlso Not IsValMissing(RateMS) Then RateVS = RateMS / RateM
+                If IsGTZero(StrmMW) Then RateMS = RateNS * StrmMW
+                If IsGTZero(StrmDens) AndAlso Not IsValMissing(RateMS) Then RateVS = RateMS / StrmDens
             Else
                 ErrBeep()
                 BDT.Solved = dSol

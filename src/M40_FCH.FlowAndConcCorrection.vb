@@ -143,12 +143,12 @@ L0:
         If FB = 0 Then Exit Sub
         If BDT.BalBas = 4 Then Exit Sub
 
-        Dim tp As Integer
-        tp = 0
+        Dim ErrNum As Integer
+        ErrNum = 0
         ' A zero first molar weight is taken to mean molar weights are not loaded yet; ProvideMW
-        ' reports failure through tp.
-        If IsEQZero(BDT.C.MW(1)) Then ProvideMW(tp)
-        CError = tp <> 0
+        ' reports failure through ErrNum.
+        If IsEQZero(BDT.C.MW(1)) Then ProvideMW(ErrNum)
+        CError = ErrNum <> 0
         If CError Then Exit Sub
         Dim dConc() As Double = {}
         ' Mixtures are dissolved before the wetting correction, so it acts on the expanded

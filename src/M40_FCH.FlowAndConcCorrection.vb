@@ -206,10 +206,10 @@ L0:
         If FB = 1 Then Exit Sub
         If BDT.BalBas = 4 Then Exit Sub
 
-        Dim tp As Integer
-        tp = 0
-        If IsEQZero(BDT.C.MW(1)) Then ProvideMW(tp)
-        CError = (tp <> 0)
+        Dim ErrNum As Integer
+        ErrNum = 0
+        If IsEQZero(BDT.C.MW(1)) Then ProvideMW(ErrNum)
+        CError = (ErrNum <> 0)
         If CError Then Exit Sub
         Dim dConc() As Double = {}
         DissolveMixtures(StrmPos, InputVals, dConc)

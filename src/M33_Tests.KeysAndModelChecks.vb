@@ -292,13 +292,13 @@ ComErr:
     ''' </summary>
     Function IsRHeatAvail(ByRef Mess As String) As Boolean
 
-        Dim RHeatMode As Integer
+        Dim ErrNum As Integer
 
         IsRHeatAvail = True : Mess = ""
 
-        ProvideFHeat(RHeatMode, 0)
+        ProvideFHeat(ErrNum, 0)
 
-        Select Case RHeatMode
+        Select Case ErrNum
             Case 0
                 IsRHeatAvail = True
             Case 1

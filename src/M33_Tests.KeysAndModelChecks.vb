@@ -357,15 +357,15 @@ EndFunct:
 
     Function IsElemAvail(ByRef Mess As String) As Boolean
 
-        Dim ELMMode As Integer
+        Dim ErrNum As Integer
 
         Mess = ""
 
-        ' ProvideELM runs only while ELM is empty; with elements already loaded ELMMode stays 0
+        ' ProvideELM runs only while ELM is empty; with elements already loaded ErrNum stays 0
         ' and the result is True.
-        If ELM.n = 0 Then ProvideELM(ELMMode)
+        If ELM.n = 0 Then ProvideELM(ErrNum)
 
-        Select Case ELMMode
+        Select Case ErrNum
             Case 0
                 IsElemAvail = True
             Case 1

@@ -75,20 +75,20 @@ Partial Module M24_Base
 
         Dim StrDbf As String
 
-        Dim StrInt As String = ".DBF"
+        Dim StrExt As String = ".DBF"
         Select Case UCase(TheType)
 
             Case "D"  'Mensile
-                StrDbf = "TD" & Format(TheDate, "yyyyMM") & StrInt
+                StrDbf = "TD" & Format(TheDate, "yyyyMM") & StrExt
 
             Case "H"  'Orari
-                StrDbf = "TH" & Format(TheDate, "yyMMdd") & StrInt
+                StrDbf = "TH" & Format(TheDate, "yyMMdd") & StrExt
 
             Case "P"  'Primari
-                StrDbf = "TP" & Format(TheDate, "yyMMdd") & StrInt
+                StrDbf = "TP" & Format(TheDate, "yyMMdd") & StrExt
 
             Case "M"  'Misure 
-                StrDbf = "TM" & Format(TheDate, "yyMMdd") & StrInt
+                StrDbf = "TM" & Format(TheDate, "yyMMdd") & StrExt
 
         End Select
 

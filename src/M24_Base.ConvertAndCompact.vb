@@ -706,7 +706,7 @@ Partial Module M24_Base
                     Dim myValue As Object
 
                     'Hlavnim loopem cyklime radky zdrojove tabulky, hodnoty vkladame do sloupcu cilove tabulky
-                    For Each desRow As DataRow In srcDataTable.Rows
+                    For Each srcRow As DataRow In srcDataTable.Rows
 
                         'Chybejici (smazane) radky doplnime pomocnymi zaznamy, aby klic zustal zachovan
                         If srcKeyColIdx > -1 Then
@@ -715,10 +715,10 @@ Partial Module M24_Base
 
                             Try
                                 'Hodnota klice
-                                errText = desRow(srcKeyColIdx)
+                                errText = srcRow(srcKeyColIdx)
 
                                 'Prevod klice na cislo pro pripadne vlozeni smazanych radku
-                                srcRowPos = CInt(desRow(srcKeyColIdx).ToString)
+                                srcRowPos = CInt(srcRow(srcKeyColIdx).ToString)
 
                                 'Nechejme to nastrkat tam "deleted rows"
                                 While RowRead < srcRowPos
@@ -736,7 +736,7 @@ Partial Module M24_Base
                                         ' Placeholders copy every other column value from the real
                                         ' row that follows the gap; only the marker column
                                         ' differs.
-                                        Dim destValueC As Object = If(srcPosC > -1, desRow(srcColNames(srcPosC)), DBNull.Value)
+                                        Dim destValueC As Object = If(srcPosC > -1, srcRow(srcColNames(srcPosC)), DBNull.Value)
 
                                         'Prvni sloupec, ktery neni Date ani Boolean, ponese znacku smazaneho radku
                                         If PosKeyCol = -1 Then
@@ -822,7 +822,7 @@ Partial Module M24_Base
                             myValue = DBNull.Value
 
                             If srcPosI > -1 Then
-                                myValue = desRow(srcColNames(srcPosI))
+                                myValue = srcRow(srcColNames(srcPosI))
                             End If
 
                             AddParameter(oleCmdIns, destColNames(destPosI), destColTypes(destPosI), destColMaxLeng(destPosI), myValue)

@@ -365,13 +365,13 @@ Module M32_SQL4
         Dim strVAL As String
         Dim strDbfNm As String
         Dim SQLCmd As String
-        Dim strTable As String
+        Dim strType As String
 
-        strTable = Mid$(src.VTAB(Idx), 2, 1)
+        strType = Mid$(src.VTAB(Idx), 2, 1)
         strVAL = GetSourceValCol(Idx, DTM2)
         DTM1 = GetBegDtm(DTM2)
 
-        strDbfNm = GetNameDbf(strTable, DTM1)
+        strDbfNm = GetNameDbf(strType, DTM1)
         If src.BASIS(Idx) > 0 And blnWholeRow Then
             strVAL = GetAllValColumns(src.BASIS(Idx), False, DTM1)
         End If

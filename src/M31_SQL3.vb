@@ -124,7 +124,7 @@ Module M31_SQL3
         Dim SQL11 As String
         Dim SQL12 As String
         Dim SQL13 As String
-        Dim TimeFrom As Integer
+        Dim MinCount As Integer
         Dim TmpStr As String
         Dim I As Integer
         HDB.TaskIdx = GetHistTaskCounter(WRK.JustName, BDT.Desc, "", True)
@@ -137,11 +137,11 @@ Module M31_SQL3
         SQL2 = SQL2 & " H.QTP<>'QMIN' "
         SQL10 = "SELECT min([COUNT]) FROM " & HTab("HIST") & " H " & SQL2
         HDB.Dst = GetHistSnap(SQL10, I)
-        TimeFrom = 0
+        MinCount = 0
         If I > 0 Then
             With HDB.Dst.Tables(0).Rows(0)
                 If Not IsDBNull(.Item(0)) Then
-                    TimeFrom = .Item(0)
+                    MinCount = .Item(0)
                 End If
             End With
         End If
@@ -150,7 +150,7 @@ Module M31_SQL3
             "WHERE H2.CD=" & BDT.BalStep & " AND H2.IDX=H.COUNT AND " & SQL2 & "H.QTP='QMIN' AND H.QID=1 AND H.CID=0 "
         SQL12 = "SELECT H2.DTM,H2.RVAL FROM " & HTab("HIST2") & " H2, " & HTab("HIST") & " H " & _
             "WHERE H2.CD=" & BDT.BalStep & " AND H2.IDX=H.COUNT AND " & SQL2 & "H.QTP='QMIN' AND H.QID=1 AND H.CID=0 "
-        TmpStr = Trim(Str(TimeFrom))
+        TmpStr = Trim(Str(MinCount))
         SQL13 = "SELECT H2.DTM,-1 FROM " & HTab("HIST2") & " H2 " & _
             "WHERE H2.DTM NOT IN (" & SQL11 & ") AND H2.CD=" & BDT.BalStep & " AND H2.IDX=" & TmpStr & " "
         SQL = SQL12 & _
@@ -162,23 +162,23 @@ Module M31_SQL3
         Dim SQL2 As String
         Dim SQL3 As String
         Dim SQL10 As String
-        Dim TimeFrom As Integer
+        Dim MinCount As Integer
         Dim TmpStr As String
         Dim I As Integer
         HDB.TaskIdx = GetHistTaskCounter(WRK.JustName, BDT.Desc, "", True)
         SQL2 = GetWhereTask("H", HDB.TaskIdx)
         SQL3 = ""
         SQL10 = "SELECT min([COUNT]) FROM " & HTab("HIST") & " H " & SQL2
-        TimeFrom = 0 : I = 0
+        MinCount = 0 : I = 0
         HDB.Dst = GetHistSnap(SQL10, I)
         If I > 0 Then
             With HDB.Dst.Tables(0).Rows(0)
                 If Not IsDBNull(.Item(0)) Then
-                    TimeFrom = .Item(0)
+                    MinCount = .Item(0)
                 End If
             End With
         End If
-        TmpStr = Trim(Str(TimeFrom))
+        TmpStr = Trim(Str(MinCount))
         SQL = "SELECT min(DTM) as DATUM FROM " & HTab("HIST2") & " " & _
             "WHERE CD=" & BDT.BalStep & " AND IDX=" & TmpStr & " "
         Return SQL
@@ -188,10 +188,10 @@ Module M31_SQL3
         Dim SQL2 As String
         Dim SQL3 As String
         Dim SQL10 As String
-        Dim TimeFrom As Integer
+        Dim MinCount As Integer
         Dim TmpStr As String
         Dim I As Integer
-        TimeFrom = 0 : I = 0 : SQL3 = ""
+        MinCount = 0 : I = 0 : SQL3 = ""
         HDB.TaskIdx = GetHistTaskCounter(WRK.JustName, BDT.Desc, "", True)
         SQL2 = GetWhereTask("H", HDB.TaskIdx)
         SQL10 = "SELECT min([COUNT]) FROM " & HTab("HIST") & " H " & SQL2
@@ -199,11 +199,11 @@ Module M31_SQL3
         If I > 0 Then
             With HDB.Dst.Tables(0).Rows(0)
                 If Not IsDBNull(.Item(0)) Then
-                    TimeFrom = .Item(0)
+                    MinCount = .Item(0)
                 End If
             End With
         End If
-        TmpStr = Trim(Str(TimeFrom))
+        TmpStr = Trim(Str(MinCount))
         SQL = "SELECT max(DTM) as DATUM FROM " & HTab("HIST2") & " " & _
             "WHERE CD=" & BDT.BalStep & " AND IDX=" & TmpStr & " "
         Return SQL

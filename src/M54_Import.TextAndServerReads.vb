@@ -255,8 +255,8 @@ Partial Module M54_Import
     Function IsQuaberoRowProcessed(ByVal cnn As OleDbConnection, ByVal strSQL As String, ByVal blnLastVal As Boolean,
                                     ByVal AgrFun As String, ByRef strMVal As String, ByRef vntMVal() As String) As Boolean
         Dim Status As Boolean
-        Dim l_use30 As Boolean : l_use30 = False
-        Call ReadSingleRow(cnn, strSQL, vntMVal, l_use30)
+        Dim blnSuccess As Boolean : blnSuccess = False
+        Call ReadSingleRow(cnn, strSQL, vntMVal, blnSuccess)
         ' A one-element result is treated as no data.
         If vntMVal.Length = 1 Then
             IsQuaberoRowProcessed = False : Exit Function
@@ -282,8 +282,8 @@ Partial Module M54_Import
     Function IsQuaberoRowProcessed(ByVal cnnOra As Oracle.ManagedDataAccess.Client.OracleConnection, ByVal strSQL As String, ByVal blnLastVal As Boolean,
                                      ByVal AgrFun As String, ByRef strMVal As String, ByRef vntMVal() As String) As Boolean
         Dim Status As Boolean
-        Dim l_use30 As Boolean : l_use30 = False
-        Call ReadSingleRow(cnnOra, strSQL, vntMVal, l_use30)
+        Dim blnSuccess As Boolean : blnSuccess = False
+        Call ReadSingleRow(cnnOra, strSQL, vntMVal, blnSuccess)
         If vntMVal.Length = 1 Then
             IsQuaberoRowProcessed = False : Exit Function
         End If

@@ -472,7 +472,7 @@ ErrExit:
             Dim SerieLoc(,) As String
 
             Dim vStat(,) As Double
-            Dim hmh1, i2, i4, nVal As Integer
+            Dim n1, i2, i4, nVal As Integer
 
             Dim idtot As Integer
             Dim sN As String
@@ -569,11 +569,11 @@ ErrExit:
                 'Write in array WRIT TITLES: nLine, DistanceX, NameList
                 '(vHu, vHN)
                 '(vHV, SerieLoc)
-                hmh1 = UBound(SerieLoc, 1)
+                n1 = UBound(SerieLoc, 1)
                 n2 = UBound(SerieLoc, 2)
                 ' Columns are the sheet name, the time label, the variables (2..n2+2) and the unit
                 ' (n2+3). Row 0 is the header.
-                ReDim MExtA(hmh1 + 1, n2 + 3)
+                ReDim MExtA(n1 + 1, n2 + 3)
 
                 MExtA(0, 0) = Msg(121, -1)
                 MExtA(0, 1) = Msg(924, -1)
@@ -582,7 +582,7 @@ ErrExit:
                 Next i4
                 MExtA(0, n2 + 3) = Msg(197, -1)
 
-                For i1 = 0 To hmh1
+                For i1 = 0 To n1
                     ' Rows without a time label (the blank separator and truncated rows) stay
                     ' empty.
                     If vHV(i1) <> "" Then

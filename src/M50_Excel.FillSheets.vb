@@ -119,7 +119,7 @@ L0:
 
     Public Sub FillSheet(ByVal iRowStart As Integer, ByVal iColStart As Integer, ByVal strSheet As String, ByRef ValArr(,) As Object)
         Const MaxRows As Integer = 20000
-        Dim While1 As Integer = iRowStart
+        Dim iRowFirst As Integer = iRowStart
         Dim iRows, iCols As Integer
         iRows = UBound(ValArr, 1)
         iCols = UBound(ValArr, 2)
@@ -147,9 +147,9 @@ L0:
             iRowStart += MaxRows
         Next i1
 
-        ' While1 still holds the starting row, so the selection returns to the first cell.
+        ' iRowFirst still holds the starting row, so the selection returns to the first cell.
         With G_Wkb.Worksheets(strSheet)
-            With .Range(.Cells(While1, iColStart), .Cells(While1, iColStart))
+            With .Range(.Cells(iRowFirst, iColStart), .Cells(iRowFirst, iColStart))
                 .Select()
             End With
         End With

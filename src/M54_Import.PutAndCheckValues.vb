@@ -317,7 +317,7 @@ Partial Module M54_Import
     Public Sub Put_Concs(ByVal blnImport As Boolean, ByVal RatePos As Integer, ByRef Arr2D(,) As String)
         Dim i As Integer
         Dim ConcI As Integer
-        Dim Lig As Integer
+        Dim nComp As Integer
         Dim ImpTgt As String = "", ImpTag As String = ""
         Dim ImpErrU As String = "", ImpErrTP As String = "", ImpErr As String = "", Misc As String = ""
         If blnImport Then
@@ -330,9 +330,9 @@ Partial Module M54_Import
         If BDT.EnS(RatePos) = 1 Then Exit Sub
         ' Component IDs are 1-based, so UBound equals the component count: UBound 3 gives rows 0
         ' to 2. With no components the single empty row stays.
-        Lig = UBound(BDT.C.ID)
-        If Lig > 0 Then ReDim Arr2D(Lig - 1, UBound(Arr2D, 2))
-        For i = 1 To Lig
+        nComp = UBound(BDT.C.ID)
+        If nComp > 0 Then ReDim Arr2D(nComp - 1, UBound(Arr2D, 2))
+        For i = 1 To nComp
             ConcI = i
             Arr2D(i - 1, 0) = BDT.C.ID(ConcI)
             ' Type, value and error come from stream BDT.MS(RatePos), so streams sharing one

@@ -88,39 +88,39 @@ Partial Module M40_FCH
         Dim Phase As Integer
         Dim RhoVPT, RhoWPT, RhoP, RhoT, ViscV, ViscW, ViscP, ViscT As Double
         Dim Rho As Double
-        Dim Quality As Integer
+        Dim ErrNum As Integer
 
-        CError = False : Dens = 0.0# : XE = 0.0# : Quality = 0 : GetViscWater = 0.0#
+        CError = False : Dens = 0.0# : XE = 0.0# : ErrNum = 0 : GetViscWater = 0.0#
         Select Case ModelPos
             Case -1
-                Quality = CalcSteam1X(P, Nothing, RhoVPT, RhoWPT, ViscV, ViscW, Nothing, Nothing, Nothing, Nothing)
-                CError = IsLEZero(ViscV) Or IsLEZero(ViscW) Or Quality > 0
+                ErrNum = CalcSteam1X(P, Nothing, RhoVPT, RhoWPT, ViscV, ViscW, Nothing, Nothing, Nothing, Nothing)
+                CError = IsLEZero(ViscV) Or IsLEZero(ViscW) Or ErrNum > 0
                 Rho = X * RhoVPT + (1.0# - X) * RhoWPT
                 ' Linear blend by X, e.g. X = 0.25 gives 0.25 * ViscV + 0.75 * ViscW.
                 GetViscWater = X * ViscV + (1.0# - X) * ViscW
                 XE = X
             Case -2
-                Quality = CalcSteam2X(T, Nothing, RhoVPT, RhoWPT, ViscV, ViscW, Nothing, Nothing, Nothing, Nothing)
-                CError = IsLEZero(ViscV) Or IsLEZero(ViscW) Or Quality > 0
+                ErrNum = CalcSteam2X(T, Nothing, RhoVPT, RhoWPT, ViscV, ViscW, Nothing, Nothing, Nothing, Nothing)
+                CError = IsLEZero(ViscV) Or IsLEZero(ViscW) Or ErrNum > 0
                 Rho = X * RhoVPT + (1.0# - X) * RhoWPT
                 GetViscWater = X * ViscV + (1.0# - X) * ViscW
                 XE = X
             Case -3
-                Quality = CalcSteam3X(P, T, Rho, XE, GetViscWater, Nothing, Phase, Nothing)
-                CError = IsLEZero(GetViscWater) Or Quality > 0
+                ErrNum = CalcSteam3X(P, T, Rho, XE, GetViscWater, Nothing, Phase, Nothing)
+                CError = IsLEZero(GetViscWater) Or ErrNum > 0
             Case -4
-                Quality = CalcSteam3X(P, T, Rho, XE, GetViscWater, Nothing, Phase, Nothing)
-                CError = IsLEZero(GetViscWater) Or Quality > 0
+                ErrNum = CalcSteam3X(P, T, Rho, XE, GetViscWater, Nothing, Phase, Nothing)
+                CError = IsLEZero(GetViscWater) Or ErrNum > 0
                 ' Cases -4 and -5 keep the case -3 result unless it lies on the unwanted side of
                 ' XE = 0.5, and then replace it from the nearest equilibrium point.
                 If XE < 0.5 And CError = False Then
-                    Call FindNearestEquiPoint(1, T, P, Quality) : CError = Quality > 0
+                    Call FindNearestEquiPoint(1, T, P, ErrNum) : CError = ErrNum > 0
                     If CError = False Then
-                        Quality = CalcSteam1X(P, Nothing, RhoP, Nothing, ViscP, Nothing, Nothing, Nothing, Nothing, Nothing)
-                        CError = IsLEZero(ViscP) Or Quality > 0
+                        ErrNum = CalcSteam1X(P, Nothing, RhoP, Nothing, ViscP, Nothing, Nothing, Nothing, Nothing, Nothing)
+                        CError = IsLEZero(ViscP) Or ErrNum > 0
                         If CError = False Then
-                            Quality = CalcSteam2X(T, Nothing, RhoT, Nothing, ViscT, Nothing, Nothing, Nothing, Nothing, Nothing)
-                            CError = IsLEZero(ViscT) Or Quality > 0
+                            ErrNum = CalcSteam2X(T, Nothing, RhoT, Nothing, ViscT, Nothing, Nothing, Nothing, Nothing, Nothing)
+                            CError = IsLEZero(ViscT) Or ErrNum > 0
                             If CError = False Then
                                 ' Geometric mean of the values at P and at T, e.g. Sqrt(4 * 9) =
                                 ' 6.
@@ -130,16 +130,16 @@ Partial Module M40_FCH
                     End If
                 End If
             Case -5
-                Quality = CalcSteam3X(P, T, Rho, XE, GetViscWater, Nothing, Phase, Nothing)
-                CError = IsLEZero(GetViscWater) Or Quality > 0
+                ErrNum = CalcSteam3X(P, T, Rho, XE, GetViscWater, Nothing, Phase, Nothing)
+                CError = IsLEZero(GetViscWater) Or ErrNum > 0
                 If XE > 0.5 And CError = False Then
-                    Call FindNearestEquiPoint(2, T, P, Quality) : CError = Quality > 0
+                    Call FindNearestEquiPoint(2, T, P, ErrNum) : CError = ErrNum > 0
                     If CError = False Then
-                        Quality = CalcSteam1X(P, Nothing, Nothing, RhoP, Nothing, ViscP, Nothing, Nothing, Nothing, Nothing)
-                        CError = IsLEZero(ViscP) Or Quality > 0
+                        ErrNum = CalcSteam1X(P, Nothing, Nothing, RhoP, Nothing, ViscP, Nothing, Nothing, Nothing, Nothing)
+                        CError = IsLEZero(ViscP) Or ErrNum > 0
                         If CError = False Then
-                            Quality = CalcSteam2X(T, Nothing, Nothing, RhoT, Nothing, ViscT, Nothing, Nothing, Nothing, Nothing)
-                            CError = IsLEZero(ViscT) Or Quality > 0
+                            ErrNum = CalcSteam2X(T, Nothing, Nothing, RhoT, Nothing, ViscT, Nothing, Nothing, Nothing, Nothing)
+                            CError = IsLEZero(ViscT) Or ErrNum > 0
                             If CError = False Then
                                 Rho = Math.Sqrt(RhoP * RhoT) : GetViscWater = Math.Sqrt(ViscP * ViscT) : XE = 0.0#
                             End If
@@ -153,8 +153,8 @@ Partial Module M40_FCH
         If IsGTZero(Rho) Then Dens = 1.0# / Rho
         ' Only the final viscosity decides CError, so flags set by a case above are overwritten; a
         ' case -4 or -5 fallback that fails midway still reports success if the earlier case -3
-        ' viscosity is positive. CE.ErrNum gets the last Quality returned.
-        CError = IsLEZero(GetViscWater) : CE.ErrNum = Quality
+        ' viscosity is positive. CE.ErrNum gets the last error code returned.
+        CError = IsLEZero(GetViscWater) : CE.ErrNum = ErrNum
         If CError Then Dens = 0.0# : GetViscWater = 0.0# : XE = 0.0#
     End Function
 

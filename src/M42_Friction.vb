@@ -36,7 +36,7 @@ Module M42_Friction
         ' Aim: Calculation of the friction for the stream segment.
 
         Dim Flow, vm, QMS As Double
-        Dim Concl As Double
+        Dim MW As Double
         Dim QM As Double
         Dim EpsPipe, L, DInt As Double
         Dim T1, P1 As Double
@@ -77,10 +77,10 @@ Module M42_Friction
             Case 0 '- flow mass basis
                 vm = Flow / Dens
             Case 1 '- flow molar basis
-                Concl = GetStrmMW(Comp, T1, P1, CError, False, True) 'Molecular weight
+                MW = GetStrmMW(Comp, T1, P1, CError, False, True) 'Molecular weight
                 If CError = True Then Return 0.0
-                vm = Flow * Concl / Dens
-                Flow *= Concl
+                vm = Flow * MW / Dens
+                Flow *= MW
             Case 2 '- flow volume basis
                 vm = Flow
             Case 4 '- flow standard volume basis

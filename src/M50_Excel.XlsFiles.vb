@@ -63,7 +63,7 @@ wbTemplate As Workbook, xlWbs As Workbooks, xlApp As Application)
         ' prepare Excel file
         On Error GoTo chyba
         Dim PocetPredloh, PocetSheets, I As Integer
-        Dim sProcName As String = "Process interrupted "
+        Dim sMsg As String = "Process interrupted "
 
         ' At first we can not paste values to not existing Excel sheets
         ' There are 3 normal sheets in new file after OpenFile method: Sheet1, Sheet2, Sheet3
@@ -110,7 +110,7 @@ chyba:
         If Err.Number <> 0 Then
             If Not TSK.AutoMode AndAlso
                     Not TSK.DLLMode _
-            Then Call ShowErrorVBW("ZalozSouborXLS", sProcName & "when creating Excel workbook.")
+            Then Call ShowErrorVBW("ZalozSouborXLS", sMsg & "when creating Excel workbook.")
             Return False
         End If
         Return True
@@ -119,7 +119,7 @@ chyba:
     Public Sub UlozSouborXLS()
         ' ulozi Excel file
         On Error GoTo chyba
-        Dim sProcName As String = "Process interrupted "
+        Dim sMsg As String = "Process interrupted "
 
         'vratit Worksheet(1) na zacatek
         G_Excel.Application.Sheets(1).Select()
@@ -135,7 +135,7 @@ chyba:
         If Err.Number <> 0 Then
             If Not TSK.AutoMode _
                     AndAlso Not TSK.DLLMode _
-            Then Call ShowErrorVBW("UlozSouborXLS", sProcName & "when saving Excel workbook.")
+            Then Call ShowErrorVBW("UlozSouborXLS", sMsg & "when saving Excel workbook.")
         End If
     End Sub
 End Module

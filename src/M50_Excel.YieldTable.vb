@@ -171,19 +171,19 @@ Partial Module M50_Excel
   End Sub
 
   Public Sub ActivateSheet(ByRef WBook As Microsoft.Office.Interop.Excel.Workbook, ByRef strSheetName As String)
-    Dim RepSheet As String
+    Dim strErr As String
     ' Activate the sheet
     If strSheetName <> "" Then
       Try
         ' This acts on the application's active workbook, which need not be WBook.
         WBook.Application.ActiveWorkbook.Sheets(strSheetName).Activate()
       Catch ex As SystemException
-        RepSheet = ex.Message
+        strErr = ex.Message
         Try
           ' If the named sheet fails, the first sheet is activated instead.
           WBook.Application.ActiveWorkbook.Sheets(1).Activate()
         Catch ex2 As System.ArgumentOutOfRangeException
-          RepSheet = ex.Message
+          strErr = ex.Message
         End Try
       End Try
 

@@ -46,12 +46,12 @@ Partial Module M54_Import
         Dim ERRcount As Integer
         Dim VALcount As Integer
         Dim MkLn As String
-        Dim Err1 As String
         Dim Wrn1 As String
+        Dim Err1 As String
 
         MkLn = ""
-        Wrn1 = "ERR: "
-        Err1 = "WRN: "
+        Err1 = "ERR: "
+        Wrn1 = "WRN: "
 
         ' With only one date given, the range collapses to that single date.
         If SrcBegDate = "" And SrcEndDate = "" Then Exit Sub
@@ -80,7 +80,7 @@ Partial Module M54_Import
         KillFile(FileERR)
 
         If SrcID = TrgID Then
-            AddPumpingError(FileERR, Wrn1 & "Source and target IDs must differ")
+            AddPumpingError(FileERR, Err1 & "Source and target IDs must differ")
             Exit Sub
         End If
 
@@ -91,24 +91,24 @@ Partial Module M54_Import
         src.n_Old = 0
         If src.n = 0 Then ReadSources("", "")
         If src.n = 0 Then
-            AddPumpingError(FileERR, Wrn1 & "Sources not found")
+            AddPumpingError(FileERR, Err1 & "Sources not found")
             Exit Sub
         End If
         SrcIdx = GetVectorIdx(1, SrcID, src.ID)
         If SrcIdx < 1 Then
-            AddPumpingError(FileERR, Wrn1 & "Source '" & SrcID & "' not found")
+            AddPumpingError(FileERR, Err1 & "Source '" & SrcID & "' not found")
             Exit Sub
         End If
 
         TRG.n_Old = 0
         If TRG.n = 0 Then ReadTargets("")
         If TRG.n = 0 Then
-            AddPumpingError(FileERR, Wrn1 & "Targets not found")
+            AddPumpingError(FileERR, Err1 & "Targets not found")
             Exit Sub
         End If
         TargIdx = GetVectorIdx(1, TrgID, TRG.ID)
         If TargIdx < 1 Then
-            AddPumpingError(FileERR, Wrn1 & "Target '" & TrgID & "' not found")
+            AddPumpingError(FileERR, Err1 & "Target '" & TrgID & "' not found")
             Exit Sub
         End If
 
@@ -140,7 +140,7 @@ Partial Module M54_Import
             End If
         End If
         If Not SrcDtmIsOK Then
-            AddPumpingError(FileERR, Wrn1 & "Invalid dates")
+            AddPumpingError(FileERR, Err1 & "Invalid dates")
             Exit Sub
         End If
 
@@ -150,13 +150,13 @@ Partial Module M54_Import
         ' either side is unreachable.
         ValEnt = IsSourceOK_Values(SrcIdx, TrgDtm, "", "", False)
         If Not ValEnt Then
-            AddPumpingError(FileERR, Wrn1 & "Connection to source '" & SrcID & "' failed")
+            AddPumpingError(FileERR, Err1 & "Connection to source '" & SrcID & "' failed")
             Exit Sub
         End If
 
         ValEnt = IsTargetOK_Values(TrgIdx, TargIdx, TrgDtm, "")
         If Not ValEnt Then
-            AddPumpingError(FileERR, Wrn1 & "Connection to target '" & TrgID & "' failed")
+            AddPumpingError(FileERR, Err1 & "Connection to target '" & TrgID & "' failed")
             Exit Sub
         End If
 
@@ -211,14 +211,14 @@ Partial Module M54_Import
                 End If
 
                 If RecVal And SrcUnitVector(ValVar) = "" Then
-                    AddPumpingError(FileERR, Wrn1 & "Source tag '" & SrcNameVector(ValVar) & "': unknown units")
+                    AddPumpingError(FileERR, Err1 & "Source tag '" & SrcNameVector(ValVar) & "': unknown units")
                     ' Rejected lines step ValVar back, so the next accepted line reuses the same
                     ' slot. The arrays are sized to the line count, so accepted tags never exceed
                     ' their bounds.
                     ValVar = ValVar - 1
                     Continue For
                 ElseIf RecVal And TrgUnitVector(ValVar) = "" Then
-                    AddPumpingError(FileERR, Wrn1 & "Target tag '" & TrgNameVector(ValVar) & "': unknown units")
+                    AddPumpingError(FileERR, Err1 & "Target tag '" & TrgNameVector(ValVar) & "': unknown units")
                     ValVar = ValVar - 1
                     Continue For
                 End If
@@ -229,7 +229,7 @@ Partial Module M54_Import
                         Yt1 = "Different units: "
                         Yt1 = Yt1 & "source tag '" & SrcNameVector(ValVar) & "' [" & SrcUnitVector(ValVar) & "]; "
                         Yt1 = Yt1 & "target tag '" & TrgNameVector(ValVar) & "' [" & TrgUnitVector(ValVar) & "]"
-                        AddPumpingError(FileERR, Err1 & Yt1)
+                        AddPumpingError(FileERR, Wrn1 & Yt1)
                     End If
                 Else
                     SrcVarTPvector(ValVar) = GetPumpedTagType(SrcUnitVector(ValVar))
@@ -244,12 +244,12 @@ Partial Module M54_Import
                     If TrgUnitVector(ValVar) = SrcUnitVector(ValVar) Then
                     ElseIf SrcVarTPvector(ValVar) = "?" Or TrgVarTPvector(ValVar) = "?" Then
                         Yt1 = "Unknown type(s): " & Yt1
-                        AddPumpingError(FileERR, Wrn1 & Yt1)
+                        AddPumpingError(FileERR, Err1 & Yt1)
                         ValVar = ValVar - 1
                         Continue For
                     ElseIf SrcVarTPvector(ValVar) <> TrgVarTPvector(ValVar) Then
                         Yt1 = "Different types: " & Yt1
-                        AddPumpingError(FileERR, Wrn1 & Yt1)
+                        AddPumpingError(FileERR, Err1 & Yt1)
                         ValVar = ValVar - 1
                         Continue For
                     End If
@@ -259,7 +259,7 @@ Partial Module M54_Import
 
         ' Stop before the "Export started" line when every mapping line was rejected or empty.
         If ValVar < 0 Then
-            AddPumpingError(FileERR, Wrn1 & "No valid tags")
+            AddPumpingError(FileERR, Err1 & "No valid tags")
             Exit Sub
         End If
 
@@ -369,20 +369,20 @@ Partial Module M54_Import
                         If ValEnt Then
                             OKcount = OKcount + 1
                         Else
-                            AddPumpingError(FileERR, Err1 & "Target tag '" & TrgNameVector(p) & _
+                            AddPumpingError(FileERR, Wrn1 & "Target tag '" & TrgNameVector(p) & _
                                                      "' timestamp " & TrgDtmStr & _
                                                      " - export failed")
                             ERRcount = ERRcount + 1
                         End If
                     Else
                         If SrcVal = "" Then
-                            AddPumpingError(FileERR, Err1 & "Source tag '" & _
+                            AddPumpingError(FileERR, Wrn1 & "Source tag '" & _
                                                     SrcNameVector(p) & _
                                                     "' timestamp " & SrcDtmStr & _
                                                     " - missing value")
                             ValVar = ValVar + 1
                         Else
-                            AddPumpingError(FileERR, Err1 & "Source tag '" & _
+                            AddPumpingError(FileERR, Wrn1 & "Source tag '" & _
                                                     SrcNameVector(p) & _
                                                     "' timestamp " & SrcDtmStr & _
                                                     " - wrong value '" & SrcVal & "'")
@@ -390,7 +390,7 @@ Partial Module M54_Import
                         End If
                     End If
                 Else
-                    AddPumpingError(FileERR, Err1 & "Source tag '" & SrcNameVector(p) & _
+                    AddPumpingError(FileERR, Wrn1 & "Source tag '" & SrcNameVector(p) & _
                                              "' timestamp " & SrcDtmStr & _
                                              " - import failed")
                     ValVar = ValVar + 1

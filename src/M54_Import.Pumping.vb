@@ -11,7 +11,7 @@ Partial Module M54_Import
                             PerStamp As Integer, AvgVal As Boolean, RecVal As Boolean)
         Dim SrcDtmIsOK As Boolean
         Dim SrcBegDtm As DateTime
-        Dim TrgDtm As DateTime
+        Dim SrcEndDtm As DateTime
         Dim SrcIdx As Integer
         Dim TrgIdx As Integer
         Dim TargIdx As Integer
@@ -123,10 +123,10 @@ Partial Module M54_Import
 
         ' The end date is tried first, and the begin date is parsed only if the end parsed. A
         ' string rejected by GetWinDateTime is still accepted if IsDate reads it.
-        TrgDtm = GetWinDateTime(SrcEndDate, SrcDtmIsOK)
+        SrcEndDtm = GetWinDateTime(SrcEndDate, SrcDtmIsOK)
         If Not SrcDtmIsOK Then
             If IsDate(SrcEndDate) Then
-                TrgDtm = SrcEndDate
+                SrcEndDtm = SrcEndDate
                 SrcDtmIsOK = True
             End If
         End If
@@ -148,13 +148,13 @@ Partial Module M54_Import
 
         ' Both connections are checked before the mapping file is read, so nothing is written when
         ' either side is unreachable.
-        ValEnt = IsSourceOK_Values(SrcIdx, TrgDtm, "", "", False)
+        ValEnt = IsSourceOK_Values(SrcIdx, SrcEndDtm, "", "", False)
         If Not ValEnt Then
             AddPumpingError(FileERR, Err1 & "Connection to source '" & SrcID & "' failed")
             Exit Sub
         End If
 
-        ValEnt = IsTargetOK_Values(TrgIdx, TargIdx, TrgDtm, "")
+        ValEnt = IsTargetOK_Values(TrgIdx, TargIdx, SrcEndDtm, "")
         If Not ValEnt Then
             AddPumpingError(FileERR, Err1 & "Connection to target '" & TrgID & "' failed")
             Exit Sub
@@ -292,7 +292,7 @@ Partial Module M54_Import
                 ' time.
                 SrcStpDtm = GetEndDtm(SrcStpDtm)
 
-                If SrcStpDtm > TrgDtm Then Exit Do
+                If SrcStpDtm > SrcEndDtm Then Exit Do
                 If SrcStpDtm > Date.Now Then Exit Do
 
                 ' The source's stamp mode decides the time used both for reading the source and

@@ -939,39 +939,39 @@ L0:
     Dim tmpArrT(Count) As Double
     Dim tmpArrP(Count) As Double
 
-    Dim dh As Double
+    Dim dT As Double
     Dim dp As Double
-    Dim dhStep As Double
+    Dim dTStep As Double
     Dim dpStep As Double
 
     ' Fallback search. Candidates move away from the input by half the distance to saturation,
     ' then by 25 more steps of 1/50 each, ending at the full distance. For region 1 with T = 400
-    ' and saturation at 410, dh = -10 and T runs 395, 394.8, ..., 390 while P rises by matching
+    ' and saturation at 410, dT = -10 and T runs 395, 394.8, ..., 390 while P rises by matching
     ' steps.
-    dh = tmpT - tmp1
+    dT = tmpT - tmp1
     dp = tmpP - tmp2
 
-    dhStep = dh / 2
+    dTStep = dT / 2
     dpStep = dp / 2
 
     ' Region 1 lowers T and raises P, and region 2 does the opposite.
     If intReg = 1 Then
-      tmpArrT(0) = tmpT - Math.Abs(dhStep)
+      tmpArrT(0) = tmpT - Math.Abs(dTStep)
       tmpArrP(0) = tmpP + Math.Abs(dpStep)
     ElseIf intReg = 2 Then
-      tmpArrT(0) = tmpT + Math.Abs(dhStep)
+      tmpArrT(0) = tmpT + Math.Abs(dTStep)
       tmpArrP(0) = tmpP - Math.Abs(dpStep)
     End If
 
-    dhStep = (dh) / Count / 2
+    dTStep = (dT) / Count / 2
     dpStep = (dp) / Count / 2
 
     For i = 1 To Count
       If intReg = 1 Then
-        tmpArrT(i) = tmpArrT(i - 1) - Math.Abs(dhStep)
+        tmpArrT(i) = tmpArrT(i - 1) - Math.Abs(dTStep)
         tmpArrP(i) = tmpArrP(i - 1) + Math.Abs(dpStep)
       ElseIf intReg = 2 Then
-        tmpArrT(i) = tmpArrT(i - 1) + Math.Abs(dhStep)
+        tmpArrT(i) = tmpArrT(i - 1) + Math.Abs(dTStep)
         tmpArrP(i) = tmpArrP(i - 1) - Math.Abs(dpStep)
       End If
 
@@ -1012,7 +1012,7 @@ L0:
     Dim reg As Integer
     Dim tmp1 As Double
 
-    Dim dh As Double
+    Dim dT As Double
     Dim dp As Double
 
     ErrNum = 4
@@ -1020,11 +1020,11 @@ L0:
     tmpT = TE
     tmpP = PE
 
-    dh = T0 - tmpT
+    dT = T0 - tmpT
     dp = P0 - tmpP
 
     ' Verify whether decreasing the temperature the point falls into region 1
-    If dh < 0.05 Then
+    If dT < 0.05 Then
       Dim dTinc As Double = 0.05
 
       TE = tmpT - dTinc
@@ -1079,7 +1079,7 @@ L0:
     Dim reg As Integer
     Dim tmp1 As Double
 
-    Dim dh As Double
+    Dim dT As Double
     Dim dp As Double
 
     ErrNum = 4
@@ -1087,11 +1087,11 @@ L0:
     tmpT = TE
     tmpP = PE
 
-    dh = T0 - tmpT
+    dT = T0 - tmpT
     dp = P0 - tmpP
 
     ' Verify whether increasing the temperature the point falls into region 2
-    If System.Math.Abs(dh) < 0.05 Then
+    If System.Math.Abs(dT) < 0.05 Then
       Dim dTdec As Double = 0.05
 
       TE = tmpT + dTdec

@@ -1025,9 +1025,9 @@ L0:
 
     ' Verify whether decreasing the temperature the point falls into region 1
     If dT < 0.05 Then
-      Dim dTinc As Double = 0.05
+      Dim dTdec As Double = 0.05
 
-      TE = tmpT - dTinc
+      TE = tmpT - dTdec
 
       PE = GetSP(0, -2, TE, bolAux, False, ErrNum2)
 
@@ -1092,9 +1092,9 @@ L0:
 
     ' Verify whether increasing the temperature the point falls into region 2
     If System.Math.Abs(dT) < 0.05 Then
-      Dim dTdec As Double = 0.05
+      Dim dTinc As Double = 0.05
 
-      TE = tmpT + dTdec
+      TE = tmpT + dTinc
 
       PE = GetSP(0, -2, TE, bolAux, False, ErrNum2)
 

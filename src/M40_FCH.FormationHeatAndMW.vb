@@ -264,9 +264,9 @@ Partial Module M40_FCH
                 ' The first zero MW triggers a single ProvideFchs call. If it fails, ErrNum is set
                 ' to 1.
                 If IsEQZero(.MW(ii)) Then
-                    Dim Xcc As Boolean
-                    ProvideFchs(Xcc)
-                    If Not Xcc Then
+                    Dim BlnFchs As Boolean
+                    ProvideFchs(BlnFchs)
+                    If Not BlnFchs Then
                         ErrNum = 1
                     End If
                     Exit For

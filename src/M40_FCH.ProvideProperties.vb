@@ -424,7 +424,7 @@ Partial Module M40_FCH
 
     Public Sub ProvideMixApi(ByVal j As Integer, ByVal cnn As OleDbConnection, ByRef utpAPI As TypeAPI, ByRef utpAPImix() As TypeAPI, Optional ByRef MWm As Double = 0.0#)
         Dim k As Integer, SelErrNum As Integer
-        Dim Arefpnt As Double, Krefpnt As Double, Verefp As Double, AFrefpnt As Double
+        Dim MWrefpnt As Double, Zrarefpnt As Double, AFrefpnt As Double, Vrefpnt As Double
         MWm = 0.0#
 
         ' Pure component
@@ -473,19 +473,19 @@ Partial Module M40_FCH
                 End If
             Next
 
-            CalcMixtureApi(MixComps, utpAPImix(j), Arefpnt, Krefpnt, Verefp, AFrefpnt, SelErrNum)
+            CalcMixtureApi(MixComps, utpAPImix(j), MWrefpnt, Zrarefpnt, AFrefpnt, Vrefpnt, SelErrNum)
 
             If BDT.C.DtbTp(j) = -1 Then
                 ' A mismatch in molecular weight only beeps; the values are still stored.
-                If IsNonZero((MWm - Arefpnt) / MWm) Then
+                If IsNonZero((MWm - MWrefpnt) / MWm) Then
                     ErrBeep()
                 End If
             End If
 
             If SelErrNum = 0 Then
-                utpAPI.Zra(j) = Krefpnt
-                utpAPI.AFsrk(j) = Verefp
-                utpAPI.Vol(j) = AFrefpnt
+                utpAPI.Zra(j) = Zrarefpnt
+                utpAPI.AFsrk(j) = AFrefpnt
+                utpAPI.Vol(j) = Vrefpnt
             End If
         End If
     End Sub

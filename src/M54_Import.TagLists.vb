@@ -40,12 +40,12 @@ Partial Module M54_Import
 
     End Sub
     Public Sub LoadTagList(SrcIdx As Integer)
-        Dim strSQL As String
         Dim strPath As String
+        Dim strSQL As String
         Dim strColRowMismatch As String
 
-        strSQL = ""
         strPath = ""
+        strSQL = ""
         strColRowMismatch = ""
 
         ' Preserve keeps lists already loaded for other sources, since Known caches them per
@@ -58,8 +58,8 @@ Partial Module M54_Import
 
 
         'retrieve list of tags admitted on chosen source
-        If IsSourceOK_Tags(SrcIdx, LD, strPath, strSQL, strColRowMismatch) Then
-            LoadTagList2(SrcIdx, strPath, strSQL)
+        If IsSourceOK_Tags(SrcIdx, LD, strSQL, strPath, strColRowMismatch) Then
+            LoadTagList2(SrcIdx, strSQL, strPath)
         Else
             If strColRowMismatch <> "" Then MsgBox(strColRowMismatch, MsgBoxStyle.Exclamation)
         End If

@@ -369,11 +369,10 @@ Module M51_SQLite
         ' passed.
         If blnLastVal Then AgrFun = "LAST"
 
-        Dim cols() As String = {}
+        Dim tagNames() As String = {}
         Dim tagArrVals(,) As String = New String(-1, -1) {}
-        ' SourceCols is passed as Nothing. cols receives the tag names, and row i of tagArrVals
-        ' belongs to cols(i).
-        ReadExcelValsViaSQLiteEnBlock(Idx, DTM2, Nothing, cols, tagArrVals, blnSuccess)
+        ' SourceCols is passed as Nothing. Row i of tagArrVals belongs to tagNames(i).
+        ReadExcelValsViaSQLiteEnBlock(Idx, DTM2, Nothing, tagNames, tagArrVals, blnSuccess)
         If Not blnSuccess Then
             strMVal = ""
             ' On failure the cached array for this source is cleared.
@@ -386,7 +385,7 @@ Module M51_SQLite
         For i = 0 To ubnd
             ' Two tags that are equal after upper-casing make Add throw. That exception is not
             ' caught here.
-            tagDict.Add(cols(i).ToUpper, i)
+            tagDict.Add(tagNames(i).ToUpper, i)
         Next
 
         Dim intIdx As Integer = -1

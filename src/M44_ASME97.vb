@@ -7,16 +7,16 @@ Module M44_ASME97
     ''' </summary>
     Public Function CalcSteam1(ByVal Pin As Double, ByRef Tout As Double, ByRef Hfout As Double, ByRef Hgout As Double, ByRef Vfout As Double, ByRef Vgout As Double, ByRef Sfout As Double, ByRef Sgout As Double) As Integer
         Dim iErrCode As Short
-        Dim iNumPoints As Short
-        Dim iNumVars As Short
-        iNumVars = 2
-        iNumPoints = 2
+        Dim iUnitOut As Short
+        Dim iUnitIn As Short
+        iUnitIn = 2
+        iUnitOut = 2
 
         Pin = Pin / 1000000.0#
 
         ' Only the pressure is converted in this function; every other output keeps whatever units
         ' STMPROP1 writes.
-        ASME97.STMPROP1(iNumVars, iNumPoints, Pin, Tout, Hfout, Hgout, Sfout, Sgout, Vfout, Vgout, iErrCode)
+        ASME97.STMPROP1(iUnitIn, iUnitOut, Pin, Tout, Hfout, Hgout, Sfout, Sgout, Vfout, Vgout, iErrCode)
 
         CalcSteam1 = iErrCode
 
@@ -24,8 +24,8 @@ Module M44_ASME97
 
     Public Function CalcSteam1X(ByVal Pin As Double, ByRef Tout As Double, ByRef Vfout As Double, ByRef Vgout As Double, ByRef Viscfout As Double, ByRef Viscgout As Double, ByRef Cpfout As Double, ByRef Cpgout As Double, ByRef Sfout As Double, ByRef Sgout As Double) As Integer
         Dim iErrCode As Short
-        Dim iNumPoints As Short
-        Dim iNumVars As Short
+        Dim iUnitOut As Short
+        Dim iUnitIn As Short
         Dim fps As Double ' Tsat * ( dP/dT )f
         Dim fpv As Double ' Tsat * ( dP/dT )g
         Dim hfgout As Double ' si,hgout-hfout
@@ -34,14 +34,14 @@ Module M44_ASME97
         Dim Ouf As Double, Toutg As Double
         Dim Douf As Double, Dtoutg As Double
 
-        iNumVars = 2
-        iNumPoints = 2
+        iUnitIn = 2
+        iUnitOut = 2
 
         Pin = Pin / 1000000.0#
 
         ' Only the ByRef parameters reach the caller. Ouf, Toutg, Douf, Dtoutg, fps, fpv, CPf,
         ' CPg, hfgout and sfgout are discarded when the function returns.
-        ASME97.STMPROP1X(iNumVars, iNumPoints, Pin, Tout, Ouf, Toutg, Sfout, Sgout, Vfout, Vgout, Douf, Dtoutg, fps, fpv, Cpfout, Cpgout, CPf, CPg, Viscfout, Viscgout, Vfout, Vgout, hfgout, sfgout, iErrCode)
+        ASME97.STMPROP1X(iUnitIn, iUnitOut, Pin, Tout, Ouf, Toutg, Sfout, Sgout, Vfout, Vgout, Douf, Dtoutg, fps, fpv, Cpfout, Cpgout, CPf, CPg, Viscfout, Viscgout, Vfout, Vgout, hfgout, sfgout, iErrCode)
 
         CalcSteam1X = iErrCode
 
@@ -49,12 +49,12 @@ Module M44_ASME97
 
     Public Function CalcSteam2(ByVal Tin As Double, ByRef Pout As Double, ByRef Hfout As Double, ByRef Hgout As Double, ByRef Vfout As Double, ByRef Vgout As Double, ByRef Sfout As Double, ByRef Sgout As Double) As Integer
         Dim iErrCode As Short
-        Dim iNumPoints As Short
-        Dim iNumVars As Short
-        iNumVars = 2
-        iNumPoints = 2
+        Dim iUnitOut As Short
+        Dim iUnitIn As Short
+        iUnitIn = 2
+        iUnitOut = 2
 
-        ASME97.STMPROP2(iNumVars, iNumPoints, Tin, Pout, Hfout, Hgout, Sfout, Sgout, Vfout, Vgout, iErrCode)
+        ASME97.STMPROP2(iUnitIn, iUnitOut, Tin, Pout, Hfout, Hgout, Sfout, Sgout, Vfout, Vgout, iErrCode)
         ' Pout comes back from STMPROP2 in MPa and is scaled to Pa. The scaling happens even when
         ' iErrCode is nonzero.
         Pout = Pout * 1000000.0#
@@ -65,8 +65,8 @@ Module M44_ASME97
 
     Public Function CalcSteam2X(ByVal Tin As Double, ByRef Pout As Double, ByRef Vfout As Double, ByRef Vgout As Double, ByRef Viscfout As Double, ByRef Viscgout As Double, ByRef Cpfout As Double, ByRef Cpgout As Double, ByRef Sfout As Double, ByRef Sgout As Double) As Integer
         Dim iErrCode As Short
-        Dim iNumPoints As Short
-        Dim iNumVars As Short
+        Dim iUnitOut As Short
+        Dim iUnitIn As Short
         Dim fps As Double ' Tsat * ( dP/dT )f
         Dim fpv As Double ' Tsat * ( dP/dT )g
         Dim hfgout As Double ' si,hgout-hfout
@@ -75,10 +75,10 @@ Module M44_ASME97
         Dim Ouf As Double, Toutg As Double
         Dim Douf As Double, Dtoutg As Double
 
-        iNumVars = 2
-        iNumPoints = 2
+        iUnitIn = 2
+        iUnitOut = 2
 
-        ASME97.STMPROP2X(iNumVars, iNumPoints, Tin, Pout, Ouf, Toutg, Sfout, Sgout, Vfout, Vgout, Douf, Dtoutg, fps, fpv, Cpfout, Cpgout, CPf, CPg, Viscfout, Viscgout, Vfout, Vgout, hfgout, sfgout, iErrCode)
+        ASME97.STMPROP2X(iUnitIn, iUnitOut, Tin, Pout, Ouf, Toutg, Sfout, Sgout, Vfout, Vgout, Douf, Dtoutg, fps, fpv, Cpfout, Cpgout, CPf, CPg, Viscfout, Viscgout, Vfout, Vgout, hfgout, sfgout, iErrCode)
         ' Same MPa to Pa scaling as CalcSteam2, applied regardless of iErrCode.
         Pout = Pout * 1000000.0#
 
@@ -90,16 +90,16 @@ Module M44_ASME97
         Dim iErrCode As Short
         Dim iReg As Short
         Dim Douf As Double
-        Dim iNumPoints As Short
-        Dim iNumVars As Short
+        Dim iUnitOut As Short
+        Dim iUnitIn As Short
 
-        iNumVars = 2
-        iNumPoints = 2
+        iUnitIn = 2
+        iUnitOut = 2
 
         Pin = Pin / 1000000.0#
 
         ' Douf is discarded. Only the listed ByRef outputs reach the caller.
-        ASME97.STMPROP3(iNumVars, iNumPoints, Pin, Tin, Hout, Sout, Vout, Xout, Douf, iReg, iErrCode)
+        ASME97.STMPROP3(iUnitIn, iUnitOut, Pin, Tin, Hout, Sout, Vout, Xout, Douf, iReg, iErrCode)
         ' The Short region code from STMPROP3 is widened to Integer for callers.
         intReg = iReg
 
@@ -110,8 +110,8 @@ Module M44_ASME97
         Dim iErrCode As Short
         Dim iReg As Short
         Dim Douf As Double
-        Dim iNumPoints As Short
-        Dim iNumVars As Short
+        Dim iUnitOut As Short
+        Dim iUnitIn As Short
         Dim Houf As Double
         Dim Uout As Double
         Dim Suf As Double
@@ -121,13 +121,13 @@ Module M44_ASME97
         Dim CVspout As Double
         Dim Coef As Double
 
-        iNumVars = 2
-        iNumPoints = 2
+        iUnitIn = 2
+        iUnitOut = 2
 
         Pin = Pin / 1000000.0#
 
         ' Douf, Houf, Uout, Suf, Duf, Zuf, Vspout, CVspout and Coef are discarded after the call.
-        ASME97.STMPROP3X(iNumVars, iNumPoints, Pin, Tin, Douf, Sout, Vout, Xout, Houf, iReg, Uout, Vspout, Suf, Duf, CPout, Zuf, Viscout, Coef, CVspout, iErrCode)
+        ASME97.STMPROP3X(iUnitIn, iUnitOut, Pin, Tin, Douf, Sout, Vout, Xout, Houf, iReg, Uout, Vspout, Suf, Duf, CPout, Zuf, Viscout, Coef, CVspout, iErrCode)
         intReg = iReg
 
         CalcSteam3X = iErrCode

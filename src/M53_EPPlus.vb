@@ -2229,10 +2229,10 @@ Module M53_EPPlus
                     Dim CallerBook As String = ""
                     Dim CalledFile As String = strRepo
                     Dim ByResult As Boolean = False
-                    Dim blnInvalid As Boolean = blnCalculate
+                    Dim blnInput As Boolean = blnCalculate
                     Dim blnboth As Boolean = False
                     Dim ErrNum0 As Integer = 0
-                    CalculateUDE(CallerString, CallerBook, CalledFile, ByResult, blnInvalid, Result, blnboth, ErrNum0)
+                    CalculateUDE(CallerString, CallerBook, CalledFile, ByResult, blnInput, Result, blnboth, ErrNum0)
 
                     If Not IsAppDbl(Result, CalcResult) Then
                         Return "*"

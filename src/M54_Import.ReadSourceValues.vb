@@ -612,7 +612,7 @@ L0:
     strVType = ""
     strMVal = ""
     strMUnit = ""
-    Dim blnEOF As Boolean = False
+    Dim blnSuccess As Boolean = False
 
     If Not IsHistOpen() Then Return False
 
@@ -624,10 +624,10 @@ L0:
       strSQL = GetHist2LValueTagSQL(TheTag, DTM1, Datum2, ValCol)
     End If
 
-    Retrieve4StrValues_JET(HDB.Ole, strSQL, False, strVType, strMVal, strMUnit, strErr, blnEOF, False)
+    Retrieve4StrValues_JET(HDB.Ole, strSQL, False, strVType, strMVal, strMUnit, strErr, blnSuccess, False)
 
-    ' The result is the flag Retrieve4StrValues_JET leaves in blnEOF, not a test of strMVal.
-    Return blnEOF
+    ' The result is the flag Retrieve4StrValues_JET leaves in blnSuccess, not a test of strMVal.
+    Return blnSuccess
 
   End Function
 
@@ -647,7 +647,7 @@ L0:
     Dim strSQL As String
     strMVal = ""
     strMUnit = ""
-    Dim blnEOF As Boolean = False
+    Dim blnSuccess As Boolean = False
 
     If Not IsHistOpen() Then Exit Function
 
@@ -655,9 +655,9 @@ L0:
 
     strSQL = GetHist2ValueVarSQL(QTP, QID, CID, DTM1, blnLastVal, ValCol)
 
-    Retrieve4StrValues_JET(HDB.Ole, strSQL, False, strMType, strMVal, strMUnit, strErr, blnEOF, False)
+    Retrieve4StrValues_JET(HDB.Ole, strSQL, False, strMType, strMVal, strMUnit, strErr, blnSuccess, False)
 
-    Return blnEOF
+    Return blnSuccess
 
   End Function
 

@@ -85,7 +85,7 @@ Partial Module M54_Import
         Dim DTM2 As Date
         Dim Mess As String = ""
         Dim Mess2 As String = ""
-        Dim errIdx As Boolean
+        Dim blnError As Boolean
 
         DTM2 = Date.Today
         If strDTM2 <> "" Then
@@ -96,13 +96,13 @@ Partial Module M54_Import
             ' A lone "?" is an error. "?" entries in a longer list are skipped, so a list of
             ' several entries that are all "?" passes.
             If SrcID(K) = "?" And UBound(SrcID) = 0 Then
-                errIdx = True
+                blnError = True
                 Mess = Msg(1922)
             ElseIf SrcID(K) <> "?" Then
                 ' Every entry is checked even after a failure, so each failing source still gets
                 ' its debug message.
                 If Not IsSourceAvailable(SrcID(K), DTM2, Mess, Mess2) Then
-                    errIdx = True
+                    blnError = True
                 End If
             End If
             ' The reason goes to the log the check shows (RF.LOG).
@@ -116,7 +116,7 @@ Partial Module M54_Import
             Mess2 = ""
         Next K
 
-        Return Not errIdx
+        Return Not blnError
 
     End Function
 

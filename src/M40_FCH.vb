@@ -414,7 +414,7 @@ Partial Module M40_FCH
         '* Get Enthalpy along the three phase equilibrium curve
         '*************************************************************************
 
-        Dim Uint As Double
+        Dim Tsat As Double
         Dim EnthV, EnthL As Double
         Dim EnthIce, EnthStm As Double
         Dim StFlag As Boolean
@@ -437,19 +437,19 @@ Partial Module M40_FCH
         ' Pp, values are interpolated between the states at Pp and at the saturation temperature
         ' for Psv. Below Psv, ice and ideal steam at the saturation temperature of P are used.
         If P >= Pp Then
-            ErrNum = CalcSteam1(P, Uint, GetEnthWater1, EnthG, 0.0#, 0.0#, 0.0#, 0.0#)
+            ErrNum = CalcSteam1(P, Tsat, GetEnthWater1, EnthG, 0.0#, 0.0#, 0.0#, 0.0#)
         ElseIf P > Psv Then
             ErrNum = CalcSteam1(Pp, 0.0#, EnthL, EnthV, 0.0#, 0.0#, 0.0#, 0.0#)
             If ErrNum = 0 Then
                 'interpolate value in TP-area
-                Uint = GetST(0, -1, Psv, StFlag, False, 0)
-                EnthIce = GetEnthIce(Uint, ErrNum)
+                Tsat = GetST(0, -1, Psv, StFlag, False, 0)
+                EnthIce = GetEnthIce(Tsat, ErrNum)
                 If ErrNum = 0 Then
                     If Not IsValMissing(EnthIce) Then
                         GetEnthWater1 = GetInterpol(EnthL, EnthIce, Pp, Psv, P)
                     End If
                 End If
-                EnthStm = GetEnthISteam(Uint, ErrNum)
+                EnthStm = GetEnthISteam(Tsat, ErrNum)
                 If ErrNum = 0 Then
                     If Not IsValMissing(EnthStm) Then
                         EnthG = GetInterpol(EnthV, EnthStm, Pp, Psv, P)
@@ -460,10 +460,10 @@ Partial Module M40_FCH
                 ErrNum = 1
             End If
         Else
-            Uint = GetST(0, -1, P, StFlag, False, 0)
-            GetEnthWater1 = GetEnthIce(Uint, ErrNum)
+            Tsat = GetST(0, -1, P, StFlag, False, 0)
+            GetEnthWater1 = GetEnthIce(Tsat, ErrNum)
             ' The ErrNum left by this call replaces the one from GetEnthIce.
-            EnthG = GetEnthISteam(Uint, ErrNum)
+            EnthG = GetEnthISteam(Tsat, ErrNum)
         End If
 
         If ErrNum <> 0 Then

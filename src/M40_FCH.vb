@@ -927,9 +927,9 @@ ErrorHandler:
         Dim Ent0, EntT0 As Double
         If IsLEZero(P) Then
             'calculate critical pressure
-            Dim VkTc As Double = WF * SpGr
-            VkTc = VkTc ^ 3.0#
-            ErrNum = CalcPCritPresPetro(1, 2, VkTc, SpGr, P)
+            Dim MeABP As Double = WF * SpGr
+            MeABP = MeABP ^ 3.0#
+            ErrNum = CalcPCritPresPetro(1, 2, MeABP, SpGr, P)
             CError = (ErrNum <> 0)
         End If
 

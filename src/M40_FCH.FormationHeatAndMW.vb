@@ -751,7 +751,7 @@ RetPos:
     ByVal T As Double, ByVal P As Double, ByRef utpCRT As TypeCRT, ByRef utpAPI As TypeAPI,
     ByRef Dens As Double) As Boolean
         'Cum Mass liquid fraction (unitless)
-        Dim QL As Double, DensSkr As Double, BubblePoint As Boolean
+        Dim QL As Double, DensSkr As Double, CError As Boolean
         Dim TC As Double, PC As Double, AF As Double
         Dim MeABP As Double, SpGr As Double, Zra As Double, Vol As Double, AFsrk As Double
         Dim ErrNum As Integer, PvSrk As Double
@@ -813,7 +813,7 @@ RetPos:
                     ConcPos = 1
                 End If
 
-                Dens = GetCompDens(StrmPos, ConcPos, FuncPos, False, T, P, QL, BubblePoint)
+                Dens = GetCompDens(StrmPos, ConcPos, FuncPos, False, T, P, QL, CError)
                 ' Dividing by MW puts the density on a mole basis, so MW must be nonzero.
                 Dens = Dens / BDT.C.MW(ConcPos)
             Case Else

@@ -63,7 +63,7 @@ Partial Module M40_FCH
 		' ******************************************************************************
 		' Purpose:  Identify parameters for Hypernode Stream
 		' ******************************************************************************
-		Dim blnNewX As Boolean
+		Dim CError As Boolean
 		Dim dblTc#, dblPc#
 
 		S = - 1
@@ -81,7 +81,7 @@ Partial Module M40_FCH
 		If WetnPos = 0 Then Exit Sub
 		If FuncPos <> - 3 Then Exit Sub
 
-		blnNewX = False
+		CError = False
 		If EntroPos = 0 Then
 			' The virtual entropy index is created once and cached in column 4 of Func, so later
 			' calls reuse it. It must be stored before the array is resized below.
@@ -101,8 +101,8 @@ Partial Module M40_FCH
 
 		' *** Instate new entropy value into unknowns
 		If IsLEZero(S) And EntroPos > BDT.X.n Then
-			S = GetEntroWater(- 3, T, P, 0, blnNewX)
-			If blnNewX = False Then
+			S = GetEntroWater(- 3, T, P, 0, CError)
+			If CError = False Then
 				If InputVals Then
 					BDT.X.InV(EntroPos) = S
 				Else
@@ -110,7 +110,7 @@ Partial Module M40_FCH
 				End If
 				If BDT.X.Tp(EntroPos) = ValTP.f Then BDT.X.Tp(EntroPos) = ValTP.n
 			Else
-				' With blnNewX set, the 1000 is returned to the caller but never stored, so the
+				' With CError set, the 1000 is returned to the caller but never stored, so the
 				' next call will try the seeding again.
 				S = 1000
 			End If

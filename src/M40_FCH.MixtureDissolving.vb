@@ -238,7 +238,7 @@ Partial Module M40_FCH
 
         Dim idx As Integer, v As Integer, vCompoundNZ As Double, D1 As Double, D2 As Double
         Dim VolMix(,) As String = New String(-1, -1) {}, SumV As Double
-        Dim Tp1 As String, Tp2 As String, AbsErr2 As Double, blnRecalc As Boolean
+        Dim Tp1 As String, Tp2 As String, AbsErr2 As Double, CError As Boolean
         Dim VFcomp() As Double = New Double(bdt.c.n) {}, vc As Integer
         Dim blnMixPresent As Boolean = False
 
@@ -270,7 +270,7 @@ Partial Module M40_FCH
                 ' A mixture with no stored composition is skipped and contributes nothing.
                 If VolMix(0, 0) = "" Then Continue For
                 D1 = CetCustomMW2(bdt.c.DtbID(idx), bdt.c.DtbTp(idx), VolMix)
-                Call RecalcMixFractions(VolMix, blnRecalc)
+                Call RecalcMixFractions(VolMix, CError)
                 For v = 0 To VB.UBound(VolMix, 1)
                     If InputVals Then
                         vCompoundNZ = bdt.c.InV(bdt.MS(StrmPos), idx) * Val(VolMix(v, 1))

@@ -686,10 +686,10 @@ L0:
     Const TENTHTRIPLETTEMP = 273.15
     Dim dblStLimT As Double
 
-    Dim blnIsPresent As Boolean = False
+    Dim blnErr As Boolean = False
     ' Water saturation pressure at 273.15, where the steam routine hands over. It is computed on
     ' every call, and GetSP also writes CE.ErrNum, which is overwritten at L2.
-    dblStLimT = GetSP(STREAMPOSICION, SUBSTRACTFUNCION, TENTHTRIPLETTEMP, blnIsPresent)
+    dblStLimT = GetSP(STREAMPOSICION, SUBSTRACTFUNCION, TENTHTRIPLETTEMP, blnErr)
 
     Dim Tsat1, Tsat2 As Double
 

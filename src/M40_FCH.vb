@@ -483,8 +483,8 @@ ErrorHandler:
         '* Get Enthalpy along the three phase equilibrium curve
         '*************************************************************************
 
-        Dim SpVolg, SpVolL As Double
-        Dim EnthV, EnthL As Double
+        Dim EnthL, EnthV As Double
+        Dim EnthIce, EnthStm As Double
 
         GetEnthWater2 = 8.0000000E+29
         EnthG = 8.0000000E+29
@@ -504,18 +504,18 @@ ErrorHandler:
             ErrNum = CalcSteam2(T, 0.0#, GetEnthWater2, EnthG, 0.0#, 0.0#, 0.0#, 0.0#)
         ElseIf T > Tp Then
             'get enthalpies and interpolate value in TP-area
-            ErrNum = CalcSteam2(Ts, 0.0#, SpVolg, SpVolL, 0.0#, 0.0#, 0.0#, 0.0#)
+            ErrNum = CalcSteam2(Ts, 0.0#, EnthL, EnthV, 0.0#, 0.0#, 0.0#, 0.0#)
             If ErrNum = 0 Then
-                EnthV = GetEnthIce(Tp, ErrNum)
+                EnthIce = GetEnthIce(Tp, ErrNum)
                 If ErrNum = 0 Then
-                    If Not IsValMissing(EnthV) Then
-                        GetEnthWater2 = GetInterpol(SpVolg, EnthV, Ts, Tp, T)
+                    If Not IsValMissing(EnthIce) Then
+                        GetEnthWater2 = GetInterpol(EnthL, EnthIce, Ts, Tp, T)
                     End If
                 End If
-                EnthL = GetEnthISteam(Tp, ErrNum)
+                EnthStm = GetEnthISteam(Tp, ErrNum)
                 If ErrNum = 0 Then
-                    If Not IsValMissing(EnthL) Then
-                        EnthG = GetInterpol(SpVolL, EnthL, Ts, Tp, T)
+                    If Not IsValMissing(EnthStm) Then
+                        EnthG = GetInterpol(EnthV, EnthStm, Ts, Tp, T)
                     End If
                 End If
             Else

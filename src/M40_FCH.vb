@@ -545,7 +545,7 @@ ErrorHandler:
         '* Get enthalpy of Water in two-phase equil.
         '*************************************************************************
 
-        Dim SpVolL As Double
+        Dim X1 As Double
         Dim Enth1 As Double
         Dim Tmp As Double
 
@@ -563,7 +563,7 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         ' Within the 1 K band above TMin the result is interpolated between the value at TMax and
-        ' a value at TMin. SpVolL below 0.5 picks steam at TMin; otherwise ice at TMin is used.
+        ' a value at TMin. X1 below 0.5 picks steam at TMin; otherwise ice at TMin is used.
         If T >= TMax Then
             If P > Ps Then
                 'in vapor region use isothermic correction
@@ -579,16 +579,16 @@ ErrorHandler:
                 'in transition region isobaric correction is used
                 'critic pressure at temperature Tmax
                 'get enthalpy for vapor (dryness fraction = 1) -> T == Ts
-                ErrNum = CalcSteam3(P, TMax, Enth1, 0.0#, SpVolL, intReg, 0.0#)
+                ErrNum = CalcSteam3(P, TMax, Enth1, 0.0#, X1, intReg, 0.0#)
             Else
                 'for region when pressure less than pressure of three equilibrium
                 'get enthalpy of saturated steam -> T == Ts
                 Enth1 = GetEnthISteam(TMax, ErrNum)
-                SpVolL = 0.0#
+                X1 = 0.0#
             End If
             If ErrNum = 0 Then
                 'get enthalpy  along the liquid line
-                If SpVolL < 0.5 Then
+                If X1 < 0.5 Then
                     Tmp = GetEnthISteam(TMin, ErrNum)
                 Else
                     Tmp = GetEnthIce(TMin, ErrNum)
@@ -599,7 +599,7 @@ ErrorHandler:
                     End If
                 End If
                 'assign spec. volume
-                X = SpVolL
+                X = X1
             End If
         Else
             'for temperature less than temperature of three equilibrium

@@ -770,7 +770,7 @@ ErrorHandler:
         '*************************************************************************
 
         GetEnthISteam2 = 8.0000000E+29
-        Dim CP0, SpVolg As Double
+        Dim P0, XE As Double
         Dim ErrBool As Boolean = False
         ErrNum = 0
 
@@ -778,11 +778,11 @@ ErrorHandler:
             ErrNum = CalcSteam2(T, 0.0#, 0.0#, GetEnthISteam2, 0.0#, 0.0#, 0.0#, 0.0#)
             ErrBool = (ErrNum <> 0)
         Else
-            CP0 = 1228.1818181818182
-            ErrNum = CalcSteam3(CP0, T, GetEnthISteam2, 0.0#, SpVolg, 0, 0.0#)
-            ' In this branch only an error together with SpVolg below 0.5 blocks the scaling.
+            P0 = 1228.1818181818182
+            ErrNum = CalcSteam3(P0, T, GetEnthISteam2, 0.0#, XE, 0, 0.0#)
+            ' In this branch only an error together with XE below 0.5 blocks the scaling.
             ' ErrNum itself is still returned to the caller unchanged.
-            ErrBool = (ErrNum <> 0 And SpVolg < 0.5)
+            ErrBool = (ErrNum <> 0 And XE < 0.5)
         End If
 
         If Not ErrBool Then

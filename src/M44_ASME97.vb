@@ -271,15 +271,15 @@ Module M44_ASME97
         Dim CompEntLiq As Double, CompEntVap As Double
         Dim XX As Double
         Dim STD As Double ' Saturation Temperature
-        Dim PCrit As Double, TCrit As Double, SCrit As Double ' Critical Point Values
-        Dim HCrit As Double, VCrit As Double ' Critical Point Values
+        Dim PCrit As Double, TCrit As Double, VCrit As Double ' Critical Point Values
+        Dim AFCrit As Double, ZCrit As Double ' Critical Point Values
 
         CE.Quantity = "Temperature"
         TPSxN = -1.0#
         dblX = -1.0#
         CError = True
 
-        Call CritWater(TCrit, PCrit, SCrit, VCrit, HCrit) ' Set Critical Values
+        Call CritWater(TCrit, PCrit, VCrit, ZCrit, AFCrit) ' Set Critical Values
         ' Only pressures strictly below PCrit enter; at or above it the -1 values set above are
         ' returned.
         If IsLTZero(dblP - PCrit) Then

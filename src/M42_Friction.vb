@@ -42,7 +42,7 @@ Module M42_Friction
         Dim T1, P1 As Double
         Dim H1, H2 As Double
         Dim Comp As Integer
-        Dim EpsR As Double
+        Dim Wetn As Double
         Dim Params As Integer 'T,P,x,V1,V2,MxID1,MxID2,etc.
         ' GetFrictDrop value returns the frictional pressure drop between 2 points.
         ' CError is True if wrong user ID e.x. wrong pipe ID
@@ -53,7 +53,7 @@ Module M42_Friction
         ' The outputs are reset first, so every early return leaves them at zero.
         Accum = 0 : Dens = 0 : Visc = 0 : FF = 0 : Re = 0
 
-        Call ParamsS(Comp, Params, T1, P1, EpsR, False, False)
+        Call ParamsS(Comp, Params, T1, P1, Wetn, False, False)
         H1 = BDT.Node.HyH(BDT.SN1(Comp)) 'HyH at the start of the pipe
         H2 = BDT.Node.HyH(BDT.SN2(Comp)) 'HyH at the end of the pipe
         L = BDT.LPipe(Comp)
@@ -63,8 +63,8 @@ Module M42_Friction
         ' Dens is filled by the viscosity call through ByRef. It must be set before the flow is
         ' divided by it below.
         If BDT.ConcBas(BDT.MS(Comp)) < 10 Then
-            EpsR = 0.0
-            Visc = GetStrmVisc(Comp, Params, T1, P1, 0, EpsR, Dens, CError, False) '- viscosity
+            Wetn = 0.0
+            Visc = GetStrmVisc(Comp, Params, T1, P1, 0, Wetn, Dens, CError, False) '- viscosity
         Else
             Visc = GetWStrmVisc(Comp, False, False, Dens, CError) '- viscosity
         End If

@@ -275,18 +275,18 @@ Module M46_Group
     Public Sub Read_Qmin(ByRef Rate2D(,) As String)
 
         Dim q, n As Integer
-        Dim CompTP() As Integer = {}
+        Dim QID() As Integer = {}
         Dim Var() As String = {}
 
-        UseQminNames(CompTP, Var, False)
+        UseQminNames(QID, Var, False)
 
         ' The row count is the entries minus the two skipped names, CHI and FREE, and holds only
         ' when each occurs exactly once. For example, UBound 10 gives 10 entries and 8 rows, with
         ' upper bound 7.
-        ReDim Rate2D(UBound(CompTP) - 1 - 2, 3)
+        ReDim Rate2D(UBound(QID) - 1 - 2, 3)
 
         n = -1
-        For q = 0 To UBound(CompTP) - 1
+        For q = 0 To UBound(QID) - 1
 
             Select Case Var(q + 1)
 

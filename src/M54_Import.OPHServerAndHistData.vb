@@ -370,7 +370,7 @@ Compute_Error:
     Dim arrComm() As String = {}
     Dim arrStatus() As String = {}
     Dim DTM2 As Date = GetEndDtm(DTM1)
-    Dim AgrType As String
+    Dim OldTarget As String
 
     Success = False
     If TRG.n = 0 Then ReadTargets("")
@@ -380,7 +380,7 @@ Compute_Error:
       Exit Sub
     Else
 
-      AgrType = BDT.ExpTarget
+      OldTarget = BDT.ExpTarget
 
       ' ExpTarget is set to the first target only for RetrieveVarParams and is restored right
       ' after it.
@@ -389,7 +389,7 @@ Compute_Error:
       NP = RetrieveVarParams(arrName, arrDesc, arrValue, arrFormat, arrUnit, Offset2, arrComm, arrStatus,
                              arrFile, arrTag, arrVariab)
 
-      BDT.ExpTarget = AgrType
+      BDT.ExpTarget = OldTarget
       CloseTargets()
 
       If NP <> 0 Then

@@ -450,7 +450,7 @@ Partial Module M54_Import
                                   ByRef SubstVal As Boolean, Optional ByRef SFlowBas As Int32 = 0) As Double
 
     Dim TmpStrmPos, TmpCompPos As Int32
-    Dim TestOnly, VarOKFlag, GetHistEstmFlag As Boolean
+    Dim Changed, TagError, SrcError As Boolean
     Dim ImpVarNm As String = ""
     Dim ImpUnits As String = ""
     Dim ImpValue As Double
@@ -460,7 +460,7 @@ Partial Module M54_Import
     Dim ImpMValue, ImpMError As Double()
     Dim ImpTime0, VarUnit, ImpUnitList As String()
 
-    VarOKFlag = False
+    TagError = False
 
     StockDesc = ""
     MType = MType
@@ -495,11 +495,11 @@ Partial Module M54_Import
 
     RunImport1(2, ImpTime, ConnImportInputs(0), ImportInputs(0), ImpPos(0), ImpSubPos(0),
                ImpVarTP(0), ImpValTp(0), ImpMValue(0), ImpMError(0), ImpUnits, VarUnit(0), ImpUnitList(0), False,
-               TestOnly, GetHistEstmFlag, VarOKFlag, "", 0.0)
+               Changed, SrcError, TagError, "", 0.0)
     APP_DoEvents()
 
     ' On this branch MType and MErr are left as the caller passed them.
-    If VarOKFlag Then
+    If TagError Then
       ImpValue = GetVarInpValue(ImpVarTP(0), TmpStrmPos, TmpCompPos)
       StockDesc = Msg(1803, -1) & "  [" & GetVarUnit(ImpVarTP(0), TmpStrmPos) & "]"
     Else

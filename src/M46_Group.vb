@@ -169,7 +169,7 @@ Module M46_Group
         Dim Key() As String = {}
         Dim Idx() As Integer = {}
 
-        Dim FailCount As Integer
+        Dim LastRow As Integer
 
         ReDim Array2D(0, 3)
 
@@ -180,7 +180,7 @@ Module M46_Group
 
         ReDim Key(0)
         n = 0
-        FailCount = -1
+        LastRow = -1
         ReDim Array2D(NameCount - 1, UBound(Array2D, 2))
 
         ' Rows follow the order given by Idx, while each lookup uses Idx(p) as the position in
@@ -226,11 +226,11 @@ Module M46_Group
                 Case "RE"
                     If IsReacNode(b, 0) Then
 
-                        FailCount += 1
-                        Array2D(FailCount, 0) = NameZ(b)
-                        Array2D(FailCount, 1) = BDT.Node.Desc(b)
-                        Array2D(FailCount, 2) = ""
-                        Array2D(FailCount, 3) = ""
+                        LastRow += 1
+                        Array2D(LastRow, 0) = NameZ(b)
+                        Array2D(LastRow, 1) = BDT.Node.Desc(b)
+                        Array2D(LastRow, 2) = ""
+                        Array2D(LastRow, 3) = ""
 
                     End If
 
@@ -247,12 +247,12 @@ Module M46_Group
                 Case "IMB"
 
                     If FirstNonEnStrm(b, 0) > 0 Then
-                        FailCount += 1
+                        LastRow += 1
 
-                        Array2D(FailCount, 0) = NameZ(b)
-                        Array2D(FailCount, 1) = BDT.Node.Desc(b)
-                        Array2D(FailCount, 2) = ValTP.n
-                        Array2D(FailCount, 3) = ""
+                        Array2D(LastRow, 0) = NameZ(b)
+                        Array2D(LastRow, 1) = BDT.Node.Desc(b)
+                        Array2D(LastRow, 2) = ValTP.n
+                        Array2D(LastRow, 3) = ""
                     End If
 
                 Case "QMIN"
@@ -265,10 +265,10 @@ Module M46_Group
 
         Next p
 
-        ' RE and IMB rows are packed from the top by FailCount, which never passes n, so packing
+        ' RE and IMB rows are packed from the top by LastRow, which never passes n, so packing
         ' only overwrites rows already visited. The array is trimmed to the packed rows when at
         ' least one was kept.
-        If FailCount > -1 Then RedimPreserveStr2(Array2D, FailCount, 3)
+        If LastRow > -1 Then RedimPreserveStr2(Array2D, LastRow, 3)
 
     End Sub
 

@@ -5,11 +5,11 @@ Module M86_Libra3
 
 
     Sub Cekacka(MiliSeconds As Integer)
-        Dim TickNow As Integer
-        TickNow = Environment.TickCount + MiliSeconds
+        Dim TickEnd As Integer
+        TickEnd = Environment.TickCount + MiliSeconds
         ' Polls the tick count and pumps messages so the UI stays responsive. A zero or negative
         ' delay returns at once.
-        Do While TickNow > Environment.TickCount
+        Do While TickEnd > Environment.TickCount
             APP_DoEvents()
         Loop
     End Sub

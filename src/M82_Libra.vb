@@ -368,7 +368,7 @@ Err_Routine:
     ''' </summary>
     Public Sub ObsahDir(ByVal ThePath As String, ByVal Pattern As String, ByRef DirContent() As String, Optional ByVal WhatContent As Integer = 0)
 
-        Dim FornowOnly As String
+        Dim FoundName As String
         Dim ChkLen As Integer
         ChkLen = 0
         ' Preserve keeps the caller's element 0, so it is not cleared here.
@@ -389,27 +389,27 @@ Err_Routine:
             Case Else
                 Exit Sub
         End Select
-        FornowOnly = UCase(Dir(ThePath & Pattern, WhatContent))
+        FoundName = UCase(Dir(ThePath & Pattern, WhatContent))
         Do
-            If FornowOnly = "" Then
+            If FoundName = "" Then
                 Exit Do
             End If
-            If (FornowOnly <> ".") And (FornowOnly <> "..") Then
+            If (FoundName <> ".") And (FoundName <> "..") Then
                 ' Both sides are upper-cased so Like ignores case under either Option Compare
                 ' setting.
-                If FornowOnly Like UCase(Pattern) Then
+                If FoundName Like UCase(Pattern) Then
                     ' A file is kept only when it has every bit of WhatContent. With 0 every file
                     ' passes.
-                    If (GetAttr(ThePath & FornowOnly) And WhatContent) = WhatContent Then
+                    If (GetAttr(ThePath & FoundName) And WhatContent) = WhatContent Then
                         ChkLen = ChkLen + 1
                         ReDim Preserve DirContent(ChkLen)
-                        DirContent(ChkLen) = FornowOnly
+                        DirContent(ChkLen) = FoundName
                     End If
                 End If
             End If
             ' Dir with no argument continues the last search. A Dir call with arguments inside
             ' this loop, such as through FilePresent, would restart it.
-            FornowOnly = UCase(Dir)
+            FoundName = UCase(Dir)
         Loop
 
     End Sub

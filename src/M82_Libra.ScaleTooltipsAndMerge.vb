@@ -46,8 +46,8 @@ Partial Module M82_Libra
 
         ' For 3..47 with 5 ticks, the span is 44 and the first step is 10. The bounds become
         ' 0..50, the step widens to 20, and the result is 0..60 with stepY 12.
-        Dim oryz As Double = Math.Log10(celkovyRozsah)
-        Dim intR1 As Double = Math.Pow(10, Math.Floor(oryz))
+        Dim radVelikosti As Double = Math.Log10(celkovyRozsah)
+        Dim intR1 As Double = Math.Pow(10, Math.Floor(radVelikosti))
 
         frakce = Int(minY / intR1) * intR1
         iLoop = 0

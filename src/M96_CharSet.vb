@@ -48,13 +48,13 @@ Module M96_CharSet
     End Sub
 
     Public Function GetDefaultEncoding() As String
-        Dim strLang As String
+        Dim strListSep As String
         Dim strRet As String
-        strLang = M82_Libra.GetListSeparator(False)
+        strListSep = M82_Libra.GetListSeparator(False)
         strRet = ""
         ' A ";" list separator selects code page "1250". Any other separator, including an empty
         ' one, selects "UTF8".
-        Select Case strLang
+        Select Case strListSep
             Case ";"
                 strRet = "1250"
             Case Else

@@ -148,9 +148,9 @@ Err_Routine:
             ChPos = InStr(1, Text, code)
             If ChPos = 0 Then Exit Do
 
-            LeftPart = Mid(Text, ChPos + Len(code), Len(Text))
-            RightPart = RTrim(Mid(Text, 1, ChPos - 1))
-            Text = RightPart & LeftPart
+            RightPart = Mid(Text, ChPos + Len(code), Len(Text))
+            LeftPart = RTrim(Mid(Text, 1, ChPos - 1))
+            Text = LeftPart & RightPart
 
         Loop
     End Sub

@@ -172,9 +172,9 @@ Err_Routine:
             ChPos = InStr(ChPos, Text, code)
             If ChPos = 0 Then Exit Do
 
-            LeftPart = Mid(Text, ChPos + Len(code), Len(Text))
-            RightPart = Mid(Text, 1, ChPos - 1)
-            Text = RightPart & LeftPart
+            RightPart = Mid(Text, ChPos + Len(code), Len(Text))
+            LeftPart = Mid(Text, 1, ChPos - 1)
+            Text = LeftPart & RightPart
 
         Loop
     End Sub

@@ -13,7 +13,7 @@ Optional ByRef Success As Boolean = True) As Date
         Dim strDatum() As String
         Dim intDay, intMonth, intYear As Integer
         Dim strTime As String
-        Dim intDayTime, intMinute, intSecond As Integer
+        Dim intHour, intMinute, intSecond As Integer
 
         GetWinDateTime = Date.MinValue
         Success = False
@@ -38,12 +38,12 @@ Optional ByRef Success As Boolean = True) As Date
                 ' Keeps exactly three slots, so a time with only hours, or hours and minutes, can
                 ' still be read, and extra parts are dropped.
                 ReDim Preserve strDatum(2)
-                intDayTime = Val(strDatum(0))
+                intHour = Val(strDatum(0))
                 intMinute = Val(strDatum(1))
                 intSecond = Val(strDatum(2))
                 ' DateAdd lets hour, minute or second values past their range roll into the next
                 ' unit instead of failing.
-                GetWinDateTime = DateAdd(DateInterval.Hour, intDayTime, GetWinDateTime)
+                GetWinDateTime = DateAdd(DateInterval.Hour, intHour, GetWinDateTime)
                 GetWinDateTime = DateAdd(DateInterval.Minute, intMinute, GetWinDateTime)
                 GetWinDateTime = DateAdd(DateInterval.Second, intSecond, GetWinDateTime)
             End If

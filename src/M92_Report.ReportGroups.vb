@@ -150,7 +150,7 @@ err_:
         Dim gstrMess As String
         Dim gstrListName As String
         Dim LongName As String
-        Dim Today As String = CurDir()
+        Dim CurrentPath As String = CurDir()
         ' ---------------------------------------------------------------------------------------
         NewRepName = GetCodedName(AppendDateCode, NewRepName, G_PeriodEnd)
         NewRepName = MinusFirst(NewRepName, "~")

@@ -141,17 +141,17 @@ L0:
         If Year(DTM2) > 2000 Then PostDTM2 = GetHistDateTimeStr(DTM2)
         Dim QVal As String
         Dim QErr As String
-        Dim Max38 As Double
+        Dim val38 As Double
         QVal = "NULL"
         ' Value and error go into the SQL unquoted. Str always uses a period as decimal separator,
         ' so the literal does not depend on regional settings. A missing value becomes NULL, while
         ' the error is written whenever it parses.
-        If IsAppDbl(MVal, Max38) Then
-            If Not IsValMissing(Max38) Then QVal = Str(Max38)
+        If IsAppDbl(MVal, val38) Then
+            If Not IsValMissing(val38) Then QVal = Str(val38)
         End If
         QErr = "NULL"
-        If IsAppDbl(MErr, Max38) Then
-            QErr = Str(Max38)
+        If IsAppDbl(MErr, val38) Then
+            QErr = Str(val38)
         End If
         Dim SqlCols As String = GetHist5Cols()
         ' Single quotes in text fields are doubled so they stay inside the SQL string literals.

@@ -147,10 +147,10 @@ Partial Public Class frmBal
 
         Dim i, availWidth, availHeight As Integer
         ' The form is kept at least 800 wide and 475 high (520 for exchangers).
-        Dim BtnWidth As Integer = 800 'ToolStrip1.Width
+        Dim minFormWidth As Integer = 800 'ToolStrip1.Width
         Dim minFormHeight As Integer = 475
         If PAR.TabIdx = 3 Then minFormHeight = 520
-        If Me.Width < BtnWidth Then Me.Width = BtnWidth
+        If Me.Width < minFormWidth Then Me.Width = minFormWidth
         If Me.Height < minFormHeight Then Me.Height = minFormHeight
         availHeight = Me.Height - 4
         availWidth = Me.Width - ToolStrip1.Width - 3

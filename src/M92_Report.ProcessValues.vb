@@ -22,7 +22,7 @@ Partial Module M92_Report
 
         Dim rCounter As Integer 'Record counter (days of month)
         Dim totRecText As String
-        Dim aVal As Double
+        Dim dblTimes As Double
         Dim i As Integer
 
         Dim acFldName As String 'Name of the active fld
@@ -39,7 +39,7 @@ Partial Module M92_Report
             IsFullAddr = True
         End If
 
-        aVal = cellRFR.Times
+        dblTimes = cellRFR.Times
         totRecText = ""
 
         If Not IsFullAddr Then
@@ -87,17 +87,17 @@ Partial Module M92_Report
             ' argument of WVal, ^ as the second.
             If acFldName Like "+>RD?*" Then
                 totRecText = vntVals(j)
-                WVal(cellRFR, 0, j, totRecText, aVal)
+                WVal(cellRFR, 0, j, totRecText, dblTimes)
             ElseIf acFldName Like "->RD?*" Then
                 ' This is the reversed order, e.g. with 30 days j = 0 reads vntVals(29).
                 totRecText = vntVals(G_PeriodLen - j - 1)
-                WVal(cellRFR, 0, j, totRecText, aVal)
+                WVal(cellRFR, 0, j, totRecText, dblTimes)
             ElseIf acFldName Like "+^RD?*" Then
                 totRecText = vntVals(j)
-                WVal(cellRFR, j, 0, totRecText, aVal)
+                WVal(cellRFR, j, 0, totRecText, dblTimes)
             ElseIf acFldName Like "-^RD?*" Then
                 totRecText = vntVals(G_PeriodLen - j - 1)
-                WVal(cellRFR, j, 0, totRecText, aVal)
+                WVal(cellRFR, j, 0, totRecText, dblTimes)
             Else
                 ' An unrecognised tag marks the cell with "*".
                 WVal(cellRFR, 0, 0, "*", 1)
@@ -122,9 +122,9 @@ Partial Module M92_Report
             ReDim vals(0, 24 - 1)
             ' vals.Length is 24 here, whether the array is 1x24 or 24x1.
             For countH = 0 To vals.Length - 1
-                vals(0, countH) = CheckedRecValue(vntVals(iAddHourInd + countH), aVal)
+                vals(0, countH) = CheckedRecValue(vntVals(iAddHourInd + countH), dblTimes)
             Next countH
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
 
 
         ElseIf acFldName Like "->RD?*" Then
@@ -133,9 +133,9 @@ Partial Module M92_Report
 
             ReDim vals(0, 24 - 1)
             For countH = 0 To vals.Length - 1
-                vals(0, countH) = CheckedRecValue(vntVals(iCount - countH), aVal)
+                vals(0, countH) = CheckedRecValue(vntVals(iCount - countH), dblTimes)
             Next countH
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
 
         ElseIf acFldName Like "+^RD?*" Then
 
@@ -143,9 +143,9 @@ Partial Module M92_Report
 
             ReDim vals(24 - 1, 0)
             For countH = 0 To vals.Length - 1
-                vals(countH, 0) = CheckedRecValue(vntVals(iAddHourInd + countH), aVal)
+                vals(countH, 0) = CheckedRecValue(vntVals(iAddHourInd + countH), dblTimes)
             Next countH
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
 
 
         ElseIf acFldName Like "-^RD?*" Then
@@ -154,9 +154,9 @@ Partial Module M92_Report
 
             ReDim vals(24 - 1, 0)
             For countH = 0 To vals.Length - 1
-                vals(countH, 0) = CheckedRecValue(vntVals(iCount - countH), aVal)
+                vals(countH, 0) = CheckedRecValue(vntVals(iCount - countH), dblTimes)
             Next countH
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
 
         Else
             WVal(cellRFR, 0, 0, "*", 1)
@@ -176,7 +176,7 @@ Partial Module M92_Report
         Dim i As Integer 'Day Counter
         Dim rCounter As Integer 'Record counter (days of month)
         Dim totRecText As String
-        Dim aVal As Double
+        Dim dblTimes As Double
 
         Dim acFldName As String 'Name of the active fld
         Dim IsFullAddr As Boolean
@@ -190,7 +190,7 @@ Partial Module M92_Report
             IsFullAddr = True
         End If
 
-        aVal = cellRFR.Times
+        dblTimes = cellRFR.Times
         totRecText = ""
 
         If Not IsFullAddr Then
@@ -228,16 +228,16 @@ Partial Module M92_Report
 
             If acFldName Like "+>RP?*" Then
                 totRecText = vntVals(j)
-                WVal(cellRFR, 0, j, totRecText, aVal)
+                WVal(cellRFR, 0, j, totRecText, dblTimes)
             ElseIf acFldName Like "->RP?*" Then
                 totRecText = vntVals(G_PeriodLen - j - 1)
-                WVal(cellRFR, 0, j, totRecText, aVal)
+                WVal(cellRFR, 0, j, totRecText, dblTimes)
             ElseIf acFldName Like "+^RP?*" Then
                 totRecText = vntVals(j)
-                WVal(cellRFR, j, 0, totRecText, aVal)
+                WVal(cellRFR, j, 0, totRecText, dblTimes)
             ElseIf acFldName Like "-^RP?*" Then
                 totRecText = vntVals(G_PeriodLen - j - 1)
-                WVal(cellRFR, j, 0, totRecText, aVal)
+                WVal(cellRFR, j, 0, totRecText, dblTimes)
             Else
                 WVal(cellRFR, 0, 0, "*", 1)
             End If
@@ -255,9 +255,9 @@ Partial Module M92_Report
         If acFldName Like "+>RP?*" Then
             ReDim vals(0, G_PeriodLen * 24 - 1)
             For countH = 0 To vals.Length - 1
-                vals(0, countH) = CheckedRecValue(vntVals(countH), aVal)
+                vals(0, countH) = CheckedRecValue(vntVals(countH), dblTimes)
             Next
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
 
 
         ElseIf acFldName Like "->RP?*" Then
@@ -266,9 +266,9 @@ Partial Module M92_Report
             ReDim vals(0, G_PeriodLen * 24 - 1)
             For countH = 0 To vals.Length - 1
                 ' The order is reversed: with 30 days, countH = 0 reads vntVals(719).
-                vals(0, countH) = CheckedRecValue(vntVals(vals.Length - 1 - countH), aVal)
+                vals(0, countH) = CheckedRecValue(vntVals(vals.Length - 1 - countH), dblTimes)
             Next
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
 
 
         ElseIf acFldName Like "+^RP?*" Then
@@ -276,9 +276,9 @@ Partial Module M92_Report
 
             ReDim vals(G_PeriodLen * 24 - 1, 0)
             For countH = 0 To vals.Length - 1
-                vals(countH, 0) = CheckedRecValue(vntVals(countH), aVal)
+                vals(countH, 0) = CheckedRecValue(vntVals(countH), dblTimes)
             Next
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
 
 
         ElseIf acFldName Like "-^RP?*" Then
@@ -286,9 +286,9 @@ Partial Module M92_Report
 
             ReDim vals(G_PeriodLen * 24 - 1, 0)
             For countH = 0 To vals.Length - 1
-                vals(countH, 0) = CheckedRecValue(vntVals(vals.Length - 1 - countH), aVal)
+                vals(countH, 0) = CheckedRecValue(vntVals(vals.Length - 1 - countH), dblTimes)
             Next
-            WArr(cellRFR, vals, "", aVal)
+            WArr(cellRFR, vals, "", dblTimes)
         Else
             WVal(cellRFR, 0, 0, "*", 1)
         End If

@@ -414,20 +414,20 @@ Partial Module M92_Report
         CursorWait2Current()
 
         Dim i As Integer
-        Dim iRow As Integer
+        Dim DayShift As Integer
         Dim aCell As Boolean
         MessBar(G_CurForm, Msg(1013, -1), 4) ' "Шукаємо дані"
-        ' This runs G_PeriodLen + 1 passes, with iRow going from G_PeriodLen - 1 down to -1 (30
+        ' This runs G_PeriodLen + 1 passes, with DayShift going from G_PeriodLen - 1 down to -1 (30
         ' days: 29 down to -1).
         For G_RepDay = 1 To G_PeriodLen + 1
-            iRow = G_PeriodLen - G_RepDay
+            DayShift = G_PeriodLen - G_RepDay
             For i = 1 To UBound(RFR)
                 If RFR(i).Type = "E" Then
                     If Not UnusedFunction(RFR(i).FN, G_RepDay) Then
                         ' A cell whose Cell field points to itself reads the source. Others copy
                         ' from the cell they point to.
                         If i = RFR(i).Cell Then
-                            ProcessExcValues2(RFR(i).Type, RFR(i).No, i, iRow, Dat_E, aCell)
+                            ProcessExcValues2(RFR(i).Type, RFR(i).No, i, DayShift, Dat_E, aCell)
                         Else
                             CopyRefer(i, RFR(i).Cell)
                         End If

@@ -415,7 +415,7 @@ Partial Module M92_Report
 
         Dim i As Integer
         Dim DayShift As Integer
-        Dim aCell As Boolean
+        Dim Done As Boolean
         MessBar(G_CurForm, Msg(1013, -1), 4) ' "Шукаємо дані"
         ' This runs G_PeriodLen + 1 passes, with DayShift going from G_PeriodLen - 1 down to -1 (30
         ' days: 29 down to -1).
@@ -427,7 +427,7 @@ Partial Module M92_Report
                         ' A cell whose Cell field points to itself reads the source. Others copy
                         ' from the cell they point to.
                         If i = RFR(i).Cell Then
-                            ProcessExcValues2(RFR(i).Type, RFR(i).No, i, DayShift, Dat_E, aCell)
+                            ProcessExcValues2(RFR(i).Type, RFR(i).No, i, DayShift, Dat_E, Done)
                         Else
                             CopyRefer(i, RFR(i).Cell)
                         End If

@@ -12,7 +12,7 @@ Partial Module M92_Report
         Dim vntRes As String() = Nothing
 
         Dim strFN As String
-        Dim strFN2 As String
+        Dim strDayVal As String
         Dim lngDim1 As Integer
         Dim lngDim2 As Integer
         Dim intI As Integer
@@ -84,16 +84,16 @@ Partial Module M92_Report
                     ' then covers just that day's 24 hours. A vector shorter than DayCount * 24 is
                     ' padded with empty entries.
                     ReDim Preserve vntVal24(0 To (intI * 24 - 1))
-                    strFN2 = GetVectSum((intI - 1) * 24, vntVal24, intN).ToString
+                    strDayVal = GetVectSum((intI - 1) * 24, vntVal24, intN).ToString
                     If intN > 0 Then
                         ' Each day adds its sum divided by its count of values and scaled by
                         ' Times. For example, 240 over 24 values with Times 24 adds 240. Days with
                         ' no values add nothing.
-                        strFN2 = (CDbl(strFN2) / intN * dblTimeFact).ToString
+                        strDayVal = (CDbl(strDayVal) / intN * dblTimeFact).ToString
                         If Trim(vntRes(0) & "") = "" Then
-                            vntRes(0) = strFN2
-                        ElseIf Trim(strFN2 & "") <> "" Then
-                            vntRes(0) = (CDbl(vntRes(0)) + CDbl(strFN2)).ToString
+                            vntRes(0) = strDayVal
+                        ElseIf Trim(strDayVal & "") <> "" Then
+                            vntRes(0) = (CDbl(vntRes(0)) + CDbl(strDayVal)).ToString
                         Else
                             vntRes(0) = ""
                         End If

@@ -290,13 +290,13 @@ L_Err:
     Public Function GetSrcValues(ByRef cellRFR As TypeRFR) As String()
         'Reads the source values of the cell tag for the report period
         Dim intDays As Integer, intNo As Integer
-        Dim blnFlag1 As Boolean, blnFlag2 As Boolean, blnFlag3 As Boolean
+        Dim blnLastVal As Boolean, blnDaySum As Boolean, blnHourly As Boolean
         Dim datFrom As Date
         Dim strTag As String = ""
-        Dim strSource As String = ""
+        Dim AgrFun As String = ""
         Dim strMsg As String = ""
         Dim strValues() As String = {}
-        DefQueryParams(cellRFR, strSource, blnFlag1, datFrom, intDays, blnFlag2, blnFlag3)
+        DefQueryParams(cellRFR, AgrFun, blnLastVal, datFrom, intDays, blnDaySum, blnHourly)
         intNo = cellRFR.No
         strTag = cellRFR.tag
         strMsg = Msg(184, -1) & " " & strTag & "  - " & Msg(311, -1) & " "
@@ -306,8 +306,8 @@ L_Err:
         If intDays > 1 Then strMsg = strMsg & "-" & GetAppDate(datFrom.AddDays(intDays - 1))
         strMsg &= " ..."
         MessBar(G_CurForm, strMsg, 4)
-        strValues = GetSrcValuesForTag(intNo, strTag, strSource, blnFlag1, datFrom, intDays, blnFlag2, blnFlag3)
-        strValues = GetSrcValues2(cellRFR, strTag, intDays, blnFlag3, strValues)
+        strValues = GetSrcValuesForTag(intNo, strTag, AgrFun, blnLastVal, datFrom, intDays, blnDaySum, blnHourly)
+        strValues = GetSrcValues2(cellRFR, strTag, intDays, blnHourly, strValues)
         ' Clears the progress text once both reads have returned.
         MessBar(G_CurForm, "", 4)
         Return strValues

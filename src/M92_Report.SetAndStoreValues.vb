@@ -204,7 +204,7 @@ Partial Module M92_Report
     Public Sub StoreData_Any(iCell As Integer, ShiftVert As Integer, ShiftHoriz As Integer)
         'Recognizes the cell RFR_FN and
         'puts the cell RFR_Str to the proper day (ShiftHoriz or ShiftVert)
-        Dim intNewPeriodLen As Integer
+        Dim intShift As Integer
         ' Any runtime error jumps to the end and leaves the sub without storing anything.
         On Error GoTo L_Err
         Select Case RFR(iCell).FN
@@ -219,17 +219,17 @@ Partial Module M92_Report
             '4. <* Word. Put the word to cells, shifted right by the Argument 1 value
             Case "KSR", "KSRV", "-KSR", "-KSRV"
                 '2. ~ Word. Put the word to cells, shifted left by the Argument- 1 value.
-                intNewPeriodLen = ShiftHoriz
+                intShift = ShiftHoriz
             Case "KRR", "KRRV", "-KRR", "-KRRV"
                 '03.03.2015
                 '1. <*Word Right. Place the word to cells, shifted right 1 down by <Argument>-1 value
                 ' the default is - current cell !
-                intNewPeriodLen = ShiftVert
+                intShift = ShiftVert
         End Select
 
         ' When no listed formula name matches, the shift stays 0 and the value goes to the first
         ' day.
-        If intNewPeriodLen < 0 Then Exit Sub
+        If intShift < 0 Then Exit Sub
 
         'Shift removed from the Case--> moved from 1 to <N>
         Select Case RFR(iCell).Type
@@ -244,10 +244,10 @@ Partial Module M92_Report
                                 ' 7 and a shift of 2 the index is 7 - 2 - 1 = 4. A shift equal to
                                 ' or above the period length gives a negative index, which
                                 ' StoreData_Offset ignores.
-                                intNewPeriodLen = G_PeriodLen - intNewPeriodLen - 1
+                                intShift = G_PeriodLen - intShift - 1
                         End Select
                 End Select
-                StoreData_Offset(iCell, intNewPeriodLen, RFR(iCell).str)
+                StoreData_Offset(iCell, intShift, RFR(iCell).str)
         End Select
 
         Exit Sub

@@ -10,8 +10,8 @@ Public Function GetSrcValuesForTag(ByVal SrcIdx As Integer, ByVal strTag As Stri
 
 Dim Tags2Add() As String
 Dim blnSuccess As Boolean
-Dim Val2Add As Double
-Dim Action2 As String
+Dim dblLimit2 As Double
+Dim strRelat2 As String
 Dim Tag1 As String
 Dim Tag2 As String
 Dim saTags1(,) As String
@@ -19,7 +19,7 @@ Dim saTags2(,) As String
 Dim saTags(,) As String
 
 
-Action2 = ""
+strRelat2 = ""
 Tag1 = ""
 Tag2 = ""
 ReDim saTags(-1, -1)
@@ -36,7 +36,7 @@ If blnLastVal Then
 End If
 
 
-SplitText("|", strTag, Tag1, Tag2, Action2, Val2Add)
+SplitText("|", strTag, Tag1, Tag2, strRelat2, dblLimit2)
 ' Only when both parts are non-empty are two tags read and combined. Otherwise the whole text is
 ' read as one tag.
 If (Tag1 <> "") And (Tag2 <> "") Then
@@ -51,7 +51,7 @@ If (Tag1 <> "") And (Tag2 <> "") Then
     GoTo ExitSub
   End If
   
-  saTags = MultiplyArrays(saTags1, saTags2, Action2, Val2Add)
+  saTags = MultiplyArrays(saTags1, saTags2, strRelat2, dblLimit2)
 Else
   saTags = GetSrcValuesForTag2(SrcIdx, strTag, AgrFun, blnLastVal, BegDate, DayCount, blnDaySum, blnHourly, blnSuccess)
   If blnSuccess = False Then

@@ -8,7 +8,7 @@ Public Function GetSrcValuesForTag(ByVal SrcIdx As Integer, ByVal strTag As Stri
                                    ByVal DayCount As Integer,
                                    ByVal blnDaySum As Boolean, ByVal blnHourly As Boolean) As String()
 
-Dim Tags2Add() As String
+Dim strValues() As String
 Dim blnSuccess As Boolean
 Dim dblLimit2 As Double
 Dim strRelat2 As String
@@ -25,8 +25,8 @@ Tag2 = ""
 ReDim saTags(-1, -1)
 ReDim saTags1(-1, -1)
 ReDim saTags2(-1, -1)
-ReDim Tags2Add(-1)
-GetSrcValuesForTag = Tags2Add
+ReDim strValues(-1)
+GetSrcValuesForTag = strValues
 
 
 If blnLastVal Then
@@ -55,15 +55,15 @@ If (Tag1 <> "") And (Tag2 <> "") Then
 Else
   saTags = GetSrcValuesForTag2(SrcIdx, strTag, AgrFun, blnLastVal, BegDate, DayCount, blnDaySum, blnHourly, blnSuccess)
   If blnSuccess = False Then
-    GetSrcValuesForTag = Tags2Add
+    GetSrcValuesForTag = strValues
     GoTo ExitSub
   End If
 End If
 
 
-Tags2Add = GetRecValues2(BegDate, DayCount, blnHourly, saTags)
+strValues = GetRecValues2(BegDate, DayCount, blnHourly, saTags)
 
-GetSrcValuesForTag = Tags2Add
+GetSrcValuesForTag = strValues
 
 ExitSub:
 End Function

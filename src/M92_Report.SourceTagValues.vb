@@ -256,7 +256,7 @@ End Function
 Public Function GetHourlyValuesCpt(ByVal SrcIdx As Integer, AgrFun As String, vntMVal As Object) As String()
 
 Dim ItemIdx2 As Integer
-Dim ItemCount2 As Integer
+Dim HourIdx As Integer
 Dim ItemIdx3 As Integer
 Dim blnMOK As Boolean
 Dim AvgTemp As Double
@@ -290,17 +290,17 @@ Select Case src.BASIS(SrcIdx)
     ReDim Preserve vntMVal(24 - 1)
     For ItemIdx2 = 1 To 24
       If IsAppDbl(CStr(vntMVal(ItemIdx2 - 1)), AvgTemp) = True Then
-        ItemCount2 = ItemIdx2 - 1
-        dblSumOrg(ItemCount2) = dblSumOrg(ItemCount2) + AvgTemp
-        dblLastVal2(ItemCount2) = AvgTemp
+        HourIdx = ItemIdx2 - 1
+        dblSumOrg(HourIdx) = dblSumOrg(HourIdx) + AvgTemp
+        dblLastVal2(HourIdx) = AvgTemp
         ' The first reading of an hour seeds max and min, so the zero start values cannot win.
-        If AvgCount(ItemCount2) = 0 Then
-          dblMaxOrg(ItemCount2) = AvgTemp
-          dblMinOrg(ItemCount2) = AvgTemp
+        If AvgCount(HourIdx) = 0 Then
+          dblMaxOrg(HourIdx) = AvgTemp
+          dblMinOrg(HourIdx) = AvgTemp
         End If
-        If dblMaxOrg(ItemCount2) < AvgTemp Then dblMaxOrg(ItemCount2) = AvgTemp
-        If dblMinOrg(ItemCount2) > AvgTemp Then dblMinOrg(ItemCount2) = AvgTemp
-        AvgCount(ItemCount2) = AvgCount(ItemCount2) + 1
+        If dblMaxOrg(HourIdx) < AvgTemp Then dblMaxOrg(HourIdx) = AvgTemp
+        If dblMinOrg(HourIdx) > AvgTemp Then dblMinOrg(HourIdx) = AvgTemp
+        AvgCount(HourIdx) = AvgCount(HourIdx) + 1
         blnMOK = True
       End If
     Next ItemIdx2
@@ -310,16 +310,16 @@ Select Case src.BASIS(SrcIdx)
     For ItemIdx2 = 1 To 48
       If IsAppDbl(CStr(vntMVal(ItemIdx2 - 1)), AvgTemp) = True Then
         ' Two readings per hour, e.g. reading 47 goes to hour 23.
-        ItemCount2 = (ItemIdx2 - 1) \ 2
-        dblSumOrg(ItemCount2) = dblSumOrg(ItemCount2) + AvgTemp
-        dblLastVal2(ItemCount2) = AvgTemp
-        If AvgCount(ItemCount2) = 0 Then
-          dblMaxOrg(ItemCount2) = AvgTemp
-          dblMinOrg(ItemCount2) = AvgTemp
+        HourIdx = (ItemIdx2 - 1) \ 2
+        dblSumOrg(HourIdx) = dblSumOrg(HourIdx) + AvgTemp
+        dblLastVal2(HourIdx) = AvgTemp
+        If AvgCount(HourIdx) = 0 Then
+          dblMaxOrg(HourIdx) = AvgTemp
+          dblMinOrg(HourIdx) = AvgTemp
         End If
-        If dblMaxOrg(ItemCount2) < AvgTemp Then dblMaxOrg(ItemCount2) = AvgTemp
-        If dblMinOrg(ItemCount2) > AvgTemp Then dblMinOrg(ItemCount2) = AvgTemp
-        AvgCount(ItemCount2) = AvgCount(ItemCount2) + 1
+        If dblMaxOrg(HourIdx) < AvgTemp Then dblMaxOrg(HourIdx) = AvgTemp
+        If dblMinOrg(HourIdx) > AvgTemp Then dblMinOrg(HourIdx) = AvgTemp
+        AvgCount(HourIdx) = AvgCount(HourIdx) + 1
         blnMOK = True
       End If
     Next ItemIdx2
@@ -332,16 +332,16 @@ Select Case src.BASIS(SrcIdx)
     For ItemIdx2 = 1 To 240
       If IsAppDbl(CStr(vntMVal(ItemIdx2 - 1)), AvgTemp) = True Then
         ' Ten readings per hour, e.g. reading 239 goes to hour 23.
-        ItemCount2 = (ItemIdx2 - 1) \ 10
-        dblSumOrg(ItemCount2) = dblSumOrg(ItemCount2) + AvgTemp
-        dblLastVal2(ItemCount2) = AvgTemp
-        If AvgCount(ItemCount2) = 0 Then
-          dblMaxOrg(ItemCount2) = AvgTemp
-          dblMinOrg(ItemCount2) = AvgTemp
+        HourIdx = (ItemIdx2 - 1) \ 10
+        dblSumOrg(HourIdx) = dblSumOrg(HourIdx) + AvgTemp
+        dblLastVal2(HourIdx) = AvgTemp
+        If AvgCount(HourIdx) = 0 Then
+          dblMaxOrg(HourIdx) = AvgTemp
+          dblMinOrg(HourIdx) = AvgTemp
         End If
-        If dblMaxOrg(ItemCount2) < AvgTemp Then dblMaxOrg(ItemCount2) = AvgTemp
-        If dblMinOrg(ItemCount2) > AvgTemp Then dblMinOrg(ItemCount2) = AvgTemp
-        AvgCount(ItemCount2) = AvgCount(ItemCount2) + 1
+        If dblMaxOrg(HourIdx) < AvgTemp Then dblMaxOrg(HourIdx) = AvgTemp
+        If dblMinOrg(HourIdx) > AvgTemp Then dblMinOrg(HourIdx) = AvgTemp
+        AvgCount(HourIdx) = AvgCount(HourIdx) + 1
         blnMOK = True
       End If
     Next ItemIdx2

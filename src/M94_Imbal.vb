@@ -447,20 +447,20 @@ Module M94_Imbal
     ''' </summary>
     Public Function NUMtoSTR(ByVal num As Double, ByVal FMT As String) As String
         Dim numout, DECSEP As String
-        Dim numstr, dnum, eps As Double
+        Dim numval, dnum, eps As Double
 
         DECSEP = GetDelim()
-        numstr = num
-        If numstr = 9.0E+29 Then
+        numval = num
+        If numval = 9.0E+29 Then
             NUMtoSTR = Space(Len(FMT) - 1) & "N"
             Exit Function
-        ElseIf numstr = 8.0E+29 Then
+        ElseIf numval = 8.0E+29 Then
             NUMtoSTR = Space(Len(FMT))
             Exit Function
-        ElseIf numstr > 99999999999.9999# Then
+        ElseIf numval > 99999999999.9999# Then
             NUMtoSTR = Format(num, "######.####E+###")
             Exit Function
-        ElseIf numstr < -9999999999.9999# Then
+        ElseIf numval < -9999999999.9999# Then
             NUMtoSTR = Format(num, "######.####E+###")
             Exit Function
         Else

@@ -531,9 +531,9 @@ ErrLbl:
         '--------------------------------------------------------------------------------
         'Export 2D TABULKY PUVODNICH VELICIN DO EXCELU
         '--------------------------------------------------------------------------------
-        Dim Typ_Num, Ind_Num As Integer
+        Dim Idx, Idx2 As Integer
         Dim Txt1, Txt2, Skratka01 As String
-        Dim Typ_Str As String = "", Ind_Str As String = "", PopTmp As String = ""          'Popisek veliciny 
+        Dim strSrcID As String = "", strTag As String = "", QTP As String = ""             'Popisek veliciny 
         If lstResults.Items.Count = 0 Then Exit Sub
         PrepareExcelPath("PRINT")
         Txt1 = lblResults.Text
@@ -559,12 +559,12 @@ ErrLbl:
             Skratka01 = Mid(lstResults.Items.Item(ZE - 1).ToString, 1)                      'Nastaveni promenne pro typ a index
             'Analyza kategorie a indexu 1.promenne
 
-            AnalItemDesc(Skratka01, PopTmp, Typ_Num, Ind_Num)                               'Vlastni zjisteni parametru promenne
-            ' Columns 8 and 9 take the type and index text; the rest of the row is cut by L_Pos2
+            AnalItemDesc(Skratka01, QTP, Idx, Idx2)                                         'Vlastni zjisteni parametru promenne
+            ' Columns 8 and 9 take the source ID and tag; the rest of the row is cut by L_Pos2
             ' below.
-            AnalImpRef(PopTmp, Typ_Num, Ind_Num, Typ_Str, Ind_Str, "", "", "", "")
-            SRR2(ZE - 1, 8) = Typ_Str
-            SRR2(ZE - 1, 9) = Ind_Str
+            AnalImpRef(QTP, Idx, Idx2, strSrcID, strTag, "", "", "", "")
+            SRR2(ZE - 1, 8) = strSrcID
+            SRR2(ZE - 1, 9) = strTag
             For XjMx = 1 To 8
                 SRR2(ZE - 1, XjMx - 1) = Trim(Mid(Skratka01, 1, L_Pos2(XjMx - 1)))          'Nacteni popisku sloupcu
                 Skratka01 = Mid(Skratka01, L_Pos2(XjMx - 1) + 1)

@@ -341,8 +341,8 @@ Partial Module M92_Report
 
     'rutina vráti povolene načítané hodnoty z príslušnej externej DBF databázy (SRC)
     Public Function GetRecValues(ByRef cellRFR As TypeRFR, Optional ValCol As String = "") As String()
-        Dim mask As String, ByTag As Boolean, ByDay As Boolean, Dat1 As Date, DatN As Integer 'pozri SELECT POMOCOU READ_FIX_RECORDS()
-        Dim FullCum As Boolean
+        Dim AgrFun As String, blnLastVal As Boolean, blnDaySum As Boolean, Dat1 As Date, DatN As Integer 'pozri SELECT POMOCOU READ_FIX_RECORDS()
+        Dim blnHourly As Boolean
         Dim Txt As String, From As String, Into As String, Y As String, FN As String
         Dim res(-1) As String
         Txt = ""
@@ -350,7 +350,7 @@ Partial Module M92_Report
         Into = ""
         Y = ""
         FN = ""
-        mask = ""
+        AgrFun = ""
         FN = UCase(Trim(cellRFR.FN)) '8.2.5
         If ValCol = "" Then 'solve MVAL/RVAL standard
           ValCol = "MVAL"
@@ -361,7 +361,7 @@ Partial Module M92_Report
           End If
         End If
         ' nahrátie hlavnej query (výber vstupnej databázy) a jej fnčných parametrov, vracia aj Period
-        DefQueryParams(cellRFR, mask, ByTag, Dat1, DatN, ByDay, FullCum)
+        DefQueryParams(cellRFR, AgrFun, blnLastVal, Dat1, DatN, blnDaySum, blnHourly)
         Txt = cellRFR.Txt
         From = cellRFR.From
         Into = cellRFR.Into
@@ -374,12 +374,12 @@ Partial Module M92_Report
         ' Only when both From and Into are empty is the value read by tag. If either one is set,
         ' the conversion path is taken.
         If (From = "") And (Into = "") Then 'bezna funkcia, vyber zo vstupneho suboru (sumy, blanky, stocks)
-            res = GetRecValuesForTag(Txt, mask, ValCol, Dat1, DatN, ByTag, ByDay, FullCum)
+            res = GetRecValuesForTag(Txt, AgrFun, ValCol, Dat1, DatN, blnLastVal, blnDaySum, blnHourly)
         Else ' zvlastne funkcie konvertujuce sumy zo zdrojoveho suboru From na iny cielovy Into (dermatoglyfy)
-            res = GetRecValuesForVar(Txt, From, Into, mask, ValCol, Dat1, DatN, ByTag, ByDay, FullCum)
+            res = GetRecValuesForVar(Txt, From, Into, AgrFun, ValCol, Dat1, DatN, blnLastVal, blnDaySum, blnHourly)
         End If
         ' Every result passes through GetSrcValues2, whichever branch produced it.
-        res = GetSrcValues2(cellRFR, Txt, DatN, FullCum, res)
+        res = GetSrcValues2(cellRFR, Txt, DatN, blnHourly, res)
         ' This clears the status text set above.
         MessBar(G_CurForm, "", 4)
         Return res

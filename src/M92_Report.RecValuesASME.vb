@@ -388,15 +388,15 @@ Partial Module M92_Report
 
   ''' <summary>
   ''' A tag with two non-empty parts around a pipe fetches both parts and combines them with
-  ''' MultiplyArrays, using the split operator and factor. ErrFlag set True by a fetch means data
-  ''' came back; the function returns Nothing when it ends False.
+  ''' MultiplyArrays, using the split operator and factor. blnSuccess set True by a fetch means
+  ''' data came back; the function returns Nothing when it ends False.
   ''' </summary>
   Function GetRecValuesForTag(strTag As String, AgrFun As String, ValCol As String, BegDate As Date, DayCount As Integer, blnLastVal As Boolean, blnDaySum As Boolean, blnHourly As Boolean) As String()
     Dim StrmArr1(-1, -1) As String
     Dim StrmArr2(-1, -1) As String
     Dim StrmArr3(-1, -1) As String
     Dim StrmArr4(-1) As String
-    Dim ErrFlag As Boolean
+    Dim blnSuccess As Boolean
     Dim strName1 As String = ""
     Dim strName2 As String = ""
     Dim strOpsgn As String = ""
@@ -404,16 +404,16 @@ Partial Module M92_Report
 
     SplitText("|", strTag, strName1, strName2, strOpsgn, MultFact1)
     If strName1 <> "" And strName2 <> "" Then
-      StrmArr2 = GetRecValueArrayForTag(strName1, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, ErrFlag)
+      StrmArr2 = GetRecValueArrayForTag(strName1, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, blnSuccess)
       ' The second fetch only runs when the first one returned data.
-      If ErrFlag Then
-        StrmArr3 = GetRecValueArrayForTag(strName2, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, ErrFlag)
-        If ErrFlag Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, MultFact1)
+      If blnSuccess Then
+        StrmArr3 = GetRecValueArrayForTag(strName2, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, blnSuccess)
+        If blnSuccess Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, MultFact1)
       End If
     Else
-      StrmArr1 = GetRecValueArrayForTag(strTag, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, ErrFlag)
+      StrmArr1 = GetRecValueArrayForTag(strTag, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, blnSuccess)
     End If
-    If Not ErrFlag Then Exit Function
+    If Not blnSuccess Then Exit Function
     StrmArr4 = GetRecValues2(BegDate, DayCount, blnHourly, StrmArr1)
     GetRecValuesForTag = StrmArr4
   End Function
@@ -428,7 +428,7 @@ Partial Module M92_Report
     Dim StrmArr2(-1, -1) As String
     Dim StrmArr3(-1, -1) As String
     Dim StrmArr4(-1) As String
-    Dim ErrFlag As Boolean
+    Dim blnSuccess As Boolean
     Dim strVar1_id As String = ""
     Dim strVar2_id As String = ""
     Dim strComp1_id As String = ""
@@ -525,16 +525,16 @@ Partial Module M92_Report
       End Select
     End If
     If strVar1_id <> "" And strVar2_id <> "" Then
-      StrmArr2 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValCol1, strCompTP1, blnLastVal, blnDaySum, blnHourly, ErrFlag)
-      If ErrFlag Then
-        StrmArr3 = GetRecValueArrayForVar(NVO, NCO, BegDate, DayCount, AgrFun, ValCol2, strCompTP2, blnLastVal, blnDaySum, blnHourly, ErrFlag)
-        If ErrFlag Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, MultFact1)
+      StrmArr2 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValCol1, strCompTP1, blnLastVal, blnDaySum, blnHourly, blnSuccess)
+      If blnSuccess Then
+        StrmArr3 = GetRecValueArrayForVar(NVO, NCO, BegDate, DayCount, AgrFun, ValCol2, strCompTP2, blnLastVal, blnDaySum, blnHourly, blnSuccess)
+        If blnSuccess Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, MultFact1)
       End If
     Else
-      StrmArr1 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValColO, VarTP, blnLastVal, blnDaySum, blnHourly, ErrFlag)
+      StrmArr1 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValColO, VarTP, blnLastVal, blnDaySum, blnHourly, blnSuccess)
     End If
-    ' Returns Nothing unless the last fetch set ErrFlag True.
-    If Not ErrFlag Then Exit Function
+    ' Returns Nothing unless the last fetch set blnSuccess True.
+    If Not blnSuccess Then Exit Function
     StrmArr4 = GetRecValues2(BegDate, DayCount, blnHourly, StrmArr1)
     GetRecValuesForVar = StrmArr4
   End Function

@@ -388,7 +388,7 @@ Partial Module M92_Report
 
   ''' <summary>
   ''' A tag with two non-empty parts around a pipe fetches both parts and combines them with
-  ''' MultiplyArrays, using the split operator and factor. blnSuccess set True by a fetch means
+  ''' MultiplyArrays, using the split operator and limit. blnSuccess set True by a fetch means
   ''' data came back; the function returns Nothing when it ends False.
   ''' </summary>
   Function GetRecValuesForTag(strTag As String, AgrFun As String, ValCol As String, BegDate As Date, DayCount As Integer, blnLastVal As Boolean, blnDaySum As Boolean, blnHourly As Boolean) As String()
@@ -400,15 +400,15 @@ Partial Module M92_Report
     Dim strName1 As String = ""
     Dim strName2 As String = ""
     Dim strOpsgn As String = ""
-    Dim MultFact1 As Double
+    Dim dblLimit2 As Double
 
-    SplitText("|", strTag, strName1, strName2, strOpsgn, MultFact1)
+    SplitText("|", strTag, strName1, strName2, strOpsgn, dblLimit2)
     If strName1 <> "" And strName2 <> "" Then
       StrmArr2 = GetRecValueArrayForTag(strName1, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, blnSuccess)
       ' The second fetch only runs when the first one returned data.
       If blnSuccess Then
         StrmArr3 = GetRecValueArrayForTag(strName2, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, blnSuccess)
-        If blnSuccess Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, MultFact1)
+        If blnSuccess Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, dblLimit2)
       End If
     Else
       StrmArr1 = GetRecValueArrayForTag(strTag, BegDate, DayCount, blnLastVal, AgrFun, ValCol, blnDaySum, blnHourly, blnSuccess)
@@ -438,7 +438,7 @@ Partial Module M92_Report
     Dim strDataRow1 As String = ""
     Dim strDataRow2 As String = ""
     Dim strOpsgn As String = ""
-    Dim MultFact1 As Double
+    Dim dblLimit2 As Double
     Dim NC As Integer
     Dim NCO As Integer
     Dim NV As Integer
@@ -457,7 +457,7 @@ Partial Module M92_Report
     ValCol1 = ValCol
     ValCol2 = ValCol
     VarTPO = VarTP
-    SplitText("|", VarID, strVar1_id, strVar2_id, strOpsgn, MultFact1)
+    SplitText("|", VarID, strVar1_id, strVar2_id, strOpsgn, dblLimit2)
     '20180706
     SplitText("|", VarTP, strCompTP1, strCompTP2, "", 0)
     SplitText("|", CompID, strComp1_id, strComp2_id, "", 0)
@@ -528,7 +528,7 @@ Partial Module M92_Report
       StrmArr2 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValCol1, strCompTP1, blnLastVal, blnDaySum, blnHourly, blnSuccess)
       If blnSuccess Then
         StrmArr3 = GetRecValueArrayForVar(NVO, NCO, BegDate, DayCount, AgrFun, ValCol2, strCompTP2, blnLastVal, blnDaySum, blnHourly, blnSuccess)
-        If blnSuccess Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, MultFact1)
+        If blnSuccess Then StrmArr1 = MultiplyArrays(StrmArr2, StrmArr3, strOpsgn, dblLimit2)
       End If
     Else
       StrmArr1 = GetRecValueArrayForVar(NV, NC, BegDate, DayCount, AgrFun, ValColO, VarTP, blnLastVal, blnDaySum, blnHourly, blnSuccess)

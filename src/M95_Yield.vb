@@ -183,16 +183,16 @@ Err_Renamed:
 
                     ' GetExtension keeps the case, and the names above are built with uppercase
                     ' extensions, so the comparisons below match.
-                    Dim ApName = IO.Path.GetExtension(PlnJmeno)
+                    Dim FileExt = IO.Path.GetExtension(PlnJmeno)
 
-                    If ApName = ".XLS" Then
+                    If FileExt = ".XLS" Then
                         Success = False
                         If ZalozSouborXLS(PlnJmeno, PolePred) Then
                             Success = ZpracujSkupinu(PolePred)
                             If Success Then UlozSouborXLS()
                         End If
 
-                    ElseIf ApName = ".XML" Then
+                    ElseIf FileExt = ".XML" Then
 
                         Success = ZpracujSkupinu(PolePred)
                         If Success Then

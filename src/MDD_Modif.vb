@@ -902,7 +902,7 @@ L0:
     On Error GoTo L0
 
         Dim ecd As Integer
-        Dim AppNm As String = "OpenTask: "
+        Dim ProcName As String = "OpenTask: "
         Dim Path As String
         Dim Name As String
         Dim ID As Integer
@@ -910,12 +910,12 @@ L0:
         OpenTask = 1 : ErrMess = "Unknown file"
         FullName = Trim(FullName)
         If FullName = "" Then
-            AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")
+            AppendMessage(OpenTask, ProcName & ErrMess & " """ & FullName & """")
             Exit Function
         End If
         AnalyzeTaskName(FullName, Path, Name, ID)
         If Not FilePresent(FullName) Then
-            AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")
+            AppendMessage(OpenTask, ProcName & ErrMess & " """ & FullName & """")
             Exit Function
         End If
 
@@ -940,7 +940,7 @@ L0:
         If ecd < 4 Then ecd = InStr(UCase(FullName), "USER")
         If ecd < 4 Then
             ErrMess = "Inappropriate path"
-            AppendMessage(OpenTask, AppNm & ErrMess & " """ & FullName & """")
+            AppendMessage(OpenTask, ProcName & ErrMess & " """ & FullName & """")
             Exit Function
         End If
 

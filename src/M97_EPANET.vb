@@ -477,8 +477,8 @@ Module M97_EPANET
     ''' band, each ending at the next header of another type.
     ''' </summary>
     Public Sub ClearPumps(ByVal PumpsPos As Integer, ByVal CurvesPos As Integer)
-        Dim VolIni As Integer
-        Dim VolEnd As Integer
+        Dim CrvIni As Integer
+        Dim CrvEnd As Integer
         Dim i As Integer
         Dim CrvFound As Boolean
         Dim RowNam As String
@@ -495,7 +495,7 @@ Module M97_EPANET
         If EPA.Data(CurvesPos).nRows = 0 Then
             Exit Sub
         End If
-        VolIni = -1
+        CrvIni = -1
         For i = 0 To EPA.Data(CurvesPos).nRows - 1
             If Not EPA.Data(CurvesPos).Rows(i) = vbNullString Then
                 'ID X-Coord Value 
@@ -503,23 +503,23 @@ Module M97_EPANET
                 RowNam = GetSubstring(RowDes, ";", ":", 0, 0)
                 Select Case UCase(RowNam)
                     Case "PUMP"
-                        VolIni = i
+                        CrvIni = i
                     Case "EFFICIENCY", "HEADLOSS", "VOLUME"
-                        If Not VolIni < 0 Then
-                            If i > VolIni Then
+                        If Not CrvIni < 0 Then
+                            If i > CrvIni Then
                                 'new Pump
-                                VolEnd = i
+                                CrvEnd = i
                                 Exit For
                             End If
                         End If
                 End Select
             End If
         Next
-        If VolEnd = 0 Then VolEnd = EPA.Data(CurvesPos).nRows - 1
+        If CrvEnd = 0 Then CrvEnd = EPA.Data(CurvesPos).nRows - 1
         'Curve/Pump Band found
-        If Not VolIni < 0 Then
+        If Not CrvIni < 0 Then
             'delete Curve/Pump Band
-            DelItemsVect(EPA.Data(CurvesPos).Rows, VolIni, VolEnd - VolIni + 0)
+            DelItemsVect(EPA.Data(CurvesPos).Rows, CrvIni, CrvEnd - CrvIni + 0)
             If EPA.Data(CurvesPos).Rows(0) = "" Then
                 EPA.Data(CurvesPos).nRows = 0
             Else
@@ -529,7 +529,7 @@ Module M97_EPANET
 
         'other pump []
         '---------------------------------------------------------------------------------------
-        VolIni = -1
+        CrvIni = -1
         For i = 0 To EPA.Data(CurvesPos).nRows - 1
             If Not EPA.Data(CurvesPos).Rows(i) = vbNullString Then
                 'ID X-Coord Value 
@@ -537,23 +537,23 @@ Module M97_EPANET
                 RowNam = GetSubstring(RowDes, ";", ":", 0, 0)
                 Select Case UCase(RowNam)
                     Case "EFFICIENCY"
-                        VolIni = i
+                        CrvIni = i
                     Case "PUMP", "HEADLOSS", "VOLUME"
-                        If Not VolIni < 0 Then
-                            If i > VolIni Then
+                        If Not CrvIni < 0 Then
+                            If i > CrvIni Then
                                 'new Pump
-                                VolEnd = i
+                                CrvEnd = i
                                 Exit For
                             End If
                         End If
                 End Select
             End If
         Next
-        If VolEnd = 0 Then VolEnd = EPA.Data(CurvesPos).nRows - 1
+        If CrvEnd = 0 Then CrvEnd = EPA.Data(CurvesPos).nRows - 1
         'Curve/Pump Band found
-        If Not VolIni < 0 Then
+        If Not CrvIni < 0 Then
             'delete Curve/Pump Band
-            DelItemsVect(EPA.Data(CurvesPos).Rows, VolIni, VolEnd - VolIni + 0)
+            DelItemsVect(EPA.Data(CurvesPos).Rows, CrvIni, CrvEnd - CrvIni + 0)
             If EPA.Data(CurvesPos).Rows(0) = "" Then
                 EPA.Data(CurvesPos).nRows = 0
             Else

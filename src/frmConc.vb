@@ -617,8 +617,8 @@ Public Class frmConc
         lblResOUT2.Text = ""
         If cmdOK.Enabled = False Then Exit Sub
 
-        Dim sMsg As String = ""
-        Dim Msg2 As String = ""
+        Dim sValIn As String = ""
+        Dim sValOut As String = ""
         Dim UDE() As String = {}
 
         AcceptData(L_DstTP, UDE, S0)
@@ -626,12 +626,12 @@ Public Class frmConc
         If S0 <> 0 Then Exit Sub '...quit if error
 
         UDE(1) = ConvertReferences(UDE(1), False)
-        CalculateUDE("", "", UDE(1), (PAR.TabIdx = 1), True, sMsg, False, ErrNum2)
+        CalculateUDE("", "", UDE(1), (PAR.TabIdx = 1), True, sValIn, False, ErrNum2)
 
         ' Reconciled values exist only after a solve. If there is none, ErrNum3 stays 0 and the
         ' reconciled label stays blank with its normal color.
         If BDT.Solved = True Then
-            CalculateUDE("", "", UDE(1), (PAR.TabIdx = 1), False, Msg2, False, ErrNum3)
+            CalculateUDE("", "", UDE(1), (PAR.TabIdx = 1), False, sValOut, False, ErrNum3)
         End If
 
         lblResIN2.ForeColor = IIf(ErrNum2 = 0, lblResIN.ForeColor, Color.Red)
@@ -639,8 +639,8 @@ Public Class frmConc
 
         ' IIf evaluates both branches and returns Object, so the result is converted with
         ' ToString.
-        lblResIN2.Text = IIf(ErrNum2 = 0, sMsg, Msg(1303, -1) & " #" & ErrNum2).ToString
-        lblResOUT2.Text = IIf(ErrNum3 = 0, Msg2, Msg(1303, -1) & " #" & ErrNum3).ToString
+        lblResIN2.Text = IIf(ErrNum2 = 0, sValIn, Msg(1303, -1) & " #" & ErrNum2).ToString
+        lblResOUT2.Text = IIf(ErrNum3 = 0, sValOut, Msg(1303, -1) & " #" & ErrNum3).ToString
 
     End Sub
 

@@ -603,7 +603,7 @@ Public Class frmConc
     End Sub
     Sub SetResults()
 
-        Dim ErrNum2, ErrNum3, S0 As Integer
+        Dim ErrNum2, ErrNum3, ErrNum1 As Integer
 
 
         'Determine conditions to allow arithmetic operations --------------------------------------
@@ -621,9 +621,9 @@ Public Class frmConc
         Dim sValOut As String = ""
         Dim UDE() As String = {}
 
-        AcceptData(L_DstTP, UDE, S0)
+        AcceptData(L_DstTP, UDE, ErrNum1)
         ' A non-zero error count from AcceptData leaves both result labels blank.
-        If S0 <> 0 Then Exit Sub '...quit if error
+        If ErrNum1 <> 0 Then Exit Sub '...quit if error
 
         UDE(1) = ConvertReferences(UDE(1), False)
         CalculateUDE("", "", UDE(1), (PAR.TabIdx = 1), True, sValIn, False, ErrNum2)

@@ -392,11 +392,11 @@ Public Class frmConc
         '...Verify molecular weights on molar basis
         '_______________________________________________________________
         Dim i As Integer
-        Dim Partial0 As Integer = BDT.ConcBas(BDT.MS(L_StrmPos))
+        Dim iConcBas As Integer = BDT.ConcBas(BDT.MS(L_StrmPos))
         Dim RunCmd As Integer = 0
 
         ' Molar basis divides every contributing flow by its MW, so each one must be positive.
-        If Partial0 = 0 Then
+        If iConcBas = 0 Then
             'Set default molecular weight
             If IsEQZero(BDT.C.MW(1)) = True Then ProvideMW(RunCmd)
 
@@ -419,7 +419,7 @@ Public Class frmConc
 
     Sub AcceptData(ByVal DstTP As String, ByRef UDE() As String, ByRef ErrNum As Integer)
 
-        Dim i, iC, iA, Partial0, iSt, iW, iSS As Integer
+        Dim i, iC, iA, iConcBas, iSt, iW, iSS As Integer
         Dim sUDE_T, sUDE_B, sUDE_Bs As String 'Top UDE, Bottom UDE
         Dim Fval As Double
 
@@ -434,7 +434,7 @@ Public Class frmConc
         iC = GetVectorIdx(1, ID, BDT.C.ID)
         ID = txtAux.Text
         iA = GetVectorIdx(1, ID, BDT.A.ID)
-        Partial0 = BDT.ConcBas(BDT.MS(L_StrmPos))
+        iConcBas = BDT.ConcBas(BDT.MS(L_StrmPos))
         iSt = GetSteamPos()
         iW = GetWaterPos()
         '...----------------------------------------------------------------
@@ -459,9 +459,9 @@ Public Class frmConc
         sUDE_Bs = ""
 
 
-        ' Partial0 0 builds molar terms (flow divided by MW) and 1 builds mass terms. Any other
+        ' iConcBas 0 builds molar terms (flow divided by MW) and 1 builds mass terms. Any other
         ' value leaves all three parts empty.
-        Select Case Partial0
+        Select Case iConcBas
 
             Case 0 'XXX and xxx (molar basis) = X
                 For i = 1 To BDT.C.n
@@ -537,7 +537,7 @@ Public Class frmConc
     Sub SetControls()
 
         Dim s As Integer
-        Dim iSI, iSJ, Partial0 As Integer
+        Dim iSI, iSJ, iConcBas As Integer
         Dim uC As String = ""
         Dim bValue As String = ""
         Dim bCompID As String = ""
@@ -547,8 +547,8 @@ Public Class frmConc
         If L_StrmPos > 0 Then
             iSI = BDT.SN1(L_StrmPos)
             iSJ = BDT.SN2(L_StrmPos)
-            Partial0 = BDT.ConcBas(BDT.MS(L_StrmPos))
-            uC = BDT.U.Conc & " " & GetConcUnitsDesc(Partial0)
+            iConcBas = BDT.ConcBas(BDT.MS(L_StrmPos))
+            uC = BDT.U.Conc & " " & GetConcUnitsDesc(iConcBas)
             lblStrm2.Text = Msg(740, -1) & ":  " & BDT.Node.ID(iSI) _
             & " -> " & BDT.Node.ID(iSJ)
         End If

@@ -540,7 +540,7 @@ Public Class frmConc
         Dim iSI, iSJ, iConcBas As Integer
         Dim uC As String = ""
         Dim bValue As String = ""
-        Dim bCompID As String = ""
+        Dim bUnit As String = ""
         Dim bValueA As String = ""
 
         'Get selected stream-ID
@@ -573,15 +573,15 @@ Public Class frmConc
             Dim TP As String = "V"
             Dim DescX As String = BDT.A.Desc(L_AuxPos)
 
-            UnitFromDesc(TP, DescX, bCompID) 'Units from description in BDT
+            UnitFromDesc(TP, DescX, bUnit) 'Units from description in BDT
             L_AuxUnit = BDT.U.Conc 'Units for this case
 
             ' A unit read from the variable description is used only if cboUnit lists it.
             ' Otherwise the unit falls back to BDT.U.Conc.
-            If bCompID <> "" Then
-                s = GetObjectIdx(bCompID, cboUnit)
+            If bUnit <> "" Then
+                s = GetObjectIdx(bUnit, cboUnit)
                 If s > -1 Then
-                    L_AuxUnit = bCompID
+                    L_AuxUnit = bUnit
                 Else
                     s = GetObjectIdx(L_AuxUnit, cboUnit)
                 End If

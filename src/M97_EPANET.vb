@@ -302,7 +302,7 @@ Module M97_EPANET
         Dim StrmIdx As Integer
         Dim StrmPos As Integer
         Dim s As Integer
-        Dim Success As Boolean
+        Dim CError As Boolean
         Dim StrmFlow As Double
         Dim StrmCur As Double
         Dim StrmBas As Integer
@@ -331,7 +331,7 @@ Module M97_EPANET
                         StrmBas = BDT.FlowBas(StrmPos)
                         InpUnit = GetStreamUnit("MF", StrmBas, False)
                         OutUnit = "GAL/MIN"
-                        RecalcStreamFlow(StrmPos, InpUnit, OutUnit, StrmFlow, StrmCur, Success, Not BDT.Solved)
+                        RecalcStreamFlow(StrmPos, InpUnit, OutUnit, StrmFlow, StrmCur, CError, Not BDT.Solved)
                         ' A positive index subtracts its flow and a negative one adds it. Example:
                         ' 40 GAL/MIN on a positive stream and 15 on a negative one give -40 + 15 =
                         ' -25, which the simulator treats as a net inflow of 25.

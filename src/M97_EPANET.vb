@@ -2126,7 +2126,7 @@ Module M97_EPANET
                 Dim mrhw As Double
                 Dim mgr As Double
                 Dim mgrw As Double
-                Dim mok As Boolean
+                Dim merr As Boolean
                 ' The row count must match the 16 rows assigned below.
                 ReDim EPA.Data(EpaPos).Rows(15)
                 EPA.Data(EpaPos).nRows = 16
@@ -2141,17 +2141,17 @@ Module M97_EPANET
                 mTtp = RecalcT(BDT.U.Temp, "K", mTtp)
                 'Calc Density of Water at actual Temperature and at 4 C
                 '           ID    InpT    InpP      Phase   Res
-                mrh = GetDensWater(-3, mTtp, 101325, 0, 0, mok)
+                mrh = GetDensWater(-3, mTtp, 101325, 0, 0, merr)
                 '           ID    InpT    InpP      Phase   Res
-                mrhw = GetDensWater(-3, 277.15, 101325, 0, 0, mok)
+                mrhw = GetDensWater(-3, 277.15, 101325, 0, 0, merr)
 
                 'Specific Gravity
                 ac = mrh / mrhw
                 'Calc Viscosity at actual Temperature, relative to Water at 20 C
                 '           ID    InpT    InpP      Phase   Res   Density
-                mgr = GetViscWater(-3, mTtp, 101325, 0, 0, mrh, mok)
+                mgr = GetViscWater(-3, mTtp, 101325, 0, 0, mrh, merr)
                 '           ID    InpT    InpP      Phase   Res   Density
-                mgrw = GetViscWater(-3, 293.15, 101325, 0, 0, mrhw, mok)
+                mgrw = GetViscWater(-3, 293.15, 101325, 0, 0, mrhw, merr)
                 ' Viscosity is written as the ratio of viscosity over density at the run
                 ' temperature to the same ratio taken from the 293.15 K reference call.
                 mucAcc = mgr / mrh / (mgrw / mrhw)                  'Viscosity

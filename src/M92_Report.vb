@@ -106,8 +106,8 @@ Partial Module M92_Report
         QuitExcel()
         Dim StartAN As Date, EndAN As Date
         Dim savedForm As Form
-        Dim BookName As String = ""
-        If Not IsExcelObjOK(BookName) Then
+        Dim ErrMess As String = ""
+        If Not IsExcelObjOK(ErrMess) Then
             AppendToFile(RF.LOG, Msg(802, -1)) '8.4.27
             Return
         End If

@@ -303,11 +303,11 @@ Partial Module M92_Report
     End Sub
 
     Public Sub WriteData()
-        Dim iR As Integer, sCell As String
+        Dim iR As Integer, sPrevBook As String
         CursorWait2Current()
-        sCell = ""
+        sPrevBook = ""
         For iR = 1 To UBound(RFR)
-            MessBar_Set(UCase(RFR(iR).Template), sCell, Msg(1933, -1))
+            MessBar_Set(UCase(RFR(iR).Template), sPrevBook, Msg(1933, -1))
             ' Only the E, S and R types are written here. Date cells were already written by
             ' ProcessDates.
             Select Case RFR(iR).Type

@@ -2,7 +2,7 @@ Namespace Torlafen.Net
 Partial Module M92_Report
 
     Public Sub CheckReference(ByVal ReferTxt As String, ByRef DataTp As String, ByRef ErrNum As Integer)
-        Dim Ins() As String = {}, AliasByUser As Boolean, ByUserAlias As String
+        Dim Ins() As String = {}, AliasKnown As Boolean, AliasTypes As String
         Dim MessN As Integer, TypeTxt, Alias1 As String, VariableIdx As Integer
         Dim MessTxt As String
         MessN = UBound(MessLine)
@@ -26,8 +26,8 @@ Partial Module M92_Report
                     GoTo ExitFor
             End Select
 
-            Alias1 = GetAlias(Ins(2), AliasByUser, ByUserAlias)
-            If Not AliasByUser Then
+            Alias1 = GetAlias(Ins(2), AliasKnown, AliasTypes)
+            If Not AliasKnown Then
                 If Ins(2) <> "" Then
                     MessTxt = Msg(1929, -1)
                     Call AddMess("*** " & MessTxt & ": " & Ins(2))
@@ -40,7 +40,7 @@ Partial Module M92_Report
 
             ' The declared alias lists the type letters it allows, and this reference's type must
             ' be one of them.
-            If InStr(ByUserAlias, TypeTxt) < 1 Then
+            If InStr(AliasTypes, TypeTxt) < 1 Then
                 MessTxt = Msg(1936, -1)
                 Call AddMess("*** " & MessTxt & " " & Ins(2)) 'Переменная не объявлялась
                 Call AddMess("")

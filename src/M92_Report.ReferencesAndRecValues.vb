@@ -373,62 +373,62 @@ NextCall:
          ByVal strMissType As String, _
          Optional ByRef vntValue As String = Nothing _
       )
-        Dim Aver As Boolean
+        Dim blnHourly As Boolean
         Dim TimeFactr As Double
         Dim lngObs As Integer
-        Dim strDataType As String
+        Dim strFN As String
         Dim dblValue As Double
-        Dim bAuto As Boolean
+        Dim bNumeric As Boolean
         '
-        strDataType = UCase(Trim(cellRFR.FN))
+        strFN = UCase(Trim(cellRFR.FN))
         ' A trailing "24" is removed before matching, so "RPA24" is handled as "RPA".
-        If Right(strDataType, 2) = "24" Then
-            strDataType = Left(strDataType, Len(strDataType) - 2)
-            Aver = True
+        If Right(strFN, 2) = "24" Then
+            strFN = Left(strFN, Len(strFN) - 2)
+            blnHourly = True
         End If
         TimeFactr = cellRFR.Times
         ' Only a numeric first value is scaled. For example, "12.5" with Times 2 gives 25, while
         ' text passes through unchanged.
-        bAuto = IsAppDbl(vntVals(0), dblValue)
+        bNumeric = IsAppDbl(vntVals(0), dblValue)
         vntValue = ""
         '
-        If strDataType Like "USER" Then
+        If strFN Like "USER" Then
             vntValue = gstrUserName   ' User Name
-        ElseIf strDataType Like "RD?*" Then
+        ElseIf strFN Like "RD?*" Then
             vntValue = vntVals(0)
-            If bAuto Then vntValue = dblValue * TimeFactr
+            If bNumeric Then vntValue = dblValue * TimeFactr
             If Trim(vntValue & "") = "" Then vntValue = "*"
-        ElseIf strDataType Like "RP*" Then
+        ElseIf strFN Like "RP*" Then
             '
             ' "RPA...", "RPX...", "RPN...", "RPS...", "RPL..."
             '
-            If strDataType Like "RPA*" Then
+            If strFN Like "RPA*" Then
                 vntValue = GetVectAvg(0, vntVals, lngObs)
                 If lngObs > 0 Then vntValue = vntValue * TimeFactr
-            ElseIf strDataType Like "RPX*" Then
+            ElseIf strFN Like "RPX*" Then
                 vntValue = GetVectMax(0, vntVals, lngObs)
                 If lngObs > 0 Then vntValue = vntValue * TimeFactr
-            ElseIf strDataType Like "RPN*" Then
+            ElseIf strFN Like "RPN*" Then
                 vntValue = GetVectMin(0, vntVals, lngObs)
                 If lngObs > 0 Then vntValue = vntValue * TimeFactr
-            ElseIf strDataType Like "RPS*" Then
+            ElseIf strFN Like "RPS*" Then
                 vntValue = GetVectSum(0, vntVals, lngObs)
                 If lngObs > 0 Then vntValue = vntValue * TimeFactr
-            ElseIf strDataType Like "RPL*" Then
+            ElseIf strFN Like "RPL*" Then
                 vntValue = GetVectLast(UBound(vntVals), vntVals, lngObs)
                 If lngObs > 0 Then vntValue = vntValue * TimeFactr
             End If
             ' A pattern with no numeric observations writes "*" instead of a number.
             If lngObs = 0 Then vntValue = "*"
             If Trim(vntValue & "") = "" Then vntValue = "*"
-        ElseIf strDataType Like "RS?*" Then
+        ElseIf strFN Like "RS?*" Then
             vntValue = vntVals(0)
-            If bAuto Then vntValue = dblValue * TimeFactr
+            If bNumeric Then vntValue = dblValue * TimeFactr
             If Trim(vntValue & "") = "" Then vntValue = "*"
-        ElseIf strDataType Like "??RD?*" Then
+        ElseIf strFN Like "??RD?*" Then
             ProcessRecValuesRD(cellRFR, vntVals)
             Exit Sub
-        ElseIf strDataType Like "??RP?*" Then
+        ElseIf strFN Like "??RP?*" Then
             ProcessRecValuesRP(cellRFR, vntVals)
             Exit Sub
         Else

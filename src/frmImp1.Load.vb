@@ -3,7 +3,7 @@ Partial Public Class frmImp1
     Inherits System.Windows.Forms.Form
 
     Private Sub frmImp1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim life As String
+        Dim LoadStep As String
         Dim li As Integer
         Dim lj As Integer
 
@@ -22,7 +22,7 @@ Partial Public Class frmImp1
         L_DGV = {grdImp, grdImpC}
         lvwTag0.BackColor = Color.FromArgb(255, 237, 255, 214)
         cboCode.BackColor = lvwTag0.BackColor
-        life = ""
+        LoadStep = ""
         Try
 
             Font = GetFontObj(Me.Font, CFG.Charset, CFG.FName, 0)
@@ -35,8 +35,8 @@ Partial Public Class frmImp1
 
             ' Citazione di accodamento
             ' ========================
-            life = "MDB"
-            ' life names the current step and is shown in the error message if the load fails.
+            LoadStep = "MDB"
+            ' LoadStep names the current step and is shown in the error message if the load fails.
             GUI_MessBar(Msg(1920, -1) & " """ & PathTo.Conf & "DSOURCES.ACCDB"" ...", 4)
 
             ' Sources are read only when none are loaded. ImpTag then gets one slot per index from
@@ -62,7 +62,7 @@ Partial Public Class frmImp1
             tabImp.TabPages(0).Name = "S"
             tabImp.TabPages(0).Text = "S"
 
-            life = "Add Tabs"
+            LoadStep = "Add Tabs"
             Dim lst() As String
             ReDim lst(-1)
             Select Case PAR.TabIdx
@@ -125,7 +125,7 @@ Partial Public Class frmImp1
             End Select
 
             ' Selezione tab
-            life = "Sel Tab"
+            LoadStep = "Sel Tab"
             L_RatePos = 0
             L_ConcPos = 0
             With tabImp
@@ -178,7 +178,7 @@ Partial Public Class frmImp1
                 Return
             End If
 
-            life = "ImpTag 1"
+            LoadStep = "ImpTag 1"
             L_DV = GetExportSet()
 
             IgnoreClick = False
@@ -186,11 +186,11 @@ Partial Public Class frmImp1
             L_RatePos = GetRatePos(0)
             L_ConcPos = 0
 
-            life = "ImpTag 2"
+            LoadStep = "ImpTag 2"
             ' An empty first cell in Rate2D means there are no rate rows, so the concentration and
             ' tag setup is skipped.
             If Rate2D(0, 0) <> "" Then
-                life = "ImpTag 3"
+                LoadStep = "ImpTag 3"
                 Put_Concs(True, L_RatePos, Conc2D)
 
                 L_ConcPos = GetConcPos(0)
@@ -203,11 +203,11 @@ Partial Public Class frmImp1
                     grdImpC.Enabled = (BDT.MS(L_RatePos) = L_RatePos)
                 End If
 
-                life = "ImpTag 4"
+                LoadStep = "ImpTag 4"
                 SetImportTag1(Rate2D(0, 4), Rate2D(0, 5), PAR.VarTP, L_RatePos, 0)
             End If
 
-            life = "ImpTag 5"
+            LoadStep = "ImpTag 5"
 
             If cboCode.Items.Count > 0 Then
                 If cboCode.SelectedIndex < 0 Then
@@ -232,7 +232,7 @@ Partial Public Class frmImp1
             G_LoadErr = True
             Dim str As String = ex.Message()
             ErrBeep()
-            MsgBox(life & ":" & vbCrLf & str, MsgBoxStyle.Critical, "frmImp1_Load")
+            MsgBox(LoadStep & ":" & vbCrLf & str, MsgBoxStyle.Critical, "frmImp1_Load")
             DialogResult = Windows.Forms.DialogResult.Cancel
 
         Finally

@@ -651,7 +651,7 @@ ReturnPoint:
         'If L_Func<>3 then use calculation in H2O2
 
         'Calculate and assign
-        Dim Density As Boolean, vState As Boolean, bErr As Boolean
+        Dim bErrST As Boolean, bErrSP As Boolean, bErr As Boolean
         Dim ErrCode As Integer
         Dim dblTemp As Double, dblPres As Double
         Dim Stau As Double, Ypres As Double, Xtemp As Double, Dense As Double
@@ -708,10 +708,10 @@ ReturnPoint:
 
         'Get the Proper Vaporization Temperature [K]
         dblPres = RecalcP(L_UnitP, "PA", L_Pres)
-        ' A true Density flag marks a failed lookup, and those fields then keep the warning. The
+        ' A true bErrST flag marks a failed lookup, and those fields then keep the warning. The
         ' margin is input temperature minus saturation temperature, both in the display unit.
-        Stau = GetST(0, -1, dblPres, Density, False, 0)
-        If Not Density Then
+        Stau = GetST(0, -1, dblPres, bErrST, False, 0)
+        If Not bErrST Then
             Stau = RecalcT("K", L_UnitT, Stau)
             lblV(3).Text = Trim(Str(RoundAdv(Stau, 3)))
             lblV(5).Text = Trim(Str(RoundAdv(L_Temp - Stau, 3)))
@@ -719,9 +719,9 @@ ReturnPoint:
 
         'Get the Proper Saturation Pressure [Pa]
         dblTemp = RecalcT(L_UnitT, "K", L_Temp)
-        ' vState plays the same role for the saturation pressure.
-        Ypres = GetSP(0, -2, dblTemp, vState, False, 0)
-        If Not vState Then
+        ' bErrSP plays the same role for the saturation pressure.
+        Ypres = GetSP(0, -2, dblTemp, bErrSP, False, 0)
+        If Not bErrSP Then
             Ypres = RecalcP("PA", L_UnitP, Ypres)
             lblV(4).Text = Trim(Str(RoundAdv(Ypres, 3)))
             lblV(6).Text = Trim(Str(RoundAdv(L_Pres - Ypres, 3)))
@@ -733,7 +733,7 @@ ReturnPoint:
                 ' With quality given, the state lies on the saturation line. So the saturation
                 ' pressure equals the input pressure and the margin is 0. Mode 1 has no
                 ' temperature input, so that value and its margin are blanked.
-                If Not Density Then
+                If Not bErrST Then
                     lblV(4).Text = Trim(Str(RoundAdv(L_Pres, 3)))
                     lblV(6).Text = "0"
                 Else
@@ -744,7 +744,7 @@ ReturnPoint:
             Case 2
                 lblV(1).Text = ""
                 ' Mode 2 mirrors this for temperature.
-                If Not vState Then
+                If Not bErrSP Then
                     lblV(3).Text = Trim(Str(RoundAdv(L_Temp, 3)))
                     lblV(5).Text = "0"
                 Else
@@ -860,7 +860,7 @@ ReturnPoint:
         End Select
 
         ' dblTemp is in kelvin, matching the limits used in SetPhaseAndColor.
-        If L_Func = 1 And Not Density Then dblTemp = RecalcT(L_UnitT, "K", Stau)
+        If L_Func = 1 And Not bErrST Then dblTemp = RecalcT(L_UnitT, "K", Stau)
         SetPhaseAndColor(dblTemp, Xtemp, sEAV, PhaseColor)
         lblV(11).Text = sEAV.ToUpper
         lblV(11).ForeColor = PhaseColor

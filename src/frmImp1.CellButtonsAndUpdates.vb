@@ -24,7 +24,7 @@ Partial Public Class frmImp1
         Dim col As Integer
         Dim ColCount As Integer = Grd.Columns.Count
         If MaxColCount > 0 Then ColCount = MaxColCount
-        Dim multi As Boolean
+        Dim IsNum As Boolean
         Dim tps As String
         Dim mesg As String
         For i = 0 To UBound(Arr2D)
@@ -64,8 +64,8 @@ Partial Public Class frmImp1
             ' The error is checked only for type ValTP.M. It must parse after '%' is given to
             ' MinusChar and must be greater than zero, so 0 and negative errors fail.
             If Trim(Arr2D(i, col - 2)) = ValTP.M Then
-                multi = IsAppDbl(MinusChar(Arr2D(i, col), "%"), X)
-                If Not multi Or X <= 0 Then
+                IsNum = IsAppDbl(MinusChar(Arr2D(i, col), "%"), X)
+                If Not IsNum Or X <= 0 Then
                     mesg = Grd.Columns(0).HeaderText & " '" & Arr2D(i, 0) & "':" & vbCrLf
                     mesg = mesg & Msg(3, -1) & Grd.Columns(col).HeaderText & "' !"
                     mesg = mesg & vbCrLf & vbCrLf & Msg(7, -1) & " " & Msg(6, -1) & "."

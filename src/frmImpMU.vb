@@ -179,16 +179,16 @@ Public Class frmImpMU
 
         Select Case VarTP
             Case "S"            'Stream; VarTP can carry value P<index>, N<index> or M<index>
-                Dim Struct As Integer
+                Dim StrmPos As Integer
 
-                Struct = GetVectorIdx(1, Grid2D(GridRow, 0), BDT.Strm.ID)
-                SEL.DstTP = GetStrmSymbol(Struct)
+                StrmPos = GetVectorIdx(1, Grid2D(GridRow, 0), BDT.Strm.ID)
+                SEL.DstTP = GetStrmSymbol(StrmPos)
                 Prev = SEL.SelID
                 If SEL.SelID = "" Or SEL.DstTP = "" Then      'Define baseis unit
-                    If BDT.EnS(Struct) = 1 Then
+                    If BDT.EnS(StrmPos) = 1 Then
                         Prev = GetHFlowUnit(BDT.U.Flow, BDT.U.Heat)
                     Else
-                        Prev = GetStreamUnit(SEL.DstTP, BDT.FlowBas(Struct), False)
+                        Prev = GetStreamUnit(SEL.DstTP, BDT.FlowBas(StrmPos), False)
                     End If
                 End If
                 If BDT.BalBas <> 4 Then

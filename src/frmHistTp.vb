@@ -906,8 +906,8 @@ Public Class frmHistTp
         G_NoHistory = True
         G_NoImport = False
 
-        Dim GED As Integer  'intResult
-        RunSelTask(Status, Mess, GED)
+        Dim intResult As Integer
+        RunSelTask(Status, Mess, intResult)
 
         G_NoExport = RunItem(0)
         G_NoHistory = RunItem(1)
@@ -919,7 +919,7 @@ Public Class frmHistTp
 
         ' A run that did not converge may still go on if the user agrees. Any non-zero result from
         ' the solver ends the procedure.
-        Select Case GED
+        Select Case intResult
             Case 0
                 If Status > 1 Then
                     ErrBeep()

@@ -256,8 +256,8 @@ Err_Renamed:
 
         ' The concentration grid gets a third of this height. Assigning the Double result to the
         ' Integer height rounds it, e.g. 301 / 3 gives 100.
-        Dim L_Zf As Integer = ToolStrip1.Height - (lblExclVariable.Top + lblExclVariable.Height)
-        grdImpC.Height = L_Zf / 3
+        Dim GridsHeight As Integer = ToolStrip1.Height - (lblExclVariable.Top + lblExclVariable.Height)
+        grdImpC.Height = GridsHeight / 3
         grdImpC.Top = ToolStrip1.Top + ToolStrip1.Height - grdImpC.Height
         lblQtyC.Top = grdImpC.Top - lblQtyC.Height
         grdImp.Height = lblQtyC.Top - grdImp.Top - lblQtyC.Height
@@ -271,7 +271,7 @@ Err_Renamed:
         ' height. IMB sizes the concentration grid to fit its rows.
         Select Case UCase(PAR.VarTP)
             Case "S"
-                If BDT.C.n = 1 Then grdImp.Height = L_Zf
+                If BDT.C.n = 1 Then grdImp.Height = GridsHeight
             Case "RE"
             Case "IMB"
                 If grdImpC.Rows.Count > 0 Then
@@ -281,7 +281,7 @@ Err_Renamed:
                     grdImp.Height = lblQtyC.Top - grdImp.Top - lblQtyC.Height
                 End If
             Case Else
-                grdImp.Height = L_Zf
+                grdImp.Height = GridsHeight
         End Select
 
         ResizeGrids()

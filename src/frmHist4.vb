@@ -1081,7 +1081,7 @@ Error_Handler:
 
                 ' IgnoreClick is saved and restored rather than cleared, so a caller that set it
                 ' keeps it.
-                Dim au As Boolean = IgnoreClick
+                Dim IgnoreClickSaved As Boolean = IgnoreClick
 
                 IgnoreClick = True
 
@@ -1089,7 +1089,7 @@ Error_Handler:
 
                 lstComp3.Enabled = True
 
-                IgnoreClick = au
+                IgnoreClick = IgnoreClickSaved
 
             End If
 

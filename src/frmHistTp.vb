@@ -955,15 +955,15 @@ Public Class frmHistTp
         ' be sent to the model editor when HasTaskTypeChanges reports changes.
         If Grid2D(0, 0) = "" Then
             'the analysis has not created the error table
-            Dim EmptySplit As Boolean
+            Dim HasTpChanges As Boolean
             Dim Grd2D(-1, -1) As String
-            EmptySplit = HasTaskTypeChanges(Grd2D)
+            HasTpChanges = HasTaskTypeChanges(Grd2D)
 
             Mess = "Model """ & WRK.JustName & """:" & vbNewLine & vbNewLine
             Mess = Mess & Msg(1037, 0) & ":" & vbNewLine 'Model converged
             Mess = Mess & "Status = " & Round4(Status) & vbNewLine & vbNewLine
 
-            If Not EmptySplit Then
+            If Not HasTpChanges Then
                 Mess = Mess & Msg(1507, 0)
                 MsgBox(Mess, MsgBoxStyle.Exclamation, lblTitle.Text & ":")
                 Exit Sub

@@ -97,9 +97,8 @@ Partial Public Class frmImp1
         Dim SrcID As String
         Dim SrcPos As Integer
         Dim ImpTagWrk As TypeValDCS
-        ' UnitCh holds the tag column (5), not the unit. A unit cannot be chosen for a row without
-        ' a tag.
-        Dim UnitCh As String = Trim(Rate2D(RowIndex, 5))  '  Tag
+        ' RowTag holds the tag column (5). A unit cannot be chosen for a row without a tag.
+        Dim RowTag As String = Trim(Rate2D(RowIndex, 5))  '  Tag
         Dim Uid As String
         Dim Tag As String
         Dim StrmPos As Integer
@@ -159,7 +158,7 @@ Partial Public Class frmImp1
             Case 6  ' unit
                 ' With no tag, the unit is cleared in both the array and the grid cell before
                 ' leaving.
-                If UnitCh = "" Then
+                If RowTag = "" Then
                     ErrBeep()
                     Rate2D(RowIndex, 6) = ""
                     grdImp.CurrentCell.Value = ""
@@ -167,7 +166,7 @@ Partial Public Class frmImp1
                     Exit Sub
                 End If
                 ' Before version 3, a unit is refused once a data source is set.
-                If UnitCh = "" OrElse TSK.AppVersion < 3 Then ' if 2.7 because in the old structure it makes no sense
+                If RowTag = "" OrElse TSK.AppVersion < 3 Then ' if 2.7 because in the old structure it makes no sense
                     SrcID = Trim(Rate2D(RowIndex, 4)) '  data source id
                     If SrcID <> "" Then
                         ErrBeep()

@@ -10,7 +10,7 @@ Partial Public Class frmGUI
         Dim PixX, PixY As Double
         Dim ItX, ItY As Single
         Dim ItPos As Integer
-        Dim SameRedraw As Boolean
+        Dim DontScrollSaved As Boolean
 
         ' This is the visible width and height in drawing units, not in pixels.
         PixX = GetPixelsX() / ZM.FactX
@@ -41,7 +41,7 @@ Partial Public Class frmGUI
         End If
         ' The caller's L_DontScroll state is saved, the flag stays raised while both Values are
         ' set, and the saved state is put back afterwards.
-        SameRedraw = L_DontScroll
+        DontScrollSaved = L_DontScroll
         L_DontScroll = True
         ' Assigning the Single to an Integer rounds it. Value is clamped again because a ScrollBar
         ' throws ArgumentOutOfRangeException outside Minimum..Maximum.
@@ -53,7 +53,7 @@ Partial Public Class frmGUI
         vsbGui.Value = ItPos
         hsbGui.Tag = Trim(hsbGui.Value.ToString)
         vsbGui.Tag = Trim(vsbGui.Value.ToString)
-        L_DontScroll = SameRedraw
+        L_DontScroll = DontScrollSaved
         DrawSchema(False)
         Select Case strVarTP
             ' The mark is drawn after DrawSchema, so the full redraw does not wipe it out.

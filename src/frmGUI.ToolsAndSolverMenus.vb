@@ -80,7 +80,7 @@ Partial Public Class frmGUI
 
 #Region " Options "
 	Private Sub Options_Click(ByVal Index As Integer)
-		Dim Size1 As Double, Txt1 As String, Txt3 As String, Txt2 As String, Iter1 As Integer
+		Dim AtmP As Double, Txt1 As String, Txt3 As String, Txt2 As String, Iter1 As Integer
 		Dim H As New TypeBDT
 		Dim Sl As New TypeSLV
 		Select Case Index
@@ -118,12 +118,12 @@ Partial Public Class frmGUI
 				H = DirectCast(CloneObj(BDT), TypeBDT)
 				Sl = DirectCast(CloneObj(SLV), TypeSLV)
 				Call BasicUnitFactors(BDT.U.Flow, BDT.U.Conc, BDT.U.Temp, BDT.U.Pres, BDT.U.Wetn, BDT.U.Heat, BDT.U.Leng, BDT.U.Dens, BDT.U.Visc, BDT.U.Volu, BDT.U.Spen)
-				Size1 = GetPascal(BDT.U.Pres, BDT.AtmPres, 0, 1)
+				AtmP = GetPascal(BDT.U.Pres, BDT.AtmPres, 0, 1)
 				' Signature of all unit codes plus atmospheric pressure in the pressure unit,
 				' compared after the dialog to detect a real change.
 				Txt1 = BDT.U.Flow + BDT.U.Conc + BDT.U.Temp + BDT.U.Pres + BDT.U.Wetn + BDT.U.Heat +
 				   BDT.U.Spen + BDT.U.Leng + BDT.U.Volu + BDT.U.Dens + BDT.U.Visc + BDT.U.HTC +
-				   Str(CSng(Size1))
+				   Str(CSng(AtmP))
 				' The task is shown in basic units while the dialog is open.
 				If UnitsBDT(True, False) Then           'calculate Basic Units 
 					BDT.BasicSI = True
@@ -132,10 +132,10 @@ Partial Public Class frmGUI
 				Dim Dlg As New frmUnits
 				Dim Res As DialogResult = Dlg.ShowDialog()
 				If FrmChanged Then
-					Size1 = GetPascal(BDT.U.Pres, BDT.AtmPres, 0, 1)
+					AtmP = GetPascal(BDT.U.Pres, BDT.AtmPres, 0, 1)
 					Txt2 = BDT.U.Flow + BDT.U.Conc + BDT.U.Temp + BDT.U.Pres + BDT.U.Wetn + BDT.U.Heat +
 						  BDT.U.Spen + BDT.U.Leng + BDT.U.Volu + BDT.U.Dens + BDT.U.Visc + BDT.U.HTC +
-						  Str(CSng(Size1))
+						  Str(CSng(AtmP))
 					' Repeats until one answer is yes; when both questions are declined, the loop
 					' asks them again.
 					Do

@@ -481,15 +481,15 @@ Partial Public Class frmGUI
     End Sub
 
     Public Sub SetMenuBar()
-        Dim L_Dummy, L_NameExist, L_LoginOK, L_AppVers As Boolean
+        Dim L_SchmMode, L_NameExist, L_LoginOK, L_AppVers As Boolean
         Dim L_Edit, L_VariMode, L_Procesbar As Boolean
 
         L_NameExist = WRK.JustName <> ""
-        L_Dummy = WorkMode.wMode = 6
+        L_SchmMode = WorkMode.wMode = 6
         L_LoginOK = USR.ID <> ""
         L_AppVers = TSK.AppVersion = 0
         ' Editing needs a non-6 mode and a task name, plus either a login or AppVersion 0.
-        L_Edit = Not L_Dummy And L_NameExist And (L_LoginOK Or L_AppVers)
+        L_Edit = Not L_SchmMode And L_NameExist And (L_LoginOK Or L_AppVers)
         L_VariMode = G_VariMode
         ' And binds tighter than Or, so this is (VariMode And ID > 0) Or Not VariMode. In variant
         ' mode with ID 0 the process menus stay visible but disabled.
@@ -501,7 +501,7 @@ Partial Public Class frmGUI
         mnuNodes.Visible = L_Edit
         mnuStreams.Visible = L_Edit
         mnuExchangers.Visible = L_Edit
-        mnuDesc.Visible = Not L_Dummy And Not L_VariMode And L_NameExist
+        mnuDesc.Visible = Not L_SchmMode And Not L_VariMode And L_NameExist
         mnuAccessories.Visible = L_Edit
         mnuOptions.Visible = L_Edit
         mnuSolver.Visible = Not L_VariMode And L_NameExist

@@ -198,8 +198,8 @@ Partial Public Class frmFchC
         'Calculate Combustion Heats
 
         Dim dblRes As Double = 0
-        Dim dblPcsFact As Double
-        Dim dblVolMol As Double
+        Dim dblCHeatLower As Double
+        Dim dblCHeatHigher As Double
         Dim intRec As Integer
         Dim blnYesNo As Boolean
         Dim strQ As String
@@ -245,17 +245,17 @@ Partial Public Class frmFchC
         strQ = str_UM
         ' The text of Text1(0) is the key for the lookup. When nothing is found, both boxes are
         ' cleared.
-        blnOK = M43_Burn.IsTableCHeatCalc(strQ, dblRes, dblPcsFact, dblVolMol, intRec)
+        blnOK = M43_Burn.IsTableCHeatCalc(strQ, dblRes, dblCHeatLower, dblCHeatHigher, intRec)
         If blnOK = True Then 'We have to calc
             ' Both results are divided by 1000 and rounded to one decimal. For example, 50123
             ' becomes "50.1", and Str adds a leading space for positive values.
-            dblPcsFact = dblPcsFact / 1000
-            strA51 = Str(M05_Common.RoundAdv(dblPcsFact, 1))
+            dblCHeatLower = dblCHeatLower / 1000
+            strA51 = Str(M05_Common.RoundAdv(dblCHeatLower, 1))
             TextA51.Text = strA51
             TextA51.Select()
 
-            dblVolMol = dblVolMol / 1000
-            strB51 = Str(M05_Common.RoundAdv(dblVolMol, 1))
+            dblCHeatHigher = dblCHeatHigher / 1000
+            strB51 = Str(M05_Common.RoundAdv(dblCHeatHigher, 1))
             TextB51.Text = strB51
             TextB51.Select()
         Else

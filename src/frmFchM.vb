@@ -1626,9 +1626,9 @@ CloseDB: myConnect.Close() : myConnect.Dispose() : myConnect = Nothing
             Exit Sub
         End If
         '
-        Dim dblXMasF, dblQsMasF As Double : Dim strMsg, strTitle As String
+        Dim dblCHeatLower, dblCHeatHigher As Double : Dim strMsg, strTitle As String
         Dim counter As Integer
-        ok = AreMixCHeatsCalc(L_Array2, dblXMasF, dblQsMasF, counter)
+        ok = AreMixCHeatsCalc(L_Array2, dblCHeatLower, dblCHeatHigher, counter)
         If Not ok Then
             strMsg = "Combustion heat can't be calculated !"
             ErrBeep()
@@ -1637,14 +1637,14 @@ CloseDB: myConnect.Close() : myConnect.Dispose() : myConnect = Nothing
         End If
         ' Both results are scaled by 1/1000 before display. Example: 12000 and 45000 give 12.0 and
         ' 45.0, and the difference shown is 33.0.
-        dblXMasF = dblXMasF / 1000
-        dblQsMasF = dblQsMasF / 1000
-        Dim dblDHCombCoal As Double = dblQsMasF - dblXMasF
-        Dim strVsoCoal As String = Str(RoundAdv(dblXMasF, 1))
-        Dim strHsoCoal As String = Str(RoundAdv(dblQsMasF, 1))
+        dblCHeatLower = dblCHeatLower / 1000
+        dblCHeatHigher = dblCHeatHigher / 1000
+        Dim dblDHCombCoal As Double = dblCHeatHigher - dblCHeatLower
+        Dim strVsoCoal As String = Str(RoundAdv(dblCHeatLower, 1))
+        Dim strHsoCoal As String = Str(RoundAdv(dblCHeatHigher, 1))
         Dim strQsoCoal As String = Str(RoundAdv(dblDHCombCoal, 1))
         ' The message appears only when the first result is non-zero.
-        If IsNonZero(dblXMasF) Then
+        If IsNonZero(dblCHeatLower) Then
             strTitle = Msg(1849) & ":  '" & Text1(1).Text & "'"
             strMsg = Msg(1869) & ": " & strHsoCoal & " " & Msg(1855) & vbCrLf
             strMsg = strMsg & Msg(1989) & ": " & strVsoCoal & " " & Msg(1855) & vbCrLf & vbCrLf

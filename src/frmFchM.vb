@@ -1627,8 +1627,8 @@ CloseDB: myConnect.Close() : myConnect.Dispose() : myConnect = Nothing
         End If
         '
         Dim dblCHeatLower, dblCHeatHigher As Double : Dim strMsg, strTitle As String
-        Dim counter As Integer
-        ok = AreMixCHeatsCalc(L_Array2, dblCHeatLower, dblCHeatHigher, counter)
+        Dim ErrNum As Integer
+        ok = AreMixCHeatsCalc(L_Array2, dblCHeatLower, dblCHeatHigher, ErrNum)
         If Not ok Then
             strMsg = "Combustion heat can't be calculated !"
             ErrBeep()

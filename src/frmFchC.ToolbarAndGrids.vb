@@ -781,22 +781,22 @@ Err_:
         Dim s52 As String
 
         Dim calcF, dHeat As Double
-        Dim state As Integer
+        Dim ErrNum As Integer
         Dim strH As String
 
         Dim mw As Double
 
         Dim s41 As String = Trim(TextA51.Text)
 
-        Dim fT As Double
-        If Not IsAppDbl(s41, fT) Then
+        Dim CHeat As Double
+        If Not IsAppDbl(s41, CHeat) Then
             ErrBeep()
             Exit Sub
         End If
 
         ' The entered value is scaled by 1000 before the calculation and the result is divided by
         ' 1000 afterwards. Example: 12.5 becomes 12500.
-        fT *= 1000
+        CHeat *= 1000
         Dim IdOK As String = Text1(0).Text
 
         Dim compType As Integer
@@ -811,9 +811,9 @@ Err_:
         End If
 
         ' This is the only difference from CommandB52_Click, which passes False here.
-        Dim solidGas As Boolean = IsTableFHeatCalc(mw, IdOK, True, fT, calcF, state)
+        Dim FHeatOK As Boolean = IsTableFHeatCalc(mw, IdOK, True, CHeat, calcF, ErrNum)
 
-        If solidGas Then
+        If FHeatOK Then
 
             calcF /= 1000
 

@@ -854,20 +854,20 @@ Err_:
         Dim s52 As String
 
         Dim calcF, dHeat As Double
-        Dim state As Integer
+        Dim ErrNum As Integer
         Dim strH As String
 
         Dim mw As Double
 
         Dim s41 As String = Trim(TextB51.Text)
 
-        Dim fT As Double
-        If Not IsAppDbl(s41, fT) Then
+        Dim CHeat As Double
+        If Not IsAppDbl(s41, CHeat) Then
             ErrBeep()
             Exit Sub
         End If
 
-        fT *= 1000
+        CHeat *= 1000
         Dim IdOK As String = Text1(0).Text
 
         Dim compType As Integer
@@ -881,9 +881,9 @@ Err_:
         End If
 
         ' This is the same as CommandA52_Click except that the third argument is False.
-        Dim solidGas As Boolean = IsTableFHeatCalc(mw, IdOK, False, fT, calcF, state)
+        Dim FHeatOK As Boolean = IsTableFHeatCalc(mw, IdOK, False, CHeat, calcF, ErrNum)
 
-        If solidGas Then
+        If FHeatOK Then
 
             calcF /= 1000
 

@@ -199,7 +199,7 @@ Partial Public Class frmGUI
 
 #Region " Solver "
 	Private Sub Solver_Click(Index As Integer)
-		Dim Iter1 As Integer
+		Dim LogSize As Integer
 		Dim Txt1 As String = "", Txt2 As String = ""
 		Dim PrevForm As Form
 		Dim BDT0 As New TypeBDT        'initialization
@@ -274,7 +274,7 @@ Partial Public Class frmGUI
 				End If
 				StartError(RF.LOG, True, "")
 				If ZM.TrackComp > 0 Or pctDesc1.Visible Then pctDesc1.Visible = False : ZM.TrackComp = 0
-				SingleRun(Iter1)
+				SingleRun(LogSize)
 				WorkMode.OMode = 0
 				If WorkMode.wMode <> 6 Then WorkMode.wMode = 0
 				SetMenuSolver()
@@ -282,8 +282,8 @@ Partial Public Class frmGUI
 				If FilePresent(RF.LOG) Then
 					RetrieveNonmeasVars(RF.LOG, Nothing, 0)
 					' The log is shown, and copied to the warnings file if that file is missing,
-					' only when its size exceeds Iter1.
-					If Iter1 < My.Computer.FileSystem.GetFileInfo(RF.LOG).Length Then
+					' only when its size exceeds LogSize.
+					If LogSize < My.Computer.FileSystem.GetFileInfo(RF.LOG).Length Then
 						BrowseText(RF.LOG)
 						If Not FilePresent(RF.Wrn) Then
 							If Not IsFileCopied(RF.LOG, RF.Wrn, "") Then

@@ -176,7 +176,7 @@ Public Class frmHistTp
 
         If Not Task_Open(Me) Then Exit Sub
 
-        Dim nRow2 As Integer = 1
+        Dim MaxLen0 As Integer = 1
         Dim Ndel As Integer = 0
         Dim nRows As Integer = L_Task.GetUpperBound(1)
         Dim ActBDT As String
@@ -193,7 +193,7 @@ Public Class frmHistTp
                 ' case), its row is selected and nothing is run.
                 If ActBDT.ToUpper = ActBDT2.ToUpper Then
                     For nCmb = 0 To cboTask.Items.Count - 1
-                        Dim ActItm As String = ObnovNazevUlohy(cboTask, nCmb, nRow2)
+                        Dim ActItm As String = ObnovNazevUlohy(cboTask, nCmb, MaxLen0)
 
                         If ActItm <> "" AndAlso ActBDT.ToUpper = ActItm.ToUpper Then
                             IgnoreClick = True
@@ -206,7 +206,7 @@ Public Class frmHistTp
             Next
         End If
 
-        ProcessNewModel(nRow2)
+        ProcessNewModel(MaxLen0)
 
     End Sub
 

@@ -31,7 +31,7 @@ Public Class frmList
         'Uses: GetFontObj, CursorWait2Current, CreateColumns, ProvideGridRows, 
         'FillGridRows, FillGridCount, DescForm, ScreenResolution
         Dim Hi As Integer, Wi As Integer, HiNew As Integer
-        Dim VarCount As Integer, RowHi As Integer
+        Dim nHidden As Integer, RowHi As Integer
 
         Try
 
@@ -72,8 +72,8 @@ Public Class frmList
             cmdDelete.Enabled = cmdAdd.Enabled
 
             DescForm()
-            VarCount = 0
-            FillGridCount(VarCount)
+            nHidden = 0
+            FillGridCount(nHidden)
 
             ScreenResolution(Wi, Hi)
 

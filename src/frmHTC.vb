@@ -98,9 +98,9 @@ L0:
 
         Dim s1 As String = BDT.U.Flow
         Dim s2 As String = "/"
-        Dim iChar As String = ""
+        Dim sLeft As String = ""
         Dim s3 As String
-        LineSplitting(s1, s2, iChar, s3)
+        LineSplitting(s1, s2, sLeft, s3)
 
         ' Keeps the SelectedIndexChanged handlers from rebuilding the unit text while the lists
         ' are only partly set.

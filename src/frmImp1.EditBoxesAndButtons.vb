@@ -496,7 +496,7 @@ Partial Public Class frmImp1
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
         Dim iCol As Integer
-        Dim sVartp As String = ""
+        Dim sErrMsg As String = ""
         Dim sRefID As String = ""
         Dim sConcID As String = ""
 
@@ -551,19 +551,19 @@ Partial Public Class frmImp1
                     grdImp.Rows(r).Cells(iCol).Selected = True
                     grdImp.FirstDisplayedCell = grdImp.CurrentCell
 
-                    sVartp = GetValErrMess(iCol, sRefID)
-                    ShowError(sVartp, "")
+                    sErrMsg = GetValErrMess(iCol, sRefID)
+                    ShowError(sErrMsg, "")
                     grdImp.Focus()
                     Exit Sub
                 End If
 
-                If Not Check_TagName(PAR.VarTP, L_RatePos, iCol, sVartp) Then
+                If Not Check_TagName(PAR.VarTP, L_RatePos, iCol, sErrMsg) Then
                     SelectTabPage(i)
                     grdImp.Rows(r).Cells(iCol).Selected = True
                     grdImp.FirstDisplayedCell = grdImp.CurrentCell
 
-                    sVartp += GetTagErrMess(iCol, sRefID)
-                    ShowError(sVartp, "")
+                    sErrMsg += GetTagErrMess(iCol, sRefID)
+                    ShowError(sErrMsg, "")
                     grdImp.Focus()
                     Exit Sub
                 End If
@@ -601,13 +601,13 @@ Partial Public Class frmImp1
 
                             ' The message starts with the rate row's header and ID so the user can
                             ' tell which stream or node the concentration belongs to.
-                            sVartp = .Columns(0).HeaderText & " '" & sRefID & "':" & vbCrLf
-                            sVartp += GetCValErrMess(iCol, sConcID)
-                            ShowError(sVartp, "")
+                            sErrMsg = .Columns(0).HeaderText & " '" & sRefID & "':" & vbCrLf
+                            sErrMsg += GetCValErrMess(iCol, sConcID)
+                            ShowError(sErrMsg, "")
                             grdImpC.Focus()
                             Exit Sub
                         End If
-                        If Not CheckC_TagName(L_RatePos, L_ConcPos, iCol, sVartp) Then
+                        If Not CheckC_TagName(L_RatePos, L_ConcPos, iCol, sErrMsg) Then
                             L_RowIdx = v
                             SelectTabPage(i)
                             grdImp.Rows(v).Cells(iCol).Selected = True
@@ -615,8 +615,8 @@ Partial Public Class frmImp1
                             grdImpC.Rows(m).Cells(iCol).Selected = True
                             grdImpC.FirstDisplayedCell = grdImpC.CurrentCell
 
-                            sVartp += GetCTagErrMess(iCol, sRefID, sConcID)
-                            ShowError(sVartp, "")
+                            sErrMsg += GetCTagErrMess(iCol, sRefID, sConcID)
+                            ShowError(sErrMsg, "")
                             grdImpC.Focus()
                             Exit Sub
                         End If
@@ -640,33 +640,33 @@ Partial Public Class frmImp1
                     ' A negative index means the row is not a master variable, so none of the
                     ' three column rules below apply to it.
                     If Pos >= 0 Then
-                        sVartp = ""
+                        sErrMsg = ""
                         iCol = -1
                         If Rate2D(r, 9) <> "" Then
                             tabImp.SelectedIndex = i
-                            sVartp = .Columns(0).HeaderText & " '" & sRefID & "': " & Msg(1617, -1) & vbCrLf
-                            sVartp += Msg(1616, -1) & .Columns(9).HeaderText & "' !"
+                            sErrMsg = .Columns(0).HeaderText & " '" & sRefID & "': " & Msg(1617, -1) & vbCrLf
+                            sErrMsg += Msg(1616, -1) & .Columns(9).HeaderText & "' !"
                             iCol = 9
                         End If
                         If Rate2D(r, 7) = "" Then
                             tabImp.SelectedIndex = i
-                            sVartp = .Columns(0).HeaderText & " '" & sRefID & "': " & Msg(1617, -1) & vbCrLf
-                            sVartp += Msg(3, -1) & .Columns(7).HeaderText & "' !"
+                            sErrMsg = .Columns(0).HeaderText & " '" & sRefID & "': " & Msg(1617, -1) & vbCrLf
+                            sErrMsg += Msg(3, -1) & .Columns(7).HeaderText & "' !"
                             iCol = 7
                         End If
-                        ' The checks run in the order 9, 7, 5, and each one overwrites sVartp and
+                        ' The checks run in the order 9, 7, 5, and each one overwrites sErrMsg and
                         ' iCol, so when several fail only the last is reported: an empty Tags cell
                         ' wins over an empty VarID cell, which wins over a filled X cell.
                         If Rate2D(r, 5) = "" Then
                             tabImp.SelectedIndex = i
-                            sVartp = .Columns(0).HeaderText & " '" & sRefID & "': " & Msg(1617, -1) & vbCrLf
-                            sVartp += Msg(3, -1) & .Columns(5).HeaderText & "' !"
+                            sErrMsg = .Columns(0).HeaderText & " '" & sRefID & "': " & Msg(1617, -1) & vbCrLf
+                            sErrMsg += Msg(3, -1) & .Columns(5).HeaderText & "' !"
                             iCol = 5
                         End If
-                        If sVartp <> "" Then
+                        If sErrMsg <> "" Then
                             grdImp.Rows(r).Cells(iCol).Selected = True
                             grdImp.FirstDisplayedCell = grdImp.CurrentCell
-                            ShowError(sVartp, "")
+                            ShowError(sErrMsg, "")
                             grdImp.Focus()
                             Exit Sub
                         End If

@@ -508,13 +508,13 @@ Partial Public Class frmImp1
 
         L_Checking = True
 
-        Dim sLines() As String = {}
-        Dim sRuleID() As String = {}
-        Dim slhs() As String = {}
+        Dim sTagNm() As String = {}
+        Dim sMinVal() As String = {}
+        Dim sMasterTag() As String = {}
         Dim lst() As String = {}
 
-        MasterTagParams(sLines, sRuleID, slhs)
-        ListOfMasterVariables(slhs, lst)
+        MasterTagParams(sTagNm, sMinVal, sMasterTag)
+        ListOfMasterVariables(sMasterTag, lst)
 
         Dim bConcs As Boolean
 

@@ -990,12 +990,12 @@ Public Class frmImp
         ' validation causes.
         L_Checking = True
 
-        Dim ValTagAr(), ValUntAr(), TagTypeA(), KeyAr() As String
+        Dim ValTagAr(), ValMinAr(), MasterTagAr(), KeyAr() As String
         Dim KeySYM As String
         ' KeyAr receives the keys of variables used as master tags. Each key is compared against
         ' the "[SYM<pos>]" keys built below.
-        MasterTagParams(ValTagAr, ValUntAr, TagTypeA)
-        ListOfMasterVariables(TagTypeA, KeyAr)     '1 - TABLICA ("Tn", "Pn"...)
+        MasterTagParams(ValTagAr, ValMinAr, MasterTagAr)
+        ListOfMasterVariables(MasterTagAr, KeyAr)     '1 - TABLICA ("Tn", "Pn"...)
 
         ' Every tab is validated, not only the visible one. Rate2D is reloaded for each tab
         ' because the grids hold one tab at a time.

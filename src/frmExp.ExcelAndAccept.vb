@@ -358,7 +358,7 @@ Partial Public Class frmExp
     ''' in nEnS, or a failed IsEachDtbNameOK(0). SetCBase hides the control when the list is empty.
     ''' </summary>
     Public Sub FillCBase()
-        Dim pICases As New ArrayList()
+        Dim CBaseItems As New ArrayList()
         cboCbase.Items.Clear()
         cboCbase.Enabled = False
         If BDT.BalBas = 4 Then Return  '' currently no input of pseudoconcentration simulations
@@ -366,12 +366,12 @@ Partial Public Class frmExp
         If Not IsEachDtbNameOK(0) Then Return
         ' Position 0 is a blank entry with value "-1", and positions 1 and 2 carry values 0 and 1.
         ' GetTargetCBase returns the position, not the Value.
-        pICases.Add(New clsItemMembers("", "-1"))
-        pICases.Add(New clsItemMembers(GetConcUnitsDesc(0), 0.ToString))
-        pICases.Add(New clsItemMembers(GetConcUnitsDesc(1), 1.ToString))
+        CBaseItems.Add(New clsItemMembers("", "-1"))
+        CBaseItems.Add(New clsItemMembers(GetConcUnitsDesc(0), 0.ToString))
+        CBaseItems.Add(New clsItemMembers(GetConcUnitsDesc(1), 1.ToString))
         cboCbase.Enabled = True
         If cboCbase.Enabled Then
-            cboCbase.DataSource = pICases
+            cboCbase.DataSource = CBaseItems
             cboCbase.DisplayMember = "Text"
             cboCbase.ValueMember = "Value"
         End If

@@ -178,14 +178,14 @@ Partial Public Class frmGUI
 
     Public Sub PointerStrm(ByVal X As Single, ByVal Y As Single)
 
-        Dim NodeOK, InsideStop As Boolean
+        Dim NodeOK, InsideHit As Boolean
         Dim SP As Integer
         Dim XP, YP As Single
-        Dim LP As Boolean
+        Dim StrmHit As Boolean
 
         If Not WorkMode.wMode = 3 Then Exit Sub
-        LP = IsStrmHit(X, Y, SP)
-        If LP Then
+        StrmHit = IsStrmHit(X, Y, SP)
+        If StrmHit Then
             Select Case WorkMode.OMode
 
                 ' The end of this range moves with CFG.FractMax. Select Case takes the first
@@ -216,20 +216,20 @@ Partial Public Class frmGUI
 
             End Select
         Else
-            NodeOK = IsNodeHit(X, Y, L_SrcNode, InsideStop, XP, YP)
+            NodeOK = IsNodeHit(X, Y, L_SrcNode, InsideHit, XP, YP)
             Select Case WorkMode.OMode
 
                 Case 100 To 99 + CFG.FractMax
-                    If NodeOK And Not InsideStop Then CursorDefault2Current() Else CursorCross2Current()
+                    If NodeOK And Not InsideHit Then CursorDefault2Current() Else CursorCross2Current()
 
                 Case 300
                     ' The second If sits inside the Else. With no active stream the cursor is
                     ' always the default; otherwise it is the default over a node edge and a cross
                     ' elsewhere.
-                    If L_ActStrm = 0 Then CursorDefault2Current() Else If NodeOK And Not InsideStop Then CursorDefault2Current() Else CursorCross2Current()
+                    If L_ActStrm = 0 Then CursorDefault2Current() Else If NodeOK And Not InsideHit Then CursorDefault2Current() Else CursorCross2Current()
 
                 Case 400 To 399 + CFG.FractMax
-                    If NodeOK And Not InsideStop Then CursorDefault2Current() Else CursorCross2Current()
+                    If NodeOK And Not InsideHit Then CursorDefault2Current() Else CursorCross2Current()
 
                 Case 700
                     CursorDefault2Current()
@@ -252,9 +252,9 @@ Partial Public Class frmGUI
             End Select
 
         End If
-        ' InsideStop is set only in the branch that missed every stream, so a stream hit always
+        ' InsideHit is set only in the branch that missed every stream, so a stream hit always
         ' ends in a Refresh.
-        If InsideStop Then
+        If InsideHit Then
             ' The stream handle is drawn only when the cases above chose the cross cursor.
             If System.Windows.Forms.Cursor.Current = Cursors.Cross Then
                 DrawStrmHandle(XP, YP, L_SrcNode, True)

@@ -871,9 +871,9 @@ Public Class frmHistTp
         ' has any nEnS, HNode or Exch items.
         ConfSAR_rep = (BDT.C.n > 1)
 
-        Dim Imp As Boolean
-        Imp = (BDT.nEnS + BDT.HNode.n + BDT.Exch.n > 0)
-        SetAutoRunParams(BDT.Vari.ID, CInt(IIf(ConfSAR_rep, 1, 0)), CInt(IIf(Imp, 1, 0)))
+        Dim BilTep As Boolean
+        BilTep = (BDT.nEnS + BDT.HNode.n + BDT.Exch.n > 0)
+        SetAutoRunParams(BDT.Vari.ID, CInt(IIf(ConfSAR_rep, 1, 0)), CInt(IIf(BilTep, 1, 0)))
 
         Dim Capt As String
         Dim InitMess As String

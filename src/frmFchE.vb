@@ -179,7 +179,7 @@ errHandler:
     End Sub
     Private Sub cmdDelete_Click(sender As Object, e As EventArgs) Handles cmdDelete.Click
         ' 26.04.2021
-        Dim intDayUsed As Integer  ' element is user defined
+        Dim intUserDef As Integer  ' element is user defined
         Dim S2 As String
         Dim vbResp As MsgBoxResult
         '
@@ -188,8 +188,8 @@ errHandler:
         L_Name = Grid.Rows(L_RowIdx).Cells(1).Value.ToString
         S2 = Msg(1859, -1) & ":  '" & L_Name & "'"  ' "Element
         '
-        intDayUsed = GetElemUserDef(L_Counter)
-        If intDayUsed = 0 Then
+        intUserDef = GetElemUserDef(L_Counter)
+        If intUserDef = 0 Then
             ErrBeep()
             MsgBox(Msg(865, -1), vbExclamation, S2)  ' "Unable to delete selected record:
             '---------------------------------------------------------------------------

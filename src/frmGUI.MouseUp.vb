@@ -44,7 +44,7 @@ Partial Public Class frmGUI
     ' //==============================//
 
     Sub AreaMove()
-        Dim I As Integer, J As Integer, StrmNo As Integer, NodIdx As Integer, TotExch As Integer
+        Dim I As Integer, J As Integer, StrmNo As Integer, NodIdx As Integer, TotInS As Integer
         Dim iMax1 As Integer, iMax2 As Integer, iMax3 As Integer, ExchID As Integer, i_ID As Integer
         Dim dID As String
         Dim SegNo As Integer
@@ -75,8 +75,8 @@ Partial Public Class frmGUI
             NodIdx = NED.n(I)
             L_Dragged = NodIdx
 
-            TotExch = BDT.Node.nInS(NodIdx)
-            For J = 1 To TotExch
+            TotInS = BDT.Node.nInS(NodIdx)
+            For J = 1 To TotInS
 
                 StrmNo = BDT.Node.InS(NodIdx, J)
                 ExchID = System.Math.Abs(StrmNo)
@@ -122,8 +122,8 @@ Partial Public Class frmGUI
             NodIdx = NED.n(I)
             L_Dragged = NodIdx
 
-            TotExch = BDT.Node.nInS(NodIdx)
-            For J = 1 To TotExch
+            TotInS = BDT.Node.nInS(NodIdx)
+            For J = 1 To TotInS
 
                 StrmNo = BDT.Node.InS(NodIdx, J)
                 ExchID = System.Math.Abs(StrmNo)
@@ -209,7 +209,7 @@ ErrExit:
         Dim X1 As Single
         Dim Y1 As Single
         Dim X2 As Single
-        Dim Y2 As Single, TotExch As Integer
+        Dim Y2 As Single, TotInS As Integer
 
         iMax1 = UBound(NED.n)
         iMax2 = UBound(NED.E)
@@ -237,8 +237,8 @@ ErrExit:
             GUI.X2N(NodIdx) += nDx / ZM.FactX
             GUI.Y2N(NodIdx) += nDy / ZM.FactY
 
-            TotExch = BDT.Node.nInS(NodIdx)
-            For J = 1 To TotExch
+            TotInS = BDT.Node.nInS(NodIdx)
+            For J = 1 To TotInS
 
                 StrmNo = BDT.Node.InS(NodIdx, J)
                 ExchID = System.Math.Abs(StrmNo)

@@ -72,20 +72,20 @@ Partial Public Class frmGUI
         mnuTask24.Visible = False
     End Sub
 
-    Public Sub SetMenuSystem(Bool As Boolean)
-        mnuSystem0.Enabled = Bool
-        mnuSystem2.Enabled = Bool
-        mnuSystem3.Enabled = Bool And Not WorkMode.wMode = 7
-        mnuSystem4.Enabled = Bool And Not WorkMode.wMode = 7
-        mnuSystem5.Enabled = Bool And Not WorkMode.wMode = 7
-        mnuSystem7.Enabled = Bool
-        mnuSystem8.Enabled = Bool
+    Public Sub SetMenuSystem(NoInterrupt As Boolean)
+        mnuSystem0.Enabled = NoInterrupt
+        mnuSystem2.Enabled = NoInterrupt
+        mnuSystem3.Enabled = NoInterrupt And Not WorkMode.wMode = 7
+        mnuSystem4.Enabled = NoInterrupt And Not WorkMode.wMode = 7
+        mnuSystem5.Enabled = NoInterrupt And Not WorkMode.wMode = 7
+        mnuSystem7.Enabled = NoInterrupt
+        mnuSystem8.Enabled = NoInterrupt
         ' mnuSystem16 is built up over three lines, each ANDed onto the previous result. It needs
         ' streams, C entries, pctDesc1 hidden, wMode not 7 and a solved task.
-        mnuSystem16.Enabled = Bool And BDT.Strm.n > 0 And BDT.C.n > 0 And Not pctDesc1.Visible
+        mnuSystem16.Enabled = NoInterrupt And BDT.Strm.n > 0 And BDT.C.n > 0 And Not pctDesc1.Visible
         mnuSystem16.Enabled = mnuSystem16.Enabled And Not WorkMode.wMode = 7
         mnuSystem16.Enabled = mnuSystem16.Enabled And BDT.Solved
-        mnuSystem18.Enabled = Bool And Not WorkMode.wMode = 7
+        mnuSystem18.Enabled = NoInterrupt And Not WorkMode.wMode = 7
     End Sub
 
     Public Sub SetMenuNodes(ByVal blnFullMode As Boolean, blnProfVers As Boolean)

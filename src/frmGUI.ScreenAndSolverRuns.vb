@@ -77,8 +77,8 @@ Partial Public Class frmGUI
     End Function
 
     Public Sub ScreenBackground()
-        Dim Idx, Idy As Integer
-        Dim SupCont() As Byte = {}
+        Dim PicWPX, PicHPX As Integer
+        Dim PicBytes() As Byte = {}
         Dim i As DialogResult
 
         ' PAR.TabTag carries data both ways with frmImag. It goes in as the current image ID. An
@@ -93,13 +93,13 @@ Partial Public Class frmGUI
         Else
             GUI.ID = PAR.TabTag
 
-            Call ReadPicture(GUI.ID, "", Idx, Idy, SupCont)
+            Call ReadPicture(GUI.ID, "", PicWPX, PicHPX, PicBytes)
             ' A picture of one byte or less is only logged, and the layout still continues with
             ' it.
-            If SupCont.Length <= 1 Then Call SaveDebug("ScreenBackground: Invalid picture " & GUI.ID)
+            If PicBytes.Length <= 1 Then Call SaveDebug("ScreenBackground: Invalid picture " & GUI.ID)
 
             GUI.X1I = 0 : GUI.Y1I = 0
-            CalcImageSize(Idx, Idy, 800, 600)
+            CalcImageSize(PicWPX, PicHPX, 800, 600)
 
 
             ' WorkScreen returns False when MenuPres is already 4. Setting 1 here makes it always

@@ -98,13 +98,13 @@ Public Class frmHistTp
             ' Binding the DataSource raises SelectedIndexChanged. Without this flag, filling the
             ' list would start opening a model.
             IgnoreClick = True
-            Dim nRow As Integer = 1
+            Dim MaxLen0 As Integer = 1
             ' FillTaskCombo clears WRK.JustName, so the open task's name is put back after it.
             Dim JustName As String = WRK.JustName
-            FillTaskCombo(cboTask, L_Task, nRow)
+            FillTaskCombo(cboTask, L_Task, MaxLen0)
             WRK.JustName = JustName
             IgnoreClick = False
-            FillHeader(nRow, lblHeader)
+            FillHeader(MaxLen0, lblHeader)
 
             DescForm()
 

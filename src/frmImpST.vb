@@ -64,7 +64,7 @@ Public Class frmImpST
         Dim DstIdx2 As Integer
 
         Dim SavedBDT As TypeBDT = Nothing
-        Dim V_Prefs() As String = {}
+        Dim MisTagNm() As String = {}
 
         CursorWait2Current()
         ' BDT is saved before any update, so a failed update can put it back.
@@ -73,7 +73,7 @@ Public Class frmImpST
         ' UpdateImportParams, old source alone runs UpdateImportSource, and file alone runs
         ' UpdateImportTags. A return of zero means success.
         If txtOldSource.Text <> "" And txtFile.Text <> "" Then
-            ok = (UpdateImportParams(WRK.Path, WRK.JustName, txtOldSource.Text, txtNewSource.Text, L_BookPath, L_JustBook, cboSheet.Text, cboOldColumn.Text, cboNewColumn.Text, V_Prefs) = 0)
+            ok = (UpdateImportParams(WRK.Path, WRK.JustName, txtOldSource.Text, txtNewSource.Text, L_BookPath, L_JustBook, cboSheet.Text, cboOldColumn.Text, cboNewColumn.Text, MisTagNm) = 0)
         ElseIf txtOldSource.Text <> "" Then
 
             ok = (UpdateImportSource(WRK.Path, WRK.JustName, txtOldSource.Text, txtNewSource.Text) = 0)

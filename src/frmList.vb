@@ -978,7 +978,7 @@ Public Class frmList
         'Strings
         Dim ErrMsg As String
         Dim VarVal As String
-        Dim PressOK As Boolean
+        Dim RangeOK As Boolean
         Dim VarValDbl As Double
         Dim VarUnit As String
         Dim VarTyDesc As String
@@ -989,7 +989,7 @@ Public Class frmList
                 VarVal = L_Var2D(i, j)
                 ErrMsg = ""
                 Dim FormOK As Boolean = IsAppDbl(VarVal, VarValDbl)
-                PressOK = True
+                RangeOK = True
                 Dim VarVal2 As Double = VarValDbl
 
                 'This additional code describes exception for absolute values for temperature and pressure
@@ -1005,8 +1005,8 @@ Public Class frmList
                             ' A zero stream value with an import reference asks the user. Yes
                             ' accepts the whole grid at once and skips checking the remaining
                             ' rows.
-                            PressOK = IsNonZero(VarVal2)
-                            If PressOK = False AndAlso BDT.Strm.ImpRef(VarPos) <> "" Then
+                            RangeOK = IsNonZero(VarVal2)
+                            If RangeOK = False AndAlso BDT.Strm.ImpRef(VarPos) <> "" Then
                                 ErrMsg = VarTyDesc & vbCrLf
                                 ErrMsg = ErrMsg & Msg(952, True) & ": """ & BDT.Strm.ImpRef(VarPos) & """" & vbCrLf & vbCrLf
                                 ErrMsg = ErrMsg & grdVar.Columns(2).HeaderText & ": """ & L_Var2D(i, 2) & """" & vbCrLf
@@ -1030,18 +1030,18 @@ Public Class frmList
                             End If
                         Case "T"
                             VarVal2 = GetKelvin(BDT.U.Temp, VarValDbl, 0, 1)
-                            PressOK = VarVal2 >= 1
+                            RangeOK = VarVal2 >= 1
 
                         Case "P"
                             VarVal2 = GetPascal(BDT.U.Pres, VarValDbl, 0, 1)
-                            PressOK = VarVal2 >= 1
+                            RangeOK = VarVal2 >= 1
 
                         Case Else
-                            PressOK = IsNonZero(VarVal2)
+                            RangeOK = IsNonZero(VarVal2)
                     End Select
                 End If
 
-                If PressOK = False Then
+                If RangeOK = False Then
                     ' The value handed to GridValuesTaken is the converted one, in kelvin or
                     ' pascal for T and P, written with a period by Str.
                     VarVal = Str(VarVal2).Trim

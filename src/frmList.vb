@@ -425,10 +425,10 @@ Public Class frmList
         FrmNm = Task & " - " + Msg(2277, True)
         FrmTP = "Use"
 
-        ' DimNum = 5 here, so Heading1 and Width1 use indices 1..5.
+        ' DimNum = 5 here, so Heading1 and Formats1 use indices 1..5.
         DimNum = UBound(Titles) - 2     'Without "Show" and "Label"
         Dim Heading1(DimNum) As String
-        Dim Width1(DimNum) As String
+        Dim Formats1(DimNum) As String
         Heading1(1) = Titles(1)
         Heading1(2) = Titles(2)
         Heading1(3) = Msg(2277, True)
@@ -436,7 +436,7 @@ Public Class frmList
         Heading1(5) = Msg(1141, True)  'Valid
 
         For n = 1 To DimNum
-            Width1(n) = "@"
+            Formats1(n) = "@"
         Next
 
         Dim Arr(,) As String
@@ -446,7 +446,7 @@ Public Class frmList
 
         SaveExcelSheets(Me, New String() {FrmNm, Task}, New String() {FrmTP, VarsNm},
                         New String()() {Heading1, Titles},
-                        New String()() {Width1, Formats},
+                        New String()() {Formats1, Formats},
                         New String()(,) {Arr, G_Exc.Arr},
                         7)
 

@@ -661,12 +661,12 @@ Public Class frmFunc
         Dim SheetTags() As String
         Dim Data()(,) As String
         Dim ColsInfo()() As String
-        Dim HSize()() As String
+        Dim FormatsInfo()() As String
         Dim DArr(,) As String
         Dim SheetCount As Integer = 1
 
         ' SheetCount = 1 sizes the arrays as 0 To 1, which gives two sheets.
-        ReDim SheetName(SheetCount), SheetTags(SheetCount), Data(SheetCount), ColsInfo(SheetCount), HSize(SheetCount)
+        ReDim SheetName(SheetCount), SheetTags(SheetCount), Data(SheetCount), ColsInfo(SheetCount), FormatsInfo(SheetCount)
         For A = 0 To SheetCount
             Data(A) = Nothing
         Next
@@ -683,7 +683,7 @@ Public Class frmFunc
         Cols(4) = Msg(781)
         Cols(5) = Msg(1141)
         ColsInfo(0) = Cols
-        HSize(0) = Format
+        FormatsInfo(0) = Format
         Data(0) = GetUsedArray("F", L_Func)
 
         'second sheet - functions values
@@ -731,12 +731,12 @@ Public Class frmFunc
             Next C
         Next
 
-        ColsInfo(1) = Cols : HSize(1) = Format
+        ColsInfo(1) = Cols : FormatsInfo(1) = Format
         Data(1) = GetFuncArray(UBound(Format), DArr)
 
         PrepareExcelPath("PRINT")
 
-        SaveExcelSheets(Me, SheetName, SheetTags, ColsInfo, HSize, Data, 7)
+        SaveExcelSheets(Me, SheetName, SheetTags, ColsInfo, FormatsInfo, Data, 7)
     End Sub
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdFind.Click

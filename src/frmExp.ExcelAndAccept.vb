@@ -57,7 +57,7 @@ Partial Public Class frmExp
         Dim TargetTPiName As String, StmVariableType As String, tmpMatrix(,) As String
         Dim nRateCol As Integer, nRateRow As Integer, NumSub As Integer, TPx As Integer, ConcIdx As Integer
         Dim cExpNm() As String, cExpID() As String, cExpData()(,) As String
-        Dim Hdr()() As String, Msr()() As String
+        Dim Hdr()() As String, ColFormats()() As String
         Dim tmpRates(-1, -1) As String, tmpConc(-1, -1) As String, tmpFuncs(-1, -1) As String
         Dim tmpRateConc(-1, -1) As String, tmpConcExcl(-1, -1) As String, tmpConcFuncs(-1, -1) As String
         Dim R_VarTags() As String = {"", M11_DESC2.Msg(781, -1), M11_DESC2.Msg(121, -1),
@@ -89,14 +89,14 @@ Partial Public Class frmExp
                                        M11_DESC2.Msg(721, -1), M11_DESC2.Msg(2104, -1),
                                        M11_DESC2.Msg(2088, -1), M11_DESC2.Msg(2107, -1),
                                        M11_DESC2.Msg(124, -1) & "  " & "<" & M11_DESC2.Msg(50, -1) & ">"}
-        ' R_ColPos and the three tag arrays each have 18 entries with a blank at index 0, and they
+        ' R_ColFormats and the three tag arrays each have 18 entries with a blank at index 0, and they
         ' must stay the same length.
-        Dim R_ColPos() As String = {"", "@", "@", "", "", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@"}
+        Dim R_ColFormats() As String = {"", "@", "@", "", "", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@"}
         Dim allVarIdx As Integer = -1, SavRateBase As Boolean
         ' Every array starts with one slot. allVarIdx starts at -1 so the first sheet lands at
         ' index 0.
         ReDim cExpNm(0) : ReDim cExpID(0) : ReDim cExpData(0)
-        ReDim Hdr(0) : ReDim Msr(0)
+        ReDim Hdr(0) : ReDim ColFormats(0)
         ' MarkExcludedC rewrites chkExclVariableC and PAR.VarTP while sheets are built, so the
         ' checkbox states and the type are captured here and put back after saving.
         Dim varTPsave As String = PAR.VarTP, VarTPxClicked As Boolean
@@ -111,7 +111,7 @@ Partial Public Class frmExp
                 RetrieveRates(False, StmVariableType, PAR.VarIdx, tmpRateConc, tmpRates, SavRateBase)
                 MarkExcluded(StmVariableType, tmpRateConc)
                 RetrieveFuncs(StmVariableType, tmpRates, tmpFuncs)
-                CombineImpExp(R_ColPos, tmpRates, tmpRateConc, tmpFuncs)
+                CombineImpExp(R_ColFormats, tmpRates, tmpRateConc, tmpFuncs)
                 nRateRow = UBound(tmpRates, 1) : nRateCol = UBound(tmpRates, 2)
                 ' RE tabs get no rate sheet. Their only sheet is the concentration sheet below,
                 ' and only when SavRateBase is set.
@@ -121,12 +121,12 @@ Partial Public Class frmExp
                     ReDim Preserve cExpID(allVarIdx)
                     ReDim Preserve cExpData(allVarIdx)
                     ReDim Preserve Hdr(allVarIdx)
-                    ReDim Preserve Msr(allVarIdx)
+                    ReDim Preserve ColFormats(allVarIdx)
                     TargetTPiName = .TabPages(TPx).Text : CancelCode(TargetTPiName, "&")
                     cExpNm(allVarIdx) = strHeadCapt & ": " & TargetTPiName
                     cExpID(allVarIdx) = StmVariableType
                     Hdr(allVarIdx) = R_VarTags
-                    Msr(allVarIdx) = R_ColPos
+                    ColFormats(allVarIdx) = R_ColFormats
                     ReDim tmpMatrix(UBound(tmpRates, 2), UBound(tmpRates, 1))
                     For Target_TPi = 0 To nRateRow
                         For Target_TPk = 0 To nRateCol
@@ -169,7 +169,7 @@ Partial Public Class frmExp
                     ReDim Preserve cExpID(allVarIdx)
                     ReDim Preserve cExpData(allVarIdx)
                     ReDim Preserve Hdr(allVarIdx)
-                    ReDim Preserve Msr(allVarIdx)
+                    ReDim Preserve ColFormats(allVarIdx)
                     If StmVariableType = "S" Then
                         cExpNm(allVarIdx) = strHeadCapt & ": " & M11_DESC2.Msg(170, -1) & " " & M05_Common.GetTaskUnit("C", True)
                         cExpID(allVarIdx) = "C<S>"
@@ -179,7 +179,7 @@ Partial Public Class frmExp
                         cExpID(allVarIdx) = "R<N>"
                         Hdr(allVarIdx) = RE_VarTags
                     End If
-                    Msr(allVarIdx) = R_ColPos
+                    ColFormats(allVarIdx) = R_ColFormats
                     If StmVariableType = "S" Then
                         ' This row count is an upper bound of one spacer plus the sub rows for
                         ' each rate row. The matrix is trimmed to numRowsTot rows once all blocks
@@ -204,13 +204,13 @@ Partial Public Class frmExp
                             RetrieveConcs(False, StmVariableType, Target_TPx, tmpConcExcl, tmpConc)
                             MarkExcludedC("S", tmpConcExcl)
                             RetrieveFuncs("C", tmpConc, tmpConcFuncs)
-                            CombineImpExp(R_ColPos, tmpConc, tmpConcExcl, tmpConcFuncs)
+                            CombineImpExp(R_ColFormats, tmpConc, tmpConcExcl, tmpConcFuncs)
                         ElseIf StmVariableType = "RE" Then
                             Target_TPx = GetVarPos("N", tmpRates(Target_TPi, 0), "")
                             RetrieveConcs(False, StmVariableType, Target_TPx, tmpConcExcl, tmpConc)
                             MarkExcludedC(StmVariableType, tmpConcExcl)
                             RetrieveFuncs(StmVariableType, tmpConc, tmpConcFuncs)
-                            CombineImpExp(R_ColPos, tmpConc, tmpConcExcl, tmpConcFuncs)
+                            CombineImpExp(R_ColFormats, tmpConc, tmpConcExcl, tmpConcFuncs)
                         End If
                         nRateRow = UBound(tmpConc, 1) : nRateCol = UBound(tmpConc, 2)
                         For Target_TPk = 0 To nRateRow
@@ -268,7 +268,7 @@ Partial Public Class frmExp
         End With
         ' Sheets were collected in tab order, and swapping entries i and n-i reverses them. With 4
         ' sheets (n = 3, NumSub = 1) 0 and 3 swap, then 1 and 2. With 5 sheets the middle one
-        ' swaps with itself. Msr needs no swap because every entry is R_ColPos.
+        ' swaps with itself. ColFormats needs no swap because every entry is R_ColFormats.
         nRateCol = UBound(cExpNm)
         If nRateCol > 0 Then
             NumSub = nRateCol \ 2
@@ -280,7 +280,7 @@ Partial Public Class frmExp
             Next Target_TPi
         End If
         PrepareExcelPath("PRINT")
-        SaveExcelSheets(Nothing, cExpNm, cExpID, Hdr, Msr, cExpData, 7)
+        SaveExcelSheets(Nothing, cExpNm, cExpID, Hdr, ColFormats, cExpData, 7)
         ' PAR.VarTP is blanked while the checkboxes are restored and set back to its saved value
         ' last.
         PAR.VarTP = ""

@@ -347,7 +347,7 @@ Error_Handler:
     '
     Private Sub cmdExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExcel.Click
         Dim j As Integer : Dim KeyString, TitleString As String
-        Dim HelpStr() As String : Dim TypeStr() As String
+        Dim ColHeads() As String : Dim TypeStr() As String
         Dim intPart As Integer
         PrepareExcelPath("PRINT")
         ' WRK.JustName is cleared for the export and restored afterwards.
@@ -358,46 +358,46 @@ Error_Handler:
             Case 0
                 TitleString = lblTitle.Text
                 KeyString = Msg(1862, 0)
-                ReDim HelpStr(4)
+                ReDim ColHeads(4)
                 ReDim TypeStr(4)
                 ' "@" is Excel's text format, so names and CAS stay text; the MW column (4) is
                 ' left without it.
                 For j = 1 To UBound(TypeStr) - 1
                     TypeStr(j) = "@"
                 Next
-                HelpStr(1) = Label1(1).Text
-                HelpStr(2) = Label1(2).Text
-                HelpStr(3) = Label1(4).Text
-                HelpStr(4) = Label1(5).Text
+                ColHeads(1) = Label1(1).Text
+                ColHeads(2) = Label1(2).Text
+                ColHeads(3) = Label1(4).Text
+                ColHeads(4) = Label1(5).Text
                 G_Exc.Arr = GetItemArray(4, L_Array)
                 SaveExcelSheets(Me, New String() {TitleString}, New String() {KeyString}, _
-                              New String()() {HelpStr}, New String()() {TypeStr}, _
+                              New String()() {ColHeads}, New String()() {TypeStr}, _
                               New String()(,) {G_Exc.Arr}, 7)
             Case Else
                 TitleString = Msg(1862) & " - " & Msg(1863)
                 KeyString = Msg(1863, 0)
-                ReDim HelpStr(6)
+                ReDim ColHeads(6)
                 ReDim TypeStr(6)
                 For j = 1 To UBound(TypeStr)
                     Select Case j
                         Case 1
-                            HelpStr(j) = Msg(1849) : TypeStr(j) = "@"
+                            ColHeads(j) = Msg(1849) : TypeStr(j) = "@"
                         Case 2
-                            HelpStr(j) = Label1(2).Text : TypeStr(j) = "@"
+                            ColHeads(j) = Label1(2).Text : TypeStr(j) = "@"
                         Case 3
-                            HelpStr(j) = Label1(4).Text : TypeStr(j) = "@"
+                            ColHeads(j) = Label1(4).Text : TypeStr(j) = "@"
                         Case 4
                             ' MW and fraction columns get no format so they stay numeric.
-                            HelpStr(j) = Label1(5).Text : TypeStr(j) = ""
+                            ColHeads(j) = Label1(5).Text : TypeStr(j) = ""
                         Case 5
-                            HelpStr(j) = Msg(126) : TypeStr(j) = "@"
+                            ColHeads(j) = Msg(126) : TypeStr(j) = "@"
                         Case 6
-                            HelpStr(j) = Msg(1871) : TypeStr(j) = ""
+                            ColHeads(j) = Msg(1871) : TypeStr(j) = ""
                     End Select
                 Next
                 G_Exc.Arr = GetItemItem2Array(1)
                 SaveExcelSheets(Me, New String() {TitleString}, New String() {KeyString}, _
-                              New String()() {HelpStr}, New String()() {TypeStr}, _
+                              New String()() {ColHeads}, New String()() {TypeStr}, _
                               New String()(,) {G_Exc.Arr}, 7)
         End Select
         WRK.JustName = tmpSave

@@ -73,8 +73,8 @@ Partial Public Class frmWIQ3
         BDT_Old = CloneObj(BDT_Prev)
         BDT = CloneObj(BDT_Start)
 
-        Dim Solved As Boolean, MinValFavor As String
-        MinValFavor = "" : Solved = IsTaskOK(RF.LOG, MinValFavor, Me)
+        Dim Solved As Boolean, TaskMess As String
+        TaskMess = "" : Solved = IsTaskOK(RF.LOG, TaskMess, Me)
 
         If Not Solved Then
             CursorDefault2Current()

@@ -59,10 +59,10 @@ Public Class frmSimul
             tabImp.TabPages.RemoveAt(i)
         Next i
 
-        Dim ExportAnyRate As String = M56_Export.GetAnyForExport
+        Dim VarType As String = M56_Export.GetAnyForExport
         'tady chci vratit ANY tabpage 1. jako current
-        tabImp.TabPages(0).Name = ExportAnyRate
-        tabImp.TabPages(0).Text = ExportAnyRate
+        tabImp.TabPages(0).Name = VarType
+        tabImp.TabPages(0).Text = VarType
         Dim DefNode(,) As String
         ' DefNode defaults to one empty cell. The RE tab is added only when RNodes_CurrArray fills
         ' in a non-empty first entry.
@@ -73,14 +73,14 @@ Public Class frmSimul
             Call M05_Common.RNodes_CurrArray(DefNode, 1)
         End If
         With tabImp.TabPages
-            If BDT.T.n > 0 And ExportAnyRate <> "T" Then .Add("T", "T")
-            If BDT.P.n > 0 And ExportAnyRate <> "P" Then .Add("P", "P")
-            If BDT.X.n > 0 And ExportAnyRate <> "X" Then .Add("X", "X")
-            If BDT.Eps.n > 0 And ExportAnyRate <> "EPS" Then .Add("EPS", "EPS")
-            If BDT.A.n > 0 And ExportAnyRate <> "V" Then .Add("V", "V")
-            If DefNode(0, 0) <> "" And ExportAnyRate <> "RE" Then .Add("RE", "RE")
-            If BDT.Exch.n > 0 And ExportAnyRate <> "HTC" Then .Add("HTC", "HTC")
-            If BDT.Exch.n > 0 And ExportAnyRate <> "Q" Then .Add("Q", "Q")
+            If BDT.T.n > 0 And VarType <> "T" Then .Add("T", "T")
+            If BDT.P.n > 0 And VarType <> "P" Then .Add("P", "P")
+            If BDT.X.n > 0 And VarType <> "X" Then .Add("X", "X")
+            If BDT.Eps.n > 0 And VarType <> "EPS" Then .Add("EPS", "EPS")
+            If BDT.A.n > 0 And VarType <> "V" Then .Add("V", "V")
+            If DefNode(0, 0) <> "" And VarType <> "RE" Then .Add("RE", "RE")
+            If BDT.Exch.n > 0 And VarType <> "HTC" Then .Add("HTC", "HTC")
+            If BDT.Exch.n > 0 And VarType <> "Q" Then .Add("Q", "Q")
             .Add("QMIN", "QMIN")
         End With
         With tabImp

@@ -918,22 +918,22 @@ ErrorHandler:
     End Sub
     Sub ReportList(ByVal TheList As ListBox, ByVal ThePath As String, ByVal Pattern As String)
         Dim Ind As Integer, Ind2 As Integer, UB As Integer
-        Dim FebDate As Date, FebDateS As String, CurDateS As String
+        Dim RepDate As Date, LaterName As String, CurName As String
         Dim AllRep(0) As String
         ObsahDir(ThePath, Pattern, AllRep, 0)
         SortAndOrderVector(0, AllRep)
         TheList.Items.Clear()
         UB = UBound(AllRep)
         For Ind2 = 1 To UB
-            CurDateS = GetDecodedName(AllRep(Ind2), FebDate)
-            If Not IsNothing(FebDate) Then
-                GroupListAdd(TheList, CurDateS)
+            CurName = GetDecodedName(AllRep(Ind2), RepDate)
+            If Not IsNothing(RepDate) Then
+                GroupListAdd(TheList, CurName)
                 For Ind = Ind2 + 1 To UB
-                    FebDateS = GetDecodedName(AllRep(Ind), FebDate)
+                    LaterName = GetDecodedName(AllRep(Ind), RepDate)
                     ' Several dated files can share one report name. Later files that decode to
                     ' the same name, ignoring case, are blanked so each report name is offered
                     ' once.
-                    If Not IsNothing(FebDate) And UCase(CurDateS) = UCase(FebDateS) Then
+                    If Not IsNothing(RepDate) And UCase(CurName) = UCase(LaterName) Then
                         AllRep(Ind) = ""
                     End If
                 Next

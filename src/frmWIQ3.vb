@@ -912,7 +912,7 @@ Err_Exit:
     Function GetWhatifArray() As String(,)
         Dim ii As Integer, kk As Integer
         Dim Arr1 As String(,), Arr2 As String(,), mm As Integer, NSELS As Integer
-        Dim swMax As Double
+        Dim CellDbl As Double
         ReDim Arr1(-1, -1), Arr2(-1, -1) : ReadAllCols(ds1, Arr1) : ReadAllCols(ds2, Arr2)
         Dim WiqRow0 As Integer, RowX As Integer, NCOLS As Integer, WiqRow10 As Integer, RowIn As Integer
         ' out2D is indexed column first, then row. Worked example: with 10 input rows, 15 output
@@ -934,8 +934,8 @@ Err_Exit:
                     Else
                         ' Numeric cells are written through Double.ToString, which gives one
                         ' number format in the export; column 0 stays text.
-                        If IsAppDbl(Arr1(kk, ii), swMax) Then
-                            out2D(NCOLS, WiqRow0 + kk) = swMax.ToString()
+                        If IsAppDbl(Arr1(kk, ii), CellDbl) Then
+                            out2D(NCOLS, WiqRow0 + kk) = CellDbl.ToString()
                         Else
                             out2D(NCOLS, WiqRow0 + kk) = Arr1(kk, ii)
                         End If
@@ -956,8 +956,8 @@ Err_Exit:
                     If ii = 0 Then
                         out2D(NCOLS, WiqRow0 + kk) = Arr2(kk, ii)
                     Else
-                        If IsAppDbl(Arr2(kk, ii), swMax) Then
-                            out2D(NCOLS, WiqRow0 + kk) = swMax.ToString()
+                        If IsAppDbl(Arr2(kk, ii), CellDbl) Then
+                            out2D(NCOLS, WiqRow0 + kk) = CellDbl.ToString()
                         Else
                             out2D(NCOLS, WiqRow0 + kk) = Arr2(kk, ii)
                         End If

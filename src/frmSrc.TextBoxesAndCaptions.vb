@@ -41,14 +41,14 @@ Partial Public Class frmSrc
         Dim Q = 1
         AcceptBoxes(PAR.VarTP, Q)           ' Modify by reading boxes
 
-        Dim Unchanged As Boolean
-        If Not AreSourceColumnsOK(Q, StrMsg, Unchanged) Then
+        Dim SrcAccessible As Boolean
+        If Not AreSourceColumnsOK(Q, StrMsg, SrcAccessible) Then
             ' --- WARNING or ERROR TO HANDLE -----------------
             Dim Chapt As String = Msg(719, -1) & " " & Chr(34) & LitG0 & Chr(34) & ":"
-            ' A failed check has two outcomes. When Unchanged is False the user may accept the
+            ' A failed check has two outcomes. When SrcAccessible is False the user may accept the
             ' warning and the save continues. When it is True the result is treated as an error
             ' and the save is always abandoned. Both abandon paths restore src from SRC_Old.
-            If Not Unchanged Then
+            If Not SrcAccessible Then
                 StrMsg = StrMsg & vbCrLf & vbCrLf & Msg(162, -1)
                 If MsgBox(StrMsg, vbYesNo + vbQuestion, Chapt) <> vbYes Then
                     src = CloneObj(SRC_Old)

@@ -132,13 +132,13 @@ Public Class frmTE
     FillInput(4, L_Wetn)
     FillOutput(4, L_Wetn2)
 
-    Dim Amb As String = "<" & Msg(2271) & ">"
+    Dim Unknown As String = "<" & Msg(2271) & ">"
     IgnoreClick = True
     ' The "<...>" entry is always the last item and index 0 is the blank item. Tag keeps the
     ' confirmed index for restoring after a cancelled selection.
     For i = 2 To L_cboInput.Length - 1
-      L_cboInput(i).Items.Add(Amb)
-      L_cboOutput(i).Items.Add(Amb)
+      L_cboInput(i).Items.Add(Unknown)
+      L_cboOutput(i).Items.Add(Unknown)
       L_cboInput(i).SelectedIndex = 0
       L_cboOutput(i).SelectedIndex = 0
 

@@ -883,8 +883,8 @@ Public Class frmRep2
         Dim Clos0 As String
         Dim Name_ As String
         Dim SelName As String
-        Dim AllocBook As Integer
-        Dim AllocCalc As Integer
+        Dim BookIdx As Integer
+        Dim i As Integer
         Dim OneSelection As Boolean
         Dim SelSheetNr As Integer
         Dim PeriodBeg As Date
@@ -896,8 +896,8 @@ Public Class frmRep2
 
         ReDim MessLine(0)
         G_SeriousErr = False
-        If Not ItemSelected(lstBooks0, AllocBook, SelNr) Then Exit Sub
-        If Not ItemSelected(lstBooks0, AllocBook, SelNr) Then Exit Sub
+        If Not ItemSelected(lstBooks0, BookIdx, SelNr) Then Exit Sub
+        If Not ItemSelected(lstBooks0, BookIdx, SelNr) Then Exit Sub
 
         ' G_SelGroup is indexed by list position from 0, while G_GroupName and G_SelTemplates are
         ' filled from index 1. So book k goes to G_GroupName(k + 1).
@@ -909,30 +909,30 @@ Public Class frmRep2
 
         Select Case SelNr
             Case Is = 1 '--- new group
-                G_SelGroup(AllocBook) = True
-                G_GroupName(AllocBook + 1) = lstBooks0.Items(AllocBook).ToString
+                G_SelGroup(BookIdx) = True
+                G_GroupName(BookIdx + 1) = lstBooks0.Items(BookIdx).ToString
                 SelSheetNr = lstSheets0.SelectedIndices.Count
                 ' With one book and no sheet selected, every template sheet of the book is used.
                 ' Otherwise only the selected sheets are used, in ascending list order.
                 If SelSheetNr = 0 Then
                     ReDim Preserve G_SelTemplates(lstSheets0.Items.Count)
-                    For AllocCalc = 1 To lstSheets0.Items.Count
-                        G_SelTemplates(AllocCalc) = lstSheets0.Items(AllocCalc - 1).ToString
-                    Next 'AllocCalc
+                    For i = 1 To lstSheets0.Items.Count
+                        G_SelTemplates(i) = lstSheets0.Items(i - 1).ToString
+                    Next 'i
                 Else
                     ReDim Preserve G_SelTemplates(SelSheetNr)
-                    For AllocCalc = 1 To SelSheetNr
-                        L_ = lstSheets0.SelectedIndices(AllocCalc - 1)
-                        G_SelTemplates(AllocCalc) = lstSheets0.Items(L_).ToString
-                    Next 'AllocCalc
+                    For i = 1 To SelSheetNr
+                        L_ = lstSheets0.SelectedIndices(i - 1)
+                        G_SelTemplates(i) = lstSheets0.Items(L_).ToString
+                    Next 'i
                 End If
             ' With several books, only group flags and names are set, and G_SelTemplates keeps
             ' just index 0, so no sheet choice is passed on.
             Case Else '--- existing groups
-                For AllocCalc = 1 To SelNr
-                    AllocBook = lstBooks0.SelectedIndices(AllocCalc - 1)
-                    G_SelGroup(AllocBook) = True
-                    G_GroupName(AllocBook + 1) = lstBooks0.Items(AllocBook).ToString
+                For i = 1 To SelNr
+                    BookIdx = lstBooks0.SelectedIndices(i - 1)
+                    G_SelGroup(BookIdx) = True
+                    G_GroupName(BookIdx + 1) = lstBooks0.Items(BookIdx).ToString
                 Next
                 ReDim MessLine(0)
         End Select

@@ -230,7 +230,7 @@ Public Class frmStod
         Dim ErrMsg1 As String, ErrMsg2 As String
         Dim UsedID As String
         Dim IDPos1 As Integer
-        Dim LinNewExt As Integer
+        Dim OrigPos As Integer
 
         If DataOK() = False Then Exit Sub
 
@@ -266,20 +266,20 @@ Public Class frmStod
         End If
 
         ErrMsg1 = Msg(229, -1) & " " & Chr(34) & TE.ID(0) & Chr(34) & ":"
-        LinNewExt = GetVectorIdx(1, L_ID, BDT.UDE.ID)
+        OrigPos = GetVectorIdx(1, L_ID, BDT.UDE.ID)
 
         ' The new name and the original name exist at two different positions, so saving would
         ' overwrite another entry; the user must confirm.
-        If IDPos1 > 0 And LinNewExt > 0 And IDPos1 <> LinNewExt Then
+        If IDPos1 > 0 And OrigPos > 0 And IDPos1 <> OrigPos Then
             ErrMsg2 = Msg(233, -1) & vbCrLf
             ErrMsg2 = ErrMsg2 & Msg(892, -1)
         ElseIf TE.ID(0) = L_ID & "&" & TE.Ext(0) Or TE.ID(0) = L_ID Then
-            If LinNewExt > 0 Then
+            If OrigPos > 0 Then
                 Dim bModif As Boolean
                 bModif = (txtDesc.Text <> L_Desc)
                 ' The stored body is converted back with ConvertReferences(..., False) so it can
                 ' be compared with the formula just built; any difference asks for confirmation.
-                Dim mExpr As String = ConvertReferences(BDT.UDE.Body(LinNewExt), False)
+                Dim mExpr As String = ConvertReferences(BDT.UDE.Body(OrigPos), False)
                 bModif = bModif Or (UDE(0) <> mExpr)
                 If bModif Then
                     ErrMsg2 = Msg(811, -1)

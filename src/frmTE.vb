@@ -1036,34 +1036,33 @@ Public Class frmTE
     gr = GetGraphicsObject(Me)
 
     Dim nOff As Integer = 236
-    Dim NewY1() As Single = {256, 256, 342, 342}
-    Dim NewX1() As Single = {256, 342, 342, 256}
-    Dim NewX2() As Single = {106, 172, 230, 129}
-    Dim NewX3() As Single = {172, 190, 129, 142}
+    Dim X() As Single = {256, 256, 342, 342}
+    Dim X2() As Single = {256, 342, 342, 256}
+    Dim Y() As Single = {106, 172, 230, 129}
+    Dim Y2() As Single = {172, 190, 129, 142}
     Dim i As Integer
 
-    ' Despite the names, NewY1 and NewX1 hold x coordinates and NewX2 and NewX3 hold y
-    ' coordinates; the offset turns 256 into 20 and 342 into 106.
-    For i = 0 To NewY1.GetUpperBound(0)
-      NewY1(i) -= nOff
-      NewX1(i) -= nOff
+    ' The offset turns the x coordinates 256 into 20 and 342 into 106.
+    For i = 0 To X.GetUpperBound(0)
+      X(i) -= nOff
+      X2(i) -= nOff
     Next i
 
-    For i = 0 To NewY1.GetUpperBound(0)
-      DrawLine(NewY1(i), NewX2(i), NewX1(i), NewX3(i), DashStyle.Solid, 1, 0)
+    For i = 0 To X.GetUpperBound(0)
+      DrawLine(X(i), Y(i), X2(i), Y2(i), DashStyle.Solid, 1, 0)
     Next i
-    DrawLine(NewY1(0), NewX2(0), NewX1(0), NewX3(3), DashStyle.Solid, 2, 0)
-    DrawLine(NewY1(2), NewX3(1), NewX1(2), NewX2(2), DashStyle.Solid, 2, 0)
+    DrawLine(X(0), Y(0), X2(0), Y2(3), DashStyle.Solid, 2, 0)
+    DrawLine(X(2), Y2(1), X2(2), Y(2), DashStyle.Solid, 2, 0)
     ' The red arrow runs horizontally at y = (129 + 190) / 2 = 159.5 from x = 106 to 150, with its
     ' head drawn by the next two lines.
-    DrawLine(NewX1(2), (NewX2(3) + NewX3(1)) / 2, NewX1(2) + 44, (NewX2(3) + NewX3(1)) / 2, DashStyle.Solid, 2, RGB(255, 0, 0))
-    DrawLine(NewX1(2) + 38, (NewX2(3) + NewX3(1)) / 2 - 5, NewX1(2) + 44, (NewX2(3) + NewX3(1)) / 2, DashStyle.Solid, 2, RGB(255, 0, 0))
-    DrawLine(NewX1(2) + 38, (NewX2(3) + NewX3(1)) / 2 + 5, NewX1(2) + 44, (NewX2(3) + NewX3(1)) / 2, DashStyle.Solid, 2, RGB(255, 0, 0))
+    DrawLine(X2(2), (Y(3) + Y2(1)) / 2, X2(2) + 44, (Y(3) + Y2(1)) / 2, DashStyle.Solid, 2, RGB(255, 0, 0))
+    DrawLine(X2(2) + 38, (Y(3) + Y2(1)) / 2 - 5, X2(2) + 44, (Y(3) + Y2(1)) / 2, DashStyle.Solid, 2, RGB(255, 0, 0))
+    DrawLine(X2(2) + 38, (Y(3) + Y2(1)) / 2 + 5, X2(2) + 44, (Y(3) + Y2(1)) / 2, DashStyle.Solid, 2, RGB(255, 0, 0))
     ' These four short lines form the black arrowheads at both stream ends.
-    DrawLine(NewY1(0) - 5, NewX3(3) - 10, NewY1(0), NewX3(3), DashStyle.Solid, 2, 0)
-    DrawLine(NewY1(0) + 5, NewX3(3) - 10, NewY1(0), NewX3(3), DashStyle.Solid, 2, 0)
-    DrawLine(NewX1(2) - 5, NewX2(2) - 10, NewX1(2), NewX2(2), DashStyle.Solid, 2, 0)
-    DrawLine(NewX1(2) + 5, NewX2(2) - 10, NewX1(2), NewX2(2), DashStyle.Solid, 2, 0)
+    DrawLine(X(0) - 5, Y2(3) - 10, X(0), Y2(3), DashStyle.Solid, 2, 0)
+    DrawLine(X(0) + 5, Y2(3) - 10, X(0), Y2(3), DashStyle.Solid, 2, 0)
+    DrawLine(X2(2) - 5, Y(2) - 10, X2(2), Y(2), DashStyle.Solid, 2, 0)
+    DrawLine(X2(2) + 5, Y(2) - 10, X2(2), Y(2), DashStyle.Solid, 2, 0)
     gr.Dispose()
   End Sub
 

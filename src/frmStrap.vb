@@ -1505,17 +1505,17 @@ Function IsRecordOK(ByVal intPart As Integer) As Boolean
 
         Case Else
             With Grid.Rows(L_RowIdx)
-                Dim strYMIN, strYMAX, strDENS_YMIN, strDENS_YMAX As String
-                ' Despite the variable names, cells 5 and 6 are XMIN/XMAX and cells 7 and 8 are
-                ' YMIN/YMAX of the selected header row. X is checked against the first pair and Y
-                ' against the second. This needs a valid L_RowIdx.
-                strYMIN = PutDot(.Cells(5).Value.ToString)
-                strYMAX = PutDot(.Cells(6).Value.ToString)
-                strDENS_YMIN = PutDot(.Cells(7).Value.ToString)
-                strDENS_YMAX = PutDot(.Cells(8).Value.ToString)
+                Dim strXMIN, strXMAX, strYMIN, strYMAX As String
+                ' Cells 5 and 6 are XMIN/XMAX and cells 7 and 8 are YMIN/YMAX of the selected
+                ' header row. X is checked against the first pair and Y against the second. This
+                ' needs a valid L_RowIdx.
+                strXMIN = PutDot(.Cells(5).Value.ToString)
+                strXMAX = PutDot(.Cells(6).Value.ToString)
+                strYMIN = PutDot(.Cells(7).Value.ToString)
+                strYMAX = PutDot(.Cells(8).Value.ToString)
 
-                msgERR2 = GetBadNum_Txt(Text1, {9, 10}, {strYMIN, strDENS_YMIN},
-                                                {strYMAX, strDENS_YMAX}, blBAD2)
+                msgERR2 = GetBadNum_Txt(Text1, {9, 10}, {strXMIN, strYMIN},
+                                                {strXMAX, strYMAX}, blBAD2)
 
                 ' For tank tables only, the X/Y pair is checked again with the Y bounds replaced
                 ' by the stored YVAL values found for this table around the new X. A value must
@@ -1533,8 +1533,8 @@ Function IsRecordOK(ByVal intPart As Integer) As Boolean
                     '--- Evaluates the next row of current X value must be bigger then current X value
                     nextLine = GetNextVal(strKey, L_Table2, "YVAL", dblXVAL, False)
 
-                    msgERR2 = GetBadNum_Txt(Text1, {9, 10}, {strYMIN, prevLine},
-                                    {strYMAX, nextLine}, blBAD2)
+                    msgERR2 = GetBadNum_Txt(Text1, {9, 10}, {strXMIN, prevLine},
+                                    {strXMAX, nextLine}, blBAD2)
                 End If
             End With
     End Select

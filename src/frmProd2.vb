@@ -5,7 +5,7 @@ Public Class frmProd2
         On Error GoTo L0
         Call CursorWait2Current()
         Me.Font = GetFontObj(Me.Font, CFG.Charset, CFG.FName)
-        Dim Idx, Decimals As Integer
+        Dim Idx, FlowBas As Integer
         Dim Value, Value1, TVal As Double
         Dim Unit, Symbol As String
         Dim BDT_BEFORE As New TypeBDT
@@ -13,8 +13,8 @@ Public Class frmProd2
 
         Idx = PAR.VarIdx
         Symbol = GetStrmSymbol(Idx)
-        Decimals = BDT.FlowBas(Idx)
-        Unit = GetStreamUnit(Symbol, Decimals)
+        FlowBas = BDT.FlowBas(Idx)
+        Unit = GetStreamUnit(Symbol, FlowBas)
 
         Text111.Text = Round4(BDT.Strm.InV(Idx))
         If BDT.EnS(Idx) = 1 Then

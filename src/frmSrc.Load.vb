@@ -5,7 +5,7 @@ Partial Public Class frmSrc
     Inherits System.Windows.Forms.Form
 
     Private Sub frmSrc_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-Dim B As OleDbConnection, Q As String, F As Integer, NS As Boolean, V As Integer, SiSt As Integer, SoSt As Integer
+Dim B As OleDbConnection, Q As String, F As Integer, NS As Boolean, V As Integer, ColSize As Integer, BoxIdx As Integer
         Dim V_SRC() As String, L() As Integer, H_SRC() As String
 Dim k As Integer
         ' Any error jumps to Errl and skips every later step; the cursor is restored on both
@@ -50,9 +50,9 @@ Dim k As Integer
         V_SRC = {"VTAB", "TCOL", "DCOL", "VCOL", "UKCOL", "QCOL", "TTAB", "TCOLT", "UKCOLT", "UCOLT", "UTAB", "UKCOLU", "UCOLU", "QVAL"}
         K = UBound(V_SRC)
         For F = 0 To K
-            SiSt = GetColSize(B, "SOURCES", V_SRC(F))
-            SoSt = L(F)
-            If SiSt > 0 Then txtSource(SoSt).MaxLength = SiSt
+            ColSize = GetColSize(B, "SOURCES", V_SRC(F))
+            BoxIdx = L(F)
+            If ColSize > 0 Then txtSource(BoxIdx).MaxLength = ColSize
         Next
         B.Close()
         ' IgnoreClick stays True only while the defaults below are set.

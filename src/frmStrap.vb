@@ -412,7 +412,7 @@ End Sub
 
 
 Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Click
-    Dim strPATH, strSHEET As String
+    Dim strTITLE, strSHEET As String
     Dim idx, idx_uplim As Integer
     Dim strDESCR As String
 
@@ -425,16 +425,16 @@ Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Cl
         Case 0
             Select Case PAR.TabIdx
                 Case 0
-                    strPATH = Msg(1830)
+                    strTITLE = Msg(1830)
 
                 Case 1
-                    strPATH = Msg(1824)
+                    strTITLE = Msg(1824)
 
                 Case 2
-                    strPATH = Msg(1899)
+                    strTITLE = Msg(1899)
 
                 Case 3
-                    strPATH = Msg(1867)
+                    strTITLE = Msg(1867)
             End Select
 
             strSHEET = Msg(1811, 0)
@@ -457,7 +457,7 @@ Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Cl
 
             G_Exc.Arr = GetItemArray(9, L_Array)
 
-            SaveExcelSheets(Me, {strPATH}, {strSHEET},
+            SaveExcelSheets(Me, {strTITLE}, {strSHEET},
                             New String()() {hdrArr}, New String()() {fmtArr},
                             New String()(,) {G_Exc.Arr},
             7)
@@ -465,18 +465,18 @@ Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Cl
         Case Else
             Select Case PAR.TabIdx
                 Case 0
-                    strPATH = Msg(1830) & ": "
+                    strTITLE = Msg(1830) & ": "
 
                 Case 1
-                    strPATH = Msg(1824) & ": "
+                    strTITLE = Msg(1824) & ": "
 
                 Case 2
-                    strPATH = Msg(1829) & ": "
+                    strTITLE = Msg(1829) & ": "
 
                 Case 3
-                    strPATH = Msg(1867) & ": "
+                    strTITLE = Msg(1867) & ": "
             End Select
-            strPATH = strPATH & Label1(0).Text & " """ & Grid.Rows(L_RowIdx).Cells(0).Value.ToString & """ - " & Msg(1336)
+            strTITLE = strTITLE & Label1(0).Text & " """ & Grid.Rows(L_RowIdx).Cells(0).Value.ToString & """ - " & Msg(1336)
 
             strSHEET = Msg(1336, 0)
 
@@ -491,7 +491,7 @@ Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Cl
 
             G_Exc.Arr = GetItemArray(2, L_Array2)
 
-            SaveExcelSheets(Me, {strPATH}, {strSHEET},
+            SaveExcelSheets(Me, {strTITLE}, {strSHEET},
                             New String()() {hdrArr}, New String()() {fmtArr},
                             New String()(,) {G_Exc.Arr},
             7)

@@ -238,8 +238,8 @@ PROC_EXIT:
     Private Sub frmTrg_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If DialogResult = Windows.Forms.DialogResult.OK Then Exit Sub
         If IsTrgChanged(TRG_Old) Then
-            Dim strTitle As String = Msg(894) & vbCrLf & Msg(938)
-            Dim iRET = MsgBox(strTitle, MsgBoxStyle.YesNo Or _
+            Dim strMsg As String = Msg(894) & vbCrLf & Msg(938)
+            Dim iRET = MsgBox(strMsg, MsgBoxStyle.YesNo Or _
                                         MsgBoxStyle.Question, Text)
             ' Answering No keeps the form open, so the edits stay in TRG.
             If iRET = vbNo Then

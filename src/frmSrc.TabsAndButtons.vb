@@ -393,7 +393,7 @@ Partial Class frmSrc
         Dim strError As String
         Dim SourceIdx As Integer
         Dim strTitle As String
-        Dim blnColNamesOK As Boolean
+        Dim SrcAccessible As Boolean
 
         strError = ""
         SourceName = txtGrid0.Text
@@ -407,7 +407,7 @@ Partial Class frmSrc
 
             strTitle = Msg(719, -1) & " """ & SourceName & """:"
 
-            If Not AreSourceColumnsOK(1, strError, blnColNamesOK) Then
+            If Not AreSourceColumnsOK(1, strError, SrcAccessible) Then
                 ShowError(strError, strTitle)
             Else
                 strError = strError & vbCr & vbLf &
@@ -566,7 +566,7 @@ Partial Class frmSrc
         Dim arrSources(,) As String
         Dim SourceIdx As Integer
         Dim strTitle As String
-        Dim blnColNamesOK As Boolean
+        Dim SrcAccessible As Boolean
 
         strMessage = ""
         ReDim arrSources(-1, -1)
@@ -600,11 +600,11 @@ Partial Class frmSrc
         AcceptBoxes(PAR.VarTP, 1)
 
         SourceIdx = 0 + 1
-        If Not AreSourceColumnsOK(SourceIdx, strMessage, blnColNamesOK) Then
+        If Not AreSourceColumnsOK(SourceIdx, strMessage, SrcAccessible) Then
             strTitle = Msg(719, -1) & " """ & SourceName & """:"
-            ' If only the column names fail, the user may save anyway. Any other column error
-            ' aborts the save.
-            If Not blnColNamesOK Then
+            ' If the source cannot be reached, the user may save anyway. Columns missing from a
+            ' reachable source abort the save.
+            If Not SrcAccessible Then
                 strMessage = strMessage & vbCr & vbLf & vbCr & vbLf & _
                     Msg(162, -1)
                 If MsgBox(strMessage, vbQuestion + vbYesNo, strTitle) <> vbYes Then

@@ -23,7 +23,7 @@ Public Class frmStrap
     Dim L_Col(), L_Col2() As String
 
 Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-    Dim blnBAD As Boolean
+    Dim blnOK As Boolean
 
     Try
         CursorWait2Current()
@@ -38,7 +38,7 @@ Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         '---
 
         CloseStraps()
-        ProvideStraps(blnBAD)
+        ProvideStraps(blnOK)
 
         '--- Gets length of the text boxes
         Dim strSTRAPS As String = PathTo.Conf & "DSOURCES.ACCDB"
@@ -49,8 +49,8 @@ Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim idx, sz, col_uplim As Integer
         col_uplim = UBound(FldName)
         For idx = 0 To col_uplim
-            ' Column sizes are read only when ProvideStraps has set blnBAD.
-            If Not blnBAD Then Exit For
+            ' Column sizes are read only when ProvideStraps has set blnOK.
+            If Not blnOK Then Exit For
 
             sz = GetColSize(adoSTRAPS, "SOURCES", FldName(idx))
             If sz > 0 Then Text1(idx).MaxLength = sz

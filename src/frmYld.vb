@@ -682,8 +682,8 @@ ErrorHandler:
 
                 Dim SheetIdx As Integer = lstSheets1.SelectedIndex
                 Dim SheetName As String = lstSheets1.Items(SheetIdx).ToString
-                Dim MoreDays As Boolean
-                Dim WCD As Date = GetWinDate(SheetName, MoreDays)
+                Dim DateOK As Boolean
+                Dim WCD As Date = GetWinDate(SheetName, DateOK)
 
                 ' Report files are named book name + yyMMdd of the sheet date + extension, and
                 ' that name is rebuilt here to find the file.

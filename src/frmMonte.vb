@@ -208,13 +208,13 @@ Fin:
     ''' </summary>
     Function GetInitDate(ByVal Steps As Integer) As Date
         Dim dtStart As Date
-        Dim inv As Boolean
+        Dim DateOK As Boolean
         Dim ii As Integer
         '
         If BDT.BalTime2 <> "" Then
             ' Also rewrites BDT.BalTime1 as a side effect.
             BDT.BalTime1 = GetBalTime1(BDT.BalTime2)
-            dtStart = GetWinDateTime(BDT.BalTime1, inv)
+            dtStart = GetWinDateTime(BDT.BalTime1, DateOK)
         Else
             If BDT.BalStep = 1440 Then                                    'period is per day
                 dtStart = Today.AddDays(-1)

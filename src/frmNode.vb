@@ -2023,7 +2023,7 @@ Public Class frmNode
     Public Function IsHNodePropModelOK(HNodePos As Integer, ByRef Mess As String) As Boolean
 
         Dim HNodIdx As Integer
-        Dim MsgCapt As String = ""
+        Dim ErrMess As String = ""
         Dim BDT_Old As TypeBDT = Nothing
         Dim SLV_Old As TypeSLV = Nothing
 
@@ -2051,8 +2051,8 @@ Public Class frmNode
 
                 HNodIdx = BDT.HNode.Node(HNodePos)
 
-                If IsHNodeModelAvailable(HNodePos, "", MsgCapt, "") = False Then
-                    Mess = Msg(50) + " " + BDT.Node.ID(HNodIdx) + ": " + MsgCapt
+                If IsHNodeModelAvailable(HNodePos, "", ErrMess, "") = False Then
+                    Mess = Msg(50) + " " + BDT.Node.ID(HNodIdx) + ": " + ErrMess
                     IsHNodePropModelOK = False
                 End If
             End If

@@ -169,9 +169,9 @@ Error_Handler_Exit:
         '
     End Sub
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
-        Dim hco, lng_1, y As Integer
+        Dim SelIdx, lng_1, y As Integer
         Dim Warn, Capt, SQL As String
-        Dim Found, NotExist As Boolean
+        Dim Found, CountOK As Boolean
         Dim BDT1 As TypeBDT
         '
         y = List1.SelectedIndex
@@ -191,7 +191,7 @@ Error_Handler_Exit:
         '
         If IsHistOpen() Then
             SQL = GetHist2VariCountSQL(L_VariID)
-            lng_1 = Val(RetrieveStrValue(HDB.Ole, SQL, False, NotExist))
+            lng_1 = Val(RetrieveStrValue(HDB.Ole, SQL, False, CountOK))
             If lng_1 > 0 Then
                 Capt = GetTaskCapt(False, True) & " [" & Msg(2050, -1) & "]"
                 Warn = Msg(2051, -1) & " #" & L_VariID & ": " & Msg(1796, -1) & " " & Msg(2060, -1) & " " & lng_1 & " " & Msg(2061, -1)
@@ -217,10 +217,10 @@ Error_Handler_Exit:
             txtID.Text = ""
             txtHeader.Text = ""
             cboParam.SelectedIndex = -1
-            hco = List1.SelectedIndex
+            SelIdx = List1.SelectedIndex
             FillVariantsList()
-            If hco > List1.Items.Count - 1 Then hco = hco - 1
-            List1.SelectedIndex = hco
+            If SelIdx > List1.Items.Count - 1 Then SelIdx = SelIdx - 1
+            List1.SelectedIndex = SelIdx
             GUI_MessBar(GetTaskCapt(True, True), 9)
             '
             If Found Then

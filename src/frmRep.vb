@@ -933,15 +933,15 @@ Failed:
 
     Public Sub ListSheets(Index As Integer)
         Dim ni As Integer
-        Dim Key As Boolean
+        Dim IsSheet As Boolean
         ' Does nothing while lists are being filled in code.
         If IgnoreClick Then Exit Sub
         Select Case Index
             Case 0
                 If ItemSelected(L_lstBooks(0), ni, 0) Then
                     Dim BookPath As String = G_PathToXltAct & L_lstBooks(0).Items(ni).ToString & ".XLSX"
-                    SheetList(Me, L_lstSheets(0), BookPath, Msg(1947) & " ...", Key)
-                    If Key Then
+                    SheetList(Me, L_lstSheets(0), BookPath, Msg(1947) & " ...", IsSheet)
+                    If IsSheet Then
                         SetRepButtons()
                     Else
                         ReduceList(L_lstBooks(0))
@@ -953,7 +953,7 @@ Failed:
 
                     If ListAllRep Then
 
-                        SheetList(Me, L_lstSheets(1), BookPath, Msg(1947) & " ...", Key)
+                        SheetList(Me, L_lstSheets(1), BookPath, Msg(1947) & " ...", IsSheet)
 
                     Else
 
@@ -963,22 +963,22 @@ Failed:
 
                             BookPath = GetCodedName(Not ListAllRep, L_lstBooks(1).Text, G_PeriodEnd)
                             BookPath = G_PathToXlsAct & BookPath & ".XLSX"
-                            Key = (Dir(BookPath) <> "")
-                            If Key Then
+                            IsSheet = (Dir(BookPath) <> "")
+                            If IsSheet Then
                                 L_lstSheets(1).Items.Clear()
                                 L_lstSheets(1).Items.Add(GetAppDate(G_PeriodEnd))
                             End If
                             BookPath = G_PathToXlsAct & L_lstBooks(1).Text & ".XLSX"
 
                         Else
-                            CodeList(Me, L_lstSheets(1), G_PathToXlsAct, L_lstBooks(1).Text, ".XLSX", "", Key)
+                            CodeList(Me, L_lstSheets(1), G_PathToXlsAct, L_lstBooks(1).Text, ".XLSX", "", IsSheet)
                         End If
 
                     End If
 
-                    ' When nothing could be listed, Key stays False and ReduceList is applied to
+                    ' When nothing could be listed, IsSheet stays False and ReduceList is applied to
                     ' the book list.
-                    If Key Then
+                    If IsSheet Then
                         SetRepButtons()
                     Else
                         ReduceList(L_lstBooks(1))
@@ -988,8 +988,8 @@ Failed:
             Case 2
                 If ItemSelected(L_lstBooks(2), ni, 0) Then
                     Dim BookPath As String = G_PathToXltAct & L_lstBooks(2).Items(ni).ToString & ".XLSX"
-                    SheetList(Me, L_lstSheets(2), BookPath, Msg(1947) & " ...", Key)
-                    If Key Then
+                    SheetList(Me, L_lstSheets(2), BookPath, Msg(1947) & " ...", IsSheet)
+                    If IsSheet Then
                         SetRepButtons()
                     Else
                         ReduceList(L_lstBooks(2))

@@ -66,10 +66,10 @@ Public Class frmPinch
     Private Sub cmdStart_Click(sender As Object, e As EventArgs) Handles cmdStart.Click
         Dim ExNo2D(-1, -1) As String
         If chkE.Checked And chkN.Checked Then
-            Dim AllLinks As Boolean
+            Dim MergeOK As Boolean
             ' Merging works on a copy, so L_Exch2D stays unchanged for later runs.
             CopyMatr(L_Exch2D, ExNo2D)
-            ExNo2D = MergeMatrices(ExNo2D, L_HNode2D, AllLinks)
+            ExNo2D = MergeMatrices(ExNo2D, L_HNode2D, MergeOK)
         ElseIf chkE.Checked Then
             CopyMatr(L_Exch2D, ExNo2D)
         ElseIf chkN.Checked Then

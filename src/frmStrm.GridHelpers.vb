@@ -493,8 +493,8 @@ LOut:
     Sub CheckDtbNames(ByRef nMissing As Integer, ByRef nWrong As Integer,
             Optional ByRef Incorrect() As String = Nothing)
         Dim Pos As Integer
-        Dim XFirst(), XWrong(), XMissing() As Integer
-        Call M40_FCH.AnalyzeDtbName(XFirst, XWrong, XMissing)
+        Dim XOK(), XWrong(), XMissing() As Integer
+        Call M40_FCH.AnalyzeDtbName(XOK, XWrong, XMissing)
         ' XMissing and XWrong are read from index 1, and their upper bound is used as the count.
         nMissing = UBound(XMissing) : nWrong = UBound(XWrong)
         Incorrect = Nothing

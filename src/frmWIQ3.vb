@@ -804,16 +804,16 @@ Exit_Sub:
     End Sub
     Sub UpdateBaseTask(ByVal WiqSource As String, ByVal BegTime As Date, ByVal EndTime As Date, ByRef ValArr(,) As Object, ByRef TimeArr(,) As Object, ByRef BaseArr(,) As Object, ByRef ErrMess As String, ByRef Success As Boolean)
         Dim ErrCode As Integer, strText As String, QArr(-1) As Double
-        Dim I As Integer, nn As Integer, ii As Integer, jj As Integer, NewVal As Integer
+        Dim I As Integer, nn As Integer, ii As Integer, jj As Integer, RetCode As Integer
         TimeArr = Nothing : BaseArr = Nothing : ErrMess = ""
         If Not IsArrayOK(ValArr) Then Call TakeFromTask(ValArr, ErrMess, Success)
         Call CursorWait2Current()
 
-        NewVal = 0
+        RetCode = 0
         If L_ITagNm(0) <> "" Then
             Call FindTaskITags(L_ITagSrc, L_SrcList, L_ITagCount, True) : Call CommentTaskITags(WiqSource, L_SrcList, L_ITagCount)
             Call RetrieveTaskITags(ValArr, L_ISrcID, L_ITagNm, L_IUnit, L_IRowIdx, False, True)
-            NewVal = ReadNewValues(WiqSource, BegTime, EndTime, L_ITagNm, QArr, ErrMess)
+            RetCode = ReadNewValues(WiqSource, BegTime, EndTime, L_ITagNm, QArr, ErrMess)
 
             If ErrMess <> "" Then
                 ErrBeep() : MsgBox(ErrMess, MsgBoxStyle.Information, "UpdateBaseTask:")
@@ -825,7 +825,7 @@ Exit_Sub:
 
         ' Only return codes 0 and 5 from ReadNewValues are accepted; any other code is reported,
         ' and the new values are not applied.
-        If NewVal <> 0 And NewVal <> 5 Then
+        If RetCode <> 0 And RetCode <> 5 Then
             ErrMess = "Reading dtb values failed"
             ParentMessBar(ErrMess, 1) : ErrBeep()
             MsgBox(ErrMess, MsgBoxStyle.Information, "UpdateBaseTask:")
@@ -837,7 +837,7 @@ Exit_Sub:
         On Error GoTo Err_Exit
         strText = "Starting update"
 
-        If NewVal = 0 Or NewVal = 5 Then
+        If RetCode = 0 Or RetCode = 5 Then
             If L_ITagNm(0) <> "" Then
                 ParentMessBar(strText, 1) : ErrMess = "" : Dim iOut As Integer
                 nn = UBound(ValArr, 1) : iOut = 0
@@ -868,27 +868,27 @@ Exit_Sub:
 
         ' TimeArr keeps the measured values before the base case is solved. Restore later copies
         ' column 4 back from it.
-        Call CopyMatr(ValArr, TimeArr) : NewVal = PassTaskParams(ValArr, False)
+        Call CopyMatr(ValArr, TimeArr) : RetCode = PassTaskParams(ValArr, False)
 
-        If NewVal <> 0 Then
+        If RetCode <> 0 Then
             ErrMess = "Applying new values failed" : ErrBeep()
             MsgBox(ErrMess, MsgBoxStyle.Information, "UpdateBasetask:")
         End If
 
         Panels1.Text = "Solving model..." : Panels2.Text = "Base-case model..." : Panels3.Text = ""
         ParentMessBar(Panels1.Text, 1) : ParentMessBar(Panels2.Text, 2) : Call CursorWait2Current()
-        G_IterMess = "" : Timer1.Enabled = True : Timer1.Start() : NewVal = RunTaskModel()
+        G_IterMess = "" : Timer1.Enabled = True : Timer1.Start() : RetCode = RunTaskModel()
         Call CursorDefault2Current() : G_IterMess = "" : Timer1.Stop() : Timer1.Enabled = False
         Panels2.Text = " " : ParentMessBar(Panels2.Text, 2)
 
-        If NewVal = 0 Then
-            NewVal = ProvideParams(ValArr) : Call CopyMatr(ValArr, BaseArr)
+        If RetCode = 0 Then
+            RetCode = ProvideParams(ValArr) : Call CopyMatr(ValArr, BaseArr)
 
         Else
             If ErrMess = "" Then
-                ErrMess = ErrDescDLL(NewVal) : ErrBeep()
+                ErrMess = ErrDescDLL(RetCode) : ErrBeep()
             Else
-                ErrMess = ErrMess & Chr(13) & Chr(10) & ErrDescDLL(NewVal)
+                ErrMess = ErrMess & Chr(13) & Chr(10) & ErrDescDLL(RetCode)
             End If
         End If
 
@@ -899,7 +899,7 @@ Exit_Sub:
 
         ' Success needs both a solved model and no message collected on the way; a read warning
         ' alone makes it False.
-        Success = (NewVal = 0 And ErrMess = "")
+        Success = (RetCode = 0 And ErrMess = "")
 
 ' The label is also reached on normal completion; Err.Number is then 0 and nothing more happens.
 Err_Exit:

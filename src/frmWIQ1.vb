@@ -739,26 +739,26 @@ Bye:
             If Not IsDBNull(.EditedFormattedValue) Then If Not IsNothing(.EditedFormattedValue) Then strNewVal = .EditedFormattedValue.ToString
         End With
         Dim DblOldG As Double
-        Dim DblOldT As Double
+        Dim DblNewT As Double
         Dim blnOldG As Boolean = IsAppDbl(strTemp, DblOldG)      'CUR VAL
-        Dim blnOldT As Boolean = IsAppDbl(strNewVal, DblOldT)     'NEW VAL
+        Dim blnNewT As Boolean = IsAppDbl(strNewVal, DblNewT)     'NEW VAL
         '
-        If Not blnOldG And Not blnOldT Then Exit Sub
+        If Not blnOldG And Not blnNewT Then Exit Sub
         If blnOldG Then
-            If blnOldT Then
-                Dim m As Double = DblOldG - DblOldT
+            If blnNewT Then
+                Dim m As Double = DblOldG - DblNewT
                 ' An unchanged value is not written again.
                 If IsEQZero(m) Then Exit Sub
             End If
         End If
         '
         Dim DrTable As DataRow = ds1.Tables(0).Rows(DdbIndex)
-        If blnOldT Then
-            DblOldT = RoundOff(DblOldT, 4)
-            DrTable(5) = DblOldT
+        If blnNewT Then
+            DblNewT = RoundOff(DblNewT, 4)
+            DrTable(5) = DblNewT
             ' The rounded value also goes into OrigIn2D, so the next comparison starts from what
             ' is stored.
-            OrigIn2D(DdbIndex, 5) = DblOldT.ToString
+            OrigIn2D(DdbIndex, 5) = DblNewT.ToString
         Else    'Otherwise defaults to originals:
             DrTable(5) = System.DBNull.Value
         End If

@@ -1562,30 +1562,30 @@ End Function
 ''' here from the text boxes, which is the only place the callers get it.
 ''' </summary>
 Function IsRecordSame(ByVal intPart As Integer, ByRef NewVals() As String) As Boolean
-    Dim strOldVal, strNewVal As String
+    Dim strNewVal, strOldVal As String
     Dim blNew, blUPDATE As Boolean
 
-    strOldVal = "" : strNewVal = ""
+    strNewVal = "" : strOldVal = ""
     Select Case intPart
         Case 0
             blNew = IsRecordNew(0, blUPDATE)
             If blNew Then
-                strOldVal = GetFullString_Txt(Text1, 0, 8, NewVals, False)
-                If blUPDATE Then strNewVal = GetFullString_Rst(Grid, L_RowIdx, 0, 8, Nothing, False)
+                strNewVal = GetFullString_Txt(Text1, 0, 8, NewVals, False)
+                If blUPDATE Then strOldVal = GetFullString_Rst(Grid, L_RowIdx, 0, 8, Nothing, False)
             End If
 
         Case 1
             blNew = IsRecordNew(1, blUPDATE)
             If blNew Then
-                strOldVal = GetFullString_Txt(Text1, 9, 10, NewVals, False)
-                If blUPDATE Then strNewVal = GetFullString_Rst(Grid2, L_RowIdx2, 0, 1, Nothing, False)
+                strNewVal = GetFullString_Txt(Text1, 9, 10, NewVals, False)
+                If blUPDATE Then strOldVal = GetFullString_Rst(Grid2, L_RowIdx2, 0, 1, Nothing, False)
             End If
     End Select
 
-    If Trim(strOldVal) = "" And Trim(strNewVal) = "" Then
+    If Trim(strNewVal) = "" And Trim(strOldVal) = "" Then
         IsRecordSame = False : Exit Function
     Else
-        If UCase(strOldVal) = UCase(strNewVal) Then
+        If UCase(strNewVal) = UCase(strOldVal) Then
             IsRecordSame = True
         End If
     End If

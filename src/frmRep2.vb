@@ -219,14 +219,14 @@ Public Class frmRep2
     ''' </summary>
     Private Sub cmdOpening0_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdOpening0.Click
         Dim RecentBeg As Date
-        Dim Last2nd As Integer
+        Dim LastIdx As Integer
         Dim StdDefault As String
         Dim FormDefault0 As String
         Dim StepBal As Integer
 
         If IsArrayOK(DHCR.TM) Then
-            Last2nd = UBound(DHCR.TM)
-            RecentBeg = DHCR.TM(Last2nd)
+            LastIdx = UBound(DHCR.TM)
+            RecentBeg = DHCR.TM(LastIdx)
             If IsNothing(RecentBeg) Then RecentBeg = Now.Date
             RecentBeg = DateAdd("H", Val(BDT.DayHour1), RecentBeg)
             StdDefault = GetAppDateTimeShort(RecentBeg, False)
@@ -268,14 +268,14 @@ Public Class frmRep2
     ''' </summary>
     Private Sub cmdClosing0_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdClosing0.Click
         Dim RecentBeg As Date
-        Dim Last2nd As Integer
+        Dim LastIdx As Integer
         Dim StdDefault As String
         Dim FormDefault0 As String
         Dim StepBal As Integer
 
         If IsArrayOK(DHCR.TM) Then
-            Last2nd = UBound(DHCR.TM)
-            RecentBeg = DHCR.TM(Last2nd)
+            LastIdx = UBound(DHCR.TM)
+            RecentBeg = DHCR.TM(LastIdx)
             If IsNothing(RecentBeg) Then RecentBeg = Now.Date
             RecentBeg = DateAdd("H", Val(BDT.DayHour1), RecentBeg)
             RecentBeg = GetBegDtm(DateAdd("D", 1, RecentBeg))

@@ -952,8 +952,8 @@ L20:
         Dim sTxt As String
         Dim iTmp As Integer
         Dim jTmp As Integer
-        Dim PosStart As Integer
-        Dim PosEnd As Integer
+        Dim Pos2 As Integer
+        Dim Pos1 As Integer
 
         'definice VarID je ve ZH-syntaxi [Var<Rate>]
         'chci vezmout prvek s [X<Rate>]
@@ -974,10 +974,10 @@ L20:
                 Exit Sub
 
             Case "RE", "NR"
-                PosStart = CInt(Val(Mid(sTxt, PosDelim1 + 1)))
-                PosEnd = CInt(Val(sTxt.Substring(0, PosDelim1 - 1)))
-                Idx = PosEnd
-                Idx2 = PosStart
+                Pos2 = CInt(Val(Mid(sTxt, PosDelim1 + 1)))
+                Pos1 = CInt(Val(sTxt.Substring(0, PosDelim1 - 1)))
+                Idx = Pos1
+                Idx2 = Pos2
                 Exit Sub
 
             Case Else

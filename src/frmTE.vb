@@ -519,7 +519,7 @@ Public Class frmTE
     Select Case Index
       Case 0
         Dim Nd As Integer = BDT.HNode.Node(G_XNodePos)
-        Dim Nkn As Integer = G_XNodePos
+        Dim HNodePos As Integer = G_XNodePos
         Dim IStrmPos As Integer = GetIStrmPos(L_cboInput(0).Text, Nd)
 
         If IStrmPos <> 0 Then
@@ -530,10 +530,10 @@ Public Class frmTE
             Select Case i
               ' The function index is taken as an absolute value, so its sign does not affect the
               ' model lookup.
-              Case 1 : StrmVar = IHF.ID(Math.Abs(BDT.HNode.Func(Nkn, IStrmPos, 0)))
-              Case 2 : StrmVar = BDT.T.ID(BDT.HNode.Func(Nkn, IStrmPos, 1))
-              Case 3 : StrmVar = BDT.P.ID(BDT.HNode.Func(Nkn, IStrmPos, 2))
-              Case 4 : StrmVar = BDT.X.ID(BDT.HNode.Func(Nkn, IStrmPos, 3))
+              Case 1 : StrmVar = IHF.ID(Math.Abs(BDT.HNode.Func(HNodePos, IStrmPos, 0)))
+              Case 2 : StrmVar = BDT.T.ID(BDT.HNode.Func(HNodePos, IStrmPos, 1))
+              Case 3 : StrmVar = BDT.P.ID(BDT.HNode.Func(HNodePos, IStrmPos, 2))
+              Case 4 : StrmVar = BDT.X.ID(BDT.HNode.Func(HNodePos, IStrmPos, 3))
             End Select
             ' With no stored variable, Pos stays 0, which selects the blank first item.
             Pos = 0
@@ -604,7 +604,7 @@ Public Class frmTE
     Select Case Index
       Case 0
         Dim Nd As Integer = BDT.HNode.Node(G_XNodePos)
-        Dim Nkn As Integer = G_XNodePos
+        Dim HNodePos As Integer = G_XNodePos
         Dim IStrmPos As Integer = GetIStrmPos(L_cboOutput(0).Text, Nd)
 
         If IStrmPos <> 0 Then
@@ -613,10 +613,10 @@ Public Class frmTE
           For i As Integer = 1 To L_cboOutput.Length - 1
             StrmVar = ""
             Select Case i
-              Case 1 : StrmVar = IHF.ID(Math.Abs(BDT.HNode.Func(Nkn, IStrmPos, 0)))
-              Case 2 : StrmVar = BDT.T.ID(BDT.HNode.Func(Nkn, IStrmPos, 1))
-              Case 3 : StrmVar = BDT.P.ID(BDT.HNode.Func(Nkn, IStrmPos, 2))
-              Case 4 : StrmVar = BDT.X.ID(BDT.HNode.Func(Nkn, IStrmPos, 3))
+              Case 1 : StrmVar = IHF.ID(Math.Abs(BDT.HNode.Func(HNodePos, IStrmPos, 0)))
+              Case 2 : StrmVar = BDT.T.ID(BDT.HNode.Func(HNodePos, IStrmPos, 1))
+              Case 3 : StrmVar = BDT.P.ID(BDT.HNode.Func(HNodePos, IStrmPos, 2))
+              Case 4 : StrmVar = BDT.X.ID(BDT.HNode.Func(HNodePos, IStrmPos, 3))
             End Select
             Pos = 0
             If StrmVar <> "" Then

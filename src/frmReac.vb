@@ -722,7 +722,7 @@ Public Class frmReac
         Dim Cof As Double
         Dim fTest As Boolean
         Dim ModM As String, Tst As Double
-        Dim fbrp As Boolean
+        Dim EachDtbNameOK As Boolean
         Dim naerr As Integer
 
         ' Grid text is copied into L_Reac and BDT first, so the checks below see the names being
@@ -752,7 +752,7 @@ Public Class frmReac
             StoS = 0.0#
 
             naerr = 0
-            fbrp = IsEachDtbNameOK(naerr)
+            EachDtbNameOK = IsEachDtbNameOK(naerr)
 
             Cof = 0 : [StoP] = 0 : StoP2 = 0 : StoE2 = 0
             For j = 1 To M02_Declar.BDT.C.n
@@ -766,7 +766,7 @@ Public Class frmReac
                 If M02_Declar.BDT.BalBas = 0 Then
                     'WORKING IN MASS BASIS:
                     Cof = Cof
-                ElseIf M02_Declar.BDT.BalBas = 1 And fbrp Then
+                ElseIf M02_Declar.BDT.BalBas = 1 And EachDtbNameOK Then
                     'WORKING IN MOLE BASIS:
                     Cof = Cof * M02_Declar.BDT.C.MW(j)
                 End If
@@ -800,7 +800,7 @@ Public Class frmReac
                 ' division is defined.
                 Tst = Math.Abs([StoP]) / (StoP2 + Math.Abs(StoE2)) * 200
                 If Math.Abs(Tst) > 0.01 Then
-                    If fbrp Then
+                    If EachDtbNameOK Then
                         ErrMsg = Msg(2288)
                     Else
                         ErrMsg = ReplaceCode(Msg(2081), "&", "")
@@ -817,7 +817,7 @@ Public Class frmReac
             If M02_Declar.BDT.BalBas = 0 Then
                 'WORKING IN MASS BASIS:
                 fTest = fTest Or Math.Abs(Tst) > 0.01
-            ElseIf M02_Declar.BDT.BalBas = 1 And fbrp Then
+            ElseIf M02_Declar.BDT.BalBas = 1 And EachDtbNameOK Then
                 'WORKING IN MOLE BASIS:
                 fTest = fTest Or Math.Abs(Tst) > 0.01
             Else 'Fraction

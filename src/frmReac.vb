@@ -34,7 +34,7 @@ Public Class frmReac
 #Region "Initiates form, except when the number of layers is not OK..."
 
     Private Sub frmReac_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim fReadGas As Boolean, PosErr As Integer = 0
+        Dim EachDtbNameOK As Boolean, PosErr As Integer = 0
 
         Try
             M07_Common3.CursorWait2Current()
@@ -45,10 +45,10 @@ Public Class frmReac
             L_Activated = False
 
             'Retrieve the appropriate file names by default:
-            fReadGas = M40_FCH.IsEachDtbNameOK(0)
+            EachDtbNameOK = M40_FCH.IsEachDtbNameOK(0)
 
             'Are M.W.'s in memory???:
-            If fReadGas Then
+            If EachDtbNameOK Then
                 ' A zero first molecular weight is read as weights not loaded. They are fetched
                 ' only in mass or mole basis (BalBas 0 or 1).
                 If IsEQZero(M02_Declar.BDT.C.MW(1)) Then
@@ -61,7 +61,7 @@ Public Class frmReac
 
             ' The kmol to kg buttons exist only in mass basis, with databases found and weights
             ' provided without error.
-            L_Calc = fReadGas And M02_Declar.BDT.BalBas = 0
+            L_Calc = EachDtbNameOK And M02_Declar.BDT.BalBas = 0
             If L_Calc Then If PosErr <> 0 Then L_Calc = False
 
             L_LightBlueGreen = RGB(220, 255, 255)

@@ -12,7 +12,7 @@ Partial Public Class frmSelec
     '==============
     Private Sub frmSelec_Load(ByVal sender As Object, ByVal E As EventArgs) Handles MyBase.Load
         '==============
-        Dim blnNoSort As Boolean
+        Dim blnSort As Boolean
         Dim ListFont As System.Drawing.Font
         Dim FromPos As Integer, ToPos As Integer
         Dim IdxLong As Integer
@@ -22,9 +22,9 @@ Partial Public Class frmSelec
         '
         M02_Declar.FrmCanceled = True
         L_Resized = False
-        ' The value is passed to ApplyList as blnSort, so True here means the list is sorted by
-        ' the first column. A category that sets it to False keeps the order it was filled in.
-        blnNoSort = True
+        ' True makes ApplyList sort the list by the first column. A category that sets it to False
+        ' keeps the order it was filled in.
+        blnSort = True
         ' A one-row filler with tag "<...>" that the "~" categories and some unit lists append.
         ' The unit lists replace its description with Msg(1790).
         ReDim ArrCSTR(0, 1)
@@ -48,10 +48,10 @@ Partial Public Class frmSelec
         Select Case SEL.DstTP
             Case "TASKVAR"
                 TaskVars_TypeArray(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "STRAPVAR"
                 StrapVars_TypeArray(Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "C"
@@ -110,7 +110,7 @@ Partial Public Class frmSelec
 
             Case "S"
                 Strms_AllArray(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "S~"
                 Strms_AllArray(Arr2D)
                 ' Appended without a check, so the "~" lists always hold at least one row and
@@ -151,10 +151,10 @@ Partial Public Class frmSelec
 
             Case "BF"
                 ListOfBrineFluxes(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "WB"
                 WaterAndBrine(Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "T"
@@ -231,24 +231,24 @@ Partial Public Class frmSelec
                 FType_Array(Arr2D)
             Case "VTP"
                 VType_Array(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "VTP*"
                 VType_Array(Arr2D)
                 AppendRowsToMatrix(Arr2D, ArrCSTR)
-                blnNoSort = False
+                blnSort = False
             Case "SFT"
                 SFlowType_Array(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "LV"
                 ReDim Arr2D(1, 1)
                 Arr2D(0, 0) = "A"
                 Arr2D(0, 1) = Msg(1971)
                 Arr2D(1, 0) = "L"
                 Arr2D(1, 1) = Msg(1972)
-                blnNoSort = False
+                blnSort = False
             Case "TIV"
                 IType_Array(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "MFU", "MFU*", "REU"
 
 
@@ -259,7 +259,7 @@ Partial Public Class frmSelec
                 If SEL.DstTP.EndsWith("*") Then
                     AppendRowsToMatrix(Arr2D, ArrCSTR)
                 End If
-                blnNoSort = False
+                blnSort = False
             Case "MFU+MLFU", "MFU+MLFU*"
                 Units_Array2(SEL.DstTP.Substring(0, 1), 0, Arr2D)
 
@@ -273,30 +273,30 @@ Partial Public Class frmSelec
                 If SEL.DstTP.EndsWith("*") Then
                     AppendRowsToMatrix(Arr2D, ArrCSTR)
                 End If
-                blnNoSort = False
+                blnSort = False
             Case "HFU", "HFU*", "HFU~"
                 Units_Array2(SEL.DstTP.Substring(0, 1), 0, Arr2D)
                 If SEL.DstTP = "HFU*" Then AppendRowsToMatrix(Arr2D, ArrCSTR3)
                 If SEL.DstTP = "HFU~" Then AppendRowsToMatrix(Arr2D, ArrCSTR)
-                blnNoSort = False
+                blnSort = False
             Case "CU", "TU", "PU", "XU"
                 ' Passes the first letter of the code. For example, "CU" gives "C".
                 UnitsArray(SEL.DstTP.Substring(0, 1), Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "CU*", "TU*", "PU*", "XU*"
                 UnitsArray(SEL.DstTP.Substring(0, 1), Arr2D)
                 If SEL.DstTP.EndsWith("*") Then AppendRowsToMatrix(Arr2D, ArrCSTR)
-                blnNoSort = False
+                blnSort = False
             Case "VU", "DVU", "DU", "HU", "SEU", "HTCU", "LU"
                 ' Strips the trailing "U". For example, "DVU" gives "DV" and "HTCU" gives "HTC".
                 UnitsArray(SEL.DstTP.Substring(0, Len(SEL.DstTP) - 1), Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "VU*", "DVU*", "DU*", "HU*", "SEU*", "HTCU*", "LU*"
                 ' Strips the trailing "U*". For example, "VU*" gives "V".
                 UnitsArray(SEL.DstTP.Substring(0, Len(SEL.DstTP) - 2), Arr2D)
                 ArrCSTR(0, 1) = Msg(1790) '<Current Units>
                 AppendRowsToMatrix(Arr2D, ArrCSTR)
-                blnNoSort = False
+                blnSort = False
             Case "MU", "MU*", "MLU", "MLU*"
                 L_BalBasis = GetBalanceBasis(SEL.SelID)
                 Units_Array3(L_BalBasis, Arr2D)
@@ -304,7 +304,7 @@ Partial Public Class frmSelec
                     ArrCSTR(0, 1) = Msg(1790) '<Current Units>
                     AppendRowsToMatrix(Arr2D, ArrCSTR)
                 End If
-                blnNoSort = False
+                blnSort = False
             Case "VLU", "VLU*", "CTU", "CTU*"
                 ' Passes the first two letters of the code. For example, "CTU*" gives "CT".
                 UnitsArray(SEL.DstTP.Substring(0, 2), Arr2D)
@@ -312,7 +312,7 @@ Partial Public Class frmSelec
                     ArrCSTR(0, 1) = Msg(1790) '<Current Units>
                     AppendRowsToMatrix(Arr2D, ArrCSTR)
                 End If
-                blnNoSort = False
+                blnSort = False
             Case "AU", "AU*", "UU", "UU*"
                 ReDim Arr2D(0, 1)
                 Arr2D(0, 0) = "1"
@@ -321,37 +321,37 @@ Partial Public Class frmSelec
                     ArrCSTR(0, 1) = Msg(1790) '<Current Units>
                     AppendRowsToMatrix(Arr2D, ArrCSTR)
                 End If
-                blnNoSort = False
+                blnSort = False
             Case "QMINU"
                 ReDim Arr2D(0, 1)
                 Arr2D(0, 0) = "1"
                 Arr2D(0, 1) = Msg(1168) '"Gallons"
-                blnNoSort = False
+                blnSort = False
             Case "PM", "PM*"
                 FillModelArray(Arr2D)
                 If SEL.DstTP = "PM*" Then AppendRowsToMatrix(Arr2D, ArrCSTR3)
-                blnNoSort = False
+                blnSort = False
             Case "F4", "F4*"
                 FillModelArray4(Arr2D)
                 If SEL.DstTP = "F4*" Then AppendRowsToMatrix(Arr2D, ArrCSTR3)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "F-"
                 FillFuncArray(Arr2D)
             Case "F"
                 FillFuncArray2(Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "F+", "EM"
                 FillFuncArray3(Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "ASME"
                 FillFuncArray4(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "UE"
                 Univ_Array("UE", Arr2D)
             Case "UF"
@@ -362,51 +362,51 @@ Partial Public Class frmSelec
                 UF3_Array(Arr2D)
             Case "GE"
                 GErr_Array(Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "STRP"
                 FillStrapArray("TANK", Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "DENS"
                 FillStrapArray("DENS", Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "VISC"
                 FillStrapArray("VISC", Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "AUX"
                 FillStrapArray("AUX", Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "IMG"
                 FillImageArray("IMAG", Arr2D)
-                blnNoSort = False
+                blnSort = False
             Case "EP", "EP-", "PS", "PS-"
                 Solver_VarArray(Arr2D)
                 If SEL.DstTP.EndsWith("-") Then
                     ClearVirtAuxs(Arr2D)
                 End If
-                blnNoSort = False
+                blnSort = False
 
 
             Case "PSN"
                 Solver_VarArray2(ValTP.n, Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "PSM"
                 Solver_VarArray2(ValTP.M, Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "ET"
                 Targets_Array(Arr2D)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "ET*"
@@ -419,7 +419,7 @@ Partial Public Class frmSelec
                 Else
                     Arr2D = ArrCSTR3
                 End If
-                blnNoSort = False
+                blnSort = False
             Case "DS", "DS*"
                 Sources_List(Arr2D)
                 If SEL.DstTP.EndsWith("*") Then
@@ -439,13 +439,13 @@ Partial Public Class frmSelec
                 If SEL.DstTP.EndsWith("*") Then
                     AppendRowsToMatrix(Arr2D, ArrCSTR3)
                 End If
-                blnNoSort = False
+                blnSort = False
             Case "VARI"
                 VariantsArray(Arr2D)
                 ' ReDim Preserve may change only the last dimension, so the rows are kept and the
                 ' last column is dropped.
                 ReDim Preserve Arr2D(UBound(Arr2D, 1), UBound(Arr2D, 2) - 1)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "VARI0"
@@ -459,7 +459,7 @@ Partial Public Class frmSelec
                 VariantsArray(Arr2DCurr)
                 AppendRowsToMatrix(Arr2D, Arr2DCurr)
                 ReDim Preserve Arr2D(UBound(Arr2D, 1), UBound(Arr2D, 2) - 1)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "WIQ"
@@ -474,7 +474,7 @@ Partial Public Class frmSelec
                 For IdxLong = 0 To UBound(ArrStr)
                     Arr2D(IdxLong, 0) = ArrStr(IdxLong)
                 Next
-                blnNoSort = False
+                blnSort = False
             Case "SIM"
                 Dim ArrFilesExt(,) As String
 
@@ -495,7 +495,7 @@ Partial Public Class frmSelec
                 End If
                 ' Keeps only the tag and description columns of the four columns filled above.
                 ReDim Preserve Arr2D(UBound(Arr2D, 1), 1)
-                blnNoSort = False
+                blnSort = False
 
 
             Case "MUM"
@@ -506,7 +506,7 @@ Partial Public Class frmSelec
                 Arr2D(1, 1) = Msg(585)
                 Arr2D(2, 0) = "2"
                 Arr2D(2, 1) = Msg(586)
-                blnNoSort = False
+                blnSort = False
             Case "PRN"
                 PrinterArray(Arr2D)
             Case "SQL"
@@ -541,7 +541,7 @@ Partial Public Class frmSelec
                 ' Cleared only after the emptiness test, so the LV list still counts as filled.
                 Arr2D(0, 0) = ""
             End If
-            ApplyList(Arr2D, blnNoSort)
+            ApplyList(Arr2D, blnSort)
         Else
             lvwTag0.Visible = False
             ErrBeep()

@@ -297,12 +297,12 @@ L0:
         Dim iST As Integer
         Dim iSgn As Integer
         Dim iCol As Integer
-        Dim AddRows As Integer
+        Dim nRows As Integer
         Dim strID2 As String
 
-        AddRows = UBound(L_Grid) + 1
+        nRows = UBound(L_Grid) + 1
 
-        For IHNode = 1 To AddRows
+        For IHNode = 1 To nRows
             ' An empty first cell marks an empty node list.
             If Trim(L_Grid(0, 0)) = "" Then Exit For
 

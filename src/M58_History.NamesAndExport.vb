@@ -363,7 +363,7 @@ Partial Module M58_History
         Dim SavBDT As TypeBDT = New TypeBDT()
         Dim SavSLV As TypeSLV = New TypeSLV
         Dim AutoModeBak As Boolean
-        Dim GoodBefore As Integer
+        Dim SolveRes As Integer
         Dim SavAutoMode As Boolean
 
         ' BDT and SLV are restored at WrapUp. The preprocessing and solve below only serve to
@@ -413,10 +413,10 @@ Partial Module M58_History
             SLV.IterTwice = 0
             AutoModeBak = G_NoSaving
             G_NoSaving = True
-            GoodBefore = Solve(0)
+            SolveRes = Solve(0)
             G_NoSaving = AutoModeBak
             ' A nonzero result from Solve leaves the name list empty.
-            If GoodBefore <> 0 Then GoTo WrapUp
+            If SolveRes <> 0 Then GoTo WrapUp
             BDT.Solved = True
             BDT.BasicSI = True
             CloseStraps()  'Fix possible straps that have weak constraint now

@@ -75,9 +75,9 @@ Partial Module M58_History   'PROCS FROM HISTORY AND TABLES IN DATABASE:
    Function ProvideParams(ByRef ValArr As Object(,)) As Integer
       ProvideParams = 0
       'COLLECT NECESSARY PARAMETERS:
-      Dim SinBal As Integer = IIf(BDT.C.n > 1, 1, 0)
-      Dim SinTime As Integer = IIf(BDT.nEnS + BDT.HNode.n + BDT.Exch.n > 0, 1, 0)
-      SetAutoRunParams(BDT.Vari.ID, SinBal, SinTime)
+      Dim intBilSlo As Integer = IIf(BDT.C.n > 1, 1, 0)
+      Dim intBilTep As Integer = IIf(BDT.nEnS + BDT.HNode.n + BDT.Exch.n > 0, 1, 0)
+      SetAutoRunParams(BDT.Vari.ID, intBilSlo, intBilTep)
       ProvideParams = RetrieveTaskParams(ValArr)
    End Function
 

@@ -605,7 +605,7 @@ Err_Renamed:
         Dim TC As Double, TCin As Double, workflow As Double, ConnFlow As Double
         Dim allConc As Double, corFc As Double, corFl As Double
         Dim conTime1 As String, UnitFl As String, UnitConc As String
-        Dim stockDens As Double, closingFlow As Double, openingFlow As Double, closingConc As Double, openingConc As Double
+        Dim stockFact As Double, closingFlow As Double, openingFlow As Double, closingConc As Double, openingConc As Double
         Dim initState As Integer
         Dim OKfc As Boolean
 
@@ -650,7 +650,7 @@ Err_Renamed:
             fB = .FlowBas(StrmPos)
             uBc = ZM.TrackComp
 
-            stockDens = GetStockFact(BDT.BalTime1)
+            stockFact = GetStockFact(BDT.BalTime1)
 
             'CalcFlowCorrections - only final value to retrieve --- TC (and not openTC)
             CalcFlowCor(StrmPos, TC, OKfc, InputVals, True)
@@ -689,10 +689,10 @@ Err_Renamed:
             Else
                 'Concentration-based - Mass Balance of this Volume element is considered --- not data in basic stream
 
-                If IsGTZero(stockDens) Then
+                If IsGTZero(stockFact) Then
                     'gets conc of this stock element for specified Unit/FlowUnit and basis
                     conTime1 = .BalTime1
-                    ' Only reached when stockDens > 0. Otherwise CompFlow stays 0 and the result
+                    ' Only reached when stockFact > 0. Otherwise CompFlow stays 0 and the result
                     ' is False.
                     UnitFl = GetStreamUnit("M", fB, False)
                     workflow = GetKg(UnitFl, workflow, 0) * TC
@@ -712,8 +712,8 @@ Err_Renamed:
                     closingFlow = GetKg(UnitFl, closingFlow, 0) * TCin
                     'change unit to true composition
                     UnitFl = BaseUnit(tabMFlows)
-                    '... * stockdens = Kg ..... stockdens comes in 1 Unit for Flow Base
-                    openingFlow = RecalcToTaskUnits(tabMFlows, UnitFl, (workflow - closingFlow) / stockDens, 0)
+                    '... * stockFact = Kg ..... stockFact comes in 1 Unit for Flow Base
+                    openingFlow = RecalcToTaskUnits(tabMFlows, UnitFl, (workflow - closingFlow) / stockFact, 0)
 
                     '...closing conc
                     closingConc = GetVarValue("C", .MS(StrmPos), uBc, InputVals)
@@ -728,10 +728,10 @@ Err_Renamed:
                     CalcConcCor(StrmPos, uBc, corFc, corFl, OKfc, InputVals, True)
                     ' Accumulated component amount: workflow times the corrected closingConc,
                     ' minus closingFlow times the corrected openingConc. Like openingFlow, it is
-                    ' divided by stockDens below, so CompPerc compares like units.
+                    ' divided by stockFact below, so CompPerc compares like units.
                     ConnFlow = workflow * (closingConc * corFc + corFl) - closingFlow * (openingConc * corFc + corFl)
                     'change unit to true composition
-                    CompFlow = RecalcToTaskUnits(tabMFlows, UnitFl, ConnFlow / stockDens, 0)
+                    CompFlow = RecalcToTaskUnits(tabMFlows, UnitFl, ConnFlow / stockFact, 0)
                     ' An openingFlow of zero gives NaN or Infinity here, not an error.
                     CompPerc = CompFlow / openingFlow * 100
                 End If

@@ -91,9 +91,9 @@ Partial Module M58_History
                     End If
                     MSum1 += xx
 
-                    Dim Task = BDT.HNode.Func(HNodePos, INodePos, 1)
-                    Dim PresDrop = BDT.HNode.Func(HNodePos, INodePos, 2)
-                    Dim WetnDrop = BDT.HNode.Func(HNodePos, INodePos, 3)
+                    Dim TempPos = BDT.HNode.Func(HNodePos, INodePos, 1)
+                    Dim PresPos = BDT.HNode.Func(HNodePos, INodePos, 2)
+                    Dim WetnPos = BDT.HNode.Func(HNodePos, INodePos, 3)
 
                     Dim ValT As Integer, UseFix As Boolean
                     Dim VFlow As Double
@@ -102,17 +102,17 @@ Partial Module M58_History
 
                     ' Values are displayed in task units first, then converted to K, Pa and
                     ' fraction for the property calls.
-                    If Task > 0 Then
+                    If TempPos > 0 Then
                         In2d(i, 3) = Round(Temp)
                         Temp = GetKelvin(BDT.U.Temp, Temp, 0, 1)
                     End If
 
-                    If PresDrop > 0 Then
+                    If PresPos > 0 Then
                         In2d(i, 4) = Round(Pres)
                         Pres = GetPascal(BDT.U.Pres, Pres, 0, 1)
                     End If
 
-                    If WetnDrop > 0 Then
+                    If WetnPos > 0 Then
                         In2d(i, 5) = Round(Qual)
                         Qual = GetFraction(BDT.U.Wetn, Qual, 1)
                     End If
@@ -238,9 +238,9 @@ Partial Module M58_History
 
                     End If
 
-                    Dim Task = BDT.HNode.Func(HNodePos, INodePos, 1)
-                    Dim PresDrop = BDT.HNode.Func(HNodePos, INodePos, 2)
-                    Dim WetnDrop = BDT.HNode.Func(HNodePos, INodePos, 3)
+                    Dim TempPos = BDT.HNode.Func(HNodePos, INodePos, 1)
+                    Dim PresPos = BDT.HNode.Func(HNodePos, INodePos, 2)
+                    Dim WetnPos = BDT.HNode.Func(HNodePos, INodePos, 3)
 
                     Dim ValT As Integer, UseFix As Boolean
                     Dim TempO As Double, PresO As Double, QualO As Double
@@ -249,9 +249,9 @@ Partial Module M58_History
                     ' which are reused for the opening state.
                     ParamsHN(HNodePos, INodePos, InputVals, ValT, TempO, PresO, QualO, 0, 0, 0)
 
-                    If Task > 0 Then Out2D(i, 3) = Round(TempO)
-                    If PresDrop > 0 Then Out2D(i, 4) = Round(PresO)
-                    If WetnDrop > 0 Then Out2D(i, 5) = Round(QualO)
+                    If TempPos > 0 Then Out2D(i, 3) = Round(TempO)
+                    If PresPos > 0 Then Out2D(i, 4) = Round(PresO)
+                    If WetnPos > 0 Then Out2D(i, 5) = Round(QualO)
 
                     Dim Enth As Double, xHCap As Double, xKinE As Double
                     Dim PrevE As Double, PrevP As Double, PrevH As Double

@@ -342,8 +342,8 @@ Err_Renamed:
         If dtHist Is Nothing Then HDB.Ole.Close() : Exit Sub
 
         s = "Reading HIST2"
-        Dim mkt As String = Left(BDT.BalTime2, 16)
-        Dim myDate As DateTime = GetWinDateTime(mkt, True)
+        Dim strTime As String = Left(BDT.BalTime2, 16)
+        Dim myDate As DateTime = GetWinDateTime(strTime, True)
         Dim begDTM As DateTime = GetBegDtm(myDate)
         Dim strDTM As String = GetHistDateTimeStr(begDTM)
         Dim cd As Integer = BDT.BalStep

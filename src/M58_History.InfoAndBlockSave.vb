@@ -365,15 +365,15 @@ Err_Renamed:
         End Try
         Dim RCount2 As Integer = ds2.Tables(0).Rows.Count
 
-        ' Sure becomes True when GetMinQ exceeds 999 (it is then capped at 999) or reaches a
+        ' blnResExcluded becomes True when GetMinQ exceeds 999 (it is then capped at 999) or reaches a
         ' positive SLV.StatusMax. It is passed to ProvideImbals and also stops rows of types HTC,
         ' Q, RE and IMB from being inserted or updated.
-        Dim Sure As Boolean = False
+        Dim blnResExcluded As Boolean = False
         Dim MaxStatus As Double = GetMinQ()
-        If MaxStatus > 999 Then MaxStatus = 999 : Sure = True 'Prevent imbalance row
-        If SLV.StatusMax > 0 Then If MaxStatus >= SLV.StatusMax Then Sure = True 'Make sure imbals are processed
+        If MaxStatus > 999 Then MaxStatus = 999 : blnResExcluded = True 'Prevent imbalance row
+        If SLV.StatusMax > 0 Then If MaxStatus >= SLV.StatusMax Then blnResExcluded = True 'Make sure imbals are processed
         Dim oImbalsArray(,) As Object = {}
-        ProvideImbals(Sure, oImbalsArray)
+        ProvideImbals(blnResExcluded, oImbalsArray)
         ' Imbalance rows are merged into the same array, so one lookup by type and names covers
         ' both. Columns read below: 3 MTP, 4 MVAL, 6 RVAL, 7 MERR, 8 QUT, 9 MTAG.
         oVerArray = MergeMatrices(oVerArray, oImbalsArray, False)
@@ -469,7 +469,7 @@ Err_Renamed:
             Dim InsertNew As Boolean = Not ImportsOnly OrElse MTAG = ""
 
             If QType = "HTC" OrElse QType = "Q" OrElse QType = tabRExtent OrElse QType = tabImbal Then
-                InsertNew = InsertNew And Not Sure
+                InsertNew = InsertNew And Not blnResExcluded
             End If
 
             If InsertNew Then

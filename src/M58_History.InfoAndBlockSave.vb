@@ -369,9 +369,9 @@ Err_Renamed:
         ' positive SLV.StatusMax. It is passed to ProvideImbals and also stops rows of types HTC,
         ' Q, RE and IMB from being inserted or updated.
         Dim blnResExcluded As Boolean = False
-        Dim MaxStatus As Double = GetMinQ()
-        If MaxStatus > 999 Then MaxStatus = 999 : blnResExcluded = True 'Prevent imbalance row
-        If SLV.StatusMax > 0 Then If MaxStatus >= SLV.StatusMax Then blnResExcluded = True 'Make sure imbals are processed
+        Dim QMin As Double = GetMinQ()
+        If QMin > 999 Then QMin = 999 : blnResExcluded = True 'Prevent imbalance row
+        If SLV.StatusMax > 0 Then If QMin >= SLV.StatusMax Then blnResExcluded = True 'Make sure imbals are processed
         Dim oImbalsArray(,) As Object = {}
         ProvideImbals(blnResExcluded, oImbalsArray)
         ' Imbalance rows are merged into the same array, so one lookup by type and names covers

@@ -19,7 +19,7 @@ Namespace Torlafen.Net
                                     ByRef VarTP() As String, ByRef Tp() As String, ByRef MValue() As Double, ByRef RValue() As Double, ByRef EValue() As Double,
                                     ByRef MUnit() As String, ByVal blnAbsError As Boolean, Optional ByRef MinVal() As String = Nothing, Optional ByRef LastVal() As String = Nothing,
                                     Optional ByRef MasterTag() As String = Nothing) As Integer
-            Dim AnyTags As String, StrID As String, StrNm As String, StrUn As String
+            Dim TaskUt As String, StrID As String, StrNm As String, StrUn As String
             Dim StrMinVal As String, StrLastVal As String, StrMasterTg As String
             Dim n As Integer, k As Integer, i As Integer
 
@@ -45,8 +45,8 @@ Namespace Torlafen.Net
             For i = 1 To BDT.Strm.n
 
                 'check if Stream or Process Tag is used
-                AnyTags = GetVarUnit("S", i) 'Streams only for Rate variables)
-                IMP_Unpack(BDT.Strm.ImpRef(i), AnyTags, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
+                TaskUt = GetVarUnit("S", i) 'Streams only for Rate variables)
+                IMP_Unpack(BDT.Strm.ImpRef(i), TaskUt, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
 
                 If Trim(StrNm) <> "" Then
                     n = n + 1
@@ -74,8 +74,8 @@ Namespace Torlafen.Net
                 'get concentrations only if stream is mass balanced
                 If AreCompsBalanced(i) = True Then
                     For k = 1 To BDT.C.n
-                        AnyTags = GetVarUnit("C", i)
-                        IMP_Unpack(BDT.C.ImpRef(i, k), AnyTags, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
+                        TaskUt = GetVarUnit("C", i)
+                        IMP_Unpack(BDT.C.ImpRef(i, k), TaskUt, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
 
                         'check if available
                         If Trim(StrNm) <> "" Then
@@ -106,8 +106,8 @@ Namespace Torlafen.Net
 
             'Get temperatures
             For i = 1 To BDT.T.n
-                AnyTags = GetVarUnit("T", i)
-                IMP_Unpack(BDT.T.ImpRef(i), AnyTags, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
+                TaskUt = GetVarUnit("T", i)
+                IMP_Unpack(BDT.T.ImpRef(i), TaskUt, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
 
                 'check if available
                 If Trim(StrNm) <> "" Then
@@ -135,8 +135,8 @@ Namespace Torlafen.Net
 
             'Get pressures
             For i = 1 To BDT.P.n
-                AnyTags = GetVarUnit("P", i)
-                IMP_Unpack(BDT.P.ImpRef(i), AnyTags, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
+                TaskUt = GetVarUnit("P", i)
+                IMP_Unpack(BDT.P.ImpRef(i), TaskUt, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
 
                 'check if available
                 If Trim(StrNm) <> "" Then
@@ -162,8 +162,8 @@ Namespace Torlafen.Net
 
             'Get X  variables
             For i = 1 To BDT.X.n
-                AnyTags = GetVarUnit("X", i)
-                IMP_Unpack(BDT.X.ImpRef(i), AnyTags, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
+                TaskUt = GetVarUnit("X", i)
+                IMP_Unpack(BDT.X.ImpRef(i), TaskUt, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
 
                 'check if available
                 If Trim(StrNm) <> "" Then
@@ -189,8 +189,8 @@ Namespace Torlafen.Net
 
             'Get EPS- effectiveness variables
             For i = 1 To BDT.Eps.n
-                AnyTags = GetVarUnit("EPS", i)
-                IMP_Unpack(BDT.Eps.ImpRef(i), AnyTags, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
+                TaskUt = GetVarUnit("EPS", i)
+                IMP_Unpack(BDT.Eps.ImpRef(i), TaskUt, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
 
                 'check if available
                 If Trim(StrNm) <> "" Then
@@ -216,8 +216,8 @@ Namespace Torlafen.Net
 
             'Get other variables
             For i = 1 To BDT.A.n
-                AnyTags = GetVarUnit("V", i)
-                IMP_Unpack(BDT.A.ImpRef(i), AnyTags, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
+                TaskUt = GetVarUnit("V", i)
+                IMP_Unpack(BDT.A.ImpRef(i), TaskUt, StrID, StrNm, StrUn, StrMinVal, StrLastVal, StrMasterTg, False)
 
                 'check if available
                 If Trim(StrNm) <> "" Then

@@ -28,7 +28,7 @@ Partial Module M58_History
         Dim Eps1(,) As String
         Dim varSTPos As Integer
         Dim varEnPos As Integer
-        Dim Maxcol As Integer
+        Dim MaxRow As Integer
         Dim SumIn() As Double, SumOut() As Double
 
         StoreCursor()
@@ -39,12 +39,12 @@ Partial Module M58_History
         NodeEBal(NodePos, Reconciled, Pred2, Eps1, SumIn, SumOut, InputVals)
 
         'Add values from all input streams
-        Maxcol = UBound(In2d, 1)
+        MaxRow = UBound(In2d, 1)
         ' All value columns of the totals row are zeroed before any stream row is added.
         For i = 1 To UBound(In2d, 2)
-            In2d(Maxcol, i) = "0"
+            In2d(MaxRow, i) = "0"
         Next i
-        For Pos = 0 To Maxcol - 1
+        For Pos = 0 To MaxRow - 1
             n2 = GetVectorIdx(1, In2d(Pos, 0), BDT.Strm.ID)
             varEnPos = BDT.SN1(n2)
             NodeEBal(varEnPos, Reconciled, Pred2, Eps1, SumMC1, SumMC2, InputVals)
@@ -59,21 +59,21 @@ Partial Module M58_History
                 ' Val reads only "." as the decimal separator, while CStr follows the current
                 ' culture. The running total therefore goes through PutDot before the next Val
                 ' reads it back.
-                In2d(Maxcol, i) = CStr(Val(In2d(Maxcol, i)) + Val(Pred2(NodeN, i)))
-                In2d(Maxcol, i) = PutDot(In2d(Maxcol, i))
+                In2d(MaxRow, i) = CStr(Val(In2d(MaxRow, i)) + Val(Pred2(NodeN, i)))
+                In2d(MaxRow, i) = PutDot(In2d(MaxRow, i))
             Next i
         Next Pos
         For i = 1 To ncol
             ' Only the totals shown are rounded.
-            In2d(Maxcol, i) = Round(SumIn(i - 1))
+            In2d(MaxRow, i) = Round(SumIn(i - 1))
         Next i
 
         'Now sum values from all output streams
-        Maxcol = UBound(Out2D, 1)
+        MaxRow = UBound(Out2D, 1)
         For i = 1 To ncol
-            Out2D(Maxcol, i) = "0"
+            Out2D(MaxRow, i) = "0"
         Next i
-        For Pos = 0 To Maxcol - 1
+        For Pos = 0 To MaxRow - 1
             n2 = GetVectorIdx(1, Out2D(Pos, 0), BDT.Strm.ID)
             varSTPos = BDT.SN2(n2)
             NodeEBal(varSTPos, Reconciled, Pred2, Eps1, SumMC1, SumMC2, InputVals)
@@ -83,12 +83,12 @@ Partial Module M58_History
                 Out2D(Pos, i) = Reconciled(NodeN, i)
             Next i
             For i = 1 To ncol
-                Out2D(Maxcol, i) = CStr(Val(Out2D(Maxcol, i)) + Val(Reconciled(NodeN, i)))
-                Out2D(Maxcol, i) = PutDot(Out2D(Maxcol, i))
+                Out2D(MaxRow, i) = CStr(Val(Out2D(MaxRow, i)) + Val(Reconciled(NodeN, i)))
+                Out2D(MaxRow, i) = PutDot(Out2D(MaxRow, i))
             Next i
         Next Pos
         For i = 1 To ncol
-            Out2D(Maxcol, i) = Round(SumOut(i - 1))
+            Out2D(MaxRow, i) = Round(SumOut(i - 1))
         Next i
 
         'Third calculate the node imbalance

@@ -468,7 +468,7 @@ Finished:
 
         Dim In2dA(,) As String, Out2DA(,) As String, Sum2DA(,) As String
         Dim Flow As Double, Flow2 As Double
-        Dim EBImbalM As Double, EBImbalF As Double
+        Dim MSum1 As Double, MSum2 As Double
         Dim SumIn() As Double, SumOut() As Double
 
         ' Lets pending window messages run before the wait cursor is shown.
@@ -529,15 +529,15 @@ Finished:
         ' rounded texts); only the totals shown are rounded.
         Call NodeCBal2(NodePos, InputVals, False, In2dA, Out2DA, Sum2DA, SumIn, SumOut)
         n = UBound(In2d, 1)
-        EBImbalM = SumIn(0)
-        EBImbalF = SumOut(0)
+        MSum1 = SumIn(0)
+        MSum2 = SumOut(0)
         dblIn = Val(In2d(n, 2))
         dblOut = Val(Out2D(RngRow, 2))
-        In2d(n, 1) = Round(EBImbalM)
+        In2d(n, 1) = Round(MSum1)
         In2d(n, 2) = Round(dblIn)
-        Out2D(RngRow, 1) = Round(EBImbalF)
+        Out2D(RngRow, 1) = Round(MSum2)
         Out2D(RngRow, 2) = Round(dblOut)
-        Call NodeImbal(0, EBImbalM, EBImbalF, dblIn, dblOut, AbsImbal, RelImbal, Sum2D)
+        Call NodeImbal(0, MSum1, MSum2, dblIn, dblOut, AbsImbal, RelImbal, Sum2D)
 
         RestoreCursor()
 

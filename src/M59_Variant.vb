@@ -1542,7 +1542,7 @@ ErrorHandler:
         Dim NewDblVal As Double, MyValue As Double
         Dim VariIOK As Boolean
         Dim aUdePos As Integer, cUdePos As Integer
-        Dim VarValues As Integer
+        Dim VariParam As Integer
         Dim LogMsg As String
 
         On Error GoTo ErrorHandler
@@ -1563,11 +1563,11 @@ ErrorHandler:
         If vResult = False Then Exit Sub
 
         Dim Acnt As Integer = -1 'counter of UDEs to be recalculated
-        Dim VariParam As String = ""
+        Dim VariDesc As String = ""
 
-        ' VariParam receives the description and VarValues the VPARAM value. VarValues above 0
+        ' VariDesc receives the description and VariParam the VPARAM value. VariParam above 0
         ' also copies applied values to the output values.
-        ReadVariParams(VID, VariParam, VarValues)
+        ReadVariParams(VID, VariDesc, VariParam)
 
         Dim nVari2 As Integer
         Dim NewVariantArr2D(,) As String
@@ -1675,7 +1675,7 @@ ErrorHandler:
                         OldVal = GetVarInpValue(QType, VarPos, 0)
                         If IsAppDbl(NewVal, NewDblVal) Then
                             SetVarInpValue(QType, VarPos, 0, NewDblVal)
-                            If VarValues > 0 Then
+                            If VariParam > 0 Then
                                 SetVarOutValue(QType, VarPos, 0, NewDblVal)
                             End If
                         End If
@@ -1759,7 +1759,7 @@ ErrorHandler:
                             OldVal = BDT.C.InV(VarPos, CompPos)
                             If IsAppDbl(NewVal, NewDblVal) Then
                                 BDT.C.InV(VarPos, CompPos) = NewDblVal
-                                If VarValues > 0 Then
+                                If VariParam > 0 Then
                                     BDT.C.OutV(VarPos, CompPos) = NewDblVal
                                 End If
                             End If

@@ -991,22 +991,22 @@ ErrorHandler:
         Dim Vari2D As String(,)
         Dim i As Integer, j As Integer
         Dim QType As String, VariValTP As String
-        Dim VariID As String, VID2 As Integer
+        Dim VariID As String, VParam As Integer
         Dim ValType As String, NewVal As Double
         Dim VariIOK As Boolean
         Dim VarPos As Integer, CompPos As Integer
         Dim nbx As Integer, nvx As Integer, nvb As Integer
         Dim VDesc As String = ""
 
-        ' VID2 receives VPARAM; 0 means nothing is applied.
-        ReadVariParams(VID, VDesc, VID2)
+        ' VParam receives VPARAM; 0 means nothing is applied.
+        ReadVariParams(VID, VDesc, VParam)
 
         'define certain variables used for VID
-        If VID2 = 0 Then Exit Sub
+        If VParam = 0 Then Exit Sub
 
         Vari2D = New String(-1, -1) {}
         VariIOK = IsVari2Read(VID, 0, 0, "", Vari2D)
-        nvb = VID2
+        nvb = VParam
 
         nbx = UBound(BaseArr, 1)
         nvx = UBound(Vari2D, 1)

@@ -202,7 +202,7 @@ Partial Module M62_Solver
     Public Function AnalNormAdjust(ByVal Soubor As String, ByVal Err2D(,) As String) As Integer
         Dim TpCp As String = "", Tp1 As String = "", TypeDesc As String = ""
         Dim i As Integer, j As Integer, Pos As Integer, CS As Integer
-        Dim dAdjust As Double, dCount As Double, dMax As Double
+        Dim dAdjust As Double, dMin As Double, dMax As Double
         Dim k, n As Integer, m As Integer
         Dim VarDesc As String, Txt1 As String
         Dim Notes(,) As String
@@ -270,20 +270,20 @@ Partial Module M62_Solver
         End If
 
         '=========================================================================### ABS VALUES NORMALIZATION
-        dCount = 1.0E+12 : dMax = -dCount
+        dMin = 1.0E+12 : dMax = -dMin
         For i = 0 To n ' sets minimum and the maximum default 
             dAdjust = Math.Abs(CDbl(Err2D(i, 1)))
-            If dCount > dAdjust Then dCount = dAdjust
+            If dMin > dAdjust Then dMin = dAdjust
             If dMax < dAdjust Then dMax = dAdjust
         Next i
 
         ' When the smallest value is zero, normalization is skipped and column 4 is left unset.
-        If IsGTZero(dCount) Then
+        If IsGTZero(dMin) Then
             ' This caps the max/min ratio at 999999999999. Example: max 1E+6 and min 1E-7 give a
-            ' ratio of 1E+13, so dCount becomes about 1.000000000001E-6.
-            If dMax / dCount > 999999999999.0 Then dCount = dMax / 999999999999.0
+            ' ratio of 1E+13, so dMin becomes about 1.000000000001E-6.
+            If dMax / dMin > 999999999999.0 Then dMin = dMax / 999999999999.0
             For i = 0 To n
-                dAdjust = Math.Abs(CDbl(Err2D(i, 1))) / dCount 'dCount normalizes the values
+                dAdjust = Math.Abs(CDbl(Err2D(i, 1))) / dMin 'dMin normalizes the values
                 Txt1 = FmtNum(Math.Abs(dAdjust), 8, 3, "", 0)
                 ' Values are left-padded with zeros to 12 characters so string order follows
                 ' numeric order. Example: "12.500" becomes "00000012.500".

@@ -19,7 +19,7 @@ Partial Module M62_Solver
     Public Function AnalSolv(ByVal Soubor As String) As Integer
 
         Dim i As Integer, j As Integer, e As Integer, f As Integer, g As Integer, k As Integer, intCountM2N As Integer
-        Dim terVal As Double, qRow As Boolean, strPrint(,) As String
+        Dim terVal As Double, Dllmode As Boolean, strPrint(,) As String
         Dim BothSetsZero As Boolean
         Dim IsImb As Boolean
 
@@ -195,10 +195,10 @@ nnxt_c:
         BDT.BasicSI = True
 
         'restoration of balance structure (inner - solution based)
-        qRow = TSK.DLLMode
+        Dllmode = TSK.DLLMode
         TSK.DLLMode = True
         AnalSolv = Solve2(Nothing, 0)
-        TSK.DLLMode = qRow
+        TSK.DLLMode = Dllmode
         ' A nonzero code from Solve2 becomes the function's result and the report stops there.
         If AnalSolv <> 0 Then GoTo las
         'balance restoration from solution to analysis (outer balance)

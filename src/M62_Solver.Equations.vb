@@ -230,7 +230,7 @@ Partial Module M62_Solver
         Dim ReacNodePos As Integer = Nothing
         Dim NodeHasReac2 As Boolean
         Dim i_S As Integer 'node tag
-        Dim StrmTag As String 'stream tag
+        Dim ConcID As String 'component ID
         Dim Sig As Integer 'sign
         Dim j_S As Integer 'stream tag 1...Nin for the given node
         Dim j_C As Integer 'conc tag 1...NC@S
@@ -269,7 +269,7 @@ Partial Module M62_Solver
                         Call DerivHNS_P(HNodePos, i_S, HeatOutS0, HeatOutSConst, [Const])
                         Call DerivHNS_X(HNodePos, i_S, HeatOutS0, HeatOutSConst, [Const])
                         For j_C = 1 To BDT.C.n
-                            StrmTag = BDT.C.ID(j_C)
+                            ConcID = BDT.C.ID(j_C)
                             If SLV.BilSlo = 0 Or BDT.C.n = 1 Then Exit For 'components not balanced
                             If IsNonZeroConc(BDT.HNode.Node(HNodePos), j_C) Then
                                 Call DerivHNS_C(HNodePos, i_S, j_C, HeatOut, False)

@@ -9,7 +9,7 @@ Partial Module M62_Solver
         Dim BD As Integer
 
         Dim SPos As Integer
-        Dim CompS As Integer
+        Dim TempS As Integer
         Dim PresS As Integer
         Dim WetnS As Integer
         Dim VirtUDE As String
@@ -69,7 +69,7 @@ NextCompC1:
                         ' reuses c as the component index, so the tag must be built before that
                         ' loop.
                         c = -BDT.SModel(StrmPos).Var
-                        CompS = BDT.sTemp(StrmPos).Var
+                        TempS = BDT.sTemp(StrmPos).Var
                         PresS = BDT.SPres(StrmPos).Var
                         WetnS = BDT.SWetn(StrmPos).Var
                         If BDT.SDens(StrmPos).Var > 0 Then
@@ -78,7 +78,7 @@ NextCompC1:
                             VirtUDE2 = BDT.UDE.Body(BDT.SDens(StrmPos).UDE)
                         Else
                             VirtUDE2 = "[D<" & Trim(Str(StrmPos)) & ":" & Trim(Str(c))
-                            VirtUDE2 = VirtUDE2 & ":" & Trim(Str(CompS))
+                            VirtUDE2 = VirtUDE2 & ":" & Trim(Str(TempS))
                             VirtUDE2 = VirtUDE2 & ":" & Trim(Str(PresS))
                             VirtUDE2 = VirtUDE2 & ":" & Trim(Str(WetnS))
                             VirtUDE2 = VirtUDE2 & ">]"
@@ -131,7 +131,7 @@ NextCompC6:
                     Case 2 'Given as moles
 
                         c = -BDT.SModel(StrmPos).Var
-                        CompS = BDT.sTemp(StrmPos).Var
+                        TempS = BDT.sTemp(StrmPos).Var
                         PresS = BDT.SPres(StrmPos).Var
                         WetnS = BDT.SWetn(StrmPos).Var
 
@@ -141,7 +141,7 @@ NextCompC6:
                             VirtUDE2 = BDT.UDE.Body(BDT.SDens(StrmPos).UDE) & "/"
                         Else
                             VirtUDE2 = "[D<" & Trim(Str(StrmPos)) & ":" & Trim(Str(c))
-                            VirtUDE2 = VirtUDE2 & ":" & Trim(Str(CompS))
+                            VirtUDE2 = VirtUDE2 & ":" & Trim(Str(TempS))
                             VirtUDE2 = VirtUDE2 & ":" & Trim(Str(PresS))
                             VirtUDE2 = VirtUDE2 & ":" & Trim(Str(WetnS))
                             VirtUDE2 = VirtUDE2 & ">]/"
@@ -291,7 +291,7 @@ NextCompC12:
 
         Dim c As Integer
         Dim SPos As Integer
-        Dim CompS As Integer
+        Dim TempS As Integer
         Dim PresS As Integer
         Dim WetnS As Integer
         Dim CB1 As Integer
@@ -324,11 +324,11 @@ NextCompLC2:
                 VirtUDE2 = ""
                 strOper = ""
                 strOper2 = "*"
-                CompS = BDT.sTemp(StrmPos).Var
+                TempS = BDT.sTemp(StrmPos).Var
                 PresS = BDT.SPres(StrmPos).Var
                 WetnS = BDT.SWetn(StrmPos).Var
                 VirtUDE3 = "[D2<" & Trim(Str(StrmPos)) & ":" & Trim(Str(CompPos))
-                VirtUDE3 = VirtUDE3 & ":" & Trim(Str(CompS))
+                VirtUDE3 = VirtUDE3 & ":" & Trim(Str(TempS))
                 VirtUDE3 = VirtUDE3 & ":" & Trim(Str(PresS))
                 VirtUDE3 = VirtUDE3 & ":" & Trim(Str(WetnS))
                 VirtUDE3 = VirtUDE3 & ">]/"
@@ -336,7 +336,7 @@ NextCompLC2:
                 ' wetness slots. The result is concentration minus sample, times the component's
                 ' D2 divided by the stream's.
                 VirtUDE3 = VirtUDE3 & "[D2<" & Trim(Str(StrmPos)) & ":" & Trim(Str(0))
-                VirtUDE3 = VirtUDE3 & ":" & Trim(Str(CompS))
+                VirtUDE3 = VirtUDE3 & ":" & Trim(Str(TempS))
                 VirtUDE3 = VirtUDE3 & ":" & Trim(Str(PresS))
                 VirtUDE3 = VirtUDE3 & ":" & Trim(Str(WetnS))
                 VirtUDE3 = VirtUDE3 & ">]"

@@ -391,14 +391,14 @@ ErrHdl:
         Dim BalancedSt As Boolean
         Dim SideBal As Integer
         Dim FuncPos As Integer
-        Dim TempPos As Integer
         Dim WetnPos As Integer
+        Dim TempPos As Integer
         Dim T As Double
         Dim P As Double
         Dim X As Double
         Dim S As Double
         Dim MaxV As Integer
-        Dim EntroPos As Integer
+        Dim PresPos As Integer
         Dim Restric As Boolean
 
         'Bucle creación--------------------------------------------"
@@ -431,10 +431,10 @@ ErrHdl:
                     ' Only streams with EnS 0 get an entropy auxiliary.
                     BalancedSt = (BDT.EnS(Math.Abs(BDT.Node.InS(BDT.HNode.Node(m), j))) = 0)
                     If BalancedSt Then
-                        Call ParamsHN(m, j, True, FuncPos, T, P, X, 0, TempPos, 0)
-                        WetnPos = BDT.HNode.Func(m, j, 1)
-                        EntroPos = BDT.HNode.Func(m, j, 2)
-                        Call CreateVirtEntro(FuncPos, WetnPos, EntroPos, TempPos, VectTPX, T, P, X, S, 0)
+                        Call ParamsHN(m, j, True, FuncPos, T, P, X, 0, WetnPos, 0)
+                        TempPos = BDT.HNode.Func(m, j, 1)
+                        PresPos = BDT.HNode.Func(m, j, 2)
+                        Call CreateVirtEntro(FuncPos, TempPos, PresPos, WetnPos, VectTPX, T, P, X, S, 0)
                     End If
                 Next SideBal
             End If

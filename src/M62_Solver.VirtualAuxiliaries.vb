@@ -446,9 +446,9 @@ ErrHdl:
         Dim i As Integer
         Dim j As Integer
         Dim FuncPos As Integer
-        Dim TempPos As Integer
-        Dim PresPos As Integer
         Dim WetnPos As Integer
+        Dim EntroPos As Integer
+        Dim TempPos As Integer
         Dim CompPos As Integer
         Dim VirtCount As Integer
         Dim T As Double
@@ -456,7 +456,7 @@ ErrHdl:
         Dim X As Double
         Dim S As Double
         Dim MaxV As Integer
-        Dim EntroPos As Integer
+        Dim PresPos As Integer
         Dim Restric As Boolean
         Dim Enthalpy As String
 
@@ -488,31 +488,31 @@ ErrHdl:
                 ' The four ends are hot in, hot out, cold in and cold out, combined as HI - HO +
                 ' CI - CO. CompPos is the hot stream for the first two and the cold stream for the
                 ' last two.
-                Call ParamsHE(i, "HI", True, FuncPos, T, P, X, 0, TempPos, 0)
-                WetnPos = BDT.Exch.HI(j, 1)
-                EntroPos = BDT.Exch.HI(j, 2)
-                Call CreateVirtEntro(FuncPos, WetnPos, EntroPos, TempPos, VectTPX, T, P, X, S, PresPos)
-                Enthalpy = GetEnthFormula(CompPos, FuncPos, WetnPos, EntroPos, TempPos, PresPos)
+                Call ParamsHE(i, "HI", True, FuncPos, T, P, X, 0, WetnPos, 0)
+                TempPos = BDT.Exch.HI(j, 1)
+                PresPos = BDT.Exch.HI(j, 2)
+                Call CreateVirtEntro(FuncPos, TempPos, PresPos, WetnPos, VectTPX, T, P, X, S, EntroPos)
+                Enthalpy = GetEnthFormula(CompPos, FuncPos, TempPos, PresPos, WetnPos, EntroPos)
 
-                Call ParamsHE(i, "HO", True, FuncPos, T, P, X, 0, TempPos, 0)
-                WetnPos = BDT.Exch.HO(j, 1)
-                EntroPos = BDT.Exch.HO(j, 2)
-                Call CreateVirtEntro(FuncPos, WetnPos, EntroPos, TempPos, VectTPX, T, P, X, S, PresPos)
-                Enthalpy = Enthalpy & "-" & GetEnthFormula(CompPos, FuncPos, WetnPos, EntroPos, TempPos, PresPos)
+                Call ParamsHE(i, "HO", True, FuncPos, T, P, X, 0, WetnPos, 0)
+                TempPos = BDT.Exch.HO(j, 1)
+                PresPos = BDT.Exch.HO(j, 2)
+                Call CreateVirtEntro(FuncPos, TempPos, PresPos, WetnPos, VectTPX, T, P, X, S, EntroPos)
+                Enthalpy = Enthalpy & "-" & GetEnthFormula(CompPos, FuncPos, TempPos, PresPos, WetnPos, EntroPos)
 
                 CompPos = BDT.Exch.CS(j)
 
-                Call ParamsHE(i, "CI", True, FuncPos, T, P, X, 0, TempPos, 0)
-                WetnPos = BDT.Exch.CI(j, 1)
-                EntroPos = BDT.Exch.CI(j, 2)
-                Call CreateVirtEntro(FuncPos, WetnPos, EntroPos, TempPos, VectTPX, T, P, X, S, PresPos)
-                Enthalpy = Enthalpy & "+" & GetEnthFormula(CompPos, FuncPos, WetnPos, EntroPos, TempPos, PresPos)
+                Call ParamsHE(i, "CI", True, FuncPos, T, P, X, 0, WetnPos, 0)
+                TempPos = BDT.Exch.CI(j, 1)
+                PresPos = BDT.Exch.CI(j, 2)
+                Call CreateVirtEntro(FuncPos, TempPos, PresPos, WetnPos, VectTPX, T, P, X, S, EntroPos)
+                Enthalpy = Enthalpy & "+" & GetEnthFormula(CompPos, FuncPos, TempPos, PresPos, WetnPos, EntroPos)
 
-                Call ParamsHE(i, "CO", True, FuncPos, T, P, X, 0, TempPos, 0)
-                WetnPos = BDT.Exch.CO(j, 1)
-                EntroPos = BDT.Exch.CO(j, 2)
-                Call CreateVirtEntro(FuncPos, WetnPos, EntroPos, TempPos, VectTPX, T, P, X, S, PresPos)
-                Enthalpy = Enthalpy & "-" & GetEnthFormula(CompPos, FuncPos, WetnPos, EntroPos, TempPos, PresPos)
+                Call ParamsHE(i, "CO", True, FuncPos, T, P, X, 0, WetnPos, 0)
+                TempPos = BDT.Exch.CO(j, 1)
+                PresPos = BDT.Exch.CO(j, 2)
+                Call CreateVirtEntro(FuncPos, TempPos, PresPos, WetnPos, VectTPX, T, P, X, S, EntroPos)
+                Enthalpy = Enthalpy & "-" & GetEnthFormula(CompPos, FuncPos, TempPos, PresPos, WetnPos, EntroPos)
 
             End If
         Next i

@@ -270,15 +270,15 @@ Partial Module M64_Solver2
     Public Function GetEnthDifHS(ExchPos As Integer, InputVals As Boolean, ByRef CError As Boolean) As Double
         Dim InStrmPos As Integer, OutStrmPos As Integer
         Dim HIn As Double, HOut As Double, VolFlowIn As Double, VolFlowOut As Double, Diam As Double, blnSuccess As Boolean
-        Dim vntTemp As Integer, T As Double, P As Double, X As Double, S As Double, vntModel2 As Integer
+        Dim vntModelPos As Integer, T As Double, P As Double, X As Double, S As Double, vntModel2 As Integer
 
         InStrmPos = BDT.Exch.HS(ExchPos)
-        Call ParamsHE(ExchPos, "HI", InputVals, vntTemp, T, P, X, S)
+        Call ParamsHE(ExchPos, "HI", InputVals, vntModelPos, T, P, X, S)
         ' A non-negative S selects the pressure and S route over the stream model.
         If IsGEZero(S) Then
             HIn = HPSxN(P, S, CError)
         Else
-            HIn = GetStrmEnth(InStrmPos, vntTemp, T, P, X, CError, InputVals)
+            HIn = GetStrmEnth(InStrmPos, vntModelPos, T, P, X, CError, InputVals)
         End If
         If CError = True Then GoTo sbDone
         Diam = GetDiamVal(InStrmPos)
@@ -289,23 +289,23 @@ Partial Module M64_Solver2
         If InputVals = False Then
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
-                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
+                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
                 VolFlowIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If
 
-        Call ParamsHE(ExchPos, "HO", InputVals, vntTemp, T, P, X, S)
+        Call ParamsHE(ExchPos, "HO", InputVals, vntModelPos, T, P, X, S)
         If IsGEZero(S) Then
             HOut = HPSxN(P, S, CError)
         Else
-            HOut = GetStrmEnth(InStrmPos, vntTemp, T, P, X, CError, InputVals)
+            HOut = GetStrmEnth(InStrmPos, vntModelPos, T, P, X, CError, InputVals)
         End If
         If CError = True Then GoTo sbDone
 
         If InputVals = False Then
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
-                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
+                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
                 VolFlowOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If
@@ -320,14 +320,14 @@ sbDone:
     Public Function GetEnthDifCS(ExchPos As Integer, InputVals As Boolean, ByRef CError As Boolean) As Double
         Dim InStrmPos As Integer, OutStrmPos As Integer
         Dim HIn As Double, HOut As Double, VolFlowIn As Double, VolFlowOut As Double, Diam As Double, blnSuccess As Boolean
-        Dim vntTemp As Integer, T As Double, P As Double, X As Double, S As Double, vntModel2 As Integer
+        Dim vntModelPos As Integer, T As Double, P As Double, X As Double, S As Double, vntModel2 As Integer
 
         InStrmPos = BDT.Exch.CS(ExchPos)
-        Call ParamsHE(ExchPos, "CI", InputVals, vntTemp, T, P, X, S)
+        Call ParamsHE(ExchPos, "CI", InputVals, vntModelPos, T, P, X, S)
         If IsGEZero(S) Then
             HIn = HPSxN(P, S, CError)
         Else
-            HIn = GetStrmEnth(InStrmPos, vntTemp, T, P, X, CError, InputVals)
+            HIn = GetStrmEnth(InStrmPos, vntModelPos, T, P, X, CError, InputVals)
         End If
         If CError = True Then GoTo sbDone
         Diam = GetDiamVal(InStrmPos)
@@ -335,23 +335,23 @@ sbDone:
         If InputVals = False Then
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
-                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
+                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
                 VolFlowIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If
 
-        Call ParamsHE(ExchPos, "CO", InputVals, vntTemp, T, P, X, S)
+        Call ParamsHE(ExchPos, "CO", InputVals, vntModelPos, T, P, X, S)
         If IsGEZero(S) Then
             HOut = HPSxN(P, S, CError)
         Else
-            HOut = GetStrmEnth(InStrmPos, vntTemp, T, P, X, CError, InputVals)
+            HOut = GetStrmEnth(InStrmPos, vntModelPos, T, P, X, CError, InputVals)
         End If
         If CError = True Then GoTo sbDone
 
         If InputVals = False Then
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
-                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntTemp)
+                If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
                 VolFlowOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If

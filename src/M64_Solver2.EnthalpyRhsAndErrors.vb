@@ -269,7 +269,7 @@ Partial Module M64_Solver2
 
     Public Function GetEnthDifHS(ExchPos As Integer, InputVals As Boolean, ByRef CError As Boolean) As Double
         Dim InStrmPos As Integer, OutStrmPos As Integer
-        Dim HIn As Double, HOut As Double, VolFlowIn As Double, VolFlowOut As Double, Diam As Double, blnSuccess As Boolean
+        Dim HIn As Double, HOut As Double, KinEIn As Double, KinEOut As Double, Diam As Double, blnSuccess As Boolean
         Dim vntModelPos As Integer, T As Double, P As Double, X As Double, S As Double, vntModel2 As Integer
 
         InStrmPos = BDT.Exch.HS(ExchPos)
@@ -283,14 +283,14 @@ Partial Module M64_Solver2
         If CError = True Then GoTo sbDone
         Diam = GetDiamVal(InStrmPos)
 
-        ' Kinetic terms are added only for calculated values and a positive diameter. VolFlowIn
-        ' and VolFlowOut hold kinetic energy per unit mass from GetStrmKEn, not volume flow. A
+        ' Kinetic terms are added only for calculated values and a positive diameter. KinEIn
+        ' and KinEOut hold kinetic energy per unit mass from GetStrmKEn. A
         ' model of 0 is replaced by GetFakeModel.
         If InputVals = False Then
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
-                VolFlowIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
+                KinEIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If
 
@@ -306,20 +306,20 @@ Partial Module M64_Solver2
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
-                VolFlowOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
+                KinEOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If
 
         ' Both kinetic terms use the inlet stream's position and diameter, with each side's own T
         ' and P. On CError the GoTo leaves the result at 0.
-        GetEnthDifHS = HIn - HOut + (VolFlowIn - VolFlowOut)
+        GetEnthDifHS = HIn - HOut + (KinEIn - KinEOut)
 
 sbDone:
     End Function
 
     Public Function GetEnthDifCS(ExchPos As Integer, InputVals As Boolean, ByRef CError As Boolean) As Double
         Dim InStrmPos As Integer, OutStrmPos As Integer
-        Dim HIn As Double, HOut As Double, VolFlowIn As Double, VolFlowOut As Double, Diam As Double, blnSuccess As Boolean
+        Dim HIn As Double, HOut As Double, KinEIn As Double, KinEOut As Double, Diam As Double, blnSuccess As Boolean
         Dim vntModelPos As Integer, T As Double, P As Double, X As Double, S As Double, vntModel2 As Integer
 
         InStrmPos = BDT.Exch.CS(ExchPos)
@@ -336,7 +336,7 @@ sbDone:
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
-                VolFlowIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
+                KinEIn = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If
 
@@ -352,12 +352,12 @@ sbDone:
             If IsGTZero(Diam) Then
                 Call ParamsS(InStrmPos, vntModel2, 0, 0, 0)
                 If vntModel2 = 0 Then vntModel2 = GetFakeModel(vntModelPos)
-                VolFlowOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
+                KinEOut = GetStrmKEn(InStrmPos, vntModel2, 1, T, P, X, False, 0, blnSuccess)
             End If
         End If
 
         ' Same layout as GetEnthDifHS: inlet minus outlet enthalpy plus the kinetic energy change.
-        GetEnthDifCS = HIn - HOut + (VolFlowIn - VolFlowOut)
+        GetEnthDifCS = HIn - HOut + (KinEIn - KinEOut)
 
 sbDone:
     End Function

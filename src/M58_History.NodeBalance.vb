@@ -96,9 +96,9 @@ Partial Module M58_History
                     Dim WetnPos = BDT.HNode.Func(HNodePos, INodePos, 3)
 
                     Dim ValT As Integer, UseFix As Boolean
-                    Dim VFlow As Double
+                    Dim S As Double
 
-                    ParamsHN(HNodePos, INodePos, InputVals, ValT, Temp, Pres, Qual, VFlow, 0, 0)
+                    ParamsHN(HNodePos, INodePos, InputVals, ValT, Temp, Pres, Qual, S, 0, 0)
 
                     ' Values are displayed in task units first, then converted to K, Pa and
                     ' fraction for the property calls.

@@ -527,7 +527,7 @@ L0:
                                ByRef Dens As Double, _
                                ByRef CError As Boolean, Optional ByVal ToBasicSI As Boolean = False) As Double
 
-        Dim TPos As Integer
+        Dim EntroPos As Integer
         Dim tempC As Double
         Dim Press As Double
         Dim XWet As Double
@@ -538,7 +538,7 @@ L0:
         Dim ModIdV As Integer
         Dim hnKE As Boolean
         Dim Diam As Double
-        Dim HNPos2 As Integer
+        Dim WetnPos As Integer
 
         CE.ErrNum = 0
         Dens = 0
@@ -550,7 +550,7 @@ L0:
             Exit Function
         End If
 
-        Call ParamsHN(HNodePos, IStrmPos, False, ModId, tempC, Press, XWet, SG, HNPos2, TPos)
+        Call ParamsHN(HNodePos, IStrmPos, False, ModId, tempC, Press, XWet, SG, WetnPos, EntroPos)
         'ModId based on the incoming petro. stream (as that providing the sg)
         Call ParamsS(StrmPos, ModIdV, 0, 0, 0, False, False)
 

@@ -212,10 +212,10 @@ Partial Module M64_Solver2
         Dim StrmTemp As Double, TemA As Double, TemB As Double, CSMU As Double, Deriv As Double, Step1 As Double
         ' Values whose type letter equals ValTP.f get no column.
         Dim StrmPhase = Left(BDT.T.Tp(It), 1) : If StrmPhase = ValTP.f Then Exit Sub
-        Dim Subs As Integer, Conc As Integer
-        ParamsHE(e_, "CI", False, Q, StrmTemp, 0, 0, 0, 0, Subs)
-        ' Any positive Subs returned by ParamsHE ends the routine without an entry.
-        If Subs > 0 Then Exit Sub
+        Dim EntroPos As Integer, Conc As Integer
+        ParamsHE(e_, "CI", False, Q, StrmTemp, 0, 0, 0, 0, EntroPos)
+        ' Any positive EntroPos returned by ParamsHE ends the routine without an entry.
+        If EntroPos > 0 Then Exit Sub
         TemA = StrmTemp : CSMU = CSVal
         Step1 = GetDerivStep("T", (StrmTemp), 20000) : TemB = TemA + Step1
         If IsEQZero(TemB - TemA) Then CError = True : Exit Sub
@@ -237,9 +237,9 @@ Partial Module M64_Solver2
         Dim It As Integer = BDT.Exch.CO(e_, 1)
         Dim StrmTemp As Double, TemA As Double, TemB As Double, CSMU As Double, Deriv As Double, Step1 As Double
         Dim StrmPhase = Left(BDT.T.Tp(It), 1) : If StrmPhase = ValTP.f Then Exit Sub
-        Dim Subs As Integer, Conc As Integer
-        ParamsHE(e_, "CO", False, Q, StrmTemp, 0, 0, 0, 0, Subs)
-        If Subs > 0 Then Exit Sub
+        Dim EntroPos As Integer, Conc As Integer
+        ParamsHE(e_, "CO", False, Q, StrmTemp, 0, 0, 0, 0, EntroPos)
+        If EntroPos > 0 Then Exit Sub
         TemA = StrmTemp : CSMU = CSVal
         Step1 = GetDerivStep("T", (StrmTemp), 20000) : TemB = TemA + Step1
         If IsEQZero(TemB - TemA) Then CError = True : Exit Sub
@@ -258,9 +258,9 @@ Partial Module M64_Solver2
         Dim It As Integer = BDT.Exch.HI(e_, 1)
         Dim StrmTemp As Double, TemA As Double, TemB As Double, CSMU As Double, Deriv As Double, Step1 As Double
         Dim StrmPhase = Left(BDT.T.Tp(It), 1) : If StrmPhase = ValTP.f Then Exit Sub
-        Dim Subs As Integer, Conc As Integer
-        ParamsHE(e_, "HI", False, Q, StrmTemp, 0, 0, 0, 0, Subs)
-        If Subs > 0 Then Exit Sub
+        Dim EntroPos As Integer, Conc As Integer
+        ParamsHE(e_, "HI", False, Q, StrmTemp, 0, 0, 0, 0, EntroPos)
+        If EntroPos > 0 Then Exit Sub
         TemA = StrmTemp : CSMU = HSVal
         Step1 = GetDerivStep("T", (StrmTemp), 20000) : TemB = TemA + Step1
         If IsEQZero(TemB - TemA) Then CError = True : Exit Sub
@@ -279,9 +279,9 @@ Partial Module M64_Solver2
         Dim It As Integer = BDT.Exch.HO(e_, 1)
         Dim StrmTemp As Double, TemA As Double, TemB As Double, CSMU As Double, Deriv As Double, Step1 As Double
         Dim StrmPhase = Left(BDT.T.Tp(It), 1) : If StrmPhase = ValTP.f Then Exit Sub
-        Dim Subs As Integer, Conc As Integer
-        ParamsHE(e_, "HO", False, Q, StrmTemp, 0, 0, 0, 0, Subs)
-        If Subs > 0 Then Exit Sub
+        Dim EntroPos As Integer, Conc As Integer
+        ParamsHE(e_, "HO", False, Q, StrmTemp, 0, 0, 0, 0, EntroPos)
+        If EntroPos > 0 Then Exit Sub
         TemA = StrmTemp : CSMU = HSVal
         Step1 = GetDerivStep("T", (StrmTemp), 20000) : TemB = TemA + Step1
         If IsEQZero(TemB - TemA) Then CError = True : Exit Sub

@@ -528,7 +528,7 @@ sbDone:
     End Function
 
     Public Function GetRhsHN(HNodePos As Integer, StrmPos As Integer, IStrmPos As Integer, FlowCor As Double, ByRef H As Double, ByRef KE As Double, ByRef CError As Boolean) As Double
-        Dim mFlow As Double, vntModelPos As Double, mPh As Double, vntTemp As Double
+        Dim mFlow As Double, MW As Double, Dens As Double, vntTemp As Double
 
         H = 0
         KE = 0
@@ -546,24 +546,24 @@ sbDone:
             Exit Function
         End If
 
-        Call PropsHN(HNodePos, StrmPos, IStrmPos, vntModelPos, mPh, CError)
+        Call PropsHN(HNodePos, StrmPos, IStrmPos, MW, Dens, CError)
         If CError = True Then
             Call AppendError(RF.LOG, CError)
             Exit Function
         End If
 
         mFlow = GetStrmFlow(StrmPos)
-        ' vntModelPos and mPh come from PropsHN and are used here as plain multipliers.
-        vntTemp = mFlow * FlowCor * (H + KE) * vntModelPos * mPh
+        ' MW and Dens come from PropsHN and are used here as plain multipliers.
+        vntTemp = mFlow * FlowCor * (H + KE) * MW * Dens
         GetRhsHN = vntTemp / 1
 
     End Function
 
     Public Function GetRhsHN2(HNodePos As Integer, StrmPos As Integer, IStrmPos As Integer, T As Double, FlowCor As Double, ByRef CError As Boolean) As Double
-        Dim vntModelPos As Double, mPh As Double, mFlow As Double
+        Dim MW As Double, Dens As Double, mFlow As Double
         Dim H As Double, KE As Double, HH As Double, T0 As Double, Dums As Double
 
-        Call PropsHN(HNodePos, StrmPos, IStrmPos, vntModelPos, mPh, CError)
+        Call PropsHN(HNodePos, StrmPos, IStrmPos, MW, Dens, CError)
         Call AppendError(RF.LOG, CError)
         If CError Then
             Exit Function
@@ -600,9 +600,9 @@ sbDone:
         'restore temperature
         BDT.T.OutV(BDT.HNode.Func(HNodePos, IStrmPos, 1)) = T0
 
-        ' Result is flow * FlowCor * (enthalpy at 273.15 K - enthalpy at T) * vntModelPos * mPh.
+        ' Result is flow * FlowCor * (enthalpy at 273.15 K - enthalpy at T) * MW * Dens.
         mFlow = GetStrmFlow(StrmPos)
-        GetRhsHN2 = mFlow * FlowCor * (HH - H) * vntModelPos * mPh
+        GetRhsHN2 = mFlow * FlowCor * (HH - H) * MW * Dens
 
     End Function
 

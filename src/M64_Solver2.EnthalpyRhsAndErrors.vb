@@ -608,17 +608,17 @@ sbDone:
 
     'Returns residual for the User Defined Equation
     Public Function GetRhsUDE(UDEPos As Integer, ByRef CError As Boolean) As Double
-        Dim Body As String, vntUDEBody As String, vntLeng As Integer
+        Dim Body As String, vntUDEBody As String, vntErrNum As Integer
         Dim CompID As String, Value As Double, strMsg As String
 
         Body = BDT.UDE.Body(UDEPos)
 
         strMsg = ""
-        ' vntLeng is used as the error number: nonzero means substitution failed and it is logged.
-        vntUDEBody = PutValues(Body, False, True, False, vntLeng, strMsg)
+        ' A nonzero vntErrNum means substitution failed, and it is logged.
+        vntUDEBody = PutValues(Body, False, True, False, vntErrNum, strMsg)
 
-        CE.ErrNum = vntLeng
-        CError = CBool(vntLeng)
+        CE.ErrNum = vntErrNum
+        CError = CBool(vntErrNum)
         Call AppendError(RF.LOG, CError)
         If CError Then
             GetRhsUDE = 0

@@ -22,7 +22,7 @@ Partial Module M64_Solver2
         Dim NTotal As Integer
         Dim k As Integer        'its S stream number
         Dim VarName As String
-        Dim VarDescA As String
+        Dim strTP As String
         Dim VarTag As String
         Dim TRGS As TypeTRG
         Dim TGID As Integer
@@ -67,7 +67,7 @@ Partial Module M64_Solver2
             'total flow + compounds (inclui propriedades globais e fisicas)
             VarName = GetExportName("S", k, 0, TGID)
 
-            VarDescA = Left(BDT.Strm.Tp(k), 1) '  "M"
+            strTP = Left(BDT.Strm.Tp(k), 1) '  "M"
             Call AnalImpRef("S", k, 0, "", ExpTag, ExpUnit, "", "", "")
             EXP_Unpack(BDT.Strm.ExpTag(k), ExpUnit, VarTag, stValue, True)
 
@@ -75,7 +75,7 @@ Partial Module M64_Solver2
             ' are allowed too.
             If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                Call VarParams_All(n, "S", k, 0, VarDescA, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "S", k, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
 
                 If BDT.EnS(k) = 0 Then
                     If BDT.StS(k) = 0 Then
@@ -98,14 +98,14 @@ Partial Module M64_Solver2
 
                         ' The type and reference use the model stream BDT.MS(k), but the export
                         ' tag is read with the stream index k.
-                        VarDescA = Left(BDT.C.Tp(BDT.MS(k), i), 1)  ' "C"
+                        strTP = Left(BDT.C.Tp(BDT.MS(k), i), 1)  ' "C"
 
                         Call AnalImpRef("C", BDT.MS(k), i, "", ExpTag, ExpUnit, "", "", "")
                         EXP_Unpack(BDT.C.ExpTag(k, i), ExpUnit, VarTag, stValue, True)
 
                         If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                            Call VarParams_All(n, "C", k, i, VarDescA, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                            Call VarParams_All(n, "C", k, i, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                             RetrieveVarType("C", k, i, n, NTotal, QTP, QIDX, QIDX2)
                         End If
 
@@ -119,13 +119,13 @@ Partial Module M64_Solver2
         For i = 1 To BDT.T.n
             VarName = GetExportName("T", i, 0, TGID)
 
-            VarDescA = Left(BDT.T.Tp(i), 1) '  "M"
+            strTP = Left(BDT.T.Tp(i), 1) '  "M"
             Call AnalImpRef("T", i, 0, "", ExpTag, ExpUnit, "", "", "")
             EXP_Unpack(BDT.T.ExpTag(i), ExpUnit, VarTag, stValue, True)
 
             If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                Call VarParams_All(n, "T", i, 0, VarDescA, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "T", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("T", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -135,11 +135,11 @@ Partial Module M64_Solver2
         For i = 1 To BDT.P.n
             VarName = GetExportName("P", i, 0, TGID)
 
-            VarDescA = Left(BDT.P.Tp(i), 1) '  "M"
+            strTP = Left(BDT.P.Tp(i), 1) '  "M"
             Call AnalImpRef("P", i, 0, "", ExpTag, ExpUnit, "", "", "")
             EXP_Unpack(BDT.P.ExpTag(i), ExpUnit, VarTag, stValue, True)
             If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                Call VarParams_All(n, "P", i, 0, VarDescA, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "P", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("P", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -148,11 +148,11 @@ Partial Module M64_Solver2
         For i = 1 To BDT.X.n
             VarName = GetExportName("X", i, 0, TGID)
 
-            VarDescA = Left(BDT.X.Tp(i), 1)     ' "X"
+            strTP = Left(BDT.X.Tp(i), 1)     ' "X"
             Call AnalImpRef("X", i, 0, "", ExpTag, ExpUnit, "", "", "")
             EXP_Unpack(BDT.X.ExpTag(i), ExpUnit, VarTag, stValue, True)
             If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                Call VarParams_All(n, "X", i, 0, VarDescA, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "X", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("X", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -161,11 +161,11 @@ Partial Module M64_Solver2
         For i = 1 To BDT.Eps.n
             VarName = GetExportName("EPS", i, 0, TGID)
 
-            VarDescA = Left(BDT.Eps.Tp(i), 1) '  "M"
+            strTP = Left(BDT.Eps.Tp(i), 1) '  "M"
             Call AnalImpRef("EPS", i, 0, "", ExpTag, ExpUnit, "", "", "")
             EXP_Unpack(BDT.Eps.ExpTag(i), ExpUnit, VarTag, stValue, True)
             If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                Call VarParams_All(n, "EPS", i, 0, VarDescA, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "EPS", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("EPS", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -175,13 +175,13 @@ Partial Module M64_Solver2
 
             VarName = GetExportName("V", i, 0, TGID)
 
-            VarDescA = Left(BDT.A.Tp(i), 1) '  "M"
+            strTP = Left(BDT.A.Tp(i), 1) '  "M"
             Call AnalImpRef("V", i, 0, "", ExpTag, ExpUnit, "", "", "")
             EXP_Unpack(BDT.A.ExpTag(i), ExpUnit, VarTag, stValue, True)
 
             If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                Call VarParams_All(n, "V", i, 0, VarDescA, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "V", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("V", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
 
@@ -195,7 +195,7 @@ Partial Module M64_Solver2
             For J = 1 To BDT.RNode.NR(i)
                 VarName = GetExportName("RE", BDT.RNode.Node(i), BDT.RNode.Reac(i, J), TGID)
 
-                VarDescA = ValTP.n
+                strTP = ValTP.n
                 ExpUnit = GetRExtentUnit(BDT.U.Flow)
 
                 EXP_Unpack(BDT.RNode.ExpTagRE(i, J), ExpUnit, VarTag, stValue, True)
@@ -217,7 +217,7 @@ Partial Module M64_Solver2
 
             'flow  (new version)
             VarName = GetExportName("HTC", i, 0, TGID)
-            VarDescA = ValTP.n
+            strTP = ValTP.n
             ExpUnit = BDT.U.HTC
 
             EXP_Unpack(BDT.Exch.ExpTagHTC(i), ExpUnit, VarTag, stValue, True)
@@ -236,7 +236,7 @@ Partial Module M64_Solver2
             'flow  (new version)
             VarName = GetExportName("Q", i, 0, TGID)
 
-            VarDescA = ValTP.n
+            strTP = ValTP.n
             ExpUnit = GetHFlowUnit(BDT.U.Flow, BDT.U.Heat)
 
             EXP_Unpack(BDT.Exch.ExpTagQ(i), ExpUnit, VarTag, stValue, True)

@@ -41,13 +41,13 @@ Partial Module M64_Solver2
     ''' </summary>
     Public Function GetRhsUDF(UDEPos As Integer, ByRef CError As Boolean, Optional ByVal InputVals As Boolean = False) As Double
         Dim s As String = BDT.UDE.Body(UDEPos)
-        ' False asks PutValues to evaluate, not only to check the formula.
-        Dim bCheckOnly As Boolean = False
-        Dim CP As Boolean = False
+        ' False asks PutValues to evaluate the arguments.
+        Dim bArgsToBasic As Boolean = False
+        Dim bVarsToBasic As Boolean = False
         Dim bIsVal As Boolean = InputVals
         Dim EN As Integer
         Dim sInfo As String = ""
-        Dim res As String = PutValues(s, bCheckOnly, CP, bIsVal, EN, sInfo)
+        Dim res As String = PutValues(s, bArgsToBasic, bVarsToBasic, bIsVal, EN, sInfo)
         ' Keeps the raw error number for later lookup; CError only carries whether it was nonzero.
         CE.ErrNum = EN
         ' Integer to Boolean conversion: any nonzero EN gives True, 0 gives False.

@@ -600,23 +600,23 @@ LError:
                                      ByRef dblMed As Double,
                                      ByRef dblSD As Double)
 
-        Dim iUdeNum As Integer
+        Dim nVals As Integer
         dblAvg = GetVectAvg(1, PartDbl, 0)
         dblMin = GetVectMin(1, PartDbl, 0)
         dblMax = GetVectMax(1, PartDbl, 0)
         dblSD = GetVectSD(1, PartDbl, 0)
         ' Items start at index 1, so the upper bound equals the item count.
-        iUdeNum = UBound(PartDbl)
+        nVals = UBound(PartDbl)
         dblMed = dblAvg
         ' Part and PartDbl are reordered in place, pairs kept together. If sorting fails the
         ' median stays equal to the average.
         If VectorsOrdered(Part, PartDbl, 1) Then   'calculate median:
             ' Even count: mean of the two middle items (n = 4 uses items 2 and 3). Odd count: the
             ' middle item (n = 5 uses item 3).
-            If (iUdeNum \ 2) * 2 = iUdeNum Then
-                dblMed = (PartDbl(iUdeNum \ 2) + PartDbl(iUdeNum \ 2 + 1)) / 2
+            If (nVals \ 2) * 2 = nVals Then
+                dblMed = (PartDbl(nVals \ 2) + PartDbl(nVals \ 2 + 1)) / 2
             Else
-                dblMed = PartDbl(iUdeNum \ 2 + 1)
+                dblMed = PartDbl(nVals \ 2 + 1)
             End If
         End If
 

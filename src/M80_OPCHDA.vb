@@ -988,7 +988,7 @@ err_enum_hda_aggregates:
 
 	Function RetrieveOPCValue(ByRef HDAServer As GBHDAAutomation.OPCHDAServer, ByVal IdxS As Integer, ByVal strTag As String, ByVal DTM1 As Date,
 							  ByVal DTM2 As Date, Optional ByRef strQuality As String = "", Optional ByRef strError As String = "") As String
-		Dim ArrNoTags As GBHDAAutomation.OPCHDAItems
+		Dim HDAItem As GBHDAAutomation.OPCHDAItems
 		Dim ItemValues() As GBHDAAutomation.OPCHDAHistory
 		Dim Errors() As Integer
 		Dim i As Integer
@@ -1003,9 +1003,9 @@ err_enum_hda_aggregates:
 		strError = GetErrorCode(0)
 
 		RetrieveOPCValue = ""
-		ArrNoTags = HDAServer.OPCHDAItems
+		HDAItem = HDAServer.OPCHDAItems
 
-		If ArrNoTags.Count = 0 Then
+		If HDAItem.Count = 0 Then
 			RetrieveOPCValue = ""
 			Exit Function
 		End If

@@ -91,13 +91,13 @@ Partial Module M62_Solver
     Public Sub RestorePostprocVals(OrigBDT As TypeBDT)
         '------------------------------------------------------------------------------
         'restore old values of input variables in case of postprocessing
-        Dim VariableArr() As String
-        Dim ItemID1 As String, ItemID2 As String, ItemID3 As String
-        Dim UDFarr() As String
-        Dim ArrayVals() As String
+        Dim VarType() As String
+        Dim ItemID1 As String, VarTP As String, ItemID3 As String
+        Dim VarID() As String
+        Dim ValueTP() As String
         Dim p_Dou As Double
         Dim bFound As Boolean
-        Dim ArrayIntegerTM() As Integer
+        Dim VarPos() As Integer
         Dim i As Integer, UDF As Integer
 
         If BDT.UDE.n = 0 Then Exit Sub
@@ -106,16 +106,16 @@ Partial Module M62_Solver
             ' Only entries with Used=3 are restored. The first variable found for the entry gets
             ' its input value back from OrigBDT.
             If BDT.UDE.Used(UDF) = 3 Then
-                bFound = FindPostUDF(UDF, VariableArr, UDFarr, ArrayIntegerTM, ArrayVals)
+                bFound = FindPostUDF(UDF, VarType, VarID, VarPos, ValueTP)
 
                 If bFound Then
                     ItemID1 = BDT.UDE.ID(UDF)
-                    i = ArrayIntegerTM(0)
-                    ItemID2 = VariableArr(0)
-                    ItemID3 = GetVarID(ItemID2, i, 0)
+                    i = VarPos(0)
+                    VarTP = VarType(0)
+                    ItemID3 = GetVarID(VarTP, i, 0)
 
-                    p_Dou = GetVarInpValueX(ItemID2, i, 0, OrigBDT)
-                    SetVarInpValue(ItemID2, i, 0, p_Dou)
+                    p_Dou = GetVarInpValueX(VarTP, i, 0, OrigBDT)
+                    SetVarInpValue(VarTP, i, 0, p_Dou)
 
                 End If
             End If

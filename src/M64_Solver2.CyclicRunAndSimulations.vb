@@ -109,7 +109,7 @@ Partial Module M64_Solver2
         Dim EndDate2 As DateTime
         Dim TimeBeg As String
         Dim TaskName As String
-        Dim IsErrD As Boolean
+        Dim DateOK As Boolean
         Dim BI As Boolean
         Dim LNB As Integer
         Dim W As TypeBDT
@@ -135,12 +135,12 @@ Partial Module M64_Solver2
         If i < 4 Then Exit Sub
         '
         ErrNum = 4
-        BegDtm = GetWinDateTime(BegDate, IsErrD)
-        ' Exits with ErrNum 4 when a non-empty date comes back with IsErrD False; an empty date is
+        BegDtm = GetWinDateTime(BegDate, DateOK)
+        ' Exits with ErrNum 4 when a non-empty date comes back with DateOK False; an empty date is
         ' allowed.
-        If IsErrD = False And BegDate <> "" Then Exit Sub
-        EndDtm = GetWinDateTime(EndDate, IsErrD)
-        If IsErrD = False And EndDate <> "" Then Exit Sub
+        If DateOK = False And BegDate <> "" Then Exit Sub
+        EndDtm = GetWinDateTime(EndDate, DateOK)
+        If DateOK = False And EndDate <> "" Then Exit Sub
         If BegDate <> "" And EndDate <> "" Then
             If BegDtm > EndDtm Then Swap(BegDtm, EndDtm)
         Else

@@ -232,27 +232,27 @@ Err_Renamed:
     Public Sub SaveHistSRec(ByVal ImportsOnly As Boolean, ByVal DTM1 As Date, ByVal i As Integer, ByVal HFUnit As String)
             Dim ifn As String
             Dim flowunit As String
-            Dim ValOld As Object
+            Dim AbsErr As Object
             Dim ValOut As Object
             ifn = ""
             flowunit = ""
-            ValOld = Nothing
+            AbsErr = Nothing
             ValOut = Nothing
             IMP_Unpack(BDT.Strm.ImpRef(i), "", "", ifn, "", "", "", "", False)
             ' In import-only mode, a stream with no import file has nothing to save.
             If ImportsOnly And ifn = "" Then Exit Sub
-            PrepareResultsForHistory(ImportsOnly, BDT.Strm.OutV(i), BDT.Strm.AbsErr(i), ValOut, ValOld)
+            PrepareResultsForHistory(ImportsOnly, BDT.Strm.OutV(i), BDT.Strm.AbsErr(i), ValOut, AbsErr)
             If BDT.EnS(i) = 1 Then 'Enthalpy stream
-                SaveHistRec2(DTM1, tabHFlows, i, BDT.Strm.ID(i), 0, "", HFUnit, BDT.Strm.Tp(i), ifn, BDT.Strm.InV(i), ValOut, ValOld)
+                SaveHistRec2(DTM1, tabHFlows, i, BDT.Strm.ID(i), 0, "", HFUnit, BDT.Strm.Tp(i), ifn, BDT.Strm.InV(i), ValOut, AbsErr)
             ElseIf BDT.StS(i) = 1 Then 'An outlet strm of splitter
                 If InStr(BDT.Strm.ID(i), "&PZ", vbBinaryCompare) < 1 Then
                     flowunit = GetStreamUnit("M", BDT.FlowBas(i), False)
-                    SaveHistRec2(DTM1, "M", i, BDT.Strm.ID(i), 0, "", flowunit, BDT.Strm.Tp(i), ifn, BDT.Strm.InV(i), ValOut, ValOld)
+                    SaveHistRec2(DTM1, "M", i, BDT.Strm.ID(i), 0, "", flowunit, BDT.Strm.Tp(i), ifn, BDT.Strm.InV(i), ValOut, AbsErr)
                 Else
                 End If
             Else
                 flowunit = GetStreamUnit(tabMFlows, BDT.FlowBas(i), False)
-                SaveHistRec2(DTM1, tabMFlows, i, BDT.Strm.ID(i), 0, "", flowunit, BDT.Strm.Tp(i), ifn, BDT.Strm.InV(i), ValOut, ValOld)
+                SaveHistRec2(DTM1, tabMFlows, i, BDT.Strm.ID(i), 0, "", flowunit, BDT.Strm.Tp(i), ifn, BDT.Strm.InV(i), ValOut, AbsErr)
             End If
     End Sub
 
@@ -262,13 +262,13 @@ Err_Renamed:
         Dim VarIFN As String
         Dim VarTP As String
         Dim VarValImp As Double
-        Dim VarValOld As Object
+        Dim AbsErr As Object
         Dim ValOut As Object
 
         VarIFN = ""
         VarTP = ""
         VarValImp = 0
-        VarValOld = Nothing
+        AbsErr = Nothing
         ValOut = Nothing
 
         ' Component data is indexed by BDT.MS(StrmPos), but the record is keyed by the stream
@@ -281,86 +281,86 @@ Err_Renamed:
         If BDT.C.n = 1 Then
             VarTP = ValTP.f
             VarValImp = RecalcC("%", BDT.U.Conc, 100)
-            PrepareResultsForHistory(ImportsOnly, VarValImp, 0, ValOut, VarValOld)
+            PrepareResultsForHistory(ImportsOnly, VarValImp, 0, ValOut, AbsErr)
         Else
             VarTP = BDT.C.Tp(j, k)
             VarValImp = BDT.C.InV(j, k)
-            PrepareResultsForHistory(ImportsOnly, BDT.C.OutV(j, k), BDT.C.AbsErr(j, k), ValOut, VarValOld)
+            PrepareResultsForHistory(ImportsOnly, BDT.C.OutV(j, k), BDT.C.AbsErr(j, k), ValOut, AbsErr)
         End If
 
         ' Enthalpy streams get no concentration records.
         If BDT.EnS(StrmPos) = 1 Then 'Enthalpy stream
         ElseIf BDT.StS(StrmPos) = 1 Then 'An outlet strm of splitter
             If InStr(BDT.Strm.ID(StrmPos), "&PZ", vbBinaryCompare) < 1 Then
-                SaveHistRec2(DTM1, "C", StrmPos, BDT.Strm.ID(StrmPos), k, BDT.C.ID(k), BDT.U.Conc, VarTP, VarIFN, VarValImp, ValOut, VarValOld)
+                SaveHistRec2(DTM1, "C", StrmPos, BDT.Strm.ID(StrmPos), k, BDT.C.ID(k), BDT.U.Conc, VarTP, VarIFN, VarValImp, ValOut, AbsErr)
             Else
             End If
         Else
-            SaveHistRec2(DTM1, "C", StrmPos, BDT.Strm.ID(StrmPos), k, BDT.C.ID(k), BDT.U.Conc, VarTP, VarIFN, VarValImp, ValOut, VarValOld)
+            SaveHistRec2(DTM1, "C", StrmPos, BDT.Strm.ID(StrmPos), k, BDT.C.ID(k), BDT.U.Conc, VarTP, VarIFN, VarValImp, ValOut, AbsErr)
         End If
     End Sub
 
     Public Sub SaveHistTRec(ByVal ImportsOnly As Boolean, ByVal DTM1 As Date, ByVal i As Integer)
             Dim VarIFN As String
             Dim ValOut As Object
-            Dim ValOld As Object
+            Dim AbsErr As Object
             VarIFN = ""
             ValOut = Nothing
-            ValOld = Nothing
+            AbsErr = Nothing
 
             ' Variables whose ID carries "&PZ" are never written to history.
             If InStr(BDT.T.ID(i), "&PZ", vbBinaryCompare) < 1 Then
                 IMP_Unpack(BDT.T.ImpRef(i), "", "", VarIFN, "", "", "", "", False)
                 If ImportsOnly And VarIFN = "" Then Exit Sub
-                PrepareResultsForHistory(ImportsOnly, BDT.T.OutV(i), BDT.T.AbsErr(i), ValOut, ValOld)
-                SaveHistRec2(DTM1, "T", i, BDT.T.ID(i), 0, "", BDT.U.Temp, BDT.T.Tp(i), VarIFN, BDT.T.InV(i), ValOut, ValOld)
+                PrepareResultsForHistory(ImportsOnly, BDT.T.OutV(i), BDT.T.AbsErr(i), ValOut, AbsErr)
+                SaveHistRec2(DTM1, "T", i, BDT.T.ID(i), 0, "", BDT.U.Temp, BDT.T.Tp(i), VarIFN, BDT.T.InV(i), ValOut, AbsErr)
             End If
     End Sub
 
     Public Sub SaveHistPRec(ByVal ImportsOnly As Boolean, ByVal DTM1 As Date, ByVal i As Integer)
             Dim VarIFN As String
             Dim ValOut As Object
-            Dim ValOld As Object
+            Dim AbsErr As Object
             VarIFN = ""
             ValOut = Nothing
-            ValOld = Nothing
+            AbsErr = Nothing
 
             If InStr(BDT.P.ID(i), "&PZ", vbBinaryCompare) < 1 Then
                 IMP_Unpack(BDT.P.ImpRef(i), "", "", VarIFN, "", "", "", "", False)
                 If ImportsOnly And VarIFN = "" Then Exit Sub
-                PrepareResultsForHistory(ImportsOnly, BDT.P.OutV(i), BDT.P.AbsErr(i), ValOut, ValOld)
-                SaveHistRec2(DTM1, "P", i, BDT.P.ID(i), 0, "", BDT.U.Pres, BDT.P.Tp(i), VarIFN, BDT.P.InV(i), ValOut, ValOld)
+                PrepareResultsForHistory(ImportsOnly, BDT.P.OutV(i), BDT.P.AbsErr(i), ValOut, AbsErr)
+                SaveHistRec2(DTM1, "P", i, BDT.P.ID(i), 0, "", BDT.U.Pres, BDT.P.Tp(i), VarIFN, BDT.P.InV(i), ValOut, AbsErr)
             End If
     End Sub
 
     Public Sub SaveHistXRec(ByVal ImportsOnly As Boolean, ByVal DTM1 As Date, ByVal i As Integer)
             Dim VarIFN As String
             Dim ValOut As Object
-            Dim ValOld As Object
+            Dim AbsErr As Object
             VarIFN = ""
             ValOut = Nothing
-            ValOld = Nothing
+            AbsErr = Nothing
 
             If InStr(BDT.X.ID(i), "&PZ", vbBinaryCompare) < 1 Then
                 IMP_Unpack(BDT.X.ImpRef(i), "", "", VarIFN, "", "", "", "", False)
                 If ImportsOnly And VarIFN = "" Then Exit Sub
-                PrepareResultsForHistory(ImportsOnly, BDT.X.OutV(i), BDT.X.AbsErr(i), ValOut, ValOld)
-                SaveHistRec2(DTM1, "X", i, BDT.X.ID(i), 0, "", BDT.U.Wetn, BDT.X.Tp(i), VarIFN, BDT.X.InV(i), ValOut, ValOld)
+                PrepareResultsForHistory(ImportsOnly, BDT.X.OutV(i), BDT.X.AbsErr(i), ValOut, AbsErr)
+                SaveHistRec2(DTM1, "X", i, BDT.X.ID(i), 0, "", BDT.U.Wetn, BDT.X.Tp(i), VarIFN, BDT.X.InV(i), ValOut, AbsErr)
             End If
     End Sub
 
     Public Sub SaveHistEpsRec(ByVal ImportsOnly As Boolean, ByVal DTM1 As Date, ByVal i As Integer)
             Dim VarIFN As String
             Dim ValOut As Object
-            Dim ValOld As Object
+            Dim AbsErr As Object
             VarIFN = ""
             ValOut = Nothing
-            ValOld = Nothing
+            AbsErr = Nothing
 
             IMP_Unpack(BDT.Eps.ImpRef(i), "", "", VarIFN, "", "", "", "", False)
             If ImportsOnly And VarIFN = "" Then Exit Sub
-            PrepareResultsForHistory(ImportsOnly, BDT.Eps.OutV(i), BDT.Eps.AbsErr(i), ValOut, ValOld)
-            SaveHistRec2(DTM1, tabRougs, i, BDT.Eps.ID(i), 0, "", BDT.U.Leng, BDT.Eps.Tp(i), VarIFN, BDT.Eps.InV(i), ValOut, ValOld)
+            PrepareResultsForHistory(ImportsOnly, BDT.Eps.OutV(i), BDT.Eps.AbsErr(i), ValOut, AbsErr)
+            SaveHistRec2(DTM1, tabRougs, i, BDT.Eps.ID(i), 0, "", BDT.U.Leng, BDT.Eps.Tp(i), VarIFN, BDT.Eps.InV(i), ValOut, AbsErr)
     End Sub
 
 

@@ -12,7 +12,7 @@ Partial Module M64_Solver2
 	Sub DerivHyS_T2(StrmPos As Integer, ByVal Baze As Double, ByRef CError As Boolean)
 
 		Dim PipeDropI, PumpHead, PresI, dRdV, PertY, dY,
-			Pres, dPres, TotPresDrop, DyDV As Double,
+			Pres, dPres, Accum, Dens As Double,
 			PipTP As String
 		Dim NodeP1, NodeP2, tPipe, kPipe As Integer
 
@@ -36,10 +36,10 @@ Partial Module M64_Solver2
 		' The value is perturbed in place because GetPipeDrop reads it from BDT, so every exit
 		' below must restore PresI.
 		BDT.T.OutV(kPipe) = PresI + PertY			    'Perturb
-		PipeDropI = GetPipeDrop((Ptr), DyDV, TotPresDrop, CError)
-		' If the pipe drop fails or DyDV is not positive, the value is restored and no entry is
+		PipeDropI = GetPipeDrop((Ptr), Dens, Accum, CError)
+		' If the pipe drop fails or Dens is not positive, the value is restored and no entry is
 		' written.
-		If CError OrElse IsLEZero(DyDV) Then		'only dP
+		If CError OrElse IsLEZero(Dens) Then		'only dP
 			BDT.T.OutV(kPipe) = PresI
 			Exit Sub
 		End If
@@ -64,7 +64,7 @@ Partial Module M64_Solver2
 	Sub DerivHyS_P1(StrmPos As Integer, ByVal Baze As Double, ByRef CError As Boolean)
 
 		Dim PipeDropI, PumpHead, PresI, dRdV, PertY, dY,
-				Pres, TotPresDrop, DyDV As Double
+				Pres, Accum, Dens As Double
 
 		Dim PipTP As String
 
@@ -84,8 +84,8 @@ Partial Module M64_Solver2
 		PertY = GetHyPerturb(PresI)
 
 		BDT.P.OutV(NodeP1) = PresI + PertY			    'Perturb y(P1)
-		PipeDropI = GetPipeDrop((Ptr), DyDV, TotPresDrop, CError)
-		If CError OrElse IsLEZero(DyDV) Then		'only dP
+		PipeDropI = GetPipeDrop((Ptr), Dens, Accum, CError)
+		If CError OrElse IsLEZero(Dens) Then		'only dP
 			BDT.P.OutV(NodeP1) = PresI
 			Exit Sub
 		End If
@@ -103,7 +103,7 @@ Partial Module M64_Solver2
 	Sub DerivHyS_P2(StrmPos As Integer, ByVal Baze As Double, ByRef CError As Boolean)
 
 		Dim PipeDropI, PumpHead, PresI, dRdV, PertY, dY,
-			 dPres, TotPresDrop, DyDV As Double
+			 dPres, Accum, Dens As Double
 
 		Dim PipTP As String
 
@@ -128,8 +128,8 @@ Partial Module M64_Solver2
 		PertY = GetHyPerturb(dPres)
 
 		BDT.P.OutV(NodeP2) = dPres + PertY			    'Perturb y(P2)
-		PipeDropI = GetPipeDrop((Ptr), DyDV, TotPresDrop, CError)
-		If CError OrElse IsLEZero(DyDV) Then		'only dP
+		PipeDropI = GetPipeDrop((Ptr), Dens, Accum, CError)
+		If CError OrElse IsLEZero(Dens) Then		'only dP
 			BDT.P.OutV(NodeP2) = dPres
 			Exit Sub
 		End If
@@ -148,7 +148,7 @@ Partial Module M64_Solver2
 	Sub DerivHyS_Eps(StrmPos As Integer, ByVal Baze As Double, ByRef CError As Boolean)					 'HYS Epsilon
 
 		Dim PipeDropI, PumpHead, dRdV, PertY, dY,
-		 TotPresDrop, DyDV, EpsI, Mult1, Mult2 As Double
+		 Accum, Dens, EpsI, Mult1, Mult2 As Double
 
 		Dim PipTP As String
 
@@ -169,8 +169,8 @@ Partial Module M64_Solver2
 		PertY = GetHyPerturb(EpsI)
 
 		BDT.Eps.OutV(EpsP) = EpsI + PertY			    'Perturb y(Pipe)
-		PipeDropI = GetPipeDrop((Ptr), DyDV, TotPresDrop, CError)
-		If CError OrElse IsLEZero(DyDV) Then
+		PipeDropI = GetPipeDrop((Ptr), Dens, Accum, CError)
+		If CError OrElse IsLEZero(Dens) Then
 			BDT.Eps.OutV(EpsP) = EpsI
 			Exit Sub
 		End If

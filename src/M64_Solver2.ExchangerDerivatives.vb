@@ -493,7 +493,7 @@ Partial Module M64_Solver2
         CError = False
         Dim i_ As Integer = StrmPos
         Dim StrmPhase = Left(BDT.Strm.Tp(i_), 1) : If StrmPhase = ValTP.f Then Exit Sub
-        Dim PresA As Double, PresB As Double, HFlowPD As Double, SQFlow As Double
+        Dim PresA As Double, PresB As Double, HFlowPD As Double, Dens As Double
         Dim StrmFlow As Double, HFlowMP As Double, Entha As Double, Step1 As Double, HFlowModif As Double
         Dim Pre1 As Double = BDT.P.OutV(BDT.Node.Pres(BDT.SN1(i_)))
         Dim Pre2 As Double = BDT.P.OutV(BDT.Node.Pres(BDT.SN2(i_)))
@@ -502,12 +502,12 @@ Partial Module M64_Solver2
         ' Only the stream flow is perturbed. Pre1 and Pre2 were read beforehand and stay at their
         ' base values in HFlowModif.
         BDT.Strm.OutV(i_) = StrmFlow + Step1
-        HFlowPD = GetPipeDrop(i_, SQFlow, 0, CError)
+        HFlowPD = GetPipeDrop(i_, Dens, 0, CError)
         ' Both early exits restore the stream flow first, so the perturbed value never survives
         ' this call.
         If CError Then BDT.Strm.OutV(i_) = StrmFlow : Exit Sub
-        ' A non-positive SQFlow from GetPipeDrop ends the derivative without an error flag.
-        If IsLEZero(SQFlow) Then BDT.Strm.OutV(i_) = StrmFlow : Exit Sub
+        ' A non-positive Dens from GetPipeDrop ends the derivative without an error flag.
+        If IsLEZero(Dens) Then BDT.Strm.OutV(i_) = StrmFlow : Exit Sub
         HFlowMP = GetPumpHead(i_) 'prip. tlak
         ' This expression must match the one that produced Baze, or the difference quotient
         ' measures the mismatch instead of the slope.
@@ -528,7 +528,7 @@ Partial Module M64_Solver2
         Dim Pres2 As Integer = BDT.Node.Pres(BDT.SN2(i_))
         Dim Pip1 As Integer = BDT.T1Pipe(i_), Pip2 As Integer = BDT.T2Pipe(i_)
         Dim StrmPhase = Left(BDT.T.Tp(Pip1), 1) : If StrmPhase = ValTP.f Then Exit Sub
-        Dim StrmTemp As Double, Temper As Double, HFlowPD As Double, SQFlow As Double
+        Dim StrmTemp As Double, Temper As Double, HFlowPD As Double, Dens As Double
         Dim HFlowMP As Double, Pre1 As Double, Pre2 As Double, PreDif As Double, Deriv As Double
         Dim Step1 As Double, HFlowModif As Double
         StrmTemp = BDT.T.OutV(Pip1)
@@ -536,10 +536,10 @@ Partial Module M64_Solver2
         ' Only the temperature at Pip1 is perturbed. The pressures are read after the pipe-drop
         ' call and are not changed by this routine.
         BDT.T.OutV(Pip1) = StrmTemp + Step1
-        HFlowPD = GetPipeDrop(i_, SQFlow, 0, CError)
+        HFlowPD = GetPipeDrop(i_, Dens, 0, CError)
         If CError Then BDT.T.OutV(Pip1) = StrmTemp : Exit Sub
         ' Both early exits put the Pip1 temperature back before leaving.
-        If IsLEZero(SQFlow) Then BDT.T.OutV(Pip1) = StrmTemp : Exit Sub
+        If IsLEZero(Dens) Then BDT.T.OutV(Pip1) = StrmTemp : Exit Sub
         HFlowMP = GetPumpHead(i_) 'prip. tlak
         Pre1 = BDT.P.OutV(Pres1)
         Pre2 = BDT.P.OutV(Pres2)

@@ -516,10 +516,10 @@ Partial Module M66_Calc
         If blnTFlag And blnPFlag And blnXFlag Then blnXFlag = IsGTZero(Wetn) And IsLTZero(Wetn - 1)
 
         Dim CritPress As Double
-        Dim CritTemp, CritEnth, CritEntro As Double
+        Dim CritTemp, CritVol, CritZ As Double
         Dim CerrP As Boolean = False
 
-        CritWater(CritTemp, CritPress, CritEnth, CritEntro, 0.0#)
+        CritWater(CritTemp, CritPress, CritVol, CritZ, 0.0#)
 
         If blnXFlag Then  'X Given is Region 4
             If Not blnTFlag Then  'P is given

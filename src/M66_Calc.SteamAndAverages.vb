@@ -350,7 +350,7 @@ Partial Module M66_Calc
 
         Dim T2ID, X2ID As Double
         Dim H2ID As Double = 8E+29
-        Dim AllOK As Boolean
+        Dim CError As Boolean
         Dim intReg1, intReg2 As Integer
         Dim TW1, PW1, XW1, HW1, HLW1, HVW1, SW1, SLW1, SVW1 As Double
         Dim TW2, PW2, XW2, HW2, HLW2, HVW2, SW2, SLW2, SVW2 As Double
@@ -380,7 +380,7 @@ Partial Module M66_Calc
                     Return IEE
             End Select
 
-            IdealOutParams(intReg2, SW1, SVW2, SLW2, PW2, T2ID, X2ID, H2ID, AllOK)
+            IdealOutParams(intReg2, SW1, SVW2, SLW2, PW2, T2ID, X2ID, H2ID, CError)
 
             If Not L_VarsToBasic Then
                 ' Only positive values are converted. Zero and negative values keep their

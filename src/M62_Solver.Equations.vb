@@ -117,7 +117,7 @@ Partial Module M62_Solver
         Dim j_C As Integer 'tag of the conditions 1...NC for NQF formulation
         Dim GlobHS As Double 'global part of the energy equation - heating
         Dim GlobCS As Double 'global part of the energy equation - cooling
-        Dim bData As Boolean
+        Dim CError As Boolean
         Dim dHS As Double
         Dim dCS As Double
 
@@ -131,37 +131,37 @@ Partial Module M62_Solver
                 If .Exch.BAL(iHE) = 1 Then
                     If Not JustRHS Then CE.NodeID = .Exch.ID(iHE)
                     SLV.iEQ += 1
-                    ' If either RHS call sets bData, GC is left untouched and the derivatives are
+                    ' If either RHS call sets CError, GC is left untouched and the derivatives are
                     ' skipped; the cooling side is evaluated only when the heating side did not
                     ' set it.
-                    GlobHS = GetRhsHS(iHE, 1, dHS, bData)
-                    If Not bData Then
-                        GlobCS = GetRhsCS(iHE, 1, dCS, bData)
-                        If Not bData Then SLV.GC(SLV.iEQ) = GlobHS + GlobCS
+                    GlobHS = GetRhsHS(iHE, 1, dHS, CError)
+                    If Not CError Then
+                        GlobCS = GetRhsCS(iHE, 1, dCS, CError)
+                        If Not CError Then SLV.GC(SLV.iEQ) = GlobHS + GlobCS
                     End If
 
-                    If Not JustRHS And Not bData Then
-                        Call DerivCS_M(iHE, dCS, bData)
-                        Call DerivHS_M(iHE, dHS, bData)
-                        Call DerivCS_T1(iHE, GlobCS, bData)
-                        Call DerivCS_T2(iHE, GlobCS, bData)
-                        Call DerivHS_T1(iHE, GlobHS, bData)
-                        Call DerivHS_T2(iHE, GlobHS, bData)
-                        Call DerivCS_P1(iHE, GlobCS, bData)
-                        Call DerivCS_P2(iHE, GlobCS, bData)
-                        Call DerivHS_P1(iHE, GlobHS, bData)
-                        Call DerivHS_P2(iHE, GlobHS, bData)
-                        Call DerivCS_X1(iHE, GlobCS, bData)
-                        Call DerivCS_X2(iHE, GlobCS, bData)
-                        Call DerivHS_X1(iHE, GlobHS, bData)
-                        Call DerivHS_X2(iHE, GlobHS, bData)
+                    If Not JustRHS And Not CError Then
+                        Call DerivCS_M(iHE, dCS, CError)
+                        Call DerivHS_M(iHE, dHS, CError)
+                        Call DerivCS_T1(iHE, GlobCS, CError)
+                        Call DerivCS_T2(iHE, GlobCS, CError)
+                        Call DerivHS_T1(iHE, GlobHS, CError)
+                        Call DerivHS_T2(iHE, GlobHS, CError)
+                        Call DerivCS_P1(iHE, GlobCS, CError)
+                        Call DerivCS_P2(iHE, GlobCS, CError)
+                        Call DerivHS_P1(iHE, GlobHS, CError)
+                        Call DerivHS_P2(iHE, GlobHS, CError)
+                        Call DerivCS_X1(iHE, GlobCS, CError)
+                        Call DerivCS_X2(iHE, GlobCS, CError)
+                        Call DerivHS_X1(iHE, GlobHS, CError)
+                        Call DerivHS_X2(iHE, GlobHS, CError)
                         For j_C = 1 To .C.n 'deriv wrt concentrations
                             If SLV.BilSlo = 0 Or .C.n = 1 Then Exit For 'components not balanced
                             Call DerivCS_C(iHE, j_C, GlobCS, False)
                             Call DerivHS_C(iHE, j_C, GlobHS, False)
                         Next j_C
                     Else
-                        ' Reached in RHS-only mode and also when bData was set.
+                        ' Reached in RHS-only mode and also when CError was set.
                         SLV.Qeq = GetQEQ(SLV.iEQ)
                     End If
                 End If

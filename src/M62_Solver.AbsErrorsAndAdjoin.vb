@@ -281,7 +281,7 @@ ErrorHandler:
         Dim i, j, k, NBal As Integer
         Dim NApr As String
         Dim TempTime As Date
-        Dim BilH As Integer, BilR As Boolean
+        Dim BilH As Integer, CError As Boolean
         TempTime = Now
 
         ' QMIN must be cleared before any stream, component or AdjoinV step adds to it. Otherwise
@@ -401,12 +401,12 @@ ErrorHandler:
             If BDT.Exch.BAL(i) = 1 Then
                 Dim qB, dH As Double
                 qB = GetStrmFlow2(BDT.Exch.CS(i), False) / BDT.StockFact
-                dH = GetEnthDifCS(i, False, BilR)
-                ' When BilR comes back true, the hot-stream flow with reversed sign is used in
+                dH = GetEnthDifCS(i, False, CError)
+                ' When CError comes back true, the hot-stream flow with reversed sign is used in
                 ' place of the cold side.
-                If BilR Then
+                If CError Then
                     qB = -GetStrmFlow2(BDT.Exch.HS(i), False) / BDT.StockFact
-                    dH = GetEnthDifHS(i, False, BilR)
+                    dH = GetEnthDifHS(i, False, CError)
                 End If
                 BDT.Exch.Q(i) = -qB * dH
                 ' HTC stays 0 unless a temperature difference can be obtained. For example, Q 500,

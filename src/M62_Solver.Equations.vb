@@ -235,8 +235,8 @@ Partial Module M62_Solver
         Dim j_S As Integer 'stream tag 1...Nin for the given node
         Dim j_C As Integer 'conc tag 1...NC@S
         Dim HeatOutS As Double
-        Dim HeatOutS0 As Double
-        Dim HeatOutSConst As Double
+        Dim H As Double
+        Dim KE As Double
         Dim CError As Boolean
         Dim InputConcBas As Integer
 
@@ -255,19 +255,19 @@ Partial Module M62_Solver
             ' input basis.
             BDT.ConcBas(BDT.MS(j_S)) = BDT.BalBas
             'calculate total heat
-            HeatOutS = GetRhsHN(HNodePos, j_S, i_S, 1, HeatOutS0, HeatOutSConst, CError)
+            HeatOutS = GetRhsHN(HNodePos, j_S, i_S, 1, H, KE, CError)
             HeatOut = Sig * HeatOutS
             SLV.GC(SLV.iEQ) += HeatOut
 
             If Not JustRHS Then
                 If Not CError Then
-                    Call DerivHNS_M(HNodePos, i_S, HeatOutS0, HeatOutSConst, CError)
+                    Call DerivHNS_M(HNodePos, i_S, H, KE, CError)
                     ' T, P, X and concentration derivatives are taken only for streams with EnS =
                     ' 0; the flow derivative covers every stream whose heat came without error.
                     If BDT.EnS(j_S) = 0 Then
-                        Call DerivHNS_T(HNodePos, i_S, HeatOutS0, HeatOutSConst, CError)
-                        Call DerivHNS_P(HNodePos, i_S, HeatOutS0, HeatOutSConst, CError)
-                        Call DerivHNS_X(HNodePos, i_S, HeatOutS0, HeatOutSConst, CError)
+                        Call DerivHNS_T(HNodePos, i_S, H, KE, CError)
+                        Call DerivHNS_P(HNodePos, i_S, H, KE, CError)
+                        Call DerivHNS_X(HNodePos, i_S, H, KE, CError)
                         For j_C = 1 To BDT.C.n
                             ConcID = BDT.C.ID(j_C)
                             If SLV.BilSlo = 0 Or BDT.C.n = 1 Then Exit For 'components not balanced

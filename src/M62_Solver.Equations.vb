@@ -329,7 +329,7 @@ Partial Module M62_Solver
         Dim Concen As Double
         Dim i_S As Integer
         Dim j_C As Integer
-        Dim CompLicate As Boolean
+        Dim CompErr As Boolean
         Dim Sig As Integer
         Dim j_S As Integer
         Dim StartTime As Date
@@ -347,7 +347,7 @@ Partial Module M62_Solver
                     ' Firing heat counts only at nodes with ReH = 1 and for streams with EnS = 0.
                     If .ReH(RNodePos2) = 1 And BDT.EnS(j_S) = 0 Then
                         Flw = Sig * GetStrmFlow(j_S, False)
-                        CompLicate = False
+                        CompErr = False
                         For j_C = 1 To BDT.C.n
                             ConcID = BDT.C.ID(j_C)
                             Concen = BDT.C.OutV(BDT.MS(j_S), j_C)
@@ -365,7 +365,7 @@ Partial Module M62_Solver
                                 ' concentrations 0.2 and 0.8 with heats 50 and 10 give 0.2*50 +
                                 ' 0.8*10 = 18.
                                 HeatGen0 += Concen * HeatGen
-                                If CError Then CompLicate = True
+                                If CError Then CompErr = True
                                 If Not JustRHS Then
                                     If Not CError Then
                                         Call DerivHNIR_C(HNodePos, i_S, j_C, 1, 1, HeatGen, False)
@@ -377,7 +377,7 @@ Partial Module M62_Solver
                         If Not JustRHS Then
                             ' A single component heat with an error is enough to drop the flow
                             ' derivative for the whole stream.
-                            If Not CompLicate Then
+                            If Not CompErr Then
                                 Call DerivHNIR_M(HNodePos, i_S, 1, HeatGen0)
                             End If
                         End If

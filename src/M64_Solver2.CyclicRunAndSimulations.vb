@@ -316,8 +316,8 @@ EH:
         Dim FNum As Integer
         Dim ErrNum As Integer
         Dim NoC As Integer
+        Dim NoNN As Integer
         Dim NoF As Integer
-        Dim [NoT] As Integer
         Dim W As TypeBDT
         Dim dofs(,) As String = New String(-1, -1) {}
         '
@@ -337,9 +337,9 @@ EH:
             FileOpen(FNum, WrnFile, OpenMode.Append)
             PrintLine(FNum, UCase(Msg(1029, -1)))
             PrintLine(FNum, "")
-            AnalClasNN(FNum, dofs, NoF)
+            AnalClasNN(FNum, dofs, NoNN)
             FileClose(FNum)
-            If NoF = 0 Then AppendToFile(RF_Auto.Wrn, "   " & Msg(2074, -1), "")
+            If NoNN = 0 Then AppendToFile(RF_Auto.Wrn, "   " & Msg(2074, -1), "")
         End If
         BDT = CType(CloneObj(W), TypeBDT)
         On Error GoTo 0
@@ -348,13 +348,13 @@ EH:
         If BDT.Strm.n - BDT.nStS > 0 Then
             ' The first pass only counts; the header and details are written only when something
             ' was found.
-            AnalNegFlows(-1, ErrNum, [NoT])
-            If [NoT] > 0 Then
+            AnalNegFlows(-1, ErrNum, NoF)
+            If NoF > 0 Then
                 FNum = FreeFile()
                 FileOpen(FNum, WrnFile, OpenMode.Append)
                 PrintLine(FNum, UCase(Msg(189, -1)))
                 PrintLine(FNum, "")
-                AnalNegFlows(FNum, ErrNum, [NoT])
+                AnalNegFlows(FNum, ErrNum, NoF)
                 FileClose(FNum)
             End If
         End If

@@ -562,12 +562,12 @@ Chyba:
         Dim ConcTP As Integer 'conc tag
         Dim Virtual As String = "" 'virtualny UDE
         Dim UdeID As String 'UDE identifier
-        Dim Conc As Boolean
+        Dim CError As Boolean
         Dim VirtConcPos As Integer 'conc pos for virtual UDE
         Dim Delka As Integer 'number of empty virtual UDE parts
         Dim WetNode As Integer
         Dim nHelp As Integer
-        Dim Concs() As String
+        Dim Exprs() As String
 
         ' Nothing to add without virtual aux or X variables.
         If BDT.nViA = 0 AndAlso BDT.nViX = 0 Then Exit Sub
@@ -585,7 +585,7 @@ Chyba:
                 ' a UDE, or of type f; concentration UDEs when the concentration is of type f.
                 k = 1 'default
                 If ConcTP = 0 Then 'flow for the flowrate
-                    Virtual = GetVirtFlowUDE(Pos, i_S, Conc)
+                    Virtual = GetVirtFlowUDE(Pos, i_S, CError)
                     If Not IsStrmN(i_S) Then 'stream is not heated not heated - can be physical or content
                         If Not IsStrmHE(i_S) Then 'stream is not required heat
                             If Not IsStrmUDE(i_S) Then k = 2
@@ -593,7 +593,7 @@ Chyba:
                     End If
                     If BDT.Strm.Tp(i_S) = ValTP.f Then k = 2
                 Else   'flow for conc
-                    Virtual = GetVirtConcUDE(Pos, i_S, ConcTP, VirtConcPos, Conc)
+                    Virtual = GetVirtConcUDE(Pos, i_S, ConcTP, VirtConcPos, CError)
                     If BDT.C.Tp(BDT.MS(i_S), ConcTP) = ValTP.f Then k = 2
                 End If
                 NewUDEpos = NewUDEpos + 1
@@ -611,17 +611,17 @@ Chyba:
             PosEnd = BDT.X.n + BDT.nViX
             For Pos = Pos To PosEnd
                 Call AnalVirtWetn(BDT.X.ID(Pos), WetNode)
-                ReDim Concs(2)
-                ' The description holds up to two expressions separated by "&"; Concs(0) is not
+                ReDim Exprs(2)
+                ' The description holds up to two expressions separated by "&"; Exprs(0) is not
                 ' used.
-                Call LineSplitting(BDT.X.Desc(Pos), "&", Concs(1), Concs(2))
+                Call LineSplitting(BDT.X.Desc(Pos), "&", Exprs(1), Exprs(2))
                 nHelp = 1
                 Do
-                    If Not String.IsNullOrEmpty(Concs(nHelp)) Then
+                    If Not String.IsNullOrEmpty(Exprs(nHelp)) Then
                         NewUDEpos = NewUDEpos + 1
                         BDT.UDE.ID(NewUDEpos) = "UDE<" & NewUDEpos & ">"
                         BDT.UDE.Desc(NewUDEpos) = "virtual"
-                        BDT.UDE.Body(NewUDEpos) = Concs(nHelp)
+                        BDT.UDE.Body(NewUDEpos) = Exprs(nHelp)
                         BDT.UDE.Used(NewUDEpos) = k
                     Else
                         ' Delka counts missing halves so the arrays can be cut to the UDEs

@@ -200,7 +200,7 @@ Partial Module M62_Solver
     End Sub
 
     Public Function AnalNormAdjust(ByVal Soubor As String, ByVal Err2D(,) As String) As Integer
-        Dim TpCp As String = "", Tp1 As String = "", TypeDesc As String = ""
+        Dim VarID As String = "", Tp1 As String = "", VarTP As String = ""
         Dim i As Integer, j As Integer, Pos As Integer, CS As Integer
         Dim dAdjust As Double, dMin As Double, dMax As Double
         Dim k, n As Integer, m As Integer
@@ -303,8 +303,8 @@ Partial Module M62_Solver
 
         ' Rows are printed in the reverse of the sorted order.
         For i = n To 0 Step -1
-            DemountItemDesc(Err2D(i, 0), TypeDesc, TpCp, Pos)
-            PrintLine(m, Err2D(i, 0) & Err2D(i, 1) & "  " & GetVarDesc(TypeDesc, Pos, 0))     'Variable code, value and description
+            DemountItemDesc(Err2D(i, 0), VarTP, VarID, Pos)
+            PrintLine(m, Err2D(i, 0) & Err2D(i, 1) & "  " & GetVarDesc(VarTP, Pos, 0))     'Variable code, value and description
         Next i
 
         PrintLine(m, Space(1))

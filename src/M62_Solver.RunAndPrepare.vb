@@ -186,8 +186,8 @@ Konec:  Return RunBase
     ' Priprava pro vypocet - nastaveni hranicnich podminek pro vypocet
     Public Function Prepare() As Integer
         On Error GoTo ErrorHandler
-        Dim ElmCount As Integer, Node As Integer, Stream As Integer, NEl As Integer
-        Dim C As Integer, NC As Integer, NX As Integer, NY As Integer, NR As Integer, Added As Boolean
+        Dim ErrNum As Integer, Node As Integer, Stream As Integer, RNodePos As Integer
+        Dim C As Integer, NC As Integer, NX As Integer, NY As Integer, NR As Integer, ReacNode As Boolean
         Dim Reac As Integer, StpN As String
         Dim i As Integer
         Dim T1 As Date = Now() : InitSolverVariables()
@@ -285,14 +285,14 @@ Konec:  Return RunBase
                     If IsSplitter(Node, NC) = True Then : BDT.Node.InS(Node, 0) = 2
                     End If
                     If BDT.Node.InS(Node, 0) = 2 Then : SLV.iEQ = SLV.iEQ + NC
-                    Else : Added = IsReacNode2(Node, NEl)
+                    Else : ReacNode = IsReacNode2(Node, RNodePos)
                         For i = 1 To BDT.C.n
-                            If Added = True Then : Exit For
+                            If ReacNode = True Then : Exit For
                             End If ' reakcni uzel projit vsechny rovnice
                             If IsNonZeroConc(Node, i) = True Then : SLV.iEQ = SLV.iEQ + 1
                             End If
                         Next
-                        If Added = True Then : Call ProvideELM(ElmCount) : SLV.iEQ = SLV.iEQ + ELM.n
+                        If ReacNode = True Then : Call ProvideELM(ErrNum) : SLV.iEQ = SLV.iEQ + ELM.n
                         End If
                     End If
                 End If

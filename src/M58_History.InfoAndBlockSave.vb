@@ -206,8 +206,8 @@ Err_Renamed:
         ReDim QNM(1)
         Dim n As Integer = 1
         Do
-            Dim errnum As Integer = 0
-            Dim Str1 As String = GetQminName(n, errnum)
+            Dim Idx As Integer = 0
+            Dim Str1 As String = GetQminName(n, Idx)
             If Str1 = "" Then Exit Do
             ReDim Preserve QID(n)
             ReDim Preserve QNM(n)
@@ -225,8 +225,8 @@ Err_Renamed:
         ReDim QNM(1)
         Dim n As Integer = 1
         Do
-            Dim errnum As Integer = 0
-            Dim Str1 As String = GetQminDesc2(n, errnum)
+            Dim DtbIdx As Integer = 0
+            Dim Str1 As String = GetQminDesc2(n, DtbIdx)
             If Str1 = "" Then Exit Do
             ReDim Preserve QID(n)
             ReDim Preserve QNM(n)

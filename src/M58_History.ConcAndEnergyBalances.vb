@@ -13,13 +13,13 @@ Partial Module M58_History
         Dim dbl5 As Double, dbl6 As Double
         Dim dbl7 As Double, dblKIn2Kf As Double
         Dim dbl8 As Double, dblKIn2Kf2 As Double
-        Dim Found As Boolean
+        Dim CError As Boolean
         Dim str1 As String
         Dim Inlets() As String, Outlets() As String
         Dim n As Integer, idx As Integer, Idx2 As Integer
         Dim Inl As Integer, Outl As Integer
         Dim UsrUnit As String
-        Dim lngStrPt As Integer, bas As Integer, asgP As Integer
+        Dim OpenBas As Integer, bas As Integer, SavBas As Integer
         Dim Con As Integer, RNodePos As Integer
         Dim BDTcopy As TypeBDT
 
@@ -62,7 +62,7 @@ Partial Module M58_History
                 In2d(Inl, 0) = Inlets(Inl)
 
                 If BDT.EnS(idx) = 0 Then
-                    Call CalcFlowCor(idx, dblKIn2Kf, Found, InputVals, True)
+                    Call CalcFlowCor(idx, dblKIn2Kf, CError, InputVals, True)
                     ' A zero correction factor is treated as no correction.
                     If IsEQZero(dblKIn2Kf) Then dblKIn2Kf = 1#
 
@@ -80,7 +80,7 @@ Partial Module M58_History
                     For Con = 1 To BDT.C.n
                         dbl2 = GetVarValue("C", BDT.MS(idx), Con, InputVals) 'C/M*
                         dbl2 = GetFraction(BDT.U.Conc, dbl2, 1)
-                        Call CalcConcCor(idx, Con, dbl4, dbl8, Found, InputVals, True)
+                        Call CalcConcCor(idx, Con, dbl4, dbl8, CError, InputVals, True)
                         ' Component amount = flow * (fraction * multiplicative correction +
                         ' additive correction), e.g. 10 * (0.2 * 1.1 + 0.01) = 2.3.
                         dbl3 = dbl1 * (dbl2 * dbl4 + dbl8)     'C/CM
@@ -134,7 +134,7 @@ Partial Module M58_History
                     ' Only needed for stock streams, where holdup change is turned into a rate.
                     dbl5 = GetStockFact(BDT.BalTime1)
 
-                    Call CalcFlowCor(idx, dblKIn2Kf, Found, InputVals, True)
+                    Call CalcFlowCor(idx, dblKIn2Kf, CError, InputVals, True)
                     If IsEQZero(dblKIn2Kf) Then dblKIn2Kf = 1#
 
                     dbl6 = GetStrmFlow(idx, InputVals)
@@ -154,7 +154,7 @@ Partial Module M58_History
 
                             dbl7 = GetVarValue("C", BDT.MS(idx), Con, InputVals) 'C/M*
                             dbl7 = GetFraction(BDT.U.Conc, dbl7, 1)
-                            Call CalcConcCor(idx, Con, dbl4, dbl8, Found, InputVals, True)
+                            Call CalcConcCor(idx, Con, dbl4, dbl8, CError, InputVals, True)
                             dbl3 = dbl6 * (dbl7 * dbl4 + dbl8)     'C/CM
 
                             Out2D(Outl, 1 + Con) = IIf(blnRound, Round(dbl3), Str(dbl3))
@@ -170,20 +170,20 @@ Partial Module M58_History
                             UsrUnit = GetStreamUnit("M", bas, False)
                             dbl6 = GetKg(UsrUnit, dbl6, 0) * dblKIn2Kf
 
-                            ' lngStrPt receives the flow basis of the opening value, which can
+                            ' OpenBas receives the flow basis of the opening value, which can
                             ' differ from the stream's own basis.
-                            dbl1 = GetOpeningValue("M", idx, 0, str1, "", "", 0, False, lngStrPt)
+                            dbl1 = GetOpeningValue("M", idx, 0, str1, "", "", 0, False, OpenBas)
 
                             ' FlowBas is swapped to the opening basis only for the correction
                             ' call, then put back, so the stream's own basis is unchanged
                             ' afterwards.
-                            asgP = BDT.FlowBas(idx)
-                            BDT.FlowBas(idx) = lngStrPt
-                            Call CalcFlowCor(idx, dblKIn2Kf2, Found, InputVals, True)
+                            SavBas = BDT.FlowBas(idx)
+                            BDT.FlowBas(idx) = OpenBas
+                            Call CalcFlowCor(idx, dblKIn2Kf2, CError, InputVals, True)
                             If IsEQZero(dblKIn2Kf2) Then dblKIn2Kf2 = 1#
-                            BDT.FlowBas(idx) = asgP
+                            BDT.FlowBas(idx) = SavBas
 
-                            UsrUnit = GetStreamUnit("M", lngStrPt, False)
+                            UsrUnit = GetStreamUnit("M", OpenBas, False)
                             dbl1 = GetKg(UsrUnit, dbl1, 0) * dblKIn2Kf2
 
                             UsrUnit = BaseUnit(tabMFlows)
@@ -199,7 +199,7 @@ Partial Module M58_History
                                 dbl7 = GetFraction(BDT.U.Conc, dbl7, 1)
                                 dbl2 = GetOpeningValue("C", BDT.MS(idx), Con, str1, "", "", 0, False, 0)
                                 dbl2 = GetFraction(BDT.U.Conc, dbl2, 1)
-                                Call CalcConcCor(idx, Con, dbl4, dbl8, Found, InputVals, True)
+                                Call CalcConcCor(idx, Con, dbl4, dbl8, CError, InputVals, True)
                                 ' The opening amount uses the opening fraction but the same
                                 ' corrections as the closing amount.
                                 dbl3 = dbl6 * (dbl7 * dbl4 + dbl8) - dbl1 * (dbl2 * dbl4 + dbl8)

@@ -89,11 +89,11 @@ Partial Module M05_Common
     Public Sub UpdateIndicesImpRef(ByVal strVarTP As String, ByVal VarPos As Integer, Optional ByVal RNodePos As Integer = 0)
         Dim i As Integer, Idx2 As Integer
         Dim strCode As String, strCode2 As String
-        Dim SrcID() As String, TagID() As String, Pos() As Integer, RNodeP() As Integer
-        Dim VarID() As String, ValC() As String
-        Dim ValMin() As Double, ValMax() As Double, ValDflt() As Double
-        Dim Unit() As String, VarLabel() As String, Desc() As String
-        Dim strError() As String
+        Dim SrcID() As String, TagID() As String, Pos() As Integer, ConcPos() As Integer
+        Dim VarTP() As String, Tp() As String
+        Dim MValue() As Double, RValue() As Double, EValue() As Double
+        Dim Unit() As String, MinVal() As String, LastVal() As String
+        Dim MasterTag() As String
         Dim j As Integer
 
         strCode = ""
@@ -101,21 +101,21 @@ Partial Module M05_Common
         ReDim SrcID(-1)
         ReDim TagID(-1)
         ReDim Pos(-1)
-        ReDim RNodeP(-1)
-        ReDim VarID(-1)
-        ReDim ValC(-1)
-        ReDim ValMin(-1)
-        ReDim ValMax(-1)
-        ReDim ValDflt(-1)
+        ReDim ConcPos(-1)
+        ReDim VarTP(-1)
+        ReDim Tp(-1)
+        ReDim MValue(-1)
+        ReDim RValue(-1)
+        ReDim EValue(-1)
         ReDim Unit(-1)
-        ReDim VarLabel(-1)
-        ReDim Desc(-1)
-        ReDim strError(-1)
-        Idx2 = RetrieveITagParams(SrcID, TagID, Pos, RNodeP, VarID, ValC, ValMin, ValMax, ValDflt, Unit, False, VarLabel, Desc, strError)
-        ' The loop relies on all arrays from RetrieveITagParams being parallel to strError.
-        j = UBound(strError)
+        ReDim MinVal(-1)
+        ReDim LastVal(-1)
+        ReDim MasterTag(-1)
+        Idx2 = RetrieveITagParams(SrcID, TagID, Pos, ConcPos, VarTP, Tp, MValue, RValue, EValue, Unit, False, MinVal, LastVal, MasterTag)
+        ' The loop relies on all arrays from RetrieveITagParams being parallel to MasterTag.
+        j = UBound(MasterTag)
         For i = 0 To j
-            strCode = Trim(strError(i) & "")
+            strCode = Trim(MasterTag(i) & "")
             ' Renumbering works on the form given by ConvertReferences(..., True). The result is
             ' turned back with False before it is packed and stored.
             strCode = ConvertReferences(strCode, True)
@@ -123,8 +123,8 @@ Partial Module M05_Common
             If strCode <> "" Then
                 strCode = UpdateIndexesUDE(strCode, strVarTP, VarPos, 0)
                 strCode = ConvertReferences(strCode, False)
-                strCode2 = IMP_Pack(SrcID(i), TagID(i), Unit(i), VarLabel(i) & "", Desc(i) & "", strCode)
-                SetVarImpRef(VarID(i), Pos(i), RNodeP(i), strCode2)
+                strCode2 = IMP_Pack(SrcID(i), TagID(i), Unit(i), MinVal(i) & "", LastVal(i) & "", strCode)
+                SetVarImpRef(VarTP(i), Pos(i), ConcPos(i), strCode2)
             End If
         Next i
     End Sub

@@ -130,11 +130,11 @@ Partial Module M05_Common
     End Sub
 
     Public Sub MasterVarArray(ByRef Array2D(,) As String)
-        Dim SrcID() As String, TagID() As String, Pos() As Integer, RNodeP() As Integer
-        Dim VarID() As String, ValC() As String
-        Dim ValMin() As Double, ValMax() As Double, ValDflt() As Double
-        Dim Unit() As String, VarLabel() As String, Desc() As String
-        Dim strError() As String
+        Dim SrcID() As String, TagID() As String, Pos() As Integer, ConcPos() As Integer
+        Dim VarTP() As String, Tp() As String
+        Dim MValue() As Double, RValue() As Double, EValue() As Double
+        Dim Unit() As String, MinVal() As String, LastVal() As String
+        Dim MasterTag() As String
         Dim Idx2 As Integer, j As Integer
         Dim CurrIdx As Integer
         Dim strLb As String, strAux As String
@@ -144,16 +144,16 @@ Partial Module M05_Common
         ReDim Array2D(1, 1)
         ReDim SrcID(-1)
         ReDim Pos(-1)
-        ReDim RNodeP(-1)
-        ReDim VarID(-1)
-        ReDim ValC(-1)
-        ReDim ValMin(-1)
-        ReDim ValMax(-1)
-        ReDim ValDflt(-1)
+        ReDim ConcPos(-1)
+        ReDim VarTP(-1)
+        ReDim Tp(-1)
+        ReDim MValue(-1)
+        ReDim RValue(-1)
+        ReDim EValue(-1)
         ReDim Unit(-1)
-        ReDim Desc(-1)
-        Idx2 = RetrieveITagParams(SrcID, TagID, Pos, RNodeP, VarID, ValC, ValMin, ValMax, ValDflt, Unit, False, VarLabel, Desc, strError)
-        j = UBound(strError)
+        ReDim LastVal(-1)
+        Idx2 = RetrieveITagParams(SrcID, TagID, Pos, ConcPos, VarTP, Tp, MValue, RValue, EValue, Unit, False, MinVal, LastVal, MasterTag)
+        j = UBound(MasterTag)
         CurrIdx = -1
 
         ' strAux is the reference of the selected stream's own variable, so that variable is kept
@@ -162,24 +162,24 @@ Partial Module M05_Common
         strID2 = GetVarID(strID, SEL.SelPos, 0)
         strAux = "[" & strID & "<" & strID2 & ">]"
         For Idx2 = 0 To j
-            strCode = Trim$(strError(Idx2) & "")
+            strCode = Trim$(MasterTag(Idx2) & "")
             strCode = UpdateStrmSymbol(strCode, True)
             strCode2 = ConvertReferences(strCode, True)
-            strLb = Trim$(VarLabel(Idx2) & "")
+            strLb = Trim$(MinVal(Idx2) & "")
             strID = TagID(Idx2)
             ' A row is added only when the formula is empty, the label is set and the tag is
             ' set.
             If strCode = "" Then
                 If strLb <> "" Then
                     If strID <> "" Then
-                        strID2 = "[" & VarID(Idx2) & "<" & GetVarID(VarID(Idx2), Pos(Idx2), 0) & ">]"
+                        strID2 = "[" & VarTP(Idx2) & "<" & GetVarID(VarTP(Idx2), Pos(Idx2), 0) & ">]"
                         If strID2 <> strAux Then
                             CurrIdx = CurrIdx + 1
                             ' The array grows one row at a time so that it ends exactly at
                             ' CurrIdx.
                             RedimPreserveStr2(Array2D, CurrIdx, 1)
                             Array2D(CurrIdx, 0) = strID2
-                            Array2D(CurrIdx, 1) = GetVarDesc(VarID(Idx2), Pos(Idx2), 0)
+                            Array2D(CurrIdx, 1) = GetVarDesc(VarTP(Idx2), Pos(Idx2), 0)
                         End If
                     End If
                 End If

@@ -499,11 +499,11 @@ Module M61_WIQ
         'Function evaluates all used ITag sources and corresponding number of used tags in the task.
 
         Dim Rows As Integer, L As Integer, Idx As Integer, J As Integer, K As Integer, JJ As Integer, Kode As Integer
-        Dim SrcKey$(), SrcTag$(), KeyNm$
-        Dim ParCat$(), Parent$()
-        Dim PFrm%(), PTTL%()
-        Dim Dsiz#(), DVal#(), MVal#()
-        Dim Tag() As String, TagUni$(), TagNm$(), QualGrd$(), TagDesc$()
+        Dim SrcKey$(), SrcUnit$(), KeyNm$
+        Dim VarTP$(), TagNm$()
+        Dim RatePos%(), ConcPos%()
+        Dim MValue#(), RValue#(), EValue#()
+        Dim MinVal() As String, Tp$(), MUnit$(), LastVal$(), MasterTag$()
 
         ReDim UsedSrcID(0)
         ReDim UsedTagCount(0)
@@ -511,27 +511,27 @@ Module M61_WIQ
         Dim TagID(0) As Integer
 
         '...Retrieve the task variables and their characteristics
-        Kode = RetrieveITagParams(ParSrc, Parent, PFrm, PTTL, ParCat, TagUni, Dsiz, DVal, MVal,
-                                  TagNm, True, Tag, QualGrd, TagDesc)
+        Kode = RetrieveITagParams(ParSrc, TagNm, RatePos, ConcPos, VarTP, Tp, MValue, RValue, EValue,
+                                  MUnit, True, MinVal, LastVal, MasterTag)
 
         Rows = UBound(ParSrc)
         ReDim strISrcID(Rows)
         ReDim SrcKey(Rows)
-        ReDim SrcTag(Rows)
+        ReDim SrcUnit(Rows)
         ReDim TagID(Rows)
 
         '...ekstraction of all ITag sources
         Idx = -1
         For L = 0 To Rows
-            ' Uniqueness is by source plus parent, so one source can appear several times.
-            ' UsedTagCount then counts these source|parent entries per source.
-            KeyNm = ParSrc(L) & "|" & Parent(L)
+            ' Uniqueness is by source plus tag name, so one source can appear several times.
+            ' UsedTagCount then counts these source|tag entries per source.
+            KeyNm = ParSrc(L) & "|" & TagNm(L)
             K = GetVectorIdx(0, KeyNm, SrcKey)
             If K < 0 Then
                 Idx = Idx + 1
                 strISrcID(Idx) = ParSrc(L)
                 SrcKey(Idx) = KeyNm
-                SrcTag(Idx) = TagNm(L)
+                SrcUnit(Idx) = MUnit(L)
                 TagID(L) = Idx
             Else
                 TagID(L) = K
@@ -543,7 +543,7 @@ Module M61_WIQ
         If Rows > -1 Then
             ReDim Preserve strISrcID(Rows)
             ReDim Preserve SrcKey(Rows)
-            ReDim Preserve SrcTag(Rows)
+            ReDim Preserve SrcUnit(Rows)
             ReDim Preserve TagID(Rows)
         End If
 

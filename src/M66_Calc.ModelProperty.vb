@@ -15,7 +15,7 @@ Partial Module M66_Calc
         ' calculation.
         Dim C As New TypeC, ELM As New TypeELM
         Dim GasDens As Double
-        Dim Reac As Boolean
+        Dim CError As Boolean
 
         ErrNum = 0
         blnSuccess = False
@@ -40,10 +40,10 @@ Partial Module M66_Calc
                     Return 0
                 ElseIf FuncPos > 0 Then
                     Press = 0
-                    ' Reac is the error flag returned by the calculation; True means the value is
+                    ' CError is the error flag returned by the calculation; True means the value is
                     ' discarded.
-                    ModelProperty = GetStrmEnth(0, FuncPos, Temp, Press, 0, Reac, L_InputVals, L_ArgsToBasic)
-                    If Reac = False Then
+                    ModelProperty = GetStrmEnth(0, FuncPos, Temp, Press, 0, CError, L_InputVals, L_ArgsToBasic)
+                    If CError = False Then
                         If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("SE", "J/KG", ModelProperty, 0)
                         blnSuccess = True
                     Else
@@ -76,16 +76,16 @@ Partial Module M66_Calc
                     If FuncPos = -3 And WetnPos > 0 Then
                         ' The wetness variant is used only for FuncPos -3 when a wetness position
                         ' is given. With WetnPos 0 the plain enthalpy call is used.
-                        ModelProperty = GetStrmEnthX(StrmPos, FuncPos, Temp, Press, Wetn, Reac, L_InputVals, L_ArgsToBasic)
+                        ModelProperty = GetStrmEnthX(StrmPos, FuncPos, Temp, Press, Wetn, CError, L_InputVals, L_ArgsToBasic)
                     Else
-                        ModelProperty = GetStrmEnth(StrmPos, FuncPos, Temp, Press, Wetn, Reac, L_InputVals, L_ArgsToBasic)
+                        ModelProperty = GetStrmEnth(StrmPos, FuncPos, Temp, Press, Wetn, CError, L_InputVals, L_ArgsToBasic)
                     End If
 
                     'Reinstate defined concentration base
                     If Not L_InputVals Then BDT.ConcBas(BDT.MS(StrmPos)) = SavConcBase
 
                     'Check no error occured during calculation
-                    If Reac = False Then
+                    If CError = False Then
                         If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("SE", "J/KG", ModelProperty, 0)
                         blnSuccess = True
                     Else
@@ -119,12 +119,12 @@ Partial Module M66_Calc
                 If Func = "GETSPB" Then
                     ' Only GETSPB passes the stream position, so the result depends on that
                     ' stream. GETSP and GETSP2 call with stream 0.
-                    ModelProperty = GetSP(StrmPos, -16, Temp, Reac, L_InputVals, 0)
+                    ModelProperty = GetSP(StrmPos, -16, Temp, CError, L_InputVals, 0)
                 Else
-                    ModelProperty = GetSP(0, -2, Temp, Reac, L_InputVals, 0)
+                    ModelProperty = GetSP(0, -2, Temp, CError, L_InputVals, 0)
                 End If
 
-                If Reac = False Then
+                If CError = False Then
                     If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("P", "PA", ModelProperty, 0)
                     blnSuccess = True 'No error detected
                 Else
@@ -139,12 +139,12 @@ Partial Module M66_Calc
                 If L_ArgsToBasic Then Press = RecalcVAL(Press, uFactP, uRefP, True)
 
                 If Func = "GETST" Then
-                    ModelProperty = GetST(0, -1, Press, Reac, L_InputVals, 0)
+                    ModelProperty = GetST(0, -1, Press, CError, L_InputVals, 0)
                 ElseIf Func = "GETSTB" Then
-                    ModelProperty = GetST(StrmPos, -16, Press, Reac, L_InputVals, 0)
+                    ModelProperty = GetST(StrmPos, -16, Press, CError, L_InputVals, 0)
                 End If
 
-                If Reac = False Then
+                If CError = False Then
                     If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("T", "K", ModelProperty, 0)
                     blnSuccess = True 'No error detected
                 Else
@@ -170,16 +170,16 @@ Partial Module M66_Calc
                 phase = IIf(Wetn > 0.5, 1, 2)
 
                 If Func = "GETTEQ" Then
-                    ModelProperty = GetTEQ(phase, Temp, Press, Reac, 0)
-                    ' The unit conversion runs before Reac is checked. On failure the converted
+                    ModelProperty = GetTEQ(phase, Temp, Press, CError, 0)
+                    ' The unit conversion runs before CError is checked. On failure the converted
                     ' value is then overwritten with 0.
                     If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("T", "K", ModelProperty, 0)
                 ElseIf Func = "GETPEQ" Then
-                    ModelProperty = GetPEQ(phase, Temp, Press, Reac, 0)
+                    ModelProperty = GetPEQ(phase, Temp, Press, CError, 0)
                     If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("P", "PA", ModelProperty, 0)
                 End If
 
-                If Reac = False Then
+                If CError = False Then
                     blnSuccess = True 'No error detected
                 Else
                     ModelProperty = 0
@@ -241,7 +241,7 @@ Partial Module M66_Calc
                     Press = 101325 'Pa
                 End If
 
-                ModelProperty = GetStrmDensM(StrmPos, phPos, Temp, Press, Wetn, GasDens, Reac, False)
+                ModelProperty = GetStrmDensM(StrmPos, phPos, Temp, Press, Wetn, GasDens, CError, False)
 
                 'Reinstate defined concentration base
                 If L_InputVals Then
@@ -252,7 +252,7 @@ Partial Module M66_Calc
                 End If
 
                 'Check no error occured during calculation
-                If Reac = False Then
+                If CError = False Then
                     If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("D", "KG/M^3", ModelProperty, 0)
                     ErrNum = 0
                 Else
@@ -309,12 +309,12 @@ Partial Module M66_Calc
                 If ConcPos > 0 Then 'Calculate condensed density (No composition info)
 
                     'Based on DENSB
-                    ModelProperty = GetCompDensPure(StrmPos, ConcPos, 0, L_InputVals, Temp, Press, Wetn, Reac)
+                    ModelProperty = GetCompDensPure(StrmPos, ConcPos, 0, L_InputVals, Temp, Press, Wetn, CError)
 
                 Else 'Calculate condensed density (with component info)
 
                     'Based on PF_DENS_COND
-                    ModelProperty = GetCompDensMix(StrmPos, 0, L_InputVals, L_ArgsToBasic, Temp, Press, Wetn, Reac, GasDens)
+                    ModelProperty = GetCompDensMix(StrmPos, 0, L_InputVals, L_ArgsToBasic, Temp, Press, Wetn, CError, GasDens)
 
                 End If
 
@@ -327,7 +327,7 @@ Partial Module M66_Calc
                 End If
 
                 'Check no error occured during calculation
-                If Reac = False Then
+                If CError = False Then
                     If Not L_VarsToBasic Then ModelProperty = RecalcToTaskUnits("D", "KG/M^3", ModelProperty, 0)
                     ErrNum = 0
                 Else
@@ -365,9 +365,9 @@ Partial Module M66_Calc
                     If L_ArgsToBasic Then Wetn = RecalcVAL(Wetn, uFactX, 0, True)
                 End If
 
-                ModelProperty = GetDensWaterX(-phPos, Temp, Press, Wetn, GasDens, Reac)
+                ModelProperty = GetDensWaterX(-phPos, Temp, Press, Wetn, GasDens, CError)
 
-                If Reac = False Then
+                If CError = False Then
                     ' Water density is converted with RecalcD to the task density unit BDT.U.Dens
                     ' rather than through RecalcToTaskUnits.
                     If Not L_VarsToBasic Then ModelProperty = RecalcD("KG/M^3", BDT.U.Dens, ModelProperty)
@@ -414,7 +414,7 @@ Partial Module M66_Calc
                     BDT.ConcBas(BDT.MS(Math.Abs(StrmPos))) = BDT.BalBas
                 End If
 
-                ModelProperty = GetStrmEntro(StrmPos, phPos, Temp, Press, Wetn, Reac, False, False)
+                ModelProperty = GetStrmEntro(StrmPos, phPos, Temp, Press, Wetn, CError, False, False)
 
                 'Reinstate defined concentration base
                 If L_InputVals Then
@@ -425,7 +425,7 @@ Partial Module M66_Calc
                 End If
 
                 'Check no error occured during calculation
-                If Reac = False Then
+                If CError = False Then
                     ' Entropy is converted using a specific-heat unit built from the task energy
                     ' and temperature units.
                     If Not L_VarsToBasic Then ModelProperty = RecalcCP(BaseUnit("CP"), GetSHeatUnit(BDT.U.Spen, BDT.U.Temp), ModelProperty)
@@ -464,9 +464,9 @@ Partial Module M66_Calc
                     If L_ArgsToBasic Then Wetn = RecalcVAL(Wetn, uFactX, 0, True)
                 End If
 
-                ModelProperty = GetEntroWaterX(-phPos, Temp, Press, Wetn, Reac)
+                ModelProperty = GetEntroWaterX(-phPos, Temp, Press, Wetn, CError)
 
-                If Reac = False Then
+                If CError = False Then
                     If Not L_VarsToBasic Then ModelProperty = RecalcCP(BaseUnit("CP"), GetSHeatUnit(BDT.U.Spen, BDT.U.Temp), ModelProperty)
                     blnSuccess = True 'No error detected
                 End If
@@ -486,9 +486,9 @@ Partial Module M66_Calc
                     Temp = RecalcVAL(Temp, uFactT, uRefT, True)
                     Press = RecalcVAL(Press, uFactP, uRefP, True)
                 End If
-                ModelProperty = GetStrmMW(StrmPos, Temp, Press, Reac, L_InputVals, L_VarsToBasic)
+                ModelProperty = GetStrmMW(StrmPos, Temp, Press, CError, L_InputVals, L_VarsToBasic)
 
-                blnSuccess = Not Reac
+                blnSuccess = Not CError
 
                 If blnSuccess = False Then ModelProperty = 0 : ErrNum = -5
 

@@ -607,7 +607,7 @@ Err_Renamed:
         Dim conTime1 As String, UnitFl As String, UnitConc As String
         Dim stockFact As Double, closingFlow As Double, openingFlow As Double, closingConc As Double, openingConc As Double
         Dim initState As Integer
-        Dim OKfc As Boolean
+        Dim CError As Boolean
 
         Dim tmpBDT As TypeBDT
 
@@ -653,7 +653,7 @@ Err_Renamed:
             stockFact = GetStockFact(BDT.BalTime1)
 
             'CalcFlowCorrections - only final value to retrieve --- TC (and not openTC)
-            CalcFlowCor(StrmPos, TC, OKfc, InputVals, True)
+            CalcFlowCor(StrmPos, TC, CError, InputVals, True)
             ' A zero correction factor is taken as 1 so the flow is not wiped out.
             If IsEQZero(TC) Then TC = 1
 
@@ -678,7 +678,7 @@ Err_Renamed:
                 UnitConc = .U.Conc
                 allConc = GetFraction(UnitConc, allConc, 1)
 
-                CalcConcCor(StrmPos, uBc, corFc, corFl, OKfc, InputVals, True)
+                CalcConcCor(StrmPos, uBc, corFc, corFl, CError, InputVals, True)
                 ' Component flow is flow × (fraction × corFc + corFl). With flow 10, fraction 0.2,
                 ' corFc 1 and corFl 0 this gives 2, and CompPerc is 2 / 10 × 100 = 20. A zero flow
                 ' makes CompPerc NaN or Infinity, not an error.
@@ -704,7 +704,7 @@ Err_Renamed:
                     ' then set back. TCin uses initState while later code sees the original basis,
                     ' so the swap must stay between these three lines.
                     .FlowBas(StrmPos) = initState
-                    CalcFlowCor(StrmPos, TCin, OKfc, InputVals, True)
+                    CalcFlowCor(StrmPos, TCin, CError, InputVals, True)
                     If IsEQZero(TCin) Then TCin = 1
                     .FlowBas(StrmPos) = fB
 
@@ -725,7 +725,7 @@ Err_Renamed:
                     'change unit to true composition
                     openingConc = GetFraction(UnitConc, openingConc, 1)
 
-                    CalcConcCor(StrmPos, uBc, corFc, corFl, OKfc, InputVals, True)
+                    CalcConcCor(StrmPos, uBc, corFc, corFl, CError, InputVals, True)
                     ' Accumulated component amount: workflow times the corrected closingConc,
                     ' minus closingFlow times the corrected openingConc. Like openingFlow, it is
                     ' divided by stockFact below, so CompPerc compares like units.

@@ -200,7 +200,7 @@ ErrHdl:
         Dim j As Integer
         Dim NewAux As Integer
         Dim FRes As Double
-        Dim RestO As Boolean
+        Dim CError As Boolean
         Dim BalW4 As Boolean
         Dim BalW6 As Boolean
         Dim TpAux As String
@@ -342,7 +342,7 @@ ErrHdl:
                                 End If
                             End If
 
-                            ImproveEstimates(i, j, NewAux, RestO)
+                            ImproveEstimates(i, j, NewAux, CError)
                         Next j
 
                     End If
@@ -354,13 +354,13 @@ ErrHdl:
             If BDT.BalBas <> BDT.FlowBas(i) Then
                 ConcCarr = BDT.ConcBas(BDT.MS(i))
                 BDT.ConcBas(BDT.MS(i)) = BDT.BalBas 'Forzar Conc Carrier = Necesario Balance E=5, H=3 configurar
-                Call CalcFlowCor(i, FRes, RestO, False, False)
+                Call CalcFlowCor(i, FRes, CError, False, False)
                 ' Restore the saved basis, because the override holds only for this CalcFlowCor
                 ' call.
                 BDT.ConcBas(BDT.MS(i)) = ConcCarr
-                ' When RestO is set, the flow is left as it was. Otherwise both values become the
+                ' When CError is set, the flow is left as it was. Otherwise both values become the
                 ' scaled output, e.g. OutV 1 and FRes 42.5 give 42.5 for InV and OutV.
-                If Not RestO Then
+                If Not CError Then
                     BDT.Strm.OutV(i) = BDT.Strm.OutV(i) * FRes
                     BDT.Strm.InV(i) = BDT.Strm.OutV(i)
                 End If

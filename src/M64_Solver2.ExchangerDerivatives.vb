@@ -12,16 +12,16 @@ Partial Module M64_Solver2
         If IsEQZero(SFHeat) Then Exit Sub
         If BDT.EnS(IStrm) = 1 Then Exit Sub
         Dim CError As Boolean
-        ' Bases 0 and 1 use SFHeat unchanged. Only basis 2 rescales it by Vol/Ent from the node
+        ' Bases 0 and 1 use SFHeat unchanged. Only basis 2 rescales it by Dens/MW from the node
         ' properties.
         Select Case BDT.BalBas
             Case 0 : SFHeat = SFHeat
             Case 1 : SFHeat = SFHeat
             Case 2
-                Dim Ent As Double, Vol As Double
-                PropsHN(HNodePos, IStrm, IStrmPos, Ent, Vol, CError)
+                Dim MW As Double, Dens As Double
+                PropsHN(HNodePos, IStrm, IStrmPos, MW, Dens, CError)
                 If CError Then Exit Sub
-                SFHeat = SFHeat * Vol / Ent
+                SFHeat = SFHeat * Dens / MW
         End Select
         ' Sign, flow correction and heat factor are multiplied into one entry for the stream's
         ' flow column.
@@ -46,11 +46,11 @@ Partial Module M64_Solver2
             Case 0
             Case 1
             Case 2
-                Dim Ent As Double, Vol As Double
-                PropsHN(HNodePos, IStrm, IStrmPos, Ent, Vol, CError)
+                Dim MW As Double, Dens As Double
+                PropsHN(HNodePos, IStrm, IStrmPos, MW, Dens, CError)
                 If CError Then Exit Sub
-                ' Basis 2 rescales the signed flow by Vol/Ent, as in DerivHNIR_M.
-                StrmFlow = StrmFlow * Vol / Ent
+                ' Basis 2 rescales the signed flow by Dens/MW, as in DerivHNIR_M.
+                StrmFlow = StrmFlow * Dens / MW
         End Select
         Dim ConcFHeat As Double = StrmFlow * FHeat
         Dim StrmPhase = Left(BDT.C.Tp(Subs, Conc), 1)
@@ -80,10 +80,10 @@ Partial Module M64_Solver2
             Case 0
             Case 1
             Case 2
-                Dim Ent As Double, Vol As Double
-                PropsHN(HNodePos, IStrm, IStrmPos, Ent, Vol, CError)
+                Dim MW As Double, Dens As Double
+                PropsHN(HNodePos, IStrm, IStrmPos, MW, Dens, CError)
                 If CError Then Exit Sub
-                StrmFlow = StrmFlow * Vol / Ent
+                StrmFlow = StrmFlow * Dens / MW
         End Select
         Dim ConcFHeat As Double = BDT.C.FHeat(ConcPos)
         Dim CorVal As Double = BDT.A.OutV(Unit)
@@ -120,12 +120,12 @@ Partial Module M64_Solver2
         If IsFixedVar("S", IStrm, 0) Then Exit Sub
         Dim CSDeriv As Double = HC
         If IsEQZero(CSDeriv) Then Exit Sub
-        Dim Vol As Double, Ent As Double
-        PropsHE(ExchPos, "CI", Ent, Vol, CError)
+        Dim Dens As Double, MW As Double
+        PropsHE(ExchPos, "CI", MW, Dens, CError)
         If CError Then Exit Sub
-        ' Exchanger streams multiply by Ent*Vol, unlike the node routines, which divide Vol by
-        ' Ent.
-        CSDeriv = CSDeriv * Ent * Vol
+        ' Exchanger streams multiply by MW*Dens, unlike the node routines, which divide Dens by
+        ' MW.
+        CSDeriv = CSDeriv * MW * Dens
         Dim StrmPhase = Left(BDT.Strm.Tp(BDT.Exch.CS(ExchPos)), 1)
         DerivVar(StrmPhase, CSDeriv, SLV.iHmot(BDT.Exch.CS(ExchPos)))
     End Sub
@@ -137,10 +137,10 @@ Partial Module M64_Solver2
         If IsFixedVar("S", IStrm, 0) Then Exit Sub
         Dim HSDeriv As Double = HH
         If IsEQZero(HSDeriv) Then Exit Sub
-        Dim Vol As Double, Ent As Double
-        PropsHE(ExchPos, "HI", Ent, Vol, CError)
+        Dim Dens As Double, MW As Double
+        PropsHE(ExchPos, "HI", MW, Dens, CError)
         If CError Then Exit Sub
-        HSDeriv = HSDeriv * Ent * Vol
+        HSDeriv = HSDeriv * MW * Dens
         Dim StrmPhase = Left(BDT.Strm.Tp(BDT.Exch.HS(ExchPos)), 1)
         DerivVar(StrmPhase, HSDeriv, SLV.iHmot(BDT.Exch.HS(ExchPos)))
     End Sub

@@ -639,13 +639,13 @@ Chyba:
     End Sub
     ''' <summary>
     ''' For each concentration with non-fixed elements, adds a virtual UDE summing the element
-    ''' positions "[V&lt;a&gt;]+[V&lt;b&gt;]" minus 100 times the share not fixed by ElemKomp.
+    ''' positions "[V&lt;a&gt;]+[V&lt;b&gt;]" minus 100 times the share not fixed by ElemPos.
     ''' </summary>
     Sub CreateVirtElemUDE()
 
+        Dim AuxPos As Integer() = {}
         Dim ElemPos As Integer() = {}
-        Dim ElemKomp As Integer() = {}
-        Dim ElemNull As Integer() = {}
+        Dim EcPos As Integer() = {}
         Dim KompCelk As Double() = {}
         Dim k As Integer
         Dim i As Integer
@@ -655,7 +655,7 @@ Chyba:
         k = 1
         For i = 1 To BDT.C.n
             BDT.C.ID(i) = BDT.C.ID(i)
-            ElemFind = IsNonFixedElem(i, iELM, ElemPos, ElemKomp, ElemNull)
+            ElemFind = IsNonFixedElem(i, iELM, AuxPos, ElemPos, EcPos)
             If ElemFind Then
                 Dim Help As String = ""
                 Dim SumFix As Double = 1
@@ -665,11 +665,11 @@ Chyba:
                     KompCelk(j) = ELM.Frac(i, j)
                 Next j
                 For j As Integer = 0 To iELM - 1
-                    Dim jELM As Integer = ElemPos(j)
+                    Dim jELM As Integer = AuxPos(j)
                     EP = Trim(Str(jELM))
                     Help = Help & "+[V<" & EP & ">]"
-                    Dim m As Integer = ElemKomp(j)
-                    ' Elements tied to a component through ElemKomp are zeroed, so only the
+                    Dim m As Integer = ElemPos(j)
+                    ' Elements tied to a component through ElemPos are zeroed, so only the
                     ' remaining fractions are subtracted from 1.
                     If m > 0 Then KompCelk(m) = 0
                 Next j

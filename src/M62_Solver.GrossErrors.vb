@@ -487,15 +487,15 @@ NextK_2:
         Dim Txt2 As String = ""
         Dim VarDif As Double
         Dim TxtVar As String = ""
-        Dim VarRef As String = ""
-        Dim VarRF As String = ""
-        Dim VarRV As String = ""
-        Dim VarKJ As String = ""
-        Dim VarC1 As String = ""
-        Dim VarC2 As String = ""
+        Dim VarSrcID As String = ""
+        Dim VarTag As String = ""
+        Dim VarUnit As String = ""
+        Dim VarMinVal As String = ""
+        Dim VarLastVal As String = ""
+        Dim VarMasterTag As String = ""
 
         intRows = intRows + 1
-        Call M54_Import.AnalImpRef(QTP, Idx, Idx2, VarRef, VarRF, VarRV, VarKJ, VarC1, VarC2)
+        Call M54_Import.AnalImpRef(QTP, Idx, Idx2, VarSrcID, VarTag, VarUnit, VarMinVal, VarLastVal, VarMasterTag)
 
         InpVal = M54_Import.GetVarInpValue(QTP, Idx, Idx2)
         OutVal = M54_Import.GetVarOutValue(QTP, Idx, Idx2)
@@ -531,7 +531,7 @@ NextK_2:
         Err2D(intRows, 0) = "  " & RTrim(TxtVar)
         Err2D(intRows, 1) = M05_Common.Round4(ValAdj)
         Err2D(intRows, 2) = M05_Common.Round4(ValThrAbs)
-        Err2D(intRows, 3) = VarRF
+        Err2D(intRows, 3) = VarTag
         Err2D(intRows, 4) = Trim(Str(InpVal))
         Err2D(intRows, 5) = Trim(Str(OutVal))
         Err2D(intRows, 6) = Trim(Str(VarDif))

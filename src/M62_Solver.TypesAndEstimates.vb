@@ -150,31 +150,31 @@ Sub ImproveEstimates(ByVal i As Integer, ByVal j As Integer, ByVal k As Integer,
     WaterPos = GetWaterPos()
 
     Dim CompNo As Integer
-    Dim InOutTP As Double
-    Dim JJTemp() As Double = New Double() {}
-    Dim JJXX() As Double = New Double() {}
-    ' JJTemp is filled by DissolveMixtures and then passed through WettingStream before
+    Dim xMoleSC As Double
+    Dim xMole() As Double = New Double() {}
+    Dim xMas() As Double = New Double() {}
+    ' xMole is filled by DissolveMixtures and then passed through WettingStream before
     ' CalcStreamMW reads it, so this order has to stay.
-    DissolveMixtures(i, False, JJTemp)
-    WettingStream(i, False, False, CompNo, InOutTP, CError, JJTemp)
-    CalcStreamMW(JJTemp, MW, CError)
+    DissolveMixtures(i, False, xMole)
+    WettingStream(i, False, False, CompNo, xMoleSC, CError, xMole)
+    CalcStreamMW(xMole, MW, CError)
 
 
     Dim BasMW As Double
-    ' With BalBas 0, mass fractions are stored. With 1, the JJTemp values go in unchanged. Any
+    ' With BalBas 0, mass fractions are stored. With 1, the xMole values go in unchanged. Any
     ' other value leaves OutV and InV untouched.
     If BDT.BalBas = 0 Then
         BasMW = 0
-        MolToMasFract(JJTemp, JJXX, BasMW, CError)
+        MolToMasFract(xMole, xMas, BasMW, CError)
         ' The same values go into OutV and InV, so both start from one estimate.
         For ii = 1 To BDT.C.n
-            BDT.C.OutV(BDT.MS(i), ii) = JJXX(ii)
-            BDT.C.InV(BDT.MS(i), ii) = JJXX(ii)
+            BDT.C.OutV(BDT.MS(i), ii) = xMas(ii)
+            BDT.C.InV(BDT.MS(i), ii) = xMas(ii)
         Next ii
     ElseIf BDT.BalBas = 1 Then
         For ii = 1 To BDT.C.n
-            BDT.C.OutV(BDT.MS(i), ii) = JJTemp(ii)
-            BDT.C.InV(BDT.MS(i), ii) = JJTemp(ii)
+            BDT.C.OutV(BDT.MS(i), ii) = xMole(ii)
+            BDT.C.InV(BDT.MS(i), ii) = xMole(ii)
         Next ii
     End If
 

@@ -11,8 +11,8 @@ Partial Module M58_History
     ''' <summary>
     ''' Fills one row per stream in In2d and Out2D from node energy balances, and puts the column
     ''' totals in the last row of each, which stays reserved for them. Input streams are looked up
-    ''' through SN1 and read from Pred2. Output streams are looked up through SN2 and read from
-    ''' Reconciled. Sum2D gets the node imbalance at the end.
+    ''' through SN1 and read from NodeOut2D. Output streams are looked up through SN2 and read from
+    ''' NodeIn2d. Sum2D gets the node imbalance at the end.
     ''' </summary>
     Public Sub EnviEBal(ByVal NodePos As Integer, ByVal In2d(,) As String, ByVal Out2D(,) As String, _
        ByVal Sum2D(,) As String, ByVal SumMC1() As Double, ByVal SumMC2() As Double, _
@@ -23,9 +23,9 @@ Partial Module M58_History
         Dim n2 As Integer
         Dim Pos As Integer
         Dim NodeN As Integer
-        Dim Reconciled(,) As String
-        Dim Pred2(,) As String
-        Dim Eps1(,) As String
+        Dim NodeIn2d(,) As String
+        Dim NodeOut2D(,) As String
+        Dim NodeSum2D(,) As String
         Dim varSTPos As Integer
         Dim varEnPos As Integer
         Dim MaxRow As Integer
@@ -36,7 +36,7 @@ Partial Module M58_History
 
         ' The element amounts are summed as numbers, as the node's own balance sums them (the rows
         ' hold rounded texts).
-        NodeEBal(NodePos, Reconciled, Pred2, Eps1, SumIn, SumOut, InputVals)
+        NodeEBal(NodePos, NodeIn2d, NodeOut2D, NodeSum2D, SumIn, SumOut, InputVals)
 
         'Add values from all input streams
         MaxRow = UBound(In2d, 1)
@@ -47,19 +47,19 @@ Partial Module M58_History
         For Pos = 0 To MaxRow - 1
             n2 = GetVectorIdx(1, In2d(Pos, 0), BDT.Strm.ID)
             varEnPos = BDT.SN1(n2)
-            NodeEBal(varEnPos, Reconciled, Pred2, Eps1, SumMC1, SumMC2, InputVals)
+            NodeEBal(varEnPos, NodeIn2d, NodeOut2D, NodeSum2D, SumMC1, SumMC2, InputVals)
             ' ncol comes from each stream's own balance, so every node balance must return the
             ' same column count for the totals to line up.
-            ncol = UBound(Pred2, 2)
-            NodeN = GetArrayIdx(0, In2d(Pos, 0), Pred2, 0)
+            ncol = UBound(NodeOut2D, 2)
+            NodeN = GetArrayIdx(0, In2d(Pos, 0), NodeOut2D, 0)
             For i = 1 To ncol
-                In2d(Pos, i) = Pred2(NodeN, i)
+                In2d(Pos, i) = NodeOut2D(NodeN, i)
             Next i
             For i = 1 To ncol
                 ' Val reads only "." as the decimal separator, while CStr follows the current
                 ' culture. The running total therefore goes through PutDot before the next Val
                 ' reads it back.
-                In2d(MaxRow, i) = CStr(Val(In2d(MaxRow, i)) + Val(Pred2(NodeN, i)))
+                In2d(MaxRow, i) = CStr(Val(In2d(MaxRow, i)) + Val(NodeOut2D(NodeN, i)))
                 In2d(MaxRow, i) = PutDot(In2d(MaxRow, i))
             Next i
         Next Pos
@@ -76,14 +76,14 @@ Partial Module M58_History
         For Pos = 0 To MaxRow - 1
             n2 = GetVectorIdx(1, Out2D(Pos, 0), BDT.Strm.ID)
             varSTPos = BDT.SN2(n2)
-            NodeEBal(varSTPos, Reconciled, Pred2, Eps1, SumMC1, SumMC2, InputVals)
-            ncol = UBound(Reconciled, 2)
-            NodeN = GetArrayIdx(0, Out2D(Pos, 0), Reconciled, 0)
+            NodeEBal(varSTPos, NodeIn2d, NodeOut2D, NodeSum2D, SumMC1, SumMC2, InputVals)
+            ncol = UBound(NodeIn2d, 2)
+            NodeN = GetArrayIdx(0, Out2D(Pos, 0), NodeIn2d, 0)
             For i = 1 To ncol
-                Out2D(Pos, i) = Reconciled(NodeN, i)
+                Out2D(Pos, i) = NodeIn2d(NodeN, i)
             Next i
             For i = 1 To ncol
-                Out2D(MaxRow, i) = CStr(Val(Out2D(MaxRow, i)) + Val(Reconciled(NodeN, i)))
+                Out2D(MaxRow, i) = CStr(Val(Out2D(MaxRow, i)) + Val(NodeIn2d(NodeN, i)))
                 Out2D(MaxRow, i) = PutDot(Out2D(MaxRow, i))
             Next i
         Next Pos

@@ -21,10 +21,10 @@ Partial Module M58_History
         Dim n As Integer
         Dim r As Double
         Dim rv As Integer
-        Dim QuantBal1 As Double
-        Dim QualBal1 As Double
-        Dim QuantBal2 As Double
-        Dim QualBal2 As Double
+        Dim AbsImbal1 As Double
+        Dim RelImbal1 As Double
+        Dim AbsImbal2 As Double
+        Dim RelImbal2 As Double
             Dim DTM2 As Date 'ending datetime
             Dim DTM1 As Date 'beginning datetime
         Dim qut As String
@@ -37,9 +37,9 @@ Partial Module M58_History
         Dim RecName As String
         Dim ErrMsg As String
         Dim vals() As Object
-        Dim vals2(-1, -1) As String
-        Dim QualVals(-1, -1) As String
-        Dim QuantVals(-1, -1) As String
+        Dim Sum2D(-1, -1) As String
+        Dim In2d(-1, -1) As String
+        Dim Out2D(-1, -1) As String
 
         ' With no history server name set, the whole save goes through SaveHistRecEnBlock and
         ' nothing below runs.
@@ -160,16 +160,16 @@ Partial Module M58_History
 
             For n = 1 To BDT.Node.n
                 If FirstNonEnStrm(n, 0) > 0 Then
-                    NodeBal(n, True, QualVals, QuantVals, vals2, QuantBal1, QualBal1)
+                    NodeBal(n, True, In2d, Out2D, Sum2D, AbsImbal1, RelImbal1)
                     ' The second balance is only computed when the solution can be used. The
                     ' percentage row needs it.
                     If Not slvng Then
-                        NodeBal(n, False, QualVals, QuantVals, vals2, QuantBal2, QualBal2)
+                        NodeBal(n, False, In2d, Out2D, Sum2D, AbsImbal2, RelImbal2)
                     End If
                     ' Row kind 1 is the absolute flow imbalance and kind 2 the percentage, the
                     ' same codes as in ProvideImbals.
-                    SaveHistRec2(DTM1, tabImbal, n, BDT.Node.ID(n), 1, "", BDT.U.Flow, ValTP.M, "", QuantBal1, IIf(slvng, "", QuantBal2), "")
-                    If Not slvng Then SaveHistRec2(DTM1, tabImbal, n, BDT.Node.ID(n), 2, "", "%", ValTP.M, "", QualBal1, QualBal2, "")
+                    SaveHistRec2(DTM1, tabImbal, n, BDT.Node.ID(n), 1, "", BDT.U.Flow, ValTP.M, "", AbsImbal1, IIf(slvng, "", AbsImbal2), "")
+                    If Not slvng Then SaveHistRec2(DTM1, tabImbal, n, BDT.Node.ID(n), 2, "", "%", ValTP.M, "", RelImbal1, RelImbal2, "")
                 End If
             Next n
         Catch ex As Exception

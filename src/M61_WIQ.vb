@@ -1054,11 +1054,11 @@ Module M61_WIQ
         End If
 
         '...Run model
-        Dim Knt As Integer = 0, LegIn As Integer = 0, Solvd As Boolean = False
-        Dim Kode As Double = 0, Rslt As Integer = 0
+        Dim Knt As Integer = 0, ErrNum As Integer = 0, Solvd As Boolean = False
+        Dim Kode As Double = 0, Iterations As Integer = 0
         ' MaxCalcTime is passed as 0 and no tag names or values are given. The return value is
         ' CalculateModel's ErrNum, so 0 means success.
-        RunModel = CalculateModel(Nothing, Nothing, Knt, LegIn, Solvd, Kode, Rslt)
+        RunModel = CalculateModel(Nothing, Nothing, Knt, ErrNum, Solvd, Kode, Iterations)
 
         '...Restore DLL model
         TSK.DLLMode = Dllmode

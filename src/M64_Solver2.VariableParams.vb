@@ -23,17 +23,17 @@ Partial Module M64_Solver2
         Dim k As Integer        'its S stream number
         Dim VarName As String
         Dim strTP As String
-        Dim VarTag As String
+        Dim ETag As String
         Dim TRGS As TypeTRG
         Dim TGID As Integer
 
-        Dim ExpTag As String
-        Dim ExpUnit As String
-        Dim stValue As String
+        Dim MTag As String
+        Dim MUnit As String
+        Dim EUnit As String
 
         TGID = 0
-        ExpTag = ""
-        ExpUnit = ""
+        MTag = ""
+        MUnit = ""
 
         ' TRG is global and the export helpers may change it, so a copy is kept here and restored
         ' after L0.
@@ -68,14 +68,14 @@ Partial Module M64_Solver2
             VarName = GetExportName("S", k, 0, TGID)
 
             strTP = Left(BDT.Strm.Tp(k), 1) '  "M"
-            Call AnalImpRef("S", k, 0, "", ExpTag, ExpUnit, "", "", "")
-            EXP_Unpack(BDT.Strm.ExpTag(k), ExpUnit, VarTag, stValue, True)
+            Call AnalImpRef("S", k, 0, "", MTag, MUnit, "", "", "")
+            EXP_Unpack(BDT.Strm.ExpTag(k), MUnit, ETag, EUnit, True)
 
             ' An entry is exported when it has a tag, or when OutOfExp2(3) is 0 so untagged values
             ' are allowed too.
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                Call VarParams_All(n, "S", k, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "S", k, 0, strTP, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
 
                 If BDT.EnS(k) = 0 Then
                     If BDT.StS(k) = 0 Then
@@ -100,12 +100,12 @@ Partial Module M64_Solver2
                         ' tag is read with the stream index k.
                         strTP = Left(BDT.C.Tp(BDT.MS(k), i), 1)  ' "C"
 
-                        Call AnalImpRef("C", BDT.MS(k), i, "", ExpTag, ExpUnit, "", "", "")
-                        EXP_Unpack(BDT.C.ExpTag(k, i), ExpUnit, VarTag, stValue, True)
+                        Call AnalImpRef("C", BDT.MS(k), i, "", MTag, MUnit, "", "", "")
+                        EXP_Unpack(BDT.C.ExpTag(k, i), MUnit, ETag, EUnit, True)
 
-                        If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
+                        If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                            Call VarParams_All(n, "C", k, i, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                            Call VarParams_All(n, "C", k, i, strTP, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                             RetrieveVarType("C", k, i, n, NTotal, QTP, QIDX, QIDX2)
                         End If
 
@@ -120,12 +120,12 @@ Partial Module M64_Solver2
             VarName = GetExportName("T", i, 0, TGID)
 
             strTP = Left(BDT.T.Tp(i), 1) '  "M"
-            Call AnalImpRef("T", i, 0, "", ExpTag, ExpUnit, "", "", "")
-            EXP_Unpack(BDT.T.ExpTag(i), ExpUnit, VarTag, stValue, True)
+            Call AnalImpRef("T", i, 0, "", MTag, MUnit, "", "", "")
+            EXP_Unpack(BDT.T.ExpTag(i), MUnit, ETag, EUnit, True)
 
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                Call VarParams_All(n, "T", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "T", i, 0, strTP, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("T", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -136,10 +136,10 @@ Partial Module M64_Solver2
             VarName = GetExportName("P", i, 0, TGID)
 
             strTP = Left(BDT.P.Tp(i), 1) '  "M"
-            Call AnalImpRef("P", i, 0, "", ExpTag, ExpUnit, "", "", "")
-            EXP_Unpack(BDT.P.ExpTag(i), ExpUnit, VarTag, stValue, True)
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                Call VarParams_All(n, "P", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+            Call AnalImpRef("P", i, 0, "", MTag, MUnit, "", "", "")
+            EXP_Unpack(BDT.P.ExpTag(i), MUnit, ETag, EUnit, True)
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
+                Call VarParams_All(n, "P", i, 0, strTP, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("P", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -149,10 +149,10 @@ Partial Module M64_Solver2
             VarName = GetExportName("X", i, 0, TGID)
 
             strTP = Left(BDT.X.Tp(i), 1)     ' "X"
-            Call AnalImpRef("X", i, 0, "", ExpTag, ExpUnit, "", "", "")
-            EXP_Unpack(BDT.X.ExpTag(i), ExpUnit, VarTag, stValue, True)
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                Call VarParams_All(n, "X", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+            Call AnalImpRef("X", i, 0, "", MTag, MUnit, "", "", "")
+            EXP_Unpack(BDT.X.ExpTag(i), MUnit, ETag, EUnit, True)
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
+                Call VarParams_All(n, "X", i, 0, strTP, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("X", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -162,10 +162,10 @@ Partial Module M64_Solver2
             VarName = GetExportName("EPS", i, 0, TGID)
 
             strTP = Left(BDT.Eps.Tp(i), 1) '  "M"
-            Call AnalImpRef("EPS", i, 0, "", ExpTag, ExpUnit, "", "", "")
-            EXP_Unpack(BDT.Eps.ExpTag(i), ExpUnit, VarTag, stValue, True)
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                Call VarParams_All(n, "EPS", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+            Call AnalImpRef("EPS", i, 0, "", MTag, MUnit, "", "", "")
+            EXP_Unpack(BDT.Eps.ExpTag(i), MUnit, ETag, EUnit, True)
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
+                Call VarParams_All(n, "EPS", i, 0, strTP, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("EPS", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
         Next i
@@ -176,34 +176,34 @@ Partial Module M64_Solver2
             VarName = GetExportName("V", i, 0, TGID)
 
             strTP = Left(BDT.A.Tp(i), 1) '  "M"
-            Call AnalImpRef("V", i, 0, "", ExpTag, ExpUnit, "", "", "")
-            EXP_Unpack(BDT.A.ExpTag(i), ExpUnit, VarTag, stValue, True)
+            Call AnalImpRef("V", i, 0, "", MTag, MUnit, "", "", "")
+            EXP_Unpack(BDT.A.ExpTag(i), MUnit, ETag, EUnit, True)
 
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
 
-                Call VarParams_All(n, "V", i, 0, strTP, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
+                Call VarParams_All(n, "V", i, 0, strTP, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP, VarID, VarDesc, VarVal, VarUT, TagID, TagUt)
                 RetrieveVarType("V", i, 0, n, NTotal, QTP, QIDX, QIDX2)
             End If
 
 
         Next i
 
-        ExpTag = ""
-        ExpUnit = ""
+        MTag = ""
+        MUnit = ""
         'reactive flows (if there) (new version)
         For i = 1 To BDT.RNode.n
             For J = 1 To BDT.RNode.NR(i)
                 VarName = GetExportName("RE", BDT.RNode.Node(i), BDT.RNode.Reac(i, J), TGID)
 
                 strTP = ValTP.n
-                ExpUnit = GetRExtentUnit(BDT.U.Flow)
+                MUnit = GetRExtentUnit(BDT.U.Flow)
 
-                EXP_Unpack(BDT.RNode.ExpTagRE(i, J), ExpUnit, VarTag, stValue, True)
-                If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
+                EXP_Unpack(BDT.RNode.ExpTagRE(i, J), MUnit, ETag, EUnit, True)
+                If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
                     ' VarParams_R writes straight into slot n, and n moves on only when it returns
                     ' True, so a rejected entry leaves that slot to be overwritten by the next
                     ' one.
-                    If VarParams_R("RE", i, J, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP(n), VarID(n), VarDesc(n), _
+                    If VarParams_R("RE", i, J, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP(n), VarID(n), VarDesc(n), _
                                    VarVal(n), VarUT(n), TagID(n), TagUt(n)) = True Then
                         n = n + 1
                     End If
@@ -218,11 +218,11 @@ Partial Module M64_Solver2
             'flow  (new version)
             VarName = GetExportName("HTC", i, 0, TGID)
             strTP = ValTP.n
-            ExpUnit = BDT.U.HTC
+            MUnit = BDT.U.HTC
 
-            EXP_Unpack(BDT.Exch.ExpTagHTC(i), ExpUnit, VarTag, stValue, True)
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                If VarParams_R("HTC", i, 0, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP(n), VarID(n), VarDesc(n), _
+            EXP_Unpack(BDT.Exch.ExpTagHTC(i), MUnit, ETag, EUnit, True)
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
+                If VarParams_R("HTC", i, 0, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP(n), VarID(n), VarDesc(n), _
                                VarVal(n), VarUT(n), TagID(n), TagUt(n)) = True Then
                     n = n + 1
                 End If
@@ -237,12 +237,12 @@ Partial Module M64_Solver2
             VarName = GetExportName("Q", i, 0, TGID)
 
             strTP = ValTP.n
-            ExpUnit = GetHFlowUnit(BDT.U.Flow, BDT.U.Heat)
+            MUnit = GetHFlowUnit(BDT.U.Flow, BDT.U.Heat)
 
-            EXP_Unpack(BDT.Exch.ExpTagQ(i), ExpUnit, VarTag, stValue, True)
+            EXP_Unpack(BDT.Exch.ExpTagQ(i), MUnit, ETag, EUnit, True)
 
-            If VarTag <> "" Or BDT.OutOfExp2(3) = 0 Then
-                If VarParams_R("Q", i, 0, VarName, TGID, ExpTag, ExpUnit, VarTag, stValue, ValueTP(n), VarID(n), VarDesc(n), _
+            If ETag <> "" Or BDT.OutOfExp2(3) = 0 Then
+                If VarParams_R("Q", i, 0, VarName, TGID, MTag, MUnit, ETag, EUnit, ValueTP(n), VarID(n), VarDesc(n), _
                                VarVal(n), VarUT(n), TagID(n), TagUt(n)) = True Then
                     n = n + 1
                 End If
@@ -273,13 +273,13 @@ Partial Module M64_Solver2
             NTotal = n
 
 
-            ExpUnit = GetVarUnit("QMIN", 0)
-            EXP_Unpack(BDT.ExpQmin, ExpUnit, VarTag, stValue, True)
+            MUnit = GetVarUnit("QMIN", 0)
+            EXP_Unpack(BDT.ExpQmin, MUnit, ETag, EUnit, True)
 
             ' With no tag given, the Qmin name prefixed with SQL.EPrefix is used instead.
-            If String.IsNullOrEmpty(VarTag) Then
-                VarTag = GetQminName(1, 0)
-                VarTag = Trim(SQL.EPrefix) & VarTag
+            If String.IsNullOrEmpty(ETag) Then
+                ETag = GetQminName(1, 0)
+                ETag = Trim(SQL.EPrefix) & ETag
             End If
 
             'increase vector dimensions
@@ -294,7 +294,7 @@ Partial Module M64_Solver2
             ReDim Preserve QIDX(n)
             ReDim Preserve QIDX2(n)
 
-            If VarParams_Qmin("QMIN", 0, 0, ExpTag, ExpUnit, VarTag, stValue, ValueTP(n), VarID(n), VarVal(n), VarUT(n), TagID(n), TagUt(n)) = True Then
+            If VarParams_Qmin("QMIN", 0, 0, MTag, MUnit, ETag, EUnit, ValueTP(n), VarID(n), VarVal(n), VarUT(n), TagID(n), TagUt(n)) = True Then
                 VarDesc(n) = "Rel.value of least-square function"
                 ' Outside DLL mode the English text is replaced by the localized message.
                 If TSK.DLLMode = False Then VarDesc(n) = Msg(1631, -1) 'Rel.value of least-square function"

@@ -1179,12 +1179,12 @@ ErrorHandler:
 
         'Define Var & Constraint Variables
         '--------------------------------------
-        Dim NamVar() As String, TagVar() As String, ValVar() As Double, TpVar() As String, UntVar() As String
+        Dim NamVar() As String, DescVar() As String, ValVar() As Double, TpVar() As String, UntVar() As String
         Dim QMin As Double
-        Dim SOVar() As String, AdjVar() As String, TypeVar() As String, IndVar() As String, IndVar2() As String
+        Dim TagIDVar() As String, TagUtVar() As String, TypeVar() As String, IndVar() As String, IndVar2() As String
 
         ReDim NamVar(0) 'if there is no variable
-        n = RetrieveVarParams(NamVar, TagVar, ValVar, TpVar, UntVar, QMin, SOVar, AdjVar, TypeVar, IndVar, IndVar2)
+        n = RetrieveVarParams(NamVar, DescVar, ValVar, TpVar, UntVar, QMin, TagIDVar, TagUtVar, TypeVar, IndVar, IndVar2)
 
         BDT.C = CloneObj(dBDT)
 
@@ -1196,7 +1196,7 @@ ErrorHandler:
         ' no EXP file remains.
         If NamVar(0) = "" Then Exit Sub
 
-        nVari2 = UBound(SOVar, 1)
+        nVari2 = UBound(TagIDVar, 1)
 
         For i = 0 To nVari2
 

@@ -1359,13 +1359,13 @@ ErrorHandler:
 
         'Define Var & Constraint Variables
         '--------------------------------------
-        Dim NamVar() As String, TagVar() As String, ValVar() As Double, TpVar() As String, UntVar() As String
+        Dim NamVar() As String, DescVar() As String, ValVar() As Double, TpVar() As String, UntVar() As String
         Dim n2 As Double
-        Dim SOVar() As String, AdjVar() As String, TypeVar() As String, IndVar() As String, IndVar2() As String
+        Dim TagIDVar() As String, TagUtVar() As String, TypeVar() As String, IndVar() As String, IndVar2() As String
         Dim AttList As String, AttList2 As String
 
         ReDim NamVar(0) 'if there is no variable
-        n = RetrieveVarParams(NamVar, TagVar, ValVar, TpVar, UntVar, n2, SOVar, AdjVar, TypeVar, IndVar, IndVar2)
+        n = RetrieveVarParams(NamVar, DescVar, ValVar, TpVar, UntVar, n2, TagIDVar, TagUtVar, TypeVar, IndVar, IndVar2)
 
         BDT.C = CloneObj(dBDT)
 
@@ -1379,7 +1379,7 @@ ErrorHandler:
         Dim nVari2 As Integer
         Dim AttName As String
 
-        nVari2 = UBound(SOVar, 1)
+        nVari2 = UBound(TagIDVar, 1)
 
         Dim ix As Integer = 0
 

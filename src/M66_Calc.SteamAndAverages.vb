@@ -157,7 +157,7 @@ Partial Module M66_Calc
         Dim ArgsTrend() As String = {}
         Dim intStart, intEnd, nTot, nGood, intOrdDwC, intSrc, TrendUnitLen As Integer  'In strCode
         Dim NomValue, CompValue, tmpComp As Double
-        Dim strVarType, strDwV, strID, strValueStr, strSourceID As String
+        Dim strUnit, strDwV, strID, strValueStr, strSourceID As String
         Dim arrValues() As String = {}
         Dim arrData() As String = {}
         Dim arrReliab() As String = {}
@@ -174,7 +174,7 @@ Partial Module M66_Calc
         Dim strErrLog As String = ""
         Dim strGoodCodeTmp As String = ""
 
-        BreakupAVGT(strSubstIn, strSourceID, strDwV, strVarType, strBadCodeAVGT, strGoodCodeTmp)
+        BreakupAVGT(strSubstIn, strSourceID, strDwV, strUnit, strBadCodeAVGT, strGoodCodeTmp)
 
         LineDemount(strDwV, ArgsTrend, ";", "")
         ' A final field of "L", in either case, asks IsValueImported for a list.
@@ -188,7 +188,7 @@ Partial Module M66_Calc
 
         dtIniTrend = GetWinDateTime(Left(BDT.BalTime2, 16), False)
 
-        Dim strUnit As String = GetVarType(strVarType, "")
+        Dim strVarType As String = GetVarType(strUnit, "")
 
         LineDemount(strDwV, ArgsTrend, ";", "")
 
@@ -209,7 +209,7 @@ Partial Module M66_Calc
             ' Only tags with no imported value get one.
             If blnImportedVal Then
                 If IsAppDbl(strValueStr, CompValue) Then
-                    CompValue = RecalcToTaskUnits(strUnit, strVarType, CompValue, 0)
+                    CompValue = RecalcToTaskUnits(strVarType, strUnit, CompValue, 0)
                     nGood = nGood + 1
                     ReDim Preserve arrValues(nGood), arrData(nGood), arrReliab(nGood)
                     arrValues(nGood) = strID
@@ -236,9 +236,9 @@ Partial Module M66_Calc
             ' A non-empty error code in the AVGT call selects the reconciled average. Every
             ' accepted value then carries that same code.
             If strBadCodeAVGT <> "" Then
-                NomValue = ReconciledTagAverage(strUnit, arrValues, arrData, arrReliab, tmpComp, arrDpTags)
+                NomValue = ReconciledTagAverage(strVarType, arrValues, arrData, arrReliab, tmpComp, arrDpTags)
             Else
-                NomValue = TestedTagAverage(strUnit, arrValues, arrData, arrDpTags)
+                NomValue = TestedTagAverage(strVarType, arrValues, arrData, arrDpTags)
             End If
             strNomVal = Trim(Str(NomValue))
         Else

@@ -269,9 +269,9 @@ Partial Module M66_Calc
         XPres = GetVarValue("X", XPos, 0, L_InputVals)  'Input value
         If L_ArgsToBasic Then Pres = RecalcP(BDT.U.Pres, "PA", Pres)
 
-        Dim tmpCode As Double = 0
+        Dim dblT As Double = 0
         Dim CritPoint As Boolean = False
-        Dim Xn = XPSxN(Pres, XPres, tmpCode, CritPoint)
+        Dim Xn = XPSxN(Pres, XPres, dblT, CritPoint)
         ' XPSxN returns a fraction. This converts it to the task's wetness unit.
         If Not L_VarsToBasic Then Xn = RecalcX("%/100", BDT.U.Wetn, Xn)
         strXPS = Trim(Str(Xn))

@@ -300,9 +300,9 @@ Partial Module M66_Calc
         TPres = GetVarValue("X", TPos, 0, L_InputVals)  'Input value
         If L_ArgsToBasic Then Pres = RecalcP(BDT.U.Pres, "PA", Pres)
 
-        Dim tmpCode As Double = 0
+        Dim dblX As Double = 0
         Dim CritPoint As Boolean = False
-        Dim Temp = TPSxN(Pres, TPres, tmpCode, CritPoint)
+        Dim Temp = TPSxN(Pres, TPres, dblX, CritPoint)
         If Not L_VarsToBasic Then Temp = RecalcT("K", BDT.U.Temp, Temp)
         strTPS = Trim(Str(Temp))
 

@@ -173,17 +173,17 @@ Partial Module M66_Calc
 
         ReDim SuspTag(k, 1)
         i = 0
-        Dim Median As Double, Avg2 As Double, Avg1 As Double, Std As Double
+        Dim Median As Double, ValMax As Double, ValMin As Double, Std As Double
         Dim CurrTest As Boolean
         Dim blnGrubb1 As Boolean, blnGrubbN As Boolean
         '
         Do
-            Call VectorCharacteristics(CurrTag, CurrVal, Avg, Avg1, Avg2, Median, Std)
+            Call VectorCharacteristics(CurrTag, CurrVal, Avg, ValMin, ValMax, Median, Std)
             If IsEQZero(Std) Then Return Median
             ' The Grubbs step runs only with 7 or more tags. Below that, or with zero spread, the
             ' median of the remaining values is returned.
             If k < 7 Then Return Median
-            CurrTest = GrubbsTest(k, Avg, Avg1, Avg2, Std, blnGrubb1, blnGrubbN)
+            CurrTest = GrubbsTest(k, Avg, ValMin, ValMax, Std, blnGrubb1, blnGrubbN)
 
             If CurrTest Then
                 sOutID = ""

@@ -230,9 +230,9 @@ Partial Module M66_Calc
         Dim h As Integer, i As Integer, k As Integer, Med As Integer = 0
         Dim CurrTag() As String, CurrVal(), CurrMAU() As Double, Status2a As Double
         Dim dVal As Double = 8 * 10 ^ 29
-        Dim Status1 As Double, Devst As Double, Streuung As Double, sOutTag As String
+        Dim Status1 As Double, RecVal2a As Double, RecVal1 As Double, sOutTag As String
         Dim sOutVal As String
-        Dim Mean As Double, Mean1 As Double, Mean2 As Double, VecMedian As Double, Stdev As Double
+        Dim Mean As Double, ValMin As Double, ValMax As Double, VecMedian As Double, Stdev As Double
         Dim Median As Double
         Status = 0
         k = UBound(TagID)
@@ -256,7 +256,7 @@ Partial Module M66_Calc
             End If
         Next
         '
-        Call VectorCharacteristics(CurrTag, CurrVal, Mean, Mean1, Mean2, VecMedian, Stdev)
+        Call VectorCharacteristics(CurrTag, CurrVal, Mean, ValMin, ValMax, VecMedian, Stdev)
         ' With fewer than 4 tags or zero spread the median is returned and Status stays 0.
         If IsEQZero(Stdev) Or (k < 4) Then
             Return VecMedian
@@ -289,36 +289,36 @@ Partial Module M66_Calc
                 End If
             End If
             '
-            Call SolveFakeTask(VarTP, 1, CurrTag, CurrVal, CurrMAU, Status1, Streuung)
-            Call SolveFakeTask(VarTP, k, CurrTag, CurrVal, CurrMAU, Status2a, Devst)
+            Call SolveFakeTask(VarTP, 1, CurrTag, CurrVal, CurrMAU, Status1, RecVal1)
+            Call SolveFakeTask(VarTP, k, CurrTag, CurrVal, CurrMAU, Status2a, RecVal2a)
             '
             If Status1 > 1 AndAlso Status2a > 1 Then
                 If Status1 <= Status2a Then
                     Status = Status1
-                    Median = Streuung
+                    Median = RecVal1
                     Med = 1
                 Else
                     Status = Status2a
-                    Median = Devst
+                    Median = RecVal2a
                     Med = k
                 End If
 
             ElseIf Status1 > 1 Then
                 Status = Status2a
-                Median = Devst
+                Median = RecVal2a
                 Med = k
             ElseIf Status2a > 1 Then
                 Status = Status1
-                Median = Streuung
+                Median = RecVal1
                 Med = 1
             Else
                 If Status1 <= Status2a Then
                     Status = Status1
-                    Median = Streuung
+                    Median = RecVal1
                     Med = 1
                 Else
                     Status = Status2a
-                    Median = Devst
+                    Median = RecVal2a
                     Med = k
                 End If
             End If

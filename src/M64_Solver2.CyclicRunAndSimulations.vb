@@ -115,7 +115,7 @@ Partial Module M64_Solver2
         Dim W As TypeBDT
         Dim N As TypeBDT
         Dim L As TypeSLV
-        Dim dofs(,) As String = New String(-1, -1) {}
+        Dim Err2D(,) As String = New String(-1, -1) {}
         On Error GoTo EH
         TaskFullName = Trim(TaskFullName)
         BegDate = UCase(Trim(BegDate))
@@ -245,7 +245,7 @@ Partial Module M64_Solver2
                 BDT = CType(CloneObj(BDT_Anal), TypeBDT)
                 L = CType(CloneObj(SLV), TypeSLV)
                 SLV.SRatio = Val("0.1")
-                AnalGErr(RF_Auto.GER, dofs)
+                AnalGErr(RF_Auto.GER, Err2D)
                 BDT = CType(CloneObj(N), TypeBDT)
                 SLV = CType(CloneObj(L), TypeSLV)
             Else
@@ -263,7 +263,7 @@ Partial Module M64_Solver2
                     TimeBeg = Msg(1037, -1) & ": "
                     ParAC.MessGEE = TimeBeg & vbNewLine & "Status = " & Round4(Status)
                 Else
-                    CopyMatr(dofs, Grid2D)
+                    CopyMatr(Err2D, Grid2D)
                     WRK.JustName = BaseName(RF_Auto.GER)
                     Application.DoEvents()
                     TimeBeg = UCase(Msg(543, -1)) & " !"

@@ -319,7 +319,7 @@ EH:
         Dim NoNN As Integer
         Dim NoF As Integer
         Dim W As TypeBDT
-        Dim dofs(,) As String = New String(-1, -1) {}
+        Dim strNote(,) As String = New String(-1, -1) {}
         '
         If Status > 1 Then
             AppendToFile(RF_Auto.Wrn, UCase(Msg(543, -1)))
@@ -337,7 +337,7 @@ EH:
             FileOpen(FNum, WrnFile, OpenMode.Append)
             PrintLine(FNum, UCase(Msg(1029, -1)))
             PrintLine(FNum, "")
-            AnalClasNN(FNum, dofs, NoNN)
+            AnalClasNN(FNum, strNote, NoNN)
             FileClose(FNum)
             If NoNN = 0 Then AppendToFile(RF_Auto.Wrn, "   " & Msg(2074, -1), "")
         End If

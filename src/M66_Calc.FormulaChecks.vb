@@ -16,7 +16,7 @@ Partial Module M66_Calc
     ''' <returns></returns>
     Public Function IdealExpansionEnth(ByVal intReg As Integer, ByRef Tid As Double, ByRef Xid As Double,
                                        ByVal P As Double, ByVal S As Double, nIter As Integer) As Double
-        Dim i As Integer, blnIdealGas As Boolean
+        Dim i As Integer, CError As Boolean
         Dim deltaT As Double
         Dim deltaS As Double
         Dim deltaF As Double
@@ -54,9 +54,9 @@ Partial Module M66_Calc
 
             '           entropia ideal
             If intReg = 3 Then
-                SID2 = M40_FCH.GetEntroWater(-3, HID, P, 0, blnIdealGas)
+                SID2 = M40_FCH.GetEntroWater(-3, HID, P, 0, CError)
             ElseIf intReg = 4 Then
-                SID2 = M40_FCH.GetEntroWater(-1, 0, P, HID2, blnIdealGas)
+                SID2 = M40_FCH.GetEntroWater(-1, 0, P, HID2, CError)
             End If
             '           derivada
             deltaF = SID2 - SID
@@ -87,20 +87,20 @@ Partial Module M66_Calc
             If intReg = 3 Then
                 ' Entropy at the new point becomes the base for the next forward difference, so
                 ' deltaF / deltaT is the slope over exactly one deltaT.
-                SID = M40_FCH.GetEntroWater(-3, HID, P, 0, blnIdealGas)
+                SID = M40_FCH.GetEntroWater(-3, HID, P, 0, CError)
             ElseIf intReg = 4 Then
-                SID = M40_FCH.GetEntroWater(-1, 0, P, HID2, blnIdealGas)
+                SID = M40_FCH.GetEntroWater(-1, 0, P, HID2, CError)
             End If
         Next
 
         '       retorno
         If intReg = 3 Then
             '       calculo
-            HOut = M40_FCH.GetEnthWater(-3, HID, P, 0, 0, blnIdealGas, 0)
+            HOut = M40_FCH.GetEnthWater(-3, HID, P, 0, 0, CError, 0)
             ' Only the input that matches intReg is written back: Tid for 3, Xid for 4.
             Tid = HID
         ElseIf intReg = 4 Then
-            HOut = M40_FCH.GetEnthWater(-1, 0, P, HID2, 0, blnIdealGas, 0)
+            HOut = M40_FCH.GetEnthWater(-1, 0, P, HID2, 0, CError, 0)
             Xid = HID2
         End If
         '       retorno principal:

@@ -240,17 +240,17 @@ Partial Module M64_Solver2
     End Function
 
     Public Function GetEnthHNS(HNodePos As Integer, StrmPos As Integer, IStrmPos As Integer, InputVals As Boolean, ByRef CError As Boolean) As Double
-        Dim vntModelPos As Integer, mPh As Integer, vntMPos As Integer
+        Dim vntModelPos As Integer, EntroPos As Integer, WetnPos As Integer
         Dim T As Double, P As Double, S As Double, X As Double
 
         CError = False
 
         ' A stream with EnS set returns 1 and clears ErrNum, so AppendError writes nothing for it.
         If BDT.EnS(StrmPos) = 0 Then
-            ParamsHN(HNodePos, IStrmPos, InputVals, vntModelPos, T, P, X, S, vntMPos, mPh)
-            ' With mPh > 0 the enthalpy comes from pressure and S; otherwise it comes from the
+            ParamsHN(HNodePos, IStrmPos, InputVals, vntModelPos, T, P, X, S, WetnPos, EntroPos)
+            ' With EntroPos > 0 the enthalpy comes from pressure and S; otherwise it comes from the
             ' stream model at T and P. Any error makes the result 0.
-            If mPh > 0 Then
+            If EntroPos > 0 Then
                 GetEnthHNS = HPSxN(P, S, CError)
             Else
                 GetEnthHNS = GetStrmEnth(StrmPos, vntModelPos, T, P, X, CError)

@@ -170,14 +170,14 @@ Partial Module M64_Solver2
         CError = False
         Dim Q As Integer = BDT.HNode.Func(HNodePos, IStrmPos, 0)
         If Q >= 0 Then Exit Sub
-        Dim Unit As Integer = BDT.HNode.Func(HNodePos, IStrmPos, 3)
-        If Q = -3 Then Unit = BDT.HNode.Func(HNodePos, IStrmPos, 4)
-        If Unit <= 0 Then Exit Sub
-        If IsFixedVar("X", Unit, 0) Then Exit Sub
-        Dim StrmPhase As String = Left(BDT.X.Tp(Unit), 1) : If StrmPhase = ValTP.f Then Exit Sub
-        Dim Deriv As Double = HNSDeriv(HNodePos, IStrmPos, BDT.X.OutV, Unit, "X", CError)
+        Dim Ix As Integer = BDT.HNode.Func(HNodePos, IStrmPos, 3)
+        If Q = -3 Then Ix = BDT.HNode.Func(HNodePos, IStrmPos, 4)
+        If Ix <= 0 Then Exit Sub
+        If IsFixedVar("X", Ix, 0) Then Exit Sub
+        Dim StrmPhase As String = Left(BDT.X.Tp(Ix), 1) : If StrmPhase = ValTP.f Then Exit Sub
+        Dim Deriv As Double = HNSDeriv(HNodePos, IStrmPos, BDT.X.OutV, Ix, "X", CError)
         If CError Then Exit Sub
-        DerivVar(StrmPhase, Deriv, SLV.iVlh(Unit))
+        DerivVar(StrmPhase, Deriv, SLV.iVlh(Ix))
     End Sub
 
     ''' <summary>

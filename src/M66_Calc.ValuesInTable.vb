@@ -31,8 +31,8 @@ Partial Module M66_Calc
             Dim BCon As Boolean
             Dim P1_Var, P2_Var, UnitV, Value As Double
             Dim CS, Symbol As String
-            Dim NSN As Double
-            Dim cos As Double
+            Dim ConcCor As Double
+            Dim ConcCor2 As Double
 
             Pos = InStr(strID, ":")
             If Pos = 0 Then
@@ -440,13 +440,13 @@ Partial Module M66_Calc
                     If strTP = "C" Then
 
                         ' concentration correction factor
-                        NSN = 1
-                        cos = 0
-                        If L_InputVals Then CalcConcCor(Idn, Rp, NSN, cos, BCon, L_InputVals, L_ArgsToBasic)
+                        ConcCor = 1
+                        ConcCor2 = 0
+                        If L_InputVals Then CalcConcCor(Idn, Rp, ConcCor, ConcCor2, BCon, L_InputVals, L_ArgsToBasic)
 
                     Else
-                        NSN = 1
-                        cos = 0
+                        ConcCor = 1
+                        ConcCor2 = 0
                         BCon = False
 
                     End If
@@ -455,8 +455,8 @@ Partial Module M66_Calc
                     If BCon Then
                         ' A set BCon resets the concentration correction to the identity, scale 1
                         ' and offset 0.
-                        NSN = 1
-                        cos = 0
+                        ConcCor = 1
+                        ConcCor2 = 0
                     End If
 
                     Value = GetVarValue(strTP, Idn, Rp, L_InputVals)
@@ -467,8 +467,8 @@ Partial Module M66_Calc
                     End If
 
                     ' This is a linear correction applied after any UDE recalc. For example, value
-                    ' 2, NSN 1.5 and cos 0.1 give 3.1. With no correction it stays 2.
-                    Value = Value * NSN + cos
+                    ' 2, ConcCor 1.5 and ConcCor2 0.1 give 3.1. With no correction it stays 2.
+                    Value = Value * ConcCor + ConcCor2
 
                     ' convert value to string to be saved in grid
                     PutValues2 = Trim(Str(Value))

@@ -606,7 +606,7 @@ Err_Renamed:
         Dim allConc As Double, corFc As Double, corFl As Double
         Dim conTime1 As String, UnitFl As String, UnitConc As String
         Dim stockFact As Double, closingFlow As Double, openingFlow As Double, closingConc As Double, openingConc As Double
-        Dim initState As Integer
+        Dim OpenBas As Integer
         Dim CError As Boolean
 
         Dim tmpBDT As TypeBDT
@@ -697,18 +697,18 @@ Err_Renamed:
                     UnitFl = GetStreamUnit("M", fB, False)
                     workflow = GetKg(UnitFl, workflow, 0) * TC
                     '...gets the closing and opening flow values
-                    closingFlow = GetOpeningValue("M", StrmPos, 0, conTime1, "", "", 0, False, initState)
+                    closingFlow = GetOpeningValue("M", StrmPos, 0, conTime1, "", "", 0, False, OpenBas)
                     'flow base for opening values can be changed
                     fB = .FlowBas(StrmPos)
                     ' FlowBas is switched to the opening basis only for this CalcFlowCor call and
-                    ' then set back. TCin uses initState while later code sees the original basis,
+                    ' then set back. TCin uses OpenBas while later code sees the original basis,
                     ' so the swap must stay between these three lines.
-                    .FlowBas(StrmPos) = initState
+                    .FlowBas(StrmPos) = OpenBas
                     CalcFlowCor(StrmPos, TCin, CError, InputVals, True)
                     If IsEQZero(TCin) Then TCin = 1
                     .FlowBas(StrmPos) = fB
 
-                    UnitFl = GetStreamUnit("M", initState, False)
+                    UnitFl = GetStreamUnit("M", OpenBas, False)
                     closingFlow = GetKg(UnitFl, closingFlow, 0) * TCin
                     'change unit to true composition
                     UnitFl = BaseUnit(tabMFlows)

@@ -115,7 +115,7 @@ Partial Module M66_Calc
         Dim ArgsVarName() As String = {}
         Dim ArgsDpZero(,) As String = {}
         Dim TotTags, DpTags, nTags As Integer
-        Dim NomValue, tmpComp As Double
+        Dim NomValue, Status As Double
         Dim arrID(), arrVals(), arrErrs() As String
 
         strSubstIn = GetSubstring(strCode, "[AVG(", ")]", intStart, intEnd)
@@ -137,7 +137,7 @@ Partial Module M66_Calc
         Next
 
         If DpTags = 0 Then
-            NomValue = ReconciledTagAverage(ArgsVarName(1), arrID, arrVals, arrErrs, tmpComp, ArgsDpZero)
+            NomValue = ReconciledTagAverage(ArgsVarName(1), arrID, arrVals, arrErrs, Status, ArgsDpZero)
         Else
             NomValue = TestedTagAverage(ArgsVarName(1), arrID, arrVals, ArgsDpZero)
         End If

@@ -156,7 +156,7 @@ Partial Module M66_Calc
         Dim i, j As Integer  'In strCode / Including Data Accessor
         Dim ArgsTrend() As String = {}
         Dim intStart, intEnd, nTot, nGood, intOrdDwC, intSrc, TrendUnitLen As Integer  'In strCode
-        Dim NomValue, CompValue, tmpComp As Double
+        Dim NomValue, CompValue, Status As Double
         Dim strUnit, strDwV, strID, strValueStr, strSourceID As String
         Dim arrValues() As String = {}
         Dim arrData() As String = {}
@@ -236,7 +236,7 @@ Partial Module M66_Calc
             ' A non-empty error code in the AVGT call selects the reconciled average. Every
             ' accepted value then carries that same code.
             If strBadCodeAVGT <> "" Then
-                NomValue = ReconciledTagAverage(strVarType, arrValues, arrData, arrReliab, tmpComp, arrDpTags)
+                NomValue = ReconciledTagAverage(strVarType, arrValues, arrData, arrReliab, Status, arrDpTags)
             Else
                 NomValue = TestedTagAverage(strVarType, arrValues, arrData, arrDpTags)
             End If

@@ -2058,15 +2058,15 @@ Module MEE_Strips
     '
     Public Sub DrawNuclear(ByVal Frm As Object, ByVal X1 As Single, ByVal Y1 As Single, ByVal X As Single, ByVal Y As Single, Optional ByVal DPW As Integer = 2)
         '
-        Dim DarkColor, WhiteColor As Integer
-        WhiteColor = RGB(255, 255, 0)   'Yellow
+        Dim DarkColor, YellowColor As Integer
+        YellowColor = RGB(255, 255, 0)   'Yellow
         DarkColor = RGB(0, 0, 0)
         Dim cx, cy, R2, w, h, R4 As Single
         Call PreparePictParams(X1, Y1, X, Y, cx, cy, R2, w, h)
-        Dim pi As Double
-        ' Math.Atan(1) is a quarter of pi, so this variable holds 2 pi. Step_Renamed is 2 pi / 12,
+        Dim TwoPi As Double
+        ' Math.Atan(1) is a quarter of pi, so TwoPi holds 2 pi. Step_Renamed is 2 pi / 12,
         ' which is 30 degrees.
-        pi = Math.Atan(1) * 8
+        TwoPi = Math.Atan(1) * 8
         Dim R5, R6, R7, R8 As Single
         R5 = R2 * 0.95
         R6 = R2 * 0.8
@@ -2075,12 +2075,12 @@ Module MEE_Strips
         ' The rings are made by overdrawing: a dark disc of R2, yellow at 0.95 R2, then dark at
         ' 0.8 R2. Each fill covers the centre of the one before, so the order matters.
         Call DrawEllipse(cx - R2, cy - R2, cx + R2, cy + R2, DarkColor, True)
-        Call DrawEllipse(cx - R5, cy - R5, cx + R5, cy + R5, WhiteColor, True)
+        Call DrawEllipse(cx - R5, cy - R5, cx + R5, cy + R5, YellowColor, True)
         Call DrawEllipse(cx - R6, cy - R6, cx + R6, cy + R6, DarkColor, True)
         Dim i, n As Integer
         n = 3
         Dim Step_Renamed As Double
-        Step_Renamed = pi / (n * 4)
+        Step_Renamed = TwoPi / (n * 4)
         ' The array gets four slots only because n is 3, and the loop sets exactly pts(0) to
         ' pts(3). With a larger n, the extra slots would stay at (0,0) and join the polygon.
         ReDim pts(n)
@@ -2099,11 +2099,11 @@ Module MEE_Strips
             pts(2) = New Point(CInt(cx + R5 * 0.99 * Math.Sin(arg)), CInt(cy + R5 * 0.99 * Math.Cos(arg)))
             arg = arg + Step_Renamed
             pts(3) = New Point(CInt(cx + R6 * 1.01 * Math.Sin(arg)), CInt(cy + R6 * 1.01 * Math.Cos(arg)))
-            Call DrawPolygon(pts, WhiteColor)
+            Call DrawPolygon(pts, YellowColor)
             arg = arg + Step_Renamed
         Next i
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
-        Call DrawEllipse(cx - R7, cy - R7, cx + R7, cy + R7, WhiteColor, True)
+        Call DrawEllipse(cx - R7, cy - R7, cx + R7, cy + R7, YellowColor, True)
         Call DrawEllipse(cx - R8, cy - R8, cx + R8, cy + R8, DarkColor, True)
     End Sub
     '_______________________________________________________________________________________

@@ -1700,39 +1700,36 @@ Module MEE_Strips
     Public Sub DrawBoiler(ByVal Frm As Object, ByVal X1 As Single, ByVal Y1 As Single, ByVal x As Single, ByVal y As Single)
         '
         Dim cx, cy, R2, w, h As Single
-        ' Width and height go to PreparePictParams in swapped order, so in this routine h holds
-        ' the horizontal size and w the vertical one. Every X offset below scales by h and every Y
-        ' offset by w; keep that pairing when editing any line here.
-        Call PreparePictParams(X1, Y1, x, y, cx, cy, R2, h, w)
+        Call PreparePictParams(X1, Y1, x, y, cx, cy, R2, w, h)
         ' Caps the horizontal size at the vertical one and recentres X; the next test caps the
-        ' vertical size at 2.5 times the horizontal. Example 100 wide by 80 tall: h becomes 80 and
-        ' X1 = cx - 40, then 80 > 200 fails and w stays 80.
-        If (h > w) Then 'Fix correct shape if off-shapen
-            h = w
-            X1 = cx - h / 2
-            x = cx + h / 2
+        ' vertical size at 2.5 times the horizontal. Example 100 wide by 80 tall: w becomes 80 and
+        ' X1 = cx - 40, then 80 > 200 fails and h stays 80.
+        If (w > h) Then 'Fix correct shape if off-shapen
+            w = h
+            X1 = cx - w / 2
+            x = cx + w / 2
         End If
-        If (w > h * 2.5) Then
-            w = h * 2.5
-            Y1 = cy - w / 2
-            y = cy + w / 2
+        If (h > w * 2.5) Then
+            h = w * 2.5
+            Y1 = cy - h / 2
+            y = cy + h / 2
         End If
-        Call DrawLine(X1 + h * 0.05, Y1 + w * 0, X1 + h * 0.95, Y1, G_FColor)  'upper side
-        Call DrawLine(X1 + h * 0.05, Y1 + w * 0, X1 + h * 0.05, Y1 + w * 0.9, G_FColor)
-        Call DrawLine(X1 + h * 0.05, Y1 + w * 0.9, X1 + h * 0.25, y, G_FColor)
-        Call DrawLine(X1 + h * 0.25, y, X1 + h * 0.5, Y1 + w * 0.9, G_FColor)
-        Call DrawLine(X1 + h * 0.5, Y1 + w * 0.9, X1 + h * 0.5, Y1 + w * 0.35, G_FColor)
-        Call DrawLine(X1 + h * 0.5, Y1 + w * 0.35, X1 + h * 0.4, Y1 + w * 0.3, G_FColor)
-        Call DrawLine(X1 + h * 0.4, Y1 + w * 0.3, X1 + h * 0.57, Y1 + w * 0.23, G_FColor)
-        Call DrawLine(X1 + h * 0.57, Y1 + w * 0.23, X1 + h * 0.57, Y1 + w * 0.49, G_FColor)
-        Call DrawLine(X1 + h * 0.95, Y1 + w * 0.0, X1 + h * 0.95, Y1 + w * 0.57, G_FColor)
-        Call DrawLine(X1 + h * 0.95, Y1 + w * 0.57, X1 + h * 0.85, Y1 + w * 0.57, G_FColor)
-        Call DrawLine(X1 + h * 0.85, Y1 + w * 0.57, X1 + h * 0.75, Y1 + w * 0.62, G_FColor)
-        Call DrawLine(X1 + h * 0.75, Y1 + w * 0.62, X1 + h * 0.57, Y1 + w * 0.49, G_FColor)
-        Call DrawBox(X1 + h * 0.95, Y1 + w * 0.38, X1 + h * 1.0, Y1 + w * 0.57, G_FColor, False)
-        Call DrawTubes2(Frm, CSng(X1 + h * 0.07), CSng(Y1 + w * 0.03), CSng(X1 + h * 0.45), CSng(Y1 + w * 0.23), 1)
-        Call DrawTubes(Frm, CSng(X1 + h * 0.61), CSng(Y1 + w * 0.03), CSng(X1 + h * 0.89), CSng(Y1 + w * 0.21), 1)
-        Call DrawTubes(Frm, CSng(X1 + h * 0.61), CSng(Y1 + w * 0.31), CSng(X1 + h * 0.89), CSng(Y1 + w * 0.49), 1)
+        Call DrawLine(X1 + w * 0.05, Y1 + h * 0, X1 + w * 0.95, Y1, G_FColor)  'upper side
+        Call DrawLine(X1 + w * 0.05, Y1 + h * 0, X1 + w * 0.05, Y1 + h * 0.9, G_FColor)
+        Call DrawLine(X1 + w * 0.05, Y1 + h * 0.9, X1 + w * 0.25, y, G_FColor)
+        Call DrawLine(X1 + w * 0.25, y, X1 + w * 0.5, Y1 + h * 0.9, G_FColor)
+        Call DrawLine(X1 + w * 0.5, Y1 + h * 0.9, X1 + w * 0.5, Y1 + h * 0.35, G_FColor)
+        Call DrawLine(X1 + w * 0.5, Y1 + h * 0.35, X1 + w * 0.4, Y1 + h * 0.3, G_FColor)
+        Call DrawLine(X1 + w * 0.4, Y1 + h * 0.3, X1 + w * 0.57, Y1 + h * 0.23, G_FColor)
+        Call DrawLine(X1 + w * 0.57, Y1 + h * 0.23, X1 + w * 0.57, Y1 + h * 0.49, G_FColor)
+        Call DrawLine(X1 + w * 0.95, Y1 + h * 0.0, X1 + w * 0.95, Y1 + h * 0.57, G_FColor)
+        Call DrawLine(X1 + w * 0.95, Y1 + h * 0.57, X1 + w * 0.85, Y1 + h * 0.57, G_FColor)
+        Call DrawLine(X1 + w * 0.85, Y1 + h * 0.57, X1 + w * 0.75, Y1 + h * 0.62, G_FColor)
+        Call DrawLine(X1 + w * 0.75, Y1 + h * 0.62, X1 + w * 0.57, Y1 + h * 0.49, G_FColor)
+        Call DrawBox(X1 + w * 0.95, Y1 + h * 0.38, X1 + w * 1.0, Y1 + h * 0.57, G_FColor, False)
+        Call DrawTubes2(Frm, CSng(X1 + w * 0.07), CSng(Y1 + h * 0.03), CSng(X1 + w * 0.45), CSng(Y1 + h * 0.23), 1)
+        Call DrawTubes(Frm, CSng(X1 + w * 0.61), CSng(Y1 + h * 0.03), CSng(X1 + w * 0.89), CSng(Y1 + h * 0.21), 1)
+        Call DrawTubes(Frm, CSng(X1 + w * 0.61), CSng(Y1 + h * 0.31), CSng(X1 + w * 0.89), CSng(Y1 + h * 0.49), 1)
     End Sub
     '_______________________________________________________________________________________
     '

@@ -42,9 +42,9 @@ Public Class frmComp
 
             IgnoreClick = False
 
-            Dim blnChange As Boolean
-            ProvideFchs(blnChange)
-            If blnChange = False Then ErrBeep()
+            Dim blnSuccess As Boolean
+            ProvideFchs(blnSuccess)
+            If blnSuccess = False Then ErrBeep()
 
             ' An empty list gets one row so the grids and L_Comp(0, ...) have something to index.
             ' The snapshot is retaken afterwards so this row alone is not reported as a change on

@@ -238,8 +238,8 @@ Public Class frmConc
 
         'RUNS A DEFAULT FCH IF NEEDED
         If IsLEZero(BDT.C.MW(L_CompPos)) = True Then
-            Dim Cmd As Integer = 0
-            ProvideMW(Cmd) '...ask for a default to continue
+            Dim ErrNum As Integer = 0
+            ProvideMW(ErrNum) '...ask for a default to continue
         End If
         '_______________________________
 

@@ -393,12 +393,12 @@ Public Class frmConc
         '_______________________________________________________________
         Dim i As Integer
         Dim iConcBas As Integer = BDT.ConcBas(BDT.MS(L_StrmPos))
-        Dim RunCmd As Integer = 0
+        Dim ErrNum As Integer = 0
 
         ' Molar basis divides every contributing flow by its MW, so each one must be positive.
         If iConcBas = 0 Then
             'Set default molecular weight
-            If IsEQZero(BDT.C.MW(1)) = True Then ProvideMW(RunCmd)
+            If IsEQZero(BDT.C.MW(1)) = True Then ProvideMW(ErrNum)
 
             'Check if molar flows are non-zero for all components in the mixture
             For i = 1 To BDT.C.n

@@ -640,7 +640,7 @@ Public Class frmComp
         Dim SQL, SQL1, SQL2 As String
         Dim strCNO As String
         Dim dblHeatLow, dblHeatHigh, dblFHeat, dblFH As Double
-        Dim AuxCnt As Integer
+        Dim ErrNum As Integer
         Dim blnCHLRes As Boolean
 
         strCType = ""
@@ -686,7 +686,7 @@ Public Class frmComp
         lblCHeatLow.Text = ""
         lblCHeatHigh.Text = ""
         lblFHeat.Text = ""
-        blnCHLRes = IsTableCHeatCalc(strCNO, dblFHeat, dblHeatLow, dblHeatHigh, AuxCnt)
+        blnCHLRes = IsTableCHeatCalc(strCNO, dblFHeat, dblHeatLow, dblHeatHigh, ErrNum)
         If blnCHLRes Then
             ' Stored values are 1000 times the shown unit. For example, 50123 shows as " 50.1",
             ' because Str adds a leading space for positive numbers and always uses a dot.

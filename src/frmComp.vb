@@ -1262,7 +1262,7 @@ L0:
 
         Dim SQL, SQL1, SQL2 As String
         Dim strCNO As String
-        Dim AuxCnt As Integer
+        Dim ErrNum As Integer
         Dim blnCHLRes As Boolean
         Dim Arr((UBound(Comp) + 1) * 20, 6) As String
         Dim vbp() As String
@@ -1299,7 +1299,7 @@ L0:
                 For j2 = 0 To UBound(mfp, 1)
                     If vbp(j2) <> "" Then
                         AppendCompFormula(vbp(j2), CP, mfp)
-                        blnCHLRes = IsTableCHeatCalc(strCNO, 0, 0, 0, AuxCnt)
+                        blnCHLRes = IsTableCHeatCalc(strCNO, 0, 0, 0, ErrNum)
                         If blnCHLRes Then
                             h = h + 1
                             Arr(h, 0) = Comp(i, 0)

@@ -11,7 +11,7 @@ Partial Module M92_Report
     ''' </summary>
     Public Sub GetDataXls()
 
-        Dim TheProduct As String
+        Dim ThePath As String
         Dim LastBName As String
         Dim TheFile As String
         Dim FileDate As Date
@@ -78,12 +78,12 @@ Partial Module M92_Report
         For UseIdx = 1 To UBound(InUse.E, 2)
             BookRow = InUse.E(1, UseIdx).TheRow
             If BookRow > 0 Then Chng(BookRow) = BookRow
-            TheProduct = UCase(Trim(InUse.E(1, UseIdx).ThePath))
+            ThePath = UCase(Trim(InUse.E(1, UseIdx).ThePath))
             LastBName = UCase(Trim(InUse.E(1, UseIdx).TheBook))
             If LastBName <> "" And Not InUse.E(1, UseIdx).FilledD Then
                 'Reading in
                 FileMask = LastBName & "??????.XLS"
-                ObsahDir(TheProduct, FileMask, TempFiles, 0)
+                ObsahDir(ThePath, FileMask, TempFiles, 0)
                 For ThisFile = UBound(TempFiles) To 1 Step -1
                     TheFile = UCase(GetDecodedName(TempFiles(ThisFile), FileDate))
                     If TheFile = LastBName And FileDate > Date.MinValue Then
@@ -148,14 +148,14 @@ Partial Module M92_Report
                 ' BookInUse also returns, through UseIdx, the entry that matched, and the next
                 ' line and the missing-file branch rely on it.
                 InUseB = BookInUse(ThisRow, Act, FirstCell, FirstEver(ThisRow), LastEver(ThisRow), PeriodFirst(ThisRow), PeriodLast(ThisRow), MonthFirst(ThisRow), MonthLast(ThisRow), UseIdx)
-                TheProduct = UCase(Trim(InUse.E(1, UseIdx).ThePath))
+                ThePath = UCase(Trim(InUse.E(1, UseIdx).ThePath))
                 LastBName = UCase(Trim(AllFiles(ThisRow, FirstCell)))
                 'Reading in
                 If LastBName <> "" And InUseB Then
                     MessBar(G_CurForm, Msg(1920, -1) & " " & UCase(LastBName) & ".XLS ...", 4)
                     ErrInfo = "Opening - " & LastBName
                     ExBName = LastBName
-                    If IsWBookOpen3(TheProduct & LastBName, 0, G_Wkb, wsD) Then
+                    If IsWBookOpen3(ThePath & LastBName, 0, G_Wkb, wsD) Then
                         ExBName = LastBName
                         ErrInfo = "Going through sheets - " & LastBName
                         For ShtIdx = 1 To wsD.Application.Activeworkbook.Sheets.Count

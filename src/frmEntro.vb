@@ -52,7 +52,7 @@ Namespace Torlafen.Net
 
     '-------------------------------------- Function (F$) -------------------------------------- 
     Private Sub cmdF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdF.Click
-      Dim Length As Integer   '=1-St(Length-1){(X,p)} или =2-(Length+1){(p,X)} (2.1-St(Length-1){(X,p,i)} или =2.2-(Length+1){(p,X,i)})
+      Dim StartPos As Integer   '=1-St(StartPos-1){(X,p)} или =2-(StartPos+1){(p,X)} (2.1-St(StartPos-1){(X,p,i)} или =2.2-(StartPos+1){(p,X,i)})
    
       ' If the selector is cancelled, txtF keeps its previous text and the rows below are rebuilt
       ' from that text again.
@@ -60,13 +60,13 @@ Namespace Torlafen.Net
       L_SelID = txtF.Text
       If L_SelID = "" Then Exit Sub
 
-      L_Args = GetSubstring(L_SelID, "(", ")", Length, 0)
+      L_Args = GetSubstring(L_SelID, "(", ")", StartPos, 0)
       L_SelFN = L_SelID        'f3=F3(T,P,Mf)
       ' L_FuncPos2 drives everything after this: 0 is rejected in AcceptData, 1 to 5 use the
       ' working name, 6 to 10 use the neutral name and show the stream row.
       L_FuncPos2 = GetVarPos("F4", L_SelID, "")
-      ' Substring(0, Length - 1) requires the Length filled in by GetSubstring to be at least 1.
-      L_SelFN = L_SelID.Substring(0, Length - 1)
+      ' Substring(0, StartPos - 1) requires the StartPos filled in by GetSubstring to be at least 1.
+      L_SelFN = L_SelID.Substring(0, StartPos - 1)
       ' Str puts a leading space before positive numbers, so Trim is needed: position 4 gives
       ' "WE4", not "WE 4".
       L_FuncW = "WE" + Trim(Str(L_FuncPos2))

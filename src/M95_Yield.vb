@@ -1255,7 +1255,7 @@ Err_Renamed:
     Sub YieldMembers(ByVal YieldPos As Integer, ByRef VectQTP() As String,
                     ByRef VectQID() As String)
         Dim i, NoOfNodesInYield As Integer
-        Dim PosI, UserIDI As Integer
+        Dim PosI, NodePos As Integer
         Dim QTPI As String
 
         ReDim VectQTP(0)
@@ -1271,8 +1271,8 @@ Err_Renamed:
             QTPI = BDT.Yield.Memb(YieldPos, i, 0)
             PosI = i - 1
             VectQTP(PosI) = QTPI
-            UserIDI = Val(BDT.Yield.Memb(YieldPos, i, 1))
-            VectQID(PosI) = BDT.Node.ID(UserIDI)
+            NodePos = Val(BDT.Yield.Memb(YieldPos, i, 1))
+            VectQID(PosI) = BDT.Node.ID(NodePos)
         Next i
 
     End Sub

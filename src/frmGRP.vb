@@ -984,15 +984,15 @@ L22:
 
     Public Sub Trend_StartG(ByVal GroupPos As Integer)
         Dim I As Integer
-        Dim DateMaxHist As Date, DateMaxBDT As Date
+        Dim HistInit As Date, HistLast As Date
 
         On Error GoTo L1
 
-        If Not IsTItervalDefined(DateMaxHist, DateMaxBDT) Then
+        If Not IsTItervalDefined(HistInit, HistLast) Then
             Exit Sub
         End If
 
-        Span_DefPos(DateMaxHist, DateMaxBDT)
+        Span_DefPos(HistInit, HistLast)
 
         ' GRP is reset before use and again at L0, on both the normal and the error path, so no
         ' group leaves its state behind.
@@ -1003,9 +1003,9 @@ L22:
         GRP.Name = BDT.Group.ID(GRP.Pos)
         GRP.TagCount = GetNGM(GRP.Pos)
 
-        ' Defaults to the latest BDT date. A history date replaces it only when it is earlier than
-        ' today.
-        GRP.LastDate = DateMaxBDT.Date
+        ' Defaults to the latest history date. A second read of that date replaces it only when it
+        ' is earlier than today.
+        GRP.LastDate = HistLast.Date
 
         Dim DateLast As Date = Nothing
         Dim HistRead As Boolean = False

@@ -49,23 +49,23 @@ Partial Public Class frmImp1
         Dim strUnit As String = "" : Dim blnUnit = IsUnitRead(Idx, strTag, strUnit)
         If strUnit <> "" Then strUnit = "[" & strUnit & "]"
 
-        Dim strError As String = ""
+        Dim strMVal As String = ""
         Select Case src.src(Idx)
-            Case 2 : ReadSQLServerVal(Idx, strTag, dtRead, True, "SNAP", strError, False, False)
+            Case 2 : ReadSQLServerVal(Idx, strTag, dtRead, True, "SNAP", strMVal, False, False)
             Case 4 : If (src.Ole(Idx) IsNot Nothing) Then
-                    IsValueImported(Idx, strTag, dtRead, True, False, "SNAP", strError, Nothing)
+                    IsValueImported(Idx, strTag, dtRead, True, False, "SNAP", strMVal, Nothing)
                 ElseIf lvwTag0.SelectedIndex > -1 Then
                     ' Without an open connection, the text shown is taken from column 1 of the
                     ' selected row of the loaded tag table.
-                    strError = ImpTag(Idx).XTAG(lvwTag0.SelectedIndex, 1)
+                    strMVal = ImpTag(Idx).XTAG(lvwTag0.SelectedIndex, 1)
                 End If
             Case 6 : src.Cnn(Idx) = prevCnn
-            Case Else : Dim blnImp As Boolean = IsValueImported(Idx, strTag, dtRead, True, False, "SNAP", strError, Nothing)
+            Case Else : Dim blnImp As Boolean = IsValueImported(Idx, strTag, dtRead, True, False, "SNAP", strMVal, Nothing)
         End Select
 
-        ' strError carries the text for the value panel, whether a value or an error, followed by
+        ' strMVal carries the text for the value panel, whether a value or an error, followed by
         ' the bracketed unit.
-        ImpMessBar(strError & " " & strUnit & "", 3)
+        ImpMessBar(strMVal & " " & strUnit & "", 3)
         CursorDefault2Current()
     End Sub
 

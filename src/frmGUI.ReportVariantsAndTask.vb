@@ -747,7 +747,7 @@ Ex:
         Dim FilterExt As String
         Dim Path As String
         Dim PathTDir As String
-        Dim TaskInfoLog As String
+        Dim FileToDelete As String
         Dim TaskFile As String
         Dim PathName As String
         Dim Deleted As Boolean
@@ -761,20 +761,20 @@ Ex:
 
         InfCapt = Msg(374, -1)
         InfTxt = Msg(33, -1)
-        TaskInfoLog = ""
+        FileToDelete = ""
 
-        Deleted = IsFileDeletedExt(InfCapt, InfTxt, JustTaskName, Path, FilterExt, TaskInfoLog)
+        Deleted = IsFileDeletedExt(InfCapt, InfTxt, JustTaskName, Path, FilterExt, FileToDelete)
 
         If Deleted = True Then
             ' Appending "" turns a Nothing path into an empty string before Trim is applied.
-            PathName = (System.IO.Path.GetDirectoryName(TaskInfoLog) & "").Trim
-            JustName = (System.IO.Path.GetFileName(TaskInfoLog) & "").Trim
+            PathName = (System.IO.Path.GetDirectoryName(FileToDelete) & "").Trim
+            JustName = (System.IO.Path.GetFileName(FileToDelete) & "").Trim
             Done = False
             DeleteAll(2, PathName, JustName, Done)
             If Done Then
                 ' The display is cleared only when the deleted task is the loaded one. The
                 ' comparison ignores case.
-                If TaskInfoLog.ToUpper = (Path & JustTaskName & WRK.Ext).ToUpper Then
+                If FileToDelete.ToUpper = (Path & JustTaskName & WRK.Ext).ToUpper Then
                     Call SetAllMenus()
                     If gr Is Nothing Then gr = GetGraphicsObject(Me)
 

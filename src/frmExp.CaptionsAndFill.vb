@@ -266,7 +266,7 @@ Partial Public Class frmExp
         Dim ID As String
         Dim Desc As String
         Dim Unit As String
-        Dim SrcExt As String
+        Dim AuxTP As String
         ' Below application version 3 the status bar keeps its current text.
         If TSK.AppVersion < 3 Then Exit Sub
         ' ConcPos 0 means a rate variable. Otherwise the concentration at ConcPos is described,
@@ -276,13 +276,13 @@ Partial Public Class frmExp
             Desc = GetVarDesc(VarTP, RatePos, 0)
             Unit = GetVarUnit(VarTP, RatePos)
             If VarTP = "V" Then
-                SrcExt = ""
-                Dim AuxUnit As String = AuxUnitFromDesc(ID, Desc, SrcExt)
-                ' For "V", the unit comes from the source type found in the description, unless
-                ' that source is "U" or none is found.
-                If SrcExt <> "" Then
-                    If SrcExt <> "U" Then
-                        Unit = GetViewUnit(GetVarUnit(SrcExt, RatePos))
+                AuxTP = ""
+                Dim AuxUnit As String = AuxUnitFromDesc(ID, Desc, AuxTP)
+                ' For "V", the unit comes from the variable type found in the description, unless
+                ' that type is "U" or none is found.
+                If AuxTP <> "" Then
+                    If AuxTP <> "U" Then
+                        Unit = GetViewUnit(GetVarUnit(AuxTP, RatePos))
                     End If
                 End If
             End If

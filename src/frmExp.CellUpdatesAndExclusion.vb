@@ -125,7 +125,7 @@ Partial Public Class frmExp
         Dim Ref As String, Uni As String
         Dim UniTrq As String
         Dim Desc As String
-        Dim STF As String
+        Dim AuxTP As String
 
         ' L_RatePos is recomputed from the row because SetButtonsC, GetConcPos and GetConcText
         ' read it.
@@ -139,8 +139,8 @@ Partial Public Class frmExp
         ' For "V", a unit of "1" counts as missing, and the auxiliary unit found from the ID
         ' replaces it when there is one.
         If PAR.VarTP = "V" AndAlso Uni = "1" Then       'Missing units: check if it is an auxiliary unit
-            STF = ""
-            UniTrq = AuxUnitFromDesc(Rate2D(intRow, 0), "", STF)
+            AuxTP = ""
+            UniTrq = AuxUnitFromDesc(Rate2D(intRow, 0), "", AuxTP)
             If UniTrq <> "" Then Uni = UniTrq
         End If
         Uni = GetLongUnit(Uni)

@@ -357,11 +357,11 @@ Public Class frmExch
         ' Export Process window's data to EXCEL spreadsheet.
 
         Dim i As Integer
-        Dim sheet As String, book As String
+        Dim sheet As String, SheetNm As String
         ' Sheet title is the exchanger ID stored in BDT, which does not reflect an unaccepted
         ' change in the ID box.
         Dim P_Temp As String = Msg(376, -1) + ": " + BDT.Exch.ID(PAR.VarIdx)
-        book = Msg(542, 0)
+        SheetNm = Msg(542, 0)
 
         ' VB arrays include their upper bound, so with 5 columns these run 0..5. They are used
         ' from 1, with P1Head(i) taken from column i - 1.
@@ -378,7 +378,7 @@ Public Class frmExch
         G_Exc.Arr = GetEParamsArray()
 
         PrepareExcelPath("PRINT")
-        SaveExcelSheets(Me, {P_Temp}, {book}, {P1Head}, {P1Form}, {G_Exc.Arr}, 7)
+        SaveExcelSheets(Me, {P_Temp}, {SheetNm}, {P1Head}, {P1Form}, {G_Exc.Arr}, 7)
     End Sub
 
     Private Sub txtExchID_TextChanged(sender As Object, e As EventArgs) Handles txtExchID.TextChanged

@@ -1560,7 +1560,7 @@ Error_Handler:
         ' TR holds exactly total entries, 0-based, one per list row.
         ReDim TR(total - 1)
 
-        Dim QID, CID, UID As Integer
+        Dim QID, CID, DtbIdx As Integer
         Dim qop, cop As String
 
         For i = p - 1 To total - 1
@@ -1710,13 +1710,13 @@ Error_Handler:
                     Dim QfNm As String
 
                     ' TR(i).tag still holds the variable name set above, since type 11 always runs
-                    ' with CompIdx 0. QID is then replaced by UID, so tag, description and unit
+                    ' with CompIdx 0. QID is then replaced by DtbIdx, so tag, description and unit
                     ' use that index rather than the one GetQminIdx2 returned.
                     QID = GetQminIdx2(TR(i).tag)
 
-                    QfNm = GetQminDesc2(QID, UID)
+                    QfNm = GetQminDesc2(QID, DtbIdx)
 
-                    QID = UID
+                    QID = DtbIdx
 
                     TR(i).tag = GetQminName(QID, 0)
                     TR(i).Desc = GetQminDesc(QID)

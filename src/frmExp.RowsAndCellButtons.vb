@@ -268,7 +268,7 @@ Partial Public Class frmExp
         Dim DVal As Double
         Dim IsOK As Boolean
         Dim S As String
-        Dim ValueToExport As String
+        Dim ValType As String
         Success = False
         If MaxColCount > 0 Then K = MaxColCount
         For I = 0 To UBound(Arr2D, 1)
@@ -276,8 +276,8 @@ Partial Public Class frmExp
             ' MaxColCount = 4 they are columns 1, 2 and 3, the layout Conc2D uses, even when the
             ' grid shows more columns.
             J = K - 3 ' ValTP
-            ValueToExport = UCase(Trim(Arr2D(I, J)))
-            If Not IsValTpProper(ValueToExport) Then
+            ValType = UCase(Trim(Arr2D(I, J)))
+            If Not IsValTpProper(ValType) Then
                 S = Grd.Columns(0).HeaderText + " '" + Arr2D(I, 0) + "':" + vbNewLine
                 S += Msg(3, -1) + Grd.Columns(J).HeaderText + "' !"
                 S += vbNewLine + vbNewLine + Msg(4, -1)

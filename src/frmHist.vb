@@ -52,7 +52,7 @@ Err_Renamed:
         Refresh()
     End Sub
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
-        Dim Idx As Integer
+        Dim nRec As Integer
         Dim Success As Boolean
         Dim Ok As Boolean
         Dim TimeStamp As Date
@@ -70,11 +70,11 @@ Err_Renamed:
         End If
         Qr = GetHist2DateCountSQL(TimeStamp)
         ' Val turns an empty result into 0, which counts as no stored record.
-        Idx = Val(RetrieveStrValue(HDB.Ole, Qr, False, Success))
+        nRec = Val(RetrieveStrValue(HDB.Ole, Qr, False, Success))
         If BDT.BalTime2 <> "" Then S2 = Msg(482, -1) & ": " & GetBalInterval2(BDT.BalTime2) & vbCrLf
         If S2 <> "" Then S2 = S2 & vbCrLf
         S2 = S2 & Msg(1796, -1) & ": " & GetHistoryName()
-        If Idx > 0 Then S2 = S2 & vbCrLf & Msg(608, -1) : Ok = False Else S2 = S2 & vbCrLf & Msg(606, -1) : Ok = True
+        If nRec > 0 Then S2 = S2 & vbCrLf & Msg(608, -1) : Ok = False Else S2 = S2 & vbCrLf & Msg(606, -1) : Ok = True
         If MsgBox(S2, vbQuestion + vbYesNo, GetTaskCapt(False, True)) <> vbYes Then Exit Sub
         Refresh()
         ' A stored record at the same time stamp is deleted only after the user confirms, so

@@ -175,7 +175,7 @@ Public Class frmImpMU
     ''' Sets SEL.DstTP and SEL.SelID for the selection dialog according to the variable type.
     ''' </summary>
     Sub PrepareListingUnits(ByVal VarTP As String)
-        Dim Prev As String = "", None As String = ""
+        Dim Prev As String = "", AuxTP As String = ""
 
         Select Case VarTP
             Case "S"            'Stream; VarTP can carry value P<index>, N<index> or M<index>
@@ -210,15 +210,15 @@ Public Class frmImpMU
                 Prev = BDT.U.Leng     'Particle size
             Case "V"            'Auxiliary values
                 If SEL.SelID = "" Or SEL.SelID = "1" Then    'if no unit is preset
-                    None = "U"
+                    AuxTP = "U"
                     ' If no auxiliary type is chosen, SEL is left unchanged.
-                    If Not IsAuxTypeSelected(None, Prev) Then Exit Sub     'if user could not choose
-                    SEL.DstTP = None
+                    If Not IsAuxTypeSelected(AuxTP, Prev) Then Exit Sub     'if user could not choose
+                    SEL.DstTP = AuxTP
                     SEL.SelID = Prev
                 End If
                 If SEL.DstTP <> "U" Then
-                    None = GetAuxType(SEL.SelID, 0)
-                    SEL.DstTP = None & "U*"
+                    AuxTP = GetAuxType(SEL.SelID, 0)
+                    SEL.DstTP = AuxTP & "U*"
                 Else
                     SEL.DstTP = "AU*"
                 End If

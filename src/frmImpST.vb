@@ -228,17 +228,17 @@ Public Class frmImpST
 
     Private Sub cboSheet_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboSheet.SelectedIndexChanged
 
-        Dim V_Prefs() As String = Nothing
+        Dim ColNames() As String = Nothing
 
-        ReadColNamesFromExcel(L_BookPath, L_JustBook, cboSheet.Text, V_Prefs)
+        ReadColNamesFromExcel(L_BookPath, L_JustBook, cboSheet.Text, ColNames)
         ' If no names are returned, or the first one is blank, the column lists are left as they
         ' are and SetControls is not called.
-        If IsNothing(V_Prefs) Then Exit Sub
-        If ([Trim](V_Prefs(0)) = "") Then Exit Sub
+        If IsNothing(ColNames) Then Exit Sub
+        If ([Trim](ColNames(0)) = "") Then Exit Sub
 
         ' Both combos get the same list of column names from the chosen sheet.
-        AddVectorItems(cboOldColumn, V_Prefs)
-        AddVectorItems(cboNewColumn, V_Prefs)
+        AddVectorItems(cboOldColumn, ColNames)
+        AddVectorItems(cboNewColumn, ColNames)
 
         SetControls()
     End Sub

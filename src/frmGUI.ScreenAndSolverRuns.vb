@@ -4,10 +4,10 @@ Partial Public Class frmGUI
 
 #Region "GUI - MenÅ¯"
     Public Function NormalScreen(ByVal X1 As Double, ByVal Y1 As Double) As Boolean
-        Dim HFact, VFact As Double
+        Dim ScrPixX, ScrPixY As Double
 
         If ZM.MenuPres = 1 Then Return False
-        Call NormScreenParams(HFact, VFact)
+        Call NormScreenParams(ScrPixX, ScrPixY)
         ZM.X1 = X1
         ZM.Y1 = Y1
         WorkMode = CloneObj(L_PrevNWorkMode)

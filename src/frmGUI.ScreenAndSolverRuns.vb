@@ -62,10 +62,10 @@ Partial Public Class frmGUI
     End Function
 
     Public Function WorkScreen() As Boolean
-        Dim HFact, VFact As Double
+        Dim ScrPixX, ScrPixY As Double
 
         If ZM.MenuPres = 4 Then Return False
-        Call FullAreaParams(HFact, VFact)
+        Call FullAreaParams(ScrPixX, ScrPixY)
         WorkMode = CloneObj(L_PrevNWorkMode)
         ZM.MenuPres = 4
         GUIHelpLine(Msg(1722))

@@ -505,7 +505,7 @@ Public Class frmFunc
         SEL.SelID = ""
 
         If Not IsNothing(cmdCalc.Tag) Then SEL.SelID = cmdCalc.Tag.ToString
-        Dim Row As Integer, TPos As Integer = 0, FC As Boolean
+        Dim Row As Integer, FuncPos As Integer = 0, CError As Boolean
         Dim TC As Double, H As Double, T As Double, TMsg As String
         Dim F As Double, FMsg As String, HMsg As String, Funcmsg As String
 
@@ -522,24 +522,24 @@ Public Class frmFunc
         ' The selected temperature is in the task unit and is converted to Kelvin before the
         ' function is evaluated.
         TC = GetKelvin(BDT.U.Temp, T)
-        TPos = L_FuncPos
-        ' FC comes back True when the calculation fails. Heat capacity is computed only after
+        FuncPos = L_FuncPos
+        ' CError comes back True when the calculation fails. Heat capacity is computed only after
         ' enthalpy succeeds.
-        H = GetStrmEnth(0, TPos, TC, 0, 0, FC)
+        H = GetStrmEnth(0, FuncPos, TC, 0, 0, CError)
 
         'procedure:
-        Funcmsg = Msg(246) & " " & BDT.F.ID(TPos) & ":"
+        Funcmsg = Msg(246) & " " & BDT.F.ID(FuncPos) & ":"
 
-        If FC = False Then
+        If CError = False Then
             ' Enthalpy comes back in the base unit and is converted to the task's specific-energy
             ' unit for display.
             H = RecalcSE(BaseUnit("SE"), BDT.U.Spen, H)
             HMsg = Round4(H)
             TMsg = Msg(134) & " = " & Round4(T) & " " & BDT.U.Temp
             TMsg = TMsg & vbNewLine & Msg(226) & ", H = " & HMsg & " " & BDT.U.Spen
-            F = GetCustomHT(TPos, TC, 0, FC)
+            F = GetCustomHT(FuncPos, TC, 0, CError)
 
-            If FC = False Then
+            If CError = False Then
                 F = RecalcCP(BaseUnit("CP"), GetSHeatUnit(BDT.U.Spen, BDT.U.Temp), F)
                 FMsg = Round4(F)
                 TMsg = TMsg & vbNewLine & Msg(226) & ", CP = " & FMsg & " " & GetSHeatUnit(BDT.U.Spen, BDT.U.Temp)

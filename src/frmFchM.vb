@@ -1173,8 +1173,8 @@ Error_Handler:
     End Function
 
     Public Function IsRecordSame(ByVal intPart As Integer, ByRef NewVals() As String) As Boolean
-        Dim Orig As String = ""
-        Dim Compare As String = ""
+        Dim strNew As String = ""
+        Dim strOld As String = ""
         Dim blnUpdate As Boolean
         '
         Select Case intPart
@@ -1182,25 +1182,25 @@ Error_Handler:
                 If IsRecordNew(0, blnUpdate) Then
                     ' NewVals receives the text values 1..5; existing rows are compared against
                     ' grid columns 1..5.
-                    Orig = GetFullString_Txt(Text1, 1, 5, NewVals, False)
+                    strNew = GetFullString_Txt(Text1, 1, 5, NewVals, False)
                     If blnUpdate Then
-                        Compare = GetFullString_Rst(Grid, L_RowIdx, 1, 5, Nothing, False)
+                        strOld = GetFullString_Rst(Grid, L_RowIdx, 1, 5, Nothing, False)
                     End If
                 End If
             Case 1
                 If IsRecordNew(1, blnUpdate) Then
                     ' NewVals receives the text values 6..8, compared against grid columns 0..2.
-                    Orig = GetFullString_Txt(Text1, 6, 8, NewVals, False)
+                    strNew = GetFullString_Txt(Text1, 6, 8, NewVals, False)
                     If blnUpdate Then
-                        Compare = GetFullString_Rst(Grid2, L_RowIdx2, 0, 2, Nothing, False)
+                        strOld = GetFullString_Rst(Grid2, L_RowIdx2, 0, 2, Nothing, False)
                     End If
                 End If
         End Select
         '
-        If Trim(Orig) = "" And Trim(Compare) = "" Then Return False
+        If Trim(strNew) = "" And Trim(strOld) = "" Then Return False
         ' True only when the edited values equal the stored row, ignoring case; callers then skip
         ' the write.
-        If UCase(Orig) = UCase(Compare) Then Return True
+        If UCase(strNew) = UCase(strOld) Then Return True
     End Function
 
     Public Function IsRecordNew(ByVal intPart As Integer, ByRef blnUpdate As Boolean) As Boolean

@@ -797,13 +797,13 @@ Err_:
         ' The entered value is scaled by 1000 before the calculation and the result is divided by
         ' 1000 afterwards. Example: 12.5 becomes 12500.
         CHeat *= 1000
-        Dim IdOK As String = Text1(0).Text
+        Dim strCCounter As String = Text1(0).Text
 
         Dim compType As Integer
-        Dim compName As String = GetCompName(IdOK, compType)
+        Dim compName As String = GetCompName(strCCounter, compType)
 
         If compType <= 1 Then
-            mw = GetTableMW(compName, compType, IdOK)
+            mw = GetTableMW(compName, compType, strCCounter)
         Else
             ' Val turns non-numeric text into 0 rather than failing.
             mw = GetPetroMW(Val(Text6(1).Text), Val(Text6(0).Text), _
@@ -811,7 +811,7 @@ Err_:
         End If
 
         ' This is the only difference from CommandB52_Click, which passes False here.
-        Dim FHeatOK As Boolean = IsTableFHeatCalc(mw, IdOK, True, CHeat, calcF, ErrNum)
+        Dim FHeatOK As Boolean = IsTableFHeatCalc(mw, strCCounter, True, CHeat, calcF, ErrNum)
 
         If FHeatOK Then
 

@@ -868,20 +868,20 @@ Err_:
         End If
 
         CHeat *= 1000
-        Dim IdOK As String = Text1(0).Text
+        Dim strCCounter As String = Text1(0).Text
 
         Dim compType As Integer
-        Dim compName As String = GetCompName(IdOK, compType)
+        Dim compName As String = GetCompName(strCCounter, compType)
 
         If compType <= 1 Then
-            mw = GetTableMW(compName, compType, IdOK)
+            mw = GetTableMW(compName, compType, strCCounter)
         Else
             mw = GetPetroMW(Val(Text6(1).Text), Val(Text6(0).Text), _
                             Val(Text6(2).Text), Val(Text6(3).Text))
         End If
 
         ' This is the same as CommandA52_Click except that the third argument is False.
-        Dim FHeatOK As Boolean = IsTableFHeatCalc(mw, IdOK, False, CHeat, calcF, ErrNum)
+        Dim FHeatOK As Boolean = IsTableFHeatCalc(mw, strCCounter, False, CHeat, calcF, ErrNum)
 
         If FHeatOK Then
 

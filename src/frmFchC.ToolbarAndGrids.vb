@@ -424,7 +424,7 @@ Err_:
     End Sub
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
         Handles cmdDelete.Click
-        Dim ItmN As Integer
+        Dim intUserDef As Integer
         Dim Tit As String
         Dim Tx As String
 
@@ -441,8 +441,8 @@ Err_:
             Case 0
                 ' A result of 0 means the component may not be deleted, and the user only gets a
                 ' message.
-                ItmN = GetCompUserDef(L_Counter)
-                If ItmN = 0 Then
+                intUserDef = GetCompUserDef(L_Counter)
+                If intUserDef = 0 Then
                     ErrBeep()
                     MsgBox(Msg(865, -1), MsgBoxStyle.Exclamation, Tit)
                     Exit Sub

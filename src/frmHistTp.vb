@@ -864,16 +864,16 @@ Public Class frmHistTp
 
     Sub ProcessNewModel(Optional ByRef MaxLen0 As Integer = -1)
 
-        Dim ConfSAR As Integer
+        Dim GErrResult As Integer
 
-        Dim ConfSAR_rep As Boolean
+        Dim BilSlo As Boolean
         ' The first flag is 1 when BDT.C has more than one entry. The second is 1 when the model
         ' has any nEnS, HNode or Exch items.
-        ConfSAR_rep = (BDT.C.n > 1)
+        BilSlo = (BDT.C.n > 1)
 
         Dim BilTep As Boolean
         BilTep = (BDT.nEnS + BDT.HNode.n + BDT.Exch.n > 0)
-        SetAutoRunParams(BDT.Vari.ID, CInt(IIf(ConfSAR_rep, 1, 0)), CInt(IIf(BilTep, 1, 0)))
+        SetAutoRunParams(BDT.Vari.ID, CInt(IIf(BilSlo, 1, 0)), CInt(IIf(BilTep, 1, 0)))
 
         Dim Capt As String
         Dim InitMess As String
@@ -945,7 +945,7 @@ Public Class frmHistTp
         ' Val always reads "." as the decimal separator whatever the locale, so this is always
         ' 0.1.
         SLV.SRatio = Val(G_SRatioBene)
-        ConfSAR = AnalGErr(RF.GER, Grid2D)
+        GErrResult = AnalGErr(RF.GER, Grid2D)
 
         BDT = CType(CloneObj(BDT1), TypeBDT)
         BDT_Solv = CType(CloneObj(BDT2), TypeBDT)

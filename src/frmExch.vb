@@ -74,15 +74,15 @@ Public Class frmExch
 
         If L_Activated Then Exit Sub
 
-        Dim canBALSolve As Boolean
+        Dim blnUserOK As Boolean
         ' Import and export need a logged-in user with rank 3 or higher.
-        canBALSolve = (Trim(USR.ID) <> "") And
+        blnUserOK = (Trim(USR.ID) <> "") And
                       (RGT.UserRank >= 3)
 
         cmdBalance.Enabled = (TSK.AppVersion = 0) Or
                              (USR.ID <> "")
         ' Import is also hidden in mode 7, and export always follows import exactly.
-        cmdImports.Enabled = (TSK.AppVersion >= 3 And canBALSolve)
+        cmdImports.Enabled = (TSK.AppVersion >= 3 And blnUserOK)
         cmdImports.Enabled = cmdImports.Enabled And (Not PAR.wMode = 7)
         cmdExports.Enabled = cmdImports.Enabled
 

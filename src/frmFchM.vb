@@ -1506,18 +1506,18 @@ CloseDB: myConnect.Close() : myConnect.Dispose() : myConnect = Nothing
 
     Public Sub UpdateMW(ByVal strCCounter As String)
         ' Update mix MW
-        Dim OldVals() As String, upper As Integer
+        Dim NewVals() As String, upper As Integer
         Dim blnSame As Boolean
         ' Label1B8 holds the MW computed by FillMixProperties; it is copied into the mixture
         ' record and saved only if the record changed.
         Text1(5).Text = Label1B8.Text
         If Text1(5).Text = "" Then Text1(5).Text = "0"
-        blnSame = IsRecordSame(0, OldVals)
+        blnSame = IsRecordSame(0, NewVals)
         If Not blnSame Then
-            upper = UBound(OldVals) + 1
-            ReDim Preserve OldVals(upper)
-            OldVals(upper) = Trim(Str(-1))
-            If SaveMixOld(0, strCCounter, "", OldVals) = 0 Then
+            upper = UBound(NewVals) + 1
+            ReDim Preserve NewVals(upper)
+            NewVals(upper) = Trim(Str(-1))
+            If SaveMixOld(0, strCCounter, "", NewVals) = 0 Then
                 FillGrid()
                 UpdateGrid()
                 SetEnabled(L_Part)

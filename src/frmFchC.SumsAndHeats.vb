@@ -271,9 +271,9 @@ Partial Public Class frmFchC
         Dim LastRow As Integer
         Dim LastCol As Integer
         Dim strArr(,) As String
-        Dim arrRecNos() As String
+        Dim NewVals() As String
 
-        Dim blnOK As Boolean
+        Dim blnSame As Boolean
 
         ReDim strArr(-1, -1)
 
@@ -316,15 +316,15 @@ Partial Public Class frmFchC
             Text1(6).Text = strArr(I, 0)
             Text1(7).Text = strArr(I, 1)
             Text1(8).Text = strArr(I, 2)
-            ReDim arrRecNos(-1)
+            ReDim NewVals(-1)
 
             ' Each row is loaded into Text1(6..8) and added only when IsRecordSame reports no
-            ' match. arrRecNos is emptied first for every row.
-            blnOK = IsRecordSame(L_Part, arrRecNos)
-            If Not blnOK Then
+            ' match. NewVals is emptied first for every row.
+            blnSame = IsRecordSame(L_Part, NewVals)
+            If Not blnSame Then
                 L_Counter2 = Text1(6).Text
                 L_Name2 = Text1(7).Text
-                AddNewItem2(L_Counter, L_Name, L_Counter2, L_Name2, arrRecNos)
+                AddNewItem2(L_Counter, L_Name, L_Counter2, L_Name2, NewVals)
             End If
 
         Next I

@@ -197,10 +197,10 @@ Partial Public Class frmFchC
     Public Sub CalcCombustionHeats()
         'Calculate Combustion Heats
 
-        Dim dblRes As Double = 0
+        Dim dblFHeat As Double = 0
         Dim dblCHeatLower As Double
         Dim dblCHeatHigher As Double
-        Dim intRec As Integer
+        Dim ErrNum As Integer
         Dim blnYesNo As Boolean
         Dim strQ As String
         Dim blnOK As Boolean
@@ -239,13 +239,13 @@ Partial Public Class frmFchC
             CommandA52.Enabled = False
         End If
 
-        Dim str_QTY As String = Text1(1).Text
-        Dim str_UM As String = Text1(0).Text
+        Dim strCName As String = Text1(1).Text
+        Dim strCCounter As String = Text1(0).Text
 
-        strQ = str_UM
+        strQ = strCCounter
         ' The text of Text1(0) is the key for the lookup. When nothing is found, both boxes are
         ' cleared.
-        blnOK = M43_Burn.IsTableCHeatCalc(strQ, dblRes, dblCHeatLower, dblCHeatHigher, intRec)
+        blnOK = M43_Burn.IsTableCHeatCalc(strQ, dblFHeat, dblCHeatLower, dblCHeatHigher, ErrNum)
         If blnOK = True Then 'We have to calc
             ' Both results are divided by 1000 and rounded to one decimal. For example, 50123
             ' becomes "50.1", and Str adds a leading space for positive values.

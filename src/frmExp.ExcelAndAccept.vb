@@ -59,7 +59,7 @@ Partial Public Class frmExp
         Dim cExpNm() As String, cExpID() As String, cExpData()(,) As String
         Dim Hdr()() As String, ColFormats()() As String
         Dim tmpRates(-1, -1) As String, tmpConc(-1, -1) As String, tmpFuncs(-1, -1) As String
-        Dim tmpRateConc(-1, -1) As String, tmpConcExcl(-1, -1) As String, tmpConcFuncs(-1, -1) As String
+        Dim tmpRateExcl(-1, -1) As String, tmpConcExcl(-1, -1) As String, tmpConcFuncs(-1, -1) As String
         Dim R_VarTags() As String = {"", M11_DESC2.Msg(781, -1), M11_DESC2.Msg(121, -1),
                                        M11_DESC2.Msg(1626, -1), M11_DESC2.Msg(998, -1),
                                        M11_DESC2.Msg(953, -1), M11_DESC2.Msg(952, -1),
@@ -92,7 +92,7 @@ Partial Public Class frmExp
         ' R_ColFormats and the three tag arrays each have 18 entries with a blank at index 0, and they
         ' must stay the same length.
         Dim R_ColFormats() As String = {"", "@", "@", "", "", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@", "@"}
-        Dim allVarIdx As Integer = -1, SavRateBase As Boolean
+        Dim allVarIdx As Integer = -1, ConcUsed As Boolean
         ' Every array starts with one slot. allVarIdx starts at -1 so the first sheet lands at
         ' index 0.
         ReDim cExpNm(0) : ReDim cExpID(0) : ReDim cExpData(0)
@@ -108,13 +108,13 @@ Partial Public Class frmExp
             For TPx = 0 To .TabPages.Count - 1
                 StmVariableType = .TabPages(TPx).Name
                 '== rates 
-                RetrieveRates(False, StmVariableType, PAR.VarIdx, tmpRateConc, tmpRates, SavRateBase)
-                MarkExcluded(StmVariableType, tmpRateConc)
+                RetrieveRates(False, StmVariableType, PAR.VarIdx, tmpRateExcl, tmpRates, ConcUsed)
+                MarkExcluded(StmVariableType, tmpRateExcl)
                 RetrieveFuncs(StmVariableType, tmpRates, tmpFuncs)
-                CombineImpExp(R_ColFormats, tmpRates, tmpRateConc, tmpFuncs)
+                CombineImpExp(R_ColFormats, tmpRates, tmpRateExcl, tmpFuncs)
                 nRateRow = UBound(tmpRates, 1) : nRateCol = UBound(tmpRates, 2)
                 ' RE tabs get no rate sheet. Their only sheet is the concentration sheet below,
-                ' and only when SavRateBase is set.
+                ' and only when ConcUsed is set.
                 If StmVariableType <> "RE" Then
                     allVarIdx = allVarIdx + 1
                     ReDim Preserve cExpNm(allVarIdx)
@@ -157,7 +157,7 @@ Partial Public Class frmExp
                 End If
                 ' A second sheet is built only for S, unless every stream counts in nEnS, and for
                 ' RE. Other types never get one.
-                If SavRateBase Then
+                If ConcUsed Then
                     If StmVariableType = "S" Then
                         If BDT.Strm.n - BDT.nEnS = 0 Then Continue For
                     ElseIf StmVariableType = "RE" Then

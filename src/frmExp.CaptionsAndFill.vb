@@ -139,9 +139,9 @@ Partial Public Class frmExp
     ''' </summary>
     Public Sub FillRates()
         Dim RateCode As String
-        Dim ConcCode(-1, -1) As String
+        Dim ImportRate2D(-1, -1) As String
         Dim ConcUsed As Boolean
-        RetrieveRates(False, PAR.VarTP, PAR.VarIdx, Rate2D, ConcCode, ConcUsed)
+        RetrieveRates(False, PAR.VarTP, PAR.VarIdx, Rate2D, ImportRate2D, ConcUsed)
         MarkExcluded(PAR.VarTP, Rate2D)
         ' Keeps L_RowIdx within the first dimension. For example, with an upper bound of 4, a
         ' stored index of 7 becomes 4 and -1 becomes 0.

@@ -191,7 +191,7 @@ Partial Public Class frmExp
     ''' L_OutOfExp.
     ''' </summary>
     Public Sub FillConcs2(RowIdx As Integer)
-        Dim ConcCode(-1, -1) As String
+        Dim ImportConc2D(-1, -1) As String
         Dim I As Integer
         ' For "RE" the rows are nodes, so the position is looked up as type "N". The node ID
         ' lookup below relies on this.
@@ -207,7 +207,7 @@ Partial Public Class frmExp
         ' UBound call in FillConcs then has an array to read.
         ReDim Conc2D(0, 7)
         If L_ConcUsed Then
-            RetrieveConcs(False, PAR.VarTP, L_RatePos, Conc2D, ConcCode)
+            RetrieveConcs(False, PAR.VarTP, L_RatePos, Conc2D, ImportConc2D)
             MarkExcludedC(PAR.VarTP, Conc2D)
             Select Case PAR.VarTP
                 Case "S"

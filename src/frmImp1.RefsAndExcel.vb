@@ -348,8 +348,8 @@ Partial Public Class frmImp1
                 ' and IMB.
                 If Not IsArrayOK(Conc2D) Then
                     If PAR.VarTP = "S" Then
-                        Dim conc3D As String(,) = New String(-1, -1) {}
-                        RetrieveConcs(True, "S", L_RatePos, Conc2D, conc3D)
+                        Dim ExportConc2D As String(,) = New String(-1, -1) {}
+                        RetrieveConcs(True, "S", L_RatePos, Conc2D, ExportConc2D)
                     ElseIf PAR.VarTP = "IMB" Then
                         Put_Imbals(False, L_RatePos, Conc2D)
                     End If

@@ -196,8 +196,8 @@ Partial Public Class frmImp1
                         ' Balance basis 4 always uses the "CTU" list and ignores the stream
                         ' symbol.
                         If BDT.BalBas <> 4 Then
-                            Dim cntData As Integer = 0
-                            If Not IsEachDtbNameOK(cntData) Then
+                            Dim WrongPos As Integer = 0
+                            If Not IsEachDtbNameOK(WrongPos) Then
                                 SEL.DstTP += "U"
                             Else
                                 SEL.DstTP += "U*"

@@ -350,13 +350,13 @@ Partial Public Class frmGUI
 				Txt2 = Msg(2025, -1) + " (N):" + vbCrLf
 				Txt2 = Txt2 + Msg(2012, -1)         'updating
 				If AnswerIsOK(GetTaskCapt(False, True), Txt2, 1) Then
-					Dim Guesses(-1, -1) As String, Measms(-1, -1) As String
-					UpdateGuesses(Guesses, False, Measms)   'update BDT.Vars from Guesses in RESULT.TXT
-					AcceptUpdates(Measms)      'update *.*
+					Dim Guesses(-1, -1) As String, Improper2D(-1, -1) As String
+					UpdateGuesses(Guesses, False, Improper2D)   'update BDT.Vars from Guesses in RESULT.TXT
+					AcceptUpdates(Improper2D)      'update *.*
 					' Emptied so the second AcceptUpdates applies only the measurement updates.
-					Measms = New String(-1, -1) {}
-					UpdateMeasurement(Measms)  'update BDT.Vars from Measms
-					AcceptUpdates(Measms)           'update *.*
+					Improper2D = New String(-1, -1) {}
+					UpdateMeasurement(Improper2D)  'update BDT.Vars of measured values
+					AcceptUpdates(Improper2D)           'update *.*
 					BDT.Solved = False
 					SLV.IT = 0        'new round will be subject to stabilization
 					If Not BDT.Solved Then

@@ -7,7 +7,7 @@ Partial Public Class frmGUI
 
     Sub SolverReport_Click(ByVal Index As Integer)
         Dim BDT_Save As TypeBDT
-        Dim Saved As Boolean
+        Dim NoExcel As Boolean
         Dim widCurr As Integer
 
         ' ******************************************************************************
@@ -30,10 +30,10 @@ Partial Public Class frmGUI
         If Index = 0 Then
             If BDT.Solved Then
                 Try
-                    ' The HTML export runs only when ResultsToExcel comes back with Saved set to
-                    ' True.
-                    ResultsToExcel(Me, Saved)
-                    If Saved Then
+                    ' The HTML export runs only when ResultsToExcel comes back with NoExcel set to
+                    ' True, that is when no Excel export was possible.
+                    ResultsToExcel(Me, NoExcel)
+                    If NoExcel Then
                         ResultsToHTML(Me)
                     End If
                 Catch ex As Exception

@@ -524,15 +524,15 @@ Public Class frmExch
         ' giving "p", which the pattern below does not match.
         Dim KeyAscii As String = ChrW(e.KeyCode)
 
-        Dim toRight As Boolean, toLeft As Boolean
-        Grid_KeyDownAcross(grdExcH, 1, e, L_ColIdxH, toRight, toLeft)
+        Dim UpperLeft As Boolean, BottomRight As Boolean
+        Grid_KeyDownAcross(grdExcH, 1, e, L_ColIdxH, UpperLeft, BottomRight)
 
-        If toRight Then
+        If UpperLeft Then
             With grdExcH.CurrentCell
                 grdExcH.Rows(.RowIndex).Cells(.ColumnIndex).Selected = False
             End With
             cboPasses.Focus()
-        ElseIf toLeft Then
+        ElseIf BottomRight Then
             With grdExcH.CurrentCell
                 grdExcH.Rows(.RowIndex).Cells(.ColumnIndex).Selected = False
             End With

@@ -562,10 +562,10 @@ Public Class frmExch
     Private Sub grdExcC_KeyDown(sender As Object, e As KeyEventArgs) Handles grdExcC.KeyDown
 
         Dim KeyAscii As String = ChrW(e.KeyCode)
-        Dim toRight As Boolean, toLeft As Boolean
-        Grid_KeyDownAcross(grdExcC, 1, e, L_ColIdxC, toRight, toLeft)
+        Dim UpperLeft As Boolean, BottomRight As Boolean
+        Grid_KeyDownAcross(grdExcC, 1, e, L_ColIdxC, UpperLeft, BottomRight)
 
-        If toRight Then
+        If UpperLeft Then
             With grdExcC.CurrentCell
                 grdExcC.Rows(.RowIndex).Cells(.ColumnIndex).Selected = False
             End With
@@ -575,7 +575,7 @@ Public Class frmExch
                 .CurrentCell = .Rows(.Rows.Count - 1).Cells(.Columns.Count - 1)
                 .Focus()
             End With
-        ElseIf toLeft Then
+        ElseIf BottomRight Then
             With grdExcC.CurrentCell
                 grdExcC.Rows(.RowIndex).Cells(.ColumnIndex).Selected = False
             End With

@@ -437,30 +437,30 @@ Public Class frmImp
     End Sub
 
     Private Sub grdImp_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles grdImp.KeyDown
-        Dim ToNextGrid As Boolean
-        Dim ToPrevGrid As Boolean
+        Dim UpperLeft As Boolean
+        Dim BottomRight As Boolean
         Dim strTMP As Integer
 
         ' Without a concentration grid, arrow navigation stays inside this grid.
         If Not grdImpC.Visible Then Grid_KeyDownInside(grdImp, 1, e, L_ColIdx) : Exit Sub
 
         strTMP = L_RowIdx
-        Grid_KeyDownAcross(grdImp, 1, e, L_ColIdx, ToNextGrid, ToPrevGrid)
+        Grid_KeyDownAcross(grdImp, 1, e, L_ColIdx, UpperLeft, BottomRight)
 
         If L_RowIdx <> grdImp.CurrentCell.RowIndex Then FillConcs()
 
-        If ToNextGrid Then
+        If UpperLeft Then
             With grdImp
                 .Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex).Selected = False
             End With
             With grdImpC
-                ' Moving forward lands on the other grid's last cell. Moving back lands on row 0,
+                ' Moving back lands on the other grid's last cell. Moving forward lands on row 0,
                 ' column 1, the first column that is not the read-only ID.
                 .Rows(.Rows.Count - 1).Cells(.Columns.Count - 1).Selected = True
                 .CurrentCell = .Rows(.Rows.Count - 1).Cells(.Columns.Count - 1)
                 .Focus()
             End With
-        ElseIf ToPrevGrid Then
+        ElseIf BottomRight Then
             With grdImp
                 .Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex).Selected = False
             End With

@@ -757,14 +757,14 @@ Public Class frmImp
     End Sub
 
     Private Sub grdImpC_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles grdImpC.KeyDown
-        Dim ToNextGrid As Boolean
-        Dim ToPrevGrid As Boolean
+        Dim UpperLeft As Boolean
+        Dim BottomRight As Boolean
         Dim strTMP As Integer
 
         strTMP = L_RowIdxC
-        Grid_KeyDownAcross(grdImpC, 1, e, L_ColIdxC, ToNextGrid, ToPrevGrid)
+        Grid_KeyDownAcross(grdImpC, 1, e, L_ColIdxC, UpperLeft, BottomRight)
 
-        If ToNextGrid Then
+        If UpperLeft Then
             With grdImpC
                 .Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex).Selected = False
             End With
@@ -773,7 +773,7 @@ Public Class frmImp
                 .CurrentCell = .Rows(.Rows.Count - 1).Cells(.Columns.Count - 1)
                 .Focus()
             End With
-        ElseIf ToPrevGrid Then
+        ElseIf BottomRight Then
             With grdImpC
                 .Rows(.CurrentCell.RowIndex).Cells(.CurrentCell.ColumnIndex).Selected = False
             End With

@@ -312,9 +312,9 @@ Partial Public Class frmGUI
             Case 1 'Whole schema
                 G_PrintWholeSchema = True
                 'See if displayed screen needs to be rezoomed
-                Dim Ctr_X As Double
-                Dim Ctr_Y As Double
-                OneScreenParams(Ctr_X, Ctr_Y)
+                Dim ScrPixX As Double
+                Dim ScrPixY As Double
+                OneScreenParams(ScrPixX, ScrPixY)
 
                 ' The saved zoom is restored only when the X factor is above the normal one. For
                 ' example, FactX 2.0 against FactNormX 1.5 gives 0.5, which is greater than zero,

@@ -583,8 +583,8 @@ errHandler:
     '
     Function IsRecordOK() As Boolean
         ' 01.12.2020 - missing or wrong data in texts
-        Dim ErrCode As Integer, strTitle As String, I As Integer
-        Dim stop_Renamed As Boolean
+        Dim intIdx As Integer, strTitle As String, I As Integer
+        Dim blnIncomplete As Boolean
         Dim blnBad As Boolean
         Dim badValues() As String
         Dim miss() As String
@@ -595,13 +595,13 @@ errHandler:
         If Trim(Text1(1).Text) <> "" Then strTitle = Msg(1859, -1) & ":  '" & Text1(1).Text & "'"  ' Element
         ' Name, ID, type code and atomic weight are required. Only the first missing field is
         ' reported and focused, then the check stops.
-        miss = GetMissing_Txt(Text1, New System.Int32() {1, 2, 3, 5}, stop_Renamed)
+        miss = GetMissing_Txt(Text1, New System.Int32() {1, 2, 3, 5}, blnIncomplete)
         For I = 0 To UBound(miss)
-            If Not stop_Renamed Then Exit For
-            ErrCode = CInt(Val(miss(I)))
-            strHead = strHead & Label1(ErrCode).Text & "' !"
+            If Not blnIncomplete Then Exit For
+            intIdx = CInt(Val(miss(I)))
+            strHead = strHead & Label1(intIdx).Text & "' !"
             Call ShowError(strHead, strTitle)
-            Text1(ErrCode).Focus()
+            Text1(intIdx).Focus()
             Return False
         Next I
         ' The atomic weight in text 5 must lie between 0 and 250. The first bad value is reported
@@ -614,10 +614,10 @@ errHandler:
         '
         For I = 0 To UBound(badValues)
             If Not blnBad Then Exit For
-            ErrCode = CInt(Val(badValues(I)))
-            strHead = strHead & Label1(ErrCode).Text & "' !"
+            intIdx = CInt(Val(badValues(I)))
+            strHead = strHead & Label1(intIdx).Text & "' !"
             Call ShowError(strHead, strTitle)
-            Text1(ErrCode).Focus()
+            Text1(intIdx).Focus()
             Return False
         Next
         Return True

@@ -192,11 +192,11 @@ Public Class frmList
         ' copied back.
         If L_Activated = False Then Exit Sub
 
-        Dim KeyUpTxt As String = ""
-        If IsNothing(grdVar.CurrentCell.Value) = False Then KeyUpTxt = grdVar.CurrentCell.Value.ToString
+        Dim CellTxt As String = ""
+        If IsNothing(grdVar.CurrentCell.Value) = False Then CellTxt = grdVar.CurrentCell.Value.ToString
         ' The grid row index equals the L_Var2D row index because hiding only toggles Visible and
         ' never removes grid rows.
-        L_Var2D(e.RowIndex, e.ColumnIndex) = KeyUpTxt
+        L_Var2D(e.RowIndex, e.ColumnIndex) = CellTxt
     End Sub
     Private Sub grdVar_CellLeave(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdVar.CellLeave
         L_RowIdx = e.RowIndex

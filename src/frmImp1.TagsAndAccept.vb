@@ -410,11 +410,11 @@ Partial Public Class frmImp1
         Dim J_Min As Integer = 0, J_Max As Integer = UBound(Conc2D, 2)
         If OneCol > -1 And OneCol <= J_Max Then J_Min = OneCol : J_Max = OneCol
         Dim strPos As Integer = GetRatePos(RowIndex)
-        Dim confPos As Integer = GetConcPos(RowIndexC)
+        Dim ConcPos As Integer = GetConcPos(RowIndexC)
 
         For Cn As Integer = J_Min To J_Max
             Dim StrVal = grdImpC.Rows(RowIndexC).Cells(Cn).Value.ToString
-            AcceptRowsC(strPos, confPos, RowIndexC, Cn, StrVal)
+            AcceptRowsC(strPos, ConcPos, RowIndexC, Cn, StrVal)
         Next
 
     End Sub

@@ -552,14 +552,14 @@ Partial Public Class frmImp1
         Dim strDesc As String = GetVarDesc(PAR_VarTP, RatePos, 0)
         Dim strUnit As String = GetVarUnit(PAR_VarTP, RatePos)   'unit       
 
-        Dim iTP = grdImp.Rows(RowIdx).Cells(6).Value
+        Dim DefaultUnit = grdImp.Rows(RowIdx).Cells(6).Value
         ' A row without a unit cell leaves all three panels unchanged.
-        If iTP Is Nothing Then Exit Sub
+        If DefaultUnit Is Nothing Then Exit Sub
 
         Dim Aux_Type As String = CurrentAuxType(VarID, "", Nothing, Nothing)
         ' Type "U" is resolved from the standard form of the unit in column 6.
         If Aux_Type = "U" Then
-            Dim U_Stand As String = GetStandUnit(iTP.ToString)
+            Dim U_Stand As String = GetStandUnit(DefaultUnit.ToString)
             Dim G_Type As String = GetVarType(U_Stand, "")
             Aux_Type = G_Type
         End If

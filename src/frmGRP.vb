@@ -449,9 +449,9 @@ L22:
 
         Dim VarTP As String = PAR.VarTP
         Dim VarIdx As String = Trim(Str(L_RatePos))
-        Dim VarVal As String = ""
+        Dim CID As String = ""
         Dim GMidx As Integer
-        AddGroupMember(Gidx, VarTP, VarIdx, VarVal, GMidx)
+        AddGroupMember(Gidx, VarTP, VarIdx, CID, GMidx)
 
         FillGroupMembers(lstGM, Gidx)
 

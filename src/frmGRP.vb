@@ -480,26 +480,26 @@ L22:
             If Gidx = 0 Then Exit Sub
         End If
 
-        Dim VarTP As String, VarIdx As String, VarVal As String
+        Dim VarTP As String, VarIdx As String, CID As String
 
         If PAR.VarTP = "S" Then
             VarTP = "C"
             VarIdx = Trim(L_RatePos.ToString)
-            VarVal = Trim(L_ConcPos.ToString)
+            CID = Trim(L_ConcPos.ToString)
         ElseIf PAR.VarTP = "RE" Then
             VarTP = "RE"
             VarIdx = Trim(L_RatePos.ToString)
             ' For RE the stored value is the reaction taken from RNode.Reac at the node's RNode
             ' position and L_ConcPos, not L_ConcPos itself.
-            VarVal = Trim(BDT.RNode.Reac(GetRNodePos(BDT.Node.ID(L_RatePos)), L_ConcPos).ToString)
+            CID = Trim(BDT.RNode.Reac(GetRNodePos(BDT.Node.ID(L_RatePos)), L_ConcPos).ToString)
         ElseIf PAR.VarTP = "IMB" Then
             VarTP = "IMB"
             VarIdx = Trim(L_RatePos.ToString)
-            VarVal = Trim(L_ConcPos.ToString)
+            CID = Trim(L_ConcPos.ToString)
         End If
 
         Dim GMidx As Integer
-        AddGroupMember(Gidx, VarTP, VarIdx, VarVal, GMidx)
+        AddGroupMember(Gidx, VarTP, VarIdx, CID, GMidx)
 
         FillGroupMembers(lstGM, Gidx)
 

@@ -364,7 +364,7 @@ L20:
         Dim J As Integer
         Dim GrmIdx As Integer
         Dim Txt As String
-        Dim GroupMemberCount As Integer
+        Dim GroupMemberIdx As Integer
 
         Dim IsSet = Grid_RowIsSet(grdImp, L_RowIdx, L_ColIdx)
         If IsSet = False Then Exit Sub
@@ -380,7 +380,7 @@ L20:
         End If
 
         ' Str puts a leading space before positive numbers, and Trim removes it.
-        AddGroupMember(GrmIdx, PAR.VarTP, Trim(Str(L_RatePos)), "", GroupMemberCount)
+        AddGroupMember(GrmIdx, PAR.VarTP, Trim(Str(L_RatePos)), "", GroupMemberIdx)
 
         Call FillGroupMembers(lstGM, GrmIdx)
 
@@ -389,7 +389,7 @@ L20:
         ' setting unchanged.
         J = CInt(IgnoreClick)
         IgnoreClick = True
-        lstGM.SelectedIndex = GroupMemberCount - 1
+        lstGM.SelectedIndex = GroupMemberIdx - 1
         IgnoreClick = CBool(J)
 
         Call SetButtons()

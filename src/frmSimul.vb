@@ -399,7 +399,7 @@ L20:
         Dim J As Integer
         Dim GrmIdx As Integer
         Dim Txt As String
-        Dim GroupMemberCount As Integer
+        Dim GroupMemberIdx As Integer
 
         Dim IsSet = Grid_RowIsSet(grdImpC, L_RowIdxC, L_ColIdxC)
         If IsSet = False Then Exit Sub
@@ -424,13 +424,13 @@ L20:
             ' current node's position and the selected row.
             VH3 = Trim(BDT.RNode.Reac(GetRNodePos(BDT.Node.ID(L_RatePos)), L_ConcPos).ToString)
         End If
-        AddGroupMember(GrmIdx, VH1, VH2, VH3, GroupMemberCount)
+        AddGroupMember(GrmIdx, VH1, VH2, VH3, GroupMemberIdx)
 
         Call FillGroupMembers(lstGM, GrmIdx)
 
         J = CInt(IgnoreClick)
         IgnoreClick = True
-        lstGM.SelectedIndex = GroupMemberCount - 1
+        lstGM.SelectedIndex = GroupMemberIdx - 1
         IgnoreClick = CBool(J)
 
         Call SetButtons()

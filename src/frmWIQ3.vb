@@ -549,15 +549,15 @@ Exit_Sub:
         nStamps = CountPointsX(dtmPrevious, dtmNow)
 
         Dim strTimeStmp As String, strDateSel As String, blnIsSrcOK As Boolean
-        Dim FieldT As Integer, TableT As Integer, Qry As Integer, iDetectTags As Integer
+        Dim IdxS As Integer, IdxT As Integer, Qry As Integer, iDetectTags As Integer
         Dim FldName As String, strTemp As String, strTblPfx As String, strTblName As String
         Dim strSelectFrom As String, strGroupBy As String, strOrderBy As String, strWhere As String
         Dim strSQL As String, strV As String, dtmV As Date, WantedTag As String, ii As Integer
 
         strOrderBy = "" : strTemp = ""
-        Call FindIndexes(WiqSource, FieldT, TableT)
-        blnIsSrcOK = IsSourceOK_Tags(FieldT, dtmNow, "", src.Cnn(FieldT), strTemp)
-        strTblPfx = "DBO." : strTblName = TRG.VTAB(TableT)
+        Call FindIndexes(WiqSource, IdxS, IdxT)
+        blnIsSrcOK = IsSourceOK_Tags(IdxS, dtmNow, "", src.Cnn(IdxS), strTemp)
+        strTblPfx = "DBO." : strTblName = TRG.VTAB(IdxT)
         If CFG_FromExport(FileCFG) Then SQL.EPrefix = CFG.EPrefix
 
         ' dtmPrevious is reset to 14 days here, so the step-dependent window above only affects
@@ -573,7 +573,7 @@ Exit_Sub:
             strOrderBy = "Order By timestmp desc "
             ' Single quotes in the tag name are doubled so the name stays one SQL string literal.
             WantedTag = "tagname ='" & Replace(L_ITagNm(0), "'", "''") & "' "
-            MaxDate = GetTimestamp(src.Ole(FieldT), strTimeStmp & strSelectFrom, strWhere, strOrderBy, StatusVal, WantedTag)
+            MaxDate = GetTimestamp(src.Ole(IdxS), strTimeStmp & strSelectFrom, strWhere, strOrderBy, StatusVal, WantedTag)
             ' A Date that is Nothing equals Date.MinValue, so any real timestamp compares greater
             ' and counts as found.
             If MaxDate > Nothing Then Return True
@@ -582,13 +582,13 @@ Exit_Sub:
         If CFG.EPrefix <> "" Then
             strTimeStmp = "SELECT MAX(timestmp) as timestmp "
             WantedTag = "tagname Like '" & Replace(CFG.EPrefix, "'", "''") & "%' "
-            MaxDate = GetTimestamp(src.Ole(FieldT), strTimeStmp & strSelectFrom, strWhere, strOrderBy, StatusVal, WantedTag)
+            MaxDate = GetTimestamp(src.Ole(IdxS), strTimeStmp & strSelectFrom, strWhere, strOrderBy, StatusVal, WantedTag)
             If MaxDate > Nothing Then Return True
         End If
         '-----------------------------------------------------------------------------------------
         strTimeStmp = "SELECT MAX(timestmp) as timestmp "
         WantedTag = ""
-        MaxDate = GetTimestamp(src.Ole(FieldT), strTimeStmp & strSelectFrom, strWhere, strOrderBy, StatusVal, WantedTag)
+        MaxDate = GetTimestamp(src.Ole(IdxS), strTimeStmp & strSelectFrom, strWhere, strOrderBy, StatusVal, WantedTag)
         Return MaxDate > Nothing
     End Function
     Private Function GetTimestamp(ByVal ObjDtb As OleDbConnection, ByVal strSelectFrom As String, ByVal strWhere As String, ByVal strOrderBy As String, ByVal StatusVal As Double, ByVal WantedTag As String) As Date

@@ -273,10 +273,10 @@ Exit_Sub:
         If Math.Abs(DateDiff("s", dtmSelected1, CDate(L_IsoBalTime1))) < 1 Then Exit Sub
         L_IsoBalTime1 = cboDate1.Text
         Erase L_TimeArr, L_BaseArr, L_VariArr, L_WhatArr
-        Dim qPreproc As Boolean, ErrMess As String
+        Dim Success As Boolean, ErrMess As String
         ErrMess = "" : Panels1.ForeColor = Color.Black : Panels3.ForeColor = Color.Black
         BDT = BDT_Start
-        Call TakeFromTask(ValArr, ErrMess, qPreproc)
+        Call TakeFromTask(ValArr, ErrMess, Success)
         Call ApplyBalTime(dtmSelected1, DtbID, ValArr, L_TimeArr, L_BaseArr, L_VariArr, L_WhatArr, "")
 
         Call ResizeGrid1() : Call ResizeGrid2()

@@ -1253,8 +1253,8 @@ Failed:
         WkbPath = SlashAddition(WkbPath)
 
         If ToUnlock Then
-            Dim Key As Boolean
-            UnprotectSheets(G_Wkb.Application.Workbooks(WkbName), ThePass, Key)
+            Dim Ok As Boolean
+            UnprotectSheets(G_Wkb.Application.Workbooks(WkbName), ThePass, Ok)
         End If
         ' Marking the workbook saved means unprotecting alone does not trigger a save prompt.
         G_Wkb.Application.Workbooks(WkbName).Saved = True

@@ -531,7 +531,7 @@ Fin:
         '------------------------------------------------------------------------------------------
         Dim DtmMC As TypeDTM                                        'start and end time of the Monte-Carlo run
         Dim Ret As Integer
-        Dim TimStr As String = "", TimLim As String
+        Dim TimStr As String = "", TimTotal As String
         Dim Txt As String, Txt2 As String = ""
         Dim GEtxt As String = ""                                    'message of an unsuccessful run
         Dim QminAvg As Double, StatAvg As Double
@@ -868,8 +868,8 @@ Fin:
         '
         '-total processing time
         DtmMC.Finish = Now
-        TimLim = GetTimeSpan(DtmMC.start, DtmMC.Finish)
-        TimLim = FmtTxt(TimLim, 12, False, "  " & Msg(1246), 32)
+        TimTotal = GetTimeSpan(DtmMC.start, DtmMC.Finish)
+        TimTotal = FmtTxt(TimTotal, 12, False, "  " & Msg(1246), 32)
         Cekacka(1000)
         MessBar(Me, "")
         Me.Refresh()
@@ -880,7 +880,7 @@ Fin:
             Txt2 = Txt
         Else
             Txt = "  " & Msg(2035)
-            Txt2 = Txt & vbNewLine & TimLim & vbNewLine & vbNewLine
+            Txt2 = Txt & vbNewLine & TimTotal & vbNewLine & vbNewLine
             Txt2 &= Msg(33) & vbNewLine
             Txt2 &= " """ & L_TaskXLS & """" & vbNewLine
             Txt2 &= " """ & L_TaskMCA & """" & vbNewLine
@@ -892,8 +892,8 @@ Fin:
         Label4.Text = Txt
         Me.Refresh()
 
-        AppendToFile(RF.LOG, TimLim)
-        AppendToFile(L_TaskMCA, TimLim)                       '14.4.2011
+        AppendToFile(RF.LOG, TimTotal)
+        AppendToFile(L_TaskMCA, TimTotal)                       '14.4.2011
         'report the success or failure of the run
         ShowInfo(Txt2, "Monte-Carlo:")
         '

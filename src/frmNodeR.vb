@@ -336,7 +336,7 @@ L0:
         Dim strMsg2 As String
         Dim MsgCapt As String
         Dim StrVarId As String
-        Dim CompSet As Boolean
+        Dim NamesOK As Boolean
 
         'Exit function if any change has not been done
         '------------------------------------
@@ -344,9 +344,9 @@ L0:
 
         If BDT.RNode.n > 0 Then
 
-            ' Grid_CheckNames clears CompSet to stop the accept.
-            Grid_CheckNames(Grid, L_Grid, 0, CompSet)
-            If Not CompSet Then Exit Sub
+            ' Grid_CheckNames clears NamesOK to stop the accept.
+            Grid_CheckNames(Grid, L_Grid, 0, NamesOK)
+            If Not NamesOK Then Exit Sub
         End If
 
         N = UBound(L_Grid, 1) + 1

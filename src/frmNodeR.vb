@@ -789,20 +789,20 @@ PrintError:
         Dim cntr1 As Integer
         Dim cntr2 As Integer
         Dim MInd As Integer
-        Dim Arr1D(0, UBound(Arr2D, 1)) As String
+        Dim Transp2D(0, UBound(Arr2D, 1)) As String
 
-        If intColCount < 1 Then Return Arr1D
+        If intColCount < 1 Then Return Transp2D
 
-        ReDim Arr1D(intColCount - 1, UBound(Arr2D, 1))
+        ReDim Transp2D(intColCount - 1, UBound(Arr2D, 1))
 
         For cntr1 = 0 To UBound(Arr2D, 1)
             MInd = cntr1
             For cntr2 = 0 To UBound(Arr2D, 2)
-                Arr1D(cntr2, cntr1) = Arr2D(MInd, cntr2)
+                Transp2D(cntr2, cntr1) = Arr2D(MInd, cntr2)
             Next
         Next
 
-        Return Arr1D
+        Return Transp2D
 
     End Function
 

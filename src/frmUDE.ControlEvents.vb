@@ -617,10 +617,10 @@ Partial Public Class frmUDE
         Dim ExchID2 As String
         Dim ExchTP2 As String
         Dim EqPos As Integer
-        Dim Équa As String
+        Dim PrevID As String
         Dim n As Integer
         Dim Pos0 As Integer
-        Dim PosĒ As Integer
+        Dim CharPos As Integer
         Dim Pos_New As Integer
         Dim Answer As DialogResult
         Dim Code As String = txtCode.Text
@@ -648,15 +648,15 @@ Partial Public Class frmUDE
         TE.UDE(1) = txtCode.Text
         ' The name is cut before the first "&". For example, "Eq&1" with "&" at position 3 becomes
         ' "Eq".
-        If IsCharInside(TE.ID(1), "&", PosĒ) Then TE.ID(1) = Strings.Left(TE.ID(1), PosĒ - 1)
+        If IsCharInside(TE.ID(1), "&", CharPos) Then TE.ID(1) = Strings.Left(TE.ID(1), CharPos - 1)
         frmH3 = New frmHTC3
         Answer = frmH3.ShowDialog
         If Answer <> Windows.Forms.DialogResult.OK Then
             TE.Initialize()
         Else
-            Équa = txtName.Text
+            PrevID = txtName.Text
             ' A result of 0 means the name currently in the box is not yet an equation in BDT.
-            Pos0 = GetVectorIdx(1, Équa, BDT.UDE.ID)
+            Pos0 = GetVectorIdx(1, PrevID, BDT.UDE.ID)
             ' TE.Pos(1) of 0 means the dialog did not report an existing equation. The edited one
             ' is then added if new, or renamed and updated if it exists.
             Select Case TE.Pos(1)
@@ -664,7 +664,7 @@ Partial Public Class frmUDE
                     If Pos0 = 0 Then
                         AddEquation(TE.ID(1), TE.Desc(1), TE.UDE(1), 1, EqPos)
                     Else
-                        RenameEquation(Équa, TE.ID(1))
+                        RenameEquation(PrevID, TE.ID(1))
                         UpdateEquation(TE.ID(1), TE.Desc(1), TE.UDE(1), 1, EqPos)
                     End If
                 Case Else

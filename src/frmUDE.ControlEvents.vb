@@ -706,11 +706,11 @@ Partial Public Class frmUDE
     Private Sub cmdHTC2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHTC2.Click
         Dim frmH2 As frmHTC2
         Dim Answer As DialogResult
-        Dim Équa As String
+        Dim PrevID As String
         Dim StrmID As String
         Dim Pos0 As Integer
         Dim EqPos As Integer
-        Dim PosĒ As Integer
+        Dim CharPos As Integer
         Dim Pos_New As Integer
 
         ' The current equation must pass IsCurrUDEOK before a heat-flux equation is built from it.
@@ -735,16 +735,16 @@ Partial Public Class frmUDE
         TE.ID(1) = txtName.Text
         TE.Desc(1) = txtDesc.Text
         TE.UDE(1) = txtCode.Text
-        ' Same "&" truncation as for HTC. Substring(0, PosĒ - 1) keeps the same characters as
+        ' Same "&" truncation as for HTC. Substring(0, CharPos - 1) keeps the same characters as
         ' Left.
-        If IsCharInside(TE.ID(1), "&", PosĒ) Then TE.ID(1) = TE.ID(1).Substring(0, PosĒ - 1)
+        If IsCharInside(TE.ID(1), "&", CharPos) Then TE.ID(1) = TE.ID(1).Substring(0, CharPos - 1)
         frmH2 = New frmHTC2
         Answer = frmH2.ShowDialog
         If Answer <> Windows.Forms.DialogResult.OK Then
             TE.Initialize()
         Else
-            Équa = txtName.Text
-            Pos0 = GetVectorIdx(1, Équa, BDT.UDE.ID)
+            PrevID = txtName.Text
+            Pos0 = GetVectorIdx(1, PrevID, BDT.UDE.ID)
             ' EqPos is reset here so that the position stored below comes only from AddEquation or
             ' UpdateEquation.
             EqPos = 0
@@ -753,7 +753,7 @@ Partial Public Class frmUDE
                     If Pos0 = 0 Then
                         AddEquation(TE.ID(1), TE.Desc(1), TE.UDE(1), 1, EqPos)
                     Else
-                        RenameEquation(Équa, TE.ID(1))
+                        RenameEquation(PrevID, TE.ID(1))
                         UpdateEquation(TE.ID(1), TE.Desc(1), TE.UDE(1), 1, EqPos)
                     End If
                 Case Else

@@ -659,7 +659,7 @@ Error_Handler_Exit:
                        ByRef Diff2D(,) As String)
         '
         Dim udetp, udetp2 As Integer
-        Dim arde(3) As String
+        Dim StageNames(3) As String
         '
         Diff2D(0, jj) = GetVarID(QTP, QID, CID)
         Diff2D(1, jj) = GetVarDesc(QTP, QID, CID)
@@ -680,29 +680,29 @@ Error_Handler_Exit:
             ' blanks the stage and keeps the type cells.
             udetp = Val(Diff2D(3, jj))
             udetp2 = Val(Diff2D(6, jj))
-            arde(0) = "Pre"
-            arde(1) = "Model"
-            arde(2) = ""
-            arde(3) = "Post"
+            StageNames(0) = "Pre"
+            StageNames(1) = "Model"
+            StageNames(2) = ""
+            StageNames(3) = "Post"
             Select Case udetp
                 Case -1, 0
                     Diff2D(2, jj) = IIf(udetp <> -1, Msg(1686, -1), Msg(1687, -1)).ToString
-                    Diff2D(3, jj) = arde(0)
+                    Diff2D(3, jj) = StageNames(0)
                 Case 1, 2
                     Diff2D(2, jj) = IIf(udetp <> 2, Msg(1686, -1), Msg(1687, -1)).ToString
-                    Diff2D(3, jj) = arde(1)
+                    Diff2D(3, jj) = StageNames(1)
                 Case 3
-                    Diff2D(3, jj) = arde(2)
+                    Diff2D(3, jj) = StageNames(2)
             End Select
             Select Case udetp2
                 Case -1, 0
                     Diff2D(5, jj) = IIf(udetp2 <> -1, Msg(1686, -1), Msg(1687, -1)).ToString
-                    Diff2D(6, jj) = arde(0)
+                    Diff2D(6, jj) = StageNames(0)
                 Case 1, 2
                     Diff2D(5, jj) = IIf(udetp2 <> 2, Msg(1686, -1), Msg(1687, -1)).ToString
-                    Diff2D(6, jj) = arde(1)
+                    Diff2D(6, jj) = StageNames(1)
                 Case 3
-                    Diff2D(6, jj) = arde(2)
+                    Diff2D(6, jj) = StageNames(2)
             End Select
         End If
         If String.IsNullOrEmpty(Diff2D(4, jj)) Then Diff2D(4, jj) = "-"

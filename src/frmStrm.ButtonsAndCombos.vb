@@ -632,17 +632,17 @@ Catch_Conc:
             ' that unit changes. On error, Tag keeps the old unit, so the next change converts
             ' from it.
             If lblMVal1.Tag.ToString <> CurSymbol Then
-                Dim MFlow As Double = Val(Rate2D(0, 3))
+                Dim OldRate As Double = Val(Rate2D(0, 3))
                 Dim vbError As Boolean
-                Dim Massflowresult As Double
-                RecalcStreamFlow(M02_Declar.PAR.VarIdx, lblMVal1.Tag.ToString, CurSymbol, MFlow, Massflowresult, vbError)
+                Dim NewRate As Double
+                RecalcStreamFlow(M02_Declar.PAR.VarIdx, lblMVal1.Tag.ToString, CurSymbol, OldRate, NewRate, vbError)
                 If vbError Then
                     'keep the old value
                     ErrBeep()
                 Else
                     'write it into the stream
-                    WritePumpCurve(M02_Declar.PAR.VarIdx, MFlow, Massflowresult)
-                    WriteStreamRate(M02_Declar.PAR.VarIdx, MFlow, Massflowresult)
+                    WritePumpCurve(M02_Declar.PAR.VarIdx, OldRate, NewRate)
+                    WriteStreamRate(M02_Declar.PAR.VarIdx, OldRate, NewRate)
                     WritePumpHead(M02_Declar.PAR.VarIdx)
                     'update the lblMVal1.Tag
                     lblMVal1.Tag = CurSymbol

@@ -384,8 +384,8 @@ Public Class frmNode
 
         Dim sh As Integer
 
-        Dim ShNam As String = lblStrm.Text + " " + BDT.Node.ID(PAR.VarIdx)
-        Dim SpecTitle As String = Msg(50, 0)
+        Dim SpecTitle As String = lblStrm.Text + " " + BDT.Node.ID(PAR.VarIdx)
+        Dim ShNam As String = Msg(50, 0)
 
         Dim SpecHead() As String = New String(grdNStrm.Columns.Count) {}
         Dim SpecFmt() As String = New String(grdNStrm.Columns.Count) {}
@@ -401,7 +401,7 @@ Public Class frmNode
 
         PrepareExcelPath("PRINT")
 
-        SaveExcelSheets(Me, New String() {ShNam}, New String() {SpecTitle},
+        SaveExcelSheets(Me, New String() {SpecTitle}, New String() {ShNam},
                         New String()() {SpecHead}, New String()() {SpecFmt}, New String()(,) {G_Exc.Arr}, 7)
 
     End Sub

@@ -411,12 +411,12 @@ Public Class frmNode
 
         Dim sh As Integer
 
-        ' Example sheet name: the label, the node ID in quotes, two spaces, then the description
+        ' Example title: the label, the node ID in quotes, two spaces, then the description
         ' in brackets when it is not empty.
-        Dim ShNam As String = lblReac.Text + " " + Chr(34) + BDT.Node.ID(PAR.VarIdx) + Chr(34) + "  "
-        If BDT.Node.Desc(PAR.VarIdx) <> "" Then ShNam = ShNam + "(" + BDT.Node.Desc(PAR.VarIdx) + ")"
+        Dim SpecTitle As String = lblReac.Text + " " + Chr(34) + BDT.Node.ID(PAR.VarIdx) + Chr(34) + "  "
+        If BDT.Node.Desc(PAR.VarIdx) <> "" Then SpecTitle = SpecTitle + "(" + BDT.Node.Desc(PAR.VarIdx) + ")"
 
-        Dim SpecTitle As String = Msg(50, 0)
+        Dim ShNam As String = Msg(50, 0)
 
         Dim SpecHead() As String = New String(grdNReac.Columns.Count + 1) {}
         Dim SpecFmt() As String = New String(grdNReac.Columns.Count + 1) {}
@@ -435,7 +435,7 @@ Public Class frmNode
 
         PrepareExcelPath("PRINT")
 
-        SaveExcelSheets(Me, New String() {ShNam}, New String() {SpecTitle},
+        SaveExcelSheets(Me, New String() {SpecTitle}, New String() {ShNam},
                         New String()() {SpecHead}, New String()() {SpecFmt}, New String()(,) {G_Exc.Arr}, 7)
 
     End Sub

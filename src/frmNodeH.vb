@@ -388,14 +388,14 @@ E_nHNode:
         ShowError(MsgA + StrID + MsgB, GetTaskCapt(False, True))
     End Sub
     Private Sub cmdExcel_Click(sender As Object, e As EventArgs) Handles cmdExcel.Click
+        Dim SheetTitle As String
         Dim SheetName As String
-        Dim FileName As String
         Dim i As Integer
         Dim Headers() As String
         Dim Formats() As String
 
-        SheetName = Msg(1198, -1)
-        FileName = Msg(50, 0)
+        SheetTitle = Msg(1198, -1)
+        SheetName = Msg(50, 0)
 
         ' Headers are 1-based: index 1 is the node column and index 2 onward are the Grid2
         ' columns. With five Grid2 columns this gives Headers(6).
@@ -414,7 +414,7 @@ E_nHNode:
         G_Exc.Arr = GetNStrmArray(L_Grid)
 
         PrepareExcelPath("PRINT")
-        SaveExcelSheets(Me, {SheetName}, {FileName}, {Headers}, {Formats}, {G_Exc.Arr}, 7)
+        SaveExcelSheets(Me, {SheetTitle}, {SheetName}, {Headers}, {Formats}, {G_Exc.Arr}, 7)
     End Sub
     Private Sub cmdExcel2_Click(sender As Object, e As EventArgs) Handles cmdExcel2.Click
         Dim SheetName As String

@@ -417,14 +417,14 @@ E_nHNode:
         SaveExcelSheets(Me, {SheetTitle}, {SheetName}, {Headers}, {Formats}, {G_Exc.Arr}, 7)
     End Sub
     Private Sub cmdExcel2_Click(sender As Object, e As EventArgs) Handles cmdExcel2.Click
+        Dim SheetTitle As String
         Dim SheetName As String
-        Dim FileName As String
         Dim i As Integer
         Dim Headers(6) As String
         Dim Formats() As String
 
-        SheetName = lblHNode2.Text
-        FileName = Msg(50, 0)
+        SheetTitle = lblHNode2.Text
+        SheetName = Msg(50, 0)
 
         ReDim Headers(Grid2.Columns.Count)
         ReDim Formats(Grid2.Columns.Count)
@@ -439,7 +439,7 @@ E_nHNode:
         G_Exc.Arr = GetCompArray(UBound(Formats), L_Grid2)
 
         PrepareExcelPath("PRINT")
-        SaveExcelSheets(Me, {SheetName}, {FileName}, {Headers}, {Formats}, {G_Exc.Arr}, 7)
+        SaveExcelSheets(Me, {SheetTitle}, {SheetName}, {Headers}, {Formats}, {G_Exc.Arr}, 7)
     End Sub
     Private Sub cmdFind_Click(sender As Object, e As EventArgs) Handles cmdFind.Click
         If L_RowIdx < 0 Then

@@ -107,10 +107,10 @@ EndSub:
     End Sub
 
     Private Sub cmdExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExcel.Click
-        Dim ShName, NodeName As String
+        Dim ShTitle, NodeName As String
 
-        ' The sheet is named after the window title that FormDesc builds.
-        ShName = Text
+        ' The title is the window title that FormDesc builds; the sheet is named NODE.
+        ShTitle = Text
         NodeName = "NODE"
         ' Both arrays run 0 to 2. Slot 0 is left unset, and slots 1 and 2 carry the label and
         ' value pairs.
@@ -129,7 +129,7 @@ EndSub:
         ReadForm(L_Index, L_Labels, L_Values)
         G_Exc.Arr = GetResultArray()
         PrepareExcelPath("PRINT")
-        SaveExcelSheets(Me, {ShName}, {NodeName}, {LabNode}, {LabVal}, {G_Exc.Arr}, 7)
+        SaveExcelSheets(Me, {ShTitle}, {NodeName}, {LabNode}, {LabVal}, {G_Exc.Arr}, 7)
     End Sub
 
     Private Sub cmdHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHelp.Click

@@ -463,10 +463,10 @@ Fin:
         Dim ExDif As Integer = 1                                                '5.4.2012
         Dim h1() As String, w1() As String
         Dim tName(ExDif) As String                                              '7.6.2010
-        Dim tHeaders(ExDif) As String                                           '7.6.2010
+        Dim tSheets(ExDif) As String                                           '7.6.2010
         Dim tRow1(ExDif)(,) As String                                           '5.4.2012
         Dim tHead(ExDif)() As String                                            '7.6.2010
-        Dim tDefWidt(ExDif)() As String                                         '5.4.2012
+        Dim tFormats(ExDif)() As String                                         '5.4.2012
         '
         tRow1(0) = Nothing
         tRow1(1) = Nothing
@@ -474,7 +474,7 @@ Fin:
         row = UBound(ResArr2)
         col = UBound(ResArr2, 2)
         tName(0) = Label1.Text & ": " & UCase(Msg(2038))
-        tHeaders(0) = Msg(2038, 0)
+        tSheets(0) = Msg(2038, 0)
         ReDim h1(col)
         ReDim w1(col)
         For ii = 1 To col
@@ -488,7 +488,7 @@ Fin:
         h1(3) = ResArr2(0, 3)                                         'row 0 is tHead
         h1(4) = ResArr2(0, 4)                                         'row 0 is tHead
         tHead(0) = h1                                                       'tHead(0) is header column sheet 1
-        tDefWidt(0) = w1                                                    'tDefwidt(0) is default widt array col 1
+        tFormats(0) = w1                                                    'tFormats(0) is default format array col 1
         tRow1(0) = ResArr2                                    'tRow1(0) is first sheet 2D array (without tHead) 
         '
         '-It is usefull to take away columns we do not need
@@ -505,7 +505,7 @@ Fin:
         row = UBound(tRow1(1))
         col = UBound(tRow1(1), 2)
         tName(1) = Label1.Text
-        tHeaders(1) = "MC"
+        tSheets(1) = "MC"
         ReDim h1(col)
         ReDim w1(col)
         w1(col) = "@"                                   ' .. text format for the last column
@@ -516,7 +516,7 @@ Fin:
         h1(5) = tRow1(1)(0, 5)
         h1(6) = tRow1(1)(0, 6)
         tHead(1) = h1                                                       'tHead(1) is header column sheet 2
-        tDefWidt(1) = w1
+        tFormats(1) = w1
         '
         '-It is usefull to take away columns we do not need
         DelRowsArray2D(tRow1(1), 0, 1)                      '1 row 0 is tHead
@@ -525,7 +525,7 @@ Fin:
         '
         DefinePathForExcel()                                                    '13.6.2014
         PrepareExcelPath("PRINT")
-        SaveExcelSheets(Nothing, tName, tHeaders, tHead, tDefWidt, tRow1, 7) '18.6.2014 
+        SaveExcelSheets(Nothing, tName, tSheets, tHead, tFormats, tRow1, 7) '18.6.2014 
     End Sub
     Sub RunMonte()
         '------------------------------------------------------------------------------------------

@@ -344,10 +344,10 @@ Partial Public Class frmSrc
         Dim i As Integer
         Dim S As String = ""
         Dim FreeNo As Integer
-        Dim FreeSources(,) As String = New String(-1, -1) {}
+        Dim StoredSources(,) As String = New String(-1, -1) {}
 
         GridSQL = GetSourceSQL(0, "ID")
-        FileToArray(PathTo.Conf, "DSOURCES.ACCDB", GridSQL, FreeSources)
+        FileToArray(PathTo.Conf, "DSOURCES.ACCDB", GridSQL, StoredSources)
 
         Dim FreeNm As String = DefaoultSrcID(strVarTP)
 
@@ -356,7 +356,7 @@ Partial Public Class frmSrc
         ' free, the last candidate, suffix 255, is returned.
         For i = 1 To 255
             S = FreeNm & CStr(i)
-            FreeNo = GetArrayIdx(0, S, FreeSources)
+            FreeNo = GetArrayIdx(0, S, StoredSources)
             If FreeNo < 0 Then
                 FreeNo = GetArrayIdx(0, S, Grid2D)
                 If FreeNo < 0 Then Exit For

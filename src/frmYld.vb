@@ -280,10 +280,10 @@ ErrorHandler:
 
         If e.Button <> MouseButtons.Left Then Exit Sub
 
-        Dim ItemIdx As Integer, SelectMode As Integer
+        Dim ItemIdx As Integer, SelNr As Integer
         Dim PageIdx As Integer = 0
         If IsNothing(lstBooks0.Tag) Then lstBooks0.Tag = ""
-        If Not ItemSelected(lstBooks0, ItemIdx, SelectMode) Then
+        If Not ItemSelected(lstBooks0, ItemIdx, SelNr) Then
             If PageIdx = 2 Then
                 If lstSheets0.Items.Count > 0 Then
                     lstSheets0.Items.Clear()
@@ -292,7 +292,7 @@ ErrorHandler:
             Else
                 ErrBeep()
             End If
-        ElseIf SelectMode = 1 Then
+        ElseIf SelNr = 1 Then
             If PageIdx = 0 Then
                 ' Tag holds the book whose sheets are shown. Sheets are reloaded only when another
                 ' book is picked or the sheet list is empty.
@@ -303,7 +303,7 @@ ErrorHandler:
                     ListSheets(0)
                 End If
             End If
-        ElseIf SelectMode > 1 Then 'Zvoleno vice polozek od jednou
+        ElseIf SelNr > 1 Then 'Zvoleno vice polozek od jednou
             If lstSheets0.Items.Count > 0 Then lstSheets0.Items.Clear()
             lstBooks0.Tag = ""
         End If

@@ -448,10 +448,10 @@ ErrorHandler:
 
         If e.Button <> MouseButtons.Left Then Exit Sub
 
-        Dim ItemIdx As Integer, SelectMode As Integer
+        Dim ItemIdx As Integer, SelNr As Integer
         Dim PageIdx As Integer = 0
         If IsNothing(lstBooks1.Tag) Then lstBooks1.Tag = ""
-        If Not ItemSelected(lstBooks1, ItemIdx, SelectMode) Then
+        If Not ItemSelected(lstBooks1, ItemIdx, SelNr) Then
             If PageIdx = 2 Then
                 If lstSheets1.Items.Count > 0 Then
                     lstSheets1.Items.Clear()
@@ -460,7 +460,7 @@ ErrorHandler:
             Else
                 ErrBeep()
             End If
-        ElseIf SelectMode = 1 Then
+        ElseIf SelNr = 1 Then
             If PageIdx = 0 Then
                 Dim SelIdx As Integer = lstBooks1.SelectedIndex
                 If SelIdx > -1 Then
@@ -472,7 +472,7 @@ ErrorHandler:
                     End If
                 End If
             End If
-        ElseIf SelectMode > 1 Then 'Zvoleno vice polozek od jednou
+        ElseIf SelNr > 1 Then 'Zvoleno vice polozek od jednou
             If lstSheets1.Items.Count > 0 Then lstSheets1.Items.Clear()
             lstBooks1.Tag = ""
         End If

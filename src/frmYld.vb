@@ -947,12 +947,12 @@ ErrorHandler:
         ' Sheet lists are not loaded while clicks are suppressed.
         If IgnoreClick Then Exit Sub
 
-        Dim SelectMode As Integer, ItemIdx As Integer
+        Dim SelNr As Integer, ItemIdx As Integer
 
         Dim IsSheet As Boolean, coBook As String, Ext As String = ".XLSX", coIdx As Integer, ReportFN As String
         Select Case Index
             Case 0
-                If ItemSelected(lstBooks0, ItemIdx, SelectMode) Then
+                If ItemSelected(lstBooks0, ItemIdx, SelNr) Then
                     MessBar(Me, Msg(1947, -1) & " ...", 4)
                     coBook = lstBooks0.Items(ItemIdx).ToString
                     coIdx = GetVectorIdx(1, coBook, BDT.Yield.ID)
@@ -968,7 +968,7 @@ ErrorHandler:
                 End If
                 Exit Sub
             Case 1
-                If ItemSelected(lstBooks1, ItemIdx, SelectMode) Then
+                If ItemSelected(lstBooks1, ItemIdx, SelNr) Then
                     ReportFN = G_PathToXlsAct & lstBooks1.Items(ItemIdx).ToString & Ext
                     ' With ListAllRep, a book is one file and its sheets are worksheets. Otherwise
                     ' each sheet is a date coded into a separate file name.

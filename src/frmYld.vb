@@ -1095,8 +1095,8 @@ ErrorHandler:
         CloseWBooks(G_Excel)
 
         G_SeriousErr = False
-        Dim coFirst As Integer, coIdx As Integer, SelectMode As Integer
-        If Not ItemSelected(lstBooks0, coFirst, SelectMode) Then Exit Sub
+        Dim coFirst As Integer, coIdx As Integer, SelNr As Integer
+        If Not ItemSelected(lstBooks0, coFirst, SelNr) Then Exit Sub
         ' G_SelGroup is indexed by list row from 0, while G_GroupName and G_SelGroupName are
         ' indexed by list row + 1, leaving element 0 unused.
         ReDim G_SelGroup(lstBooks0.Items.Count - 1)
@@ -1104,7 +1104,7 @@ ErrorHandler:
         ReDim G_SelGroupName(lstBooks0.Items.Count)
         ReDim G_SelTemplates(0)
         IgnoreClick = True
-        If SelectMode = 1 Then
+        If SelNr = 1 Then
             G_SelGroup(coFirst) = True
             G_GroupName(coFirst + 1) = lstBooks0.Items(coFirst).ToString
 
@@ -1129,9 +1129,9 @@ ErrorHandler:
 
             End If
         Else
-            ' SelectMode holds the number of selected books here, so each selected index is read
+            ' SelNr holds the number of selected books here, so each selected index is read
             ' from SelectedIndices. In this case all templates of every selected group are used.
-            For coFirst = 1 To SelectMode
+            For coFirst = 1 To SelNr
                 coIdx = lstBooks0.SelectedIndices(coFirst - 1)
                 G_SelGroup(coIdx) = True
                 G_GroupName(coIdx + 1) = lstBooks0.Items(coIdx).ToString
@@ -1150,7 +1150,7 @@ ErrorHandler:
         ' back afterwards.
         Dim Owner As Form = G_CurForm
         G_CurForm = Me
-        RunYields(D0, D1, SelectMode)
+        RunYields(D0, D1, SelNr)
         G_CurForm = Owner
 
         IgnoreClick = False

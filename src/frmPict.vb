@@ -13,23 +13,23 @@ Public Class frmPict
         Dim Itms As Collections.ArrayList
         Itms = New Collections.ArrayList
         If lstImage.Items.Count > 1 Then
-            Dim TabIndex As Integer
-            TabIndex = 1
+            Dim ImageIdx As Integer
+            ImageIdx = 1
             If PAR.TabIdx > 0 Then 'parameter value stores the tab index you want to select
-                TabIndex = GetObjectVal(PAR.TabIdx, lstImage)
+                ImageIdx = GetObjectVal(PAR.TabIdx, lstImage)
                 ' A result below 1 falls back to the first real image rather than the placeholder.
-                If TabIndex < 1 Then TabIndex = 1
-                lstImage.SelectedIndex = TabIndex
+                If ImageIdx < 1 Then ImageIdx = 1
+                lstImage.SelectedIndex = ImageIdx
                 ' Keeps the name parameter matching the item actually selected.
                 PAR.TabTag = CType(lstImage.SelectedItem, clsItemMembers).Text
             ElseIf PAR.TabTag <> "" Then 'parameter value stores the name of tab you want to select
-                TabIndex = GetObjectTxt(PAR.TabTag, lstImage)
-                If TabIndex < 1 Then TabIndex = 1
-                lstImage.SelectedIndex = TabIndex
+                ImageIdx = GetObjectTxt(PAR.TabTag, lstImage)
+                If ImageIdx < 1 Then ImageIdx = 1
+                lstImage.SelectedIndex = ImageIdx
                 PAR.TabIdx = CType(lstImage.SelectedItem, clsItemMembers).Value
             End If
             ' Covers the case where neither parameter is set, so the first real image is selected.
-            lstImage.SelectedIndex = TabIndex
+            lstImage.SelectedIndex = ImageIdx
         End If
         DecForm()
         Me.CenterToParent()

@@ -958,7 +958,7 @@ Public Class frmTE
     Dim Pos As Integer
     Dim strTI As String
     Dim strTO As String
-    Dim strTit As String
+    Dim strParts As String
 
     Dim IHF As String = "H2O"
     Dim StrVar As String = L_cboInput(2).Text
@@ -1014,19 +1014,19 @@ Public Class frmTE
 
     ' The inlet part always comes before the outlet part, then the optional ideal T, then the
     ' optional ideal X.
-    strTit = strTI & ";" & strTO
+    strParts = strTI & ";" & strTO
 
     If Not String.IsNullOrEmpty(txtIdealT.Text) Then
       Dim strT As String = "[T<" & txtIdealT.Text & ">]"
-      strTit &= ";" & strT
+      strParts &= ";" & strT
     End If
 
     If Not String.IsNullOrEmpty(txtIdealX.Text) Then
       Dim strX As String = "[X<" & txtIdealX.Text & ">]"
-      strTit &= ";" & strX
+      strParts &= ";" & strX
     End If
 
-    UDE(0) = "[IEE(" & strTit & ")]"
+    UDE(0) = "[IEE(" & strParts & ")]"
     ' In post-processing mode there is no "[V<...>]-" prefix; the efficiency variable is linked
     ' through PrepAux in cmdOK_Click instead.
     If Not L_PostProc Then UDE(0) = "[V<" & txtEffic.Text & ">]-" & UDE(0)

@@ -495,15 +495,15 @@ Failed:
     Private Sub cmdExit_Click(sender As Object, e As System.EventArgs) _
     Handles cmdExit.Click
 
-        Dim reply As String
+        Dim Ques As String
 
         ' The question is asked only on the create tab with a complete selection. An empty message
         ' skips it.
         If PAR.TabIdx = 0 Then
             If cmdNew.Enabled Then
-                reply = Msg(2013)
-                If reply <> "" Then
-                    If MsgBox(reply, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Me.Text) <> MsgBoxResult.Yes Then
+                Ques = Msg(2013)
+                If Ques <> "" Then
+                    If MsgBox(Ques, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Me.Text) <> MsgBoxResult.Yes Then
                         ' DialogResult None keeps the form open.
                         Me.DialogResult = System.Windows.Forms.DialogResult.None
                         Exit Sub

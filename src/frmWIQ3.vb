@@ -768,8 +768,8 @@ Exit_Sub:
                     Panels1.Text = "" : sbrHelp.Refresh() : ParentMessBar(Panels2.Text, 2)
                     ' SLV.SQPD is zeroed only while the variant is solved and restored straight
                     ' after, so later solves use the user's setting.
-                    Dim iSQP As Integer : iSQP = SLV.SQPD : SLV.SQPD = 0
-                    G_NoPreproc = False : ErrCode = RunTaskModel() : SLV.SQPD = iSQP
+                    Dim iSQPD As Integer : iSQPD = SLV.SQPD : SLV.SQPD = 0
+                    G_NoPreproc = False : ErrCode = RunTaskModel() : SLV.SQPD = iSQPD
                     G_NoPreproc = False : Panels2.Text = " " : sbrHelp.Refresh()
                     ParentMessBar(Panels2.Text, 2) : If ErrCode = 0 Then ErrCode = ProvideParams(VariArr)
                 End If

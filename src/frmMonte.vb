@@ -534,7 +534,7 @@ Fin:
         Dim TimStr As String = "", TimTotal As String
         Dim Txt As String, Txt2 As String = ""
         Dim GEtxt As String = ""                                    'message of an unsuccessful run
-        Dim QminAvg As Double, StatAvg As Double
+        Dim QminAvg As Double, QminCritAvg As Double
         Dim JrNo As Integer, IterLim As Integer
         Dim rr As Double
         '
@@ -555,7 +555,7 @@ Fin:
         Dim ResArr(,) As String
         Dim mcHist() As Object
         Dim ColStat As String
-        Dim ColStatMax As Double                                    'critical Qmin of the run
+        Dim QminCrit As Double                                    'critical Qmin of the run
         Dim ColG As String
         Dim ColT As String
         Dim strQmin As String
@@ -722,7 +722,7 @@ Fin:
                 '=================================================
                 qm(GEcount) = SLV.IterX
                 qmin(GEcount) = SLV.QMIN
-                ColStatMax = SLV.ChiKrit
+                QminCrit = SLV.ChiKrit
                 StatTmp = GetMinQ()
                 ' A status above 1 marks the run as a gross error: it is counted, flagged with "!"
                 ' and labelled in the last column.
@@ -730,7 +730,7 @@ Fin:
                 DoR += SLV.IterX
                 QminSum += qmin(GEcount)
                 StatSum += StatTmp                                          'sum for average Stat
-                StatAll += ColStatMax
+                StatAll += QminCrit
                 If StatMax < StatTmp Then
                     StatMax = StatTmp
                     dtGEmax = BegMC                                              'date of the worst result
@@ -826,15 +826,15 @@ Fin:
             rr = StatSum / GEcount                                             '4.2.2011
             DoRAvg = DoR / GEcount
             QminAvg = QminSum / GEcount                                          '12.4.2012
-            StatAvg = StatAll / GEcount
+            QminCritAvg = StatAll / GEcount
             strStatMax = GetValString(StatMax, DIG, DEC)
             strStatAvg = GetValString(rr, DIG, DEC)                               '4.2.2011
             strQminAvg = GetValString(QminAvg, DIG, DEC)
-            StatCrit = GetValString(ColStatMax, DIG, DEC)                            '9.6.2016
+            StatCrit = GetValString(QminCrit, DIG, DEC)                            '9.6.2016
             strStatCrit = GetValString(0, DIG, DEC)
             ' Average DoR divided by the average critical Qmin, e.g. 12 / 4 = 3. It stays at the
             ' formatted zero when that average is zero.
-            If IsNonZero(StatAvg) Then strStatCrit = GetValString(DoRAvg / StatAvg, DIG, DEC)
+            If IsNonZero(QminCritAvg) Then strStatCrit = GetValString(DoRAvg / QminCritAvg, DIG, DEC)
             '
             strDoR = GetValString(DoRAvg, DIG + DEC - 1, 1)                          '16.6.2016
             For JrNo = 1 To GEcount

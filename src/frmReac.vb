@@ -481,7 +481,7 @@ Public Class frmReac
 
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
         Dim ID As String
-        Dim strm0, strm1 As String
+        Dim Mess, WhereUsed As String
 
         If L_RowIdx < 0 Then Exit Sub
         If grdReac.Rows.Count = 0 Then Exit Sub
@@ -492,13 +492,13 @@ Public Class frmReac
         AcceptReactions()
         L_RowIdx = GetArrayIdx(0, ID, L_Reac)
 
-        strm0 = ""
-        strm1 = ""
+        Mess = ""
+        WhereUsed = ""
         ' A reaction still referenced elsewhere is not deleted. The in-use message is shown only
-        ' when strm0 comes back empty.
-        If Not IsAccessoryFree("R", L_RowIdx + 1, L_Reac, strm0, strm1) Then
-            If strm0 = "" Then
-                Call VariableInUse("R", L_Reac(L_RowIdx, 0), strm1)
+        ' when Mess comes back empty.
+        If Not IsAccessoryFree("R", L_RowIdx + 1, L_Reac, Mess, WhereUsed) Then
+            If Mess = "" Then
+                Call VariableInUse("R", L_Reac(L_RowIdx, 0), WhereUsed)
             End If
             Exit Sub
         End If

@@ -398,16 +398,16 @@ Partial Public Class frmStrm
         'Insert numeric values into the concentration table and assign type
         Dim i As Integer
         ' Upper bound of the rows. With no rows it is -1, and the loops below do not run.
-        Dim Count As Integer = UBound(Data2D, 1)
+        Dim UBnd As Integer = UBound(Data2D, 1)
 
-        Dim CompID(Count) As String
-        Dim CompPos(Count) As Integer
-        Dim MWCompVal(Count) As Double
-        Dim ConcVal(Count) As Double
-        Dim FCompVal(Count) As Double
-        Dim CompMW(Count) As Double
+        Dim CompID(UBnd) As String
+        Dim CompPos(UBnd) As Integer
+        Dim MWCompVal(UBnd) As Double
+        Dim ConcVal(UBnd) As Double
+        Dim FCompVal(UBnd) As Double
+        Dim CompMW(UBnd) As Double
         Dim TotalMW As Double = 0
-        For i = 0 To Count
+        For i = 0 To UBnd
             CompID(i) = Data2D(i, 1)
             If IsAppDbl(Data2D(i, 2), DblVal) Then 'concentration in %W
                 MWCompVal(i) = DblVal
@@ -419,7 +419,7 @@ Partial Public Class frmStrm
         '------------------------------------------------------------------------------
         Dim CBasTxt As String = GetSubstring(lblCVal1.Text, "[", "]")
         'the mixture given in %w
-        For i = 0 To Count
+        For i = 0 To UBnd
             ' Base 0 example: 50 and 50 with MW 18 and 44 gives 50*18/(900+2200) = 0.29. A TotalMW
             ' of 0 yields NaN, not an exception.
             Select Case CBasItem
@@ -453,7 +453,7 @@ Partial Public Class frmStrm
             M02_Declar.BDT.C.MErr(wVarIdx, j) = 0                                               'delete everything but the xtp's
         Next
 
-        For j As Integer = 0 To Count
+        For j As Integer = 0 To UBnd
 
             ' Components are matched by database ID. A component that is not found is appended as
             ' a new C at index n.

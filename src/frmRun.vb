@@ -85,10 +85,10 @@ Public Class frmRun
 
     Function GetCalcTime() As String
         Dim Res As String
-        Dim IterTime As Double
+        Dim MiliSec As Double
 
         MyDtm.Finish = Now
-        Res = GetTimeSpan(MyDtm.start, MyDtm.Finish, IterTime)
+        Res = GetTimeSpan(MyDtm.start, MyDtm.Finish, MiliSec)
         Res = ReplaceCode(Res, "00:00:00.", "00.")
         Do While Res.StartsWith("00:")
             Res = Res.Substring(3)

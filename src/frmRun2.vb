@@ -43,12 +43,12 @@ Public Class frmRun2
     End Sub
 
     Function GetCalcTime() As String
-        Dim ts As Double
+        Dim MiliSec As Double
         Dim caption As String
 
         MyDtm.Finish = Date.Now
         With MyDtm
-            caption = GetTimeSpan(.start, .Finish, ts)
+            caption = GetTimeSpan(.start, .Finish, MiliSec)
             ' Leading zero hour and minute parts are removed, so short runs show mostly seconds.
             caption = ReplaceCode(caption, "00:00:00.", "00.")
             Do While caption.StartsWith("00:")

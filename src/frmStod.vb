@@ -321,7 +321,7 @@ Public Class frmStod
         Dim Pos1 As Integer
         Dim Pos2 As Integer
         Dim NodPos As Integer
-        Dim Type1 As String
+        Dim StrmVar As String
         Dim Txt As String
         Dim Res As String
         Dim i As Integer
@@ -342,30 +342,30 @@ Public Class frmStod
                 If ItemPos = 0 Then Exit Select
 
                 For i = 1 To L_cboInput.Length - 1
-                    Type1 = ""
+                    StrmVar = ""
 
                     Select Case i
                         Case 1
                             ' Func columns 0 to 3 feed combos 1 to 4. Math.Abs drops the sign of
                             ' the model reference before the lookup.
                             Pos2 = Math.Abs(BDT.HNode.Func(Pos1, ItemPos, 0))
-                            Type1 = IHF.ID(Pos2)
+                            StrmVar = IHF.ID(Pos2)
                         Case 2
                             Pos2 = BDT.HNode.Func(Pos1, ItemPos, 1)
-                            Type1 = BDT.T.ID(Pos2)
+                            StrmVar = BDT.T.ID(Pos2)
                         Case 3
                             Pos2 = BDT.HNode.Func(Pos1, ItemPos, 2)
-                            Type1 = BDT.P.ID(Pos2)
+                            StrmVar = BDT.P.ID(Pos2)
                         Case 4
                             Pos2 = BDT.HNode.Func(Pos1, ItemPos, 3)
-                            Type1 = BDT.X.ID(Pos2)
+                            StrmVar = BDT.X.ID(Pos2)
                     End Select
 
                     ' An empty ID selects index 0, the blank entry. A value of -1 from
                     ' GetObjectIdx leaves the current selection.
                     ItemPos2 = 0
-                    If Type1 <> "" Then
-                        ItemPos2 = GetObjectIdx(Type1, L_cboInput(i))
+                    If StrmVar <> "" Then
+                        ItemPos2 = GetObjectIdx(StrmVar, L_cboInput(i))
                     End If
 
                     If ItemPos2 > -1 Then

@@ -438,7 +438,7 @@ Public Class frmStod
         Dim Pos1 As Integer
         Dim Pos2 As Integer
         Dim NodPos As Integer
-        Dim Type1 As String
+        Dim StrmVar As String
         Dim Txt As String
         Dim Res As String
         Dim i As Integer
@@ -455,26 +455,26 @@ Public Class frmStod
                 If ItemPos = 0 Then Exit Select
 
                 For i = 1 To L_cboOutput.Length - 1
-                    Type1 = ""
+                    StrmVar = ""
 
                     Select Case i
                         Case 1
                             Pos2 = Math.Abs(BDT.HNode.Func(Pos1, ItemPos, 0))
-                            Type1 = IHF.ID(Pos2)
+                            StrmVar = IHF.ID(Pos2)
                         Case 2
                             Pos2 = BDT.HNode.Func(Pos1, ItemPos, 1)
-                            Type1 = BDT.T.ID(Pos2)
+                            StrmVar = BDT.T.ID(Pos2)
                         Case 3
                             Pos2 = BDT.HNode.Func(Pos1, ItemPos, 2)
-                            Type1 = BDT.P.ID(Pos2)
+                            StrmVar = BDT.P.ID(Pos2)
                         Case 4
                             Pos2 = BDT.HNode.Func(Pos1, ItemPos, 3)
-                            Type1 = BDT.X.ID(Pos2)
+                            StrmVar = BDT.X.ID(Pos2)
                     End Select
 
                     ItemPos2 = 0
-                    If Type1 <> "" Then
-                        ItemPos2 = GetObjectIdx(Type1, L_cboOutput(i))
+                    If StrmVar <> "" Then
+                        ItemPos2 = GetObjectIdx(StrmVar, L_cboOutput(i))
                     Else
                         L_cboOutput(i).Enabled = False
                     End If

@@ -631,17 +631,17 @@ Partial Module M18_GUI
     ''' <summary>
     ''' Hit tests take form client coordinates, as the mouse events give them; the drawing lies
     ''' G_MenuH lower. The last object drawn, which lies on top, is found first.
-    ''' A node is hit inside its frame. InsideHit is True on its edge strip, where streams attach,
+    ''' A node is hit inside its frame. StripHit is True on its edge strip, where streams attach,
     ''' and FX, FY then give the point on the edge (IsNodeStripHit).
     ''' </summary>
-    Public Function IsNodeHit(ByVal X As Single, ByVal Y As Single, ByRef NodePos As Integer, ByRef InsideHit As Boolean, ByRef FX As Single, ByRef FY As Single) As Boolean
+    Public Function IsNodeHit(ByVal X As Single, ByVal Y As Single, ByRef NodePos As Integer, ByRef StripHit As Boolean, ByRef FX As Single, ByRef FY As Single) As Boolean
         Dim X1, Y1, X2, Y2 As Single
-        NodePos = 0 : InsideHit = False : FX = X : FY = Y
+        NodePos = 0 : StripHit = False : FX = X : FY = Y
         For i As Integer = BDT.Node.n To 1 Step -1
             NodeFramePosition(i, 0, X1, Y1, X2, Y2)
             If X >= X1 AndAlso X <= X2 AndAlso Y - G_MenuH >= Y1 AndAlso Y - G_MenuH <= Y2 Then
                 NodePos = i
-                InsideHit = IsNodeStripHit(i, X, Y, FX, FY)
+                StripHit = IsNodeStripHit(i, X, Y, FX, FY)
                 Return True
             End If
         Next

@@ -355,7 +355,7 @@ Module M29_SQL
     End Function
 
     '------------  M29_SQL.GetInsertStrap_SQL -------------------------- ver. 11.3.6  ------------------------
-    Function GetInsertStrap_SQL(intDbg As Integer, strID As String, strTab As String, vntVal() As String) As String
+    Function GetInsertStrap_SQL(intPart As Integer, strID As String, strTab As String, vntVal() As String) As String
         '-------------------------------------------------------------------- vrsi 2.7.0
         Dim IerCol As Integer
         Dim strSQL As String = ""
@@ -364,7 +364,7 @@ Module M29_SQL
         Dim strFields() As String
         strScols = ""
         strSVals = ""
-        Select Case intDbg
+        Select Case intPart
             Case 0 'strapping tables
                 strFields = {"ID", "DESCR", "XUNIT", "YUNIT", "VDEAD", "XMIN", "XMAX", "YMIN", "YMAX"}
                 strScols = "ID,DESCR,XUNIT,YUNIT"
@@ -387,7 +387,7 @@ Module M29_SQL
     End Function
 
     '------------  M29_SQL.GetUpdateStrap_SQL -------------------------- ver. 11.3.6  ------------------------
-    Function GetUpdateStrap_SQL(intDbg As Integer, strID As String, strID2 As String, strTab As String, vntVal() As String) As String
+    Function GetUpdateStrap_SQL(intPart As Integer, strID As String, strID2 As String, strTab As String, vntVal() As String) As String
         '------------------------------------------------------------------- vrsi 11.3.6
         Dim IerCol As Integer
         Dim strSQL As String = ""
@@ -395,7 +395,7 @@ Module M29_SQL
         Dim strWhere As String = ""
         Dim strSet As String = ""
         Dim strFields() As String
-        Select Case intDbg
+        Select Case intPart
             Case 0 'strapping tables
                 strFields = {"ID", "DESCR", "XUNIT", "YUNIT", "VDEAD", "XMIN", "XMAX", "YMIN", "YMAX"}
                 strUpd = "UPDATE " & strTab & " "
@@ -425,9 +425,9 @@ Module M29_SQL
     End Function
 
     '------------  M29_SQL.GetDeleteStrap_SQL -------------------------- ver. 11.3.6  ------------------------
-    Function GetDeleteStrap_SQL(intDbg As Integer, strID As String, strID2 As String, strTab As String) As String
+    Function GetDeleteStrap_SQL(intPart As Integer, strID As String, strID2 As String, strTab As String) As String
         GetDeleteStrap_SQL = ""
-        Select Case intDbg
+        Select Case intPart
             Case 0 'strapping tables
                 GetDeleteStrap_SQL = "DELETE FROM " & strTab & " WHERE ID='" & EscapeSqlText(strID) & "' "
             Case 1 'strapping values
@@ -563,14 +563,14 @@ Module M29_SQL
     End Function
 
     '============ M29_SQL.GetChemCompsSQL ==================================== 11.4.0  24-10-2021 
-    Function GetChemCompsSQL(intDbg As Integer, strCCounter As String, strCols As String, strOrder As String, blnComps As Boolean,
+    Function GetChemCompsSQL(intPart As Integer, strCCounter As String, strCols As String, strOrder As String, blnComps As Boolean,
                              Optional strCName As String = "") As String
         '-------------------------------------------------------------------- vrsi 9.2.2 + 11.4.0
         Dim strSQL As String = "", strAdd As String = "", strELEMtp As String = ""
         strCCounter = Trim(strCCounter)
         If strCCounter = "" Then strCCounter = "NULL"
         strOrder = Trim(strOrder)
-        Select Case intDbg
+        Select Case intPart
             Case 0 'LIST CHEMCOMPS
                 strAdd = ""
                 If blnComps Then

@@ -60,7 +60,7 @@ Module M30_SQL2
 
 #Region "Mix Updates"
 
-  Public Function GetInsertMixSQL(ByVal intDbg As Integer, ByVal strCCounter As String,
+  Public Function GetInsertMixSQL(ByVal intPart As Integer, ByVal strCCounter As String,
                                ByVal vntVal() As String) As String
 
     Dim strSQL As String
@@ -72,7 +72,7 @@ Module M30_SQL2
 
     'yy09 see GetUpdateMixSQL()
 
-    If intDbg = 0 Then
+    If intPart = 0 Then
       If Trim(vntVal(4)) = "" Then vntVal(4) = "null"
       If Trim(vntVal(5)) = "" Then vntVal(5) = "-1"
     Else
@@ -80,7 +80,7 @@ Module M30_SQL2
 
     strVc = ""
     strVf = ""
-    Select Case intDbg
+    Select Case intPart
       Case 0
         strVc = "NAME,CAS,TYPE,TP_DESC,MW,USER_DEF"
         strVf = "'" & SqlText(vntVal(0)) & "','" & SqlText(vntVal(1)) & "'," & vntVal(2) & ",'" & SqlText(vntVal(3)) & "'," & vntVal(4) & "," & vntVal(5) & " "
@@ -96,7 +96,7 @@ Module M30_SQL2
 
   End Function
 
-  Public Function GetUpdateMixSQL(ByVal intDbg As Integer, ByVal strCCounter As String,
+  Public Function GetUpdateMixSQL(ByVal intPart As Integer, ByVal strCCounter As String,
                                   ByVal strCCounter2 As String, ByVal vntVal() As String) As String
 
     Dim strSQL As String
@@ -113,13 +113,13 @@ Module M30_SQL2
     If Trim(strCCounter) = "" Then strCCounter = "NULL"
 
     'yy09 handle odd data issue. (user must specify)
-    If intDbg = 0 Then
+    If intPart = 0 Then
       If Trim(vntVal(4)) = "" Then vntVal(4) = "null"
       If Trim(vntVal(5)) = "" Then vntVal(5) = "-1"
     Else
     End If
 
-    Select Case intDbg
+    Select Case intPart
       Case 0
         strSQLU = "UPDATE CHEMCOMP "
         strSQLF = "SET NAME='" & SqlText(vntVal(0)) & "',CAS='" & SqlText(vntVal(1)) & "',TYPE=" & vntVal(2) & ",TP_DESC='" & SqlText(vntVal(3)) & "',MW=" & vntVal(4) & ",USER_DEF=" & vntVal(5) & "  "
@@ -139,14 +139,14 @@ Module M30_SQL2
 
   End Function
 
-  Public Function GetDeleteMixSQL(ByVal intDbg As Integer, ByVal strCCounter As String,
+  Public Function GetDeleteMixSQL(ByVal intPart As Integer, ByVal strCCounter As String,
                               ByVal strCCounter2 As String) As String
 
     Dim strSQL As String
 
     strSQL = ""
 
-    Select Case intDbg
+    Select Case intPart
       Case 0
         strSQL = "DELETE FROM CHEMCOMP WHERE COUNT=" & strCCounter & " "
       Case 1
@@ -166,7 +166,7 @@ Module M30_SQL2
 #Region "Data Update"
 
 
-  Public Function GetInsertFchSQL(ByVal intDbg As Integer, ByVal blnComps As Boolean,
+  Public Function GetInsertFchSQL(ByVal intPart As Integer, ByVal blnComps As Boolean,
                                ByVal strCCounter As String, ByVal strECounter As String,
                                ByVal vntVal() As String) As String
 
@@ -179,7 +179,7 @@ Module M30_SQL2
 
     'handle odd data issue
 
-    If intDbg = 0 Then
+    If intPart = 0 Then
       If Trim(vntVal(4)) = "" Then vntVal(4) = "null"
       If Trim(vntVal(5)) = "" Then vntVal(5) = "null"
     Else
@@ -191,7 +191,7 @@ Module M30_SQL2
     strVc = ""
     strVf = ""
 
-    Select Case intDbg
+    Select Case intPart
       Case 0
 
         If blnComps Then
@@ -236,7 +236,7 @@ Module M30_SQL2
 
   End Function
 
-  Public Function GetUpdateFchSQL(ByVal intDbg As Integer, ByVal blnComps As Boolean,
+  Public Function GetUpdateFchSQL(ByVal intPart As Integer, ByVal blnComps As Boolean,
                                ByVal strCCounter As String, ByVal strECounter As String,
                                ByVal vntVal() As String) As String
 
@@ -247,7 +247,7 @@ Module M30_SQL2
     Dim strVw As String
     Dim iCnt As Integer
 
-    If intDbg = 0 Then
+    If intPart = 0 Then
       If Trim(vntVal(4)) = "" Then vntVal(4) = "null"
       If Trim(vntVal(5)) = "" Then vntVal(5) = "null"
     Else
@@ -256,7 +256,7 @@ Module M30_SQL2
       Next
     End If
 
-    Select Case intDbg
+    Select Case intPart
       Case 0
 
         If blnComps Then
@@ -305,13 +305,13 @@ Module M30_SQL2
 
   End Function
 
-  Public Function GetDeleteFchSQL(ByVal intDbg As Integer, ByVal strCCounter As String,
+  Public Function GetDeleteFchSQL(ByVal intPart As Integer, ByVal strCCounter As String,
                                Optional ByVal strECounter As String = "NULL") As String
 
     Dim strSQL As String
 
     If Trim(strCCounter) = "" Then strCCounter = "NULL"
-    Select Case intDbg
+    Select Case intPart
       Case 0
         strSQL = "DELETE FROM CHEMCOMP WHERE COUNT=" & strCCounter & " "
       Case 1
@@ -348,7 +348,7 @@ Module M30_SQL2
 #Region "Old Arrays"
 
 
-  Public Function GetFchArraySQL(ByVal intDbg As Integer, ByVal blnComps As Boolean,
+  Public Function GetFchArraySQL(ByVal intPart As Integer, ByVal blnComps As Boolean,
                                ByVal strCCounter As String) As String
 
     Dim strSQL As String
@@ -365,7 +365,7 @@ Module M30_SQL2
       strFw = "TYPE <0"
     End If
 
-    Select Case intDbg
+    Select Case intPart
       Case 0
         If blnComps Then
           If strCCounter = "" Then

@@ -392,7 +392,7 @@ EndFunct:
 
         Dim k As Integer, IStrm_k As Integer, StrmPos_k As Integer
         Dim NodePos As Integer, ReacNodePos As Integer, RNodePos As Integer, InvStrm As Integer
-        Dim NodeMess As String, IsReacNode_HNodePos As Boolean, CalcErr As Boolean
+        Dim NodeMess As String, ReacNode As Boolean, CalcErr As Boolean
         Dim Fi As Double, Comp As Integer
 
         ErrMess = ""
@@ -406,7 +406,7 @@ EndFunct:
 
             NodeMess = Msg(50, -1) & " " & .Node.ID(NodePos) & ": "
 
-            IsReacNode_HNodePos = IsReacNode2(NodePos, RNodePos)
+            ReacNode = IsReacNode2(NodePos, RNodePos)
 
             '   Ověří dostupnost modelů přes entalpie
             For IStrm_k = 1 To .Node.nInS(.HNode.Node(HNodePos))
@@ -425,7 +425,7 @@ EndFunct:
                 End If
 
                 If SLV.BilSlo = 1 Then
-                    If IsReacNode_HNodePos AndAlso BDT.RNode.ReH(RNodePos) = 1 AndAlso BDT.EnS(StrmPos_k) = 0 Then
+                    If ReacNode AndAlso BDT.RNode.ReH(RNodePos) = 1 AndAlso BDT.EnS(StrmPos_k) = 0 Then
 
                         '   Reakční režim, výpočet reakčního tepla
                         For Comp = 1 To .C.n
@@ -450,7 +450,7 @@ EndFunct:
 
                 '   Ověří dostupnost reakčního tepla
 
-                If Not IsReacNode_HNodePos AndAlso Trim(ErrMess) = "" Then
+                If Not ReacNode AndAlso Trim(ErrMess) = "" Then
                     ' Reached only for nodes IsReacNode2 did not report as reaction nodes and only
                     ' while no error has been found.
                     If .Reac.n > 0 Then

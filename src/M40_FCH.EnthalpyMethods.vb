@@ -513,7 +513,7 @@ Partial Module M40_FCH
 		Dim FName As String
 		Dim A As Double, B As Double, C As Double, D As Double, E As Double, F As Double
 		Dim ToK As Double, ToKT As Double
-		Dim glignore As Boolean, IsArgon As Boolean
+		Dim IsWater As Boolean, IsArgon As Boolean
 		Dim H255K As Double, HIG As Double, H0 As Double
 
 		CError = True
@@ -529,7 +529,7 @@ Partial Module M40_FCH
 
 		FName = utpTHP.CName(i)
 		IsArgon = (FName = "Argon")
-		glignore = (FName = "Water" OrElse FName = "Steam")
+		IsWater = (FName = "Water" OrElse FName = "Steam")
 
 		' When all six coefficients are zero there is no THP data, so this is an error. Argon is
 		' exempt because it takes its values from the NASA table instead.
@@ -539,14 +539,14 @@ Partial Module M40_FCH
 
 		'------ Calculate enthalpy of ideal gas from THP eqns
 		FName = utpTHP.CName(i)
-		glignore = (FName = "Water" Or FName = "Steam")
+		IsWater = (FName = "Water" Or FName = "Steam")
 
 		If IsArgon Then
 
 			'Get Enthalpy of Ideal Gas for ARGON using the NASA Method
 			HIG = GetEnthIGasNASA("Argon", T, 273.15#) * utpTHP.MW(i)		'J/Kmol
 
-		ElseIf glignore Then
+		ElseIf IsWater Then
 
 			If FName = "Steam" Then
 				H255K = GetEnthISteam(T, Count)

@@ -644,12 +644,12 @@ EndFunct:
     Function IsStrmModelCompatible(StrmPos As Integer, ErrNum As Integer) As Boolean
 
         Dim StrmPos_i As Integer, Sim As Integer, Fi As Integer
-        Dim Sem As Integer, Se As Double, Se_1 As Double, Cs As Double
-        Dim Ce As Double, PropL As Integer, FrictFact As Double, FrictFact_1 As Double
+        Dim Sem As Integer, Dens As Double, Dens_1 As Double, Cs As Double
+        Dim Ce As Double, PropL As Integer, X As Double, X_1 As Double
         Dim ShortNode As Boolean, ShortNode_1 As Boolean, PhFlow As Double, FlowErr As Boolean
         Dim HNodePos As Integer, IStrmPos As Integer, Kin As Double
-        Dim VisS_1 As Double, VisS As Double, VisC As Double, Cc As Double
-        Dim VisC_1 As Double, Cc_1 As Double, L As Double, L_1 As Double
+        Dim Wetn_1 As Double, Wetn As Double, VisC As Double, T1 As Double
+        Dim VisC_1 As Double, T2 As Double, P1 As Double, P2 As Double
         Dim VisErr As Boolean, VisErr_1 As Boolean
 
         StrmPos_i = StrmPos
@@ -677,20 +677,20 @@ EndFunct:
                     ElseIf (.SDens(StrmPos_i).Var > 0 Or .SDens(StrmPos_i).UDE > 0) AndAlso (.SVisc(StrmPos_i).Var > 0 Or .SVisc(StrmPos_i).UDE > 0) Then
                     Else
                         '   Definování viskozity v závislosti na teplotě parametry L & C
-                        ParamsHyS(StrmPos, PropL, Cc, Cc_1, L, L_1, 0, 0, FrictFact, False)
+                        ParamsHyS(StrmPos, PropL, T1, T2, P1, P2, 0, 0, X, False)
                         ' Reached only for hydraulic pipes without PRPipe where density or
                         ' viscosity has neither a variable nor a UDE. Each end is evaluated with
-                        ' its own C and L parameters.
-                        VisC = GetStrmVisc(StrmPos_i, PropL, Cc, L, FrictFact, VisS, Se, VisErr, False)
-                        VisC_1 = GetStrmVisc(StrmPos_i, PropL, Cc_1, L_1, FrictFact_1, VisS_1, Se_1, VisErr_1, False)
+                        ' its own temperature and pressure.
+                        VisC = GetStrmVisc(StrmPos_i, PropL, T1, P1, X, Wetn, Dens, VisErr, False)
+                        VisC_1 = GetStrmVisc(StrmPos_i, PropL, T2, P2, X_1, Wetn_1, Dens_1, VisErr_1, False)
                         If VisErr Or VisErr_1 Then ErrNum = 16
                         ' Once a viscosity error has set 16 the mismatch tests are skipped. With
-                        ' PropL negative the viscosity gap may not exceed 0.05; otherwise the two
-                        ' Se values may differ at most by factor 2, so 1.0 and 2.5 give 7.
+                        ' PropL negative the wetness gap may not exceed 0.05; otherwise the two
+                        ' densities may differ at most by factor 2, so 1.0 and 2.5 give 7.
                         If ErrNum <> 0 Then
                         ElseIf PropL < 0 Then
-                            If Math.Abs(VisS - VisS_1) > 0.05 Then ErrNum = 7
-                        ElseIf Se / Se_1 > 2 Or Se_1 / Se > 2 Then
+                            If Math.Abs(Wetn - Wetn_1) > 0.05 Then ErrNum = 7
+                        ElseIf Dens / Dens_1 > 2 Or Dens_1 / Dens > 2 Then
                             ErrNum = 7
                         End If
                     End If

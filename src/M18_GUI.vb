@@ -581,9 +581,9 @@ Partial Module M18_GUI
         SetColor_Circ(ExchPos)
         M19_Draw.DrawExchFrame(ExchPos)
 
-        Dim eXL As Single, eYL As Single, eXR As Single, eYR As Single
-        MeasureExchLabel(ExchPos, eXL, eYL, eXR, eYR)
-        PrintLabel(BDT.Exch.ID(ExchPos), eXL, eYL, eXR, eYR, G_FColor)
+        Dim eXL As Single, eYL As Single, eAngle As Single, eFSize As Single
+        MeasureExchLabel(ExchPos, eXL, eYL, eAngle, eFSize)
+        PrintLabel(BDT.Exch.ID(ExchPos), eXL, eYL, eAngle, eFSize, G_FColor)
 
         ' The bounding square of the circle is added to the drawing limits so the extents include
         ' the exchanger.

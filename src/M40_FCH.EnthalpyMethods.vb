@@ -252,8 +252,8 @@ Partial Module M40_FCH
 		Dim CError As Boolean
 		Dim XG() As Double = {}, TCG() As Double = {}, PCG() As Double = {}, AFG() As Double = {}, MWG() As Double = {}
 		Dim HG() As Double = {}, HL() As Double = {}
-		Dim HW() As Double = {}, HWV() As Double = {}, HWL() As Double = {}
-		Dim xMoleG() As Double = {}, xMoleL() As Double = {}
+		Dim XW() As Double = {}, TCW() As Double = {}, PCW() As Double = {}
+		Dim AFW() As Double = {}, MWW() As Double = {}
 		Dim xMole0() As Double = {}
 		Dim i As Integer, Pos As Integer
 		Dim Count As Integer, Status As Integer
@@ -302,7 +302,7 @@ Partial Module M40_FCH
 		'-----Create Wet Part of Stream
 		Dim WWET() As Integer = {}
 		Dim XW0() As Double = {}
-		CreateWetStream(utpCRT, xMole, HW, HWV, HWL, xMoleG, xMoleL, FTotL, WWET)
+		CreateWetStream(utpCRT, xMole, XW, TCW, PCW, AFW, MWW, FTotL, WWET)
 
 		Count = UBound(WWET)
 		ReDim XW0(Count)	'WET stream mole fraction

@@ -514,7 +514,7 @@ L0:
         Dim Dens As Double = 8.0E+29
         Dim v, vi, vv, xq, c As Double
         Dim xT, xP As Double
-        Dim Tsp As Double
+        Dim Entro As Double
         ErrNum = 0
         Dim Tc As Double = GetWaterMinT()
         Dim Tc1 As Double = Tc + 1.0#
@@ -535,7 +535,7 @@ L0:
             End If
         ElseIf T > Tc Then
             If P > Psat Then
-                ErrNum = CalcSteam3(P, Tc1, c, vv, xq, 0, Tsp)
+                ErrNum = CalcSteam3(P, Tc1, c, vv, xq, 0, Entro)
             Else
                 vv = GetDensISteam(Tc1, P, ErrNum)
                 xq = 0.0#

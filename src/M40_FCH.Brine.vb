@@ -306,14 +306,14 @@ Partial Module M40_FCH
             Exit Function
         Else 'Legitimate range
             If SP <= 10 Then
-                Dim SP1 As Double = 0, SPModel As Integer = -2
-                Dim SP2 As Double = T90, Method As Integer = 0
+                Dim P1 As Double = 0, SPModel As Integer = -2
+                Dim T1 As Double = T90, Method As Integer = 0
                 Dim F As Double = 0, xGly As Double = 1
                 Dim RID1 As Double, RID2 As Double, DID As Double = 0
                 ' Below SP = 10 the fit is not used: the SP = 0 end comes from the pure-stream
                 ' density at T90, and the result is interpolated between it and the fitted value
                 ' just above 10.
-                RID1 = GetStrmDens(Method, SPModel, SP2, SP1, xGly, DID, CError, False)
+                RID1 = GetStrmDens(Method, SPModel, T1, P1, xGly, DID, CError, False)
                 If CError Then Exit Function
                 ' The recursive call passes 10.00000001 so it lands just above the SP <= 10 test
                 ' and takes the fitted path; a value at or below 10 here would recurse without

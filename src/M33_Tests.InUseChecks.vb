@@ -347,27 +347,27 @@ Partial Module M33_Tests
                            Optional ShowInfo As Boolean = True) As Boolean
         Dim i, Tg As Integer
         Dim sq As String
-        Dim szChkTP() As String = {}
-        Dim szChkID() As String = {}
+        Dim SrcID() As String = {}
+        Dim TagNm() As String = {}
         Dim stgPos() As Integer = {}
         Dim sitPos() As Integer = {}
         Dim stgTP() As String = {}
         Dim sitTP() As String = {}
-        Dim szComp() As String = {}
-        Dim stgID() As String = {}
-        Dim ID() As String = {}
+        Dim MUnit() As String = {}
+        Dim MinVal() As String = {}
+        Dim LastVal() As String = {}
         Dim Par() As String = {}
-        Dim SimSubst() As Double = {}
-        Dim yldSubst() As Double = {}
-        Dim ITagSubst() As Double = {}
+        Dim MValue() As Double = {}
+        Dim RValue() As Double = {}
+        Dim EValue() As Double = {}
 
         '
         '§ Count the ID tags in the given formula & normalize
         '
         Mess = ""
-        Tg = RetrieveITagParams(szChkTP, szChkID, stgPos, sitPos, stgTP, sitTP,
-                                SimSubst, yldSubst, ITagSubst, szComp, False,
-                                stgID, ID, Par)
+        Tg = RetrieveITagParams(SrcID, TagNm, stgPos, sitPos, stgTP, sitTP,
+                                MValue, RValue, EValue, MUnit, False,
+                                MinVal, LastVal, Par)
         ' stgTP and stgPos must be filled in step with Par, since the same index i is used for all
         ' three.
         For i = 0 To UBound(Par)

@@ -283,9 +283,9 @@ Module M23_XML
                 Case "RNK"
                     USR.Rank = strValue
                 Case "PSW"
-                    Dim strCipher As String
-                    strCipher = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strValue, "D")
-                    USR.Pass = strCipher
+                    Dim strPassD As String
+                    strPassD = GetCodedBF("BLOWFISH_KEY_PLACEHOLDER", strValue, "D")
+                    USR.Pass = strPassD
             End Select
         Next
 

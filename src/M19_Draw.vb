@@ -2334,7 +2334,7 @@ eh:
         Call RedimPresSFrac(SFrac, GUI.PPL(StrmPos))
 
         Dim i As Integer
-        Dim R1, R2, RotSelFl, RefSelFl As Integer '1,2 .. order
+        Dim R1, R2, R1SelFl, R2SelFl As Integer '1,2 .. order
         R1 = BDT.SN1(StrmPos)
         R2 = BDT.SN2(StrmPos)
 
@@ -2364,9 +2364,9 @@ eh:
         '3.4.
         SFrac.Sdir = GUI.SDir(StrmPos)
         '3.4.
-        RotSelFl = GetVarVectorIdx(1, R1, SelNode)
+        R1SelFl = GetVarVectorIdx(1, R1, SelNode)
         ' An index of 0 is taken to mean that node is not selected.
-        RefSelFl = GetVarVectorIdx(1, R2, SelNode)
+        R2SelFl = GetVarVectorIdx(1, R2, SelNode)
 
         SFrac.Env = False
         SFrac.Inside = False
@@ -2377,7 +2377,7 @@ eh:
         If NodePos = R1 Then 'if R1=0 node1 is the same as node0 = env.str       2009-02
             If R2 = 0 Then
                 SFrac.Env = True
-            ElseIf RefSelFl = 0 Then
+            ElseIf R2SelFl = 0 Then
                 'inner stream infinitesimaly small chunk
                 'handled as emnv.str.
                 SFrac.Inside = False
@@ -2387,7 +2387,7 @@ eh:
         ElseIf NodePos = R2 Then        'if R2=0 node2 is the same as node0 = env.str       2009-02
             If R1 = 0 Then
                 SFrac.Env = True
-            ElseIf RotSelFl = 0 Then
+            ElseIf R1SelFl = 0 Then
                 'inner stream infinitesimaly small chunk
                 'handled as emnv.str.
                 SFrac.Inside = False

@@ -263,11 +263,11 @@ Partial Module M40_FCH
         Dim VBW = M40_FCH.GetViscWater(-2, T90, 0, 1, 0, 0, CError)
         If CError Then Exit Function
 
-        Dim vot = M40_FCH.ClFromSp(SP)
-        vot = M40_FCH.VolClFromSp(SP, T90, P)
+        Dim Clv = M40_FCH.ClFromSp(SP)
+        Clv = M40_FCH.VolClFromSp(SP, T90, P)
         Dim A = 0.00005185 * T68 + 0.00010675
         Dim B = 0.000033 * T68 + 0.002591
-        Dim Result = VBW * (1 + A * vot ^ 0.5 + B * vot)
+        Dim Result = VBW * (1 + A * Clv ^ 0.5 + B * Clv)
         CError = Result <= 0
         GetViscBrine18 = Result
 

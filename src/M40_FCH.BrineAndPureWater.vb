@@ -498,15 +498,15 @@ Partial Module M40_FCH
         ' only if every earlier one flagged failure. Only GetDensBrine7 receives the pressure, and
         ' only above 100000 Pa.
         CError = True
-        Dim MaxResult As Double = GetDensBrine5(Sp, T90, 0, CError)
-        If CError Then MaxResult = GetDensBrine8(Sp, T90, 0, CError)
-        If CError Then MaxResult = GetDensBrine6(Sp, T90, 0, CError)
-        If CError And P > 100000 Then MaxResult = GetDensBrine7(Sp, T90, P, CError)
+        Dim Result As Double = GetDensBrine5(Sp, T90, 0, CError)
+        If CError Then Result = GetDensBrine8(Sp, T90, 0, CError)
+        If CError Then Result = GetDensBrine6(Sp, T90, 0, CError)
+        If CError And P > 100000 Then Result = GetDensBrine7(Sp, T90, P, CError)
 
         ' The returned flag depends only on the sign of the last value tried, not on which
         ' correlation produced it.
-        CError = MaxResult <= 0
-        GetDensBrine2 = MaxResult
+        CError = Result <= 0
+        GetDensBrine2 = Result
     End Function
 
     'This function computes the enthalpy of the brine solution as a function 

@@ -555,13 +555,13 @@ Partial Module M40_FCH
         If Not M40_FCH.IsStrmBrine(StrmPos, Sp, InputVals) Then Exit Function
         ' Vapour pressure falls back through correlations 29 to 33 in order. The first whose range
         ' check and result succeed wins.
-        Dim MinResult As Double = GetVPresBrine29(Sp, T90, 0, CError)
-        If CError Then MinResult = GetVPresBrine30(Sp, T90, CError)
-        If CError Then MinResult = GetVPresBrine31(Sp, T90, CError)
-        If CError Then MinResult = GetVPresBrine32(Sp, T90, CError)
-        If CError Then MinResult = GetVPresBrine33(Sp, T90, CError)
-        CError = MinResult <= 0
-        GetVPresBrine = MinResult
+        Dim Result As Double = GetVPresBrine29(Sp, T90, 0, CError)
+        If CError Then Result = GetVPresBrine30(Sp, T90, CError)
+        If CError Then Result = GetVPresBrine31(Sp, T90, CError)
+        If CError Then Result = GetVPresBrine32(Sp, T90, CError)
+        If CError Then Result = GetVPresBrine33(Sp, T90, CError)
+        CError = Result <= 0
+        GetVPresBrine = Result
     End Function
 
     'GETS THE BPE

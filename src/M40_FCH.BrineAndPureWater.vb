@@ -584,14 +584,14 @@ Partial Module M40_FCH
         Dim Sp As Double
         If Not M40_FCH.IsStrmBrine(StrmPos, Sp, InputVals) Then Exit Function
         ' Viscosity falls back in the order 22, 20, 16, each called with pressure 0.
-        Dim MinResult As Double = GetViscBrine22(Sp, T90, 0, CError)
+        Dim Result As Double = GetViscBrine22(Sp, T90, 0, CError)
         If CError Then
 
         End If
-        If CError Then MinResult = GetViscBrine20(Sp, T90, 0, CError)
-        If CError Then MinResult = GetViscBrine16(Sp, T90, 0, CError)
-        CError = MinResult <= 0
-        GetViscBrine = MinResult
+        If CError Then Result = GetViscBrine20(Sp, T90, 0, CError)
+        If CError Then Result = GetViscBrine16(Sp, T90, 0, CError)
+        CError = Result <= 0
+        GetViscBrine = Result
     End Function
 
     ''

@@ -631,24 +631,24 @@ Partial Module M40_FCH
             If Not WasMixtureDissolved Then M82_Libra.CopyMatr(SavDOut, M02_Declar.BDT.C.OutV)
 
             'get mass fractions
-            Dim DoubleTemp(-1) As Double
+            Dim xMas(-1) As Double
             Dim Errore As Boolean
-            CalcMassFractions(StrmPos, DoubleTemp, Errore, InputVals)
+            CalcMassFractions(StrmPos, xMas, Errore, InputVals)
             If Errore Then
                 M82_Libra.CopyMatr(SavDOut, M02_Declar.BDT.C.OutV)
                 Exit Function
             End If
 
             'get water content, exit if 0
-            Dim waterC As Double = DoubleTemp(WaterPos)
+            Dim waterC As Double = xMas(WaterPos)
             If M82_Libra.IsEQZero(waterC) Then
                 M82_Libra.CopyMatr(SavDOut, M02_Declar.BDT.C.OutV)
                 Exit Function
             End If
 
             'Get Salinity from the salt present, exit if 0
-            Dim saltc As Double = DoubleTemp(SaltPos)
-            saltc += DoubleTemp(SalinityPos)
+            Dim saltc As Double = xMas(SaltPos)
+            saltc += xMas(SalinityPos)
             If M82_Libra.IsEQZero(saltc) Then
                 M82_Libra.CopyMatr(SavDOut, M02_Declar.BDT.C.OutV)
                 Exit Function
@@ -662,7 +662,7 @@ Partial Module M40_FCH
                     Case WaterPos
                         'done
                     Case Else
-                        saltc += DoubleTemp(i)
+                        saltc += xMas(i)
                 End Select
             Next
 

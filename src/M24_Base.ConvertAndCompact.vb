@@ -354,7 +354,7 @@ Partial Module M24_Base
 
         Dim blnSuccess As Boolean
         Dim cilAccdb As String = ""
-        Dim myNewFile As String = ""
+        Dim strMess As String = ""
 
         ' Numbered targets X.1.ACCDB to X.9.ACCDB are tried in turn. A slot is skipped when its
         ' old file cannot be deleted, for example while it is locked.
@@ -374,13 +374,13 @@ Partial Module M24_Base
 
                 Select Case Path.GetFileName(sourceAccdb).ToUpper
                     Case "RFCH.ACCDB"
-                        CreateFchTables(connX, cilAccdb, myNewFile, TableList)
+                        CreateFchTables(connX, cilAccdb, strMess, TableList)
 
                     Case "DSOURCES.ACCDB"
-                        CreateSourceTables(connX, cilAccdb, myNewFile, TableList)
+                        CreateSourceTables(connX, cilAccdb, strMess, TableList)
 
                     Case "STRAPS.ACCDB"
-                        CreateStrapTables(connX, cilAccdb, myNewFile, TableList)
+                        CreateStrapTables(connX, cilAccdb, strMess, TableList)
 
                     Case Else 'Chybyny typ databáze
                         ErrBeep()

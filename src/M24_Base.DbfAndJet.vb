@@ -441,8 +441,8 @@ ErrHand:
         If MdbTabPresent(Dtb, "VARIANTS") Then Dst(1) = GetDataset(Dtb, SqlCmd(1))
         If MdbTabPresent(Dtb, "VARIANTS2") Then Dst(2) = GetDataset(Dtb, SqlCmd(2))
 
-        Dim Var1(,), Outg2(,) As String
-        ReDim Var1(-1, -1), Outg2(-1, -1)
+        Dim Var1(,), Var2(,) As String
+        ReDim Var1(-1, -1), Var2(-1, -1)
 
         ' Both tables are held in memory before the file is deleted, because the rows are written
         ' back into the rebuilt database.
@@ -450,7 +450,7 @@ ErrHand:
         Dst(1).Dispose()
         Dst(1) = Nothing
 
-        ReadAllCols(Dst(2), Outg2)
+        ReadAllCols(Dst(2), Var2)
         Dst(2).Dispose()
         Dst(2) = Nothing
 
@@ -491,23 +491,23 @@ ErrHand:
             End If
         Next
 
-        For i = 0 To UBound(Outg2)
-            If Outg2(0, 0) = "" Then Exit For
-            V2 = Val(Outg2(i, 0))
+        For i = 0 To UBound(Var2)
+            If Var2(0, 0) = "" Then Exit For
+            V2 = Val(Var2(i, 0))
             If V2 > 0 Then
-                Q02 = Outg2(i, 1)
-                Q2 = Val(Outg2(i, 2))
-                CZ1 = Outg2(i, 3)
-                C02 = Val(Outg2(i, 4))
-                C01 = Outg2(i, 5)
-                C04 = Outg2(i, 6)
-                S01 = Outg2(i, 7)
-                S02 = Outg2(i, 8)
-                S03 = Outg2(i, 9)
+                Q02 = Var2(i, 1)
+                Q2 = Val(Var2(i, 2))
+                CZ1 = Var2(i, 3)
+                C02 = Val(Var2(i, 4))
+                C01 = Var2(i, 5)
+                C04 = Var2(i, 6)
+                S01 = Var2(i, 7)
+                S02 = Var2(i, 8)
+                S03 = Var2(i, 9)
                 CDP3 = "null"
                 ' Older layouts have ten columns (0 to 9); CDP3 is then sent as the SQL literal
                 ' null.
-                If UBound(Outg2, 2) > 9 Then CDP3 = Outg2(i, 10)
+                If UBound(Var2, 2) > 9 Then CDP3 = Var2(i, 10)
                 SqlCmd(2) = GetInsertVari2_SQL(V2, Q02, Q2, CZ1, C02, C01, C04, S01, S02, S03, CDP3)
 
                 If Not ExecuteDML(Dtb, SqlCmd(2), False) Then

@@ -309,7 +309,7 @@ Partial Module M18_GUI
         Dim TagsX(,) As String = New String(-1, -1) {}
         Dim TagsN(,) As String = New String(-1, -1) {}
         Dim Streams(,) As String = New String(-1, -1) {}
-        Dim HeadersX(,) As String = New String(-1, -1) {}
+        Dim HydrGroups(,) As String = New String(-1, -1) {}
         Dim sHeadersT2(,) As String = New String(-1, -1) {}
         Dim sHeadersP2(,) As String = New String(-1, -1) {}
         Dim sHeadersXM(,) As String = New String(-1, -1) {}
@@ -405,7 +405,7 @@ Partial Module M18_GUI
                 SaveTitles(3) = Msg(100, 0)         'ADDED 20sep2013    'FIXED 11dic2013
                 'Flowsheet reviews
                 'Hydraulic Groups
-                HeadersX = GetHydrReview(FHeadersX, FHeadersX0)       'FIXED 06nov2013
+                HydrGroups = GetHydrReview(FHeadersX, FHeadersX0)       'FIXED 06nov2013
                 'Streams
                 Streams = GetStrmReview(FHeadersS, FHeadersS0)       'FIXED 09dic2013        'FIXED 28feb2014
                 'COM Elements
@@ -424,7 +424,7 @@ Partial Module M18_GUI
                 TitleArrAll(2) = FHeaders0
                 TitleArrAll(3) = FHeadersN0
                 ReDim TagsArrAll(3)     'FIXED 06nov2013   '19feb2018
-                TagsArrAll(0) = HeadersX
+                TagsArrAll(0) = HydrGroups
                 TagsArrAll(1) = Streams
                 TagsArrAll(2) = TagsX
                 TagsArrAll(3) = Nodes

@@ -570,7 +570,7 @@ EndFunct:
         ' not 0.
         Dim StrmPos_i As Integer, Comp As Integer, FrictFact As Double
         Dim Flow As Double, Conc As Double, Conc_1 As Double, CalcErr As Boolean
-        Dim ErrMess As String, i_ErrMess As String
+        Dim UdeBody As String, ResE As String
 
         ErrNum = 0
         StrmPos_i = StrmPos
@@ -606,8 +606,8 @@ EndFunct:
                     ' reported as 15.
                     If BDT.UDE.Used(.PrepS(StrmPos_i).UDE) = 0 Then
                         '   Pravá strana UDE
-                        ErrMess = OdstranBileZnaky(.UDE.Body(.PrepS(StrmPos_i).UDE))
-                        i_ErrMess = PutValues(ErrMess, False, False, True, ErrNum, "")
+                        UdeBody = OdstranBileZnaky(.UDE.Body(.PrepS(StrmPos_i).UDE))
+                        ResE = PutValues(UdeBody, False, False, True, ErrNum, "")
                         If ErrNum <> 0 Then ErrNum = 15
                     End If
                 End If

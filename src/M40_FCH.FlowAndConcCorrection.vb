@@ -194,8 +194,8 @@ L0:
         On Error GoTo L0
 
         Dim FB As Integer
-        Dim iDum As Integer
-        Dim dDum1 As Double, dDum2 As Double, dDum3 As Double
+        Dim ModelPos As Integer
+        Dim T As Double, P As Double, X As Double
         Dim WMW As Double = 1.0#
         Dim rDens As Double = 1.0#
         CError = False
@@ -225,13 +225,13 @@ L0:
             Case 1
                 ErrBeep()
             Case 2
-                ParamsS(StrmPos, iDum, dDum1, dDum2, dDum3, InputVals, ToBasicSI)
-                rDens = GetCompDensMix(StrmPos, iDum, InputVals, ToBasicSI, dDum1, dDum2, dDum3, CError, 0.0#)
+                ParamsS(StrmPos, ModelPos, T, P, X, InputVals, ToBasicSI)
+                rDens = GetCompDensMix(StrmPos, ModelPos, InputVals, ToBasicSI, T, P, X, CError, 0.0#)
                 If CError Then Exit Sub
                 FlowCor = rDens / WMW
             Case 3
-                ParamsS(StrmPos, iDum, dDum1, dDum2, dDum3, InputVals, ToBasicSI)
-                rDens = GetCompDensMix(StrmPos, iDum, InputVals, ToBasicSI, 273.15, 101325.0#, 0,
+                ParamsS(StrmPos, ModelPos, T, P, X, InputVals, ToBasicSI)
+                rDens = GetCompDensMix(StrmPos, ModelPos, InputVals, ToBasicSI, 273.15, 101325.0#, 0,
                                        CError, 0.0#)
                 If CError Then Exit Sub
                 FlowCor = rDens / WMW

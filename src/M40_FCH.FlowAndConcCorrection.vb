@@ -364,8 +364,8 @@ L0:
         On Error GoTo L0
 
         Dim CB As Integer
-        Dim iDum As Integer, iDum1 As Integer
-        Dim dDum1 As Double, dDum2 As Double, dDum3 As Double
+        Dim ModelPos As Integer, iDum1 As Integer
+        Dim T As Double, P As Double, X As Double
         Dim WMW As Double = 1.0#
         Dim rDens As Double = 1.0#
         Dim CDens As Double, V As Double
@@ -402,11 +402,11 @@ L0:
             Case 1
                 ErrBeep()
             Case 2
-                ParamsS(StrmPos, iDum, dDum1, dDum2, dDum3, InputVals, ToBasicSI)
-                rDens = GetCompDensMix(StrmPos, iDum, InputVals, ToBasicSI, dDum1, dDum2, dDum3,
+                ParamsS(StrmPos, ModelPos, T, P, X, InputVals, ToBasicSI)
+                rDens = GetCompDensMix(StrmPos, ModelPos, InputVals, ToBasicSI, T, P, X,
                                        CError, 0.0#)
                 If CError Then Exit Sub
-                CDens = GetCompDensPure(StrmPos, ConcPos, iDum, InputVals, dDum1, dDum2, dDum3,
+                CDens = GetCompDensPure(StrmPos, ConcPos, ModelPos, InputVals, T, P, X,
                                         CError)
                 If CError Then Exit Sub
                 ConcCor = WMW / BDT.C.MW(ConcPos) * (CDens / rDens)

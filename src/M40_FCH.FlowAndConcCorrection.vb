@@ -441,11 +441,11 @@ L0:
         Dim i As Integer, CPos As Integer, NPos As Integer
         Dim Conc As Double, SumConc As Double
         Dim CNotDef As Boolean, BaseCr As Double
-        Dim MW As Double = 0.0#, SumMW As Double = 0.0#
+        Dim MW As Double = 0.0#, SumConc2 As Double = 0.0#
         Dim CodeC_S As String, WMW() As Double, WConc2() As Double, IsNotDef() As Boolean
         ' A single row with an empty code counts as an empty table.
         If (UBound(Comp2D) = 0) And (Comp2D(0, 0) = "") Then Return 0.0#
-        SumMW = 0.0#
+        SumConc2 = 0.0#
         SumConc = 0.0#
         If (CTp = 0) Or (CTp = 1) Then
             'get Basic MW
@@ -475,16 +475,16 @@ L0:
                         WConc2(i) = RecalcC(sU, "%", WConc2(i))
                     End If
                     SumConc += Conc
-                    SumMW += WConc2(i)
+                    SumConc2 += WConc2(i)
                 End If
             Next
             If CTp > 0 Then SumConc /= 100.0#   '>>> only for Mass (%wt)
-            If CTp > 0 Then SumMW /= 100.0#     '>>> only for Mass (%wt)
+            If CTp > 0 Then SumConc2 /= 100.0#     '>>> only for Mass (%wt)
             BaseCr = 0.0#
             ' Rows without the flag are scaled to fill the remainder. E.g. a flagged 0.2 converted
             ' to 0.3 gives BaseCr = 0.7/0.8 = 0.875. If either remainder is not above zero, BaseCr
             ' is 0 and those rows drop out.
-            If IsGTZero(1.0# - SumConc) AndAlso IsGTZero(1.0# - SumMW) Then BaseCr = (1.0# - SumMW) / (1.0# - SumConc)
+            If IsGTZero(1.0# - SumConc) AndAlso IsGTZero(1.0# - SumConc2) Then BaseCr = (1.0# - SumConc2) / (1.0# - SumConc)
             MW = 0.0#
             SumConc = 0.0#
             For i = 1 To NPos

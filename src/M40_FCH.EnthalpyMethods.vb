@@ -617,7 +617,7 @@ Partial Module M40_FCH
 		'------------------------------------------------------------------------------------
 		Dim FMP As Integer, Status As Integer, pt As Integer
 		Dim Entro1 As Double, Entro2 As Double, Entro3 As Double, T21 As Double
-		Dim Tmin As Double, Pmin As Double, Region3 As Double
+		Dim Tmin As Double, Pmin As Double, XE As Double
 		Dim Tq As Double, Pq As Double, Result As Double
 
 		' On success, execution falls through into L0 with Err.Number = 0.
@@ -656,15 +656,15 @@ Partial Module M40_FCH
 				End If
 
 			Case -3
-				Result = GetEntroWater3(T, P, Region3, Status)
+				Result = GetEntroWater3(T, P, XE, Status)
 				CError = IsValMissing(Result) Or Status <> 0
 
 			Case -4
-				Result = GetEntroWater3(T, P, Region3, Status)
+				Result = GetEntroWater3(T, P, XE, Status)
 				CError = IsValMissing(Result) Or Status <> 0
-				' The direct result is kept only when Region3 > 0.5. Otherwise the entropy is
+				' The direct result is kept only when XE > 0.5. Otherwise the entropy is
 				' taken from IAPS 84 at the nearest liquid equilibrium point.
-				If Not CError And Region3 > 0.5 Then
+				If Not CError And XE > 0.5 Then
 					Result = Result
 				Else
 					Result = 0.0#
@@ -682,11 +682,11 @@ Partial Module M40_FCH
 				End If
 
 			Case -5
-				Result = GetEntroWater3(T, P, Region3, Status)
+				Result = GetEntroWater3(T, P, XE, Status)
 				CError = IsValMissing(Result) Or Status <> 0
-				' The direct result is kept only when Region3 < 0.5. Otherwise the second output
+				' The direct result is kept only when XE < 0.5. Otherwise the second output
 				' of IAPS 84 at equilibrium point 2 is used.
-				If Not CError And Region3 < 0.5 Then
+				If Not CError And XE < 0.5 Then
 					Result = Result
 				Else
 					Result = 0.0#

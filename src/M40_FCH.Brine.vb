@@ -599,7 +599,7 @@ Partial Module M40_FCH
         ' For Unit Consistency, refer to the readme.txt
         Dim Tc As Double, T As Double, H1 As Double
         Dim D As Double  'Enthalpy of seawater kJ/kg at T90
-        Dim T2 As Double 'Excess enthalpy of seawater kJ/kg at Temp T90
+        Dim DelH As Double 'Excess enthalpy of seawater kJ/kg at Temp T90
         'Pure water numerical values
         Dim C01 As Double, C02 As Double, C03 As Double
         Dim C04 As Double, C05 As Double, C06 As Double
@@ -649,17 +649,17 @@ Partial Module M40_FCH
         Sig(8) = C08
         Sig(9) = C09
         Sig(10) = c10
-        T2 = 0
+        DelH = 0
 
-        T2 = T2 + Sig(1) + Sig(2) * Xsk + Sig(3) * Xsk ^ 2 + Sig(4) * Xsk ^ 3
-        T2 = T2 + Sig(5) * Tc + Sig(6) * Tc ^ 2 + Sig(7) * Tc ^ 3
-        T2 = T2 + Sig(8) * Xsk * Tc + Sig(9) * Xsk ^ 2 * Tc + Sig(10) * Xsk * Tc ^ 2
+        DelH = DelH + Sig(1) + Sig(2) * Xsk + Sig(3) * Xsk ^ 2 + Sig(4) * Xsk ^ 3
+        DelH = DelH + Sig(5) * Tc + Sig(6) * Tc ^ 2 + Sig(7) * Tc ^ 3
+        DelH = DelH + Sig(8) * Xsk * Tc + Sig(9) * Xsk ^ 2 * Tc + Sig(10) * Xsk * Tc ^ 2
 
         ' The whole excess term is multiplied by Xsk, so at SP = 0 the result equals H1; it is not
         ' scaled by 1000.
-        T2 = T2 * Xsk
+        DelH = DelH * Xsk
 
-        D = H1 - T2
+        D = H1 - DelH
         CError = D <= 0
         GetEnthBrine43 = D
 

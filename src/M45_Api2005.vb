@@ -1295,19 +1295,19 @@ L0:
   Function CalcMDensSRK2(ByVal IUin As Short, ByVal OUin As Short, ByVal MeABPin As Double, ByVal SpGrIn As Double, ByVal IBP As Double, ByVal Tin As Double, ByVal Pin As Double, ByRef DLout As Double, ByRef DGout As Double) As Integer
     On Error GoTo L0
 
-    Dim MW As Double, TC As Double, PC As Double
+    Dim AF As Double, PC As Double, TC As Double
     Dim API As Double = 0
 
     Dim ErrNum As Short = 0
 
-    PROC2B3_1(IUin, MeABPin, SpGrIn, API, MW, ErrNum)
+    PROC2B3_1(IUin, MeABPin, SpGrIn, API, AF, ErrNum)
     If ErrNum <> 0 Then GoTo L0
-    PROC4D3_1(IUin, OUin, MeABPin, SpGrIn, PC, ErrNum)
+    PROC4D3_1(IUin, OUin, MeABPin, SpGrIn, TC, ErrNum)
     If ErrNum <> 0 Then GoTo L0
-    PROC4D4_1(IUin, OUin, MeABPin, SpGrIn, TC, ErrNum)
+    PROC4D4_1(IUin, OUin, MeABPin, SpGrIn, PC, ErrNum)
     If ErrNum <> 0 Then GoTo L0
 
-    PROC8D1_6(IUin, OUin, Tin, Pin, PC, TC, MW, IBP, DLout, DGout, ErrNum)
+    PROC8D1_6(IUin, OUin, Tin, Pin, TC, PC, AF, IBP, DLout, DGout, ErrNum)
 L0:
     If Err.Number > 0 Then ErrNum = -Err.Number
     If ErrNum > 0 Then

@@ -63,7 +63,7 @@ Partial Module M47_Flash							'Flash calculations
                         Optional ByVal ToBasicSI As Boolean = False)
 	'Purpose: Vypocet pro vstupni proudy
 	'===========================================================================
-	Dim Muvar As Boolean
+	Dim CError As Boolean
 	Dim PodilPar As Double
 	Dim eNast As Double
 	Dim eNastKap As Double
@@ -113,7 +113,7 @@ Partial Module M47_Flash							'Flash calculations
 		End Select
 
 	'1. Procedure - input control
-		If Not IsMoleFractOK(L_StrmPos, InputVals, ToBasicSI, Tin, Pin, 0.0, XC, Muvar) Then Return
+		If Not IsMoleFractOK(L_StrmPos, InputVals, ToBasicSI, Tin, Pin, 0.0, XC, CError) Then Return
 
 		' Mix types 2 and 4 give ErrNum 4 and 5, and unknown types give 6; types 1, 3, 5 and 6
 		' proceed.

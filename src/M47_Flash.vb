@@ -816,7 +816,7 @@ Error_Handler:
 		Dim Total As Double = 0
         Dim Y0sumar As Double = 0
         Dim Pomoc As Double, ZnaTeplotu As Double, ZnaDolni As Double, Znap As Double, EntalMerMol As Double
-        Dim dTot As Double
+        Dim CP As Double
         Dim EnthPom As Double
 
         For I = 1 To BDT.C.n
@@ -834,7 +834,7 @@ Error_Handler:
 		    Total = Total + Pomoc * CRT.ZC(I)
 	    Next I
 
-		DPH0 = GetEnthIGas(L_StrmPos, T, P, EnthPom, dTot, IgnoreResult, InputVals, ToBasicSI)
+		DPH0 = GetEnthIGas(L_StrmPos, T, P, EnthPom, CP, IgnoreResult, InputVals, ToBasicSI)
 
 		EntalMerMol = GetStrmMW(L_StrmPos, T, P, IgnoreResult, InputVals, ToBasicSI)
 

@@ -451,14 +451,14 @@ Partial Module M54_Import
 
     Dim TmpStrmPos, TmpCompPos As Int32
     Dim Changed, TagError, SrcError As Boolean
-    Dim ImpVarNm As String = ""
+    Dim ImpMinVal As String = ""
     Dim ImpUnits As String = ""
     Dim ImpValue As Double
     Dim ConnImportInputs, ImportInputs As String()
     Dim ImpPos, ImpSubPos As Int32()
     Dim ImpVarTP, ImpValTp As String()
     Dim ImpMValue, ImpMError As Double()
-    Dim ImpTime0, VarUnit, ImpUnitList As String()
+    Dim ImpTime0, MinValList, ImpUnitList As String()
 
     TagError = False
 
@@ -473,7 +473,7 @@ Partial Module M54_Import
     SubstVal = True
 
     ReDim ConnImportInputs(0), ImportInputs(0), ImpPos(0), ImpSubPos(0), ImpVarTP(0), ImpValTp(0),
-          ImpMValue(0), ImpMError(0), ImpTime0(0), VarUnit(0), ImpUnitList(0)
+          ImpMValue(0), ImpMError(0), ImpTime0(0), MinValList(0), ImpUnitList(0)
 
     ConnImportInputs(0) = ""
     ImportInputs(0) = ""
@@ -485,16 +485,16 @@ Partial Module M54_Import
     ImpVarTP(0) = QTP
     ImpValTp(0) = GetValType(QTP, TmpStrmPos, TmpCompPos)
 
-    AnalImpRef(ImpVarTP(0), ImpPos(0), ImpSubPos(0), "", "", "", ImpVarNm, ImpUnits, "")
-    ' ImpVarNm is cleared, so VarUnit(0) is always passed as "".
-    ImpVarNm = ""
-    VarUnit(0) = ImpVarNm
+    AnalImpRef(ImpVarTP(0), ImpPos(0), ImpSubPos(0), "", "", "", ImpMinVal, ImpUnits, "")
+    ' ImpMinVal is cleared, so MinValList(0) is always passed as "".
+    ImpMinVal = ""
+    MinValList(0) = ImpMinVal
     ImpUnitList(0) = ImpUnits
 
     APP_DoEvents()
 
     RunImport1(2, ImpTime, ConnImportInputs(0), ImportInputs(0), ImpPos(0), ImpSubPos(0),
-               ImpVarTP(0), ImpValTp(0), ImpMValue(0), ImpMError(0), ImpUnits, VarUnit(0), ImpUnitList(0), False,
+               ImpVarTP(0), ImpValTp(0), ImpMValue(0), ImpMError(0), ImpUnits, MinValList(0), ImpUnitList(0), False,
                Changed, SrcError, TagError, "", 0.0)
     APP_DoEvents()
 

@@ -357,18 +357,18 @@ Compute_Error:
     '  Prepise latest data hodnoty z historie pro specifikovane ED do properties daneho datasetu.
     '  V natazeni dat se pokracuje i v pripade, ze vsechna data z nejakeho tagu nejsou na historii dispo.
 
-    Dim Offset1, Offset2 As Double
+    Dim dblVal, MINQ As Double
     Dim NP As Integer
-    Dim arrFile() As String = {}
-    Dim arrTag() As String = {}
-    Dim arrVariab() As String = {}
+    Dim arrQTP() As String = {}
+    Dim arrQID() As String = {}
+    Dim arrCID() As String = {}
     Dim arrName() As String = {}
     Dim arrDesc() As String = {}
     Dim arrValue() As Double = {}
     Dim arrFormat() As String = {}
     Dim arrUnit() As String = {}
-    Dim arrComm() As String = {}
-    Dim arrStatus() As String = {}
+    Dim arrTagID() As String = {}
+    Dim arrTagUt() As String = {}
     Dim DTM2 As Date = GetEndDtm(DTM1)
     Dim OldTarget As String
 
@@ -386,8 +386,8 @@ Compute_Error:
       ' after it.
       If BDT.ExpTarget = "" Then BDT.ExpTarget = TRG.ID(1)
       ReDim arrName(0)
-      NP = RetrieveVarParams(arrName, arrDesc, arrValue, arrFormat, arrUnit, Offset2, arrComm, arrStatus,
-                             arrFile, arrTag, arrVariab)
+      NP = RetrieveVarParams(arrName, arrDesc, arrValue, arrFormat, arrUnit, MINQ, arrTagID, arrTagUt,
+                             arrQTP, arrQID, arrCID)
 
       BDT.ExpTarget = OldTarget
       CloseTargets()
@@ -398,14 +398,14 @@ Compute_Error:
       Else
 
         Dim blnReadM As Boolean
-        Dim File As String = ""
+        Dim QTP As String = ""
         Dim strStatusM As String = ""
         Dim ValueM As String = ""
         Dim ValX As String = ""
         Dim ValY As String = ""
         ' This snapshot is restored when the user declines the save.
         Dim OldBDT As TypeBDT = CType(CloneObj(BDT), TypeBDT)
-        Dim ITag, IVar As Integer
+        Dim QID, CID As Integer
         Dim Idx, NT, NV As Integer
         Dim Mess, KpCapt As String
 
@@ -413,12 +413,12 @@ Compute_Error:
         NV = 0
         For Idx = 0 To NT
 
-          File = arrFile(Idx)
-          ITag = CInt(Val(arrTag(Idx)))
-          IVar = CInt(Val(arrVariab(Idx)))
+          QTP = arrQTP(Idx)
+          QID = CInt(Val(arrQID(Idx)))
+          CID = CInt(Val(arrCID(Idx)))
 
           Dim strRawM As String = ""
-          Dim strT As String = GetValType(File, ITag, IVar)
+          Dim strT As String = GetValType(QTP, QID, CID)
           ' Only measured-format variables of type M are read. Every other row leaves strRawM
           ' empty and is skipped.
           If (arrFormat(Idx) = "M" And strT = "M") Then
@@ -432,7 +432,7 @@ Compute_Error:
           End If
 
           If strRawM <> "" Then
-            blnReadM = IsHistValueRead_Var4(File, ITag, IVar, DTM2, False, "", strRawM, strStatusM, ValueM, ValX, ValY)
+            blnReadM = IsHistValueRead_Var4(QTP, QID, CID, DTM2, False, "", strRawM, strStatusM, ValueM, ValX, ValY)
           Else
             blnReadM = False
           End If
@@ -440,8 +440,8 @@ Compute_Error:
           If blnReadM Then
 
             ' Only values that parse as numbers count.
-            If (IsAppDbl(ValueM, Offset1)) Then
-              SetVarInpValue(File, ITag, IVar, Offset1)
+            If (IsAppDbl(ValueM, dblVal)) Then
+              SetVarInpValue(QTP, QID, CID, dblVal)
               NV += 1
             End If
           End If

@@ -99,12 +99,12 @@ Partial Module M54_Import
         Dim VarTP As String, TagNm As String
         Dim VarMidx As Integer, VarIdx As Integer
         Dim VarTP1 As String
-        Dim ErrDev As String = "", ErrType As String = "", ImpUnits As String = ""
+        Dim ErrDev As String = "", ErrType As String = "", ErrStr As String = ""
         Dim ErrValue As Double, MValue As Double, SuppliedVal As Double
         Dim ReplicNum As Double
-        Dim MVal As String = ""
-        Dim TaskUnit2 As Double
-        Dim ParentDupl As Boolean
+        Dim MUnit As String = ""
+        Dim TaskVal2 As Double
+        Dim ValidRow As Boolean
         On Error GoTo Err_
         '
         Dim UB1 As Integer = UBound(SumArr, 1)
@@ -120,9 +120,9 @@ Partial Module M54_Import
             Next j
             VarTP = SumArr(R, 0).ToString : TagNm = SumArr(R, 1).ToString
             VarTP1 = "" : VarIdx = 0
-            ' ParentDupl is true only for a nonblank tag of one of the listed types. Other rows
+            ' ValidRow is true only for a nonblank tag of one of the listed types. Other rows
             ' are not read further.
-            ParentDupl = (TagNm <> "")
+            ValidRow = (TagNm <> "")
             Select Case VarTP
                 Case "S", "MF", "HF", "M"
                 Case "C"
@@ -133,32 +133,32 @@ Partial Module M54_Import
                 Case "V"
                     VarTP = VarTP
                 Case Else
-                    ParentDupl = False
+                    ValidRow = False
             End Select
             Dim Observable2 As Boolean = False, ImpOK2 As Boolean = False
-            Dim VarPresent2 As String = ""
-            Dim ItemPos2 As String = ""
+            Dim Tp2 As String = ""
+            Dim TpS2 As String = ""
 
-            If ParentDupl Then
+            If ValidRow Then
                 TagNm = SumArr(R, 1).ToString()
                 ErrDev = SumArr(R, 2).ToString()
                 ErrType = SumArr(R, 3).ToString()
                 MValue = If(SumArr(R, 4).ToString() = "", 0.0, SumArr(R, 4))
-                ImpUnits = SumArr(R, 5).ToString()
+                ErrStr = SumArr(R, 5).ToString()
                 SuppliedVal = If(SumArr(R, 6).ToString() = "", 0.0, SumArr(R, 6))
                 ReplicNum = If(SumArr(R, 7).ToString() = "", 0.0, SumArr(R, 7))
-                MVal = SumArr(R, 8).ToString()
+                MUnit = SumArr(R, 8).ToString()
                 If VarTP = "V" Then
                     ' V rows ignore the unit column. "[1]" reduces to the unit "1" after the
                     ' bracket extraction below.
-                    MVal = "[1]"
+                    MUnit = "[1]"
                 End If
                 ' Only the first character of the error type is used, both for GetErrVal and for
                 ' SetValType.
                 ErrType = Left(ErrType, 1)
-                ErrValue = GetErrVal(ErrType, ImpUnits)
+                ErrValue = GetErrVal(ErrType, ErrStr)
                 ' The unit is the text between "[" and "]" of column 8.
-                MVal = Trim(GetSubstring(MVal, "[", "]", 0, 0))
+                MUnit = Trim(GetSubstring(MUnit, "[", "]", 0, 0))
                 VarIdx = GetVarPos(VarTP, TagNm, "")
                 VarMidx = 0
                 If VarTP = "C" Then
@@ -170,22 +170,22 @@ Partial Module M54_Import
                     VarIdx = GetVarPos("S", TagNm, "")
                     VarMidx = GetVarPos(VarTP, "", VarTP1)
                     If VarIdx > 0 And VarMidx > 0 Then
-                        Observable2 = IsValueObservable("C", VarIdx, VarMidx, VarPresent2, ItemPos2)
+                        Observable2 = IsValueObservable("C", VarIdx, VarMidx, Tp2, TpS2)
                         ' Concentrations are checked in the task's concentration unit. The
                         ' imported unit is then reduced to one of the forms CleanConcUnits knows.
-                        ImpOK2 = IsProperValue("C", VarPresent2, BDT.U.Conc, SuppliedVal, False)
-                        MVal = CleanConcUnits(MVal)
+                        ImpOK2 = IsProperValue("C", Tp2, BDT.U.Conc, SuppliedVal, False)
+                        MUnit = CleanConcUnits(MUnit)
                     End If
                 Else
                     If VarIdx > 0 Then
-                        Observable2 = IsValueObservable(VarTP, VarIdx, VarMidx, VarPresent2, ItemPos2)
-                        ImpOK2 = IsProperValue(VarTP, VarPresent2, MVal, SuppliedVal, False)
+                        Observable2 = IsValueObservable(VarTP, VarIdx, VarMidx, Tp2, TpS2)
+                        ImpOK2 = IsProperValue(VarTP, Tp2, MUnit, SuppliedVal, False)
                     End If
                 End If
             End If
             ' An item of type ValTP.n whose supplied value fails the check and is zero or negative
             ' gets SLV.EpsR and is accepted.
-            If VarPresent2 = ValTP.n Then
+            If Tp2 = ValTP.n Then
                 If Not ImpOK2 Then
                     If IsLEZero(SuppliedVal) Then
                         SuppliedVal = SLV.EpsR
@@ -198,19 +198,19 @@ Partial Module M54_Import
             ' only observable items whose supplied value passed the check are written, and the
             ' supplied value replaces the measured one.
             If Not UpdateInputs Then
-                MValue = RecalcToTaskUnits(VarTP, MVal, MValue, VarIdx)
+                MValue = RecalcToTaskUnits(VarTP, MUnit, MValue, VarIdx)
                 ' Only a positive error is converted. A zero or negative error is stored
                 ' unchanged.
                 If IsGTZero(ErrValue) Then
-                    TaskUnit2 = RecalcToTaskUnits(VarTP, MVal, MValue + ErrValue, VarIdx) : ErrValue = TaskUnit2 - MValue
+                    TaskVal2 = RecalcToTaskUnits(VarTP, MUnit, MValue + ErrValue, VarIdx) : ErrValue = TaskVal2 - MValue
                 End If
                 If VarIdx > 0 Then SetValType(VarTP, VarIdx, VarMidx, ErrType) : SetVarValue(VarTP, VarIdx, VarMidx, MValue, True) : SetVarError(VarTP, VarIdx, VarMidx, ErrValue)
             Else
                 If Observable2 And ImpOK2 Then
-                    SuppliedVal = RecalcToTaskUnits(VarTP, MVal, SuppliedVal, VarIdx)
+                    SuppliedVal = RecalcToTaskUnits(VarTP, MUnit, SuppliedVal, VarIdx)
                     MValue = SuppliedVal
                     If IsGTZero(ErrValue) Then
-                        TaskUnit2 = RecalcToTaskUnits(VarTP, MVal, MValue + ErrValue, VarIdx) : ErrValue = TaskUnit2 - MValue
+                        TaskVal2 = RecalcToTaskUnits(VarTP, MUnit, MValue + ErrValue, VarIdx) : ErrValue = TaskVal2 - MValue
                     End If
                     If VarIdx > 0 Then
                         SetValType(VarTP, VarIdx, VarMidx, ErrType)

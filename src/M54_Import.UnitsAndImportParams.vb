@@ -500,7 +500,7 @@ Partial Module M54_Import
         On Error GoTo Err_Renamed
 
         Dim i, k, iTit, NumVar As Integer
-        Dim SrcID, Explan, SrcType, Unit, BCon, ImpStr, VarSet, VarType As String
+        Dim SrcID, MTag, MUnit, Unit, MinVal, ImpStr, LastVal, MasterTag As String
         Dim ReplaceTag As Boolean = False
         ReDim MisTagNm(0)
 
@@ -522,22 +522,22 @@ Partial Module M54_Import
         For i = 1 To NumVar
 
             Unit = GetVarUnit("S", i)
-            IMP_Unpack(BDT.Strm.ImpRef(i), Unit, SrcID, Explan, SrcType, BCon, VarSet, VarType, False)
+            IMP_Unpack(BDT.Strm.ImpRef(i), Unit, SrcID, MTag, MUnit, MinVal, LastVal, MasterTag, False)
 
             If SrcID = OldSrcID Then
                 SrcID = NewSrcID
-                BDT.Strm.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                BDT.Strm.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                 ' Stream tags are renamed only inside the source-ID match, unlike the component,
                 ' T, P, X, Eps and A loops below, which rename tags whatever source ID they carry.
-                If (ReplaceTag) And Trim(Explan) <> "" Then
+                If (ReplaceTag) And Trim(MTag) <> "" Then
                     ' The search starts at index 1, so OldTagNm(0) is never matched; it only
                     ' decides ReplaceTag.
-                    iTit = GetVectorIdx(1, Explan, OldTagNm)
+                    iTit = GetVectorIdx(1, MTag, OldTagNm)
                     If iTit > 0 Then
-                        Explan = NewTagNm(iTit)
-                        BDT.Strm.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                        MTag = NewTagNm(iTit)
+                        BDT.Strm.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                     Else
-                        EnhanceVector(MisTagNm, Explan)
+                        EnhanceVector(MisTagNm, MTag)
                     End If
                 End If
             End If
@@ -550,20 +550,20 @@ Partial Module M54_Import
 
                     ' The component unit is looked up by the stream index i.
                     Unit = GetVarUnit("C", i)
-                    IMP_Unpack(BDT.C.ImpRef(i, k), Unit, SrcID, Explan, SrcType, BCon, VarSet, VarType, False)
+                    IMP_Unpack(BDT.C.ImpRef(i, k), Unit, SrcID, MTag, MUnit, MinVal, LastVal, MasterTag, False)
 
                     If SrcID = OldSrcID Then
                         SrcID = NewSrcID
-                        BDT.C.ImpRef(i, k) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                        BDT.C.ImpRef(i, k) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                     End If
 
-                    If (ReplaceTag) And Trim(Explan) <> "" Then
-                        iTit = GetVectorIdx(1, Explan, OldTagNm)
+                    If (ReplaceTag) And Trim(MTag) <> "" Then
+                        iTit = GetVectorIdx(1, MTag, OldTagNm)
                         If iTit > 0 Then
-                            Explan = NewTagNm(iTit)
-                            BDT.C.ImpRef(i, k) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                            MTag = NewTagNm(iTit)
+                            BDT.C.ImpRef(i, k) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                         Else
-                            EnhanceVector(MisTagNm, Explan)
+                            EnhanceVector(MisTagNm, MTag)
                         End If
                     End If
 
@@ -575,20 +575,20 @@ Partial Module M54_Import
         For i = 1 To BDT.T.n
 
             Unit = GetVarUnit("T", i)
-            IMP_Unpack(BDT.T.ImpRef(i), Unit, SrcID, Explan, SrcType, BCon, VarSet, VarType, False)
+            IMP_Unpack(BDT.T.ImpRef(i), Unit, SrcID, MTag, MUnit, MinVal, LastVal, MasterTag, False)
 
             If SrcID = OldSrcID Then
                 SrcID = NewSrcID
-                BDT.T.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                BDT.T.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
             End If
 
-            If (ReplaceTag) And Trim(Explan) <> "" Then
-                iTit = GetVectorIdx(1, Explan, OldTagNm)
+            If (ReplaceTag) And Trim(MTag) <> "" Then
+                iTit = GetVectorIdx(1, MTag, OldTagNm)
                 If iTit > 0 Then
-                    Explan = NewTagNm(iTit)
-                    BDT.T.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                    MTag = NewTagNm(iTit)
+                    BDT.T.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                 Else
-                    EnhanceVector(MisTagNm, Explan)
+                    EnhanceVector(MisTagNm, MTag)
                 End If
             End If
 
@@ -597,20 +597,20 @@ Partial Module M54_Import
         For i = 1 To BDT.P.n
 
             Unit = GetVarUnit("P", i)
-            IMP_Unpack(BDT.P.ImpRef(i), Unit, SrcID, Explan, SrcType, BCon, VarSet, VarType, False)
+            IMP_Unpack(BDT.P.ImpRef(i), Unit, SrcID, MTag, MUnit, MinVal, LastVal, MasterTag, False)
 
             If SrcID = OldSrcID Then
                 SrcID = NewSrcID
-                BDT.P.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                BDT.P.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
             End If
 
-            If (ReplaceTag) And Trim(Explan) <> "" Then
-                iTit = GetVectorIdx(1, Explan, OldTagNm)
+            If (ReplaceTag) And Trim(MTag) <> "" Then
+                iTit = GetVectorIdx(1, MTag, OldTagNm)
                 If iTit > 0 Then
-                    Explan = NewTagNm(iTit)
-                    BDT.P.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                    MTag = NewTagNm(iTit)
+                    BDT.P.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                 Else
-                    EnhanceVector(MisTagNm, Explan)
+                    EnhanceVector(MisTagNm, MTag)
                 End If
             End If
 
@@ -619,20 +619,20 @@ Partial Module M54_Import
         For i = 1 To BDT.X.n
 
             Unit = GetVarUnit("X", i)
-            IMP_Unpack(BDT.X.ImpRef(i), Unit, SrcID, Explan, SrcType, BCon, VarSet, VarType, False)
+            IMP_Unpack(BDT.X.ImpRef(i), Unit, SrcID, MTag, MUnit, MinVal, LastVal, MasterTag, False)
 
             If SrcID = OldSrcID Then
                 SrcID = NewSrcID
-                BDT.X.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                BDT.X.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
             End If
 
-            If (ReplaceTag) And Trim(Explan) <> "" Then
-                iTit = GetVectorIdx(1, Explan, OldTagNm)
+            If (ReplaceTag) And Trim(MTag) <> "" Then
+                iTit = GetVectorIdx(1, MTag, OldTagNm)
                 If iTit > 0 Then
-                    Explan = NewTagNm(iTit)
-                    BDT.X.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                    MTag = NewTagNm(iTit)
+                    BDT.X.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                 Else
-                    EnhanceVector(MisTagNm, Explan)
+                    EnhanceVector(MisTagNm, MTag)
                 End If
             End If
 
@@ -641,20 +641,20 @@ Partial Module M54_Import
         For i = 1 To BDT.Eps.n
 
             Unit = GetVarUnit("EPS", i)
-            IMP_Unpack(BDT.Eps.ImpRef(i), Unit, SrcID, Explan, SrcType, BCon, VarSet, VarType, False)
+            IMP_Unpack(BDT.Eps.ImpRef(i), Unit, SrcID, MTag, MUnit, MinVal, LastVal, MasterTag, False)
 
             If SrcID = OldSrcID Then
                 SrcID = NewSrcID
-                BDT.Eps.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                BDT.Eps.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
             End If
 
-            If (ReplaceTag) And Trim(Explan) <> "" Then
-                iTit = GetVectorIdx(1, Explan, OldTagNm)
+            If (ReplaceTag) And Trim(MTag) <> "" Then
+                iTit = GetVectorIdx(1, MTag, OldTagNm)
                 If iTit > 0 Then
-                    Explan = NewTagNm(iTit)
-                    BDT.Eps.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                    MTag = NewTagNm(iTit)
+                    BDT.Eps.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                 Else
-                    EnhanceVector(MisTagNm, Explan)
+                    EnhanceVector(MisTagNm, MTag)
                 End If
             End If
 
@@ -663,20 +663,20 @@ Partial Module M54_Import
         For i = 1 To BDT.A.n
 
             Unit = GetVarUnit("V", i)
-            IMP_Unpack(BDT.A.ImpRef(i), Unit, SrcID, Explan, SrcType, BCon, VarSet, VarType, False)
+            IMP_Unpack(BDT.A.ImpRef(i), Unit, SrcID, MTag, MUnit, MinVal, LastVal, MasterTag, False)
 
             If SrcID = OldSrcID Then
                 SrcID = NewSrcID
-                BDT.A.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                BDT.A.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
             End If
 
-            If (ReplaceTag) And Trim(Explan) <> "" Then
-                iTit = GetVectorIdx(1, Explan, OldTagNm)
+            If (ReplaceTag) And Trim(MTag) <> "" Then
+                iTit = GetVectorIdx(1, MTag, OldTagNm)
                 If iTit > 0 Then
-                    Explan = NewTagNm(iTit)
-                    BDT.A.ImpRef(i) = IMP_Pack(SrcID, Explan, SrcType, BCon, VarSet, VarType)
+                    MTag = NewTagNm(iTit)
+                    BDT.A.ImpRef(i) = IMP_Pack(SrcID, MTag, MUnit, MinVal, LastVal, MasterTag)
                 Else
-                    EnhanceVector(MisTagNm, Explan)
+                    EnhanceVector(MisTagNm, MTag)
                 End If
             End If
 

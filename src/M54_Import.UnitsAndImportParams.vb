@@ -342,13 +342,13 @@ Partial Module M54_Import
         Dim k, iRet, NumVar As Integer
 
         Dim aITagNm(-1) As String
-        Dim aSrcID(-1), aType(-1), aTyp(-1) As String
-        Dim aIndex(-1), aOwner(-1) As Integer
-        Dim aOldMin(-1), aOldVal(-1), aLimit(-1) As Double
-        Dim aMUnit(-1), aBCond(-1), aVarExplan(-1), aVarSet(-1) As String
-        Dim ImpStr, VarType, VarTp, strMUnit As String
+        Dim aSrcID(-1), aVarTP(-1), aTp(-1) As String
+        Dim aRatePos(-1), aConcPos(-1) As Integer
+        Dim aMValue(-1), aRValue(-1), aEValue(-1) As Double
+        Dim aMUnit(-1), aMinVal(-1), aLastVal(-1), aMasterTag(-1) As String
+        Dim ImpStr, VarType, TheUnit, AuxType As String
 
-        iRet = RetrieveITagParams(aSrcID, aITagNm, aIndex, aOwner, aType, aTyp, aOldMin, aOldVal, aLimit, aMUnit, False, aBCond, aVarExplan, aVarSet)
+        iRet = RetrieveITagParams(aSrcID, aITagNm, aRatePos, aConcPos, aVarTP, aTp, aMValue, aRValue, aEValue, aMUnit, False, aMinVal, aLastVal, aMasterTag)
 
         ' 5 means no import tags could be read; the same code is returned when the first source ID
         ' is blank. Otherwise the function returns 0.
@@ -358,9 +358,9 @@ Partial Module M54_Import
         End If
 
         ImpStr = ""
-        VarTp = OldUnit
-        strMUnit = ""
-        VarType = GetVarType(VarTp, strMUnit)
+        TheUnit = OldUnit
+        AuxType = ""
+        VarType = GetVarType(TheUnit, AuxType)
 
         OldUnit = OldUnit.ToUpper
         NewUnit = NewUnit.ToUpper
@@ -370,15 +370,15 @@ Partial Module M54_Import
         For k = 0 To NumVar
             ' Units are compared without regard to case, and the new unit is stored upper-cased.
             If OldUnit = aMUnit(k).ToUpper Then
-                ' Owner 0 marks a variable stored under its own type; any other owner stores the
-                ' reference as component "C" of that owner.
-                Select Case aOwner(k)
+                ' ConcPos 0 marks a variable stored under its own type; any other ConcPos stores
+                ' the reference as that component "C" of the stream at RatePos.
+                Select Case aConcPos(k)
                     Case 0
-                        ImpStr = IMP_Pack(aSrcID(k), aITagNm(k), NewUnit, aBCond(k), aVarExplan(k), aVarSet(k))
-                        SetVarImpRef(aType(k), aIndex(k), 0, ImpStr)
+                        ImpStr = IMP_Pack(aSrcID(k), aITagNm(k), NewUnit, aMinVal(k), aLastVal(k), aMasterTag(k))
+                        SetVarImpRef(aVarTP(k), aRatePos(k), 0, ImpStr)
                     Case Else
-                        ImpStr = IMP_Pack(aSrcID(k), aITagNm(k), NewUnit, aBCond(k), aVarExplan(k), aVarSet(k))
-                        SetVarImpRef("C", aIndex(k), aOwner(k), ImpStr)
+                        ImpStr = IMP_Pack(aSrcID(k), aITagNm(k), NewUnit, aMinVal(k), aLastVal(k), aMasterTag(k))
+                        SetVarImpRef("C", aRatePos(k), aConcPos(k), ImpStr)
                 End Select
             End If
         Next k

@@ -700,12 +700,12 @@ Err_Renamed:
 
         Dim iRet As Integer
 
-        Dim aSrcID(-1), aMUnit(-1), aType(-1), aTyp(-1) As String
-        Dim aIndex(-1), aOwner(-1) As Integer
-        Dim aOldMin(-1), aOldVal(-1), aLimit(-1) As Double
-        Dim aBCond(-1) As String
+        Dim aSrcID(-1), aMUnit(-1), aVarTP(-1), aTp(-1) As String
+        Dim aRatePos(-1), aConcPos(-1) As Integer
+        Dim aMValue(-1), aRValue(-1), aEValue(-1) As Double
+        Dim aLastVal(-1) As String
 
-        iRet = RetrieveITagParams(aSrcID, TagNm, aIndex, aOwner, aType, aTyp, aOldMin, aOldVal, aLimit, aMUnit, False, MinVal, aBCond, MasterTag)
+        iRet = RetrieveITagParams(aSrcID, TagNm, aRatePos, aConcPos, aVarTP, aTp, aMValue, aRValue, aEValue, aMUnit, False, MinVal, aLastVal, MasterTag)
 
     End Sub
 

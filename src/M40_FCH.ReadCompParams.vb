@@ -455,11 +455,11 @@ Partial Module M40_FCH
             If BDT.EnS(i) = 0 Then
                 Dim sFlow As Double = GetVarInpValue("S", i, 0)
                 If IsNonZero(sFlow) Then
-                    Dim DryStream As Boolean, intUnitsPos As Integer, DryFraction As Double, Error0 As Boolean
+                    Dim DryStream As Boolean, H2OPos As Integer, xMoleSC As Double, CError As Boolean
                     DissolveMixtures(i, True, vaIN)
-                    WettingStream(i, True, True, intUnitsPos, DryFraction, Error0, vaIN)
+                    WettingStream(i, True, True, H2OPos, xMoleSC, CError, vaIN)
                     ' A stream whose wetting fails keeps an all-zero row.
-                    If Error0 Then Continue For
+                    If CError Then Continue For
                     Dim intBasPos As Integer = BDT.ConcBas(BDT.MS(i))
                     DryStream = (intBasPos >= 10)
                     For icomp As Integer = 1 To BDT.C.n

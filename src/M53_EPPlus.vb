@@ -1259,8 +1259,8 @@ Module M53_EPPlus
         CursorWait2Current()
         Dim c As Integer
         Dim inCols As Integer
-        Dim UpRows As Integer
         Dim UpCols As Integer
+        Dim UpRows As Integer
         Dim LastRow As Integer
         Dim ColWidth As Single
 
@@ -1298,18 +1298,18 @@ Module M53_EPPlus
                     Dim Sheet As ExcelWorksheet = package.Workbook.Worksheets.Add(vSheet(i))
                     Dim arr2D(,) As String = vaArr2D(i)
                     If IsArray(arr2D) Then
-                        ' UpRows counts the data columns (the first dimension) and is never below
+                        ' UpCols counts the data columns (the first dimension) and is never below
                         ' 3.
-                        UpRows = UBound(arr2D) + 1
-                        If UpRows <= 2 Then
-                            UpRows = 3
+                        UpCols = UBound(arr2D) + 1
+                        If UpCols <= 2 Then
+                            UpCols = 3
                         End If
-                        UpCols = UBound(arr2D, 2) + 1
-                        LastRow = UpCols + HeadLines
+                        UpRows = UBound(arr2D, 2) + 1
+                        LastRow = UpRows + HeadLines
                         '-------------------------
                         vsCol = vvCol(i)
                         vsFrm = vvFrm(i)
-                        Dim ArrExc(,) As String = GetExcelWholeArr(HeadLines, LastRow, UpRows, vsCol, vsFrm, arr2D)
+                        Dim ArrExc(,) As String = GetExcelWholeArr(HeadLines, LastRow, UpCols, vsCol, vsFrm, arr2D)
                         LastRow = UBound(ArrExc)
                         ' A leading apostrophe marks a text entry for Excel, which drops it; the
                         ' cells written here take the text without it.
@@ -1319,7 +1319,7 @@ Module M53_EPPlus
                             Next
                         Next
                         ' Set cells number format
-                        For c = 1 To GetMin(New Integer() {UpRows, UBound(vsFrm)})
+                        For c = 1 To GetMin(New Integer() {UpCols, UBound(vsFrm)})
                             vntCol = Sheet.Cells(HeadLines + 1, c)
                             vntFrm = Sheet.Cells(HeadLines + 1, c).Offset(arr2D.GetUpperBound(0), 0)
                             strRange = ConvertColNumberToLetter(c) & CStr(HeadLines + 1) & ":" &
@@ -1342,7 +1342,7 @@ Module M53_EPPlus
                         Next
                         '
                         vntCol = Sheet.Cells(1, 1)                                      ' first cell in the range
-                        vntFrm = Sheet.Cells(1, 1).Offset(LastRow - 1, UpRows - 1)      ' final cell in the range
+                        vntFrm = Sheet.Cells(1, 1).Offset(LastRow - 1, UpCols - 1)      ' final cell in the range
                         strRange = String.Format("{0}:{1}", vntCol, vntFrm)
                         ' All texts, headers included, are written first, numbers as numbers in the
                         ' columns not formatted as text ("@"). The numeric pass below then overwrites
@@ -1388,14 +1388,14 @@ Module M53_EPPlus
                         End If
                         ' Headlines - Sheet(1)
                         vntCol = Sheet.Cells(HeadLines, 1)                           ' first cell in the range
-                        ' The header row is bold and carries the AutoFilter across UpRows columns.
-                        vntFrm = Sheet.Cells(HeadLines, 1).Offset(0, UpRows - 1)    ' final cell in the range
+                        ' The header row is bold and carries the AutoFilter across UpCols columns.
+                        vntFrm = Sheet.Cells(HeadLines, 1).Offset(0, UpCols - 1)    ' final cell in the range
                         strRange = String.Format("{0}:{1}", vntCol, vntFrm)
                         Sheet.Cells(strRange).Style.Font.Bold = True        ' Set for a font bold
                         Sheet.Cells(strRange).AutoFilter = True             ' Set AutoFilter (TrueFalse)
                         ' Set automatic width for LabelNames
                         vntCol = Sheet.Cells(HeadLines + 1, 1)                          ' first cell in the range
-                        vntFrm = Sheet.Cells(HeadLines, 1).Offset(arr2D.GetUpperBound(1) + 2, UpRows - 1)      ' final cell in the range
+                        vntFrm = Sheet.Cells(HeadLines, 1).Offset(arr2D.GetUpperBound(1) + 2, UpCols - 1)      ' final cell in the range
                         strRange = String.Format("{0}:{1}", vntCol, vntFrm)
                         Sheet.Cells(strRange).AutoFitColumns()
                         Sheet.Cells(strRange).Style.WrapText = False

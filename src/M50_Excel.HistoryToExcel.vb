@@ -242,15 +242,15 @@ ErrExit:
         Dim aaFrm()() As String = Nothing, aaCol()() As String = Nothing
         Dim aaArr2D()(,) As String = Nothing
 
-        Dim vID() As String = {}, vT() As String = {}
+        Dim vQTP() As String = {}, vQID() As String = {}
         Dim Symb As String
         Dim P1, P2 As Integer
 
         Dim lpTheVar1, lpTheVar2, lpTheVar4 As Integer
 
-        GroupMembers(GroupPos, vID, vT)
+        GroupMembers(GroupPos, vQTP, vQID)
         ' The group has no members.
-        If vID(0) = "" Then Exit Sub
+        If vQTP(0) = "" Then Exit Sub
 
         SheetM = Msg(194, -1)
         SheetR = Msg(195, -1)
@@ -260,7 +260,7 @@ ErrExit:
         ExportInfo(11, EX.NmQ, EX.Ut)
 
         ' One column per member. Column 0 is not used for a member.
-        DimExcArrays(0, UBound(vID) + 1, EX)
+        DimExcArrays(0, UBound(vQTP) + 1, EX)
 
         'Sheet title
         EX.NmQ = BDT.Group.ID(HST.GrpIdx)
@@ -271,7 +271,7 @@ ErrExit:
                                      BDT.Eps.n, BDT.A.n, BDT.Exch.n})
         ' EX.ID is indexed by variable position, which can exceed the member count, so it is sized
         ' by the largest of all counts.
-        NVar = GetMax(New Integer() {NVar, UBound(vID) + 1})
+        NVar = GetMax(New Integer() {NVar, UBound(vQTP) + 1})
 
         ReDim EX.ID(NVar)
         ReDim EX.Nm(NVar)
@@ -286,27 +286,27 @@ ErrExit:
         'Initialization of array for sheets and numbers
         nSht = -1
 
-        For i2 = 0 To UBound(vID)
-            ' Any ID containing "C" takes this branch. The description holds the component name
+        For i2 = 0 To UBound(vQTP)
+            ' Any type containing "C" takes this branch. Its vQID holds the component name
             ' before "<" and the stream symbol between "<" and ">".
-            If InStr(vID(i2), "C") > 0 Then
-                'CASE: Comp  vID(i2) = <index> desc
-                Symb = GetSubstring(vT(i2), "<", ">", P1, P2)
+            If InStr(vQTP(i2), "C") > 0 Then
+                'CASE: Comp  vQTP(i2) = <index> desc
+                Symb = GetSubstring(vQID(i2), "<", ">", P1, P2)
                 lpTheVar1 = GetVarPos("S", Symb, "")
-                lpTheVar2 = GetVarPos("C", "", Left(vT(i2), P1 - 1))
+                lpTheVar2 = GetVarPos("C", "", Left(vQID(i2), P1 - 1))
                 ' Maps the component position to its output column (member index + 1).
                 EX.ID(lpTheVar2) = i2 + 1
                 ' The read uses the plain "C" type.
-                vID(i2) = "C"
+                vQTP(i2) = "C"
                 EX.UtG(i2 + 1) = GetTaskUnit("C", True)
 
-            ElseIf vID(i2) = VarTP.IMB Then
+            ElseIf vQTP(i2) = VarTP.IMB Then
                 'CASE: Mas or Mol B
-                Symb = GetSubstring(vT(i2), "<", ">", P1, P2)
+                Symb = GetSubstring(vQID(i2), "<", ">", P1, P2)
                 lpTheVar1 = GetVarPos("N", Symb, "")
                 ' The first character of the description picks set 1 or 2. A non-digit gives 0 and
                 ' is raised to 1, and "7" is lowered to 2.
-                lpTheVar2 = CInt(Val(Left(vT(i2), 1)))
+                lpTheVar2 = CInt(Val(Left(vQID(i2), 1)))
                 If lpTheVar2 < 1 Then lpTheVar2 = 1
                 If lpTheVar2 > 2 Then lpTheVar2 = 2
                 EX.ID(lpTheVar2) = i2 + 1
@@ -314,31 +314,31 @@ ErrExit:
                 ' Set 2 holds percentages.
                 If lpTheVar2 = 2 Then EX.UtG(i2 + 1) = "[%]"
             Else
-                'CASE: Others    vID(i2) = <special> desc
-                lpTheVar1 = GetVarPos(vID(i2), vT(i2), "")
+                'CASE: Others    vQTP(i2) = <special> desc
+                lpTheVar1 = GetVarPos(vQTP(i2), vQID(i2), "")
                 lpTheVar2 = 0
                 EX.ID(lpTheVar1) = i2 + 1
 
                 'TASK_ELE name
-                If InStr(vID(i2), "S") > 0 Then
-                    lpTheVar4 = GetVarPos(vID(i2), vT(i2), "")
+                If InStr(vQTP(i2), "S") > 0 Then
+                    lpTheVar4 = GetVarPos(vQTP(i2), vQID(i2), "")
                     ' The stream ID is replaced by its symbol before the unit lookup and the read
                     ' below.
-                    vID(i2) = GetStrmSymbol(lpTheVar4)
+                    vQTP(i2) = GetStrmSymbol(lpTheVar4)
                 End If
 
                 'Units:
-                EX.UtG(i2 + 1) = GetTaskUnit(vID(i2), True)
+                EX.UtG(i2 + 1) = GetTaskUnit(vQTP(i2), True)
                 'Volumen: Need more than one variable
-                If vID(i2) = "V" Then
+                If vQTP(i2) = "V" Then
                     ' Volume units depend on the member description, not on the type alone.
-                    EX.UtG(i2 + 1) = AuxUnitFromDesc2(vT(i2), "[SI]", False)
+                    EX.UtG(i2 + 1) = AuxUnitFromDesc2(vQID(i2), "[SI]", False)
                 End If
 
             End If
-            EX.Nm(i2 + 1) = vT(i2)
+            EX.Nm(i2 + 1) = vQID(i2)
 
-            ReadForExcel(InitDate, LastDate, vID(i2), lpTheVar1, lpTheVar2, HST.QLimit, EX)
+            ReadForExcel(InitDate, LastDate, vQTP(i2), lpTheVar1, lpTheVar2, HST.QLimit, EX)
 
         Next i2
 

@@ -7,14 +7,14 @@ Partial Module M50_Excel
        ByRef aaInp()(,) As String, ByRef aaOut()(,) As String, ByRef aaDif()(,) As String
   ) '20170824
     Dim a, i, j As Integer
-    Dim colNum As String = ""
+    Dim strAutoFit As String = ""
     Dim vCol As String() = {}
     Dim vColIdx As Integer() = {}
     Dim vFrm As String() = {}
-    Dim vTitTab As String() = {}
+    Dim vUnits As String() = {}
 
     'vsechny sloupecky 
-    Call YieldTabColumns(vCol, vFrm, vColIdx, vTitTab, colNum)
+    Call YieldTabColumns(vCol, vFrm, vColIdx, vUnits, strAutoFit)
 
     Dim xTxtDateEnd As String = GetAppDate(G_PeriodEnd)
     Dim xTxtTaskStart As String = "1"
@@ -43,12 +43,12 @@ Partial Module M50_Excel
           .Select() 'takhle se dela, az budou hodnoty
           With .Cells(iAS + iCorr, 2)
 
-            ' Each cell holds the column name with its title one row below, so the header uses
+            ' Each cell holds the column name with its unit one row below, so the header uses
             ' rows 10 and 11 and is underlined.
             For i = 0 To UBound(vColIdx)
               a = vColIdx(i)
               Call ZapisHodnotu(.Offset(1, i), vCol(a), vFrm(0), True)
-              Call ZapisHodnotu(.Offset(2, i), vTitTab(a), vFrm(0), True)
+              Call ZapisHodnotu(.Offset(2, i), vUnits(a), vFrm(0), True)
               .Offset(2, i).HorizontalAlignment = -4108
             Next
 
@@ -109,7 +109,7 @@ Partial Module M50_Excel
           Call RamecTabulkyExcelu(.Cells(iAS + 1, 2).Offset(0, 0), .Cells(iAS, 2).Offset(iCorr, UBound(vColIdx)))
 
           'sirky sloupecku
-          .Columns(colNum).EntireColumn.AutoFit()
+          .Columns(strAutoFit).EntireColumn.AutoFit()
 
           With .Cells(1, 2)
             .Value = GetAppCapt(True)
@@ -187,11 +187,11 @@ Partial Module M50_Excel
         End If
 
         aaIdx(x) = vColIdx
-        ' This shares vCol's array, so the loop appends the titles into vCol itself. vTitTab must
+        ' This shares vCol's array, so the loop appends the units into vCol itself. vUnits must
         ' be at least as long as vCol.
         aaCol(x) = vCol
         For i = 0 To ubTitTab
-          aaCol(x)(i) &= vbLf & vTitTab(i)
+          aaCol(x)(i) &= vbLf & vUnits(i)
         Next
         aaFrm(x) = vFrm
         ' The arrays are stored as references, not copies.

@@ -911,8 +911,8 @@ Module M53_EPPlus
         Dim strTit() As String = New String() {}
         Dim intCol() As Integer = New Integer() {}
         Dim strFrm() As String = New String() {}
-        Dim strCol() As String = New String() {}
-        YieldTabColumns(strTit, strFrm, intCol, strCol, Radky)
+        Dim strUnits() As String = New String() {}
+        YieldTabColumns(strTit, strFrm, intCol, strUnits, Radky)
         '
         Dim Konec As String = GetAppDate(G_PeriodEnd)
         Dim TypInfo As String = "1"
@@ -937,10 +937,10 @@ Module M53_EPPlus
         Dim i1 As Integer
         For i = 0 To UBound(intCol)
             i1 = intCol(i)
-            ' intCol selects and orders the columns of the source arrays. strTit and strCol are
+            ' intCol selects and orders the columns of the source arrays. strTit and strUnits are
             ' indexed by the same source column.
             ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(1, i), strTit(i1), strFrm(0), True)
-            ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(2, i), strCol(i1), strFrm(0), True)
+            ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(2, i), strUnits(i1), strFrm(0), True)
             ws.Cells(GUI + nr2, 2).Offset(2, i).Style.HorizontalAlignment = ExcelHorizontalAlignment.Center
         Next
         '  Kóty dolní čáry

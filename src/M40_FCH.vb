@@ -173,11 +173,11 @@ Partial Module M40_FCH
                 TmpC(i) = BDT.C.DtbTp(BDT.C.n)
                 TmpPos(i) = BDT.C.DtbPos(BDT.C.n)
             Next
-            Dim phSt As Boolean
+            Dim blnDissolved As Boolean
             ' BDT.C.OutV is copied before DissolveMixtureC and restored at the end. Early returns
             ' below restore it as well.
-            DissolveMixtureC(StrmPos, False, phSt)
-            If Not phSt Then CopyMatr(OutV, BDT.C.OutV)
+            DissolveMixtureC(StrmPos, False, blnDissolved)
+            If Not blnDissolved Then CopyMatr(OutV, BDT.C.OutV)
             Dim ArrMix() As Double = {}
             If Not IsMoleFractOK(StrmPos, InputVals, ToBasicSI, T, P, 0.0#, ArrMix, CError) Then
                 CopyMatr(OutV, BDT.C.OutV)

@@ -102,7 +102,7 @@ ErrorHandler:
 
 		Dim SolErrSave As Boolean
 		Dim i As Integer, j As Integer, k As Integer, FuncPos As Integer, EP As Integer, Pos1 As Integer, Pos2 As Integer
-		Dim T As Double, P As Double, X As Double, H0 As Double
+		Dim T As Double, P As Double, X As Double, S As Double
 		Dim StrmID As String = "", VarName As String = ""
 		Dim CP As Integer, NP As Integer, HSP As Integer
 		Dim vsErrID() As Object
@@ -131,15 +131,15 @@ ErrorHandler:
 					If BDT.Exch.BAL(i) <> 1 Then GoTo NextExch
 					CE.NodeID = BDT.Exch.ID(i)
 					If BDT.Exch.CS(i) = EP Then
-						Call ParamsHE(i, "CI", InputVals, FuncPos, T, P, X, H0, 0, 0)
+						Call ParamsHE(i, "CI", InputVals, FuncPos, T, P, X, S, 0, 0)
 						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
-						Call ParamsHE(i, "CO", InputVals, FuncPos, T, P, X, H0, 0, 0)
+						Call ParamsHE(i, "CO", InputVals, FuncPos, T, P, X, S, 0, 0)
 						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
 					End If
 					If BDT.Exch.HS(i) = EP Then
-						Call ParamsHE(i, "HI", InputVals, FuncPos, T, P, X, H0, 0, 0)
+						Call ParamsHE(i, "HI", InputVals, FuncPos, T, P, X, S, 0, 0)
 						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
-						Call ParamsHE(i, "HO", InputVals, FuncPos, T, P, X, H0, 0, 0)
+						Call ParamsHE(i, "HO", InputVals, FuncPos, T, P, X, S, 0, 0)
 						Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
 					End If
 NextExch: 
@@ -153,7 +153,7 @@ NextExch:
 					For j = 1 To BDT.Node.nInS(BDT.HNode.Node(i))
 						' Inlet entries are signed, so they are matched by absolute value.
 						If EP = Math.Abs(BDT.Node.InS(BDT.HNode.Node(i), j)) Then
-							Call ParamsHN(i, j, InputVals, FuncPos, T, P, X, H0, 0, 0)
+							Call ParamsHN(i, j, InputVals, FuncPos, T, P, X, S, 0, 0)
 							Call CheckPhase_Enth(EP, FuncPos, T, P, X, vntErrArr)
 						End If
 					Next j

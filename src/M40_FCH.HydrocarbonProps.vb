@@ -423,23 +423,23 @@ Partial Module M40_FCH
         GetPetroMinT = RecalcT("F", "K", -200)
     End Function
     Public Sub PropsHN(HNodePos As Integer, StrmPos As Integer, IStrmPos As Integer, ByRef MW As Double, ByRef Dens As Double, ByRef CError As Boolean)
-        Dim ModelPos As Integer, T As Double, P As Double, DensRDP As Double, AuxRDP As Double
+        Dim ModelPos As Integer, T As Double, P As Double, X As Double, S As Double
         ' Both outputs start at 1.0. Whichever one the balance basis does not compute stays 1.0.
         MW = 1.0 : Dens = 1.0 : CError = False
         If BDT.EnS(StrmPos) = 1 Then Exit Sub
         If BDT.BalBas = 0 Then Exit Sub
-        Call ParamsHN(HNodePos, IStrmPos, False, ModelPos, T, P, DensRDP, AuxRDP, 0, 0)
+        Call ParamsHN(HNodePos, IStrmPos, False, ModelPos, T, P, X, S, 0, 0)
         Select Case BDT.BalBas
             Case 1
                 MW = GetStrmMW(StrmPos, T, P, CError, False, False)
             Case 2
                 Dim StrmModelPos As Integer
-                Dim Tdum As Double, Pdum As Double, DensDum As Double
-                Call ParamsS(StrmPos, StrmModelPos, Tdum, Pdum, DensDum, False, False)
+                Dim Tdum As Double, Pdum As Double, Xdum As Double
+                Call ParamsS(StrmPos, StrmModelPos, Tdum, Pdum, Xdum, False, False)
                 ' A stream without its own model borrows one derived from the node model. T, P and
-                ' DensRDP come from the node, and the stream's own values are ignored.
+                ' X come from the node, and the stream's own values are ignored.
                 If StrmModelPos = 0 Then StrmModelPos = GetFakeModel(ModelPos)
-                Dens = GetStrmDens(StrmPos, StrmModelPos, T, P, DensRDP, Nothing, CError, False)
+                Dens = GetStrmDens(StrmPos, StrmModelPos, T, P, X, Nothing, CError, False)
         End Select
         ' Zero results are replaced by 1.0, so CError is the only failure signal.
         If IsEQZero(MW) Then MW = 1.0

@@ -315,7 +315,7 @@ Partial Module M40_FCH
 
     Public Function ChemCompoundsOnly(ByVal StrmPos As Integer, ByVal InputVals As Boolean, ByVal ToBasicSI As Boolean, ByRef xMole() As Double, ByRef CError As Boolean, Optional ByRef intMixType As Integer = 0, Optional ByRef FirstPos As Integer = 0) As Boolean
 
-        Dim intMixT As Integer, Fpos As Integer
+        Dim intCount As Integer, Fpos As Integer
 
         'Check existence of crude oils
         ChemCompoundsOnly = False
@@ -326,13 +326,13 @@ Partial Module M40_FCH
 
         ReDim xMole(bdt.c.n)
 
-        If IsCompTypePresent(StrmPos, 1, intMixT, FirstPos) Then
+        If IsCompTypePresent(StrmPos, 1, intCount, FirstPos) Then
             ' One type-1 component gives mix type 4, and one type-2 component gives 2. More than
             ' one of either gives 7. Both paths return False with CError still True.
-            intMixType = IIf(intMixT = 1, 4, 7)
+            intMixType = IIf(intCount = 1, 4, 7)
             GoTo Exit_CCO
-        ElseIf IsCompTypePresent(StrmPos, 2, intMixT, FirstPos) Then
-            intMixType = IIf(intMixT = 1, 2, 7)
+        ElseIf IsCompTypePresent(StrmPos, 2, intCount, FirstPos) Then
+            intMixType = IIf(intCount = 1, 2, 7)
             GoTo Exit_CCO
         Else
 

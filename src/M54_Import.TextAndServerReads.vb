@@ -421,7 +421,7 @@ L0:
                             ByRef blnStop As Boolean, ByRef Mess As String) As Boolean
         'returns true when data loaded and calculation done
         IsAutoRunOK = False
-        Dim SavHistRec As Boolean, iRes As Integer
+        Dim blnSuccess As Boolean, iRes As Integer
         Dim ImportOK As Boolean, ShowMenu As Boolean
         Dim strMess As String
         Dim tmpBDT As TypeBDT
@@ -504,9 +504,9 @@ L0:
                             Exit Function
                         End If
                     Case Is > 0
-                        Call RunVariant(BDT.Vari.ID, Nothing, SavHistRec)
+                        Call RunVariant(BDT.Vari.ID, Nothing, blnSuccess)
                         WorkMode.wMode = 0 : WorkMode.OMode = 0
-                        If Not SavHistRec Then
+                        If Not blnSuccess Then
                             BDT = CType(CloneObj(BDT_Prev), TypeBDT)
                             Exit Function
                         End If

@@ -795,8 +795,8 @@ ErrorHandler:
 
     Public Function GetApiEnthIGas(ByVal strDtbName As String, ByVal T As Double, ByRef ErrOut As Integer) As Double
         Const PosEqu As Integer = 2
-        Dim DoWFct, DoSpGr, DoTminEq, DoTmaxEq, DoH As Double
-        Dim DoK0, DoTcrit0, DoTb0, DoSpGr0 As Double
+        Dim DoF, DoG, DoTminEq, DoTmaxEq, DoE As Double
+        Dim DoA, DoB, DoC, DoD As Double
 
         GetApiEnthIGas = 8.0000000E+29
         If IsLEZero(T) Then
@@ -809,26 +809,26 @@ ErrorHandler:
         Dim strDtbTpName As String
         strDtbTpName = GetApiName(strDtbName)
         'read Equation coefficients
-        ErrOut = ReadTab7A1_2(PosEqu, strDtbTpName, DoK0, DoTcrit0, DoTb0, DoSpGr0, DoH, DoWFct, DoSpGr, DoTminEq, DoTmaxEq)
+        ErrOut = ReadTab7A1_2(PosEqu, strDtbTpName, DoA, DoB, DoC, DoD, DoE, DoF, DoG, DoTminEq, DoTmaxEq)
         ' A nonzero code from ReadTab7A1_2 leaves the 8.0E+29 marker as the result.
         If ErrOut Then Exit Function
         'find enthalpy
-        GetApiEnthIGas = GetApiEq7A1_1_1(DoK0, DoTcrit0, DoTb0, DoSpGr0, DoH, DoWFct, T)
+        GetApiEnthIGas = GetApiEq7A1_1_1(DoA, DoB, DoC, DoD, DoE, DoF, T)
         ' A zero DoTminEq or DoTmaxEq means no limit on that side. Outside a given limit the value
         ' is extended linearly with the slope over 1 K. For example, H(Tmin) = 100, H(Tmin + 1) =
         ' 102 and T = Tmin - 5 give 100 - 2 * 5 = 90.
         If IsNonZero(DoTminEq) Then
             If IsLTZero(T - DoTminEq) Then
-                GetApiEnthIGas = GetApiEq7A1_1_1(DoK0, DoTcrit0, DoTb0, DoSpGr0, DoH, DoWFct, DoTminEq)
-                GetApiEnthIGas -= (GetApiEq7A1_1_1(DoK0, DoTcrit0, DoTb0, DoSpGr0, DoH, _
-                    DoWFct, DoTminEq + 1.0#) - GetApiEnthIGas) * (DoTminEq - T)
+                GetApiEnthIGas = GetApiEq7A1_1_1(DoA, DoB, DoC, DoD, DoE, DoF, DoTminEq)
+                GetApiEnthIGas -= (GetApiEq7A1_1_1(DoA, DoB, DoC, DoD, DoE, _
+                    DoF, DoTminEq + 1.0#) - GetApiEnthIGas) * (DoTminEq - T)
             End If
         End If
         If IsNonZero(DoTmaxEq) Then
             If IsGTZero(T - DoTmaxEq) Then
-                GetApiEnthIGas = GetApiEq7A1_1_1(DoK0, DoTcrit0, DoTb0, DoSpGr0, DoH, DoWFct, DoTmaxEq)
-                GetApiEnthIGas = GetApiEnthIGas + (GetApiEnthIGas - GetApiEq7A1_1_1(DoK0, DoTcrit0, DoTb0, _
-                    DoSpGr0, DoH, DoWFct, DoTmaxEq - 1.0#)) * (T - DoTmaxEq)
+                GetApiEnthIGas = GetApiEq7A1_1_1(DoA, DoB, DoC, DoD, DoE, DoF, DoTmaxEq)
+                GetApiEnthIGas = GetApiEnthIGas + (GetApiEnthIGas - GetApiEq7A1_1_1(DoA, DoB, DoC, _
+                    DoD, DoE, DoF, DoTmaxEq - 1.0#)) * (T - DoTmaxEq)
             End If
         End If
 

@@ -619,11 +619,11 @@ L0:
     Return ErrNum
   End Function
 
-  Function CalcCritTempPetro(ByVal IUin As Short, ByVal OUin As Short, ByVal MeABPin As Double, ByVal SpGrIn As Double, ByRef TCMout As Double) As Integer
+  Function CalcCritTempPetro(ByVal IUin As Short, ByVal OUin As Short, ByVal VABPin As Double, ByVal SpGrIn As Double, ByRef TCMout As Double) As Integer
     On Error GoTo L0
 
     Dim ErrNum As Short = 0
-    PROC4D1_1(IUin, OUin, MeABPin, SpGrIn, TCMout, ErrNum)
+    PROC4D1_1(IUin, OUin, VABPin, SpGrIn, TCMout, ErrNum)
 L0:
     If Err.Number > 0 Then ErrNum = -Err.Number
     If ErrNum > 0 Then

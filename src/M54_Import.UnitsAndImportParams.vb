@@ -236,11 +236,11 @@ Partial Module M54_Import
                                        ByVal OldColumn As String, ByVal NewColumn As String, ByVal MisTagNm() As String) As Integer
 
         Dim DirCnt As Integer
-        Dim CurrWrk, CurrSrc As Integer
+        Dim CurrWrk, ErrCode As Integer
         Dim WrkSave As TypeWRK
         Dim SrcSave As TypeSRC
         Dim TrgSave As TypeTRG
-        Dim Result, ErrCount As Boolean
+        Dim Result, IsCurrTask As Boolean
 
         ' An empty path means the default task folder; an empty name below means every .BDT file
         ' in it.
@@ -271,14 +271,14 @@ Partial Module M54_Import
 
         If JustName = "*" Then
             ObsahDir(TaskPath, "*.BDT", aFiles, 0)
-            ErrCount = False
+            IsCurrTask = False
         Else
             ReDim aFiles(1)
             aFiles(1) = JustName
             ' When the single named task is the one already loaded, it is edited in memory:
             ' Task_Load is skipped, nothing is written to disk, and the edited state is neither
             ' reloaded nor reset afterwards.
-            ErrCount = ((UCase(TaskPath) = WRK.Path) And (UCase(JustName) = WRK.JustName))
+            IsCurrTask = ((UCase(TaskPath) = WRK.Path) And (UCase(JustName) = WRK.JustName))
         End If
 
         WRK.Path = TaskPath
@@ -294,16 +294,16 @@ Partial Module M54_Import
             CloseSources()
             CloseTargets()
 
-            If ErrCount Then
+            If IsCurrTask Then
                 Result = True
             Else
                 Result = Task_Load()
             End If
 
             If Result Then
-                CurrSrc = UpdateImportParams2(OldSrcID, NewSrcID, OldTagNm, NewTagNm, MisTagNm)
-                If CurrSrc = 0 Then
-                    If Not ErrCount Then
+                ErrCode = UpdateImportParams2(OldSrcID, NewSrcID, OldTagNm, NewTagNm, MisTagNm)
+                If ErrCode = 0 Then
+                    If Not IsCurrTask Then
                         If BDT_Save(WRK.Path + WRK.JustName + ".BDT") Then
                             ' The task's .GRT file is deleted only after the .BDT save succeeds.
                             KillFile(WRK.Path + WRK.JustName + ".GRT")
@@ -312,7 +312,7 @@ Partial Module M54_Import
                 Else
                     ' The result is set only for a nonzero code from UpdateImportParams2, so the
                     ' last failing task decides it; 0 means no task reported an error.
-                    UpdateImportParams = CurrSrc
+                    UpdateImportParams = ErrCode
                 End If
             End If
 
@@ -324,12 +324,12 @@ Partial Module M54_Import
 
         ' The loop left the last processed task in BDT; the task that was open before is reloaded,
         ' or BDT and GUI return to their initial state if none was open.
-        If WRK.JustName <> "" And Not (ErrCount) Then
+        If WRK.JustName <> "" And Not (IsCurrTask) Then
             If Not (Task_Load()) Then
                 ErrBeep()
             End If
         Else
-            If Not (ErrCount) Then
+            If Not (IsCurrTask) Then
                 BDT = CloneObj(BDT_Init)
                 GUI = CloneObj(GUI_Init)
             End If

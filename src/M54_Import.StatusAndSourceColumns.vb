@@ -202,10 +202,10 @@ Partial Module M54_Import
 
       Dim b1 As Boolean
       Dim ColType As String
-      Dim ColDotNet As String = GetColTypeSQL(src.src(IdxS), src.VTAB(IdxS), src.QCOL(IdxS))
-      If ColDotNet = "" Then Exit Function
+      Dim strSQL As String = GetColTypeSQL(src.src(IdxS), src.VTAB(IdxS), src.QCOL(IdxS))
+      If strSQL = "" Then Exit Function
 
-      ColType = RetrieveStrValue(src.Ole(IdxS), ColDotNet, False, b1)
+      ColType = RetrieveStrValue(src.Ole(IdxS), strSQL, False, b1)
       If Not b1 Then Exit Function
 
       Return (ColType = "NUMBER")

@@ -159,7 +159,7 @@ Partial Module M54_Import
       If IsLEZero(StatusMax) Then Exit Sub
 
       Dim StLevel As Double = GetMinQ()
-      Dim ImpStatus As Double
+      Dim StatusVal As Double
       Dim blnNumeric As Boolean
 
       ' If StatusMax is 1 or less, the result is "100" only when the level does not exceed it.
@@ -176,10 +176,10 @@ Partial Module M54_Import
                ExpStatus = "100"
             ElseIf StLevel < StatusMax Then
                ' Example: StatusMax 5 and StLevel 3 give 100 - (100 / 4) * 2 = 50.
-               ImpStatus = 100 - (100 / (StatusMax - 1)) * (StLevel - 1)
+               StatusVal = 100 - (100 / (StatusMax - 1)) * (StLevel - 1)
                ' Str always writes a period as decimal separator and a leading space for
                ' non-negative values, which Trim removes.
-               ExpStatus = Trim(Str(ImpStatus))
+               ExpStatus = Trim(Str(StatusVal))
             Else
                ExpStatus = ""
             End If

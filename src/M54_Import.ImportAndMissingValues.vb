@@ -152,11 +152,11 @@ Partial Module M54_Import
     Dim intTagCount As Integer
     Dim j As Integer
     Dim strS As String
-    Dim blnError, blnStrmErr, blnAnyChange, IsForceFlowNonm_ITag As Boolean
+    Dim blnError, blnSrcErr, blnAnyChange, blnRestored As Boolean
     Dim RatePos(-1), ConcPos(-1) As Integer
     Dim SrcID(-1), TagName(-1), VarTP(-1), TP(-1) As String
-    Dim MeasValue(-1), MeasError(-1), EstmValue(-1) As Double
-    Dim MUnit(-1), MinVal(-1), LastVal(-1), ImportInputs(-1), ConnImportInputs(-1) As String
+    Dim MeasValue(-1), RValue(-1), EValue(-1) As Double
+    Dim MUnit(-1), MinVal(-1), LastVal(-1), MasterTag(-1), UsedSrcID(-1) As String
     Dim TmpBDT, TmpBDT0 As TypeBDT
     
     NoImport = False
@@ -171,7 +171,7 @@ Partial Module M54_Import
     If Not (blnStop OrElse G_Stop) Then
       blnAnyChange = False
       blnError = False
-      blnStrmErr = False
+      blnSrcErr = False
       
       BDT.BalTime2 = BDT.BalTime2
       
@@ -181,12 +181,12 @@ Partial Module M54_Import
         Return False
       Else
         intTagCount = RetrieveITagParams(SrcID, TagName, RatePos, ConcPos, VarTP, TP, MeasValue,
-                                         MeasError, EstmValue, MUnit, True, MinVal, LastVal, ImportInputs)
-        ' With NoImport set, the second source test is skipped, and ConnImportInputs stays empty.
+                                         RValue, EValue, MUnit, True, MinVal, LastVal, MasterTag)
+        ' With NoImport set, the second source test is skipped, and UsedSrcID stays empty.
         If intTagCount = 5 Then
           NoImport = True
         Else
-          If Not IsImportTest2OK(FromIdx, intTagCount, SrcID, ConnImportInputs, Mess) Then
+          If Not IsImportTest2OK(FromIdx, intTagCount, SrcID, UsedSrcID, Mess) Then
             BDT = CType(CloneObj(TmpBDT), TypeBDT)
             Return False
           End If
@@ -215,15 +215,15 @@ Partial Module M54_Import
         ' Under G_NoCalc one available source is enough; otherwise every source must be available.
         If FromIdx = 0 Then
           If Not G_NoCalc Then
-            blnStrmErr = Not AreSourcesAvailable(ConnImportInputs, BDT.BalTime2)
+            blnSrcErr = Not AreSourcesAvailable(UsedSrcID, BDT.BalTime2)
           Else
-            blnStrmErr = Not IsAnySourceAvailable(ConnImportInputs, BDT.BalTime2)
+            blnSrcErr = Not IsAnySourceAvailable(UsedSrcID, BDT.BalTime2)
           End If
         Else
-          blnStrmErr = Not IsHistOpen()
+          blnSrcErr = Not IsHistOpen()
         End If
         CursorDefault2Current()
-        If blnStrmErr Then
+        If blnSrcErr Then
           AppendToFile(RF.LOG, Msg(235, -1) & " -> " & Msg(1507, -1))
           BDT = CType(CloneObj(TmpBDT), TypeBDT)
           Return False
@@ -238,20 +238,20 @@ Partial Module M54_Import
         ' listed variables from it. Missing-only imports use BalTime1, not BalTime2.
         If MissingOnly Then
           PruneVariables(Grid2D, SrcID, TagName, RatePos, ConcPos, VarTP, TP,
-                         MeasValue, EstmValue, MUnit, MinVal, LastVal)
+                         MeasValue, EValue, MUnit, MinVal, LastVal)
           ImportTime = BDT.BalTime1
         End If
         
         RunImport(FromIdx, ImportTime, SrcID, TagName, RatePos, ConcPos, VarTP, TP,
-                  MeasValue, EstmValue, MUnit, MinVal, LastVal, blnStop, blnAnyChange, blnStrmErr, blnError, Frm)
-        RunImport2(FromIdx, SrcID, TagName, RatePos, ConcPos, VarTP, TP, MinVal, ImportInputs,
+                  MeasValue, EValue, MUnit, MinVal, LastVal, blnStop, blnAnyChange, blnSrcErr, blnError, Frm)
+        RunImport2(FromIdx, SrcID, TagName, RatePos, ConcPos, VarTP, TP, MinVal, MasterTag,
                    MeasValue)
         
-        RestoreNonmeasured(True, IsForceFlowNonm_ITag, Nothing)
+        RestoreNonmeasured(True, blnRestored, Nothing)
         CursorDefault2Current()
         APP_DoEvents()
         If Not (blnStop OrElse G_Stop) Then
-          If blnStrmErr Then
+          If blnSrcErr Then
             AppendToFile(RF.LOG, "", Msg(1507, -1))
             BDT = CType(CloneObj(TmpBDT), TypeBDT)
             Return False

@@ -454,7 +454,7 @@ Partial Module M54_Import
     Dim ImpMinVal As String = ""
     Dim ImpUnits As String = ""
     Dim ImpValue As Double
-    Dim ConnImportInputs, ImportInputs As String()
+    Dim ImpSrcID, ImpTagNm As String()
     Dim ImpPos, ImpSubPos As Int32()
     Dim ImpVarTP, ImpValTp As String()
     Dim ImpMValue, ImpMError As Double()
@@ -472,11 +472,11 @@ Partial Module M54_Import
     TmpCompPos = CompPos
     SubstVal = True
 
-    ReDim ConnImportInputs(0), ImportInputs(0), ImpPos(0), ImpSubPos(0), ImpVarTP(0), ImpValTp(0),
+    ReDim ImpSrcID(0), ImpTagNm(0), ImpPos(0), ImpSubPos(0), ImpVarTP(0), ImpValTp(0),
           ImpMValue(0), ImpMError(0), ImpTime0(0), MinValList(0), ImpUnitList(0)
 
-    ConnImportInputs(0) = ""
-    ImportInputs(0) = ""
+    ImpSrcID(0) = ""
+    ImpTagNm(0) = ""
     ImpVarTP(0) = ""
     ImpValTp(0) = ""
     ImpTime0(0) = ImpTime
@@ -493,7 +493,7 @@ Partial Module M54_Import
 
     APP_DoEvents()
 
-    RunImport1(2, ImpTime, ConnImportInputs(0), ImportInputs(0), ImpPos(0), ImpSubPos(0),
+    RunImport1(2, ImpTime, ImpSrcID(0), ImpTagNm(0), ImpPos(0), ImpSubPos(0),
                ImpVarTP(0), ImpValTp(0), ImpMValue(0), ImpMError(0), ImpUnits, MinValList(0), ImpUnitList(0), False,
                Changed, SrcError, TagError, "", 0.0)
     APP_DoEvents()

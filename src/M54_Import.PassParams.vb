@@ -245,7 +245,7 @@ Err_:
     Public Function PassTagParams(ByVal SrcID() As String, ByVal TagNm() As String, ByVal MValue() As Double, ByVal ToTaskUnits As Boolean) As Integer
         'used for Excel imports
         On Error GoTo Err_
-        Dim JmpStr As String = "", VarName As String = "", MUnit As String = ""
+        Dim strSrc As String = "", VarName As String = "", MUnit As String = ""
         Dim ksd As Integer, ksc As Integer, kst As Integer, ksp As Integer, ksx As Integer
         Dim ksv As Integer, kseps As Integer
         Dim i As Integer
@@ -272,13 +272,13 @@ Err_:
         ' when AreCompsBalanced, then T, P, X, EPS and V items. Only items whose AnalImpRef name
         ' is nonblank take a row, so SrcID, TagNm and MValue must be built in this same order.
         For ksd = 1 To BDT.Strm.n
-            AnalImpRef("S", ksd, 0, JmpStr, VarName, MUnit, "", "", "")
+            AnalImpRef("S", ksd, 0, strSrc, VarName, MUnit, "", "", "")
             If Trim(VarName) <> "" Then
                 ud = ud + 1
                 G_Import2D(ud, 3) = MUnit
                 If SrcID(ud) <> "" And TagNm(ud) <> "" Then
                     'pick or hand input
-                    If Not TagsMatched(JmpStr, SrcID(ud), VarName, TagNm(ud)) Then
+                    If Not TagsMatched(strSrc, SrcID(ud), VarName, TagNm(ud)) Then
                         G_Import2D(ud, 4) = VarName & " ???"
                         ' Returns 6 at the first mismatch. Values for earlier rows are already
                         ' stored in BDT, and this row's status column names the expected item.
@@ -309,12 +309,12 @@ Err_:
             End If
             If AreCompsBalanced(ksd) Then
                 For ksc = 1 To BDT.C.n
-                    AnalImpRef("C", ksd, ksc, JmpStr, VarName, MUnit, "", "", "")
+                    AnalImpRef("C", ksd, ksc, strSrc, VarName, MUnit, "", "", "")
                     If Trim(VarName) <> "" Then
                         ud = ud + 1
                         G_Import2D(ud, 3) = MUnit
                         If SrcID(ud) <> "" And TagNm(ud) <> "" Then
-                            If Not TagsMatched(JmpStr, SrcID(ud), VarName, TagNm(ud)) Then
+                            If Not TagsMatched(strSrc, SrcID(ud), VarName, TagNm(ud)) Then
                                 G_Import2D(ud, 4) = VarName & " ???"
                                 PassTagParams = 6 : Exit Function
                             End If
@@ -340,12 +340,12 @@ Err_:
             End If
         Next ksd
         For kst = 1 To BDT.T.n
-            AnalImpRef("T", kst, 0, JmpStr, VarName, MUnit, "", "", "")
+            AnalImpRef("T", kst, 0, strSrc, VarName, MUnit, "", "", "")
             If Trim(VarName) <> "" Then
                 ud = ud + 1
                 G_Import2D(ud, 3) = MUnit
                 If SrcID(ud) <> "" And TagNm(ud) <> "" Then
-                    If Not TagsMatched(JmpStr, SrcID(ud), VarName, TagNm(ud)) Then
+                    If Not TagsMatched(strSrc, SrcID(ud), VarName, TagNm(ud)) Then
                         G_Import2D(ud, 4) = VarName & " ???"
                         PassTagParams = 6 : Exit Function
                     End If
@@ -369,12 +369,12 @@ Err_:
             End If
         Next kst
         For ksp = 1 To BDT.P.n
-            AnalImpRef("P", ksp, 0, JmpStr, VarName, MUnit, "", "", "")
+            AnalImpRef("P", ksp, 0, strSrc, VarName, MUnit, "", "", "")
             If Trim(VarName) <> "" Then
                 ud = ud + 1
                 G_Import2D(ud, 3) = MUnit
                 If SrcID(ud) <> "" And TagNm(ud) <> "" Then
-                    If Not TagsMatched(JmpStr, SrcID(ud), VarName, TagNm(ud)) Then
+                    If Not TagsMatched(strSrc, SrcID(ud), VarName, TagNm(ud)) Then
                         G_Import2D(ud, 4) = VarName & " ???"
                         PassTagParams = 6 : Exit Function
                     End If
@@ -398,12 +398,12 @@ Err_:
             End If
         Next ksp
         For ksx = 1 To BDT.X.n
-            AnalImpRef("X", ksx, 0, JmpStr, VarName, MUnit, "", "", "")
+            AnalImpRef("X", ksx, 0, strSrc, VarName, MUnit, "", "", "")
             If Trim(VarName) <> "" Then
                 ud = ud + 1
                 G_Import2D(ud, 3) = MUnit
                 If SrcID(ud) <> "" And TagNm(ud) <> "" Then
-                    If Not TagsMatched(JmpStr, SrcID(ud), VarName, TagNm(ud)) Then
+                    If Not TagsMatched(strSrc, SrcID(ud), VarName, TagNm(ud)) Then
                         G_Import2D(ud, 4) = VarName & " ???"
                         PassTagParams = 6 : Exit Function
                     End If
@@ -427,12 +427,12 @@ Err_:
             End If
         Next ksx
         For kseps = 1 To BDT.Eps.n
-            AnalImpRef("EPS", kseps, 0, JmpStr, VarName, MUnit, "", "", "")
+            AnalImpRef("EPS", kseps, 0, strSrc, VarName, MUnit, "", "", "")
             If Trim(VarName) <> "" Then
                 ud = ud + 1
                 G_Import2D(ud, 3) = MUnit
                 If SrcID(ud) <> "" And TagNm(ud) <> "" Then
-                    If Not TagsMatched(JmpStr, SrcID(ud), VarName, TagNm(ud)) Then
+                    If Not TagsMatched(strSrc, SrcID(ud), VarName, TagNm(ud)) Then
                         G_Import2D(ud, 4) = VarName & " ???"
                         PassTagParams = 6 : Exit Function
                     End If
@@ -456,12 +456,12 @@ Err_:
             End If
         Next kseps
         For ksv = 1 To BDT.A.n
-            AnalImpRef("V", ksv, 0, JmpStr, VarName, MUnit, "", "", "")
+            AnalImpRef("V", ksv, 0, strSrc, VarName, MUnit, "", "", "")
             If Trim(VarName) <> "" Then
                 ud = ud + 1
                 G_Import2D(ud, 3) = MUnit
                 If SrcID(ud) <> "" And TagNm(ud) <> "" Then
-                    If Not TagsMatched(JmpStr, SrcID(ud), VarName, TagNm(ud)) Then
+                    If Not TagsMatched(strSrc, SrcID(ud), VarName, TagNm(ud)) Then
                         G_Import2D(ud, 4) = VarName & " ???"
                         PassTagParams = 6 : Exit Function
                     End If

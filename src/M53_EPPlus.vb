@@ -2009,14 +2009,14 @@ Module M53_EPPlus
         ReDim RFR(0)
         ' RFR(0) never holds a reference. An upper bound of 0 later means that none were stored.
         Count_R = 0
-        Dim LastR As Integer = ws.Dimension.Start.Row
+        Dim rowStart As Integer = ws.Dimension.Start.Row
         ' The scan covers at least 200 rows and 50 columns, even when the used range is smaller.
-        Dim LastRow As Integer = Math.Max(200, ws.Dimension.End.Row)
-        Dim LastCol As Integer = ws.Dimension.Start.Column
-        Dim LastCol1 As Integer = Math.Max(50, ws.Dimension.End.Column)
+        Dim rowEnd As Integer = Math.Max(200, ws.Dimension.End.Row)
+        Dim colStart As Integer = ws.Dimension.Start.Column
+        Dim colEnd As Integer = Math.Max(50, ws.Dimension.End.Column)
         '
-        For row As Integer = LastR To LastRow
-            For col As Integer = LastCol To LastCol1
+        For row As Integer = rowStart To rowEnd
+            For col As Integer = colStart To colEnd
                 Dim cell As ExcelRange = ws.Cells(row, col)
                 If cell.Value Is Nothing Then Continue For
 

@@ -931,7 +931,7 @@ Module M53_EPPlus
         Dim Forma As String = PrunedText(Msg(2232, -1), "&") & ": " & Msg(51, -1) & " " & strSheetName & " " & ObsahMakrouzlu
         ' Popis zdroje dat v záhlaví
         Dim Tisk As Boolean = True
-        Dim GUI As Integer = 9  ' Řádek, začátek popisu
+        Dim iAS As Integer = 9  ' Řádek, začátek popisu
         Dim sngXX As Integer = 4
         Dim nr2 As Integer = 0
         Dim i1 As Integer
@@ -939,24 +939,24 @@ Module M53_EPPlus
             i1 = intCol(i)
             ' intCol selects and orders the columns of the source arrays. strTit and strUnits are
             ' indexed by the same source column.
-            ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(1, i), strTit(i1), strFrm(0), True)
-            ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(2, i), strUnits(i1), strFrm(0), True)
-            ws.Cells(GUI + nr2, 2).Offset(2, i).Style.HorizontalAlignment = ExcelHorizontalAlignment.Center
+            ZapisHodnotu(ws, ws.Cells(iAS + nr2, 2).Offset(1, i), strTit(i1), strFrm(0), True)
+            ZapisHodnotu(ws, ws.Cells(iAS + nr2, 2).Offset(2, i), strUnits(i1), strFrm(0), True)
+            ws.Cells(iAS + nr2, 2).Offset(2, i).Style.HorizontalAlignment = ExcelHorizontalAlignment.Center
         Next
         '  Kóty dolní čáry
-        Dim r1 As Object = ws.Cells(GUI + nr2, 2).Offset(0, 0)
-        Dim r2 As Object = ws.Cells(GUI + nr2, 2).Offset(0, UBound(intCol))
+        Dim r1 As Object = ws.Cells(iAS + nr2, 2).Offset(0, 0)
+        Dim r2 As Object = ws.Cells(iAS + nr2, 2).Offset(0, UBound(intCol))
         ' Bottom lines go under row 9 and under the column label row.
         Call DolniCara(ws, r1, r2, True)
-        r1 = ws.Cells(GUI + nr2, 2).Offset(2, 0)
-        r2 = ws.Cells(GUI + nr2, 2).Offset(2, UBound(intCol))
+        r1 = ws.Cells(iAS + nr2, 2).Offset(2, 0)
+        r2 = ws.Cells(iAS + nr2, 2).Offset(2, UBound(intCol))
         Call DolniCara(ws, r1, r2, True)
         '------------- network input
         nr2 = nr2 + 3
         For i = 0 To UBound(intCol)
             i1 = intCol(i)
             For r = 1 To UBound(aInp)
-                ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(r, i), aInp(r, i1), strFrm(i1), False)
+                ZapisHodnotu(ws, ws.Cells(iAS + nr2, 2).Offset(r, i), aInp(r, i1), strFrm(i1), False)
             Next
         Next
         ' Data rows of a group take offsets 1 to UBound, followed by one blank row before the bold
@@ -965,35 +965,35 @@ Module M53_EPPlus
         nr2 = nr2 + UBound(aInp) + 1 + 1
         For i = 0 To UBound(intCol)
             i1 = intCol(i)
-            ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(0, i), aInp(0, i1), strFrm(i1), True)
+            ZapisHodnotu(ws, ws.Cells(iAS + nr2, 2).Offset(0, i), aInp(0, i1), strFrm(i1), True)
         Next
-        Call DolniCara(ws, ws.Cells(GUI + nr2, 2).Offset(0, 0), ws.Cells(GUI + nr2, 2).Offset(0, UBound(intCol)), False)
+        Call DolniCara(ws, ws.Cells(iAS + nr2, 2).Offset(0, 0), ws.Cells(iAS + nr2, 2).Offset(0, UBound(intCol)), False)
         ' ------------- network output
         nr2 = nr2 + 1
         For i = 0 To UBound(intCol)
             i1 = intCol(i)
             For r = 1 To UBound(aOut)
-                ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(r, i), aOut(r, i1), strFrm(i1), False)
+                ZapisHodnotu(ws, ws.Cells(iAS + nr2, 2).Offset(r, i), aOut(r, i1), strFrm(i1), False)
             Next
         Next
         nr2 = nr2 + UBound(aOut) + 1 + 1
         For i = 0 To UBound(intCol)
             i1 = intCol(i)
-            ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(0, i), aOut(0, i1), strFrm(i1), True)
+            ZapisHodnotu(ws, ws.Cells(iAS + nr2, 2).Offset(0, i), aOut(0, i1), strFrm(i1), True)
         Next
-        Call DolniCara(ws, ws.Cells(GUI + nr2, 2).Offset(0, 0), ws.Cells(GUI + nr2, 2).Offset(0, UBound(intCol)), False)
+        Call DolniCara(ws, ws.Cells(iAS + nr2, 2).Offset(0, 0), ws.Cells(iAS + nr2, 2).Offset(0, UBound(intCol)), False)
         ' ------------- differences
         nr2 = nr2 + 2
         For i = 0 To UBound(intCol)
             i1 = intCol(i)
-            ZapisHodnotu(ws, ws.Cells(GUI + nr2, 2).Offset(0, i), aDif(0, i1), strFrm(i1), True)
+            ZapisHodnotu(ws, ws.Cells(iAS + nr2, 2).Offset(0, i), aDif(0, i1), strFrm(i1), True)
         Next
-        Call DolniCara(ws, ws.Cells(GUI + nr2, 2).Offset(0, 0), ws.Cells(GUI + nr2, 2).Offset(0, UBound(intCol)), False)
+        Call DolniCara(ws, ws.Cells(iAS + nr2, 2).Offset(0, 0), ws.Cells(iAS + nr2, 2).Offset(0, UBound(intCol)), False)
         ' -------------------------------------------------------------------------------------
-        Call LevaCara(ws, ws.Cells(GUI + 0, 2).Offset(1, 0), ws.Cells(GUI + nr2, 2).Offset(0, 0), False)
+        Call LevaCara(ws, ws.Cells(iAS + 0, 2).Offset(1, 0), ws.Cells(iAS + nr2, 2).Offset(0, 0), False)
         ' Inner vertical lines go on the left of every second column, starting at column C.
         For i = 1 To UBound(intCol) - 1
-            Call LevaCara(ws, ws.Cells(GUI + 0, 2).Offset(1, 2 * i - 1), ws.Cells(GUI + nr2, 2).Offset(0, 2 * i - 1), False)
+            Call LevaCara(ws, ws.Cells(iAS + 0, 2).Offset(1, 2 * i - 1), ws.Cells(iAS + nr2, 2).Offset(0, 2 * i - 1), False)
         Next
         ws.Cells(Radky).AutoFitColumns()
         With ws.Cells(1, 2)

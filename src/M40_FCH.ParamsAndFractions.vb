@@ -149,7 +149,7 @@ Partial Module M40_FCH
 		' ******************************************************************************
 		' Purpose:  Identify parameters for Exchanger Stream
 		' ******************************************************************************
-		Dim blnNewX As Boolean
+		Dim CError As Boolean
 		Dim dblTC#, dblPC#
 
 		S = - 1
@@ -165,7 +165,7 @@ Partial Module M40_FCH
 		If WetnPos = 0 Then Exit Sub
 		If FuncPos <> - 3 Then Exit Sub
 
-		blnNewX = False
+		CError = False
 		If EntroPos = 0 Then
 			EntroPos = GetVectorIdx(1, "[X<" & WetnPos & ">]", BDT.X.ID)
 			Select Case strTP
@@ -189,8 +189,8 @@ Partial Module M40_FCH
 
 		' *** Instate new entropy value into unknowns
 		If IsLEZero(S) And EntroPos > BDT.X.n Then
-			S = GetEntroWaterX(- 3, T, P, X, blnNewX)
-			If blnNewX = False Then
+			S = GetEntroWaterX(- 3, T, P, X, CError)
+			If CError = False Then
 				If InputVals Then
 					BDT.X.InV(EntroPos) = S
 				Else

@@ -509,12 +509,12 @@ RetPos:
             For CompPos = 1 To BDT.C.n
                 RMoleCoef = GetRCoef(ReacPos, CompPos, False)
                 RMasCoef = RMoleCoef
-                Dim Xsk = GetFHeatH2O(CompPos, HV)
+                Dim FHeat = GetFHeatH2O(CompPos, HV)
                 ' The mass basis divides each coefficient by its MW, so every component needs a
                 ' nonzero MW. For example, coefficient -1, FHeat -241800 and MW 18 give +13433 on
                 ' mass basis and +241800 on mole basis.
-                FHeatMasBase = FHeatMasBase + Xsk * (RMasCoef / BDT.C.MW(CompPos))
-                FHeatMoleBase = FHeatMoleBase + Xsk * RMoleCoef
+                FHeatMasBase = FHeatMasBase + FHeat * (RMasCoef / BDT.C.MW(CompPos))
+                FHeatMoleBase = FHeatMoleBase + FHeat * RMoleCoef
             Next
         End If
 

@@ -18,7 +18,7 @@ Partial Module M54_Import
         Dim FileERR As String
         Dim n As Integer
         Dim List() As String
-        Dim CRT0 As String
+        Dim BaseNm As String
         Dim POS As Integer
         Dim LEN0 As Integer
         Dim SrcNameVector() As String
@@ -67,8 +67,8 @@ Partial Module M54_Import
         ' The log goes beside the mapping file, with the same base name and .ERR extension.
         FileERR = SlashAddition(Path.GetDirectoryName(FileID))
         If Not FileERR.EndsWith("\") Then FileERR = FileERR & "\"
-        CRT0 = Path.GetFileNameWithoutExtension(FileID)
-        FileERR = FileERR & CRT0 & ".ERR"
+        BaseNm = Path.GetFileNameWithoutExtension(FileID)
+        FileERR = FileERR & BaseNm & ".ERR"
 
         ' A non-empty previous log is backed up before deletion, so each run starts with a fresh
         ' log.

@@ -420,15 +420,15 @@ Partial Module M54_Import
     ''' Each message is one line. The first call creates the file, and later calls append.
     ''' </summary>
     Public Sub AddPumpingError(FileERR As String, ErrMess As String)
-        Dim CRT0 As String()
+        Dim TheLine As String()
 
-        ReDim CRT0(0)
-        CRT0(0) = ErrMess
+        ReDim TheLine(0)
+        TheLine(0) = ErrMess
 
         If FilePresent(FileERR) Then
-            AppendToFile(FileERR, CRT0(0))
+            AppendToFile(FileERR, TheLine(0))
         Else
-            FileWriting(FileERR, CRT0)
+            FileWriting(FileERR, TheLine)
         End If
     End Sub
 

@@ -151,11 +151,11 @@ Partial Public Class frmGUI
 
     Public Sub PointerNode(ByVal X As Single, ByVal Y As Single)
 
-        Dim NodeHit, StrmHit, InsideHit As Boolean
+        Dim NodeHit, StrmHit, StripHit As Boolean
         Dim FX, FY As Single
 
         If Not WorkMode.wMode = 2 Then Exit Sub
-        NodeHit = IsNodeHit(X, Y, L_SrcNode, InsideHit, FX, FY)
+        NodeHit = IsNodeHit(X, Y, L_SrcNode, StripHit, FX, FY)
         Select Case WorkMode.OMode
             Case 100
                 StrmHit = IsStrmHit(X, Y, 0)
@@ -178,7 +178,7 @@ Partial Public Class frmGUI
 
     Public Sub PointerStrm(ByVal X As Single, ByVal Y As Single)
 
-        Dim NodeOK, InsideHit As Boolean
+        Dim NodeOK, StripHit As Boolean
         Dim SP As Integer
         Dim XP, YP As Single
         Dim StrmHit As Boolean
@@ -216,20 +216,20 @@ Partial Public Class frmGUI
 
             End Select
         Else
-            NodeOK = IsNodeHit(X, Y, L_SrcNode, InsideHit, XP, YP)
+            NodeOK = IsNodeHit(X, Y, L_SrcNode, StripHit, XP, YP)
             Select Case WorkMode.OMode
 
                 Case 100 To 99 + CFG.FractMax
-                    If NodeOK And Not InsideHit Then CursorDefault2Current() Else CursorCross2Current()
+                    If NodeOK And Not StripHit Then CursorDefault2Current() Else CursorCross2Current()
 
                 Case 300
                     ' The second If sits inside the Else. With no active stream the cursor is
                     ' always the default; otherwise it is the default over a node edge and a cross
                     ' elsewhere.
-                    If L_ActStrm = 0 Then CursorDefault2Current() Else If NodeOK And Not InsideHit Then CursorDefault2Current() Else CursorCross2Current()
+                    If L_ActStrm = 0 Then CursorDefault2Current() Else If NodeOK And Not StripHit Then CursorDefault2Current() Else CursorCross2Current()
 
                 Case 400 To 399 + CFG.FractMax
-                    If NodeOK And Not InsideHit Then CursorDefault2Current() Else CursorCross2Current()
+                    If NodeOK And Not StripHit Then CursorDefault2Current() Else CursorCross2Current()
 
                 Case 700
                     CursorDefault2Current()
@@ -252,9 +252,9 @@ Partial Public Class frmGUI
             End Select
 
         End If
-        ' InsideHit is set only in the branch that missed every stream, so a stream hit always
+        ' StripHit is set only in the branch that missed every stream, so a stream hit always
         ' ends in a Refresh.
-        If InsideHit Then
+        If StripHit Then
             ' The stream handle is drawn only when the cases above chose the cross cursor.
             If System.Windows.Forms.Cursor.Current = Cursors.Cross Then
                 DrawStrmHandle(XP, YP, L_SrcNode, True)

@@ -480,7 +480,6 @@ RetPos:
     'DEPARTMENTS -1 +0 -1 =Reactants only =Products only =reactants & products
     '
     'Gets reaction delta Enthalpy in CalorBase
-    'CC#58
     Public Function GetRHeat(ByVal RNodePos As Integer, ByVal NReacPos As Integer, ByRef CError As Boolean) As Double
         CError = False : If RNodePos = 0 OrElse NReacPos = 0 Then Return 0.0
         ' CError stays True until a BalBas case below matches, so a basis other than 0 or 1
@@ -536,7 +535,6 @@ RetPos:
         ' A positive HeatA index replaces the stored reaction heat with BDT.A.OutV at that
         ' position.
         GetRHeat2 = BDT.Reac.Heat(ReacPos)
-        'CC#101
         RxPos = BDT.Reac.HeatA(ReacPos)
         If RxPos > 0 Then GetRHeat2 = BDT.A.OutV(RxPos)
     End Function
@@ -599,10 +597,8 @@ RetPos:
     Public Function GetFHeatH2O(ByVal CompPos As Integer, Optional ByRef HV As Double = Nothing) As Double
         Dim SteamPos As Integer
 
-        'CC#58
         GetFHeatH2O = BDT.C.FHeat(CompPos)
 
-        'CC#110
         SteamPos = 0
         ' SteamPos is 0, so this branch runs only for CompPos 0. The steam heat is kept in cu and
         ' is read from the table again only while cu is zero.
@@ -708,7 +704,7 @@ RetPos:
                     Count = Count + 1
                     If LookForCompCounter(.DtbID(ii), .DtbTp(ii)) = 0 Then ErrBeep()
 
-                    'CC#83E loosely transferring
+                    'loosely transferring
                     Select Case .DtbTp(ii)
                         Case Is < 0
                             If IsGTZero(xMole(ii) - ComMole) Then ComMole = xMole(ii) : MixPos = ii

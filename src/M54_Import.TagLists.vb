@@ -159,7 +159,7 @@ Partial Module M54_Import
             Case SourceTP.LIMSServer
                 LIMSServerTagArray(Idx, ImpTag(Idx).XTAG)
             Case SourceTP.OPHServer
-                OPHServerTagArray(Idx, ImpTag(Idx).XTAG) '#0012
+                OPHServerTagArray(Idx, ImpTag(Idx).XTAG)
             Case SourceTP.MySQLServer
                 ReadArray(src.Ole(Idx), strSQL, ImpTag(Idx).XTAG, True)
         End Select

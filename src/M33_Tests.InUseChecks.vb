@@ -349,14 +349,14 @@ Partial Module M33_Tests
         Dim sq As String
         Dim SrcID() As String = {}
         Dim TagNm() As String = {}
-        Dim stgPos() As Integer = {}
-        Dim sitPos() As Integer = {}
-        Dim stgTP() As String = {}
-        Dim sitTP() As String = {}
+        Dim RatePos() As Integer = {}
+        Dim ConcPos() As Integer = {}
+        Dim VarTP() As String = {}
+        Dim Tp() As String = {}
         Dim MUnit() As String = {}
         Dim MinVal() As String = {}
         Dim LastVal() As String = {}
-        Dim Par() As String = {}
+        Dim MasterTag() As String = {}
         Dim MValue() As Double = {}
         Dim RValue() As Double = {}
         Dim EValue() As Double = {}
@@ -365,14 +365,14 @@ Partial Module M33_Tests
         '§ Count the ID tags in the given formula & normalize
         '
         Mess = ""
-        Tg = RetrieveITagParams(SrcID, TagNm, stgPos, sitPos, stgTP, sitTP,
+        Tg = RetrieveITagParams(SrcID, TagNm, RatePos, ConcPos, VarTP, Tp,
                                 MValue, RValue, EValue, MUnit, False,
-                                MinVal, LastVal, Par)
-        ' stgTP and stgPos must be filled in step with Par, since the same index i is used for all
+                                MinVal, LastVal, MasterTag)
+        ' VarTP and RatePos must be filled in step with MasterTag, since the same index i is used for all
         ' three.
-        For i = 0 To UBound(Par)
+        For i = 0 To UBound(MasterTag)
             'normalization of the refences
-            sq = Trim(Par(i) & "")       'fully normalized formula
+            sq = Trim(MasterTag(i) & "")       'fully normalized formula
             sq = ConvertReferences(sq, True)
             'empty
             If sq = "" Then Continue For
@@ -381,7 +381,7 @@ Partial Module M33_Tests
                 'see error 2128
                 If ShowInfo Then
                     Mess = Msg(2128, -1) & ": "
-                    Mess = Mess + GetVarTypeDesc(stgTP(i), stgPos(i))
+                    Mess = Mess + GetVarTypeDesc(VarTP(i), RatePos(i))
                     Mess = Mess & vbCrLf & Msg(422, -1)
                     ShowError(Mess, GetVarTypeDesc(strVarTP, VarPos) & ":")
                     ' With ShowInfo, the first hit is shown and returned at once, and Mess keeps
@@ -389,11 +389,11 @@ Partial Module M33_Tests
                     Return True
                 Else
                     'no ShowError, only collect the descriptions
-                    Dim szDesc As String = GetVarDesc(stgTP(i), stgPos(i), 0)
-                    If szDesc = "" Then szDesc = "(" & stgTP(i) & ")"
+                    Dim szDesc As String = GetVarDesc(VarTP(i), RatePos(i), 0)
+                    If szDesc = "" Then szDesc = "(" & VarTP(i) & ")"
                     ' Without ShowInfo, every hit adds two fields, each led by ";". For example,
                     ' two hits give ";TypeA;DescA;TypeB;DescB".
-                    Mess = Mess & ";" & GetVarTypeDesc(stgTP(i), stgPos(i))
+                    Mess = Mess & ";" & GetVarTypeDesc(VarTP(i), RatePos(i))
                     Mess = Mess & ";" & szDesc
 
                 End If

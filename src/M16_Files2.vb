@@ -578,16 +578,16 @@ Path_004:
         ' Copies reconciled outputs into the inputs of non-measured values, or of every type when
         ' TypesMNF is set. Each accepted value is appended to Prev2D before InV is overwritten.
         ' Values failing IsProperValue go to Improper2D and keep their input.
-        Dim IdxS As Integer, IdxC As Integer, VarTP As String, TpS As String, strErr2 As String
+        Dim IdxS As Integer, IdxC As Integer, Tp As String, TpS As String, strErr2 As String
         Dim Success As Boolean, Prev2D(-1, -1) As String, UXX(-1, -1) As String, IdxX As Integer, IdxY As Integer, ArrUX(,) As String
         Dim isProper As Boolean
 
-        strErr2 = "" : VarTP = "" : TpS = ""
+        strErr2 = "" : Tp = "" : TpS = ""
         If BDT.Solved = False Then Return
         For IdxS = 1 To BDT.Strm.n
-            Success = IsValueObservable("S", IdxS, 0, VarTP, TpS)
+            Success = IsValueObservable("S", IdxS, 0, Tp, TpS)
             If Success = False Then
-            ElseIf VarTP = ValTP.N Or TypesMNF = True Then
+            ElseIf Tp = ValTP.N Or TypesMNF = True Then
                 ' Streams use another test: the output is taken unless the type starts with
                 ' ValTP.N and the output is zero. Such flows are only reported.
                 If Left(BDT.Strm.Tp(IdxS), 1) <> ValTP.N Or IsNonZero(BDT.Strm.OutV(IdxS)) Then
@@ -601,9 +601,9 @@ Path_004:
             ' Components are handled only for streams whose components are balanced.
             If AreCompsBalanced(IdxS) Then
                 For IdxC = 1 To BDT.C.n
-                    Success = IsValueObservable("C", IdxS, IdxC, VarTP, TpS)
+                    Success = IsValueObservable("C", IdxS, IdxC, Tp, TpS)
                     If Success = False Then Continue For
-                    If VarTP = ValTP.N Or TypesMNF = True Then
+                    If Tp = ValTP.N Or TypesMNF = True Then
                         isProper = IsProperValue("C", BDT.C.Tp(IdxS, IdxC), BDT.U.Conc, BDT.C.OutV(IdxS, IdxC))
                         If isProper Then
                             AppendNonmeasInputValue("C", IdxS, IdxC, Prev2D, TypesMNF)
@@ -617,9 +617,9 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.T.n
-            Success = IsValueObservable("T", IdxS, 0, VarTP, TpS)
+            Success = IsValueObservable("T", IdxS, 0, Tp, TpS)
             If Success = False Then Continue For
-            If VarTP = ValTP.N Or TypesMNF = True Then
+            If Tp = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("T", BDT.T.Tp(IdxS), BDT.U.Temp, BDT.T.OutV(IdxS))
                 If isProper Then
                     AppendNonmeasInputValue("T", IdxS, 0, Prev2D, TypesMNF)
@@ -631,9 +631,9 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.P.n
-            Success = IsValueObservable("P", IdxS, 0, VarTP, TpS)
+            Success = IsValueObservable("P", IdxS, 0, Tp, TpS)
             If Success = False Then Continue For
-            If VarTP = ValTP.N Or TypesMNF = True Then
+            If Tp = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("P", BDT.P.Tp(IdxS), BDT.U.Pres, BDT.P.OutV(IdxS))
                 If isProper Then
                     AppendNonmeasInputValue("P", IdxS, 0, Prev2D, TypesMNF)
@@ -645,9 +645,9 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.X.n
-            Success = IsValueObservable("X", IdxS, 0, VarTP, TpS)
+            Success = IsValueObservable("X", IdxS, 0, Tp, TpS)
             If Success = False Then Continue For
-            If VarTP = ValTP.N Or TypesMNF = True Then
+            If Tp = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("X", BDT.X.Tp(IdxS), BDT.U.Wetn, BDT.X.OutV(IdxS))
                 If isProper Then
                     AppendNonmeasInputValue("X", IdxS, 0, Prev2D, TypesMNF)
@@ -659,9 +659,9 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.Eps.n
-            Success = IsValueObservable("EPS", IdxS, 0, VarTP, TpS)
+            Success = IsValueObservable("EPS", IdxS, 0, Tp, TpS)
             If Success = False Then Continue For
-            If VarTP = ValTP.N Or TypesMNF = True Then
+            If Tp = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("EPS", BDT.Eps.Tp(IdxS), BDT.U.Leng, BDT.Eps.OutV(IdxS))
                 If isProper Then
                     AppendNonmeasInputValue("EPS", IdxS, 0, Prev2D, TypesMNF)
@@ -673,9 +673,9 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.A.n
-            Success = IsValueObservable("V", IdxS, 0, VarTP, TpS)
+            Success = IsValueObservable("V", IdxS, 0, Tp, TpS)
             If Success = False Then Continue For
-            If VarTP = ValTP.N Or TypesMNF = True Then
+            If Tp = ValTP.N Or TypesMNF = True Then
                 isProper = IsProperValue("V", BDT.A.Tp(IdxS), "1", BDT.A.OutV(IdxS))
                 If isProper Then
                     AppendNonmeasInputValue("V", IdxS, 0, Prev2D, TypesMNF)

@@ -733,14 +733,14 @@ Path_004:
     Public Sub UpdateMeasurement(Optional ByRef Improper2D(,) As String = Nothing)
         ' Overwrites inputs of measured values (ValTP.M) with their reconciled outputs, after two
         ' confirmations that both default to No.
-        Dim IdxS As Integer, IdxC As Integer, Success As Boolean, VarTP As String, TpS As String
+        Dim IdxS As Integer, IdxC As Integer, Success As Boolean, Tp As String, TpS As String
         Dim ArrUX(,) As String, UXX(,) As String, IdxX As Integer, IdxY As Integer, strErr2 As String
         Dim TheTitle As String, TheMsg As String
         Dim Tpm As String
         Dim isProper As Boolean
 
         Tpm = ""
-        VarTP = "" : TpS = ""
+        Tp = "" : TpS = ""
         ' Requires a solved task with at least one unknown and one iteration.
         If BDT.Solved = False Then Exit Sub
         If SLV.NX = 0 Then Exit Sub
@@ -776,8 +776,8 @@ Path_004:
         For IdxS = 1 To BDT.Strm.n
             ' Success is not checked. Every stream whose type is not M goes to Improper2D without
             ' a plausibility test.
-            Success = IsValueObservable("S", IdxS, 0, VarTP, TpS)
-            If VarTP = ValTP.M Then
+            Success = IsValueObservable("S", IdxS, 0, Tp, TpS)
+            If Tp = ValTP.M Then
                 AppendMeasInputValue("S", IdxS, 0, UXX)
                 BDT.Strm.InV(IdxS) = BDT.Strm.OutV(IdxS)
             Else
@@ -785,10 +785,10 @@ Path_004:
             End If
             If AreCompsBalanced(IdxS) Then
                 For IdxC = 1 To BDT.C.n
-                    Success = IsValueObservable("C", IdxS, IdxC, VarTP, TpS)
+                    Success = IsValueObservable("C", IdxS, IdxC, Tp, TpS)
                     ' For components and the other kinds, only measured values are considered.
                     ' Implausible ones go to Improper2D and keep their input.
-                    If VarTP = ValTP.M Then
+                    If Tp = ValTP.M Then
                         isProper = IsProperValue("C", BDT.C.Tp(IdxS, IdxC), BDT.U.Conc, BDT.C.OutV(IdxS, IdxC))
                         If isProper Then
                             AppendMeasInputValue("C", IdxS, IdxC, UXX)
@@ -802,8 +802,8 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.T.n
-            Success = IsValueObservable("T", IdxS, 0, VarTP, TpS)
-            If VarTP = ValTP.M Then
+            Success = IsValueObservable("T", IdxS, 0, Tp, TpS)
+            If Tp = ValTP.M Then
                 isProper = IsProperValue("T", BDT.T.Tp(IdxS), BDT.U.Temp, BDT.T.OutV(IdxS))
                 If isProper Then
                     AppendMeasInputValue("T", IdxS, 0, UXX)
@@ -814,8 +814,8 @@ Path_004:
             End If
         Next IdxS
         For IdxS = 1 To BDT.P.n
-            Success = IsValueObservable("P", IdxS, 0, VarTP, TpS)
-            If VarTP = ValTP.M Then
+            Success = IsValueObservable("P", IdxS, 0, Tp, TpS)
+            If Tp = ValTP.M Then
                 isProper = IsProperValue("P", BDT.P.Tp(IdxS), BDT.U.Pres, BDT.P.OutV(IdxS))
                 If isProper Then
                     AppendMeasInputValue("P", IdxS, 0, UXX)
@@ -826,8 +826,8 @@ Path_004:
             End If
         Next IdxS
         For IdxS = 1 To BDT.X.n
-            Success = IsValueObservable("X", IdxS, 0, VarTP, TpS)
-            If VarTP = ValTP.M Then
+            Success = IsValueObservable("X", IdxS, 0, Tp, TpS)
+            If Tp = ValTP.M Then
                 isProper = IsProperValue("X", BDT.X.Tp(IdxS), BDT.U.Wetn, BDT.X.OutV(IdxS))
                 If isProper Then
                     AppendMeasInputValue("X", IdxS, 0, UXX)
@@ -839,8 +839,8 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.Eps.n
-            Success = IsValueObservable("EPS", IdxS, 0, VarTP, TpS)
-            If VarTP = ValTP.M Then
+            Success = IsValueObservable("EPS", IdxS, 0, Tp, TpS)
+            If Tp = ValTP.M Then
                 isProper = IsProperValue("EPS", BDT.Eps.Tp(IdxS), BDT.U.Leng, BDT.Eps.OutV(IdxS))
                 If isProper Then
                     AppendMeasInputValue("EPS", IdxS, 0, UXX)
@@ -852,8 +852,8 @@ Path_004:
         Next IdxS
 
         For IdxS = 1 To BDT.A.n
-            Success = IsValueObservable("V", IdxS, 0, VarTP, TpS)
-            If VarTP = ValTP.M Then
+            Success = IsValueObservable("V", IdxS, 0, Tp, TpS)
+            If Tp = ValTP.M Then
                 isProper = IsProperValue("V", BDT.A.Tp(IdxS), 1.ToString, BDT.A.OutV(IdxS))
                 If isProper Then
                     AppendMeasInputValue("V", IdxS, 0, UXX)

@@ -460,9 +460,9 @@ ChoseOtherTodo:
                         Case 4
                             Jednots = BDT.U.Cnt
                     End Select
-                    Dim MassUnit As String = ""
-                    If GetMassUnit(BDT.U.Flow, MassUnit) <> "" Then
-                        Jednots = Jednots & "/" & MassUnit
+                    Dim TimeUt As String = ""
+                    If GetMassUnit(BDT.U.Flow, TimeUt) <> "" Then
+                        Jednots = Jednots & "/" & TimeUt
                     End If
                     SEL.SelID = Jednots
                     SEL.DstTP = GetVarType(DtbUnit, "") & "U" & ZNak

@@ -132,7 +132,7 @@ Partial Module M18_GUI
         Dim i1 As Integer
         Dim i2 As Integer
         Dim InfoV As Integer
-        Dim Test As Single
+        Dim sngHeight As Single
         Dim sngWidth As Single
         Dim sngWidths() As Single
         Dim sngHeights() As Single
@@ -158,7 +158,7 @@ Partial Module M18_GUI
             For i2 = 0 To UBound(NodeInfo, 2)
                 If NodeInfo(i1, i2) = "" Then
                 Else
-                    MeasureText(s1, FSInt, NodeInfo(i1, i2), sngWidth, Test)
+                    MeasureText(s1, FSInt, NodeInfo(i1, i2), sngWidth, sngHeight)
                     If sngWidths(i2) < 0 Then
                         sngWidths(i2) = sngWidth
                     ElseIf sngWidths(i2) < sngWidth Then

@@ -376,11 +376,11 @@ Partial Module GALSAREN_Pinch
         Dim xsup, ysup, zsup, xcros, EntBal12, nExchUnd As Double
         Dim bFound As Boolean
         Dim dblExchSup, dblExchUnd, dblExch, transfLabel As String
-        Dim nHS(), nCS() As String
-        Dim Grid2D(nCols, nRows), FutureGrid2D(nCols, nRows) As String
+        Dim ListHS(), ListCS() As String
+        Dim Hot(nCols, nRows), Cold(nCols, nRows) As String
         Dim GridHS(,), GridCS(,) As String
 
-        PrepareArrays(ForGrid2D, Grid2D, FutureGrid2D, nHS, nCS)                                    ' cleared of currents utilities != from “PINCH”
+        PrepareArrays(ForGrid2D, Hot, Cold, ListHS, ListCS)                                    ' cleared of currents utilities != from “PINCH”
 
         'Start from the hot currents
         nCols = 1 + BDT.Strm.n
@@ -389,11 +389,11 @@ Partial Module GALSAREN_Pinch
         ' the second the grid column. Only the last dimension can grow under ReDim Preserve, which
         ' is why columns are appended there.
         ReDim GridHS(nCols, nRows)                                                                  ' part of the grid above the pinch
-        PrepareGridHS(ForGrid2D, Grid2D, nHS, nRowHS, GridHS)                                       'extrapolate the hot streams
+        PrepareGridHS(ForGrid2D, Hot, ListHS, nRowHS, GridHS)                                       'extrapolate the hot streams
 
         nColSup = 0
         nExchCSup = 0
-        For iRow = 0 To UBound(nHS)
+        For iRow = 0 To UBound(ListHS)
 
             ' With no exchange above or across the pinch, the hot part gets no exchange columns.
             If (nExchAbove = 0 And nExchCross = 0) Then
@@ -401,13 +401,13 @@ Partial Module GALSAREN_Pinch
             End If
 
             ' A single empty entry means there are no hot streams.
-            If (UBound(nHS) = 0 And nHS(0) = "") Then                             'check if the pinch exists
+            If (UBound(ListHS) = 0 And ListHS(0) = "") Then                             'check if the pinch exists
                 Exit For
             End If
 
-            dblExchSup = nHS(iRow)                                  'reads an extreme hot flow from those extrapolated from the previous subroutine
+            dblExchSup = ListHS(iRow)                                  'reads an extreme hot flow from those extrapolated from the previous subroutine
 
-            HotstreamAbove(dblExchSup, iRow, nCols, Grid2D, Above2D, Cross2D, nExchCSup, GridHS)
+            HotstreamAbove(dblExchSup, iRow, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
         Next
 
         ' Columns 0 to 3 hold headers, so the marker goes right after the last above-pinch
@@ -416,41 +416,41 @@ Partial Module GALSAREN_Pinch
 
         ReDim Preserve GridHS(nCols, nColSup)
 
-        For iRow = 0 To UBound(nHS)
+        For iRow = 0 To UBound(ListHS)
 
             ' The marker is written before the Exit For test, so it appears even when nothing
-            ' crosses the pinch, as long as nHS has an element.
+            ' crosses the pinch, as long as ListHS has an element.
             GridHS(0, nColSup) = G_PINCH
             If nExchCross = 0 Then Exit For
 
-            dblExchSup = nHS(iRow)
-            HotstreamCross(dblExchSup, iRow, nColSup, nCols, Grid2D, Above2D, Cross2D, nExchCSup, GridHS)
+            dblExchSup = ListHS(iRow)
+            HotstreamCross(dblExchSup, iRow, nColSup, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
         Next
 
         nExchCSup = nColSup - 3
 
-        For iRow = 0 To UBound(nHS)
+        For iRow = 0 To UBound(ListHS)
             If nExchUnder = 0 And nExchCross = 0 Then Exit For
-            dblExchSup = nHS(iRow)
-            HotstreamUnder(dblExchSup, iRow, nCols, Grid2D, Cross2D, Under2D, nExchCSup, GridHS)
+            dblExchSup = ListHS(iRow)
+            HotstreamUnder(dblExchSup, iRow, nCols, Hot, Cross2D, Under2D, nExchCSup, GridHS)
         Next
 
         ReDim GridCS(nCols, nRows)    'part of the grid below the pinch
         nExchCS = 0
-        Call PrepareGridCS(ForGrid2D, FutureGrid2D, nCS, nRowCs, GridCS)
+        Call PrepareGridCS(ForGrid2D, Cold, ListCS, nRowCs, GridCS)
 
         nExchCS = 0 ' l'ho spostato all'inizio nel sub precedente
-        For iRow = 0 To UBound(nCS)
+        For iRow = 0 To UBound(ListCS)
 
-            dblExchSup = nCS(iRow)
+            dblExchSup = ListCS(iRow)
 
-            iRow12 = GetRowIdx(0, dblExchSup, FutureGrid2D, 4)
-            jLabel = GetRowLastIdx(0, dblExchSup, FutureGrid2D, 4)
+            iRow12 = GetRowIdx(0, dblExchSup, Cold, 4)
+            jLabel = GetRowLastIdx(0, dblExchSup, Cold, 4)
             For jRow = jLabel To iRow12 Step -1
 
-                If FutureGrid2D(jRow, 4) = dblExchSup Then            ' if a cold flow is found under the pinch
+                If Cold(jRow, 4) = dblExchSup Then            ' if a cold flow is found under the pinch
 
-                    transfLabel = FutureGrid2D(jRow, 0)               ' label of the exchange off Cold Stream
+                    transfLabel = Cold(jRow, 0)               ' label of the exchange off Cold Stream
                     jCol = GetRowIdx(0, transfLabel, Above2D, 0)      ' row in the Exchanges above the pinch
                     If jCol < 0 Then
                         jCol = GetRowIdx(0, transfLabel, Cross2D, 0)
@@ -468,7 +468,7 @@ Partial Module GALSAREN_Pinch
                     If jCol > -1 Then                                 ' if the Exchange exists !!:  its exchanges are stored in GridCS
                         nExchCS += 1
                         ReDim Preserve GridCS(nCols, 3 + nExchCS)
-                        SplitExchName(FutureGrid2D(jRow, 0), dblExchUnd, dblExch)
+                        SplitExchName(Cold(jRow, 0), dblExchUnd, dblExch)
                         transfLabel = dblExchUnd                ' cold stream
                         transfLabel = dblExchUnd
                         ' For an exchange with the environment, the hot stream label is used.
@@ -484,7 +484,7 @@ Partial Module GALSAREN_Pinch
                         ' the cold exchange shifts one column right.
                         If 3 + nExchCS <= UBound(GridHS, 2) Then
                             If GridHS(0, 3 + nExchCS) <> G_PINCH Then
-                                jEnvir = GetRowIdx(0, GridHS(0, 3 + nExchCS) & ">ENVIRON", Grid2D, 0) ' genericos "Existing exchanges" with "ENVIRON"?
+                                jEnvir = GetRowIdx(0, GridHS(0, 3 + nExchCS) & ">ENVIRON", Hot, 0) ' genericos "Existing exchanges" with "ENVIRON"?
                             End If
                             If jEnvir > -1 Then
                                 ReDim Preserve GridCS(nCols, 3 + nExchCS)
@@ -501,16 +501,16 @@ Partial Module GALSAREN_Pinch
 
         nCols4 = 3 + nExchCS + 1
         ReDim Preserve GridCS(nCols, nCols4)
-        For iRow = 0 To UBound(nCS)
+        For iRow = 0 To UBound(ListCS)
             GridCS(0, nCols4) = G_PINCH
             If nExchCross = 0 Then Exit For
-            dblExchSup = nCS(iRow)
+            dblExchSup = ListCS(iRow)
 
-            iRow12 = GetRowIdx(0, dblExchSup, FutureGrid2D, 4)
-            jLabel = GetRowLastIdx(0, dblExchSup, FutureGrid2D, 4)
+            iRow12 = GetRowIdx(0, dblExchSup, Cold, 4)
+            jLabel = GetRowLastIdx(0, dblExchSup, Cold, 4)
             For jRow = jLabel To iRow12 Step -1
-                If FutureGrid2D(jRow, 4) = dblExchSup Then               ' if a cold flow is found under the pinch
-                    jCol = GetRowIdx(0, FutureGrid2D(jRow, 0), Cross2D, 0)   'Exchanges on cold current above the pinch through the pinch
+                If Cold(jRow, 4) = dblExchSup Then               ' if a cold flow is found under the pinch
+                    jCol = GetRowIdx(0, Cold(jRow, 0), Cross2D, 0)   'Exchanges on cold current above the pinch through the pinch
 
                     If jCol > -1 Then
                         zcros = CSng(Val(Cross2D(jCol, 4)))
@@ -519,7 +519,7 @@ Partial Module GALSAREN_Pinch
                     End If
 
                     If jCol > -1 Then
-                        SplitExchName(FutureGrid2D(jRow, 0), transfLabel, "")
+                        SplitExchName(Cold(jRow, 0), transfLabel, "")
                         GridCS(1 + iRow, nCols4) = transfLabel
                     End If
                 End If
@@ -529,19 +529,19 @@ Partial Module GALSAREN_Pinch
         ' Starts one short of the marker offset, so with the write at 3 + nExchCS + 1 the first
         ' below-pinch column is nCols4 + 1. For example, nCols4 = 6 gives column 7.
         nExchCS = nCols4 - 1 - 3
-        For iRow = 0 To UBound(nCS)
+        For iRow = 0 To UBound(ListCS)
             If nExchUnder = 0 And nExchCross = 0 Then Exit For
-            dblExchSup = nCS(iRow)
+            dblExchSup = ListCS(iRow)
 
-            iRow12 = GetRowIdx(0, dblExchSup, FutureGrid2D, 4)        ' return the row at which the Stream is, in the array with the Exchanges lying and crossing the pinch
+            iRow12 = GetRowIdx(0, dblExchSup, Cold, 4)        ' return the row at which the Stream is, in the array with the Exchanges lying and crossing the pinch
 
-            jLabel = GetRowLastIdx(0, dblExchSup, FutureGrid2D, 4)    'last row of stream with Exchanges lying and crossing the pinch
+            jLabel = GetRowLastIdx(0, dblExchSup, Cold, 4)    'last row of stream with Exchanges lying and crossing the pinch
 
             For jRow = jLabel To iRow12 Step -1
-                If FutureGrid2D(jRow, 4) = dblExchSup Then ' if a cold flow is found under the pinch
+                If Cold(jRow, 4) = dblExchSup Then ' if a cold flow is found under the pinch
                     'and not above the pinch
 
-                    jCol = GetRowIdx(0, FutureGrid2D(jRow, 0), Cross2D, 0)   'Exchanges on cold current above the pinch through the pinch
+                    jCol = GetRowIdx(0, Cold(jRow, 0), Cross2D, 0)   'Exchanges on cold current above the pinch through the pinch
 
                     If jCol > -1 Then
                         zcros = CSng(Val(Cross2D(jCol, 4)))
@@ -550,14 +550,14 @@ Partial Module GALSAREN_Pinch
                     End If
 
                     If jCol < 0 Then
-                        jCol = GetRowIdx(0, FutureGrid2D(jRow, 0), Under2D, 0)      'Exchanges on cold current below the pinch
+                        jCol = GetRowIdx(0, Cold(jRow, 0), Under2D, 0)      'Exchanges on cold current below the pinch
 
                     End If
 
                     If jCol > -1 Then
                         nExchCS += 1
                         ReDim Preserve GridCS(nCols, 3 + nExchCS + 1)
-                        SplitExchName(FutureGrid2D(jRow, 0), transfLabel, "")
+                        SplitExchName(Cold(jRow, 0), transfLabel, "")
                         GridCS(0, 3 + nExchCS + 1) = transfLabel
                         GridCS(1 + iRow, 3 + nExchCS + 1) = transfLabel
                     End If

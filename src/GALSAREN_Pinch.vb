@@ -375,7 +375,7 @@ Partial Module GALSAREN_Pinch
         Dim zcros, ycros As Single
         Dim xsup, ysup, zsup, xcros, EntBal12, nExchUnd As Double
         Dim bFound As Boolean
-        Dim dblExchSup, dblExchUnd, dblExch, transfLabel As String
+        Dim StrmID, dblExchUnd, dblExch, transfLabel As String
         Dim ListHS(), ListCS() As String
         Dim Hot(nCols, nRows), Cold(nCols, nRows) As String
         Dim GridHS(,), GridCS(,) As String
@@ -405,9 +405,9 @@ Partial Module GALSAREN_Pinch
                 Exit For
             End If
 
-            dblExchSup = ListHS(iRow)                                  'reads an extreme hot flow from those extrapolated from the previous subroutine
+            StrmID = ListHS(iRow)                                  'reads an extreme hot flow from those extrapolated from the previous subroutine
 
-            HotstreamAbove(dblExchSup, iRow, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
+            HotstreamAbove(StrmID, iRow, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
         Next
 
         ' Columns 0 to 3 hold headers, so the marker goes right after the last above-pinch
@@ -423,16 +423,16 @@ Partial Module GALSAREN_Pinch
             GridHS(0, nColSup) = G_PINCH
             If nExchCross = 0 Then Exit For
 
-            dblExchSup = ListHS(iRow)
-            HotstreamCross(dblExchSup, iRow, nColSup, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
+            StrmID = ListHS(iRow)
+            HotstreamCross(StrmID, iRow, nColSup, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
         Next
 
         nExchCSup = nColSup - 3
 
         For iRow = 0 To UBound(ListHS)
             If nExchUnder = 0 And nExchCross = 0 Then Exit For
-            dblExchSup = ListHS(iRow)
-            HotstreamUnder(dblExchSup, iRow, nCols, Hot, Cross2D, Under2D, nExchCSup, GridHS)
+            StrmID = ListHS(iRow)
+            HotstreamUnder(StrmID, iRow, nCols, Hot, Cross2D, Under2D, nExchCSup, GridHS)
         Next
 
         ReDim GridCS(nCols, nRows)    'part of the grid below the pinch
@@ -442,13 +442,13 @@ Partial Module GALSAREN_Pinch
         nExchCS = 0 ' l'ho spostato all'inizio nel sub precedente
         For iRow = 0 To UBound(ListCS)
 
-            dblExchSup = ListCS(iRow)
+            StrmID = ListCS(iRow)
 
-            iRow12 = GetRowIdx(0, dblExchSup, Cold, 4)
-            jLabel = GetRowLastIdx(0, dblExchSup, Cold, 4)
+            iRow12 = GetRowIdx(0, StrmID, Cold, 4)
+            jLabel = GetRowLastIdx(0, StrmID, Cold, 4)
             For jRow = jLabel To iRow12 Step -1
 
-                If Cold(jRow, 4) = dblExchSup Then            ' if a cold flow is found under the pinch
+                If Cold(jRow, 4) = StrmID Then            ' if a cold flow is found under the pinch
 
                     transfLabel = Cold(jRow, 0)               ' label of the exchange off Cold Stream
                     jCol = GetRowIdx(0, transfLabel, Above2D, 0)      ' row in the Exchanges above the pinch
@@ -504,12 +504,12 @@ Partial Module GALSAREN_Pinch
         For iRow = 0 To UBound(ListCS)
             GridCS(0, nCols4) = G_PINCH
             If nExchCross = 0 Then Exit For
-            dblExchSup = ListCS(iRow)
+            StrmID = ListCS(iRow)
 
-            iRow12 = GetRowIdx(0, dblExchSup, Cold, 4)
-            jLabel = GetRowLastIdx(0, dblExchSup, Cold, 4)
+            iRow12 = GetRowIdx(0, StrmID, Cold, 4)
+            jLabel = GetRowLastIdx(0, StrmID, Cold, 4)
             For jRow = jLabel To iRow12 Step -1
-                If Cold(jRow, 4) = dblExchSup Then               ' if a cold flow is found under the pinch
+                If Cold(jRow, 4) = StrmID Then               ' if a cold flow is found under the pinch
                     jCol = GetRowIdx(0, Cold(jRow, 0), Cross2D, 0)   'Exchanges on cold current above the pinch through the pinch
 
                     If jCol > -1 Then
@@ -531,14 +531,14 @@ Partial Module GALSAREN_Pinch
         nExchCS = nCols4 - 1 - 3
         For iRow = 0 To UBound(ListCS)
             If nExchUnder = 0 And nExchCross = 0 Then Exit For
-            dblExchSup = ListCS(iRow)
+            StrmID = ListCS(iRow)
 
-            iRow12 = GetRowIdx(0, dblExchSup, Cold, 4)        ' return the row at which the Stream is, in the array with the Exchanges lying and crossing the pinch
+            iRow12 = GetRowIdx(0, StrmID, Cold, 4)        ' return the row at which the Stream is, in the array with the Exchanges lying and crossing the pinch
 
-            jLabel = GetRowLastIdx(0, dblExchSup, Cold, 4)    'last row of stream with Exchanges lying and crossing the pinch
+            jLabel = GetRowLastIdx(0, StrmID, Cold, 4)    'last row of stream with Exchanges lying and crossing the pinch
 
             For jRow = jLabel To iRow12 Step -1
-                If Cold(jRow, 4) = dblExchSup Then ' if a cold flow is found under the pinch
+                If Cold(jRow, 4) = StrmID Then ' if a cold flow is found under the pinch
                     'and not above the pinch
 
                     jCol = GetRowIdx(0, Cold(jRow, 0), Cross2D, 0)   'Exchanges on cold current above the pinch through the pinch

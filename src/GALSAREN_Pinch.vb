@@ -371,7 +371,7 @@ Partial Module GALSAREN_Pinch
         Dim nExchCross As Integer = CountExchs(Cross2D)
         Dim nExchUnder As Integer = CountExchs(Under2D)
         Dim iRow12, jLabel, jCol, iRow, jRow, jEnth, jEnvir, nColsAdd, nRows4 As Integer
-        Dim nExchCSup, nExchCS, nRowHS, nRowCs, nColSup, nCols4, nGridExch, nGridUnder As Integer
+        Dim nExchHS, nExchCS, nRowHS, nRowCs, nColSup, nCols4, nGridExch, nGridUnder As Integer
         Dim zcros, ycros As Single
         Dim xsup, ysup, zsup, xcros, EntBal12, nExchUnd As Double
         Dim bFound As Boolean
@@ -392,7 +392,7 @@ Partial Module GALSAREN_Pinch
         PrepareGridHS(ForGrid2D, Hot, ListHS, nRowHS, GridHS)                                       'extrapolate the hot streams
 
         nColSup = 0
-        nExchCSup = 0
+        nExchHS = 0
         For iRow = 0 To UBound(ListHS)
 
             ' With no exchange above or across the pinch, the hot part gets no exchange columns.
@@ -407,12 +407,12 @@ Partial Module GALSAREN_Pinch
 
             StrmID = ListHS(iRow)                                  'reads an extreme hot flow from those extrapolated from the previous subroutine
 
-            HotstreamAbove(StrmID, iRow, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
+            HotstreamAbove(StrmID, iRow, nCols, Hot, Above2D, Cross2D, nExchHS, GridHS)
         Next
 
         ' Columns 0 to 3 hold headers, so the marker goes right after the last above-pinch
         ' exchange. For example, two exchanges in columns 4 and 5 put PINCH in column 6.
-        nColSup = 3 + nExchCSup + 1
+        nColSup = 3 + nExchHS + 1
 
         ReDim Preserve GridHS(nCols, nColSup)
 
@@ -424,15 +424,15 @@ Partial Module GALSAREN_Pinch
             If nExchCross = 0 Then Exit For
 
             StrmID = ListHS(iRow)
-            HotstreamCross(StrmID, iRow, nColSup, nCols, Hot, Above2D, Cross2D, nExchCSup, GridHS)
+            HotstreamCross(StrmID, iRow, nColSup, nCols, Hot, Above2D, Cross2D, nExchHS, GridHS)
         Next
 
-        nExchCSup = nColSup - 3
+        nExchHS = nColSup - 3
 
         For iRow = 0 To UBound(ListHS)
             If nExchUnder = 0 And nExchCross = 0 Then Exit For
             StrmID = ListHS(iRow)
-            HotstreamUnder(StrmID, iRow, nCols, Hot, Cross2D, Under2D, nExchCSup, GridHS)
+            HotstreamUnder(StrmID, iRow, nCols, Hot, Cross2D, Under2D, nExchHS, GridHS)
         Next
 
         ReDim GridCS(nCols, nRows)    'part of the grid below the pinch

@@ -371,9 +371,9 @@ Partial Module GALSAREN_Pinch
         Dim nExchCross As Integer = CountExchs(Cross2D)
         Dim nExchUnder As Integer = CountExchs(Under2D)
         Dim iRow12, jLabel, jCol, iRow, jRow, jEnth, jEnvir, nColsAdd, nRows4 As Integer
-        Dim nExchHS, nExchCS, nRowHS, nRowCs, nColSup, nCols4, nGridExch, nGridUnder As Integer
+        Dim nExchHS, nExchCS, nRowHS, nRowCs, nColSup, nCols4, nGridExch, nGridCross As Integer
         Dim zcros, ycros As Single
-        Dim xsup, ysup, zsup, xcros, EntBal12, nExchUnd As Double
+        Dim xsup, ysup, zsup, xcros, EntBal12, QAcross As Double
         Dim bFound As Boolean
         Dim StrmID, dblExchUnd, dblExch, transfLabel As String
         Dim ListHS(), ListCS() As String
@@ -626,7 +626,7 @@ Partial Module GALSAREN_Pinch
         GridHS(3, 1) = "Q Across"
         For jEnth = 4 To nRows
             EntBal12 = 0.0
-            nExchUnd = 0.0
+            QAcross = 0.0
             For iExch = 1 + nRows4 To nRowHS + nRows4
                 If GridHS(iExch, jEnth) <> "" Then
                     nGridExch = GetRowIdx(0, GridHS(iExch, jEnth), ForGrid2D, 0)
@@ -644,10 +644,10 @@ Partial Module GALSAREN_Pinch
                         EntBal12 += Val(ForGrid2D(nGridExch, 7))
                         GridHS(2, jEnth) = Str(EntBal12)
 
-                        nGridUnder = GetRowIdx(0, GridHS(iExch, jEnth), Cross2D, 0)
-                        If nGridUnder > -1 Then
-                            nExchUnd += Val(Cross2D(nGridUnder, 5))           'sommatoria entalpie backward nei vari iExch per ottenere un unico record delle entalpie cumulate backward
-                            GridHS(3, jEnth) = Str(nExchUnd)                        'entalpie backward
+                        nGridCross = GetRowIdx(0, GridHS(iExch, jEnth), Cross2D, 0)
+                        If nGridCross > -1 Then
+                            QAcross += Val(Cross2D(nGridCross, 5))           'sommatoria entalpie backward nei vari iExch per ottenere un unico record delle entalpie cumulate backward
+                            GridHS(3, jEnth) = Str(QAcross)                        'entalpie backward
                         End If
                     End If
                 End If
@@ -665,7 +665,7 @@ Partial Module GALSAREN_Pinch
         GridCS(nCols - 0, 1) = ""
         For jEnth = 4 To nRows
             EntBal12 = 0.0
-            nExchUnd = 0.0
+            QAcross = 0.0
 
             For iExch = 1 To nRowCs
                 If GridCS(iExch, jEnth) <> "" Then
@@ -679,10 +679,10 @@ Partial Module GALSAREN_Pinch
                         EntBal12 += Val(ForGrid2D(nGridExch, 7))
                         GridCS(nCols - 2, jEnth) = Str(EntBal12)
 
-                        nGridUnder = GetRowIdx(0, GridCS(iExch, jEnth), Cross2D, 0)
-                        If nGridUnder > -1 Then
-                            nExchUnd += Val(Cross2D(nGridUnder, 5))           ' total cumulative backward balances in various exchanges to obtain enthalpies
-                            GridCS(nCols - 1, jEnth) = Str(nExchUnd)                ' entalpie backward
+                        nGridCross = GetRowIdx(0, GridCS(iExch, jEnth), Cross2D, 0)
+                        If nGridCross > -1 Then
+                            QAcross += Val(Cross2D(nGridCross, 5))           ' total cumulative backward balances in various exchanges to obtain enthalpies
+                            GridCS(nCols - 1, jEnth) = Str(QAcross)                ' entalpie backward
                         End If
                     End If
                 End If

@@ -61,8 +61,8 @@ Partial Module GALSAREN_Pinch
         Dim nPinchCurve As Integer
         Dim bTargPinch, bLimitPinch As Boolean
         Dim ForGrid2D(,), UnderStr2D(,), CrossStr2D(,), AboveStr2D(,), NetGrid(,) As String
-        Dim nPinch, i, nRow12, nHR, iCS, indCS, indHS, iHS As Integer
-        Dim dblT, CpCS, CpHS, Tmin, Tmn12, hR_Target, Tmin2 As Double
+        Dim nPinch, i, nRow12, nHR, iHC1, iHC2, iCC1, iCC2 As Integer
+        Dim dblT, SumHC, SumCC, Tmin, Tmn12, hR_Target, Tmin2 As Double
         Dim CornerCurve(), HR(), tcCS(), FlowRateHs(), FlowRateCs(), CumHR() As Double
         Dim CumHR_Target(,) As Double
         Dim thPinch(), tcPinch(), enthPinch() As Double
@@ -110,13 +110,13 @@ Partial Module GALSAREN_Pinch
             ReduceStreams("CS", Exch2D)
 
             'Perform Heat Cascade
-            HeatCascade(dblDeltaT, Exch2D, nHR, CornerCurve, iCS, indCS, CpCS, HR, indHS, iHS, CpHS, tcCS, CumHR)
-            HeatCurves(nHR, CornerCurve, iCS, indCS, CpCS, HR, indHS, iHS, CpHS, tcCS, CumHR, nPinchCurve)
+            HeatCascade(dblDeltaT, Exch2D, nHR, CornerCurve, iHC1, iHC2, SumHC, HR, iCC1, iCC2, SumCC, tcCS, CumHR)
+            HeatCurves(nHR, CornerCurve, iHC1, iHC2, SumHC, HR, iCC1, iCC2, SumCC, tcCS, CumHR, nPinchCurve)
             bTargPinch = IsThreshhold(dblDeltaT, CornerCurve, HR, tcCS, Tmn12, hR_Target, CumHR_Target)
 
-            ' For example, dblDeltaT = 10 with corners 85 (cold) and 90 (hot) gives 85 + 5 - (90 -
+            ' For example, dblDeltaT = 10 with corners 85 (hot) and 90 (cold) gives 85 + 5 - (90 -
             ' 5) = 5, so the upper-limit case holds.
-            Tmin2 = CornerCurve(indCS) + dblDeltaT / 2 - (CornerCurve(indHS) - dblDeltaT / 2)            'pinch in the Upper Limit
+            Tmin2 = CornerCurve(iHC2) + dblDeltaT / 2 - (CornerCurve(iCC1) - dblDeltaT / 2)            'pinch in the Upper Limit
             ' Compared in Single so Double rounding noise below Zero5 does not trigger the
             ' upper-limit case.
             bLimitPinch = CSng(dblDeltaT - Tmin2) > Zero5

@@ -63,7 +63,7 @@ Partial Module GALSAREN_Pinch
         Dim ForGrid2D(,), UnderStr2D(,), CrossStr2D(,), AboveStr2D(,), NetGrid(,) As String
         Dim nPinch, i, nRow12, nHR, iHC1, iHC2, iCC1, iCC2 As Integer
         Dim dblT, SumHC, SumCC, Tmin, Tmn12, hR_Target, Tmin2 As Double
-        Dim CornerCurve(), HR(), tcCS(), FlowRateHs(), FlowRateCs(), CumHR() As Double
+        Dim CornerCurve(), HR(), eCC(), FlowRateHs(), FlowRateCs(), CumHR() As Double
         Dim CumHR_Target(,) As Double
         Dim thPinch(), tcPinch(), enthPinch() As Double
         Dim StrmOrder() As String
@@ -103,16 +103,16 @@ Partial Module GALSAREN_Pinch
                 Next
             End If
             nHR = UBound(CornerCurve, 1)
-            ReDim HR(nHR), tcCS(nHR), CumHR(nHR), FlowRateHs(nHR), FlowRateCs(nHR)
+            ReDim HR(nHR), eCC(nHR), CumHR(nHR), FlowRateHs(nHR), FlowRateCs(nHR)
 
             'Reduce coerent streams
             ReduceStreams("HS", Exch2D)
             ReduceStreams("CS", Exch2D)
 
             'Perform Heat Cascade
-            HeatCascade(dblDeltaT, Exch2D, nHR, CornerCurve, iHC1, iHC2, SumHC, HR, iCC1, iCC2, SumCC, tcCS, CumHR)
-            HeatCurves(nHR, CornerCurve, iHC1, iHC2, SumHC, HR, iCC1, iCC2, SumCC, tcCS, CumHR, nPinchCurve)
-            bTargPinch = IsThreshhold(dblDeltaT, CornerCurve, HR, tcCS, Tmn12, hR_Target, CumHR_Target)
+            HeatCascade(dblDeltaT, Exch2D, nHR, CornerCurve, iHC1, iHC2, SumHC, HR, iCC1, iCC2, SumCC, eCC, CumHR)
+            HeatCurves(nHR, CornerCurve, iHC1, iHC2, SumHC, HR, iCC1, iCC2, SumCC, eCC, CumHR, nPinchCurve)
+            bTargPinch = IsThreshhold(dblDeltaT, CornerCurve, HR, eCC, Tmn12, hR_Target, CumHR_Target)
 
             ' For example, dblDeltaT = 10 with corners 85 (hot) and 90 (cold) gives 85 + 5 - (90 -
             ' 5) = 5, so the upper-limit case holds.
@@ -149,7 +149,7 @@ Partial Module GALSAREN_Pinch
 
         NetworkGrid(ForGrid2D, 1, thPinch, tcPinch, UnderStr2D, CrossStr2D, AboveStr2D, NetGrid)
 
-        PinchToExcel(strPinch, Tmin, CornerCurve, HR, tcCS, CumHR, CumHR_Target, 1, thPinch, tcPinch, ForGrid2D, NetGrid)
+        PinchToExcel(strPinch, Tmin, CornerCurve, HR, eCC, CumHR, CumHR_Target, 1, thPinch, tcPinch, ForGrid2D, NetGrid)
 
     End Sub
 

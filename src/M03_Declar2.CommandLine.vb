@@ -31,8 +31,8 @@ Partial Module M03_Declar2
 
         Dim IdxPos1 As Integer
 
-        Dim LenBas As Integer
-        Dim LenPnt As Integer
+        Dim InitPos As Integer
+        Dim LastPos As Integer
 
         Dim FnConf1 As Boolean
         Dim SubPath As String
@@ -137,9 +137,9 @@ Partial Module M03_Declar2
                 ElseIf WrdVal Like "A#:*" Or
                WrdVal Like "A##:*" Or
                WrdVal Like "A###:*" Then
-                    LenBas = 0
-                    LenPnt = 0
-                    WorkDay = Val(GetSubstring(WrdVal, "A", ":", LenBas, LenPnt))
+                    InitPos = 0
+                    LastPos = 0
+                    WorkDay = Val(GetSubstring(WrdVal, "A", ":", InitPos, LastPos))
                     k = UBound(ParVct) + 1 + 1
                     ReDim Preserve ParVct(k)
                     ParVct(k - 1) = "/eD /nD=" & Trim(Str(WorkDay))
@@ -155,8 +155,8 @@ Partial Module M03_Declar2
 
             FnConf1 = False
 
-            SubPath = Trim(GetSubstring2(CmdLine, """", LenBas, LenPnt))
-            If SubPath = "" Then SubPath = Trim(GetSubstring(CmdLine, "[", "]", LenBas, LenPnt))
+            SubPath = Trim(GetSubstring2(CmdLine, """", InitPos, LastPos))
+            If SubPath = "" Then SubPath = Trim(GetSubstring(CmdLine, "[", "]", InitPos, LastPos))
             ReDim ParVct(0)
 
             If SubPath <> "" Then
@@ -179,7 +179,7 @@ Partial Module M03_Declar2
 
                 ' This runs whether or not the .BDT file exists, so a quoted or bracketed name is
                 ' always cut out of the line before the word scans.
-                CmdLine = Trim(Left(CmdLine, LenBas - 1)) & " " & Trim(Mid(CmdLine, LenPnt + 1))   '220210
+                CmdLine = Trim(Left(CmdLine, InitPos - 1)) & " " & Trim(Mid(CmdLine, LastPos + 1))   '220210
                 CmdLine = Trim(CmdLine)                                                            '220210
 
             End If

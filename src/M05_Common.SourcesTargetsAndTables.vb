@@ -151,16 +151,12 @@ Partial Module M05_Common
             TRG.AbsErr(i) = TRG.AbsErr(i + 1)
             TRG.DELIM2(i) = TRG.DELIM2(i + 1)
             TRG.PREF2(i) = TRG.PREF2(i + 1)
-            ' Connection state in src is shifted by the target index here, so it stays aligned
-            ' with the target entries.
-            src.Ole(i) = src.Ole(i + 1)
-            src.Ora(i) = src.Ora(i + 1)
-            src.Obj(i) = src.Obj(i + 1)
-            src.OleFailed(i) = src.OleFailed(i + 1)
-            src.OraFailed(i) = src.OraFailed(i + 1)
-            src.ds(i) = src.ds(i + 1)
-            src.dsf(i) = src.dsf(i + 1)
-            src.rf(i) = src.rf(i + 1)
+            ' The type, format, basis and column AddDataTarget took from the source move with the
+            ' target; the connection state in src stays indexed by source.
+            TRG.TRG(i) = TRG.TRG(i + 1)
+            TRG.FMT(i) = TRG.FMT(i + 1)
+            TRG.BASIS(i) = TRG.BASIS(i + 1)
+            TRG.VCOL(i) = TRG.VCOL(i + 1)
             TRG.CSV(i) = TRG.CSV(i + 1)
         Next
         TRG.n = TRG.n - 1

@@ -582,6 +582,47 @@ Public Class EditorTests
         Assert.Equal(Name(0), Name(1))
     End Sub
 
+    ' ------------------------------------------------------------------ export targets
+
+    ''' <summary>
+    ''' Program > Administration > Targets: targets on the Access source ACC1 and the Excel source
+    ''' XLS1 added, then ACC1's deleted: XLS1's target still shows the Excel type.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetDeletedInTheTargetsEditorLeavesTheOthersTheirType()
+        ImportData.Start()
+        Try
+            Dim Db As String = Path.Combine(WorkDir, "PLANT.ACCDB"), Book As String = Path.Combine(WorkDir, "PLANT.XLSX")
+            MakeNarrowDb(Db) : MakeNarrowWorkbook(Book)
+            DefineSource("MDB", "ACC1", Db, Boxes:=NarrowBoxes()).Close()
+            DefineSource("XLS", "XLS1", Book, Boxes:=NarrowBoxes()).Close()
+            Dim Shown(2) As String
+            USR.ID = "ADMIN"
+            MainWindow().SetMenuProgram()
+            OnDialog(Of frmTrg)(Sub(F)
+                                    For Each ID As String In {"ACC1", "XLS1"}
+                                        F.lstSources.SelectedIndex = F.lstSources.Items.IndexOf(ID)
+                                        F.cmdPlus.PerformClick()
+                                    Next
+                                    F.lstTargets.SelectedIndex = 0 : Shown(0) = F.lblType4.Text
+                                    F.lstTargets.SelectedIndex = 1 : Shown(1) = F.lblType4.Text
+                                    F.lstTargets.SelectedIndex = 0
+                                    F.cmdMinus.PerformClick()
+                                    ' The target left is picked, should the list not show it picked.
+                                    If F.lstTargets.SelectedIndex <> 0 Then F.lstTargets.SelectedIndex = 0
+                                    Shown(2) = F.lblType4.Text
+                                    F.cmdOK.PerformClick()
+                                End Sub)
+            MainWindow().mnuProgramAdmin13.PerformClick()
+            Assert.NotEqual(Shown(0), Shown(1))
+            Assert.Equal(Shown(1), Shown(2))
+            Assert.Equal("XLS1", TRG.ID(1))
+            Assert.Equal(src.src(GetSourceIdx("XLS1")), TRG.TRG(1))
+        Finally
+            ImportData.Finish()
+        End Try
+    End Sub
+
     Private Shared Function GetCompCAS(ByVal Name As String) As String
         Dim Data(,) As String = New String(0, 0) {}
         FileToArray(PathTo.Data, "RFCH.ACCDB", "SELECT NAME,CAS FROM CHEMCOMP", Data)

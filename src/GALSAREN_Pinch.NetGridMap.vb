@@ -86,12 +86,12 @@ Namespace Torlafen.Net
                         Address(ii, 3) = CStr(LineColor)
                         LineStyle = 1
                         Address(ii, 4) = CStr(1)
-                        ' After the swap Thot holds column 3 and Tcold holds column 2. Cold lines
-                        ' run right to left, so Address(ii, 1) is the right-hand end.
+                        ' After the swap Thot holds column 3 (the supply) and Tcold column 2 (the
+                        ' target). Cold lines run right to left, so Address(ii, 1) is the right end.
                         Swap(Thot, Tcold)
-                        If IsGEZero(Tcold - tpCold) Then
+                        If IsGEZero(Thot - tpCold) Then
                             Address(ii, 1) = PinchColLetter & CStr(FirstRow + i)
-                        ElseIf IsLEZero(Thot - tpCold) Then
+                        ElseIf IsLEZero(Tcold - tpCold) Then
                             Address(ii, 2) = PinchColLetter & CStr(FirstRow + i)
                         End If
                         LastRowCS = FirstRow + i

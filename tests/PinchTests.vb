@@ -38,8 +38,51 @@ Public Class PinchTests
         End Try
     End Sub
 
+    ' Solver > pinch on two exchangers that keep 10 C and more: E1 cools H1 200 -> 100 C against
+    ' C2 70 -> 140 C (100 kJ/s), E2 cools H2 100 -> 80 C against C1 30 -> 90 C (60 kJ/s). The
+    ' curves come no closer than 21.8 C, so the analysis takes that threshold, its pinch at 100 C
+    ' hot and 78.2 C cold. Both cold streams start below 78.2 C and end above it, so the grid
+    ' diagram draws each across the pinch line.
+    <Fact>
+    Public Sub ColdStreamsThatCrossThePinch_AreDrawnAcrossThePinchLine()
+        TestApp.Start()
+        Dim SavedBDT As TypeBDT = CloneObj(BDT), SavedVersion As Integer = TSK.AppVersion
+        Dim F As New frmPinch
+        Try
+            BuildNetwork({0, 200, 100, 70, 140, 100, 80, 30, 90}, {0, 100, 60})
+            TSK.AppVersion = 3
+            F.Show()
+            Assert.Equal("10.0", F.lblMinTE.Text)
+            Dim Book As String = Path.Combine(If(PathTo.UserPrint = "", PathTo.User, PathTo.UserPrint), "PRINT.XLSX")
+            If File.Exists(Book) Then File.Delete(Book)
+            F.cmdStart.PerformClick()
+            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+                Dim NG = Pkg.Workbook.Worksheets("NG")
+                Assert.Contains("threshold", NG.Cells(5, 1).Text)
+                Dim Lines = NG.Drawings.OfType(Of OfficeOpenXml.Drawing.ExcelShape)().Where(Function(L) L.Style = eShapeStyle.Line).ToList()
+                Dim PinchCol As Integer = Lines.First(Function(L) (L.Border.Fill.Color.ToArgb() And &HFFFFFF) = &H228B22).From.Column
+                For Each Cold As String In {"C1", "C2"}
+                    Dim Row As Integer = Enumerable.Range(1, NG.Dimension.End.Row).First(Function(r) NG.Cells(r, 1).Text = "CS" AndAlso NG.Cells(r, 2).Text = Cold) - 1
+                    Dim Drawn = Lines.First(Function(L) L.From.Row = Row AndAlso L.To.Row = Row AndAlso L.To.Column > L.From.Column)
+                    Assert.True(Drawn.From.Column < PinchCol AndAlso Drawn.To.Column > PinchCol, Cold & " drawn from column " & Drawn.From.Column & " to " & Drawn.To.Column & ", pinch line at " & PinchCol)
+                Next
+            End Using
+        Finally
+            F.Close()
+            BDT = SavedBDT : TSK.AppVersion = SavedVersion
+        End Try
+    End Sub
+
     ''' <summary>Four water streams, two exchangers, eight temperatures, marked solved.</summary>
     Private Shared Sub BuildNetwork()
+        BuildNetwork({0, 170, 90, 80, 140, 150, 30, 20, 110}, {0, 240, 180})
+    End Sub
+
+    ''' <summary>
+    ''' The same network with H1 in and out, C2 in and out, H2 in and out and C1 in and out at
+    ''' T(1) to T(8), and the duties of E1 and E2 at Q(1) and Q(2).
+    ''' </summary>
+    Private Shared Sub BuildNetwork(T() As Double, Q() As Double)
         InitReconVariables() : InitSolverVariables()
         BDT.U = New TypeU
         DefaultUnits()
@@ -54,15 +97,14 @@ Public Class PinchTests
             BDT.Strm.Tp(s) = ValTP.M : BDT.Strm.InV(s) = Flows(s) : BDT.Strm.OutV(s) = Flows(s) : BDT.Strm.MErr(s) = 0.1
             BDT.C.Tp(s, 1) = ValTP.f : BDT.C.InV(s, 1) = 100 : BDT.C.OutV(s, 1) = 100
         Next
-        Dim T() As Double = {0, 170, 90, 80, 140, 150, 30, 20, 110}
         BDT.T.n = 8 : RedimPresTemps(8)
         For k As Integer = 1 To 8
             BDT.T.ID(k) = "T" & k : BDT.T.Tp(k) = ValTP.M : BDT.T.InV(k) = T(k) : BDT.T.OutV(k) = T(k)
         Next
         BDT.Exch.n = 2 : RedimPresExchs(2)
-        BDT.Exch.ID(1) = "E1" : BDT.Exch.HS(1) = 1 : BDT.Exch.CS(1) = 4 : BDT.Exch.Q(1) = 240
+        BDT.Exch.ID(1) = "E1" : BDT.Exch.HS(1) = 1 : BDT.Exch.CS(1) = 4 : BDT.Exch.Q(1) = Q(1)
         BDT.Exch.HI(1, 1) = 1 : BDT.Exch.HO(1, 1) = 2 : BDT.Exch.CI(1, 1) = 3 : BDT.Exch.CO(1, 1) = 4
-        BDT.Exch.ID(2) = "E2" : BDT.Exch.HS(2) = 2 : BDT.Exch.CS(2) = 3 : BDT.Exch.Q(2) = 180
+        BDT.Exch.ID(2) = "E2" : BDT.Exch.HS(2) = 2 : BDT.Exch.CS(2) = 3 : BDT.Exch.Q(2) = Q(2)
         BDT.Exch.HI(2, 1) = 5 : BDT.Exch.HO(2, 1) = 6 : BDT.Exch.CI(2, 1) = 7 : BDT.Exch.CO(2, 1) = 8
         BDT.Solved = True
     End Sub

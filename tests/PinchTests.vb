@@ -73,6 +73,41 @@ Public Class PinchTests
         End Try
     End Sub
 
+    ' Solver > pinch on the two exchangers of the test above and a third made of two heat nodes:
+    ' NH cools SH1 120 C to SH2 90 C and passes 30 kJ/s by the heat flow QX to NC, which heats SC1
+    ' 40 C to SC2 70 C. NC was made a heat node first, so it comes before NH in the heat node list.
+    ' The threshold is 30 C, the pinch at 100 C hot and 70 C cold: NH gives 20 kJ/s from above
+    ' 100 C to NC's side wholly below 70 C, and E2 20 kJ/s from H2, wholly below 100 C, to C1
+    ' above 70 C, so 40 kJ/s cross the pinch.
+    <Fact>
+    Public Sub HeatNodeExchangerListedColdSideFirst_KeepsItsHeatAcrossThePinch()
+        TestApp.Start()
+        Dim SavedBDT As TypeBDT = CloneObj(BDT), SavedVersion As Integer = TSK.AppVersion
+        Dim F As New frmPinch
+        Try
+            BuildNetwork({0, 200, 100, 70, 140, 100, 80, 30, 90}, {0, 100, 60})
+            AddHeatNodeExchanger()
+            TSK.AppVersion = 3
+            F.Show()
+            Assert.True(F.chkE.Checked And F.chkN.Checked)
+            Dim Book As String = Path.Combine(If(PathTo.UserPrint = "", PathTo.User, PathTo.UserPrint), "PRINT.XLSX")
+            If File.Exists(Book) Then File.Delete(Book)
+            F.cmdStart.PerformClick()
+            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+                Dim NG = Pkg.Workbook.Worksheets("NG")
+                Assert.Contains("threshold: min dT =  30", NG.Cells(5, 1).Text)
+                Dim Across = Enumerable.Range(1, NG.Dimension.End.Row).Where(Function(r) NG.Cells(r, 2).Text = "Q Across").ToList()
+                Assert.Equal(2, Across.Count)
+                For Each r As Integer In Across
+                    Assert.Equal(40, NG.Cells(r, NG.Dimension.End.Column).GetValue(Of Double)(), 6)
+                Next
+            End Using
+        Finally
+            F.Close()
+            BDT = SavedBDT : TSK.AppVersion = SavedVersion
+        End Try
+    End Sub
+
     ''' <summary>Four water streams, two exchangers, eight temperatures, marked solved.</summary>
     Private Shared Sub BuildNetwork()
         BuildNetwork({0, 170, 90, 80, 140, 150, 30, 20, 110}, {0, 240, 180})
@@ -107,6 +142,34 @@ Public Class PinchTests
         BDT.Exch.ID(2) = "E2" : BDT.Exch.HS(2) = 2 : BDT.Exch.CS(2) = 3 : BDT.Exch.Q(2) = Q(2)
         BDT.Exch.HI(2, 1) = 5 : BDT.Exch.HO(2, 1) = 6 : BDT.Exch.CI(2, 1) = 7 : BDT.Exch.CO(2, 1) = 8
         BDT.Solved = True
+    End Sub
+
+    ''' <summary>
+    ''' Adds nodes NH and NC, streams SH1 and SH2 (1 kg/s through NH), SC1 and SC2 (through NC),
+    ''' the heat flow QX of 30 kJ/s from NH to NC, and T9-T12 at 120, 90, 40 and 70 C; NC is the
+    ''' first heat node, NH the second.
+    ''' </summary>
+    Private Shared Sub AddHeatNodeExchanger()
+        BDT.Node.n = 2 : RedimPresNodes(2)
+        BDT.Node.ID(1) = "NH" : BDT.Node.ID(2) = "NC"
+        BDT.Strm.n = 9 : RedimPresStrms(9) : RedimPresIncid(9, 2)
+        Dim Names() As String = {"SH1", "SH2", "SC1", "SC2", "QX"}
+        For s As Integer = 5 To 9
+            BDT.Strm.ID(s) = Names(s - 5) : BDT.MS(s) = s
+            BDT.Strm.Tp(s) = ValTP.M : BDT.Strm.InV(s) = 1 : BDT.Strm.OutV(s) = 1 : BDT.Strm.MErr(s) = 0.1
+        Next
+        BDT.Strm.InV(9) = 30 : BDT.Strm.OutV(9) = 30 : BDT.EnS(9) = 1
+        BDT.SN2(5) = 1 : BDT.SN1(6) = 1 : BDT.SN2(7) = 2 : BDT.SN1(8) = 2 : BDT.SN1(9) = 1 : BDT.SN2(9) = 2
+        BDT.Node.nInS(1) = 3 : BDT.Node.InS(1, 1) = 5 : BDT.Node.InS(1, 2) = -6 : BDT.Node.InS(1, 3) = -9
+        BDT.Node.nInS(2) = 3 : BDT.Node.InS(2, 1) = 7 : BDT.Node.InS(2, 2) = -8 : BDT.Node.InS(2, 3) = 9
+        BDT.T.n = 12 : RedimPresTemps(12)
+        For k As Integer = 9 To 12
+            BDT.T.ID(k) = "T" & k : BDT.T.Tp(k) = ValTP.M : BDT.T.InV(k) = {120, 90, 40, 70}(k - 9) : BDT.T.OutV(k) = BDT.T.InV(k)
+        Next
+        ' Func(heat node, place of the stream in the node, 1) is the stream's temperature.
+        BDT.HNode.n = 2 : RedimPresHNodes1(2) : RedimPresHNodes2(2, 3)
+        BDT.HNode.Node(1) = 2 : BDT.HNode.Func(1, 1, 1) = 11 : BDT.HNode.Func(1, 2, 1) = 12
+        BDT.HNode.Node(2) = 1 : BDT.HNode.Func(2, 1, 1) = 9 : BDT.HNode.Func(2, 2, 1) = 10
     End Sub
 
 End Class

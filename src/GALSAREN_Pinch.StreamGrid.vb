@@ -277,8 +277,8 @@ Partial Module GALSAREN_Pinch
             GridCS(nCold, 0) = "CS"
             GridCS(nCold, 1) = StrmID
             ' Copied as text without Str(Val()), so blanks stay blank.
-            GridCS(nCold, 2) = Cold(indC2, 6) 'Tsupply
-            GridCS(nCold, 3) = Cold(indC1, 5) 'Ttarget
+            GridCS(nCold, 2) = Cold(indC2, 6) 'Ttarget
+            GridCS(nCold, 3) = Cold(indC1, 5) 'Tsupply
         Next i
 
         For i = 0 To UBound(ForGrid2D)

@@ -74,6 +74,21 @@ Public Class MiscellaneousTests
         End Try
     End Sub
 
+    ' A variable list to Excel lists each use of a variable (GetUsedArray): S1, fed into N1 and
+    ' taken by twelve user equations, gets all thirteen rows after the blank row that leads its
+    ' block, more than the ten set aside for one variable.
+    <Fact>
+    Public Sub EachUseOfAMuchUsedVariableIsListed()
+        SolverTask.Build()
+        BDT.UDE.n = 12 : RedimPresUDE(12)
+        For i As Integer = 1 To 12
+            BDT.UDE.ID(i) = "E" & i : BDT.UDE.Body(i) = "[S<1>]-" & i : BDT.UDE.Used(i) = 1
+        Next i
+        Dim Arr(,) As String = GetUsedArray("S", New String(,) {{"S1", "Feed"}})
+        Assert.Equal(14, Arr.GetLength(1))
+        Assert.Equal("E12", Arr(3, 13))
+    End Sub
+
     ' The base task solved, without the files of an earlier variant, and the Professional edition
     ' raised in memory for a planner (the tests begin behind the edition check).
     Private Shared Function SolvedForVariants() As frmGUI

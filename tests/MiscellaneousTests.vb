@@ -89,6 +89,17 @@ Public Class MiscellaneousTests
         Assert.Equal("E12", Arr(3, 13))
     End Sub
 
+    ' A reference of a user equation, read back (FromUDE), gives the kind and the indices it was
+    ' written with (ForUDE): component 4 of stream 2, then temperature 7.
+    <Fact>
+    Public Sub EquationReferenceReadsBackAsWritten()
+        Dim TP As String = "", Idx As Object = Nothing, Idx2 As Object = Nothing
+        FromUDE(ForUDE("C", 2, 4), TP, Idx, Idx2)
+        Assert.Equal({"C", "2", "4"}, {TP, CStr(Idx), CStr(Idx2)})
+        FromUDE(ForUDE("T", 7), TP, Idx, Idx2)
+        Assert.Equal({"T", "7", ""}, {TP, CStr(Idx), CStr(Idx2)})
+    End Sub
+
     ' The base task solved, without the files of an earlier variant, and the Professional edition
     ' raised in memory for a planner (the tests begin behind the edition check).
     Private Shared Function SolvedForVariants() As frmGUI

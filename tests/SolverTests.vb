@@ -342,4 +342,29 @@ Public Class SolverTests
         Assert.Equal(54.78, BDT_Solv.C.OutV(3, 1), 2)
     End Sub
 
+    ' A library caller (CalculateModel) hands the opening values of the stock stream S3 in the
+    ' order of their tags: its amount at the start of the period (5), then its temperature then
+    ' (45). The opening stream S3&PZ takes the previous temperature T1&PZ; S3 keeps T1.
+    <Fact>
+    Public Sub Library_OpeningValuesGoToTheOpeningStream()
+        SolverTask.Build()
+        BDT.StS(3) = 1 : BDT.nStS = 1
+        BDT.T.n = 1 : UpdateArrays()
+        BDT.T.ID(1) = "T1" : BDT.T.Tp(1) = ValTP.M : BDT.T.InV(1) = 50 : BDT.T.MErr(1) = 1
+        BDT.sTemp(3).Var = 1
+        BDT.BalTime2 = "04.05.2024 10:00" : BDT.BalTime1 = GetBalTime1(BDT.BalTime2)
+        BDT_Init = CloneObj(BDT)
+        TSK.DLLMode = True
+        Try
+            Dim ErrNum As Integer = -1
+            Assert.Equal(0, CalculateModel({"M&S3&PZ", "T&T1&PZ"}, {"5", "45"}, 0, ErrNum))
+        Finally
+            TSK.DLLMode = False
+        End Try
+        Dim Opening As Integer = GetVectorIdx(1, "S3&PZ", BDT_Anal.Strm.ID)
+        Assert.Equal("T1", BDT_Anal.T.ID(BDT_Anal.sTemp(3).Var))
+        Assert.Equal("T1&PZ", BDT_Anal.T.ID(BDT_Anal.sTemp(Opening).Var))
+        Assert.Equal(BDT_Anal.T.InV(1) - 5, BDT_Anal.T.InV(BDT_Anal.sTemp(Opening).Var), 6)
+    End Sub
+
 End Class

@@ -367,4 +367,41 @@ Public Class SolverTests
         Assert.Equal(BDT_Anal.T.InV(1) - 5, BDT_Anal.T.InV(BDT_Anal.sTemp(Opening).Var), 6)
     End Sub
 
+    ' The stock stream S3 has its amount for the hour 08:00-09:00 in the task's history (Task >
+    ' history > create, store results); then it gets the temperature T1. Solving the next hour
+    ' takes the opening amount from the history, but not the opening temperature, which is not
+    ' there: the run asks first whether the values are to be updated, as it asks for an amount.
+    <Fact>
+    Public Sub OpeningTemperatureMissingFromTheHistoryIsToConfirm()
+        SolverTask.Build()
+        WRK.JustName = "STOCK" : DefResultFiles(WRK.Path, WRK.JustName)
+        File.WriteAllText(WRK.Path & "STOCK.BDT", "")
+        CloseHistory(True) : KillHistoryFile(WRK.Path, WRK.JustName)
+        TSK.AppVersion = 3 : USR.ID = "TEST"
+        Try
+            Using D As New DialogAnswerer
+                D.OnForm = Sub(F)
+                               If TypeOf F Is frmStock Then DirectCast(F, frmStock).cmdOK.PerformClick() Else F.Close()
+                           End Sub
+                Dim G As frmGUI = MainWindow()
+                G.SetAllMenus() : G.mnuTaskHistory0.PerformClick()
+                BDT.StS(3) = 1 : BDT.nStS = 1 : BDT_Init = CloneObj(BDT)
+                BDT.BalTime2 = "04.05.2024 09:00" : BDT.BalTime1 = GetBalTime1(BDT.BalTime2)
+                TSK.AutoMode = True : Assert.Equal(0, RunBase(0)) : TSK.AutoMode = False
+                G.SetAllMenus() : G.mnuTaskHistory1.PerformClick()
+                BDT.T.n = 1 : UpdateArrays()
+                BDT.T.ID(1) = "T1" : BDT.T.Tp(1) = ValTP.M : BDT.T.InV(1) = 50 : BDT.T.MErr(1) = 1
+                BDT.sTemp(3).Var = 1
+                BDT.BalTime2 = "04.05.2024 10:00" : BDT.BalTime1 = GetBalTime1(BDT.BalTime2)
+                BDT_Init = CloneObj(BDT)
+                D.Answer = "No" : D.Texts.Clear()
+                RunBase(0)
+                Assert.Contains(D.Texts, Function(T) T.Contains(Msg(1804)))
+            End Using
+        Finally
+            TSK.AutoMode = False : TSK.AppVersion = 0 : USR.ID = ""
+            CloseHistory(True) : KillHistoryFile(WRK.Path, WRK.JustName)
+        End Try
+    End Sub
+
 End Class

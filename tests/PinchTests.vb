@@ -18,10 +18,7 @@ Public Class PinchTests
             Assert.True(F.chkE.Checked)
             Assert.Equal("10.0", F.lblMinTE.Text)
             Assert.Equal(420, Val(F.lblSumQE.Text.Replace(",", "")))
-            Dim Book As String = Path.Combine(If(PathTo.UserPrint = "", PathTo.User, PathTo.UserPrint), "PRINT.XLSX")
-            If File.Exists(Book) Then File.Delete(Book)
-            F.cmdStart.PerformClick()
-            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+            Using Pkg As OfficeOpenXml.ExcelPackage = StartToBook(F)
                 Dim Names = Pkg.Workbook.Worksheets.Select(Function(W) W.Name).ToList()
                 Assert.Equal({"NG", "GCC", "DF", "CC"}, Names)
                 Dim GCC = Pkg.Workbook.Worksheets("GCC")
@@ -53,10 +50,7 @@ Public Class PinchTests
             TSK.AppVersion = 3
             F.Show()
             Assert.Equal("10.0", F.lblMinTE.Text)
-            Dim Book As String = Path.Combine(If(PathTo.UserPrint = "", PathTo.User, PathTo.UserPrint), "PRINT.XLSX")
-            If File.Exists(Book) Then File.Delete(Book)
-            F.cmdStart.PerformClick()
-            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+            Using Pkg As OfficeOpenXml.ExcelPackage = StartToBook(F)
                 Dim NG = Pkg.Workbook.Worksheets("NG")
                 Assert.Contains("threshold", NG.Cells(5, 1).Text)
                 Dim Lines = NG.Drawings.OfType(Of OfficeOpenXml.Drawing.ExcelShape)().Where(Function(L) L.Style = eShapeStyle.Line).ToList()
@@ -90,10 +84,7 @@ Public Class PinchTests
             TSK.AppVersion = 3
             F.Show()
             Assert.True(F.chkE.Checked And F.chkN.Checked)
-            Dim Book As String = Path.Combine(If(PathTo.UserPrint = "", PathTo.User, PathTo.UserPrint), "PRINT.XLSX")
-            If File.Exists(Book) Then File.Delete(Book)
-            F.cmdStart.PerformClick()
-            Using Pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+            Using Pkg As OfficeOpenXml.ExcelPackage = StartToBook(F)
                 Dim NG = Pkg.Workbook.Worksheets("NG")
                 Assert.Contains("threshold: min dT =  30", NG.Cells(5, 1).Text)
                 Dim Across = Enumerable.Range(1, NG.Dimension.End.Row).Where(Function(r) NG.Cells(r, 2).Text = "Q Across").ToList()
@@ -107,6 +98,14 @@ Public Class PinchTests
             BDT = SavedBDT : TSK.AppVersion = SavedVersion
         End Try
     End Sub
+
+    ''' <summary>Clicks Start in the pinch window and opens the PRINT.XLSX it writes (an old one deleted first).</summary>
+    Private Shared Function StartToBook(F As frmPinch) As OfficeOpenXml.ExcelPackage
+        Dim Book As String = Path.Combine(If(PathTo.UserPrint = "", PathTo.User, PathTo.UserPrint), "PRINT.XLSX")
+        If File.Exists(Book) Then File.Delete(Book)
+        F.cmdStart.PerformClick()
+        Return New OfficeOpenXml.ExcelPackage(New FileInfo(Book))
+    End Function
 
     ''' <summary>Four water streams, two exchangers, eight temperatures, marked solved.</summary>
     Private Shared Sub BuildNetwork()

@@ -393,23 +393,24 @@ Public Class ExcelReportTests
     Public Sub EnvironmentBalance_OfTheReconciledExampleIsZero()
         SolveExample()
         Dim Rows As New List(Of String)
-        Dim T As New Timer() With {.Interval = 200}
-        AddHandler T.Tick, Sub()
-                               Dim F As frmBal = Application.OpenForms.OfType(Of frmBal).FirstOrDefault()
-                               If F Is Nothing Then Exit Sub
-                               T.Stop()
-                               F.optData1.Checked = True
-                               For Each G As DataGridView In {F.grdIn, F.grdOut, F.grdSum}
-                                   Rows.Add(String.Join(" ", G.Rows.Cast(Of DataGridViewRow).Select(Function(R) R.Cells(1).FormattedValue)))
-                               Next
-                               F.Close()
-                           End Sub
+        ' Read when the dialog waits for the user, as EnvironmentTotals does.
+        Dim Read As EventHandler = Nothing
+        Read = Sub()
+                   Dim F As frmBal = Application.OpenForms.OfType(Of frmBal).FirstOrDefault()
+                   If F Is Nothing Then Exit Sub
+                   RemoveHandler Application.Idle, Read
+                   F.optData1.Checked = True
+                   For Each G As DataGridView In {F.grdIn, F.grdOut, F.grdSum}
+                       Rows.Add(String.Join(" ", G.Rows.Cast(Of DataGridViewRow).Select(Function(R) R.Cells(1).FormattedValue)))
+                   Next
+                   F.Close()
+               End Sub
         Try
-            T.Start()
+            AddHandler Application.Idle, Read
             TestApp.MainWindow().mnuSystemData7.PerformClick()
             Assert.Equal({"7.40 7.67 15.1", "10.0 5.02 15.1", "0"}, Rows)
         Finally
-            T.Stop()
+            RemoveHandler Application.Idle, Read
             Reset()
         End Try
     End Sub
@@ -421,28 +422,30 @@ Public Class ExcelReportTests
     ''' </summary>
     Private Shared Function EnvironmentTotals(ByVal Choose As Func(Of frmBal, RadioButton)) As List(Of String)
         Dim Rows As New List(Of String)
-        Dim T As New Timer() With {.Interval = 200}
-        AddHandler T.Tick, Sub()
-                               Dim F As frmBal = Application.OpenForms.OfType(Of frmBal).FirstOrDefault()
-                               If F Is Nothing Then Exit Sub
-                               T.Stop()
-                               Try
-                                   F.optData1.Checked = True
-                                   Choose(F).Checked = True
-                                   For Each G As DataGridView In {F.grdIn, F.grdOut, F.grdSum}
-                                       Dim R As DataGridViewRow = G.Rows(If(G Is F.grdSum, 0, G.Rows.Count - 1))
-                                       Rows.Add(String.Join(" ", R.Cells.Cast(Of DataGridViewCell).Skip(1).Select(Function(C) C.FormattedValue)))
-                                   Next
-                               Finally
-                                   F.Close()
-                               End Try
-                           End Sub
+        ' Read when the dialog waits for the user (Idle): a timer could tick inside its Load,
+        ' which pumps messages (EnviBal's DoEvents) before it has laid out the grids.
+        Dim Read As EventHandler = Nothing
+        Read = Sub()
+                   Dim F As frmBal = Application.OpenForms.OfType(Of frmBal).FirstOrDefault()
+                   If F Is Nothing Then Exit Sub
+                   RemoveHandler Application.Idle, Read
+                   Try
+                       F.optData1.Checked = True
+                       Choose(F).Checked = True
+                       For Each G As DataGridView In {F.grdIn, F.grdOut, F.grdSum}
+                           Dim R As DataGridViewRow = G.Rows(If(G Is F.grdSum, 0, G.Rows.Count - 1))
+                           Rows.Add(String.Join(" ", R.Cells.Cast(Of DataGridViewCell).Skip(1).Select(Function(C) C.FormattedValue)))
+                       Next
+                   Finally
+                       F.Close()
+                   End Try
+               End Sub
         Try
-            T.Start()
+            AddHandler Application.Idle, Read
             TestApp.MainWindow().mnuSystemData7.PerformClick()
             Return Rows
         Finally
-            T.Stop()
+            RemoveHandler Application.Idle, Read
             Reset()
         End Try
     End Function

@@ -39,6 +39,7 @@ Partial Module M40_FCH
 		MW = 1
 		Dens = 1
 		CError = False
+		StrmPos = If(Left(UCase(Trim(strTP)), 1) = "H", BDT.Exch.HS(ExchPos), BDT.Exch.CS(ExchPos))
 		If BDT.EnS(StrmPos) = 1 Then Exit Sub
 		If BDT.BalBas = 0 Then Exit Sub
 

@@ -157,6 +157,22 @@ Public Class ThermoTests
         End Try
     End Sub
 
+    ' An exchanger whose cold stream is AIR, on a molar balance: its molecular weight is AIR's.
+    <Fact>
+    Public Sub ExchangerStream_MolecularWeightIsItsStreams()
+        BuildTask()
+        Try
+            BDT.Exch.n = 1 : RedimPresExchs(1) : BDT.Exch.CS(1) = 1
+            BDT.BalBas = 1
+            Dim MW, Dens As Double, CErr As Boolean
+            PropsHE(1, "CI", MW, Dens, CErr)
+            Assert.False(CErr)
+            Assert.Equal(28.851, MW, 3)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
     ' The conversions between mass, mole and volume fractions that the property models use.
     <Fact>
     Public Sub FractionConversions()

@@ -49,7 +49,7 @@ Partial Module M40_FCH
             Case 1, 11
             Case 2, 12
                 Call ParamsS(StrmPos, idx, D1, D2, D3, InputVals, Not bdt.BasicSI)
-                Call VolToMolFract(StrmPos, idx, D1, D2, D3, InputVals, VolFractCompNZ, xMole, 0#, haveSoln)
+                Call VolToMolFract(StrmPos, idx, D1, D2, D3, InputVals, VfEducts, xMole, 0#, haveSoln)
         End Select
 
         ReDim VolFractCompNZ(bdt.c.n)

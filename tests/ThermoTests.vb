@@ -173,6 +173,24 @@ Public Class ThermoTests
         End Try
     End Sub
 
+    ' AIR (ideal gas, -15, at 300 K and 101325 Pa) with its concentrations by volume: its molecular
+    ' weight weighs the components by those shares, 0.767 * 28.014 + 0.233 * 31.998.
+    <Fact>
+    Public Sub VolumeConcentrations_GiveTheStreamsMolecularWeight()
+        BuildTask()
+        Try
+            BDT.T.n = 1 : BDT.P.n = 1 : UpdateArrays()
+            BDT.T.OutV(1) = 300 : BDT.P.OutV(1) = 101325
+            BDT.SModel(1).Var = 15 : BDT.sTemp(1).Var = 1 : BDT.SPres(1).Var = 1
+            BDT.ConcBas(1) = 2
+            Dim CErr As Boolean
+            Assert.Equal(28.942, GetStrmMW(1, 300, 101325, CErr), 3)
+            Assert.False(CErr)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
     ' The conversions between mass, mole and volume fractions that the property models use.
     <Fact>
     Public Sub FractionConversions()

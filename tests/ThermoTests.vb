@@ -174,9 +174,10 @@ Public Class ThermoTests
     End Sub
 
     ' AIR (ideal gas, -15, at 300 K and 101325 Pa) with its concentrations by volume: its molecular
-    ' weight weighs the components by those shares, 0.767 * 28.014 + 0.233 * 31.998.
+    ' weight weighs the components by those shares, 0.767 * 28.014 + 0.233 * 31.998, and on a mass
+    ' balance nitrogen's correction to mass is its density over the mixture's at that state, 28.014 / 28.942.
     <Fact>
-    Public Sub VolumeConcentrations_GiveTheStreamsMolecularWeight()
+    Public Sub VolumeConcentrations_GiveTheStreamsMolecularWeightAndMassCorrection()
         BuildTask()
         Try
             BDT.T.n = 1 : BDT.P.n = 1 : UpdateArrays()
@@ -186,6 +187,10 @@ Public Class ThermoTests
             Dim CErr As Boolean
             Assert.Equal(28.942, GetStrmMW(1, 300, 101325, CErr), 3)
             Assert.False(CErr)
+            Dim Cor, Cor2 As Double
+            CalcConcCor(1, 1, Cor, Cor2, CErr)
+            Assert.False(CErr)
+            Assert.Equal(28.014 / 28.942, Cor, 3)
         Finally
             Restore()
         End Try

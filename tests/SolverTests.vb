@@ -124,6 +124,26 @@ Public Class SolverTests
         Assert.Equal(2.0, Y(2, 7))
     End Sub
 
+    ' E1 heats S1 (cold side, water H2OL(T,P) at 450 K and 300 kPa, which is steam) with S2 (hot
+    ' side, H2OL(T,P) at 350 K, liquid): the stream phase check lists S1, not S2.
+    <Fact>
+    Public Sub PhaseCheck_ChecksEachExchangerStreamWithItsOwnSide()
+        SolverTask.Build()
+        BDT.T.n = 2 : BDT.P.n = 1 : UpdateArrays()
+        BDT.T.InV(1) = 450 : BDT.T.InV(2) = 350 : BDT.P.InV(1) = 300000
+        BDT.Exch.n = 1 : RedimPresExchs(1) : BDT.Exch.ID(1) = "E1" : BDT.Exch.BAL(1) = 1
+        BDT.Exch.CS(1) = 1 : BDT.Exch.HS(1) = 2
+        For Each Side As Integer(,) In {BDT.Exch.CI, BDT.Exch.CO, BDT.Exch.HI, BDT.Exch.HO}
+            Side(1, 0) = -4 : Side(1, 2) = 1
+        Next
+        BDT.Exch.CI(1, 1) = 1 : BDT.Exch.CO(1, 1) = 1 : BDT.Exch.HI(1, 1) = 2 : BDT.Exch.HO(1, 1) = 2
+        SLV.BilTep = 1 : RF.LOG = ""
+        Dim Found(,) As String = Nothing
+        CheckStreamPhase(True, Found)
+        Dim Text As String = String.Join(" ", Found.Cast(Of String)())
+        Assert.Contains("S1", Text) : Assert.DoesNotContain("S2", Text)
+    End Sub
+
     <Fact>
     Public Sub GetEps_CorrectsTheLogMeanForShellPasses()
         ' Counterflow (pass 0) needs no correction; one shell with R = 1 and P = 0.5 gives 0.802.

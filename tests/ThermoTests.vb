@@ -55,6 +55,8 @@ Public Class ThermoTests
         Assert.Equal(1, X)
         Assert.Equal(1 / 0.00100215168, GetDensWater3(300, 3000000, X, ErrNum), 3)
         Assert.Equal(4.17301218, GetHCapacWater3(300, 3000000, X, ErrNum), 6)
+        ' Region 1 backward T(p, s) (the release's table 9) at 80 MPa, 3 kJ/(kg K).
+        Assert.Equal(565.899909, TPS1N(80000000, 3000), 5)
         ' Region 2 at 3500 Pa, 300 K and at 30 MPa, 700 K.
         Assert.Equal(2549911.45, GetEnthWater(-3, 300, 3500, 0, 0, CErr), 0)
         Assert.Equal(1 / 39.4913866, GetDensWater3(300, 3500, X, ErrNum), 8)

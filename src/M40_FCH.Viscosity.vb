@@ -278,11 +278,12 @@ Partial Module M40_FCH
         Call CalcMixtureCrit(xMole, BDT.C.MW, CRT, MWm, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         If IsLEZero(MWm) Then Return 0.0#
 
-        ' T must be nonzero, because it divides here.
-        Dim A1 As Double = 2.12574 + 2063.71 / T + 0.0011926 * MWm
+        ' T must be nonzero, because it divides here. The correlation takes T in degrees Rankine
+        ' (1.8 * T).
+        Dim A1 As Double = 2.12574 + 2063.71 / (1.8 * T) + 0.0011926 * MWm
         ' Equivalent to 1.09809 + 0.0392851 * A1.
         Dim b As Double = 1.09809 - (-0.0392851 * A1)
-        Dim C As Double = (16.7175 + 0.0419188 * MWm) * Math.Pow(T, 1.40256) / (212.209 + 18.1349 * MWm + T)
+        Dim C As Double = (16.7175 + 0.0419188 * MWm) * Math.Pow(1.8 * T, 1.40256) / (212.209 + 18.1349 * MWm + 1.8 * T)
         GetViscNG = C * Math.Exp(A1 * Math.Pow(Dens / 1000.0#, b)) / 10000.0#
         ' Together with the division above, this scales the result down by 10^7 in total.
         GetViscNG = GetViscNG / 1000.0#

@@ -198,6 +198,18 @@ Public Class ThermoTests
         End Try
     End Sub
 
+    ' Natural gas viscosity (-14) of methane at 300 K and 1 atm: about 11.1 µPa s measured.
+    <Fact>
+    Public Sub NaturalGas_ViscosityOfMethane()
+        BuildTask("Methane", "Nitrogen", 100)
+        Try
+            Dim CErr As Boolean, W, Dens As Double
+            Assert.InRange(GetStrmVisc(1, -14, 300, 101325, 0, W, Dens, CErr), 0.0000106, 0.0000116)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
     ' The conversions between mass, mole and volume fractions that the property models use.
     <Fact>
     Public Sub FractionConversions()

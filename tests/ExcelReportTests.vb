@@ -116,6 +116,17 @@ Public Class ExcelReportTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The class column of a solved task's result sheets: S1, entered as measured, is measured and
+    ''' redundant (MC) after the analysis.
+    ''' </summary>
+    <Fact>
+    Public Sub ResultClass_OfASolvedTaskIsTheAnalysedOne()
+        Assert.Equal(0, SolverTask.Solve())
+        Assert.Equal(ValTP.M, BDT.Strm.Tp(1))
+        Assert.Equal(ValTP.MC, GetClass(VarTP.MF, 1))
+    End Sub
+
     ''' <summary>A report equation R1 (Used 3) on S3's flow, which gives the task its report template.</summary>
     Private Shared Sub AddReportEquation()
         BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}

@@ -439,7 +439,7 @@ Partial Module M64_Solver2
                     ' Reaction extents have only a reconciled value, so the measured and error
                     ' values are 0.
                     MValue(ExpItems) = 0
-                    RValue(ExpItems) = BDT.C.OutV(i, j)
+                    RValue(ExpItems) = BDT.RNode.RExt(i, j)
                     EValue(ExpItems) = 0
                     VarTP(ExpItems) = "RE"
                     Tp(ExpItems) = ValTP.n

@@ -144,6 +144,19 @@ Public Class SolverTests
         Assert.Contains("S1", Text) : Assert.DoesNotContain("S2", Text)
     End Sub
 
+    ' A reaction extent at N2 with an export tag is retrieved for export with its reconciled extent.
+    <Fact>
+    Public Sub ExportTags_GiveTheReactionExtent()
+        SolverTask.Build(True)
+        BDT.RNode.n = 1 : BDT.Reac.n = 1 : RedimPresRNodes(1, 1) : RedimPresReactions(1, 1)
+        BDT.RNode.Node(1) = 2 : BDT.RNode.NR(1) = 1 : BDT.RNode.Reac(1, 1) = 1 : BDT.RNode.RExt(1, 1) = 7.5
+        BDT.RNode.ExpTagRE(1, 1) = "RX1[" & GetRExtentUnit(BDT.U.Flow) & "]"
+        Dim Tags(), Kinds(), Tps(), Units() As String, Rates(), Concs() As Integer, MVals(), RVals(), EVals() As Double
+        Assert.Equal(0, RetrieveETagParams(Tags, Rates, Concs, Kinds, Tps, MVals, RVals, EVals, Units))
+        Assert.Equal({"RX1"}, Tags)
+        Assert.Equal(7.5, RVals(0), 9)
+    End Sub
+
     <Fact>
     Public Sub GetEps_CorrectsTheLogMeanForShellPasses()
         ' Counterflow (pass 0) needs no correction; one shell with R = 1 and P = 0.5 gives 0.802.

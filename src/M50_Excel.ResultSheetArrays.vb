@@ -383,8 +383,8 @@ Partial Module M50_Excel
                         utpEX.ArrM(ii, 5) = BDT.RNode.RExt(RID, j)                               'Value
                         utpEX.ArrM(ii, 6) = ""                                      'Value
                         utpEX.ArrM(ii, 7) = utpEX.Ut                                        'UNIT
-                        utpEX.ArrM(ii, 8) = GetITag(QTP, i1)           'Tag input value
-                        utpEX.ArrM(ii, 9) = GetETag(QTP, i1)           'Tag estimated value
+                        utpEX.ArrM(ii, 8) = GetITag(QTP, i, i1)           'Tag input value
+                        utpEX.ArrM(ii, 9) = GetETag(QTP, i, i1)           'Tag estimated value
                     Next Phs
                 End If
 

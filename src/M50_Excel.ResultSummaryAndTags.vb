@@ -318,7 +318,9 @@ Partial Module M50_Excel
         '
         ExportTrg = GetExportName(QTP, ii, CID, j)
         ExportVar = GetVarName2(ExportTrg, j, 1)
-        ExportID = GetVarID(QTP, ii, CID)
+        ' GetVarID takes a reaction extent by reaction node and its place there, not by node and
+        ' reaction as GetExportName does.
+        If QTP <> VarTP.Re Then ExportID = GetVarID(QTP, ii, CID)
         VarUnit = GetTaskUnit(QTP, True)
         Exp1 = ExportVar & VarUnit
         GetETag = Exp1

@@ -127,6 +127,23 @@ Public Class ExcelReportTests
         Assert.Equal(ValTP.MC, GetClass(VarTP.MF, 1))
     End Sub
 
+    ''' <summary>
+    ''' The reaction sheet's export tag of reaction R1 at node N2 (the second node, the only
+    ''' reaction node) names R1 at N2, as the export to target TRG1 does.
+    ''' </summary>
+    <Fact>
+    Public Sub ReactionRow_HasTheExportTagOfItsNodeAndReaction()
+        SolverTask.Build(True)
+        BDT.RNode.n = 1 : BDT.Reac.n = 1 : RedimPresRNodes(1, 1) : RedimPresReactions(1, 1)
+        BDT.Reac.ID(1) = "R1" : BDT.RNode.Node(1) = 2 : BDT.RNode.NR(1) = 1 : BDT.RNode.Reac(1, 1) = 1
+        TRG.n = 1 : TRG.ID = {"", "TRG1"} : TRG.Re = {"", "RE"} : TRG.Delim = {"", "."} : TRG.PREF = {0, 0}
+        TRG.CALC = {"", "R"} : TRG.DELIM2 = {"", "_"} : TRG.PREF2 = {0, 0}
+        BDT.ExpTarget = "TRG1"
+        Dim Ex As New TypeEX With {.Nm = {"", "N2"}}
+        ResultsToExcel3(VarTP.Re, 1, Ex)
+        Assert.Contains("R_RE.R1<N2>", Ex.ArrM(0, 9))
+    End Sub
+
     ''' <summary>A report equation R1 (Used 3) on S3's flow, which gives the task its report template.</summary>
     Private Shared Sub AddReportEquation()
         BDT.UDE.n = 1 : BDT.UDE.ID = {"", "R1"} : BDT.UDE.Desc = {"", ""}

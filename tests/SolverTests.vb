@@ -95,6 +95,27 @@ Public Class SolverTests
         Assert.Equal(5.0, SLV.GCres(1))
     End Sub
 
+    ' 4 y1 + 4 y3 + x1 = 1, 2 y2 + x2 = 2 and y1 + y3 + x3 = 3: y3 leaves row 3 with y1, so it is
+    ' free and row 1 (pivot y1) rests on it; row 2 (pivot y2) moves first, its equation number with it.
+    <Fact>
+    Public Sub Elim_MovesASolvableRowWithItsEquationNumber()
+        TestApp.Start()
+        InitSolverVariables()
+        SLV.NEQ = 3 : SLV.NX = 3 : SLV.NY = 3 : SLV.EpsA = 0.00000000000001 : SLV.EpsR = 0.0001
+        ReDim SLV.IX(3, 3) : ReDim SLV.IY(3, 3) : ReDim SLV.GX(20) : ReDim SLV.GY(20)
+        ReDim SLV.iGX(20) : ReDim SLV.iGY(20) : ReDim SLV.iPX(3) : ReDim SLV.iPY(3) : ReDim SLV.iSP(3)
+        ReDim SLV.GC(3) : ReDim SLV.GCres(3)
+        SLV.IY(1, 1) = 1 : SLV.GY(1) = 4 : SLV.IY(1, 3) = 2 : SLV.GY(2) = 4 : SLV.IY(2, 2) = 3 : SLV.GY(3) = 2
+        SLV.IY(3, 1) = 4 : SLV.GY(4) = 1 : SLV.IY(3, 3) = 5 : SLV.GY(5) = 1 : SLV.KGY = 5
+        SLV.IX(1, 1) = 1 : SLV.GX(1) = 1 : SLV.IX(2, 2) = 2 : SLV.GX(2) = 1 : SLV.IX(3, 3) = 3 : SLV.GX(3) = 1 : SLV.KGX = 3
+        SLV.GC(1) = 1 : SLV.GC(2) = 2 : SLV.GC(3) = 3
+        Assert.Equal(0, Elim())
+        Assert.Equal(2, SLV.HMY) : Assert.Equal(1, SLV.nSP)
+        ' Row 1 holds equation 2 (constant 2 / 2), row 2 equation 1 (1 / 4).
+        Assert.Equal({0.0, 1.0, 0.25}, SLV.GCres.Take(3))
+        Assert.Equal({0, 2, 1, 3}, SLV.jPY)
+    End Sub
+
     ' Two components: per component the node balance sum(sign F c) gives sign c at each flow and
     ' sign F at each concentration (DerivN_M, DerivN_C); each stream's sum(c) - 1 gives 1 at its
     ' concentrations (DerivNorm_C); a reaction extent enters with minus its coefficient (DerivR_RE).

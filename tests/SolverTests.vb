@@ -178,6 +178,19 @@ Public Class SolverTests
         Assert.Equal(7.5, RVals(0), 9)
     End Sub
 
+    ' A virtual auxiliary of S2's water concentration, S2 taking its composition from S1 (MS 1): the
+    ' result goes to S1's concentration row, which takes the balance basis; S2's own row keeps its basis.
+    <Fact>
+    Public Sub VirtualConcentrationResult_SetsTheBasisOfItsRow()
+        SolverTask.Build(True)
+        BDT.MS(2) = 1 : BDT.ConcBas(1) = BDT.BalBas + 1 : BDT.ConcBas(2) = BDT.BalBas + 1
+        BDT_Solv = CloneObj(BDT)
+        BDT_Solv.nViA = 1 : BDT_Solv.A.ID = {"", "[C<2:1>]"} : BDT_Solv.A.OutV = {0, 0.3}
+        TakeVirtResults()
+        Assert.Equal(0.3, BDT.C.OutV(1, 1))
+        Assert.Equal({BDT.BalBas, BDT.BalBas + 1}, {BDT.ConcBas(1), BDT.ConcBas(2)})
+    End Sub
+
     <Fact>
     Public Sub GetEps_CorrectsTheLogMeanForShellPasses()
         ' Counterflow (pass 0) needs no correction; one shell with R = 1 and P = 0.5 gives 0.802.

@@ -617,6 +617,7 @@ Compute_Error:
         If Not FileBackUp(WRK.Path & WRK.JustName & ".BDT", ".BAK") Then ErrBeep()
 
         BDT.BalTime2 = TSK.AutoTime2
+        Task_Save()
         BDT.Solved = False
         BDT_Prev = CType(CloneObj(BDT), TypeBDT)
         Mess = Msg(676, -1)

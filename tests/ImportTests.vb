@@ -510,6 +510,22 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' Task parameters from a grid (PassTaskParams), a stream's reading in kg/h: it is stored in the task's unit, and a
+    ''' row without a tag after it leaves the stream as that row set it.
+    ''' </summary>
+    <Fact>
+    Public Sub TaskParamsFromAGridInTheTaskUnit()
+        MakeTask("ACC1")
+        Dim Grid(,) As Object = {{"", "", "", "", "", "", "", "", ""},
+                                 {"S", "S1", "", "M", 5.0, "2", "", "", "[KG/H]"},
+                                 {"S", "", "", "", "", "", "", "", ""}}
+        Assert.Equal(0, PassTaskParams(Grid))
+        Dim V As Double = RecalcToTaskUnits("S", "KG/H", 5.0, 1)
+        Assert.NotEqual(5.0, V)
+        Assert.Equal(V, BDT.Strm.InV(1))
+    End Sub
+
+    ''' <summary>
     ''' Check sources (import settings screen): the task's sources answer; when a reference names a source the list no
     ''' longer holds, the check fails and the log it shows says so.
     ''' </summary>

@@ -525,6 +525,17 @@ Public Class ImportTests
         Assert.Equal(V, BDT.Strm.InV(1))
     End Sub
 
+    ''' <summary>Exclusion marks of a stream grid (MarkExcluded): flows kept out of the export are marked, a stock's opening stream (&amp;PZ) after them is not.</summary>
+    <Fact>
+    Public Sub StreamGridMarksExcludedFlowsButNotAnOpeningStock()
+        MakeTask("ACC1")
+        BDT.Strm.ID(3) = "S3&PZ" : BDT.StS(3) = 1
+        BDT.OutOfExp(GetVarVectorIdx(0, "MF", G_OutOfExp)) = 1
+        Dim Grid(,) As String = {{"S1"}, {"S3&PZ"}}
+        MarkExcluded("S", Grid)
+        Assert.Equal({"x", ""}, {Grid(0, 1), Grid(1, 1)})
+    End Sub
+
     ''' <summary>
     ''' Check sources (import settings screen): the task's sources answer; when a reference names a source the list no
     ''' longer holds, the check fails and the log it shows says so.

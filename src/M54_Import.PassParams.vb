@@ -198,19 +198,23 @@ Partial Module M54_Import
             ' only observable items whose supplied value passed the check are written, and the
             ' supplied value replaces the measured one.
             If Not UpdateInputs Then
+                ' TaskVal2 keeps the imported value, so that the error is converted as the imported
+                ' value plus the error, less the converted value.
+                TaskVal2 = MValue
                 MValue = RecalcToTaskUnits(VarTP, MUnit, MValue, VarIdx)
                 ' Only a positive error is converted. A zero or negative error is stored
                 ' unchanged.
                 If IsGTZero(ErrValue) Then
-                    TaskVal2 = RecalcToTaskUnits(VarTP, MUnit, MValue + ErrValue, VarIdx) : ErrValue = TaskVal2 - MValue
+                    TaskVal2 = RecalcToTaskUnits(VarTP, MUnit, TaskVal2 + ErrValue, VarIdx) : ErrValue = TaskVal2 - MValue
                 End If
                 If VarIdx > 0 Then SetValType(VarTP, VarIdx, VarMidx, ErrType) : SetVarValue(VarTP, VarIdx, VarMidx, MValue, True) : SetVarError(VarTP, VarIdx, VarMidx, ErrValue)
             Else
                 If Observable2 And ImpOK2 Then
+                    TaskVal2 = SuppliedVal
                     SuppliedVal = RecalcToTaskUnits(VarTP, MUnit, SuppliedVal, VarIdx)
                     MValue = SuppliedVal
                     If IsGTZero(ErrValue) Then
-                        TaskVal2 = RecalcToTaskUnits(VarTP, MUnit, MValue + ErrValue, VarIdx) : ErrValue = TaskVal2 - MValue
+                        TaskVal2 = RecalcToTaskUnits(VarTP, MUnit, TaskVal2 + ErrValue, VarIdx) : ErrValue = TaskVal2 - MValue
                     End If
                     If VarIdx > 0 Then
                         SetValType(VarTP, VarIdx, VarMidx, ErrType)

@@ -510,8 +510,8 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
-    ''' Task parameters from a grid (PassTaskParams), a stream's reading in kg/h: it is stored in the task's unit, and a
-    ''' row without a tag after it leaves the stream as that row set it.
+    ''' Task parameters from a grid (PassTaskParams), a stream's reading in kg/h: it and its error are stored in the task's
+    ''' unit, and a row without a tag after it leaves the stream as that row set it.
     ''' </summary>
     <Fact>
     Public Sub TaskParamsFromAGridInTheTaskUnit()
@@ -522,7 +522,7 @@ Public Class ImportTests
         Assert.Equal(0, PassTaskParams(Grid))
         Dim V As Double = RecalcToTaskUnits("S", "KG/H", 5.0, 1)
         Assert.NotEqual(5.0, V)
-        Assert.Equal(V, BDT.Strm.InV(1))
+        Assert.Equal((V, RecalcToTaskUnits("S", "KG/H", 7.0, 1) - V), (BDT.Strm.InV(1), BDT.Strm.MErr(1)))
     End Sub
 
     ''' <summary>Exclusion marks of a stream grid (MarkExcluded): flows kept out of the export are marked, a stock's opening stream (&amp;PZ) after them is not.</summary>

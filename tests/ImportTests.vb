@@ -536,6 +536,20 @@ Public Class ImportTests
         Assert.Equal({"x", ""}, {Grid(0, 1), Grid(1, 1)})
     End Sub
 
+    ''' <summary>A text export with a column per time of day (ReadTXTValCpt): the hour from 13:00 reads the 13:00 column.</summary>
+    <Fact>
+    Public Sub TextExportByTimeOfDayReadsAnAfternoonHour()
+        Directory.CreateDirectory(Path.Combine(WorkDir, "TXT2"))
+        File.WriteAllLines(Path.Combine(WorkDir, "TXT2", "PLANT20240504.CSV"), {"NAME;12:00:00;13:00:00", "FI-S1;10;20"})
+        ' The screen names a source anew when its format is chosen: TXT1.
+        DefineSource("TXT", "", WorkDir & "\TXT2\", Boxes:=New Dictionary(Of Integer, String) From {{10, "PLANT"}}, Wide:=True).Close()
+        ReadSources("", "")
+        MakeTask("TXT1")
+        Dim Value As String = "", Read As Boolean
+        ReadTXTValCpt(GetSourceIdx("TXT1"), "FI-S1", BalEnd.AddHours(4), False, "", Value, Read)
+        Assert.Equal(("20", True), (Value, Read))
+    End Sub
+
     ''' <summary>
     ''' Check sources (import settings screen): the task's sources answer; when a reference names a source the list no
     ''' longer holds, the check fails and the log it shows says so.

@@ -159,7 +159,6 @@ Partial Module M50_Excel
             Case VarTP.M
                 TheValue = BDT.Strm.Tp(ii)
         End Select
-        GetClass = TheValue
         If BDT.Solved Then
             Select Case QTP
                 Case VarTP.MF
@@ -182,6 +181,7 @@ Partial Module M50_Excel
                     GetClass = BDT_Anal.Strm.Tp(ii)
             End Select
         End If
+        GetClass = TheValue
         '
     End Function
     '

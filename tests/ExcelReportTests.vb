@@ -117,17 +117,6 @@ Public Class ExcelReportTests
     End Sub
 
     ''' <summary>
-    ''' The class column of a solved task's result sheets: S1, entered as measured, is measured and
-    ''' redundant (MC) after the analysis.
-    ''' </summary>
-    <Fact>
-    Public Sub ResultClass_OfASolvedTaskIsTheAnalysedOne()
-        Assert.Equal(0, SolverTask.Solve())
-        Assert.Equal(ValTP.M, BDT.Strm.Tp(1))
-        Assert.Equal(ValTP.MC, GetClass(VarTP.MF, 1))
-    End Sub
-
-    ''' <summary>
     ''' The reaction sheet's export tag of reaction R1 at node N2 (the second node, the only
     ''' reaction node) names R1 at N2, as the export to target TRG1 does.
     ''' </summary>

@@ -73,16 +73,21 @@ Public Class SolverTests
         End Try
     End Sub
 
+    ' An empty system of NEQ equations in NX measured and NY unmeasured variables, for Elim.
+    Private Shared Sub NewElimSystem(ByVal NEQ As Integer, ByVal NX As Integer, ByVal NY As Integer)
+        TestApp.Start()
+        InitSolverVariables()
+        SLV.NEQ = NEQ : SLV.NX = NX : SLV.NY = NY : SLV.EpsA = 0.00000000000001 : SLV.EpsR = 0.0001
+        ReDim SLV.IX(NEQ, NX) : ReDim SLV.IY(NEQ, NY) : ReDim SLV.GX(20) : ReDim SLV.GY(20)
+        ReDim SLV.iGX(20) : ReDim SLV.iGY(20) : ReDim SLV.iPX(NX) : ReDim SLV.iPY(NY) : ReDim SLV.iSP(NY)
+        ReDim SLV.GC(NEQ) : ReDim SLV.GCres(NEQ)
+    End Sub
+
     ' y1 + x1 - x2 + 2 = 0 and y1 - x3 + 5 = 0. Elim pivots y1 in row 1, then x1 in row 2:
     ' row 2 becomes x1 - x2 + x3 - 3 = 0 (the one redundancy) and row 1 y1 - x3 + 5 = 0.
     <Fact>
     Public Sub Elim_SmallSystem_GivesTheReducedForm()
-        TestApp.Start()
-        InitSolverVariables()
-        SLV.NEQ = 2 : SLV.NX = 3 : SLV.NY = 1 : SLV.EpsA = 0.00000000000001 : SLV.EpsR = 0.0001
-        ReDim SLV.IX(2, 3) : ReDim SLV.IY(2, 1) : ReDim SLV.GX(20) : ReDim SLV.GY(20)
-        ReDim SLV.iGX(20) : ReDim SLV.iGY(20) : ReDim SLV.iPX(3) : ReDim SLV.iPY(1) : ReDim SLV.iSP(1)
-        ReDim SLV.GC(2) : ReDim SLV.GCres(2)
+        NewElimSystem(2, 3, 1)
         SLV.IY(1, 1) = 1 : SLV.GY(1) = 1 : SLV.IY(2, 1) = 2 : SLV.GY(2) = 1 : SLV.KGY = 2
         SLV.IX(1, 1) = 1 : SLV.GX(1) = 1 : SLV.IX(1, 2) = 2 : SLV.GX(2) = -1 : SLV.IX(2, 3) = 3 : SLV.GX(3) = -1 : SLV.KGX = 3
         SLV.GC(1) = 2 : SLV.GC(2) = 5
@@ -99,12 +104,7 @@ Public Class SolverTests
     ' free and row 1 (pivot y1) rests on it; row 2 (pivot y2) moves first, its equation number with it.
     <Fact>
     Public Sub Elim_MovesASolvableRowWithItsEquationNumber()
-        TestApp.Start()
-        InitSolverVariables()
-        SLV.NEQ = 3 : SLV.NX = 3 : SLV.NY = 3 : SLV.EpsA = 0.00000000000001 : SLV.EpsR = 0.0001
-        ReDim SLV.IX(3, 3) : ReDim SLV.IY(3, 3) : ReDim SLV.GX(20) : ReDim SLV.GY(20)
-        ReDim SLV.iGX(20) : ReDim SLV.iGY(20) : ReDim SLV.iPX(3) : ReDim SLV.iPY(3) : ReDim SLV.iSP(3)
-        ReDim SLV.GC(3) : ReDim SLV.GCres(3)
+        NewElimSystem(3, 3, 3)
         SLV.IY(1, 1) = 1 : SLV.GY(1) = 4 : SLV.IY(1, 3) = 2 : SLV.GY(2) = 4 : SLV.IY(2, 2) = 3 : SLV.GY(3) = 2
         SLV.IY(3, 1) = 4 : SLV.GY(4) = 1 : SLV.IY(3, 3) = 5 : SLV.GY(5) = 1 : SLV.KGY = 5
         SLV.IX(1, 1) = 1 : SLV.GX(1) = 1 : SLV.IX(2, 2) = 2 : SLV.GX(2) = 1 : SLV.IX(3, 3) = 3 : SLV.GX(3) = 1 : SLV.KGX = 3

@@ -20,9 +20,9 @@ Friend Class XmlToHtmlClass
         _XmlFile = XmlFile
     End Sub
 
-    Public ReadOnly Property GetHtml() As Double
+    Public ReadOnly Property GetHtml() As String
         Get
-            Return CDbl(_HtmlFile)
+            Return _HtmlFile
         End Get
     End Property
 

@@ -882,9 +882,9 @@ Module M99_Dummies
             _XmlFile = XmlFile
         End Sub
 
-        Public ReadOnly Property GetHtml As Double
+        Public ReadOnly Property GetHtml As String
             Get
-                Return CDbl(_HtmlFile)
+                Return _HtmlFile
             End Get
         End Property
 

@@ -74,6 +74,21 @@ Public Class MiscellaneousTests
         End Try
     End Sub
 
+    ' An XML file converted to HTML gives its HTML back: each converter makes the leaf Tag a row.
+    <Fact>
+    Public Sub XmlFileConvertedGivesItsHtml()
+        Dim Xml As String = Path.GetTempFileName()
+        Try
+            File.WriteAllText(Xml, "<Root><Tag>S1</Tag></Root>")
+            Dim Html As String = New XmlToHtmlClass(Xml).GetHtml
+            Assert.Contains("<td>Tag</td><td>S1</td>", Html)
+            Html = New M99_Dummies.XmlToHtmlClass(Xml).GetHtml
+            Assert.Contains("<td>Tag</td><td>S1</td>", Html)
+        Finally
+            File.Delete(Xml)
+        End Try
+    End Sub
+
     ' A variable list to Excel lists each use of a variable (GetUsedArray): S1, fed into N1 and
     ' taken by twelve user equations, gets all thirteen rows after the blank row that leads its
     ' block, more than the ten set aside for one variable.

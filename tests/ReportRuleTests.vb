@@ -2,8 +2,9 @@ Imports System.IO
 Imports OfficeOpenXml
 
 ''' <summary>
-''' The rules the reports rest on: how a reference of a template is checked, and how the hourly
-''' values of a source tag become the value of a cell.
+''' The rules the reports rest on: how a reference of a template is checked, how the hourly
+''' values of a source tag become the value of a cell, and which history column gives a reaction
+''' extent.
 ''' </summary>
 <Collection("Program state")>
 Public Class ReportRuleTests
@@ -63,6 +64,31 @@ Public Class ReportRuleTests
             Ws.Cells("A1").Value = ""
             Assert.Equal({"N"}, Agg("RDA", "F1|F2", Hours, 1))
         End Using
+    End Sub
+
+    ' A reaction extent (type RE) of R1 at N2 in the task history has no measured value: the
+    ' cell reads it from the reconciled column, whatever column it would read otherwise.
+    <Fact>
+    Public Sub RecValues_OfAReactionExtentAreTheReconciledOnes()
+        SolverTask.Build(True)
+        BDT.RNode.n = 1 : BDT.Reac.n = 1 : RedimPresRNodes(1, 1) : RedimPresReactions(1, 1)
+        BDT.Reac.ID(1) = "R1" : BDT.RNode.Node(1) = 2 : BDT.RNode.NR(1) = 1 : BDT.RNode.Reac(1, 1) = 1
+        Dim Dir As String = Path.Combine(Path.GetTempPath(), "rechist" & Guid.NewGuid.ToString("N")) & "/"
+        Directory.CreateDirectory(Dir)
+        WRK.Path = Dir : WRK.JustName = "RTASK"
+        CloseHistory(True)
+        Try
+            Assert.True(IsHistCreated())
+            For Each Sql As String In {"INSERT INTO HIST (QTP,QID,QNM,CID,CNM) VALUES ('RE',2,'N2',1,'R1')",
+                                       "INSERT INTO HIST2 (IDX,DTM,CD,MTP,MVAL,RVAL) SELECT [COUNT]," & GetHistDateTimeStr(#3/5/2024 1:00:00 PM#) & ",60,'n',NULL,7.5 FROM HIST"}
+                Assert.True(ExecuteDML(HDB.Ole, Sql))
+            Next
+            Assert.Equal({"7.5"}, GetRecValuesForVar("N2", "RE", "R1", "AVG", "MVAL", #3/5/2024#, 1, False, False, False))
+        Finally
+            CloseHistory(True)
+            WRK.Path = "" : WRK.JustName = ""
+            Directory.Delete(Dir, True)
+        End Try
     End Sub
 
 End Class

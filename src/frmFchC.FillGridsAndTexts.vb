@@ -300,20 +300,20 @@ Partial Public Class frmFchC
                 FillSum(strCounter)
             End If
 
-            ' The property sections are loaded only when Grid2 has rows. With no rows they are not
-            ' reloaded here.
-            ReadArray3(strCounter)
-            ' The property sections receive the compound row L_RowIdx, not L_RowIdx2. They show
-            ' row 0 of the per-compound query result, whichever mixture row is selected.
-            FillTexts3(L_RowIdx)
-            ReadArray4(strCounter)
-            FillTexts4(L_RowIdx)
-            ReadArray5(strCounter)
-            FillTexts5(L_RowIdx)
-            ReadArray6(strCounter)
-            FillTexts6(L_RowIdx)
-
         End If
+
+        ' The property sections are loaded whether or not Grid2 has rows, so a compound without
+        ' elements shows its own (empty) properties.
+        ReadArray3(strCounter)
+        ' The property sections receive the compound row L_RowIdx, not L_RowIdx2. They show
+        ' row 0 of the per-compound query result, whichever mixture row is selected.
+        FillTexts3(L_RowIdx)
+        ReadArray4(strCounter)
+        FillTexts4(L_RowIdx)
+        ReadArray5(strCounter)
+        FillTexts5(L_RowIdx)
+        ReadArray6(strCounter)
+        FillTexts6(L_RowIdx)
 
     End Sub
 

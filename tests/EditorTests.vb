@@ -563,6 +563,34 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub CompoundWithoutElementsShowsNoCriticalDataOfTheOneBefore()
+        ' A new compound has no elements yet: picked after Methane, its critical-property page
+        ' is empty, not Methane's.
+        Dim PutBack As Action = KeepDataFile("RFCH.ACCDB")
+        Try
+            Dim Tc(1) As String
+            USR.ID = "ADMIN"
+            MainWindow().SetMenuProgram()
+            OnDialog(Of frmFchC)(Sub(F)
+                                     F.Text10.Text = "" : F.Text11.Text = "Acetone" : F.Text12.Text = "67-64-1"
+                                     F.Combo14.SelectedIndex = 0
+                                     F.cmdNew.PerformClick()
+                                     Dim Row = Function(Name As String) F.Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = Name).Index
+                                     ClickCell(F.Grid, Row("Methane"), 1)
+                                     Tc(0) = F.Text30.Text
+                                     ClickCell(F.Grid, Row("Acetone"), 1)
+                                     Tc(1) = F.Text30.Text
+                                     F.cmdClose.PerformClick()
+                                 End Sub)
+            MainWindow().mnuProgramAdmin5.PerformClick()
+            Assert.NotEqual("", Tc(0))
+            Assert.Equal("", Tc(1))
+        Finally
+            PutBack()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MixtureComponentKeepsItsNameOnDelete()
         ' The mixture editor's component box takes its name from the component list only.
         Dim Name(1) As String

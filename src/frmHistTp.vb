@@ -251,6 +251,9 @@ Public Class frmHistTp
     End Sub
 
     Private Sub imgRegister_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles imgRegister.Paint
+        ' The login is asked for when the picture is first drawn, not at each repaint (the dialog
+        ' closing repaints it); a click on the picture asks again.
+        RemoveHandler imgRegister.Paint, AddressOf imgRegister_Paint
         LoginUser()
     End Sub
     Private Sub imgRegister_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles imgRegister.Click

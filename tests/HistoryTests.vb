@@ -257,6 +257,36 @@ Public Class HistoryTests
     End Sub
 
     ''' <summary>
+    ''' Task > history > type history by a user of limited rights: the screen asks for the login once; the login
+    ''' cancelled, the screen stays open without asking again.
+    ''' </summary>
+    <Fact>
+    Public Sub TypeHistoryAsksALimitedUserToLogInOnce()
+        DefineSqlSource("")
+        WRK.Path = Dir : WRK.JustName = "HTASK"
+        USR.Rank = "1"
+        Dim Logins, Waited As Integer
+        Dialogs.OnForm = Sub(Frm As Form)
+                             If TypeOf Frm Is frmSelec Then
+                                 DirectCast(Frm, frmSelec).lvwTag0.Items.Cast(Of ListViewItem).First(Function(x) x.Text = "SQLHIST").Selected = True
+                                 DirectCast(Frm, frmSelec).TakeItem()
+                             ElseIf TypeOf Frm Is frmLogin2 Then
+                                 Logins += 1
+                                 ' Asked again and again, the type history is closed after the third.
+                                 If Logins >= 3 Then Application.OpenForms.OfType(Of frmHistTp).Single.DialogResult = DialogResult.Cancel
+                                 DirectCast(Frm, frmLogin2).cmdCancel.PerformClick()
+                             ElseIf TypeOf Frm Is frmHistTp AndAlso Logins > 0 Then
+                                 Waited += 1
+                                 If Waited > 5 Then DirectCast(Frm, frmHistTp).cmdClose.PerformClick()
+                             End If
+                         End Sub
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        F.mnuTaskHistory6.PerformClick()
+        Assert.Equal(1, Logins)
+    End Sub
+
+    ''' <summary>
     ''' ErrMan started without a task (RunErrMan as ErrManStarted calls it, past its checks), choosing an SQL Server
     ''' history that holds no task yet: the type history opens to insert one, not in the 'frmHistTp_Load' box.
     ''' </summary>

@@ -78,8 +78,9 @@ Err_Renamed:
         If MsgBox(S2, vbQuestion + vbYesNo, GetTaskCapt(False, True)) <> vbYes Then Exit Sub
         Refresh()
         ' A stored record at the same time stamp is deleted only after the user confirms, so
-        ' saving replaces it instead of adding a duplicate.
-        If Not Ok Then DelHistTimeStamp(TimeStamp, False)
+        ' saving replaces it instead of adding a duplicate, and only for a solved balance, the
+        ' only one that SaveHistRec stores.
+        If Not Ok AndAlso BDT.Solved Then DelHistTimeStamp(TimeStamp, False)
         ' BDT.BalTime2 is switched to the chosen date only for the save and then restored, so the
         ' rest of the program keeps its balance time.
         Dim TempBalTime2 As String = BDT.BalTime2

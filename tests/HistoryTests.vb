@@ -159,6 +159,25 @@ Public Class HistoryTests
     End Sub
 
     <Fact>
+    Public Sub ChoosingAStoredTimeStampWithoutASolvedBalanceKeepsItsValues()
+        ' Task > history > choose a time stamp, the balance no longer solved: the save stores
+        ' nothing (SaveHistRec), so overwriting the stored time stamp leaves its rows.
+        Assert.True(IsHistCreated())
+        SolveAt("05.03.2024 14:00", 100)
+        Assert.True(IsHistRecSaved(Nothing, False))
+        BDT.Solved = False
+        Dialogs.OnForm = Sub(Frm As Form)
+                             If TypeOf Frm Is frmHist Then DirectCast(Frm, frmHist).cmdOK.PerformClick()
+                         End Sub
+        Dim F As frmGUI = TestApp.MainWindow()
+        F.SetAllMenus()
+        F.mnuTaskHistory2.PerformClick()
+        Dim t = StoredS1()
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal(100.0, CDbl(t.Rows(0)("MVAL")), 6)
+    End Sub
+
+    <Fact>
     Public Sub AnOldMdbHistoryIsConvertedWhenTheTaskLooksForItsHistory()
         ' <task>.MDB of an older version: IsHistPresent (task open, menus) makes <task>.ACCDB from it, rows and all
         File.Copy(PathTo.Conf & "TEMP_HST.ACCDB", Dir & "HTASK.MDB")

@@ -591,6 +591,20 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub KinematicViscosityBoxTakesNoLetter()
+        ' The kinematic viscosity at 100 F (Text62) takes a number only, as the other property boxes.
+        Dim Typed As New KeyPressEventArgs("a"c)
+        USR.ID = "ADMIN"
+        MainWindow().SetMenuProgram()
+        OnDialog(Of frmFchC)(Sub(F)
+                                 GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.Text62, {Typed})
+                                 F.cmdClose.PerformClick()
+                             End Sub)
+        MainWindow().mnuProgramAdmin5.PerformClick()
+        Assert.Equal(Chr(0), Typed.KeyChar)
+    End Sub
+
+    <Fact>
     Public Sub MixtureComponentKeepsItsNameOnDelete()
         ' The mixture editor's component box takes its name from the component list only.
         Dim Name(1) As String

@@ -1032,7 +1032,7 @@ Public Class frmImp
                     End Select
                     ShowError(ErrMsg)
                     grdImp.Focus()
-                    Exit Sub
+                    GoTo ExitFunc
                 End If
 
                 If Not Check_TagName(PAR.VarTP, L_RatePos, CurCol, ErrMsg) Then
@@ -1049,7 +1049,7 @@ Public Class frmImp
                     End Select
                     ShowError(ErrMsg)
                     grdImp.Focus()
-                    Exit Sub
+                    GoTo ExitFunc
                 End If
             Next ii
 
@@ -1090,7 +1090,7 @@ Public Class frmImp
                         End Select
                         ShowError(ErrMsg)
                         grdImpC.Focus()
-                        Exit Sub
+                        GoTo ExitFunc
                     End If
 
                     If Not CheckC_TagName(L_RatePos, L_ConcPos, CurCol, ErrMsg) Then
@@ -1110,7 +1110,7 @@ Public Class frmImp
                         End Select
                         ShowError(ErrMsg)
                         grdImpC.Focus()
-                        Exit Sub
+                        GoTo ExitFunc
                     End If
 
                 Next jj
@@ -1169,7 +1169,7 @@ Public Class frmImp
                         grdImp.FirstDisplayedCell = grdImp.CurrentCell
                         ShowError(ErrMsg)
                         grdImp.Focus()
-                        Exit Sub
+                        GoTo ExitFunc
                     End If
                 End If
 

@@ -734,6 +734,33 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' Task > Import > import settings on the example, OK pressed while S1's water is measured with no error: the check
+    ''' names it; its type then keyed to N (unmeasured) reaches the task, and OK passes.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportSettingsTakeATypeKeyedAfterAFailedCheck()
+        Dim G As frmGUI = OpenExample()
+        BDT.C.MErr(1, 1) = 0
+        Dim Result As Windows.Forms.DialogResult
+        Using Boxes As New DialogAnswerer()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmImp)
+                               If F Is Nothing Then Exit Sub
+                               F.cmdOK.PerformClick()
+                               F.grdImpC.CurrentCell = F.grdImpC.Rows(0).Cells(1)
+                               GetType(Windows.Forms.Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(F.grdImpC, {New Windows.Forms.KeyPressEventArgs("N"c)})
+                               F.cmdOK.PerformClick()
+                               Result = F.DialogResult
+                               If F.Visible Then F.cmdCancel.PerformClick()
+                           End Sub
+            G.mnuTaskImport0.PerformClick()
+            Assert.Single(Boxes.Texts)
+        End Using
+        Assert.Equal(Windows.Forms.DialogResult.OK, Result)
+        Assert.Equal("N", BDT.C.Tp(1, 1))
+    End Sub
+
+    ''' <summary>
     ''' Task > Import > import settings on the example: the source and the tag picked in the selectors for S1's first
     ''' component, its unit cell left blank, are kept after OK with the task's concentration unit.
     ''' </summary>

@@ -554,7 +554,7 @@ Partial Public Class frmImp1
                     sErrMsg = GetValErrMess(iCol, sRefID)
                     ShowError(sErrMsg, "")
                     grdImp.Focus()
-                    Exit Sub
+                    GoTo ErrorHandler
                 End If
 
                 If Not Check_TagName(PAR.VarTP, L_RatePos, iCol, sErrMsg) Then
@@ -565,7 +565,7 @@ Partial Public Class frmImp1
                     sErrMsg += GetTagErrMess(iCol, sRefID)
                     ShowError(sErrMsg, "")
                     grdImp.Focus()
-                    Exit Sub
+                    GoTo ErrorHandler
                 End If
             Next
             With grdImp
@@ -605,7 +605,7 @@ Partial Public Class frmImp1
                             sErrMsg += GetCValErrMess(iCol, sConcID)
                             ShowError(sErrMsg, "")
                             grdImpC.Focus()
-                            Exit Sub
+                            GoTo ErrorHandler
                         End If
                         If Not CheckC_TagName(L_RatePos, L_ConcPos, iCol, sErrMsg) Then
                             L_RowIdx = v
@@ -618,7 +618,7 @@ Partial Public Class frmImp1
                             sErrMsg += GetCTagErrMess(iCol, sRefID, sConcID)
                             ShowError(sErrMsg, "")
                             grdImpC.Focus()
-                            Exit Sub
+                            GoTo ErrorHandler
                         End If
                     Next
                 Next
@@ -668,7 +668,7 @@ Partial Public Class frmImp1
                             grdImp.FirstDisplayedCell = grdImp.CurrentCell
                             ShowError(sErrMsg, "")
                             grdImp.Focus()
-                            Exit Sub
+                            GoTo ErrorHandler
                         End If
                     End If
 

@@ -834,6 +834,37 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
+    ''' S3's export tags on the example, OK pressed while S3's water is unmeasured with no value: the check names it; a
+    ''' tag then typed for S3, its error typed after it and the water's value reach the task, and OK passes.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportTagsTakeATagTypedAfterAFailedCheck()
+        Dim G As frmGUI = OpenExample()
+        BDT.C.InV(3, 1) = 0
+        Dim Result As Windows.Forms.DialogResult
+        Using Boxes As New DialogAnswerer()
+            Boxes.OnForm = Sub(Frm)
+                               Dim F = TryCast(Frm, frmExp)
+                               If F Is Nothing Then Exit Sub
+                               F.cmdOK.PerformClick()
+                               ClickCell(F.grdImp, 0, 5)
+                               TypeInto(F.grdImp, 0, 5, "FI-303")
+                               ClickCell(F.grdImp, 0, 3)
+                               TypeInto(F.grdImp, 0, 3, "0.5")
+                               ClickCell(F.grdImpC, 0, 2)
+                               TypeInto(F.grdImpC, 0, 2, "55")
+                               F.cmdOK.PerformClick()
+                               Result = F.DialogResult
+                               If F.Visible Then F.cmdCancel.PerformClick()
+                           End Sub
+            RightClickItem(G, 250, 130, "mnuStreams9")
+            Assert.Single(Boxes.Texts)
+        End Using
+        Assert.Equal(Windows.Forms.DialogResult.OK, Result)
+        Assert.StartsWith("FI-303[", BDT.Strm.ExpTag(3))
+    End Sub
+
+    ''' <summary>
     ''' The task of MakeSolvedTask, its Access target TRG1 chosen afterwards in Task > Export target.
     ''' </summary>
     Private Function ChooseTargetAfterSolving() As frmGUI

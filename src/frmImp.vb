@@ -2115,6 +2115,7 @@ LBL_ERROR:
         IgnoreClickOld = IgnoreClick : IgnoreClick = True
         grdImp.Rows(RowIndex).Cells(ColIndex).Value = SEL.SelID
         IgnoreClick = IgnoreClickOld                            'i wstawianie jednostki bo z jakims returnem to nie idzie
+        If ColIndex = 1 Then Update_TP(GetRatePos(RowIndex), RowIndex)
 
         '===== updatowaie importa w RAM
         If Trim(Rate2D(RowIndex, 4)) = "" Then                                  'Źródło
@@ -2257,6 +2258,7 @@ LBL_ERROR:
         IgnoreClickOld = IgnoreClick : IgnoreClick = True
         grdImpC.Rows(RowIndex).Cells(ColIndex).Value = SEL.SelID
         IgnoreClick = IgnoreClickOld                            'i wstawianie jednostki bo z jakims returnem to nie idzie
+        If ColIndex = 1 Then UpdateC_TP(L_RatePos, RowIndex)
 
         '===== updatowaie importa w RAM
         If Trim(Conc2D(RowIndex, 4)) = "" Then                                  'Źródło

@@ -795,6 +795,33 @@ Public Class ImportTests
         Assert.Equal(("ACC1", Tags(3), UCase(BDT.U.Conc)), (SrcID, Tag, Unit))
     End Sub
 
+    ''' <summary>
+    ''' Task > Import > import settings on the example: the type N picked in the selector for S1 and for its first
+    ''' component is kept after OK.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportSettingsKeepAPickedType()
+        Dim G As frmGUI = OpenExample()
+        Using Boxes As New DialogAnswerer()
+            Boxes.OnForm = Sub(Frm)
+                               If TypeOf Frm Is frmSelec Then
+                                   For Each It As Windows.Forms.ListViewItem In DirectCast(Frm, frmSelec).lvwTag0.Items
+                                       It.Selected = (Trim(It.Text) = ValTP.n)
+                                   Next
+                                   DirectCast(Frm, frmSelec).TakeItem()
+                               ElseIf TypeOf Frm Is frmImp Then
+                                   Dim F = DirectCast(Frm, frmImp)
+                                   ClickCell(F.grdImp, 0, 1)
+                                   ClickCell(F.grdImpC, 0, 1)
+                                   F.cmdOK.PerformClick()
+                               End If
+                           End Sub
+            G.mnuTaskImport0.PerformClick()
+            Assert.Empty(Boxes.Texts)
+        End Using
+        Assert.Equal((ValTP.n, ValTP.n), (BDT.Strm.Tp(1), BDT.C.Tp(1, 1)))
+    End Sub
+
     ''' <summary>The exchanger's import tags (right-click on E1): a row for each of its streams, S2 and S5.</summary>
     <Fact>
     Public Sub ExchangerImportTagsListEachStream()

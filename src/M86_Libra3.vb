@@ -201,7 +201,7 @@ ErrOff:
         Q = (3.0# * C - b * b) / 9.0#
         R = (2.0# * b ^ 3 / 27.0# - b * C / 3.0# + D) / 2.0#
         delta = Q ^ 3 + R ^ 2
-        rCbrt = System.Math.Sign(R) * System.Math.Sqrt(System.Math.Abs(Q))
+        rCbrt = If(R < 0.0#, -1.0#, 1.0#) * System.Math.Sqrt(System.Math.Abs(Q))
         Theta = R / rCbrt ^ 3
 
         'First case: Q > 0

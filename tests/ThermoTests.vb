@@ -210,6 +210,17 @@ Public Class ThermoTests
         End Try
     End Sub
 
+    ' Cubics whose roots lie symmetric about b / 3 (R = 0): (x - 1)(x - 3)(x - 5) has its three
+    ' real roots, (x - 2)^3 + (x - 2) the one root 2.
+    <Fact>
+    Public Sub CubicWithRootsSymmetricAboutTheShift()
+        Dim X1, X2, X3 As Double
+        SolveCubicEquation(-9, 23, -15, X1, X2, X3)
+        Assert.Equal({1.0, 3.0, 5.0}, {X1, X2, X3}.OrderBy(Function(x) x).Select(Function(x) Math.Round(x, 6)))
+        SolveCubicEquation(-6, 13, -10, X1, X2, X3)
+        Assert.Equal({2.0, 2.0, 2.0}, {X1, X2, X3}.Select(Function(x) Math.Round(x, 6)))
+    End Sub
+
     ' The conversions between mass, mole and volume fractions that the property models use.
     <Fact>
     Public Sub FractionConversions()

@@ -173,6 +173,7 @@ Partial Module M66_Calc
 
         ReDim SuspTag(k, 1)
         i = 0
+        dVal = 8 * 10 ^ 29
         Dim Median As Double, ValMax As Double, ValMin As Double, Std As Double
         Dim CurrTest As Boolean
         Dim blnGrubb1 As Boolean, blnGrubbN As Boolean

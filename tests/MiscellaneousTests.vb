@@ -27,6 +27,20 @@ Public Class MiscellaneousTests
         Assert.Equal(15.0, Val(PutValues("[AVG([S<1>];[S<2>])]", False, False, True, ErrNum)))
     End Sub
 
+    ' Seven readings, one without an error (so no reconciliation): none is an outlier, and the
+    ' average is their median, 11.
+    <Fact>
+    Public Sub AverageOfSevenTestedReadingsIsTheirMedian()
+        InitReconVariables()
+        BDT.Strm.n = 7 : RedimPresStrms(7)
+        Dim Vals() As Double = {0, 10, 11, 12, 10, 11, 12, 13}
+        For s As Integer = 1 To 7
+            BDT.Strm.ID(s) = "S" & s : BDT.Strm.InV(s) = Vals(s) : BDT.Strm.MErr(s) = If(s = 1, 0, 1)
+        Next s
+        Dim ErrNum As Integer
+        Assert.Equal(11.0, Val(PutValues("[AVG([S<1>];[S<2>];[S<3>];[S<4>];[S<5>];[S<6>];[S<7>])]", False, False, True, ErrNum)))
+    End Sub
+
     ' The stream editor sets no help topic; its Help button ends where the program's help
     ' ends without a help file, instead of failing on the missing topic.
     <Fact>

@@ -77,7 +77,7 @@ Partial Module M66_Calc
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                SpanN = PartDbl(nVals - 1) - PartDbl(1)
+                SpanN = PartDbl(nVals) - PartDbl(2)
                 If IsNonZero(SpanN) Then
                     DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil
@@ -89,7 +89,7 @@ Partial Module M66_Calc
                     blnDeanDix1 = DeanDix1 > DeanDixUtil
                 End If
 
-                SpanN = PartDbl(nVals - 2) - PartDbl(1)
+                SpanN = PartDbl(nVals) - PartDbl(3)
                 If IsNonZero(SpanN) Then
                     DeanDixN = (PartDbl(nVals) - PartDbl(nVals - 2)) / SpanN
                     blnDeanDixN = DeanDixN > DeanDixUtil

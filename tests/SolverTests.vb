@@ -191,6 +191,18 @@ Public Class SolverTests
         Assert.Equal({BDT.BalBas, BDT.BalBas + 1}, {BDT.ConcBas(1), BDT.ConcBas(2)})
     End Sub
 
+    ' Dixon's r21 (11 to 13 values) and r22 (14 to 20) take the high end's gap over the range
+    ' without the lowest one or two values: 15 after 1 to 10 gives 6 / 13 = 0.46, below 0.575;
+    ' 19 after 1 to 13 gives 7 / 16 = 0.44, below 0.546. Neither is an outlier.
+    <Fact>
+    Public Sub DeanDixon_HighEndRatioOfElevenAndMoreValues()
+        Dim Hi1 As Boolean, HiN As Boolean
+        Assert.False(DeanDixTest(11, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 15}, Hi1, HiN))
+        Assert.False(HiN)
+        Assert.False(DeanDixTest(14, {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 19}, Hi1, HiN))
+        Assert.False(HiN)
+    End Sub
+
     <Fact>
     Public Sub GetEps_CorrectsTheLogMeanForShellPasses()
         ' Counterflow (pass 0) needs no correction; one shell with R = 1 and P = 0.5 gives 0.802.

@@ -91,4 +91,25 @@ Public Class ReportRuleTests
         End Try
     End Sub
 
+    ' A tag pair of which one tag has no readings in the source gives an empty list, as a single tag
+    ' without readings does, and a pair of tags with readings gives a value for the day.
+    <Fact>
+    Public Sub SourceValues_OfATagPairWithoutReadingsAreAnEmptyList()
+        ImportData.Start()
+        Try
+            Dim f As String = Path.Combine(WorkDir, "PLANT.ACCDB")
+            MakeNarrowDb(f)
+            DefineSource("MDB", "ACC1", f, Boxes:=NarrowBoxes()).Close()
+            ReadSources("", "")
+            Dim Idx As Integer = GetSourceIdx("ACC1")
+            Dim Day As Date = BalEnd.Date
+            Assert.Single(GetSrcValuesForTag(Idx, "FI-S1|FI-S2", "", False, Day, 1, False, False))
+            Assert.Empty(GetSrcValuesForTag(Idx, "NOSUCH", "", False, Day, 1, False, False))
+            Assert.Empty(GetSrcValuesForTag(Idx, "FI-S1|NOSUCH", "", False, Day, 1, False, False))
+            Assert.Empty(GetSrcValuesForTag(Idx, "NOSUCH|FI-S1", "", False, Day, 1, False, False))
+        Finally
+            ImportData.Finish()
+        End Try
+    End Sub
+
 End Class

@@ -369,6 +369,7 @@ Partial Public Class frmImp1
             grdImp.Rows(RowIndex).Cells(ColIndex).Value = (SEL.SelID <> "")
         End If
         IgnoreClick = IgnoreClickOld
+        If ColIndex = 1 Then Update_TP(GetRatePos(RowIndex), RowIndex)
 
         ' The import reference is rebuilt only once data source, tag and unit are all filled.
         If Trim(Rate2D(RowIndex, 4)) = "" Then Exit Sub 'data source
@@ -489,6 +490,7 @@ Partial Public Class frmImp1
             grdImpC.Rows(RowIndex).Cells(ColIndex).Value = (SEL.SelID <> "")
         End If
         IgnoreClick = IgnoreClickOld
+        If ColIndex = 1 Then UpdateC_TP(L_RatePos, RowIndex)
 
         If Trim(Conc2D(RowIndex, 4)) = "" Then Exit Sub 'datasource
         If Trim(Conc2D(RowIndex, 5)) = "" Then Exit Sub 'tag
